@@ -1,0 +1,153 @@
+Option Compare Text
+
+<Runtime.InteropServices.ProgId("BackupView_NET.BackupView")>  Public Class BackupView
+    Private sBackUpPath As String
+    Private oProfile As Profile
+    Private iReturn As Short
+    Private sPickedFile As String
+    Private eImportFormat As BabelFiles.FileType
+    Private aFileArray(,) As Object
+    Private iElementNo As String
+    Private sMode As String
+
+    Public WriteOnly Property BackupPath() As String
+        Set(ByVal Value As String)
+            sBackUpPath = Value
+        End Set
+    End Property
+
+    Public WriteOnly Property SetMode() As String
+        Set(ByVal Value As String)
+            sMode = Value
+        End Set
+    End Property
+
+    Public WriteOnly Property Profile() As Profile
+        Set(ByVal Value As Profile)
+            oProfile = Value
+        End Set
+    End Property
+
+    Public ReadOnly Property ReturnValue() As Short
+        Get
+            ReturnValue = iReturn
+        End Get
+    End Property
+
+    Public Sub Class_Terminate_Renamed()
+
+    End Sub
+''' <summary>
+''' This mails the database copy, the license and the chosen backup files to the support address, or
+''' to the fixed address when none is set.
+''' </summary>
+Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
+        Dim oMyMail As New vbMail
+        Dim sCompanyName As String
+        Dim sMessage As String
+        Dim sShortMessage As String
+        Dim i As Integer
+        Dim iEmlTest As Integer
+        Dim oDb As DAL = Nothing
+        Dim sSQL As String = ""
+        Dim sCompanyNo As String = ""
+
+        Try
+
+            sCompanyNo = "1"
+            'Get some info about EMail-address and CompanyName
+            oDb = New DAL
+            oDb.TypeOfDB = DAL.DatabaseType.BBDB
+            If Not oDb.ConnectToDB() Then
+                Throw New Exception(oDb.ErrorMessage)
+            End If
+
+            sSQL = "SELECT * FROM Company "
+            sSQL = sSQL & "WHERE Company_ID = " & sCompanyNo
+
+            oDb.SQL = sSQL
+            If oDb.Reader_Execute() Then
+                Do While oDb.Reader_ReadRecord
+                    sCompanyName = oDb.Reader_GetString("Name")
+                    ' The column is read as a string and converted to Boolean implicitly.
+                    If oDb.Reader_GetString("EmailSMTP") Then
+                        oMyMail.EMail_SMTP = True
+                    Else
+                        oMyMail.EMail_SMTP = False
+                        iEmlTest = 1
+                    End If
+
+                    ' sMessage starts as Nothing, which VB concatenates as an empty string. The
+                    ' text keeps growing if more than one row is read.
+                    sMessage = sMessage & oDb.Reader_GetString("Name") & vbCrLf
+
+                    sMessage = sMessage & vbCrLf & vbCrLf & "Backupfiles from PelnoVik"
+                    sMessage = sMessage & vbCrLf & vbCrLf
+                    sMessage = sMessage & "_____________________________________________________________________" & vbCrLf
+                    sMessage = sMessage & "Systeminfo:" & vbCrLf
+                    sMessage = sMessage & "Programfolder: " & Application.StartupPath & vbCrLf
+                    sMessage = sMessage & "Programversion: " & Application.ProductVersion & vbCrLf
+                    sMessage = sMessage & "Database: " & BB_DatabasePath() & vbCrLf
+                    sMessage = sMessage & "License: " & BB_LicensePath() & vbCrLf & vbCrLf
+
+                    sMessage = sMessage & "Windows version: " & My.Computer.Info.OSFullName & vbCrLf
+                    sMessage = sMessage & "Windows version number: " & My.Computer.Info.OSVersion & vbCrLf
+                    sMessage = sMessage & "Windows platform ID " & My.Computer.Info.OSPlatform & vbCrLf & vbCrLf
+
+                    ' iEmlTest becomes 1 only after a row reports EmailSMTP as false, and it is
+                    ' never cleared, so the mail is built and sent only after such a row.
+                    If iEmlTest = 1 Then
+                        If (oDb.Reader_GetString("EmailSMTP")) And (Len(Trim$(oDb.Reader_GetString("eMailSMTPHost"))) > 0) Then
+                            oMyMail.EMail_SMTP = True
+                            oMyMail.eMailSMTPHost = oDb.Reader_GetString("eMailSMTPHost")
+                        End If
+
+                        oMyMail.eMailSender = oDb.Reader_GetString("eMailSender")
+                        oMyMail.eMailSenderDisplayName = oDb.Reader_GetString("eMailDisplayName")
+                        'Recipient
+                        If Len(oDb.Reader_GetString("EMailSupport")) > 0 Then
+                            oMyMail.AddReceivers(Trim$(oDb.Reader_GetString("EMailSupport")), oDb.Reader_GetString("eMailAutoDisplayName"))
+                        Else
+                            oMyMail.AddReceivers("support@vendor-help.example", oDb.Reader_GetString("eMailAutoDisplayName"))
+                        End If
+                        'Replyto
+                        oMyMail.eMailReplyTo = oDb.Reader_GetString("eMailReplyAdress")
+
+                        'Attachment
+                        oMyMail.Subject = "Backupfiles PelnoVik " & sCompanyName
+                        ' This attaches the database path with "_copy" appended, not the database
+                        ' itself. Nothing here creates that file.
+                        oMyMail.AddAttachment(BB_DatabasePath() & "_copy")
+                        oMyMail.AddAttachment(BB_LicensePath())
+
+                        If Not Array_IsEmpty(aFilesArray) Then
+                            For i = 0 To UBound(aFilesArray, 2)
+                                ' Column 0 marks a chosen file with "TRUE" and column 7 holds its
+                                ' path. Option Compare Text makes this match case-insensitive.
+                                If aFilesArray(0, i) = "TRUE" Then
+                                    oMyMail.AddAttachment(CStr(aFilesArray(7, i)))
+                                End If
+                            Next i
+                        End If
+
+                        oMyMail.Body = sMessage
+
+                        oMyMail.Send()
+
+                        ' Only success is reported to the user. A failed send shows nothing here.
+                        If oMyMail.Success Then
+                            MsgBox(LRS(60224), MsgBoxStyle.Information)
+                        End If
+                        oMyMail = Nothing
+                    End If
+                Loop
+            End If
+        Catch ex As Exception
+            oMyMail = Nothing
+
+            sShortMessage = Err.Description
+            Err.Raise(15011, , sShortMessage)
+        End Try ' We had an error
+
+    End Sub
+End Class
