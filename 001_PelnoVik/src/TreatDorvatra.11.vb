@@ -727,23 +727,23 @@ Partial Module TreatDorvatra
         ' separator, so a failed call reads "300" followed directly by the message.
         Dim sErrorstring As String = "0"
         Try
-            Using oConnection As New Progress.Open4GL.Proxy.Connection(sAppserverConnectionString, "", "", "")
+            Using oConnection As New Global.Progress.Open4GL.Proxy.Connection(sAppserverConnectionString, "", "", "")
 
                 ' 1 = Session-free
                 oConnection.SessionModel = 1
 
                 sErrorstring = "100"
-                Using oOpen4GL As New Progress.Open4GL.Proxy.OpenAppObject(oConnection, "")
+                Using oOpen4GL As New Global.Progress.Open4GL.Proxy.OpenAppObject(oConnection, "")
 
                     ' Two parameters for pelnovikpro_get.p: index 0 is the search text in, and
                     ' index 1 is the case number out.
-                    Dim oparamArray As New Progress.Open4GL.Proxy.ParamArray(2)
+                    Dim oparamArray As New Global.Progress.Open4GL.Proxy.ParamArray(2)
 
 
                     sErrorstring = "200"
                     ' Set inputparameter(s)
-                    oparamArray.AddCharacter(0, sSearchString, Progress.Open4GL.Proxy.ParamArrayMode.INPUT)
-                    oparamArray.AddInteger(1, iSaknr, Progress.Open4GL.Proxy.ParamArrayMode.OUTPUT) ' OUtputparameter  
+                    oparamArray.AddCharacter(0, sSearchString, Global.Progress.Open4GL.Proxy.ParamArrayMode.INPUT)
+                    oparamArray.AddInteger(1, iSaknr, Global.Progress.Open4GL.Proxy.ParamArrayMode.OUTPUT) ' OUtputparameter  
 
                     sErrorstring = "300"
                     oOpen4GL.RunProc("pelnovikpro_get.p", oparamArray)
