@@ -47,6 +47,8 @@ Public Class MAPI
         Catch ex As Exception
             sLastError = ex.Message
             Return 2
+        Finally
+            oMessage.Dispose()
         End Try
     End Function
 
