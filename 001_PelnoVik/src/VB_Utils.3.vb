@@ -12,8 +12,6 @@ Partial Module vb_Utils
     ''' </summary>
     Public Const HELP_CONTEXTMENU = 10
     Public Const HELP_FINDER = 11
-    Public Const HELP_SETPOPUP_POS = 13
-    Public Const HELP_TCARD_OTHER_CALLER = 17
 
     ''' <summary>
     ''' bDebugRunTimeSet guards the cache, so bDebugRuntime is meaningful only once it is True.

@@ -5,9 +5,6 @@ Imports vbBabel.BabelFiles
 
 Partial Module vb_Utils
 
-    Public Const BFFM_SETSELECTIONA As Integer = 1126
-    Public Const HELP_FINDER As Integer = 11
-    Public Const HELP_SETPOPUP_POS As Integer = 13
 
 	'Func:10001
 	Public Sub RaiseInvalidObject()

@@ -4,7 +4,6 @@ Imports VB = Microsoft.VisualBasic
 Imports System.IO
 Imports Microsoft.VisualBasic.Compatibility
 Partial Module vb_Utils
-    Public Const HELP_POPUPID As Integer = 260
 
     Private Function QualifyPath(ByRef sPath As String) As String
         If Len(sPath) > 0 Then

@@ -8,7 +8,6 @@ Imports System.Math
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Module vb_Utils
-	Public Const HELP_CONTEXTMENU As Integer = 10
 	Public Sub FormLRSCaptions(ByRef frm As System.Windows.Forms.Form)
 		On Error Resume Next
 		Dim tempCtrl As System.Windows.Forms.Control

@@ -141,11 +141,9 @@ Partial Module vb_Utils
     Public Const HELP_COMMAND As Integer = &H102
     Public Const HELP_CONTENTS As Integer = &H3
     Public Const HELP_CONTEXT As Integer = &H1
-    Public Const HELP_CONTEXTMENU As Integer = &HA
     Public Const HELP_CONTEXTPOPUP As Integer = &H8
     Public Const HELP_CONTEXTNOFOCUS As Integer = &H108
     Public Const HELP_POPUPID As Integer = &H104
-    Public Const HELP_FINDER As Integer = &HB
     Public Const HELP_FORCEFILE As Integer = &H9
     Public Const HELP_HELPONHELP As Integer = &H4
     ''' <summary>
@@ -163,10 +161,8 @@ Partial Module vb_Utils
     ''' </summary>
     Public Const HELP_SETINDEX As Integer = &H5
     Public Const HELP_SETWINPOS As Integer = &H203
-    Public Const HELP_SETPOPUP_POS As Integer = &HD
     Public Const HELP_TCARD As Integer = &H8000
     Public Const HELP_TCARD_DATA As Integer = &H10
-    Public Const HELP_TCARD_OTHER_CALLER As Integer = &H11
     Public Const HELP_WM_HELP As Integer = &HC
     Public Const HELPMSGSTRING As String = "commdlg_help"
 
