@@ -1,7 +1,7 @@
 ' Stand-in for the export filters of the ActiveReports engine (DataDynamics.ActiveReports.Export.*,
 ' not to be had here): each writes the plain text Document of the stand-in engine to a file in the
 ' plainest valid form of its kind (text, RTF, HTML table, tab-separated cells for Excel, a PDF with
-' the lines in Courier, a TIFF image of each page).
+' the lines in Courier, a black and white TIFF image of each page).
 Option Strict Off
 Option Explicit On
 
@@ -160,41 +160,86 @@ End Namespace
 Namespace DataDynamics.ActiveReports.Export.Tiff
 
     Public Class TiffExport
-        ''' <summary>Writes one TIFF frame a page, the lines drawn on an A4 page at 100 dots an inch.</summary>
-        Public Sub Export(ByVal oDocument As ARDocument, ByVal sFilePath As String)
-            Dim oCodec As System.Drawing.Imaging.ImageCodecInfo = Nothing
-            Dim oParameters As New System.Drawing.Imaging.EncoderParameters(1)
-            Dim aImages As New List(Of System.Drawing.Bitmap)
+        Private Const iWidth As Integer = 827
+        Private Const iHeight As Integer = 1169
 
-            For Each oEncoder As System.Drawing.Imaging.ImageCodecInfo In System.Drawing.Imaging.ImageCodecInfo.GetImageEncoders()
-                If oEncoder.MimeType = "image/tiff" Then oCodec = oEncoder
-            Next
-            Try
+        ''' <summary>Writes an uncompressed black and white TIFF, one image a page: the lines drawn on A4 at 100 dots an inch.</summary>
+        Public Sub Export(ByVal oDocument As ARDocument, ByVal sFilePath As String)
+            Using oFile As New FileStream(sFilePath, FileMode.Create), oOut As New BinaryWriter(oFile)
+                Dim nNextPointer As Long = 4
+                Dim Entry = Sub(iTag As Integer, iType As Integer, nValue As Long)
+                                oOut.Write(CUShort(iTag))
+                                oOut.Write(CUShort(iType))
+                                oOut.Write(CUInt(1))
+                                If iType = 3 Then
+                                    oOut.Write(CUShort(nValue))
+                                    oOut.Write(CUShort(0))
+                                Else
+                                    oOut.Write(CUInt(nValue))
+                                End If
+                            End Sub
+                ' Little-endian header; each page's directory pointer is filled in once its place is known.
+                oOut.Write(New Byte() {73, 73, 42, 0, 0, 0, 0, 0})
                 For i As Integer = 0 To Math.Max(1, oDocument.Pages.Count) - 1
-                    Dim oImage As New System.Drawing.Bitmap(827, 1169)
-                    oImage.SetResolution(100, 100)
-                    Using oGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(oImage)
-                        oGraphics.Clear(System.Drawing.Color.White)
-                        If i < oDocument.Pages.Count Then oDocument.DrawPage(oGraphics, New System.Drawing.Rectangle(50, 50, 727, 1069), i)
-                    End Using
-                    aImages.Add(oImage)
-                Next
-                oParameters.Param(0) = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, CLng(System.Drawing.Imaging.EncoderValue.MultiFrame))
-                aImages(0).Save(sFilePath, oCodec, oParameters)
-                If aImages.Count > 1 Then
-                    oParameters.Param(0) = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, CLng(System.Drawing.Imaging.EncoderValue.FrameDimensionPage))
-                    For i As Integer = 1 To aImages.Count - 1
-                        aImages(0).SaveAdd(aImages(i), oParameters)
+                    Dim aBits() As Byte = PageBits(oDocument, i)
+                    Dim nData As Long = oFile.Position
+                    oOut.Write(aBits)
+                    If oFile.Position Mod 2 = 1 Then oOut.Write(CByte(0))
+                    Dim nDirectory As Long = oFile.Position
+                    oFile.Position = nNextPointer
+                    oOut.Write(CUInt(nDirectory))
+                    oFile.Position = nDirectory
+                    Dim nResolution As Long = nDirectory + 2 + 11 * 12 + 4
+                    oOut.Write(CUShort(11))
+                    Entry(256, 3, iWidth)
+                    Entry(257, 3, iHeight)
+                    Entry(258, 3, 1)
+                    Entry(259, 3, 1)
+                    Entry(262, 3, 0)
+                    Entry(273, 4, nData)
+                    Entry(278, 3, iHeight)
+                    Entry(279, 4, aBits.Length)
+                    Entry(282, 5, nResolution)
+                    Entry(283, 5, nResolution + 8)
+                    Entry(296, 3, 2)
+                    nNextPointer = oFile.Position
+                    oOut.Write(CUInt(0))
+                    For j As Integer = 1 To 2
+                        oOut.Write(CUInt(100))
+                        oOut.Write(CUInt(1))
                     Next
-                    oParameters.Param(0) = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.SaveFlag, CLng(System.Drawing.Imaging.EncoderValue.Flush))
-                    aImages(0).SaveAdd(oParameters)
-                End If
-            Finally
-                For Each oImage As System.Drawing.Bitmap In aImages
-                    oImage.Dispose()
                 Next
-            End Try
+            End Using
         End Sub
+
+        ' Draws the page and packs it one bit a pixel, 1 for a dark pixel.
+        Private Function PageBits(ByVal oDocument As ARDocument, ByVal iPage As Integer) As Byte()
+            Dim iRowBytes As Integer = (iWidth + 7) \ 8
+            Dim aBits(iRowBytes * iHeight - 1) As Byte
+            Dim aPixels(iWidth * iHeight * 4 - 1) As Byte
+
+            Using oImage As New System.Drawing.Bitmap(iWidth, iHeight, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                oImage.SetResolution(100, 100)
+                Using oGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(oImage)
+                    oGraphics.Clear(System.Drawing.Color.White)
+                    If iPage < oDocument.Pages.Count Then oDocument.DrawPage(oGraphics, New System.Drawing.Rectangle(50, 50, iWidth - 100, iHeight - 100), iPage)
+                End Using
+                Dim oData As System.Drawing.Imaging.BitmapData = oImage.LockBits(New System.Drawing.Rectangle(0, 0, iWidth, iHeight), System.Drawing.Imaging.ImageLockMode.ReadOnly, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                For y As Integer = 0 To iHeight - 1
+                    System.Runtime.InteropServices.Marshal.Copy(oData.Scan0 + y * oData.Stride, aPixels, y * iWidth * 4, iWidth * 4)
+                Next
+                oImage.UnlockBits(oData)
+            End Using
+            For y As Integer = 0 To iHeight - 1
+                For x As Integer = 0 To iWidth - 1
+                    Dim p As Integer = (y * iWidth + x) * 4
+                    If CInt(aPixels(p)) + aPixels(p + 1) + aPixels(p + 2) < 384 Then
+                        aBits(y * iRowBytes + x \ 8) = aBits(y * iRowBytes + x \ 8) Or CByte(&H80 >> (x Mod 8))
+                    End If
+                Next
+            Next
+            Return aBits
+        End Function
     End Class
 
 End Namespace
