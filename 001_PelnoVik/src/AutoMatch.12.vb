@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Text.RegularExpressions
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module AutoMatch
 

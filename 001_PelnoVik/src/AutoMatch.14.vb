@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Text.RegularExpressions
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Xml.XPath
 Imports System.String
 Imports System.Reflection

@@ -4,9 +4,9 @@ Option Explicit On
 Imports Scripting
 Imports VB = Microsoft.VisualBasic
 Imports valdeNia
-Imports vbBabel.BabelFiles
-Imports vbBabel.Error
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.Error
+Imports valdeNia.DataAccess
 Imports System.Text.RegularExpressions
 Partial Module AutoMatch
 

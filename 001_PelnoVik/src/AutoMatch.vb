@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DAL
+Imports valdeNia.DAL
 Partial Module AutoMatch
 
     Private lKCounter As Integer

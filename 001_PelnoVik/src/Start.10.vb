@@ -4,10 +4,10 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
 Imports vb_Utils
-Imports vbBabel.BabelFiles.FileType
-Imports vbBabel.BabelFiles.CodePage
-Imports vbBabel.BabelFiles.BankEnum
-Imports vbBabel.BabelFiles.MatchType
+Imports valdeNia.BabelFiles.FileType
+Imports valdeNia.BabelFiles.CodePage
+Imports valdeNia.BabelFiles.BankEnum
+Imports valdeNia.BabelFiles.MatchType
 Imports Scripting
 Imports System.IO
 

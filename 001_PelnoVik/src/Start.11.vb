@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 Imports System.Net.Mail
 Imports System.IO.Compression
 Imports System.Security.Cryptography
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module Start
 

@@ -7,7 +7,7 @@ Imports System.Data.OleDb
 Imports System.Data.SqlClient
 Imports VB = Microsoft.VisualBasic
 Imports System.Net.Mail
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Reflection
 Imports System.IO.Ports
 Imports System.Linq

@@ -1,7 +1,7 @@
 Imports Microsoft.VisualBasic.FileIO
-Imports vbBabel.Babel_env
+Imports valdeNia.Babel_env
 Imports vb_Utils2
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.IO
 Imports LRSCommonStartup
 Imports System.Runtime.CompilerServices

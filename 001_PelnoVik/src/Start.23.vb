@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.Tax
+Imports valdeNia.Tax
 Imports valdeNia
 
 Partial Module Start

@@ -3,7 +3,7 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports System.IO
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports vbLog.Logging
 Imports Microsoft.VisualBasic.FileIO
 Imports BabelSetup
@@ -41,7 +41,7 @@ Partial Module Start
                     End If
                 End If
                 ' lJournalNo retrieves a file number for the original transaction (if any found), else it returns zero
-                If Not vbLog.vb_Utils.EmptyString(oMyDal.Reader_GetString("JNo", True)) Then
+                If Not vb_Utils.EmptyString(oMyDal.Reader_GetString("JNo", True)) Then
                     ' Text is assigned to a Long here. With Option Strict Off, a non-numeric JNo
                     ' throws and is rewrapped below.
                     lJournalNo = oMyDal.Reader_GetString("JNo", True)
@@ -50,32 +50,32 @@ Partial Module Start
                 End If
                 ' R1 to R6 default to "0" because they go unquoted into the INSERT. R7 to R12 are
                 ' quoted there, so empty text is kept as it is.
-                If Not vbLog.vb_Utils.EmptyString(oMyDal.Reader_GetString("R1", True)) Then
+                If Not vb_Utils.EmptyString(oMyDal.Reader_GetString("R1", True)) Then
                     sR1_ReskPosting = oMyDal.Reader_GetString("R1", True)
                 Else
                     sR1_ReskPosting = "0"
                 End If
-                If Not vbLog.vb_Utils.EmptyString(oMyDal.Reader_GetString("R2", True)) Then
+                If Not vb_Utils.EmptyString(oMyDal.Reader_GetString("R2", True)) Then
                     sR2_ReskPosting = oMyDal.Reader_GetString("R2", True)
                 Else
                     sR2_ReskPosting = "0"
                 End If
-                If Not vbLog.vb_Utils.EmptyString(oMyDal.Reader_GetString("R3", True)) Then
+                If Not vb_Utils.EmptyString(oMyDal.Reader_GetString("R3", True)) Then
                     sR3_ReskPosting = oMyDal.Reader_GetString("R3", True)
                 Else
                     sR3_ReskPosting = "0"
                 End If
-                If Not vbLog.vb_Utils.EmptyString(oMyDal.Reader_GetString("R4", True)) Then
+                If Not vb_Utils.EmptyString(oMyDal.Reader_GetString("R4", True)) Then
                     sR4_ReskPosting = oMyDal.Reader_GetString("R4", True)
                 Else
                     sR4_ReskPosting = "0"
                 End If
-                If Not vbLog.vb_Utils.EmptyString(oMyDal.Reader_GetString("R5", True)) Then
+                If Not vb_Utils.EmptyString(oMyDal.Reader_GetString("R5", True)) Then
                     sR5_ReskPosting = oMyDal.Reader_GetString("R5", True)
                 Else
                     sR5_ReskPosting = "0"
                 End If
-                If Not vbLog.vb_Utils.EmptyString(oMyDal.Reader_GetString("R6", True)) Then
+                If Not vb_Utils.EmptyString(oMyDal.Reader_GetString("R6", True)) Then
                     sR6_ReskPosting = oMyDal.Reader_GetString("R6", True)
                 Else
                     sR6_ReskPosting = "0"
@@ -125,7 +125,7 @@ Partial Module Start
 
         Call Visma_CreateInfoFieldsForIncomingPayments(sCID, sExtRef1, sExtRef2, sExtRef3, sTxt, sTxt2, oinvoice, oPayment, bMatchedOnPayment, nAmountToUse)
 
-        If Not vbLog.vb_Utils.EmptyString(sAgRef_CrossReferenceInVisma) Then
+        If Not vb_Utils.EmptyString(sAgRef_CrossReferenceInVisma) Then
             sSQL = "SELECT Round(RCurAm*100, 0) AS BBRET_Amount, RAm, ExRt, ExRt2, Cur2, VoDt FROM " & sDatabaseName & ".dbo.CustTr WHERE Ref = '" & Replace(sAgRef_CrossReferenceInVisma, "'", "''") & "'"
             If lJournalNo <> 0 Then
                 ' lJournalNo 0 means no journal number was found, so the match is by Ref alone.
@@ -143,7 +143,7 @@ Partial Module Start
                         ' This variable holds RAm, not a rate. Empty or "0" means no company
                         ' amount remains, so the current rate is used.
                         sExRtDefinedAtFirstPosting = oMyDal.Reader_GetString("RAm", True)
-                        If vbLog.vb_Utils.EmptyString(sExRtDefinedAtFirstPosting) Or sExRtDefinedAtFirstPosting = "0" Then
+                        If vb_Utils.EmptyString(sExRtDefinedAtFirstPosting) Or sExRtDefinedAtFirstPosting = "0" Then
                             dCurAmToUse = Math.Round(Math.Abs(nAmountToUse * nCompanyCurAgainstPaymentCurRateToUseInCalculation), 0)
                             dDefinedExRtAtFirstPosting = nCompanyCurAgainstPaymentCurRate
                         Else
@@ -152,7 +152,7 @@ Partial Module Start
                             ' with the original voucher's ExRt, e.g. RAm 1000.00 gives Am 100000.
                             ' Otherwise Am is the paid amount times the calculation rate, e.g.
                             ' 50000 × 10.5 = 525000.
-                            If vbLog.vb_Utils.IsEqualAmount(CDbl(oMyDal.Reader_GetString("BBRET_Amount", True)), nAmountToUse) Then
+                            If vb_Utils.IsEqualAmount(CDbl(oMyDal.Reader_GetString("BBRET_Amount", True)), nAmountToUse) Then
                                 ' Antar at hele kreditnota/invoice er tidligere oppgjort. (Vil overkjøre tidligere covereringer)
                                 ' hente ExRt fra orginalbilaget
                                 dCurAmToUse = Math.Round(Math.Abs(CDbl(sExRtDefinedAtFirstPosting) * 100), 0)
@@ -169,7 +169,7 @@ Partial Module Start
                     Throw New Exception("Visma_CreateINSERTForIncomingPayments" & vbCrLf & "35209: " & vbCrLf & LRS(35209, sSQL, "0"))
                 End If
             Else
-                Throw New Exception(vbLog.vb_Utils.LRSCommon(45002) & oMyDal.ErrorMessage)
+                Throw New Exception(vb_Utils.LRSCommon(45002) & oMyDal.ErrorMessage)
             End If
         Else
             dCurAmToUse = Math.Round(Math.Abs(nAmountToUse * nCompanyCurAgainstPaymentCurRateToUseInCalculation), 0)
@@ -190,7 +190,7 @@ Partial Module Start
             nAmountToUseInGLPosting = nAmountToUseInGLPosting + Math.Abs(nAmountToUse)
             ' SmDb and SmCr only count lines with a real customer number; "0" or empty leaves them
             ' unchanged.
-            If sCustomerNo = "0" Or vbLog.vb_Utils.EmptyString(sCustomerNo) Then
+            If sCustomerNo = "0" Or vb_Utils.EmptyString(sCustomerNo) Then
             Else
                 nWaBnd_SmDb = nWaBnd_SmDb - nAmountToUse
             End If
@@ -202,15 +202,15 @@ Partial Module Start
             sSQL = sSQL & ", '" & Replace(Left$(sExtRef3, 20), "'", "''") & "', '" & Replace(sTxt, "'", "''") & "', '" & Replace(sTxt2, "'", "''") & "', " & sCustomerNo & ", 0, " & sAccountType & ", 0, "
             nSumTotalAm = nSumTotalAm - Math.Abs(nAmountToUse)
             nAmountToUseInGLPosting = nAmountToUseInGLPosting - Math.Abs(nAmountToUse)
-            If sCustomerNo = "0" Or vbLog.vb_Utils.EmptyString(sCustomerNo) Then
+            If sCustomerNo = "0" Or vb_Utils.EmptyString(sCustomerNo) Then
             Else
                 nWaBnd_SmCr = nWaBnd_SmCr + nAmountToUse
             End If
             nBatchAmount = nBatchAmount + dCurAmToUse
         End If
 
-        sSQL = sSQL & vbLog.vb_Utils.ConvertFromAmountToString(dCurAmToUse) & ", " & Trim$(Str(dDefinedExRtAtFirstPosting)) & ", " & Trim$(Str(nCompanyCur2AgainstCompanyCurRate)) & ", " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountToUse)) _
-            & ", " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Round(Math.Abs(nAmountToUse * nCompanyCur2AgainstCompanyCurRateToUseInCalculation), 0)) & ", " & sCurNo & ", "
+        sSQL = sSQL & vb_Utils.ConvertFromAmountToString(dCurAmToUse) & ", " & Trim$(Str(dDefinedExRtAtFirstPosting)) & ", " & Trim$(Str(nCompanyCur2AgainstCompanyCurRate)) & ", " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountToUse)) _
+            & ", " & vb_Utils.ConvertFromAmountToString(Math.Round(Math.Abs(nAmountToUse * nCompanyCur2AgainstCompanyCurRateToUseInCalculation), 0)) & ", " & sCurNo & ", "
 
         ' sCustomerNo is ByVal, so this reset only clears the Cust column below. The account
         ' columns above already hold the number.
@@ -273,7 +273,7 @@ Partial Module Start
 
         ' Am and CurAm carry the same rounded amount, with ExRt fixed at 100 and no second
         ' currency.
-        sSQL = sSQL & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nDeviationAmountToUse)) & ", 100.000000, 0.000000, " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nDeviationAmountToUse)) & ", 0.000000, " & sCurNo & ", "
+        sSQL = sSQL & vb_Utils.ConvertFromAmountToString(Math.Abs(nDeviationAmountToUse)) & ", 100.000000, 0.000000, " & vb_Utils.ConvertFromAmountToString(Math.Abs(nDeviationAmountToUse)) & ", 0.000000, " & sCurNo & ", "
 
         sSQL = sSQL & "0, '', '" & Replace(Trim(oinvoice.Unique_Id), "'", "''") & "', 0, "
         sSQL = sSQL & "0, CONVERT(VARCHAR(8), SYSDATETIME(), 112), REPLACE(CONVERT(VARCHAR(5), SYSDATETIME(), 114), ':', ''), '" & Replace(sUser, "'", "''") & "', "
@@ -290,16 +290,16 @@ Partial Module Start
         Dim oinvoiceLocal As valdeNia.Invoice
 
         sCID = Trim$(oinvoice.Unique_Id)
-        If Not vbLog.vb_Utils.EmptyString(oPayment.E_Name) Then
+        If Not vb_Utils.EmptyString(oPayment.E_Name) Then
             sExtRef1 = Trim$(oPayment.E_Name) & " "
         End If
-        If Not vbLog.vb_Utils.EmptyString(oPayment.E_Adr1) Then
+        If Not vb_Utils.EmptyString(oPayment.E_Adr1) Then
             sExtRef1 = sExtRef1 & Trim$(oPayment.E_Adr1) & " "
         End If
-        If Not vbLog.vb_Utils.EmptyString(oPayment.E_Zip) Then
+        If Not vb_Utils.EmptyString(oPayment.E_Zip) Then
             sExtRef1 = sExtRef1 & Trim$(oPayment.E_Zip) & " "
         End If
-        If Not vbLog.vb_Utils.EmptyString(oPayment.E_City) Then
+        If Not vb_Utils.EmptyString(oPayment.E_City) Then
             sExtRef1 = sExtRef1 & Trim$(oPayment.E_City) & " "
         End If
         ' Single and double quotes are stripped, not escaped, before the 20-character cut.
@@ -311,12 +311,12 @@ Partial Module Start
         Next oinvoiceLocal
         sExtRef2 = Trim$(sExtRef2)
 
-        If Not vbLog.vb_Utils.EmptyString(sExtRef1) Then sExtRef1 = sExtRef1.Replace("'", "")
-        If Not vbLog.vb_Utils.EmptyString(sExtRef2) Then sExtRef2 = sExtRef2.Replace("'", "")
+        If Not vb_Utils.EmptyString(sExtRef1) Then sExtRef1 = sExtRef1.Replace("'", "")
+        If Not vb_Utils.EmptyString(sExtRef2) Then sExtRef2 = sExtRef2.Replace("'", "")
 
         If nAmountToUse < 0 Then
             ' 35270_NB: Kreditnota til kunde skal markeres med "KN"
-            If vbLog.vb_Utils.EmptyString(sExtRef3) Then
+            If vb_Utils.EmptyString(sExtRef3) Then
                 sExtRef3 = LRS(35305) ' KoKo
             Else
                 sExtRef3 = sExtRef3 & " " & LRS(35305)  ' just add to the end
@@ -361,17 +361,17 @@ Partial Module Start
         ' A negative amount debits the bank account and a positive one credits it. At zero, the
         ' sign of the computed company amount decides.
         If nAmount < 0 Then
-            sSQL = sSQL & ", " & sGLAccount & ", 3, 0, 0, " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
+            sSQL = sSQL & ", " & sGLAccount & ", 3, 0, 0, " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
         ElseIf nAmount = 0 Then
             If nAmountCurToUseInGLPosting <= 0 Then
-                sSQL = sSQL & ", " & sGLAccount & ", 3, 0, 0, " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
+                sSQL = sSQL & ", " & sGLAccount & ", 3, 0, 0, " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
             Else
-                sSQL = sSQL & ", 0, 0, " & sGLAccount & ", 3, " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
+                sSQL = sSQL & ", 0, 0, " & sGLAccount & ", 3, " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
             End If
         Else
-            sSQL = sSQL & ", 0, 0, " & sGLAccount & ", 3, " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vbLog.vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
+            sSQL = sSQL & ", 0, 0, " & sGLAccount & ", 3, " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmountCurToUseInGLPosting)) & ", " & vb_Utils.ConvertFromAmountToString(Math.Abs(nAmount))
         End If
-        sSQL = sSQL & ", " & Trim$(Str(nCompanyCurAgainstPaymentCurRate)) & ", " & sCurNo & ", " & vbLog.vb_Utils.ConvertFromAmountToString(nAmountCur2ToUseInGLPosting) & ", " & Trim$(Str(nCompanyCur2AgainstCompanyCurRate)) & ", " & Trim$(Str(iCurNo2Company))
+        sSQL = sSQL & ", " & Trim$(Str(nCompanyCurAgainstPaymentCurRate)) & ", " & sCurNo & ", " & vb_Utils.ConvertFromAmountToString(nAmountCur2ToUseInGLPosting) & ", " & Trim$(Str(nCompanyCur2AgainstCompanyCurRate)) & ", " & Trim$(Str(iCurNo2Company))
 
         sSQL = sSQL & ", ' ', '', '', 0, '"
         sSQL = sSQL & Replace(Left$(sI_Account, 20), "'", "''") & "', "

@@ -1,6 +1,6 @@
 Option Strict Off
 Option Explicit On
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports valdeNia
 Imports vbLog
 

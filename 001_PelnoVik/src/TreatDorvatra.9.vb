@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Xml.Serialization
 Imports System.IO
 Imports Scripting

@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.Payment
+Imports valdeNia.BabelFiles
+Imports valdeNia.Payment
 Imports System.Text.RegularExpressions
 
 Partial Module TreatSpecial

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Partial Module TreatSpecial
 
     ' XNET 12.11.2012

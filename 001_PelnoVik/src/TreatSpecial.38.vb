@@ -1,11 +1,11 @@
 Option Strict Off
 Option Explicit On
-Imports vbBabel.BabelFiles
-Imports vbBabel.BabelFile
-Imports vbBabel.Batch
-Imports vbBabel.Payment
-Imports vbBabel.Invoice
-Imports vbBabel.Enums
+Imports valdeNia.BabelFiles
+Imports valdeNia.BabelFile
+Imports valdeNia.Batch
+Imports valdeNia.Payment
+Imports valdeNia.Invoice
+Imports valdeNia.Enums
 
 Imports System.Windows.Forms
 

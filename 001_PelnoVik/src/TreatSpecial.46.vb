@@ -1,15 +1,15 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Data.OleDb
 Imports Microsoft.VisualBasic.FileIO
 Imports System.Text
 Imports System.Runtime.Serialization.Formatters.Binary
-Imports vbBabel.DataAccess
+Imports valdeNia.DataAccess
 Imports System.Web
 Imports System.Security.Cryptography.X509Certificates
-Imports vbBabel.vbBabelService
+Imports valdeNia.vbBabelService
 
 Partial Module TreatSpecial
 

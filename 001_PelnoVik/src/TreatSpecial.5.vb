@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Collections.Generic
 Imports System.Linq
-Imports vbbabel
+Imports valdeNia
 
 Partial Module TreatSpecial
 

@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
 Imports System.ServiceModel
 Imports DidiSoft.Pgp
 

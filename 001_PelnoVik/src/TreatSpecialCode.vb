@@ -5,8 +5,8 @@ Imports Microsoft.VisualBasic.Compatibility
 Imports Scripting
 Imports System.IO
 Imports System.Data.SqlClient
-Imports vbBabel.DAL
-Imports vbBabel.BabelFiles
+Imports valdeNia.DAL
+Imports valdeNia.BabelFiles
 
 Partial Module TreatSpecial
     Private Function MergeAnalyse(ByRef aMergeDebitNotes As Object(,), ByRef aMergeCreditNotes As Object(,), ByRef iTextLimit As Short) As Boolean

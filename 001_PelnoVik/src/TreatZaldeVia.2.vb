@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports valdeNia
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module TreatZaldeVia
 

@@ -1,10 +1,10 @@
 Imports valdeNia
-Imports vbBabel.BabelFiles
-Imports vbBabel.Batch
-Imports vbBabel.Payment
-Imports vbBabel.Invoice
-Imports vbBabel.BabelFile
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.Batch
+Imports valdeNia.Payment
+Imports valdeNia.Invoice
+Imports valdeNia.BabelFile
+Imports valdeNia.DataAccess
 Imports System.IO
 Imports System.IO.File
 Partial Module TreatZaldeVia

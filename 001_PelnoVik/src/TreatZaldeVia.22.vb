@@ -4,7 +4,7 @@ Option Explicit On
 Imports ImportExport
 Imports valdeNia
 Imports Scripting
-Imports vbBabel.BabelFiles.FileType
+Imports valdeNia.BabelFiles.FileType
 
 Partial Module TreatZaldeVia
 

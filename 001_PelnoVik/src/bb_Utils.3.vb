@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports Microsoft.VisualBasic.Compatibility
 Imports valdeNia
-Imports vbBabel.Tools
+Imports valdeNia.Tools
 Imports vbLog
 Imports System.Math
 Imports vblib = vbBabel.DotNetLibrary

@@ -2,10 +2,10 @@ Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports System.Security.Cryptography
-Imports vbBabel.Payment
-Imports vbBabel.Bank
+Imports valdeNia.Payment
+Imports valdeNia.Bank
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module bb_utils
 

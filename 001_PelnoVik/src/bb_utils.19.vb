@@ -4,14 +4,14 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports System.IO
 Imports valdeNia
-Imports vbBabel.BabelFiles
-Imports vbBabel.ERPDB
-Imports vbBabel.ERPDB.DBHelper
-Imports vbBabel.DB
-Imports vbBabel.Payment
-Imports vbBabel.Invoice
-Imports vbBabel.Enums
-Imports vbBabel.vbLog
+Imports valdeNia.BabelFiles
+Imports valdeNia.ERPDB
+Imports valdeNia.ERPDB.DBHelper
+Imports valdeNia.DB
+Imports valdeNia.Payment
+Imports valdeNia.Invoice
+Imports valdeNia.Enums
+Imports valdeNia.vbLog
 Partial Module bb_utils
 
     ''' <summary>

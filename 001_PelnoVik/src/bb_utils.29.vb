@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports System.IO
 Imports System.Linq
-Imports vbBabel.DataLayer
+Imports valdeNia.DataLayer
 
 Imports System.Data.SqlClient 'added to be able to send data as xml to a stored procedure
 Imports System.Math

@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Math
-Imports vbBabel.BabelFiles
-Imports vbBabel.File
+Imports valdeNia.BabelFiles
+Imports valdeNia.File
 
 Partial Module bb_utils
 

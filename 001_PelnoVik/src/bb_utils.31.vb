@@ -4,8 +4,8 @@ Imports VB = Microsoft.VisualBasic
 Imports System.IO.StringReader
 Imports Scripting
 Imports valdeNia
-Imports vbBabel.Gen
-Imports vbBabel.DataAccess
+Imports valdeNia.Gen
+Imports valdeNia.DataAccess
 Partial Module bb_utils
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DataLayer
+Imports valdeNia.DataLayer
 Imports VB = Microsoft.VisualBasic
 Imports System.Security.Cryptography
 

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports PelnoVik.BbDatabase
 Imports PelnoVik.BabelFiles
-Imports vbBabel.BabelFiles.FileType
+Imports valdeNia.BabelFiles.FileType
 
 Partial Module bb_utils
 

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic
 Imports System.Data.SqlClient
-Imports vbBabel.Files
+Imports valdeNia.Files
 Imports valdeNia
 Imports System.Security.Cryptography
 Imports System.IO.Ports

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Friend Class frmMATCH_Manual
     Inherits System.Windows.Forms.Form

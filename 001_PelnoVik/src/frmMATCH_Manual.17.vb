@@ -1,6 +1,6 @@
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbbabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Text.RegularExpressions
 
 Partial Friend Class frmMATCH_Manual

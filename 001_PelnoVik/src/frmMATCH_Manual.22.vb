@@ -3,7 +3,7 @@ Option Explicit On
 Imports System.IO
 Imports System.Collections.Generic
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Friend Class frmMATCH_Manual
 	Inherits System.Windows.Forms.Form

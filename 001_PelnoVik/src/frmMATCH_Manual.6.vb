@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Text.RegularExpressions
 Imports System.ServiceModel
 Imports valdeNia
-Imports vbBabel.DAL
+Imports valdeNia.DAL
 Imports System.IO
 Imports System.Data.OleDb
 Imports System.Linq

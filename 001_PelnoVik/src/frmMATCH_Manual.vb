@@ -4,7 +4,7 @@ Imports System.ComponentModel
 Imports System.Runtime.InteropServices
 Imports System.Drawing.Printing
 Imports System.Threading
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.IO
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _

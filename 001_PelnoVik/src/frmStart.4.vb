@@ -1,5 +1,5 @@
 Option Strict Off
-Imports vbBabel.DataAccess
+Imports valdeNia.DataAccess
 Imports System.Data.OleDb
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.ServiceModel

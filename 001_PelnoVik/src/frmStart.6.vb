@@ -2,7 +2,7 @@ Imports System.Math
 Imports System
 Imports System.IO
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports Microsoft.VisualBasic.Compatibility.VB6
 Imports VB = Microsoft.VisualBasic
 

@@ -4,7 +4,7 @@ Option Explicit On
 Imports LRS
 Imports System.IO
 Imports System.Windows.Forms
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System
 Imports System.Runtime
 

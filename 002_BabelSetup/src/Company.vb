@@ -2,10 +2,10 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports vbBabel.Loader
+Imports valdeNia.Loader
 Imports Microsoft.Win32
 Imports valdeNia
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports Microsoft.VisualBasic
 
 

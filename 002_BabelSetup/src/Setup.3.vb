@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module Setup
 

@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 
 Imports WK_Error
-Imports vbBabel.BabelFiles.FileType
+Imports valdeNia.BabelFiles.FileType
 
 Module BabelError
 

@@ -7,10 +7,10 @@ Imports System.IO
 Imports System.Xml
 Imports System.Xml.Xsl
 Imports System.Math
-Imports vbBabel.BabelFiles
-Imports vbBabel.Payment
-Imports vbBabel.Invoice
-Imports vbBabel.Freetext
+Imports valdeNia.BabelFiles
+Imports valdeNia.Payment
+Imports valdeNia.Invoice
+Imports valdeNia.Freetext
 
 Partial Public Class BabelFile
 

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports vbBabel.DataLayer
+Imports valdeNia.DataLayer
 Imports System.Xml
 Imports System.Windows.Forms
 Imports Scripting

@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports vbBabel.DATA
+Imports valdeNia.DATA
 Partial Public Class BabelFile
 
 #Region "Local variables used in propertysets/gets"

@@ -5,10 +5,10 @@ Option Explicit On
 Imports System.Math
 Imports System.IO
 Imports System.Collections.Generic
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
-Imports vbBabel.Payment
-Imports vbBabel.BabelFile
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
+Imports valdeNia.Payment
+Imports valdeNia.BabelFile
 Partial Class BabelFile
 
 
@@ -268,9 +268,9 @@ Partial Class BabelFile
 
         'The next statement reads the first record for this batch and sets the import line buffer pointer.
         If Me.oCargo.Special = "RALNOTIX" Then
-            sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRalnotixRecord(oFile, False)
+            sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRalnotixRecord(oFile, False)
         Else
-            sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRecord(oFile, False)
+            sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRecord(oFile, False)
         End If
 
         bEOF = False  'End of file. Stops the outer (file) loop when it becomes true.
@@ -319,9 +319,9 @@ Partial Class BabelFile
 
             If bContinue Then
                 If Me.oCargo.Special = "RALNOTIX" Then
-                    sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRalnotixRecord(oFile, False)
+                    sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRalnotixRecord(oFile, False)
                 Else
-                    sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRecord(oFile, False)
+                    sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRecord(oFile, False)
                 End If
             End If
             ' The end-of-stream flag is only tested at the top of the next pass, after the line
@@ -370,12 +370,12 @@ EndTransAndFile:
         'The next statement reads the first record for this batch and sets the import line buffer pointer.
         If Me.oCargo.Special = "LINE80" Then
             'Revert to old way of reading the file
-            sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRecord(oFile, True)
+            sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRecord(oFile, True)
         ElseIf TelepayType = "+" Then
             ' XNET 24.03.2011 added
-            sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayPlusRecord(oFile)
+            sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayPlusRecord(oFile)
         Else
-            sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRecord(oFile, False)
+            sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRecord(oFile, False)
         End If
 
         bEOF = False  'End of file. Stops the outer (file) loop when it becomes true.
@@ -423,14 +423,14 @@ EndTransAndFile:
 
             If bContinue Then
                 If Me.oCargo.Special = "LINE80" Then
-                    sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRecord(oFile, True)
+                    sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRecord(oFile, True)
                 Else
                     If TelepayType = "+" Then
                         ' XNET 24.03.2011 added
-                        sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayPlusRecord(oFile)
+                        sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayPlusRecord(oFile)
 
                     Else
-                        sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadTelepayRecord(oFile, False)
+                        sImportLineBuffer = valdeNia.ReadRecords.ReadTelepayRecord(oFile, False)
                     End If
 
                 End If
@@ -466,7 +466,7 @@ EndTransAndFile:
         nAppendNoOfTrans = 0
 
         ' 1st record
-        sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadDirremRecord(oFile)
+        sImportLineBuffer = valdeNia.ReadRecords.ReadDirremRecord(oFile)
 
 
         ' The loop stops as soon as the stream is exhausted, even if sImportLineBuffer holds a
@@ -513,14 +513,14 @@ EndTransAndFile:
                         oImportedLine = oCargo.ImportedLines.Add("")
                         oImportedLine.Text = sImportLineBuffer
                         oImportedLine.Qualifier = 1
-                        sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadDirremRecord(oFile)
+                        sImportLineBuffer = valdeNia.ReadRecords.ReadDirremRecord(oFile)
                         ' A NY000010 line is kept aside until the next line is read. It is stored
                         ' only when NY01 follows; otherwise the inner loop ends without storing
                         ' it.
                         If Mid(sImportLineBuffer, 1, 8) = "NY000010" Then
                             'Append this one before aborting
                             sTempImportLineBuffer = sImportLineBuffer
-                            sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadDirremRecord(oFile)
+                            sImportLineBuffer = valdeNia.ReadRecords.ReadDirremRecord(oFile)
                             If Mid(sImportLineBuffer, 1, 4) <> "NY01" Then
                                 bContainsTransactions = False
                                 Exit Do
@@ -580,7 +580,7 @@ EndTransAndFile:
                     If CBool(oFile.AtEndOfStream) Then
                         Exit Do
                     End If
-                    sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadDirremRecord(oFile)
+                    sImportLineBuffer = valdeNia.ReadRecords.ReadDirremRecord(oFile)
                     ' A line shorter than five characters is taken as the end of data and ends the
                     ' outer loop.
                     If Len(sImportLineBuffer) < 5 Then
@@ -598,7 +598,7 @@ EndTransAndFile:
 
 
             If bContainsTransactions Then
-                sImportLineBuffer = valdeNia.DataAccess.ReadRecords.ReadDirremRecord(oFile)
+                sImportLineBuffer = valdeNia.ReadRecords.ReadDirremRecord(oFile)
             End If
 
             ' Only a "20" record sets bReturnValue, so a Batch is created per batch end and gets

@@ -6,14 +6,9 @@ Imports System.IO
 Imports System.Text
 
 Partial Public Class BabelFile
-    Private Property oAppAdmImport As CAppAdmImport
     Private bRejected As Boolean = False
     Private bVisma_BatchBooking As Boolean = False
 
-    Public Property TypeOfTransaction As BabelFiles.TypeOfTransaction
-    Public Property Cargo As Cargo
-    Public Property BankByCode As BabelFiles.Bank
-    Public Property Special As String
 
     ''' <summary>
     ''' Returns True only when both InitImport and Convert succeed; then oXMLDoc holds the

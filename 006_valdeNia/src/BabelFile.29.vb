@@ -2,10 +2,10 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.Constants
-Imports vbBabel.DataAccess
-Imports vbBabel.BabelFiles
-Imports vbBabel.Enums
+Imports valdeNia.Constants
+Imports valdeNia.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.Enums
 
 Partial Public Class BabelFile
 

@@ -3,8 +3,8 @@ Option Strict Off
 Option Explicit On
 
 Imports vb = Microsoft.VisualBasic
-Imports vbBabel.DATA
-Imports vbBabel.BabelFiles
+Imports valdeNia.DATA
+Imports valdeNia.BabelFiles
 
 Partial Public Class BabelFile
 

@@ -187,7 +187,7 @@ Partial Public Class BabelFile
 
         ' 19.04.2019
         ' must do what SQL_Export does
-        If iExportFormat = BabelFiles.FileType.MiderelUnitel Or iExportFormat = Constants.BabelFiles.FileType.DanskeBankLokaleDanske Or iExportFormat = Constants.BabelFiles.FileType.Sydbank Or iExportFormat = BabelFiles.FileType.Bankdata_DK_45 Then
+        If iExportFormat = BabelFiles.FileType.MiderelUnitel Or iExportFormat = BabelFiles.FileType.DanskeBankLokaleDanske Or iExportFormat = BabelFiles.FileType.Sydbank Or iExportFormat = BabelFiles.FileType.Bankdata_DK_45 Then
 
             ' This runs last for these four formats, so it works on payments that already carry
             ' the offset credit notes.
@@ -249,7 +249,7 @@ Visma_GeneralErr:
                     ' SubmittedAmount is set to LT 0 by function "FindMatchingAmountForCreditNote"
                     ' when finding money to wait for (in vb_eLevering_CollectSubmittedPayments, frmMATCH_eLevering
                     ' and in vb_eLevering_MatchAccountingInformation).
-                    If oPayment.MATCH_DifferenceExact And iExportFormat = Constants.BabelFiles.FileType.Leverantorsbetalningar Then
+                    If oPayment.MATCH_DifferenceExact And iExportFormat = BabelFiles.FileType.Leverantorsbetalningar Then
                         'if rest < 0 do not deduct first payment
                     Else
                         'Try to cover with creditnote

@@ -8,7 +8,7 @@ Imports System.Linq
 Imports System
 Imports System.ComponentModel
 Imports vbLog.Logging
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Partial Public Class BabelFile
 
     ''' <summary>

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.Linq
 Imports ReadRecords = vbBabel.DBObjects.BBDB_File
-Imports vbBabel.Logger
+Imports valdeNia.Logger
 Imports bb = vbBabel.BabelFiles
 Imports System.ServiceModel.Configuration
 

@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Runtime.InteropServices
 Imports DataDynamics.ActiveReports
 

@@ -2,9 +2,9 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 Imports System.Math
-Imports vbBabel.DataLayer
-Imports vbBabel.BabelFiles
-Imports vbBabel.Bank
+Imports valdeNia.DataLayer
+Imports valdeNia.BabelFiles
+Imports valdeNia.Bank
 
 Partial Public Class Batch
 

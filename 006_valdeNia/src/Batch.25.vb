@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Scripting
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Public Class Batch
 

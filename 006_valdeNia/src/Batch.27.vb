@@ -1,8 +1,8 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
-Imports vbBabel.DataLayer
-Imports vbBabel.BabelFiles
+Imports valdeNia.DataLayer
+Imports valdeNia.BabelFiles
 
 Partial Public Class Batch
 

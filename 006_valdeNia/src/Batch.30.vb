@@ -2,10 +2,10 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.Fonn
+Imports valdeNia.Fonn
 Imports System.Math
 Imports System.Linq
-Imports vbBabel.DataAccessLayer
+Imports valdeNia.DataAccessLayer
 Partial Public Class Batch
 
 

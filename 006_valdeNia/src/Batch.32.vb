@@ -2,8 +2,8 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DataLayer
-Imports vbBabel.BabelFiles.HelperClasses
+Imports valdeNia.DataLayer
+Imports valdeNia.BabelFiles.HelperClasses
 
 Partial Public Class Batch
 

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.IO
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Public Class Batch
 

@@ -3,9 +3,9 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Xml
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
-Imports vbBabel.Union
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
+Imports valdeNia.Union
 
 Partial Public Class Batch
 

@@ -3,8 +3,8 @@ Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
 
 Partial Public Class CAppAdmExport
 

@@ -3,11 +3,11 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
 Imports System.Windows.Forms
 
-Imports vbBabel.Fakturamodul
+Imports valdeNia.Fakturamodul
 
 
 Partial Public Class CAppAdmExport

@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 ''' <summary>
 ''' Walks the XML mapping of one EDIFACT message type in step with the segments read from the file.

@@ -3,8 +3,8 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.DataAccess
-Imports vbBabel.BabelFiles
+Imports valdeNia.DataAccess
+Imports valdeNia.BabelFiles
 
 ''' <summary>
 ''' Shows frmCorrect for the one payment named in InfoArray and highlights the fields reported

@@ -2,9 +2,9 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Data.SqlClient
-Imports vbBabel.DataAccess
+Imports valdeNia.DataAccess
 
 Partial Public Class DAL
 

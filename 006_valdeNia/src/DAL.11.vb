@@ -1,15 +1,14 @@
 Option Compare Text
 
-Imports vbBabel.DataAccess
+Imports valdeNia.DataAccess
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Configuration
 
 Partial Public Class DAL
 
 #Region " Declaration "
     ' Public Constants:
-    Public Const constBBRET_Address2 As Integer = 10
 #End Region
 
     ''' <summary>

@@ -14,7 +14,6 @@ Partial Public Class DAL
     ''' ignored. The remaining text always begins with a marker at 0, and starting past it finds the
     ''' next record instead.
     ''' </summary>
-    Public Const constBBRET_Address2 As Integer = 10  'bbRET_Address2
 #Region "Import functions"
     Friend Function ZENRITEC_ParseManually(sResult As String) As String()
         Dim sTemp As String

@@ -1,14 +1,11 @@
 Option Compare Text
 #If Not CREDITOR Then
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Public Class DAL
     Inherits Object
 #Region "Developer declarations"
     ' Declarations needed during development
-    Public Const constBBRET_Address2 As Integer = 10
-    Public Const constBBRET_Double2 As Integer = 25
-    Public Const constBBRET_Dim2 As Integer = 30
 #End Region
 
 #Region "Enumerations"

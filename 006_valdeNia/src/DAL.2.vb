@@ -3,8 +3,8 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
-Imports vbBabel.DAL
+Imports valdeNia.BabelFiles
+Imports valdeNia.DAL
 
 Partial Public Class DAL
 

@@ -6,7 +6,7 @@ Imports System.Data.OleDb
 Imports System.Data.SqlClient
 
 Imports System.Linq
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.StringComparer
 Imports System.Data.Common
 Imports System.ServiceModel

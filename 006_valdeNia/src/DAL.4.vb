@@ -7,9 +7,9 @@ Imports vbLog.Logging
 Imports System.Transactions
 Imports System.Text
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.Payment
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.Payment
+Imports valdeNia.DataAccess
 Imports VB = Microsoft.VisualBasic
 ' XNET 28.10.2013
 Imports System.Security.Cryptography
@@ -19,7 +19,6 @@ Imports System.Data.SqlClient
 
 Partial Public Class DAL
 
-    Public Const constBBRET_Address2 As Integer = 10
 
 #Region "Constants"
 

@@ -10,7 +10,7 @@ Imports System.Security.Cryptography
 Imports System.Xml
 Imports System.Xml.Serialization
 
-Imports vbBabel.BabelFileCoreLib
+Imports valdeNia.BabelFileCoreLib
 Partial Public Class DAL
 
 

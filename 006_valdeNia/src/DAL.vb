@@ -67,7 +67,6 @@ Partial Public Class DAL
     Public Const FieldType_Boolean As Int32 = 21
     Public Const FieldType_Byte As Int32 = 22
     Public Const FieldType_Date As Int32 = 31
-    Public Const FieldType_Value As Int32 = 41
 
     Private ConnERP As Common.DbConnection
     Private readerCommand As Common.DbCommand

@@ -5,8 +5,8 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports System.Data.OleDb
 Imports ERPDBConnectionNamespace
-Imports vbBabel.Constants
-Imports vbBabel.DataAccess
+Imports valdeNia.Constants
+Imports valdeNia.DataAccess
 
 Partial Public Class Invoice
 

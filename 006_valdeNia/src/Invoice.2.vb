@@ -4,8 +4,8 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports System.Math
-Imports vbBabel.BabelFiles
-Imports vbBabel.DBTool
+Imports valdeNia.BabelFiles
+Imports valdeNia.DBTool
 
 Partial Public Class Invoice
 

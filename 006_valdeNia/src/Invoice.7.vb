@@ -2,8 +2,8 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
 Imports System.Xml
 
 Partial Public Class Invoice

@@ -4,8 +4,8 @@ Option Explicit On
 
 Imports System.Xml.XPath
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataLayer
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataLayer
 
 Partial Public Class Invoice
 

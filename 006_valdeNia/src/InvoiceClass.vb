@@ -4,7 +4,7 @@ Option Explicit On
 
 
 Imports Microsoft.Office.Interop
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports vb = Microsoft.VisualBasic
 Imports Compatibility = Microsoft.VisualBasic.Compatibility
 Partial Public Class Invoice

@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Public Class Payment
 

@@ -2,9 +2,9 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
-Imports vbBabel.Constants
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
+Imports valdeNia.Constants
 
 Partial Public Class Payment
 

@@ -4,7 +4,7 @@ Option Explicit On
 Imports VB6 = Microsoft.VisualBasic.Compatibility
 
 Imports System.IO
-Imports vbBabel.DAL
+Imports valdeNia.DAL
 
 Partial Public Class Payment
 #Region "Declaration of variables"

@@ -1,7 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Partial Public Class Payment
 
     Friend Function Galbemex_Validate() As Boolean

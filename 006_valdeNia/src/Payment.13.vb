@@ -8,33 +8,6 @@ Partial Public Class Payment
 
     ' Local variables to hold property values
 
-    Public Property Invoices() As Invoices
-        Get
-            Invoices = oInvoices
-        End Get
-        Set(ByVal Value As Invoices)
-            oInvoices = Value
-        End Set
-    End Property
-
-    Public Property I_Account() As String
-        Get
-            I_Account = sI_Account
-        End Get
-        Set(ByVal Value As String) '- trolig denne som blir bryteren - trengs egentlig kun for ZenmeTro
-            sI_Account = Value
-        End Set
-    End Property
-
-    Public Property ImportFormat() As Short
-        Get
-            ImportFormat = iImportFormat
-        End Get
-        Set(ByVal Value As Short)
-            iImportFormat = Value
-        End Set
-    End Property
-
     Friend WriteOnly Property objFile() As Scripting.TextStream
         Set(ByVal Value As Scripting.TextStream)
             oFile = Value

@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Runtime.InteropServices
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Linq
 
 Partial Public Class Payment

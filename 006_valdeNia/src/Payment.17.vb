@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 Imports Microsoft.VisualBasic.FileIO
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Security.Permissions
 Imports System.Data.SqlClient
 Imports vb = Microsoft.VisualBasic

@@ -5,8 +5,8 @@ Option Explicit On
 Imports vbLog.modLog
 Imports System.Linq
 Imports System.Xml
-Imports vbBabel.BabelFiles
-Imports vbBabel.BabelFileFormat
+Imports valdeNia.BabelFiles
+Imports valdeNia.BabelFileFormat
 
 Partial Public Class Payment
 

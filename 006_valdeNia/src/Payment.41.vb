@@ -2,9 +2,9 @@ Option Compare Text
 
 Imports System.Math
 Imports Scripting
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
-Imports vbBabel.Constants
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
+Imports valdeNia.Constants
 Imports System.Reflection
 
 

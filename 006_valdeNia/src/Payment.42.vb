@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.Windows.Forms
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Partial Public Class Payment
 
     Private Function ReadCyroraExcelXLS() As String

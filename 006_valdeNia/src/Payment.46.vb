@@ -3,8 +3,8 @@ Option Explicit On
 
 Imports VB = Microsoft.VisualBasic
 Imports System.Windows.Forms
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
 
 
 Partial Public Class Payment

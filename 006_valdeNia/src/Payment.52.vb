@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DataAccess
+Imports valdeNia.DataAccess
 Imports Microsoft.VisualBasic.Compatibility
 
 Partial Public Class Payment

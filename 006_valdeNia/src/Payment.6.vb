@@ -1,8 +1,8 @@
 Option Compare Text
 
 Imports VB = Microsoft.VisualBasic
-Imports vbBabel.BabelFiles
-Imports vbBabel.DAL
+Imports valdeNia.BabelFiles
+Imports valdeNia.DAL
 Imports System.Linq
 
 Partial Public Class Payment

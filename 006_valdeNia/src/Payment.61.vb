@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports VB = Microsoft.VisualBasic
 Imports System.Runtime.InteropServices
-Imports vbBabel.BB_SpecialCls
+Imports valdeNia.BB_SpecialCls
 Imports Microsoft.Identity.Client
 
 Partial Public Class Payment

@@ -5,7 +5,7 @@ Option Explicit On
 Imports System.Runtime.CompilerServices
 Imports System.Runtime.InteropServices
 Imports System.Xml
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Public Class Payment
 

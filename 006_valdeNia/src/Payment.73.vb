@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.Xml
 Imports System.Linq
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Partial Public Class Payment
 
     ' *************************************************************************************

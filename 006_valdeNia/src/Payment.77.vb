@@ -2,9 +2,9 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.Tools
-Imports vbBabel.DataLayer
+Imports valdeNia.BabelFiles
+Imports valdeNia.Tools
+Imports valdeNia.DataLayer
 
 Partial Public Class Payment
 

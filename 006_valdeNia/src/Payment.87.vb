@@ -1,8 +1,8 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
-Imports vbBabel.BabelFiles
-Imports vbBabel.DATA
+Imports valdeNia.BabelFiles
+Imports valdeNia.DATA
 Partial Public Class Payment
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.IO
 Imports Excel = Microsoft.Office.Interop.Excel
 

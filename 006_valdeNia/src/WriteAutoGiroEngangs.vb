@@ -5,7 +5,7 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.IO
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Module WriteAutoGiroEngangs
 	Private sLine As String

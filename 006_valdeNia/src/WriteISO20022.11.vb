@@ -5,7 +5,7 @@ Imports System.Linq
 Imports System
 Imports System.IO
 Imports System.Xml
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.ServiceModel.Configuration
 
 Partial Module WriteISO20022

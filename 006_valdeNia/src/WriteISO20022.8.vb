@@ -6,7 +6,7 @@ Imports System.Diagnostics
 Imports System.Xml
 Imports System.IO
 Imports System.Runtime.InteropServices
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module WriteISO20022
     ''' <summary>

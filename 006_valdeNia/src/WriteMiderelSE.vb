@@ -5,7 +5,7 @@ Option Explicit On
 Imports System.Math
 Imports Microsoft.Win32
 Imports System.IO
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Module WriteMiderelSE
 
 	''' <summary>

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Security.Cryptography.X509Certificates
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module WriteSpecial
 

@@ -5,7 +5,7 @@ Option Explicit On
 Imports System.Windows.Forms
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Text.RegularExpressions
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module WriteSpecial
 

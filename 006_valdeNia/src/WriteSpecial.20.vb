@@ -3,9 +3,9 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports vbBabel.Constants
+Imports valdeNia.Constants
 Imports VB = Microsoft.VisualBasic
-Imports vbBabel.DataLayer
+Imports valdeNia.DataLayer
 
 Partial Module WriteSpecial
 

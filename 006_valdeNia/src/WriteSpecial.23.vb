@@ -2,11 +2,11 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.Payment
-Imports vbBabel.DAL
-Imports vbBabel.BabelFiles.Division
-Imports vbBabel.BabelFiles.Bank
+Imports valdeNia.BabelFiles
+Imports valdeNia.Payment
+Imports valdeNia.DAL
+Imports valdeNia.BabelFiles.Division
+Imports valdeNia.BabelFiles.Bank
 Imports Scripting
 
 Partial Module WriteSpecial

@@ -12,7 +12,7 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Xml.Serialization
-Imports vbBabel.Velvera.Sales
+Imports valdeNia.Velvera.Sales
 Imports System.Reflection
 
 Partial Module WriteSpecial

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.IO
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module WriteSpecial
     ''' <summary>

@@ -4,12 +4,12 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
 Imports System.Xml.Schema
-Imports vbBabel.BabelFiles
-Imports vbBabel.BabelFile
-Imports vbBabel.Batch
-Imports vbBabel.Payment
-Imports vbBabel.Invoice
-Imports vbBabel.Structures
+Imports valdeNia.BabelFiles
+Imports valdeNia.BabelFile
+Imports valdeNia.Batch
+Imports valdeNia.Payment
+Imports valdeNia.Invoice
+Imports valdeNia.Structures
 
 Partial Module WriteSpecial
 

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Math
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module WriteSpecificERP
 

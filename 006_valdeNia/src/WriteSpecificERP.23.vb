@@ -5,9 +5,9 @@ Option Explicit On
 Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Xml.XPath
-Imports vbBabel.BabelFiles
-Imports vbBabel.DAL
-Imports vbBabel.Scripting
+Imports valdeNia.BabelFiles
+Imports valdeNia.DAL
+Imports valdeNia.Scripting
 Imports System.Data.OleDb
 Partial Module WriteSpecificERP
 	' XokNET 07.09.2012

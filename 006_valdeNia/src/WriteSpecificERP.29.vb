@@ -5,7 +5,7 @@ Imports VB = Microsoft.VisualBasic
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Imports System.Xml.Serialization
 Imports System.Type
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports Scripting
 Partial Module WriteSpecificERP
 

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.Math
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports Scripting
 
 Partial Module WriteSpecificERP

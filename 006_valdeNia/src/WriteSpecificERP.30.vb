@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Xml
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.IO
 Imports VB = Microsoft.VisualBasic
 Imports System.Text

@@ -3,13 +3,13 @@ Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.Payment
-Imports vbBabel.BabelFiles
-Imports vbBabel.BabelFile
-Imports vbBabel.Batch
-Imports vbBabel.Invoice
-Imports vbBabel.ERPDB
-Imports vbBabel.StripCharacters
+Imports valdeNia.Payment
+Imports valdeNia.BabelFiles
+Imports valdeNia.BabelFile
+Imports valdeNia.Batch
+Imports valdeNia.Invoice
+Imports valdeNia.ERPDB
+Imports valdeNia.StripCharacters
 
 Partial Module WriteSpecificERP
 

@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Xml
-Imports vbBabel.Payment
+Imports valdeNia.Payment
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 

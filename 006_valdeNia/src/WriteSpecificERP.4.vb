@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DB
+Imports valdeNia.DB
 Imports System.Text
 Imports System.Xml
 Imports System.Xml.Serialization

@@ -3,11 +3,11 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports vbBabel.BabelFiles
-Imports vbBabel.Payment
-Imports vbBabel.Invoice
-Imports vbBabel.BabelFile
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.Payment
+Imports valdeNia.Invoice
+Imports valdeNia.BabelFile
+Imports valdeNia.DataAccess
 
 Partial Module WriteSpecificERP
 

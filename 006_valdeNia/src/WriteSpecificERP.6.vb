@@ -6,7 +6,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System
 Imports System.IO
 Imports System.Collections
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module WriteSpecificERP
 

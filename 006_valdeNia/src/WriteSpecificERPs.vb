@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Text
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Module WriteSpecificERP

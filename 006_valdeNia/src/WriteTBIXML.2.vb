@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Module WriteTBIXML
 
@@ -22,7 +22,6 @@ Module WriteTBIXML
     Dim bShowJustErrors As Boolean
     Dim bShowAllPaymentsInfrmCorrect As Boolean
     Dim bEditAllInfrmCorrect As Boolean
-    Dim aErrorArray(,) As Object
 
     Private Function SEPA_Charges(ByRef oPayment As Payment, ByRef bChargesOwn As Boolean, ByRef bChargesAbroad As Boolean) As Boolean
         ' For SEPA-payments, and where BANK_CountryCode

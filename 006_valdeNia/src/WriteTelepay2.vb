@@ -5,8 +5,8 @@ Option Explicit On
 Imports Scripting
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
-Imports vbBabel.BabelFiles
-Imports vbBabel.Profile
+Imports valdeNia.BabelFiles
+Imports valdeNia.Profile
 ''' <summary>
 ''' The module fields carry state between the record writers during one WriteTelepay2File call.
 ''' bDomestic and bCurrentIsTBIO choose the transaction code in each header, gb numbers the headers,

@@ -3,11 +3,11 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Xml.XPath
 Imports Scripting
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.DataAccess
+Imports valdeNia.DataAccess
 Imports System.DBNull
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Runtime

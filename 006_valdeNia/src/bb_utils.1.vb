@@ -3,7 +3,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DB
+Imports valdeNia.DB
 
 Partial Module bb_utils
 

@@ -3,11 +3,11 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Text.RegularExpressions
-Imports vbBabel.Payment
-Imports vbBabel.BabelFiles
-Imports vbBabel.BabelFile
-Imports vbBabel.Invoice
-Imports vbBabel.Profile
+Imports valdeNia.Payment
+Imports valdeNia.BabelFiles
+Imports valdeNia.BabelFile
+Imports valdeNia.Invoice
+Imports valdeNia.Profile
 Imports System.Linq
 Partial Module bb_utils
     Friend Function IsEU_EEAPayment(ByVal oPayment As valdeNia.Payment, Optional ByVal sSWIFTAdressDebitAccount As String = "", Optional ByVal bCheckCharges As Boolean = True) As Boolean

@@ -1,7 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
-Imports vbBabel.DAL
+Imports valdeNia.DAL
 Imports Microsoft.Identity.Client
 Imports DGVPrinterHelper
 

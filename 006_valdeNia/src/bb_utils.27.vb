@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports vbAccount
 Imports System.Data.SqlClient
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module bb_utils
 

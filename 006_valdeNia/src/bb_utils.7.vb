@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DAL
+Imports valdeNia.DAL
 Imports Microsoft.VisualBasic.Compatibility
 Partial Module bb_utils
     ''' <summary>

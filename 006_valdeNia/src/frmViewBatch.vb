@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 ''' <summary>
 ''' Lists batches from oBabelFiles in gridBatch and opens payment, detail, search and report dialogs

@@ -4,8 +4,8 @@ Option Explicit On
 
 Imports System.Linq
 Imports Scripting
-Imports vbBabel.Data
-Imports vbBabel.Fakturakort
+Imports valdeNia.Data
+Imports valdeNia.Fakturakort
 Imports System.Windows.Forms
 Imports System.Reflection
 

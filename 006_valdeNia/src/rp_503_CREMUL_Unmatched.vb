@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DataAccess
-Imports vbBabel.BabelFiles
+Imports valdeNia.DataAccess
+Imports valdeNia.BabelFiles
 Imports vb = Microsoft.VisualBasic
 
 <Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _

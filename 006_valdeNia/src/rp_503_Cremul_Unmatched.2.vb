@@ -2,8 +2,8 @@ Option Compare Text
 Imports System
 Imports System.Drawing.Printing
 Imports System.Windows.Forms
-Imports vbBabel.BabelFiles
-Imports vbBabel.DataAccess
+Imports valdeNia.BabelFiles
+Imports valdeNia.DataAccess
 Imports System.Linq
 
 

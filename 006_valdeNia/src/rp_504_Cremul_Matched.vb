@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports DataDynamics.ActiveReports
 Imports DataDynamics.ActiveReports.Document
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 <Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class rp_504_Cremul_Matched
     Inherits ActiveReport

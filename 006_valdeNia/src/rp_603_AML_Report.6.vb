@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DataLayer
+Imports valdeNia.DataLayer
 Partial Public Class rp_603_AML_Report
     Inherits DataDynamics.ActiveReports.ActiveReport
 

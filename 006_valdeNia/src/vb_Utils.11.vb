@@ -2,7 +2,7 @@ Option Compare Text
 Option Strict Off
 Option Explicit On
 
-Imports vbBabel.DataLayer
+Imports valdeNia.DataLayer
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6

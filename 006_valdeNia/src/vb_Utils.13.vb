@@ -3,7 +3,7 @@ Option Strict Off
 Option Explicit On
 
 Imports Microsoft.Win32
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports System.Net.Http
 Imports MsalB2C
 

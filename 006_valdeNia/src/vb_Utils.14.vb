@@ -7,8 +7,8 @@ Imports System.Net.Mail
 Imports Microsoft.Identity.Client
 Imports System.Text
 Imports System.Windows.Forms
-Imports vbBabel.DAL
-Imports vbBabel.BabelFiles
+Imports valdeNia.DAL
+Imports valdeNia.BabelFiles
 Imports System.IO
 
 Partial Module vb_Utils

@@ -80,7 +80,6 @@ Partial Module vb_Utils
 		Dim x As Integer
 		Dim y As Integer
 	End Structure
-	Public Const BIF_BROWSEINCLUDEFILES As Integer = &H4000
 
 	Public Enum ErrorMessageType
 		Dont_Show = 0

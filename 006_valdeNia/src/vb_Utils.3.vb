@@ -6,8 +6,6 @@ Imports VB = Microsoft.VisualBasic
 Imports System.IO
 
 Partial Module vb_Utils
-    Public Const HELP_SETPOPUP_POS As Integer = &HD
-    Public Const HELP_TCARD_OTHER_CALLER As Integer = &H11 '17
     ''' <summary>
     ''' The marker file is checked only on the first call. Creating or deleting it later has no
     ''' effect until the program restarts. The function returns False when the file exists.

@@ -11,12 +11,10 @@ Imports System.Security.Authentication
 
 Imports Scripting
 
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module vb_Utils
 
-    Public Const HELP_CONTEXTMENU As Integer = &HA
-    Public Const HELP_SETPOPUP_POS As Integer = &HD
 
     Public Function pwDeCrypt(ByRef pw As String) As String
         Dim i As Short

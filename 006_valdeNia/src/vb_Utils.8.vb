@@ -14,11 +14,6 @@ Imports System.Attribute
 
 Partial Module vb_Utils
 
-    Public Const HELP_CONTEXTMENU As Integer = &HA
-    Public Const HELP_FINDER As Integer = &HB
-    Public Const HELP_WM_HELP As Integer = &HC
-    Public Const HELP_SETPOPUP_POS As Integer = &HD
-    Public Const HELP_TCARD_OTHER_CALLER As Integer = &H11
 
     ''' <summary>
     ''' Returns True when dDate is a holiday in the country sISOCountry. When bWeekendsAsWell is

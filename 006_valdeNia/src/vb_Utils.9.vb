@@ -2,10 +2,6 @@ Option Compare Text
 Imports vbLog
 Imports valdeNia.BabelFiles
 Partial Module vb_Utils
-    Public Const BFFM_SETSELECTIONA = &H466
-    Public Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByRef lParam As Integer) As Integer
-    Public Declare Function SHSimpleIDListFromPath Lib "shell32" Alias "#162" (ByVal szPath As String) As Integer
-    Public Declare Function GetVersionEx Lib "kernel32" Alias "GetVersionExA" (ByRef lpVersionInformation As OSVERSIONINFO) As Integer
 
     Public Function ExtractAccountFromIBAN(sAccount As String, Optional sCountryCode As String = "", Optional bShowErrorMessage As Boolean = True, Optional sErrorMessage As String = "") As String
         Dim sACCOUNT_CountryCode As String

@@ -56,10 +56,8 @@ Partial Module vb_Utils
     Public Const HELP_SETCONTENTS As Integer = 5
     Public Const HELP_SETINDEX As Integer = 5
     Public Const HELP_SETWINPOS As Integer = 515
-    Public Const HELP_SETPOPUP_POS As Integer = 13
     Public Const HELP_TCARD As Integer = 32768
     Public Const HELP_TCARD_DATA As Integer = 16
-    Public Const HELP_TCARD_OTHER_CALLER As Integer = 17
     Public Const HELP_WM_HELP As Integer = 12
     Public Const HELPMSGSTRING As String = "commdlg_help"
 
