@@ -1,6 +1,7 @@
 Option Strict On
 Option Explicit On
 
+Namespace My
 
 '''<summary>
 '''  A strongly-typed resource class, for looking up localized strings, etc.
@@ -26,7 +27,7 @@ Friend Class Resources
     Friend Shared ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
         Get
             If Object.ReferenceEquals(resourceMan, Nothing) Then
-                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("vbBabel.Resources", GetType(Resources).Assembly)
+                Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("valdeNia.Resources", GetType(Resources).Assembly)
                 resourceMan = temp
             End If
             Return resourceMan
@@ -127,3 +128,4 @@ Friend Class Resources
         End Get
     End Property
 End Class
+End Namespace

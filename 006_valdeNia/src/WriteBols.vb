@@ -517,7 +517,7 @@ errWriteQUANERIA_BOLSExport:
 
         ' Error 15022 is raised again with the resource text placed before the original
         ' description.
-        Err.Raise(15022, "WriteQUANERIA_BOLSFile", LoadResourceString(15022) & Err.Description)
+        Err.Raise(15022, "WriteQUANERIA_BOLSFile", LRS(15022) & Err.Description)
 
     End Function
     Public Function WriteQUANERIA_BOLSPayment(ByRef oPayment As Payment) As String

@@ -6,7 +6,6 @@ Imports DataDynamics.ActiveReports.Document
 
 Partial Public Class rp_003_PaymentInvoice
     Inherits DataDynamics.ActiveReports.ActiveReport
-    Private bSQLServer As Boolean
 
     Public Sub New()
         ' Report data does not come from SQL Server.

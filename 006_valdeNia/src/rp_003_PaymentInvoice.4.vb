@@ -6,46 +6,6 @@ Imports DataDynamics.ActiveReports.Document
 Partial Public Class rp_003_PaymentInvoice
     Inherits DataDynamics.ActiveReports.ActiveReport
 
-    Friend WithEvents txtMON_OriginallyPaidAmount As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtMON_InvoiceAmount As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtMON_AccountAmount As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtChargesAbroad As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtChargesDomestic As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtExchangeRate As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtMON_OriginallyPaidCurrency As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtMON_InvoiceCurrency As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtMON_AccountCurrency As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents grPaymentInternationalFooter As DataDynamics.ActiveReports.GroupFooter
-    Friend WithEvents grFreetextHeader As DataDynamics.ActiveReports.GroupHeader
-    Friend WithEvents SubRptFreetext As DataDynamics.ActiveReports.SubReport
-    Friend WithEvents txtErrorText As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents grFreetextFooter As DataDynamics.ActiveReports.GroupFooter
-    Friend WithEvents txtUniqueID As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtInvoiceAmount As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents txtPayI_Account As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents lblPayI_Account As DataDynamics.ActiveReports.Label
-    Private WithEvents txtFilename As DataDynamics.ActiveReports.TextBox
-    Private WithEvents txtE_CountryCode As DataDynamics.ActiveReports.TextBox
-    Private WithEvents txtI_Adr3 As DataDynamics.ActiveReports.TextBox
-    Private WithEvents lblBB_Id As DataDynamics.ActiveReports.Label
-    Private WithEvents txtPelnoVik_ID As DataDynamics.ActiveReports.TextBox
-    Friend WithEvents grBatchHeader As DataDynamics.ActiveReports.GroupHeader
-
-    Dim sOldI_Account As String
-    Dim sClientInfo As String
-    Dim bShowBatchfooterTotals As Boolean
-    Dim bShowDATE_Production As Boolean
-    Dim bShowClientName As Boolean
-    Dim bShowI_Account As Boolean
-    Dim bShowFilename As Boolean
-    Dim bFirstTime As Boolean
-    Dim sReportName As String
-    Dim iBreakLevel As Integer
-    Dim bUseLongDate As Boolean
-    Dim sReportNumber As String
-    Dim bReportFromDatabase As Boolean
-    Dim bEmptyReport As Boolean
-
     ''' <summary>
     ''' Fields are declared before any data is read. BreakField is always needed; a report that does
     ''' not come from the database must declare every field its bound text boxes use.

@@ -8,23 +8,6 @@ Imports DataDynamics.ActiveReports.Document
 Partial Public Class rp_003_PaymentInvoice
     Inherits DataDynamics.ActiveReports.ActiveReport
 
-    Dim iCompany_ID As Integer
-    Dim iBabelfile_ID As Integer
-    Dim iBatch_ID As Integer
-    Dim iPayment_ID As Integer
-    Dim iInvoice_ID As Integer
-    Dim oBabelFiles As BabelFiles
-    Dim oInvoice As Invoice
-    Dim oFreeText As Freetext
-    Dim sSpecial As String
-    Dim sClientNumber As String
-    Dim bReportOnSelectedItems As Boolean
-    Dim bIncludeOCR As Boolean
-    Dim bPrintReport As Boolean
-    Dim sPrinterName As String
-    Dim bAskForPrinter As Boolean
-    Dim iEvdeMexTeller As Integer
-
     ''' <summary>
     ''' This runs for every detail row and builds the freetext subreport from one of three sources:
     ''' the double-check table, the Freetext table, or the in-memory invoice.
