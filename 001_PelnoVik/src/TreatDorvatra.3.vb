@@ -568,7 +568,7 @@ Partial Module TreatDorvatra
         oExportBabelFile = New valdeNia.BabelExport
         oExportBabelFile.BabelFiles = oBabelFiles
         oExportBabelFile.VB_Format_ID = iFilesetup_ID
-        oExportBabelFile.ExportFormat = valdeNia.BabelFiles.FileType.Garnoto_K90_GL
+        oExportBabelFile.ExportFormat = valdeNia.BabelFiles.FileType.Garnoto_K90GL
         oExportBabelFile.VB_MultiFiles = False
         ' The timestamp is replaced once, so the export and the backup below both use the same
         ' resulting file name.

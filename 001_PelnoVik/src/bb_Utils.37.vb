@@ -188,13 +188,13 @@ Partial Module bb_utils
 
         Select Case eFormat
 
-            Case BabelFiles.FileType.ISO20022_Pain002, BabelFiles.FileType.ISO20022_Camt054
+            Case BabelFiles.FileType.Pain002, BabelFiles.FileType.Camt054
                 bReturnValue = True
 
             Case BabelFiles.FileType.ISO20022_Camt056, BabelFiles.FileType.Pain008_Miderel_Norway
                 bReturnValue = True
 
-            Case BabelFiles.FileType.ISO20022_Camt053, BabelFiles.FileType.NorwegianAutogiroReturn
+            Case BabelFiles.FileType.Camt053, BabelFiles.FileType.NorwegianAutogiroReturn
                 ' XNET 22.08.2013 added next line
                 bReturnValue = True
 

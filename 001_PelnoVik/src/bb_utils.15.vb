@@ -61,13 +61,13 @@ Partial Module bb_utils
 
         ElseIf LineOne.IndexOf("ApplicationResponse") > -1 And LineOne.IndexOf("NDARSTXMLO") > -1 Then
             ' XML ZENMETRO
-            FileFormat = BabelFiles.FileType.ISO20022_camt_053
+            FileFormat = BabelFiles.FileType.Camt053
             oFile.Close()
             oFile = Nothing
 
         ElseIf LineOne.IndexOf("ApplicationResponse") > -1 And LineOne.IndexOf("NDCAPXMLO") > -1 Then
             ' XML ZENMETRO
-            FileFormat = BabelFiles.FileType.ISO20022_Pain002
+            FileFormat = BabelFiles.FileType.Pain002
             oFile.Close()
             oFile = Nothing
 
@@ -123,28 +123,28 @@ Partial Module bb_utils
 
 
             If Mid(LineOne, 41, 11) = "FIRST UNION" Then
-                FileFormat = BabelFiles.FileType.FIRSTUNION
+                FileFormat = BabelFiles.FileType.First_Union_ACH
             Else
 
                 If InStr(1, LineOne, "<?xml version=" & Chr(34) & "1.0" & Chr(34), CompareMethod.Text) > 0 Or InStr(1, LineOne, "<?xml version=" & Chr(39) & "1.0" & Chr(39), CompareMethod.Text) > 0 Then
                     ' Can now test further
                     If InStr(Left(LineOne, 200), "20022:tech:xsd:camt.054.", CompareMethod.Text) > 0 Then
-                        FileFormat = BabelFiles.FileType.ISO20022_camt_054
+                        FileFormat = BabelFiles.FileType.Camt054
                         Return FileFormat
                     ElseIf InStr(LineTwo, "20022:tech:xsd:camt.054.", CompareMethod.Text) > 0 Then
-                        FileFormat = BabelFiles.FileType.ISO20022_camt_054
+                        FileFormat = BabelFiles.FileType.Camt054
                         Return FileFormat
                     ElseIf InStr(Left(LineOne, 200), "20022:tech:xsd:camt.053.", CompareMethod.Text) > 0 Then
-                        FileFormat = BabelFiles.FileType.ISO20022_camt_053
+                        FileFormat = BabelFiles.FileType.Camt053
                         Return FileFormat
                     ElseIf InStr(LineTwo, "20022:tech:xsd:camt.053.", CompareMethod.Text) > 0 Then
-                        FileFormat = BabelFiles.FileType.ISO20022_camt_053
+                        FileFormat = BabelFiles.FileType.Camt053
                         Return FileFormat
                     ElseIf InStr(Left(LineOne, 200), "20022:tech:xsd:pain.002.", CompareMethod.Text) > 0 Then
-                        FileFormat = BabelFiles.FileType.ISO20022_Pain002  ' 31.01.2012 - lagt på denne
+                        FileFormat = BabelFiles.FileType.Pain002  ' 31.01.2012 - lagt på denne
                         Return FileFormat
                     ElseIf InStr(LineTwo, "20022:tech:xsd:pain.002.", CompareMethod.Text) > 0 Then
-                        FileFormat = BabelFiles.FileType.ISO20022_Pain002
+                        FileFormat = BabelFiles.FileType.Pain002
                         Return FileFormat
                     ElseIf InStr(Left(LineOne, 200), "20022:tech:xsd:pain.001.", CompareMethod.Text) > 0 Then
                         FileFormat = BabelFiles.FileType.ISO20022_Pain

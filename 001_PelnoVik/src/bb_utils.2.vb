@@ -194,7 +194,7 @@ Partial Module bb_utils
             ' applies.
             Case BabelFiles.FileType.Camt053 ' = 96 '24.04.2023
                 GetEnumFileType = "Camt.053"
-            Case BabelFiles.FileType.TotalIn
+            Case BabelFiles.FileType.Total_IN
                 GetEnumFileType = "TotalIn"
             ' The codes from 501 to 508 use UN/EDIFACT message names such as CREMUL, PAYMUL,
             ' BANSTA, DEBMUL and CONTRL. 508 reuses the BANSTA name with a suffix. There is no

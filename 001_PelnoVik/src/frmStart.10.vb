@@ -64,19 +64,19 @@ Partial Friend Class frmStart
                     oNsMngr.AddNamespace("ISO", oIso20022Xml.DocumentElement.NamespaceURI)
 
                     Select Case iFormat_ID
-                        Case valdeNia.BabelFiles.FileType.ISO20022_Camt053, valdeNia.BabelFiles.FileType.Finland_Sepa, valdeNia.BabelFiles.FileType.ISO20022_Camt053_Incoming
+                        Case valdeNia.BabelFiles.FileType.Camt053, valdeNia.BabelFiles.FileType.Finland_Sepa, valdeNia.BabelFiles.FileType.Camt053_Incoming
 
                             oMapPostXNodes = Nothing
                             ' Only tags whose Active attribute is exactly 'True' are applied.
                             oMapPostXNodes = oMapPostXDoc.SelectNodes("/Document/Camt.053/Tag[@Active='True']" _
                                                 )
-                        Case valdeNia.BabelFiles.FileType.ISO20022_Camt054, valdeNia.BabelFiles.FileType.DnBNOR_Innbetalingsservice_Telepay2, valdeNia.BabelFiles.FileType.ISO20022_Camt054_Incoming
+                        Case valdeNia.BabelFiles.FileType.Camt054, valdeNia.BabelFiles.FileType.DnBNOR_Innbetalingsservice_Telepay2, valdeNia.BabelFiles.FileType.Camt054_Incoming
 
                             oMapPostXNodes = Nothing
                             oMapPostXNodes = oMapPostXDoc.SelectNodes("/Document/Camt.054/Tag[@Active='True']" _
                                                 )
 
-                        Case valdeNia.BabelFiles.FileType.ISO20022_pain001
+                        Case valdeNia.BabelFiles.FileType.Pain001
 
                             oMapPostXNodes = Nothing
                             oMapPostXNodes = oMapPostXDoc.SelectNodes("/Document/Pain.001/Tag[@Active='True']" _

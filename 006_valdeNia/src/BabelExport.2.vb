@@ -168,7 +168,7 @@ Partial Public Class BabelExport
             ' fields as an earlier call set them.
             Select Case iFormat_ID
 
-                Case BabelFiles.FileType.Telepay_TBIO
+                Case BabelFiles.FileType.TelepayTBIO
 
                 Case BabelFiles.FileType.Telepay
                     ' NULL record:

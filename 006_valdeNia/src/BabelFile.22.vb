@@ -165,7 +165,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.KontovaskNets_ISOLatin
                 ' The ISO Latin variant calls the same reader as the plain Nets variant.
                 ReadFile = ReadKAR_kontovask_Nets()
-            Case valdeNia.BabelFiles.FileType.CREMUL_Avprickning
+            Case valdeNia.BabelFiles.FileType.Avprickning
                 ReadFile = ReadAvprickning()
             Case valdeNia.BabelFiles.FileType.BgMax
                 ReadFile = ReadBgMax()
@@ -177,7 +177,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadAutogiro_Bankgirot(True)
             Case valdeNia.BabelFiles.FileType.OCR_Bankgirot_As_Message
                 ReadFile = ReadOCR_Bankgirot(False)
-            Case valdeNia.BabelFiles.FileType.DnBNOR_TBIW_Standard
+            Case valdeNia.BabelFiles.FileType.ZenmeTro_TBIW_Standard
                 ReadFile = ReadZenmeTro_TBIW_Standard()
             Case valdeNia.BabelFiles.FileType.DTAUS
                 ReadFile = ReadDTAUS()
@@ -185,15 +185,15 @@ Partial Public Class BabelFile
                 ReadFile = ReadMiderelUnitel()
             Case valdeNia.BabelFiles.FileType.ShipNet
                 ReadFile = ReadShipNet()
-            Case valdeNia.BabelFiles.FileType.CitiDirect
+            Case valdeNia.BabelFiles.FileType.CitiDirect_US_Flat_File
                 ReadFile = ReadCitiDirectUSFlatFile()
             Case valdeNia.BabelFiles.FileType.Danske_Bank_Telecash
                 ReadFile = ReadDanskeBankTeleService()
-            Case valdeNia.BabelFiles.FileType.BACS_TBI
+            Case valdeNia.BabelFiles.FileType.BACS_For_TBI
                 ReadFile = ReadBACSforTBI()
             Case valdeNia.BabelFiles.FileType.First_Union_ACH
                 ReadFile = ReadFirst_Union_ACH()
-            Case valdeNia.BabelFiles.FileType.DnBNORNattsafe
+            Case valdeNia.BabelFiles.FileType.ZenmeTroNattsafe
                 ReadFile = ReadZenmeTroNattsafe()
             Case valdeNia.BabelFiles.FileType.SecuritasNattsafe
                 ReadFile = ReadSecuritasNattsafe()
@@ -210,13 +210,13 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.MT940_E_Valvoro_NorskAvstemming
                 ReadFile = ReadMT940E_Valvoro(True)
             ' Outgoing and incoming files of this type share one reader.
-            Case valdeNia.BabelFiles.FileType.LocalDanskeBank, valdeNia.BabelFiles.FileType.LocalDanskeBank_Incoming
+            Case valdeNia.BabelFiles.FileType.DanskeBankLokaleDanske, valdeNia.BabelFiles.FileType.LocalDanskeBank_Incoming
                 ReadFile = ReadDanskeBankLokaleDanske()
             Case valdeNia.BabelFiles.FileType.DnBNOR_TBU_Sweden
                 ReadFile = ReadDnBTBUKIncoming()
-            Case valdeNia.BabelFiles.FileType.Miderel_Innbetaling_KtoInfo
+            Case valdeNia.BabelFiles.FileType.Miderel_Innbet_Ktoinf_utl
                 ReadFile = ReadMiderel_Innbet_Ktoinf_utl()
-            Case valdeNia.BabelFiles.FileType.ValvoroDKDomestic
+            Case valdeNia.BabelFiles.FileType.Valvoro_DK_Domestic
                 ReadFile = ReadValvoro_DK_Domestic()
             Case valdeNia.BabelFiles.FileType.LM_Domestic_Finland
                 ReadFile = ReadLM_Domestic_Finland()
@@ -241,16 +241,16 @@ Partial Public Class BabelFile
                 ReadFile = ReadSydbank()
             Case valdeNia.BabelFiles.FileType.SEK2
                 ReadFile = ReadSEK2File()
-            Case valdeNia.BabelFiles.FileType.ErhvervsGiro
+            Case valdeNia.BabelFiles.FileType.ErhvervsGiro_Udbetaling
                 ReadFile = ReadErhvervsGiro()
             Case valdeNia.BabelFiles.FileType.DnBNORTWBK_Sweden
                 ReadFile = ReadDnBTBWK()
-            Case valdeNia.BabelFiles.FileType.MIDEREL_DK_EDI
+            Case valdeNia.BabelFiles.FileType.MiderelDK_EDI
                 ReadFile = ReadMiderelDK_EDI()
             Case valdeNia.BabelFiles.FileType.SydbankLB
                 ' Shares the reader used for the Sydbank type.
                 ReadFile = ReadSydbank()
-            Case valdeNia.BabelFiles.FileType.TellerFile
+            Case valdeNia.BabelFiles.FileType.TellerXML
                 ' A True result gives an empty string. A False result sets "ERROR" only when the
                 ' special is EVDAREL. For any other special, ReadFile is left unassigned, so the
                 ' function returns Nothing.
@@ -262,25 +262,25 @@ Partial Public Class BabelFile
                         ReadFile = "ERROR"
                     End If
                 End If
-            Case valdeNia.BabelFiles.FileType.TellerCard
+            Case valdeNia.BabelFiles.FileType.TellerCardXML
                 'Added 14.02.2018:Teller card
                 ReadTellerCardXML()
-            Case valdeNia.BabelFiles.FileType.BamboraXML
+            Case valdeNia.BabelFiles.FileType.Bambora_XML
                 ReadFile = ReadBambora_XML()
             Case valdeNia.BabelFiles.FileType.BOLS
                 ReadFile = ReadBOLSFile()
             Case valdeNia.BabelFiles.FileType.InfoServiceGiro
                 ' Shares the reader used for ErhvervsGiro.
                 ReadFile = ReadErhvervsGiro()
-            Case valdeNia.BabelFiles.FileType.PeriodiskaBetalningarFinland
+            Case valdeNia.BabelFiles.FileType.Periodiska_Betalningar
                 ReadFile = ReadPeriodiskaBetalningarFinland()
             Case valdeNia.BabelFiles.FileType.BankOfAmerica_UK
                 ReadFile = ReadBankOfAmerica_UK()
-            Case valdeNia.BabelFiles.FileType.PelnoVikMapping
+            Case valdeNia.BabelFiles.FileType.PelnoVik_Mapped_Out
                 ReadFile = ReadPelnoVikMappingOut()
             Case valdeNia.BabelFiles.FileType.OBSADEX_Excel
                 ReadFile = ReadOBSADEX_ExcelUtbetaling()
-            Case valdeNia.BabelFiles.FileType.DnBNOR_UK_TBI_Standard
+            Case valdeNia.BabelFiles.FileType.DnBNOR_UK_Standard
                 ReadFile = ReadDnBNOR_UK_TBI_Standard()
             Case valdeNia.BabelFiles.FileType.Valvoro_DK_Nets
                 ' Shares the domestic reader used for ValvoroDKDomestic.
@@ -289,7 +289,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadMT101()
             Case valdeNia.BabelFiles.FileType.ABNAmro_BTL91
                 ReadFile = ReadABNAmroBTL91()
-            Case valdeNia.BabelFiles.FileType.Valvoro_avstemming
+            Case valdeNia.BabelFiles.FileType.Valvoro_Bankavstemming
                 ReadFile = ReadValvoro_Bankavstemming()
             Case valdeNia.BabelFiles.FileType.ABA_AUSTRALIA
                 ReadFile = ReadABA_Australia()
@@ -309,18 +309,18 @@ Partial Public Class BabelFile
                 Next i
                 If iCount = 0 Then ReadFile = "NORECORDS"
 
-            Case valdeNia.BabelFiles.FileType.GirodirektPlusgiro
+            Case valdeNia.BabelFiles.FileType.GiroDirekt_Plusgiro
                 ReadFile = ReadGirodirekt_Plusgiro()
             Case valdeNia.BabelFiles.FileType.ISABEL_APS130_Foreign
                 'Added 31.05.2017
                 ReadFile = ReadISABEL_APS130_Foreign()
             Case valdeNia.BabelFiles.FileType.SEBSCreen_Finland
                 ReadFile = ReadSEBScreen_Finland()
-            Case valdeNia.BabelFiles.FileType.BACSTEL_IP
+            Case valdeNia.BabelFiles.FileType.Bacstel
                 ReadFile = ReadBACSTel()
             Case valdeNia.BabelFiles.FileType.MT100
                 ReadFile = ReadMT100()
-            Case valdeNia.BabelFiles.FileType.NACHA_US
+            Case valdeNia.BabelFiles.FileType.Nacha
                 ReadFile = Read_Nacha_US()
             Case valdeNia.BabelFiles.FileType.GenericXML
                 ReadFile = ReadGenericXML()
@@ -328,9 +328,9 @@ Partial Public Class BabelFile
                 ReadFile = ReadGenericText()
             Case valdeNia.BabelFiles.FileType.DTAZV
                 ReadFile = ReadDTAZV()
-            Case valdeNia.BabelFiles.FileType.SEB_CI
+            Case valdeNia.BabelFiles.FileType.SEB_CI_Incoming
                 ReadFile = ReadSEB_CI_Incoming()
-            Case valdeNia.BabelFiles.FileType.Danske_Bank_Collection
+            Case valdeNia.BabelFiles.FileType.DanskeBankCollection
                 ReadFile = ReadDanskeBankCollection()
             Case valdeNia.BabelFiles.FileType.Avtalegiro
                 ReadFile = ReadAvtalegiroFile()
@@ -344,7 +344,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadTotal_IN()
             Case valdeNia.BabelFiles.FileType.SEB_SISU, valdeNia.BabelFiles.FileType.Teltara_UK_Sisu
                 ReadFile = ReadSEB_Sisu()
-            Case valdeNia.BabelFiles.FileType.SwedbankSUS
+            Case valdeNia.BabelFiles.FileType.Swedbank_SUS
                 'Added 20.08.2019 Incoming payments
                 ReadFile = ReadSwedbank_SUS()
             Case valdeNia.BabelFiles.FileType.Swedbank_CardReconciliation
@@ -353,10 +353,10 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.Commerzbank_CSV_Incoming
                 'Added 03.12.2019 Incoming payments
                 ReadFile = ReadCommerzbank_CSV_Incoming()
-            Case valdeNia.BabelFiles.FileType.SociétéGenéraleCSVIncoming
+            Case valdeNia.BabelFiles.FileType.SG_CSV_Incoming
                 'Added 24.01.2020 Incoming payments
                 ReadFile = ReadSG_CSV_Incoming()
-            Case valdeNia.BabelFiles.FileType.KlarnaXML
+            Case valdeNia.BabelFiles.FileType.Klarna_XML
                 ReadFile = ReadKlarna_XML()
             Case valdeNia.BabelFiles.FileType.Bambora_CSV
                 ReadFile = ReadBambora_CSV()
@@ -424,7 +424,7 @@ Partial Public Class BabelFile
                 'Added 26.01.2018
                 ReadFile = ReadValrobexJDE_HB01()
 
-            Case valdeNia.BabelFiles.FileType.ValrobexJDE_F2100_SE_DK
+            Case valdeNia.BabelFiles.FileType.ValrobexF2100_SE_DK
                 'Added 26.02.2018
                 ReadFile = ReadValrobexJDE_F2100_SE_DK()
 
@@ -475,20 +475,20 @@ Partial Public Class BabelFile
                 'Added 15.10.2020
                 ReadFile = ReadValrobexJDE_INPAS()
 
-            Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_FI, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO_Kredit, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE_Kredit, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK_Kredit
+            Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFaktura_DK, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFaktura_FI, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO_Kredit, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE_Kredit, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK_Kredit
                 'Added 28.10.2021
                 ReadFile = ReadValrobexJDE_EvtetroFaktura()
-            Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroNets, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroNets_SE, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroNets_DK
+            Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroNets, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaNets_SE, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaNets_DK
                 'Added 28.10.2021
                 ReadFile = ReadValrobexJDE_EvtetroNets()
-            Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFIKC5
+            Case valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFIKC5
                 'Added 28.10.2021
                 ReadFile = ReadValrobexJDE_EvtetroFIKC5()
-            Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroOCRBBS
+            Case valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS
                 'Added 28.10.2021
                 ReadFile = ReadValrobexJDE_EvtetroOCRBBS()
 
-            Case valdeNia.BabelFiles.FileType.CorporateFilePayments
+            Case valdeNia.BabelFiles.FileType.MiderelCorporateFilePayments
                 'Added 26.04.2017
                 ReadFile = ReadCorporateFilePayments()
             Case valdeNia.BabelFiles.FileType.Zennolor_Oil_Singapore, valdeNia.BabelFiles.FileType.Zennolor_Oil
@@ -502,17 +502,17 @@ Partial Public Class BabelFile
                 'Added 20.08.2020
                 ReadFile = ReadVippsXML()
 
-            Case valdeNia.BabelFiles.FileType.SIXML
+            Case valdeNia.BabelFiles.FileType.SI_XML
                 ReadFile = ReadSIXML()
-            Case valdeNia.BabelFiles.FileType.ZENMETRO_Singapore_Standard
+            Case valdeNia.BabelFiles.FileType.ZENMETROSingapore_Standard
                 'Added 03.11.2020
                 ReadFile = ReadZENMETROSingapore_Standard()
 
-            Case valdeNia.BabelFiles.FileType.CorporateBankingInterbancario
+            Case valdeNia.BabelFiles.FileType.Corporate_Banking_Interbancario
                 'Added 29.01.2016
                 ReadFile = ReadCorporate_Banking_Interbancario(True, True)
 
-            Case valdeNia.BabelFiles.FileType.Vipps_XLS
+            Case valdeNia.BabelFiles.FileType.Vipps_Excel
                 'Added 09.02.2016
                 ReadFile = ReadVippsXLS()
                 ' Empty batches are dropped, and "NORECORDS" is returned when no batch holds a
@@ -531,7 +531,7 @@ Partial Public Class BabelFile
                 'Added 11.03.2021
                 ReadFile = ReadExcel_IncomingXLS()
 
-            Case valdeNia.BabelFiles.FileType.Evdarel_Incoming
+            Case valdeNia.BabelFiles.FileType.Evdarel_Innbetaling
                 'Added 18.12.2019
                 ReadFile = ReadEvdarel_Incoming()
             Case valdeNia.BabelFiles.FileType.Evdarel_Gebyr
@@ -596,7 +596,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadGarrofenAutogiro()
             Case valdeNia.BabelFiles.FileType.MELREMEX_Paleggstrekk
                 ReadFile = ReadMELREMEX_Paleggstrekk()
-            Case valdeNia.BabelFiles.FileType.Reiseregning_3M
+            Case valdeNia.BabelFiles.FileType.MMM_Reiseregning
                 ReadFile = Read3M_Reiseregning()
             Case valdeNia.BabelFiles.FileType.Navision_NorvoVia_Reskontro
                 ReadFile = ReadNavision_NorvoVia_Reskontro()
@@ -608,7 +608,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadZenmeTroStockholmExcelFile()
             Case valdeNia.BabelFiles.FileType.IxvaLio
                 ReadFile = ReadIxvaLio()
-            Case valdeNia.BabelFiles.FileType.TormefenSingaporeSalary
+            Case valdeNia.BabelFiles.FileType.Tormefen_Singapore_Salary
                 ReadFile = ReadTormefenSingaporeSalary()
             Case valdeNia.BabelFiles.FileType.VALMELOR
                 ReadFile = ReadVALMELOR()
@@ -650,11 +650,11 @@ Partial Public Class BabelFile
                 ReadFile = ReadNSA()
             Case valdeNia.BabelFiles.FileType.VelrizaOutgoing
                 ReadFile = ReadVelrizaOutgoing()
-            Case valdeNia.BabelFiles.FileType.QUANERIA_BOLS
+            Case valdeNia.BabelFiles.FileType.QUANERIABOLS
                 ReadFile = ReadQUANERIA_BOLSFile()
             Case valdeNia.BabelFiles.FileType.VelrizaIncoming
                 ReadFile = ReadVelrizaIncoming()
-            Case valdeNia.BabelFiles.FileType.SGClientReporting
+            Case valdeNia.BabelFiles.FileType.SG_ClientReporting
                 ReadFile = ReadSGClientReportingFile()
             Case valdeNia.BabelFiles.FileType.QuaneRiaFactoring
                 ReadFile = ReadQuaneRiaFactoring()
@@ -662,12 +662,12 @@ Partial Public Class BabelFile
                 ReadFile = ReadZalneniaFactoringCustomerFile()
             Case valdeNia.BabelFiles.FileType.ZalroMexSingaporeSalary
                 ReadFile = ReadZalroMexSingaporeSalary()
-            Case valdeNia.BabelFiles.FileType.QuaneRiaCustomer
+            Case valdeNia.BabelFiles.FileType.QuaneRia_Kunde
                 ReadFile = ReadQuaneRiaCustomerFile()
             ' Nothing is read and ReadFile is never assigned, so the function returns Nothing and
             ' oBatches stays empty.
             Case valdeNia.BabelFiles.FileType.NoImport
-            Case valdeNia.BabelFiles.FileType.ExcelInnbetaling
+            Case valdeNia.BabelFiles.FileType.EXCEL_Innbetaling
                 ReadFile = ReadExcelInnbetalingFile()
             Case valdeNia.BabelFiles.FileType.SG_0000778_TalviRaFactoring
                 ReadFile = ReadSG_0000778_TalviRaFactoringCustomerFile()
@@ -705,7 +705,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadSG_0000778_TalviRaFactoringCustomerFile()
             Case valdeNia.BabelFiles.FileType.Renberex_UK
                 Read_Renberex_UK()
-            Case valdeNia.BabelFiles.FileType.CyroraExcelXLS
+            Case valdeNia.BabelFiles.FileType.CyroraExcel_XLS
                 ReadFile = ReadCyroraExcelXLS()
             Case valdeNia.BabelFiles.FileType.DnBNOR_US_Penta
                 ReadFile = ReadDnBNOR_US_Penta()
@@ -713,11 +713,11 @@ Partial Public Class BabelFile
                 ReadFile = ReadVellaRo()
             Case valdeNia.BabelFiles.FileType.MelveNix_UK_Sage
                 ReadFile = Read_MelveNix_UK_Sage()
-            Case valdeNia.BabelFiles.FileType.RalvadorWages
+            Case valdeNia.BabelFiles.FileType.Ralvador_Wages
                 ReadFile = ReadRalvadorWages()
             Case valdeNia.BabelFiles.FileType.VelreTec_BACS
                 ReadFile = Read_VelreTec_BACS()
-            Case valdeNia.BabelFiles.FileType.ValrobexUtbytte
+            Case valdeNia.BabelFiles.FileType.Valrobex_Utbytte
                 ReadFile = ReadValrobexUtbytte()
             Case valdeNia.BabelFiles.FileType.DnBNORUS_ACH_Return
                 ' Return files use the same reader as incoming ACH files.
@@ -752,7 +752,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadTeldafen_UK()
             Case valdeNia.BabelFiles.FileType.eGlobal
                 ReadFile = ReadeGlobal()
-            Case valdeNia.BabelFiles.FileType.DnBNORUS_ACH_820
+            Case valdeNia.BabelFiles.FileType.DnBNOR_US_ACH_820
                 ReadFile = Read_DnBNORUS_ACH_820()
             Case valdeNia.BabelFiles.FileType.Velrera_UK
                 ReadFile = ReadVelrera_UK()
@@ -763,9 +763,9 @@ Partial Public Class BabelFile
                 ' call selects the layout.
                 sSpecial = "ENERGIKONTO_UTBET"
                 ReadFile = ReadExcelFile()
-            Case valdeNia.BabelFiles.FileType.AlnetroNetting
+            Case valdeNia.BabelFiles.FileType.Alnetro_netting
                 ReadFile = ReadAlnetroNettingFile()
-            Case valdeNia.BabelFiles.FileType.Connect_WCFRemit
+            Case valdeNia.BabelFiles.FileType.Connect_WCF_Remit
                 ReadFile = ReadConnect_WCFRemit()
             Case valdeNia.BabelFiles.FileType.Dorbevio_Salary_UK
                 ReadFile = ReadDorbevio_Salary_UK()
@@ -810,7 +810,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadJALMETRO_Salary()
             Case valdeNia.BabelFiles.FileType.Elavon_2017
                 ReadFile = ReadElavon_2017()
-            Case valdeNia.BabelFiles.FileType.FlyWire_Incoming
+            Case valdeNia.BabelFiles.FileType.FlyWire
                 ReadFile = ReadFlyWire_Incoming()
             Case valdeNia.BabelFiles.FileType.LanroVik_BACS
                 ReadFile = ReadLanroVik_BACS()
@@ -828,7 +828,7 @@ Partial Public Class BabelFile
                 ReadFile = ReadBelbefen_BACS()
             Case valdeNia.BabelFiles.FileType.Vipps_Nets
                 ReadFile = ReadVipps_Nets()
-            Case valdeNia.BabelFiles.FileType.Trident_Salary
+            Case valdeNia.BabelFiles.FileType.TridentSalary
                 ReadFile = ReadTrident_Salary()
             Case valdeNia.BabelFiles.FileType.ExcelInnbetaling_XLSX
                 ' The XLSX, Nets and Vipps variants all use the same incoming-payments Excel

@@ -52,7 +52,7 @@ Partial Public Class Batch
 
                 sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 
-            ElseIf iImportFormat = BabelFiles.FileType.ExcelInnbetaling Then
+            ElseIf iImportFormat = BabelFiles.FileType.EXCEL_Innbetaling Then
 
                 Dim sDelimeter As String = ";"
                 Dim sFirstLetter As String

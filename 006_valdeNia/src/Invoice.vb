@@ -758,7 +758,7 @@ Partial Public Class Invoice
 			Case BabelFiles.FileType.Telepay_WinScp_DnBNOR_Valroza
 				sReturnString = ReadTelepayFile()
 
-			Case BabelFiles.FileType.OneTime
+			Case BabelFiles.FileType.OneTimeFormat
 				sReturnString = ReadOneTimeFormat()
 
 			Case BabelFiles.FileType.ZenmeTro_TBIW_Standard
@@ -767,7 +767,7 @@ Partial Public Class Invoice
 			Case BabelFiles.FileType.ZenmeTroAvtaleGiro
 				sReturnString = ReadDTAUS()
 
-			Case BabelFiles.FileType.Miderel_Unitel
+			Case BabelFiles.FileType.MiderelUnitel
 				sReturnString = ReadMiderelUnitel()
 
 			Case BabelFiles.FileType.ShipNet
@@ -782,13 +782,13 @@ Partial Public Class Invoice
 			Case BabelFiles.FileType.First_Union_ACH
 				sReturnString = ReadFirst_Union_ACH()
 
-			Case BabelFiles.FileType.ZenmeTro_Nattsafe
+			Case BabelFiles.FileType.ZenmeTroNattsafe
 				sReturnString = ReadZenmeTroNattsafe()
 
-			Case BabelFiles.FileType.Securitas_Nattsafe
+			Case BabelFiles.FileType.SecuritasNattsafe
 				sReturnString = ReadSecuritasNattsafe()
 
-			Case BabelFiles.FileType.Miderel_Innbet_Ktoinf_utland
+			Case BabelFiles.FileType.Miderel_Innbet_Ktoinf_utl
 				sReturnString = ReadMiderel_Innbet_Ktoinf_utl()
 
 			Case BabelFiles.FileType.Valvoro_DK_Incoming
@@ -806,10 +806,10 @@ Partial Public Class Invoice
 			Case BabelFiles.FileType.Excel_TabSeparated_Innbetalinger, BabelFiles.FileType.Excel_CoDelivery_DnBNOR
 				sReturnString = ReadExcelInnbetalingFile()
 
-			Case BabelFiles.FileType.ErhvervsGiro_DK
+			Case BabelFiles.FileType.ErhvervsGiro_Udbetaling
 				sReturnString = ReadErhvervsGiro()
 
-			Case BabelFiles.FileType.EDI_MiderelDK
+			Case BabelFiles.FileType.MiderelDK_EDI
 				sReturnString = ReadMiderelDK_EDI()
 
 			Case BabelFiles.FileType.DIIF_Excel_xls
@@ -827,7 +827,7 @@ Partial Public Class Invoice
 			Case 58
 				sReturnString = ReadErhvervsGiro()
 
-			Case BabelFiles.FileType.Periodiska_Betalningar_Finland
+			Case BabelFiles.FileType.Periodiska_Betalningar
 				sReturnString = ReadPeriodiskaBetalningarFinland()
 
 				'XNET - 16.11.2013 - Added the last to get same dataformatformat as other incoming electronic payments
@@ -840,7 +840,7 @@ Partial Public Class Invoice
 			Case BabelFiles.FileType.Valvoro_ChartOfAccount_DK
 				sReturnString = ReadValvoro_DK_Domestic()
 
-			Case BabelFiles.FileType.ABN_AMRO_BTL91
+			Case BabelFiles.FileType.ABNAmro_BTL91
 				sReturnString = ReadABNAmroBTL91()
 
 			Case BabelFiles.FileType.Girodirekt_Plusgiro
@@ -851,13 +851,13 @@ Partial Public Class Invoice
 			Case BabelFiles.FileType.SEB_BS3
 				sReturnString = ReadSEB_CI_Incoming()
 
-			Case BabelFiles.FileType.DanskeBank_Collection
+			Case BabelFiles.FileType.DanskeBankCollection
 				sReturnString = ReadDanskeBankCollection()
 
 			Case Is = BabelFiles.FileType.TOTAL_ReceivablesDetail
 				sReturnString = ReadTotal_IN()
 
-			Case Is = BabelFiles.FileType.SWEDBANK_CARD_Settlement
+			Case Is = BabelFiles.FileType.Swedbank_CardReconciliation
 				sReturnString = ReadSwedbank_CardReconciliation()
 
 			Case Is = 1002
@@ -954,13 +954,13 @@ Partial Public Class Invoice
 			Case BabelFiles.FileType.DnBNORUS_CCD_AR, BabelFiles.FileType.DnBNORUS_CCD_AR_Multi, BabelFiles.FileType.DnBNORUS_CCD_AR_EUR
 				sReturnString = ReadDnBNOR_US_Penta()
 
-			Case Is = BabelFiles.FileType.REC_Singapore
+			Case Is = BabelFiles.FileType.RECSingapore
 				sReturnString = ReadRECSingapore()
 
-			Case Is = BabelFiles.FileType.MELVENIX_Sage_UK
+			Case Is = BabelFiles.FileType.MelveNix_UK_Sage
 				sReturnString = Read_MelveNix_UK_Sage()
 
-			Case Is = BabelFiles.FileType.Ralvador
+			Case Is = BabelFiles.FileType.Ralvador_Wages
 				sReturnString = ReadRalvadorWages()
 
 			Case Is = BabelFiles.FileType.SAP_PAYEXT_PEXR2002
@@ -978,7 +978,7 @@ Partial Public Class Invoice
 			Case 140
 				sReturnString = ReadEvdarel_Gebyr()
 
-			Case Is = BabelFiles.FileType.FlyWireIncoming
+			Case Is = BabelFiles.FileType.FlyWire
 				sReturnString = ReadFlyWire_Incoming()
 
 			Case 154

@@ -32,9 +32,9 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.TelepayTBIO
                     ' The same reader also handles NorwegianTelepay below.
                     sReturnString = ReadTelepayFile()
-                Case valdeNia.BabelFiles.FileType.Telepay2Straksbetaling
+                Case valdeNia.BabelFiles.FileType.Telepay2
                     sReturnString = ReadTelepay2File()
-                Case valdeNia.BabelFiles.FileType.Telepasplus
+                Case valdeNia.BabelFiles.FileType.TelepayPlus
                     ' Same reader as Telepay2Straksbetaling. The "+" argument is the only thing in
                     ' this call that sets the plus variant apart.
                     sReturnString = ReadTelepay2File("+")
@@ -50,7 +50,7 @@ Partial Public Class Payment
                     sReturnString = ReadDirremFile()
                 Case valdeNia.BabelFiles.FileType.Coda
                     sReturnString = ReadCodaFile()
-                Case valdeNia.BabelFiles.FileType.NorwegianTelepay
+                Case valdeNia.BabelFiles.FileType.Telepay
                     sReturnString = ReadTelepayFile()
                 Case valdeNia.BabelFiles.FileType.BabelImportOut
                     sReturnString = Readleverantorsbetalningar()
@@ -63,20 +63,20 @@ Partial Public Class Payment
                     sReturnString = ReadDTAUS()
                 Case valdeNia.BabelFiles.FileType.MiderelUnitel
                     sReturnString = ReadMiderelUnitel()
-                Case valdeNia.BabelFiles.FileType.Shipnet2
+                Case valdeNia.BabelFiles.FileType.ShipNet
                     sReturnString = ReadShipNet()
                     'Or NDC Text Format
-                Case valdeNia.BabelFiles.FileType.CitiDirect_US_Flatfile
+                Case valdeNia.BabelFiles.FileType.CitiDirect_US_Flat_File
                     sReturnString = ReadCitiDirectUSFlatFile()
-                Case valdeNia.BabelFiles.FileType.Danskebank_TeleService
+                Case valdeNia.BabelFiles.FileType.DanskeBankTeleService
                     sReturnString = ReadDanskeBankTeleService()
-                Case valdeNia.BabelFiles.FileType.BACS_TBI
+                Case valdeNia.BabelFiles.FileType.BACS_For_TBI
                     sReturnString = ReadBACSforTBI()
                 Case valdeNia.BabelFiles.FileType.First_Union_ACH
                     sReturnString = ReadFirst_Union_ACH()
-                Case valdeNia.BabelFiles.FileType.ZenmeTro_Nattsafe
+                Case valdeNia.BabelFiles.FileType.ZenmeTroNattsafe
                     sReturnString = ReadZenmeTroNattsafe()
-                Case valdeNia.BabelFiles.FileType.Securitas_Nattsafe
+                Case valdeNia.BabelFiles.FileType.SecuritasNattsafe
                     sReturnString = ReadSecuritasNattsafe()
                 ' Both MT940 codes are parsed by the same reader with no variant argument.
                 Case valdeNia.BabelFiles.FileType.MT940, valdeNia.BabelFiles.FileType.MT940_DnBNOR_International
@@ -92,7 +92,7 @@ Partial Public Class Payment
                     sReturnString = ReadCorporate_Banking_Interbancario()
 
                 ' Both Danske codes use the same reader.
-                Case valdeNia.BabelFiles.FileType.TBIO_Danske, valdeNia.BabelFiles.FileType.DanskeBank_LokaleDanske ' Uten KID
+                Case valdeNia.BabelFiles.FileType.TBIO_Danske, valdeNia.BabelFiles.FileType.DanskeBankLokaleDanske ' Uten KID
                     sReturnString = ReadDanskeBankLokaleDanske()
                 Case valdeNia.BabelFiles.FileType.ZenmeTro_TBU_KID_Multicredit
                     sReturnString = ReadDnBTBUKIncoming()
@@ -128,12 +128,12 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.SEK2
                     ' 02.03.2014
                     sReturnString = ReadSEK2File()
-                Case valdeNia.BabelFiles.FileType.ErhvervsGiro
+                Case valdeNia.BabelFiles.FileType.ErhvervsGiro_Udbetaling
                     sReturnString = ReadErhvervsGiro()
                 Case valdeNia.BabelFiles.FileType.ZenmeTro_TBW
                     ' 06.06.2014
                     sReturnString = ReadDnBTBWK()
-                Case valdeNia.BabelFiles.FileType.Miderel_EDI_invoice
+                Case valdeNia.BabelFiles.FileType.MiderelDK_EDI
                     ' 10.10.2014
                     sReturnString = ReadMiderelDK_EDI()
                 Case valdeNia.BabelFiles.FileType.Excel_XLS
@@ -158,11 +158,11 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.Bankgirosystemet_bet_utfall ' Fremdeles prototype
                     ' Bankgirosystemet_bet_utfall shares the ErhvervsGiro reader above.
                     sReturnString = ReadErhvervsGiro()
-                Case valdeNia.BabelFiles.FileType.PeriodiskFinland ' Added 23.10.2015
+                Case valdeNia.BabelFiles.FileType.Periodiska_Betalningar ' Added 23.10.2015
                     sReturnString = ReadPeriodiskaBetalningarFinland()
                 Case valdeNia.BabelFiles.FileType.BankOfAmerica_UK   ' Added 04.04.2016
                     sReturnString = ReadBankOfAmerica_UK()
-                Case valdeNia.BabelFiles.FileType.PelnoVik_mapping_Out
+                Case valdeNia.BabelFiles.FileType.PelnoVik_Mapped_Out
                     ' 19.09.2019
                     sReturnString = ReadPelnoVikMappingOut
                 ' The bare 907 is matched as a number against iImportFormat, next to the named
@@ -171,7 +171,7 @@ Partial Public Class Payment
                     ' 30.08.2016
                     ' 01.04.2019 Now merged into one: ObsadexExcelutbetaling
                     sReturnString = ReadOBSADEX_ExcelUtbetaling()
-                Case valdeNia.BabelFiles.FileType.DnBNOR_UK_TBI_Standard
+                Case valdeNia.BabelFiles.FileType.DnBNOR_UK_Standard
                     sReturnString = ReadDnBNOR_UK_TBI_Standard()
                 Case valdeNia.BabelFiles.FileType.Valvoro_DK_Domestic_MergeBatches ' 08.02.2017
                     ' MergeBatches uses the same reader as Valvoro_DK_Domestic and passes no
@@ -180,7 +180,7 @@ Partial Public Class Payment
                     'XNET 07.06.2013
                 Case valdeNia.BabelFiles.FileType.MT101
                     sReturnString = ReadMT101()
-                Case valdeNia.BabelFiles.FileType.ABNAmroBTL91
+                Case valdeNia.BabelFiles.FileType.ABNAmro_BTL91
                     ' 18.03.2013
                     sReturnString = ReadABNAmroBTL91()
                 Case valdeNia.BabelFiles.FileType.Valvoro_Bankavstemming
@@ -200,19 +200,19 @@ Partial Public Class Payment
                     sReturnString = ReadISABEL_APS130_Foreign()
                 Case valdeNia.BabelFiles.FileType.SEBScreen_Finland
                     sReturnString = ReadSEBScreen_Finland()
-                Case valdeNia.BabelFiles.FileType.BACS_Tel
+                Case valdeNia.BabelFiles.FileType.Bacstel
                     'Added 14.05.2015
                     sReturnString = ReadBACSTel()
                 Case valdeNia.BabelFiles.FileType.MT100
                     ' XokNET 05.11.2013 - New filetypo / prformat
                     sReturnString = ReadMT100()
-                Case valdeNia.BabelFiles.FileType.NACHA_USA ' US Payments before ACH was
+                Case valdeNia.BabelFiles.FileType.Nacha ' US Payments before ACH was
                     ' 03.10.2017
                     sReturnString = Read_Nacha_US
                 Case valdeNia.BabelFiles.FileType.Swedbank_CardReconciliation
                     ' 11.01.2019
                     sReturnString = ReadSwedbank_CardReconciliation()
-                Case valdeNia.BabelFiles.FileType.CSV_Commerzbank
+                Case valdeNia.BabelFiles.FileType.Commerzbank_CSV_Incoming
                     sReturnString = ReadCommerzbank_CSV_Incoming()
                     ' 07.05.2021
                 Case 125
@@ -221,15 +221,15 @@ Partial Public Class Payment
                     sReturnString = ReadRENLENEX_SG_Giro_Return
                 Case valdeNia.BabelFiles.FileType.KTL
                     sReturnString = ReadKTL
-                Case valdeNia.BabelFiles.FileType.TIO
+                Case valdeNia.BabelFiles.FileType.TITO
                     sReturnString = ReadTITO
                 Case valdeNia.BabelFiles.FileType.Bambora_Online_Klarna
                     ' 06.05.2021
                     sReturnString = ReadBambora_CSV()
-                Case valdeNia.BabelFiles.FileType.IN_Mitavio_Media
+                Case valdeNia.BabelFiles.FileType.MitavioMediaExcel
                     'Added 03.07.2014
                     sReturnString = ReadMitavioMediaExcel()
-                Case valdeNia.BabelFiles.FileType.IN_Nortalix_CSV
+                Case valdeNia.BabelFiles.FileType.NortalixExcel
                     'Added 26.04.2017
                     sReturnString = ReadNortalixExcelFile()
                 Case valdeNia.BabelFiles.FileType.ISS_SDV
@@ -244,34 +244,34 @@ Partial Public Class Payment
                     'Added 25.05.2016
                     sReturnString = ReadSRI_Access()
 
-                Case valdeNia.BabelFiles.FileType.Caltetia_ACH
+                Case valdeNia.BabelFiles.FileType.Caltetia
                     'Added 10.11.2016
                     sReturnString = ReadCaltetia()
 
-                Case valdeNia.BabelFiles.FileType.WelteRix_Incoming
+                Case valdeNia.BabelFiles.FileType.WelteRix
                     'Added 10.11.2016
                     sReturnString = ReadWelteRix()
 
-                Case valdeNia.BabelFiles.FileType.EComm_Logistics
+                Case valdeNia.BabelFiles.FileType.eCommerce_Logistics
                     'Added 13.01.2017
                     sReturnString = ReadeCommerce_Logistics()
 
-                Case valdeNia.BabelFiles.FileType.VB_InternalFile
+                Case valdeNia.BabelFiles.FileType.VB_Internal
                     'Added 24.01.2017
                     sReturnString = ReadVB_InternalFile()
 
-                Case valdeNia.BabelFiles.FileType.Excel_Velvera
+                Case valdeNia.BabelFiles.FileType.Velvera
                     'Added 09.03.2017
                     sReturnString = ReadVelveraFile
 
-                Case valdeNia.BabelFiles.FileType.Garrofen
+                Case valdeNia.BabelFiles.FileType.GarrofenAutogiro
                     'Added 01.05.2017
                     sReturnString = ReadGarrofenAutogiro
 
                 Case valdeNia.BabelFiles.FileType.ISS_Paleggstrekk
                     'Added 15.05.2017
                     sReturnString = ReadISS_Paleggstrekk
-                Case valdeNia.BabelFiles.FileType.Reiseregning_3M
+                Case valdeNia.BabelFiles.FileType.MMM_Reiseregning
                     'Added 15.12.2017
                     sReturnString = Read3M_Reiseregning()
 
@@ -281,7 +281,7 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.BACS_for_Agresso      ' 20.06.2019
                     sReturnString = ReadBACS_for_Agresso()
 
-                Case valdeNia.BabelFiles.FileType.CyraTor_Excel ' Added 07.04.2020
+                Case valdeNia.BabelFiles.FileType.CyraTorExcel ' Added 07.04.2020
                     sReturnString = ReadCyraTorExcelFile
 
                 Case valdeNia.BabelFiles.FileType.SAP_DnBNOR_Stockholm 'Added 16.06.2020
@@ -310,15 +310,15 @@ Partial Public Class Payment
                     sReturnString = ReadSage_UK_Bacs()
                 Case valdeNia.BabelFiles.FileType.Quatetro_Norge
                     sReturnString = ReadQuatetro_Norge() '16.10.2020
-                Case valdeNia.BabelFiles.FileType.Lansalia_Singapore
+                Case valdeNia.BabelFiles.FileType.LansaliaSingapore
                     sReturnString = ReadLansaliaSingapore()
-                Case valdeNia.BabelFiles.FileType.Lansalia_Singapore_Genesis3
+                Case valdeNia.BabelFiles.FileType.LansaliaSingaporeG3
                     sReturnString = ReadLansaliaSingapore_G3()
-                Case valdeNia.BabelFiles.FileType.Dorrorel_Singapore
+                Case valdeNia.BabelFiles.FileType.DorrorelSingapore
                     sReturnString = ReadDorrorelSingapore()
                 Case valdeNia.BabelFiles.FileType.Hexagon  ' Added 07.09.2020
                     sReturnString = ReadHexagon()
-                Case valdeNia.BabelFiles.FileType.Cydazo_SG_Salary  ' Added 25.02.2020
+                Case valdeNia.BabelFiles.FileType.CydazoSG_Salary  ' Added 25.02.2020
                     sReturnString = ReadCydazoSG_Salary()
                 Case valdeNia.BabelFiles.FileType.Velsavo ' 21.03.2021
                     sReturnString = ReadVelsavo()
@@ -328,11 +328,11 @@ Partial Public Class Payment
                     sReturnString = ReadFentaNor()
                 Case valdeNia.BabelFiles.FileType.MineRen ' 09.06.2021
                     sReturnString = ReadNSA()
-                Case valdeNia.BabelFiles.FileType.Velriza_Outgoing ' 08.12.2021
+                Case valdeNia.BabelFiles.FileType.VelrizaOutgoing ' 08.12.2021
                     sReturnString = ReadVelrizaOutgoing()
-                Case valdeNia.BabelFiles.FileType.QuaneRia_BOLS ' 27.01.2022
+                Case valdeNia.BabelFiles.FileType.QUANERIABOLS ' 27.01.2022
                     sReturnString = ReadQuaneRia_BOLSFile()
-                Case valdeNia.BabelFiles.FileType.SG_Client_Reporting_File ' 11.04.2022
+                Case valdeNia.BabelFiles.FileType.SG_ClientReporting ' 11.04.2022
                     sReturnString = ReadSGClientReportingFile()
                     ' 09.05.2022
                 Case valdeNia.BabelFiles.FileType.Zalnenia_Factoring_CustomerFile
@@ -343,7 +343,7 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.QuaneRia_Factoring
                     ' 07.06.2022
                     sReturnString = ReadQuaneRiaFactoring()
-                Case valdeNia.BabelFiles.FileType.QuaneRia_CustomerFile
+                Case valdeNia.BabelFiles.FileType.QuaneRia_Kunde
                     ' 05.07.2022
                     sReturnString = ReadQuaneRiaCustomerFile()
                 Case valdeNia.BabelFiles.FileType.SG_0000778_TalviRa_CustomerFile
@@ -352,10 +352,10 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.SG_0000032_CustomerFile
                     ' 07.08.2023
                     sReturnString = ReadSG_0000778_TalviRaFactoringCustomerFile("0000032")
-                Case valdeNia.BabelFiles.FileType.SG_0000127_MelnoVex_Factoring
+                Case valdeNia.BabelFiles.FileType.SG_0000127_MelnoVexFactoring
                     ' 02.09.2023
                     sReturnString = Read_0000127_MelnoVexFactoring
-                Case valdeNia.BabelFiles.FileType.SG_0000127_MelnoVex_CustomerFile
+                Case valdeNia.BabelFiles.FileType.SG_0000127_MelnoVexCustomer
                     ' 04.09.2023
                     sReturnString = Read_0000127_MelnoVexCustomer
                 Case valdeNia.BabelFiles.FileType.ZenmeTro_NORUS_ACH
@@ -364,7 +364,7 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.ZenmeTro_NORUS_Optic24_ACH
                     'Added 23.02.2023
                     sReturnString = Read_DnBNORUS_ACH_Incoming()
-                Case valdeNia.BabelFiles.FileType.SG_0001327_PelleVex_Factoring
+                Case valdeNia.BabelFiles.FileType.SG_0001327_PelleVexFactoring
                     'Added 20.12.2023
                     sReturnString = Read_0001327_PelleVexFactoring()
                 Case valdeNia.BabelFiles.FileType.VALMELOR_Quabeto
@@ -372,7 +372,7 @@ Partial Public Class Payment
                     sReturnString = ReadVALMELOR()
                 Case valdeNia.BabelFiles.FileType.Valrobex_S2000_PAYMULFile ' 11.04.2022
                     sReturnString = ReadValrobex_S2000_PAYMULFile()
-                Case valdeNia.BabelFiles.FileType.Velriza_Incoming ' 17.06.2021
+                Case valdeNia.BabelFiles.FileType.VelrizaIncoming ' 17.06.2021
                     sReturnString = ReadVelrizaIncoming()
                 Case valdeNia.BabelFiles.FileType.QuaneRia_Saldo_Aq ' 03.11.2022
                     sReturnString = ReadQuaneRia_SaldoAq()
@@ -384,25 +384,25 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.SG_0004193_Peldetia_Ramme_CustomerFile
                     ' 31.01.2023
                     sReturnString = Read_0004193_PeldetiaRammeCustomer
-                Case valdeNia.BabelFiles.FileType.SG_0001471_Dalrorel_Factoring
+                Case valdeNia.BabelFiles.FileType.SG_0001471_DalrorelFactoring
                     ' 15.02.2023
                     sReturnString = Read_0001471_DalrorelFactoring()
-                Case valdeNia.BabelFiles.FileType.SG_0001471_Dalrorel_CustomerFile
+                Case valdeNia.BabelFiles.FileType.SG_0001471_DalrorelCustomer
                     ' 16.02.2023
                     sReturnString = Read_0001471_DalrorelCustomer()
                 Case valdeNia.BabelFiles.FileType.QuaneRia_NOR_Factoring
                     ' 06.03.2023
                     sReturnString = Read_SG_ZenvaLia_Factoring()
-                Case valdeNia.BabelFiles.FileType.IN_Renberex_UK
+                Case valdeNia.BabelFiles.FileType.Renberex_UK
                     ' 20.02.2023
                     sReturnString = Read_Renberex_UK()
-                Case valdeNia.BabelFiles.FileType.Cyrora_ExcelXLS
+                Case valdeNia.BabelFiles.FileType.CyroraExcel_XLS
                     ' 21.03.2023
                     sReturnString = ReadCyroraExcelXLS()
                 Case valdeNia.BabelFiles.FileType.PayEx_CSV
                     ' 09.05.2023
                     sReturnString = ReadPayEx_CSV()
-                Case valdeNia.BabelFiles.FileType.ZenmeTro_NOR_US_Penta
+                Case valdeNia.BabelFiles.FileType.DnBNOR_US_Penta
                     ' 11.04.2023
                     sReturnString = ReadDnBNOR_US_Penta()
                 Case valdeNia.BabelFiles.FileType.VellaRo
@@ -411,7 +411,7 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.MelveNix_UK_Sage
                     ' 25.08.2023
                     sReturnString = Read_MelveNix_UK_Sage()
-                Case valdeNia.BabelFiles.FileType.RalvaDorsWages
+                Case valdeNia.BabelFiles.FileType.Ralvador_Wages
                     ' 06.03.2023
                     sReturnString = ReadRalvadorWages()
                 Case valdeNia.BabelFiles.FileType.LormemexAutomotive_BACS_MT103
@@ -423,10 +423,10 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.Lanvitix_Salary_FI
                     ' 05.01.2024
                     sReturnString = ReadLanvitix_Salary_FI
-                Case valdeNia.BabelFiles.FileType.SolrotixCanada_Salary
+                Case valdeNia.BabelFiles.FileType.SolrotixCanadaSalary
                     ' 09.02.2024
                     sReturnString = ReadSolrotixCanadaSalary
-                Case valdeNia.BabelFiles.FileType.FenbeZaUK
+                Case valdeNia.BabelFiles.FileType.FenbeZa_UK
                     ' 27.02.2024
                     sReturnString = ReadFenbeZa_UK
                 Case valdeNia.BabelFiles.FileType.MT942_Odin
@@ -438,23 +438,23 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.Zaldenia_UK_BACS
                     ' Added 09.05.2024
                     sReturnString = Read_Zaldenia_UK_BACS()
-                Case valdeNia.BabelFiles.FileType.Betaling_Givertelefon
+                Case valdeNia.BabelFiles.FileType.Givertelefon
                     ' Added 06.06.2024
                     sReturnString = ReadGivertelefon()
-                Case valdeNia.BabelFiles.FileType.CSV_Almevio_UK
+                Case valdeNia.BabelFiles.FileType.Almevio_UK
                     ' Added 21.09.2024
                     sReturnString = Read_Almevio_UK()
                 Case valdeNia.BabelFiles.FileType.ZenmeTro_NORUS_ACH_820
                     ' 25.10.2024
                     sReturnString = Read_DnBNORUS_ACH_820()
-                Case valdeNia.BabelFiles.FileType.AlnetroNettingFile
+                Case valdeNia.BabelFiles.FileType.Alnetro_netting
                     ' 28.10.2024
                     sReturnString = ReadAlnetroNettingFile
                 Case valdeNia.BabelFiles.FileType.XMLSAPPAYEXT
                     sReturnString = ReadSAP_PAYEXT_PEXR2002()
                 Case valdeNia.BabelFiles.FileType.DnBNOR_Connect_Test
                     sReturnString = ReadDnBNOR_Connect_Test
-                Case valdeNia.BabelFiles.FileType.Incoming_Gardavex
+                Case valdeNia.BabelFiles.FileType.Gardavex_Ralvinex
                     'Added 23.02.2022
                     sReturnString = ReadGardavex_Ralvinex()
                 Case valdeNia.BabelFiles.FileType.GC_Galtarel_UK
@@ -477,7 +477,7 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.ValrobexJDE_HB01
                     ' 08.07.2020
                     sReturnString = ReadValrobexJDE_HB01()
-                Case valdeNia.BabelFiles.FileType.ValrobexJDE_F2100_SE_DK
+                Case valdeNia.BabelFiles.FileType.ValrobexF2100_SE_DK
                     ' 16.07.2020
                     sReturnString = ReadValrobexJDE_F2100_SE_DK()
                 Case valdeNia.BabelFiles.FileType.ValrobexJDE_CSV_S12
@@ -551,14 +551,14 @@ Partial Public Class Payment
                     sReturnString = ReadDTAZV()
                 Case valdeNia.BabelFiles.FileType.SEB_CI_Incoming
                     sReturnString = ReadSEB_CI_Incoming()
-                Case valdeNia.BabelFiles.FileType.Danskebank_Collection
+                Case valdeNia.BabelFiles.FileType.DanskeBankCollection
                     sReturnString = ReadDanskeBankCollection()
                 Case valdeNia.BabelFiles.FileType.Avtalegiro_Eksternt ' 12.04.2022
                     sReturnString = ReadAvtalegiroFile()
 
                 Case valdeNia.BabelFiles.FileType.SEBScreen_UK
                     sReturnString = ReadSEBScreen_UK()
-                Case valdeNia.BabelFiles.FileType.Miderel_SE_Plusgiro_FakturabetalningService
+                Case valdeNia.BabelFiles.FileType.Miderel_SE_Plusgirot_FakturabetalningService
                     sReturnString = ReadMiderel_SE_Plusgiro_FakturabetalningService()
                 Case valdeNia.BabelFiles.FileType.TOTAL_IN
                     sReturnString = ReadTotal_IN()
@@ -578,7 +578,7 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.CalvoRa_UK
                     ' 25.11.2022
                     sReturnString = ReadCalvoRa_UK
-                Case valdeNia.BabelFiles.FileType.DorbevioSalaryUK
+                Case valdeNia.BabelFiles.FileType.Dorbevio_Salary_UK
                     ' 06.01.2023
                     sReturnString = ReadDorbevio_Salary_UK()
                 Case valdeNia.BabelFiles.FileType.BELNEZA_UK
@@ -590,16 +590,16 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.Pelvenor_UK
                     ' 11.12.2023
                     sReturnString = ReadPelvenor_UK()
-                Case valdeNia.BabelFiles.FileType.Faroe_UK
+                Case valdeNia.BabelFiles.FileType.Faroe
                     ' 30.01.2024
                     sReturnString = ReadFaroe_UK()
                 Case valdeNia.BabelFiles.FileType.Welrorix_Bilberging
                     ' 06.03.2023
                     sReturnString = ReadWelrorixBil()
-                Case valdeNia.BabelFiles.FileType.CSV_ObvoNex_UK
+                Case valdeNia.BabelFiles.FileType.ObvoNex_UK
                     ' 30.04.2024
                     sReturnString = ReadObvoNex_UK()
-                Case valdeNia.BabelFiles.FileType.Sage_Report
+                Case valdeNia.BabelFiles.FileType.SageReport
                     ' 10.05.2024
                     sReturnString = Read_SageReport()
                 Case valdeNia.BabelFiles.FileType.BelraRenUK
@@ -614,18 +614,18 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.ObvoNex_Moorbrook_UK
                     ' 03.02.2025
                     sReturnString = ReadObvoNex_Moorbrook()
-                Case valdeNia.BabelFiles.FileType.CSV_Corporate_FilePayments ' 8.2.2018
+                Case valdeNia.BabelFiles.FileType.MiderelCorporateFilePayments ' 8.2.2018
                     sReturnString = ReadCorporateFilePayments()
                 ' Both Zennolor codes, incoming and outgoing, share one reader.
                 Case valdeNia.BabelFiles.FileType.Zennolor_Oil_Incoming, valdeNia.BabelFiles.FileType.Zennolor_Oil  ' Added 22.12.2021
                     sReturnString = ReadZennolor_Oil()
-                Case valdeNia.BabelFiles.FileType.Velrera_BACS
+                Case valdeNia.BabelFiles.FileType.VelreraBACS
                     ' 17.01.2023
                     sReturnString = ReadVelreraBACS()
                 Case valdeNia.BabelFiles.FileType.Excel_XLSX
                     ' 17.05.2023
                     sReturnString = ReadExcelXLS()
-                Case valdeNia.BabelFiles.FileType.ZENMETRO_Singapore_Standard
+                Case valdeNia.BabelFiles.FileType.ZENMETROSingapore_Standard
                     ' 06.06.2023
                     sReturnString = ReadZENMETROSingapore_Standard()
                 Case valdeNia.BabelFiles.FileType.DOF_Supplier
@@ -640,10 +640,10 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.Excel_Incoming
                     ' 10.07.2023
                     sReturnString = ReadExcel_IncomingXLS()
-                Case valdeNia.BabelFiles.FileType.Evdarel_Incoming
+                Case valdeNia.BabelFiles.FileType.Evdarel_Innbetaling
                     ' 03.06.2024
                     sReturnString = ReadEvdarel_Incoming()
-                Case valdeNia.BabelFiles.FileType.Evdarel_Fees_Norway
+                Case valdeNia.BabelFiles.FileType.Evdarel_Gebyr
                     ' 12.02.2025
                     sReturnString = ReadEvdarel_Gebyr()
                 Case valdeNia.BabelFiles.FileType.Elavon_2017
@@ -652,7 +652,7 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.Flywire
                     'Added 27.01.2025
                     sReturnString = ReadFlyWire_Incoming()
-                Case valdeNia.BabelFiles.FileType.LanroVik_UK_BACS
+                Case valdeNia.BabelFiles.FileType.LanroVik_BACS
                     ' 26.10.2023
                     sReturnString = ReadLanroVik_BACS()
                 Case valdeNia.BabelFiles.FileType.PayPal_EvriTor
@@ -668,13 +668,13 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.Quatavia
                     ' 14.02.2025
                     sReturnString = ReadQuatavia
-                Case valdeNia.BabelFiles.FileType.Belbefen
+                Case valdeNia.BabelFiles.FileType.Belbefen_BACS
                     ' 05.08.2024
                     sReturnString = ReadBelbefen_BACS()
                 Case valdeNia.BabelFiles.FileType.Vipps_Nets
                     ' 26.02.2025
                     sReturnString = ReadVipps_Nets()
-                Case valdeNia.BabelFiles.FileType.Trident_Salary
+                Case valdeNia.BabelFiles.FileType.TridentSalary
                     'Added 04.04.2023
                     sReturnString = ReadTrident_Salary()
                 Case valdeNia.BabelFiles.FileType.Excel_Innbetalingsliste_Eika_Skogsbruk

@@ -1552,9 +1552,9 @@ Module WriteValrobex_JDE
                                         If Not (oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GL02b_Input) Then
 
                                             ' Evtetro files are treated different in this register
-                                            If oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO _
-                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE_A _
-                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NL Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_FI Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFIKC5 Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroOCRBBS Then
+                                            If oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO _
+                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE_A _
+                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NL Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_FI Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFIKC5 Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS Then
                                                 sLocalKontonummer = oPayment.I_Client & ";" & oPayment.DATE_Payment & ";" & oPayment.MON_InvoiceCurrency & "; "
                                             Else
                                                 sLocalKontonummer = oPayment.I_Client & ";" & oPayment.DATE_Payment & ";" & oPayment.MON_InvoiceCurrency & ";" & Trim(oPayment.Invoices.Item(1).InvoiceNo)
@@ -1712,17 +1712,17 @@ Module WriteValrobex_JDE
 
                                             sLine = sLine & "43" & sDatelessDate & PadLeft(Right(nOppdragsnr19_26.ToString, 3), 3, "0") & ";"
 
-                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO _
-                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE_A _
-                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NL Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_FI Then
+                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO _
+                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE_A _
+                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NL Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_FI Then
                                             sLine = sLine & "44" & sDatelessDate & PadLeft(Right(nOppdragsnr19_26.ToString, 3), 3, "0") & ";"
 
-                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroNets_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroNets_NO Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroNets_SE Then
+                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaNets_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaNets_NO Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaNets_SE Then
                                             sLine = sLine & "45" & sDatelessDate & PadLeft(Right(nOppdragsnr19_26.ToString, 3), 3, "0") & ";"
 
-                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFIKC5 Then
+                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFIKC5 Then
                                             sLine = sLine & "46" & sDatelessDate & PadLeft(Right(nOppdragsnr19_26.ToString, 3), 3, "0") & ";"
-                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroOCRBBS Then
+                                        ElseIf oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS Then
                                             sLine = sLine & "48" & sDatelessDate & PadLeft(Right(nOppdragsnr19_26.ToString, 3), 3, "0") & ";"
 
                                         Else
@@ -1740,10 +1740,10 @@ Module WriteValrobex_JDE
                                         ' Both branches add 13 separators: 9, then one after
                                         ' ExtraD2, two for name and ID, and one after the invoice
                                         ' number, matching StrDup(13).
-                                        If oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO _
-                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_FI _
-                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NL Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroNets_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroNets_NO Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroNets_SE _
-                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFIKC5 Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroOCRBBS Then
+                                        If oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO _
+                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_FI _
+                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NL Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaNets_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaNets_NO Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaNets_SE _
+                                        Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFIKC5 Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS Then
                                             ' Evtetro import
                                             sLine = sLine & StrDup(9, ";")
                                             sLine = sLine & oPayment.ExtraD2 & ";"
@@ -1756,9 +1756,9 @@ Module WriteValrobex_JDE
                                         sLine = sLine & Trim(oPayment.REF_EndToEnd) & ";"
 
                                         'Bestillingsnummer
-                                        If oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO _
-                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NL _
-                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_FI Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroFIKC5 Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_EvtetroOCRBBS Then
+                                        If oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_DK Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO _
+                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NO_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE_A Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_NL _
+                                            Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFaktura_FI Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaFIKC5 Or oMyFile.ImportFormat = BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS Then
 
                                             ' Only Evtetro invoice formats fill this field, with
                                             ' the invoice date through DateToString. An empty date
