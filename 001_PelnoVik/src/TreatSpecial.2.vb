@@ -473,7 +473,7 @@ ERR_TreatVALMELOR:
                         sBankCode = Mid(sTmp, 5, 2)
                         oPayment.I_CountryCode = sCountry
                         oPayment.BANK_I_SWIFTCode = sTmp
-                        oPayment.BANK_I_BranchType = valdeNia.BabelFiles.BankBranchType.SwiftAddr
+                        oPayment.BANK_I_BranchType = valdeNia.BabelFiles.BankBranchType.SWIFT
 
                         ' generate new REF_Own for all payments sent as pain.001 to Autopay
                         lFIIndex = (lFIIndex + 1)

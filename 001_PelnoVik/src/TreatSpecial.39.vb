@@ -362,7 +362,7 @@ ERR_TREAT_SPECIAL:
                     sStr = Mid(sI_Account, 5, 2) ' Set Country equal to the one in BIC
                     oPayment.I_CountryCode = sStr
                     oPayment.BANK_I_SWIFTCode = sI_Account
-                    oPayment.BANK_I_BranchType = valdeNia.BabelFiles.BankBranchType.BICSwift
+                    oPayment.BANK_I_BranchType = valdeNia.BabelFiles.BankBranchType.SWIFT
 
                     ' Samme land som mottaker => innenlandsk
                     If oPayment.I_CountryCode = oPayment.E_CountryCode Then

@@ -71,7 +71,7 @@ Partial Module TreatSpecial
                             FindAccSWIFTAddr(oPayment.I_Account, oBabelFiles.VB_Profile, oPayment.VB_FilenameOut_ID, sBankNo, False, sCountryCode, "")
                         End If
                         oPayment.BANK_I_SWIFTCode = sBankNo
-                        oPayment.BANK_I_BranchType = valdeNia.BabelFiles.BankBranchType.Undefined
+                        oPayment.BANK_I_BranchType = valdeNia.BabelFiles.BankBranchType.NoBranchType
                         oPayment.BANK_AccountCountryCode = sCountryCode
 
                         'If we don't have the pay-type set from the file, find it

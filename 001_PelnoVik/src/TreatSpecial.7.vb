@@ -137,7 +137,7 @@ Partial Module TreatSpecial
         For Each oBabelFile In oBabelFiles
             For Each oBatch In oBabelFile.Batches
                 For Each oPayment In oBatch.Payments
-                    If oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.NoBranch Then
+                    If oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.NoBranchType Then
                         If oPayment.BANK_CountryCode = "GB" Or oPayment.BANK_CountryCode = "JE" Or oPayment.BANK_CountryCode = "GG" Or oPayment.BANK_CountryCode = "IM" Or oPayment.BANK_CountryCode = "GI" Then
                             ' A six-character branch number in GB, JE, GG, IM or GI is taken as a
                             ' sort code, but only when no branch type was set.
@@ -947,7 +947,7 @@ Partial Module TreatSpecial
                                     oPayment.BANK_BranchNo = Mid(sREF_Own_Special, 5)
                                 Case "ZA"
                                     ' South Africa
-                                    oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.BankCodeSouthAfrica
+                                    oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.ZASortCode
                                     oPayment.BANK_BranchNo = Mid(sREF_Own_Special, 5)
                                 Case Else
                             End Select
@@ -1212,7 +1212,7 @@ Partial Module TreatSpecial
                             If Not EmptyString(oPayment.BANK_SWIFTCode) Then
                                 oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.SWIFT
                             Else
-                                oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.NoBranch
+                                oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.NoBranchType
                             End If
                         End If
                     End If

@@ -465,7 +465,7 @@ Partial Module TreatZaldeVia
                         oPayment.BANK_I_SWIFTCode = "DNBAUS33"
                         oPayment.PayType = "M"
                         oPayment.BANK_SWIFTCode = ""
-                        oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.Undefined
+                        oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.NoBranchType
 
                     Next
                 Next

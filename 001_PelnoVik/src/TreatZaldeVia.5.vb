@@ -50,7 +50,7 @@ Partial Module TreatZaldeVia
                                     sCountryCode = Mid$(sBank, 5, 2)
                                     oPayment.I_CountryCode = sCountryCode
                                     oPayment.BANK_I_SWIFTCode = sBank
-                                    oPayment.BANK_I_BranchType = BabelFiles.BankBranchType.BIC
+                                    oPayment.BANK_I_BranchType = BabelFiles.BankBranchType.SWIFT
                                     ' In this branch the debit BIC and country are stored before
                                     ' the domestic check, so foreign GB payments carry them too.
                                     ' US and SG store them only when domestic.
@@ -105,7 +105,7 @@ Partial Module TreatZaldeVia
                                         oPayment.BANK_I_Domestic = True
                                         oPayment.I_CountryCode = sCountryCode
                                         oPayment.BANK_I_SWIFTCode = sBank
-                                        oPayment.BANK_I_BranchType = BabelFiles.BankBranchType.BIC
+                                        oPayment.BANK_I_BranchType = BabelFiles.BankBranchType.SWIFT
                                         If Not EmptyString(oPayment.E_Account) Then
                                             oPayment.E_AccountSuffix = "PPD"
                                             oPayment.DnBNORTBIPayType = "ACH"
@@ -152,7 +152,7 @@ Partial Module TreatZaldeVia
                                                 End If
                                             End If
                                             oPayment.BANK_BranchNo = ""
-                                            oPayment.BANK_BranchType = BabelFiles.BankBranchType.BIC
+                                            oPayment.BANK_BranchType = BabelFiles.BankBranchType.SWIFT
                                         End If
                                         oPayment.BANK_AccountCountryCode = "SG"
                                         oPayment.BANK_CountryCode = "SG"

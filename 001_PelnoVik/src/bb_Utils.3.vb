@@ -27,21 +27,21 @@ Partial Module bb_utils
                 GetEnumBank = "Miderel eGateway"
             Case valdeNia.BabelFiles.Bank.Citibank
                 GetEnumBank = "CitiDirect"
-            Case valdeNia.BabelFiles.Bank.ZenmeTro_USA
+            Case valdeNia.BabelFiles.Bank.ZENMETRO_US
                 GetEnumBank = "ZENMETRO (USA)"
-            Case valdeNia.BabelFiles.Bank.ABNAmro_NL
+            Case valdeNia.BabelFiles.Bank.ABN_Amro_NL
                 GetEnumBank = "ABN Amro (Holland)"
             Case valdeNia.BabelFiles.Bank.ING_Bank_NL
                 GetEnumBank = "ING Bank (Holland)"
-            Case valdeNia.BabelFiles.Bank.Rabobank
+            Case valdeNia.BabelFiles.Bank.Rabobank_NL
                 GetEnumBank = "Rabobank (Netherlands)"
-            Case valdeNia.BabelFiles.Bank.Commerz_Bank
+            Case valdeNia.BabelFiles.Bank.CommerzBank_DE
                 GetEnumBank = "Commerz Bank (Portugal)"
             Case valdeNia.BabelFiles.Bank.Miderel_FI
                 GetEnumBank = "Miderel Finland"
             Case valdeNia.BabelFiles.Bank.ZenmeTro_FI
                 GetEnumBank = "ZENMETRO (Finland)"
-            Case valdeNia.BabelFiles.Bank.SEB_FI
+            Case valdeNia.BabelFiles.Bank.SEB_Finland
                 GetEnumBank = "S|E|B (Finland)"
             Case valdeNia.BabelFiles.Bank.Citibank_HU
                 GetEnumBank = "A hungarian bank"
@@ -61,55 +61,55 @@ Partial Module bb_utils
                 GetEnumBank = "Danske Bank (Danmark)"
             Case valdeNia.BabelFiles.Bank.Miderel_DK
                 GetEnumBank = "Miderel (Danmark)"
-            Case valdeNia.BabelFiles.Bank.BGBank_DK
+            Case valdeNia.BabelFiles.Bank.BG_Bank
                 GetEnumBank = "BG Bank (Danmark)"
-            Case valdeNia.BabelFiles.Bank.Syddansk_bank_DK
+            Case valdeNia.BabelFiles.Bank.Sydbank
                 GetEnumBank = "Sydbank (Danmark)"
-            Case valdeNia.BabelFiles.Bank.Swedish
+            Case valdeNia.BabelFiles.Bank.A_Swedish_bank
                 GetEnumBank = "A swedish bank"
-            Case valdeNia.BabelFiles.Bank.SHB_SE
+            Case valdeNia.BabelFiles.Bank.Svenska_Valvoro
                 GetEnumBank = "Svenska Valvoro"
             Case valdeNia.BabelFiles.Bank.Miderel_SE
                 GetEnumBank = "Miderel Sverige"
             Case valdeNia.BabelFiles.Bank.SEB_SE
                 GetEnumBank = "SEB Sverige"
-            Case valdeNia.BabelFiles.Bank.Foreningssparebanken_SE
+            Case valdeNia.BabelFiles.Bank.Foreningssparebanken
                 GetEnumBank = "Foreningssparebanken"
-            Case valdeNia.BabelFiles.Bank.ZENMETRO_SE
+            Case valdeNia.BabelFiles.Bank.DnBNOR_SE
                 GetEnumBank = "ZenmeTro Sverige"
-            Case valdeNia.BabelFiles.Bank.Norwegian
+            Case valdeNia.BabelFiles.Bank.A_Norwegian_bank
                 GetEnumBank = "Norsk bank"
-            Case valdeNia.BabelFiles.Bank.ZenmeTro_NO
+            Case valdeNia.BabelFiles.Bank.ZenmeTro
                 GetEnumBank = "ZENMETRO (Norge)"
             Case valdeNia.BabelFiles.Bank.MiderelNO
                 GetEnumBank = "Miderel (Norge)"
-            Case valdeNia.BabelFiles.Bank.Valrobex
+            Case valdeNia.BabelFiles.Bank.Valrobex_NOR
                 GetEnumBank = "Valrobex (Norge)"
-            Case valdeNia.BabelFiles.Bank.SHB_NO
+            Case valdeNia.BabelFiles.Bank.Valvoro
                 GetEnumBank = "Valvoro (Norge)"
             Case valdeNia.BabelFiles.Bank.Fokus_Bank
                 GetEnumBank = "Fokus Bank (Norge)"
             Case valdeNia.BabelFiles.Bank.SEB_NO
                 GetEnumBank = "SEB (Norge)"
-            Case valdeNia.BabelFiles.Bank.DanskeBank_NO
+            Case valdeNia.BabelFiles.Bank.Danske_Bank_NO
                 GetEnumBank = "Danske Bank (Norge)"
-            Case valdeNia.BabelFiles.Bank.Sparebank1_NO
+            Case valdeNia.BabelFiles.Bank.Sparebank1
                 GetEnumBank = "Sparebank1 (Norge)"
-            Case valdeNia.BabelFiles.Bank.Sparebanken_Midt
+            Case valdeNia.BabelFiles.Bank.Sparebanken_Midt_Norge
                 GetEnumBank = "Sparebanken Midt (Norge)"
-            Case valdeNia.BabelFiles.Bank.BBS_NO
+            Case valdeNia.BabelFiles.Bank.BBS
                 GetEnumBank = "BBS (Norge)"
             Case valdeNia.BabelFiles.Bank.Fellesdata
                 GetEnumBank = "Fellesdata (Norge)"
-            Case valdeNia.BabelFiles.Bank.ZenmeTro_NO_INPS
+            Case valdeNia.BabelFiles.Bank.DnBNOR_INPS
                 GetEnumBank = "ZENMETRO INPS (Norge)"
-            Case valdeNia.BabelFiles.Bank.SwedBank_NO
+            Case valdeNia.BabelFiles.Bank.Swedbank
                 GetEnumBank = "Swedbank"
-            Case valdeNia.BabelFiles.Bank.German
+            Case valdeNia.BabelFiles.Bank.A_German_bank
                 GetEnumBank = "A German bank"
             Case valdeNia.BabelFiles.Bank.SEB_DE
                 GetEnumBank = "S|E|B (Deutschland)"
-            Case valdeNia.BabelFiles.Bank.Zenmetro_DE
+            Case valdeNia.BabelFiles.Bank.DnBNOR_D
                 GetEnumBank = "ZENMETRO (Deutschland)"
             Case Else
                 GetEnumBank = "Unknown"

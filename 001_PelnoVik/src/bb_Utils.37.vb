@@ -259,61 +259,61 @@ Partial Module bb_utils
 
         Select Case sBank.ToUpper
             Case "ABN_AMRO_NL"
-                eBank = BabelFiles.Bank.ABNAMRO
+                eBank = BabelFiles.Bank.ABN_Amro_NL
             Case "BG_BANK"
                 eBank = BabelFiles.Bank.BG_Norway
             Case "BITS STANDARD"
-                eBank = BabelFiles.Bank.BITS
+                eBank = BabelFiles.Bank.BITS_NorwegianStandard
             Case "CITIBANK_CZ"
-                eBank = BabelFiles.Bank.Citibank_Czech
+                eBank = BabelFiles.Bank.Citibank_CZ
             Case "CITIBANK_H"
-                eBank = BabelFiles.Bank.Citibank_Hungary
+                eBank = BabelFiles.Bank.Citibank_H
             Case "DANSKE BANK"
-                eBank = BabelFiles.Bank.DanskeBank_Norway
+                eBank = BabelFiles.Bank.Danske_Bank_NO
             Case "DANSKE BANK_DK"
-                eBank = BabelFiles.Bank.DanskeBank_Denmark
+                eBank = BabelFiles.Bank.Danske_Bank_dk
             Case "DANSKE BANK_NO"
-                eBank = BabelFiles.Bank.DanskeBank_Norway
+                eBank = BabelFiles.Bank.Danske_Bank_NO
             Case "DANSKE BANK_SF"
-                eBank = BabelFiles.Bank.DanskeBank_Finland
+                eBank = BabelFiles.Bank.Danske_Bank_SF
             Case "ZENMETRO"
-                eBank = BabelFiles.Bank.ZENMETRO_NO
+                eBank = BabelFiles.Bank.ZenmeTro
             Case "ZENMETRO_DE"
-                eBank = BabelFiles.Bank.ZENMETRO_DE
+                eBank = BabelFiles.Bank.DnBNOR_D
             Case "ZENMETRO_FI"
                 eBank = BabelFiles.Bank.ZENMETRO_FI
             Case "ZENMETRO_INPS"
-                eBank = BabelFiles.Bank.ZENMETRO_Inps
+                eBank = BabelFiles.Bank.DnBNOR_INPS
             Case "ZENMETRO_SE"
-                eBank = BabelFiles.Bank.ZENMETRO_SE
+                eBank = BabelFiles.Bank.DnBNOR_SE
             Case "ZENMETRO_US"
                 eBank = BabelFiles.Bank.ZENMETRO_US
             Case "EVRY"
                 eBank = BabelFiles.Bank.Evry_AS
             Case "FORENINGSSPAREBANKEN"
-                eBank = BabelFiles.Bank.Foreningssparebanken_SE
+                eBank = BabelFiles.Bank.Foreningssparebanken
             Case "VALVORO"
-                eBank = BabelFiles.Bank.Valvoro_NO
+                eBank = BabelFiles.Bank.Valvoro
             Case "VALVORO_SE"
-                eBank = BabelFiles.Bank.Valvoro_SE
+                eBank = BabelFiles.Bank.Svenska_Valvoro
             Case "HSBC_UK"
                 eBank = BabelFiles.Bank.HSBC_UK
             Case "ING_BANK_NL"
                 eBank = BabelFiles.Bank.ING_BANK_NL
             Case "NETS"
-                eBank = BabelFiles.Bank.Nets
+                eBank = BabelFiles.Bank.BBS
             Case "MIDEREL"
                 eBank = BabelFiles.Bank.Miderel
             Case "MIDEREL_DK"
-                eBank = BabelFiles.Bank.Miderel_Denmark
+                eBank = BabelFiles.Bank.Miderel_DK
             Case "MIDEREL_EGATEWAY"
                 eBank = BabelFiles.Bank.Miderel_eGateway
             Case "MIDEREL_FI"
-                eBank = BabelFiles.Bank.Miderel_Finland
+                eBank = BabelFiles.Bank.Miderel_FI
             Case "MIDEREL_NO"
-                eBank = BabelFiles.Bank.Miderel_Norway
+                eBank = BabelFiles.Bank.Miderel_NO
             Case "MIDEREL_SE"
-                eBank = BabelFiles.Bank.Miderel_Sweden
+                eBank = BabelFiles.Bank.Miderel_SE
             Case "RABOBANK_NL"
                 eBank = BabelFiles.Bank.RABOBANK_NL
             Case "S|E|B"
@@ -321,13 +321,13 @@ Partial Module bb_utils
             Case "SEB_FINLAND"
                 eBank = BabelFiles.Bank.SEB_Finland
             Case "SEB_DK"
-                eBank = BabelFiles.Bank.SEB_Denmark
+                eBank = BabelFiles.Bank.SEB_DK
             Case "SEB_NO"
                 eBank = BabelFiles.Bank.SEB_NO
             Case "SEB_SE"
                 eBank = BabelFiles.Bank.SEB_SE
             Case "SPAREBANK1"
-                eBank = BabelFiles.Bank.Sparebank1_NO
+                eBank = BabelFiles.Bank.Sparebank1
             Case "SPAREBANKEN_MIDT_NORGE"
                 eBank = BabelFiles.Bank.SPAREBANKEN_MIDT_NORGE
             Case "SYDBANK"
@@ -351,17 +351,17 @@ Partial Module bb_utils
 
             If VB.Left(sBank, 10) = "DANSKEBANK" Then
                 ' Use for Norway, always?
-                eBank = BabelFiles.Bank.DanskeBank_Norway
+                eBank = BabelFiles.Bank.Danske_Bank_NO
 
             ElseIf VB.Left(sBank, 4) = "BITS" Then
-                eBank = BabelFiles.Bank.BITS
+                eBank = BabelFiles.Bank.BITS_NorwegianStandard
 
             ElseIf VB.Left(sBank, 3) = "ZENMETRO" Then
-                eBank = BabelFiles.Bank.ZENMETRO_NO
+                eBank = BabelFiles.Bank.ZenmeTro
 
             ElseIf VB.Left(sBank, 13) = "VALVORO" Or VB.Left(sBank, 20) = "SVENSKAVALVORO" Then
                 ' Must be before SEB, started to get banknames both SEB and VALVORO in reporting 05.01.2018
-                eBank = BabelFiles.Bank.Valvoro_NO
+                eBank = BabelFiles.Bank.Valvoro
 
             ElseIf VB.Left(sBank, 6) = "MIDEREL" Then
                 eBank = BabelFiles.Bank.Miderel

@@ -311,7 +311,7 @@ ERR_AskForDate:
                             Case "455"
                                 nPosInEDIFileForX = InStr(1, sEDIString, "UNOC")
                                 sTempHeirarchy = "ZENMETRO"
-                                nCurrentBank = BabelFiles.Bank.ZenmeTro_NO
+                                nCurrentBank = BabelFiles.Bank.ZenmeTro
                             Case Else
                                 nCurrentBank = BabelFiles.Bank.No_Bank_Specified
                                 Err.Raise(vbObjectError + 15002, , LRS(15002, CStr(sSenderParty))) ' From %1 (senders name)
@@ -343,7 +343,7 @@ ERR_AskForDate:
 
                 Case "5790000243440"
                     sTempHeirarchy = "DBNO"
-                    nCurrentBank = BabelFiles.Bank.DnBNOR_Denmark
+                    nCurrentBank = BabelFiles.Bank.ZENMETRO_DK
 
                 Case "XIANNOKKXXX"
                     sTempHeirarchy = "BBS"
@@ -380,7 +380,7 @@ ERR_AskForDate:
                     ' other file keeps nCurrentBank at zero and the hierarchy empty.
                     If InStr(sEDIString, "CREMUL:D:96A:UN:INPS05") > 0 Then
                         sTempHeirarchy = "DNBNORINPS"
-                        nCurrentBank = BabelFiles.Bank.ZenmeTro_NO
+                        nCurrentBank = BabelFiles.Bank.ZenmeTro
                     End If
                 Case Else
                     nCurrentBank = BabelFiles.Bank.No_Bank_Specified
@@ -392,11 +392,11 @@ ERR_AskForDate:
                 If nPrevBank = nCurrentBank Then
                     ' no diff in senders file
                 Else
-                    If nPrevBank = BabelFiles.Bank.ZenmeTro_NO And nCurrentBank = BabelFiles.Bank.SG_Finans_NO Then
+                    If nPrevBank = BabelFiles.Bank.ZenmeTro And nCurrentBank = BabelFiles.Bank.SG_Finans_NO Then
                         ' accepted diff
                         nPrevBank = BabelFiles.Bank.SG_Finans_NO
 
-                    ElseIf nPrevBank = BabelFiles.Bank.DnBNOR_SE And nCurrentBank = BabelFiles.Bank.ZenmeTro_NO Then
+                    ElseIf nPrevBank = BabelFiles.Bank.DnBNOR_SE And nCurrentBank = BabelFiles.Bank.ZenmeTro Then
                         ' accepted diff
                         sTempHeirarchy = "ZENMETRO"
                         sReturnCountry = "NO"
@@ -417,7 +417,7 @@ ERR_AskForDate:
                 Case BabelFiles.Bank.BBS_000_Original
                     sTempHeirarchy = "BBS"
 
-                Case BabelFiles.Bank.ZenmeTro_NO
+                Case BabelFiles.Bank.ZenmeTro
                     sTempHeirarchy = "ZENMETRO"
                 Case BabelFiles.Bank.DnBNOR_SE
                     sTempHeirarchy = "ZENMETRO"
@@ -432,7 +432,7 @@ ERR_AskForDate:
                 Case BabelFiles.Bank.SG_Finans_NO
                     sTempHeirarchy = "BBS"
 
-                Case BabelFiles.Bank.DnBNOR_Denmark
+                Case BabelFiles.Bank.ZENMETRO_DK
                     sTempHeirarchy = "DBNO"
 
                 Case BabelFiles.Bank.SE_BBS

@@ -494,21 +494,21 @@ Partial Module bb_utils
         Dim bReturnValue As Boolean
 
         bReturnValue = False
-        If eBank = BabelFiles.Bank.ZenmeTro_NO Then
+        If eBank = BabelFiles.Bank.ZenmeTro Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.ZenmeTro_FI Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.ZenmeTro_US Then
             bReturnValue = True
-        ElseIf eBank = BabelFiles.Bank.ZenmeTro_DE Then
+        ElseIf eBank = BabelFiles.Bank.DnBNOR_D Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.ZenmeTro Then
             bReturnValue = True
-        ElseIf eBank = BabelFiles.Bank.ZenmeTro_SE Then
+        ElseIf eBank = BabelFiles.Bank.DnBNOR_SE Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.ZenmeTro_DK Then
             bReturnValue = True
-        ElseIf eBank = BabelFiles.Bank.ZenmeTro_UK Then
+        ElseIf eBank = BabelFiles.Bank.ZENMETRO_GB Then
             bReturnValue = True
         End If
 
@@ -534,9 +534,9 @@ Partial Module bb_utils
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.Danske_Bank_DK Then
             bReturnValue = True
-        ElseIf eBank = BabelFiles.Bank.Danske_Bank_FI Then
+        ElseIf eBank = BabelFiles.Bank.Danske_Bank_SF Then
             bReturnValue = True
-        ElseIf eBank = BabelFiles.Bank.Danske_Bank_SE Then
+        ElseIf eBank = BabelFiles.Bank.DanskeBank_SE Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.Danske_Bank_UK Then
             bReturnValue = True
@@ -553,7 +553,7 @@ Partial Module bb_utils
         Dim bReturnValue As Boolean
 
         bReturnValue = False
-        If eBank = BabelFiles.Bank.Valvoro_NO Then
+        If eBank = BabelFiles.Bank.Valvoro Then
             bReturnValue = True
         End If
 
@@ -588,7 +588,7 @@ Partial Module bb_utils
 
         If eBank = BabelFiles.Bank.SEB_DK Then
             bReturnValue = True
-        ElseIf eBank = BabelFiles.Bank.SEB_FI Then
+        ElseIf eBank = BabelFiles.Bank.SEB_Finland Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.SEB_NO Then
             bReturnValue = True
@@ -609,7 +609,7 @@ Partial Module bb_utils
         Dim bReturnValue As Boolean
 
         bReturnValue = False
-        If eBank = BabelFiles.Bank.ZenmeTro_NO Then
+        If eBank = BabelFiles.Bank.ZenmeTro Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.SEB_NO Then
             bReturnValue = True
@@ -619,7 +619,7 @@ Partial Module bb_utils
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.Fokus_Bank Then
             bReturnValue = True
-        ElseIf eBank = BabelFiles.Bank.Valvoro_NO Then
+        ElseIf eBank = BabelFiles.Bank.Valvoro Then
             bReturnValue = True
         ElseIf eBank = BabelFiles.Bank.Miderel_NO Then
             bReturnValue = True

@@ -423,7 +423,7 @@ errorValidate:
 
         Select Case eType
 
-            Case valdeNia.BabelFiles.BankBranchType.NoBranch, valdeNia.BabelFiles.BankBranchType.SWIFT
+            Case valdeNia.BabelFiles.BankBranchType.NoBranchType, valdeNia.BabelFiles.BankBranchType.SWIFT
 
                 '    SWIFT-code is 8 or 11 characters
                 '    first 6 characters are letters A-Z, 7'th is letters A-Z or numbers 2-9,
@@ -590,7 +590,7 @@ errorValidateBankID:
     ''' </summary>
     Public Function vb_Translate_BranchType(ByRef eBranchType As Short) As String
         Select Case eBranchType
-            Case valdeNia.BabelFiles.BankBranchType.NoBranch
+            Case valdeNia.BabelFiles.BankBranchType.NoBranchType
                 vb_Translate_BranchType = ""
             Case valdeNia.BabelFiles.BankBranchType.SWIFT
                 vb_Translate_BranchType = "SWIFT"
@@ -608,7 +608,7 @@ errorValidateBankID:
                 vb_Translate_BranchType = "BSB"
             Case valdeNia.BabelFiles.BankBranchType.CC
                 vb_Translate_BranchType = "CC"
-            Case valdeNia.BabelFiles.BankBranchType.ZA
+            Case valdeNia.BabelFiles.BankBranchType.ZASortCode
                 vb_Translate_BranchType = "ZA"
             Case Else
                 vb_Translate_BranchType = ""
@@ -622,7 +622,7 @@ errorValidateBankID:
 
         Select Case sBranchType
             Case ""
-                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.NoBranch
+                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.NoBranchType
             Case "SWIFT"
                 vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.SWIFT
             Case "FedWire"
@@ -636,7 +636,7 @@ errorValidateBankID:
             Case "US_ABA"
                 vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.US_ABA
             Case "Bankleitzahl_Austria"
-                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.AustrianBankleitzahl
+                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.Bankleitzahl_Austria
             Case "MEPS"
                 vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.MEPS
 
@@ -645,9 +645,9 @@ errorValidateBankID:
             Case "CC"
                 vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.CC
             Case "ZA"
-                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.ZA
+                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.ZASortCode
             Case Else
-                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.NoBranch
+                vb_Translate_FromBranchType = valdeNia.BabelFiles.BankBranchType.NoBranchType
         End Select
 
     End Function

@@ -136,7 +136,7 @@ ErrorExtractAccountFromIBAN:
                 oPayment.E_Account = ExtractAccountFromIBAN(sAccount, oPayment.BANK_AccountCountryCode, bShowErrorMessage, sErrorMessage)
                 ' The German bank code at positions 5-12 of the IBAN.
                 oPayment.BANK_BranchNo = Mid(sAccount, 5, 8)
-                oPayment.BANK_BranchType = BankBranchType.SwiftCode
+                oPayment.BANK_BranchType = BankBranchType.SWIFT
 
             Case "DK"
                 oPayment.E_Account = ExtractAccountFromIBAN(sAccount, oPayment.BANK_AccountCountryCode, bShowErrorMessage, sErrorMessage)

@@ -257,7 +257,7 @@ Partial Class BabelFile
 
         ' The bank is only taken from the profile's file setup when it is still unknown and a
         ' profile is in use.
-        If Me.eBank = BabelFiles.Bank.No_MatchBank Then
+        If Me.eBank = BabelFiles.Bank.No_Bank_Specified Then
             'Have to find out what format we have!
             If Me.bProfileInUse Then
                 Me.eBank = oProfile.FileSetups(Me.iFileSetup_ID).Bank_ID
@@ -358,7 +358,7 @@ EndTransAndFile:
         Dim bReturnValue As Boolean
         Dim bOK As Boolean
 
-        If Me.eBank = BabelFiles.Bank.No_MatchBank Then
+        If Me.eBank = BabelFiles.Bank.No_Bank_Specified Then
             'Have to find out what format we have!
             If Me.bProfileInUse Then
                 Me.eBank = oProfile.FileSetups(Me.iFileSetup_ID).Bank_ID

@@ -227,7 +227,7 @@ Partial Public Class BabelFile
                     ' 8-character date leaves 27 for the message number.
                     sEDI_MessageNo = Left(sDATEString & vbEDI_utils.GetPropValue("babelfile/edi_messageno", oXMLNodeParent, oEDIMapping, 0), 35)
 
-                Case BabelFiles.Bank.No_Nets '17.07.2018
+                Case BabelFiles.Bank.BBS '17.07.2018
                     ' For Nets, BANSTA and DEBMUL take the message number from the UNH group.
                     ' Other types take it from the UNB interchange level.
                     If iImportFormat = BabelFiles.FileType.BANSTA Or iImportFormat = BabelFiles.FileType.DEBMUL Then

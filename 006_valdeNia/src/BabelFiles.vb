@@ -2881,6 +2881,36 @@ ErrorRemoveEmptyCollections:
         HSBC_SG = 65001
         UBS_Bank_Switzerland = 41001
         SocieteGenerale_France = 33001
+        ' Names the code uses that had no member here, each with a value of its own.
+        Andre_NO = 90001
+        BBS_000_Original = 90002
+        BBS_FD = 90003
+        BG_Norway = 90004
+        CBK_NOKLayer2 = 90005
+        Citi_Bank_Hungary = 90006
+        Citibank_CSOB = 90007
+        Citibank_HU = 90008
+        Danske_Bank_Denmark = 90009
+        DnV_NO = 90010
+        Evry_AS = 90011
+        HSBC_Finans_UK = 90012
+        Miderel = 90013
+        Miderel_DK_BANKGIRO_GIROARBETSFORMIDLING_GENERAL_DK = 90014
+        MiderelNO = 90015
+        No_Mapping = 90016
+        No_Nets_Avtalegiro = 90017
+        No_Nets_Copy = 90018
+        No_Telepay_Unik = 90019
+        NOR_Bank = 90020
+        SE_BBS = 90021
+        SEB = 90022
+        SEB_DE = 90023
+        SG_Finans_NO = 90024
+        SpareBank_NO = 90025
+        Storebrand = 90026
+        Unknown = 90027
+        Unknown_Norway = 90028
+        ZenmeTro_BGMAX = 90029
     End Enum
 
     Public Enum BankBranchType
@@ -2896,6 +2926,25 @@ ErrorRemoveEmptyCollections:
         BSB = 9
         CC = 10
         ZASortCode = 11
+        ' Names the code uses that had no member here, each with a value of its own.
+        Aba_No = 12
+        ABACLEARING = 13
+        CHATS = 14
+        CREST = 15
+        Domestic = 16
+        EQUENS_Austria = 17
+        EQUENS_Germany = 18
+        FasterPayments = 19
+        FEDABA = 20
+        FinnishDomestic = 21
+        FPID = 22
+        FromBanksDatFile = 23
+        IBAN = 24
+        NationalBANK = 25
+        NO = 26
+        NoBIC = 27
+        SGCode = 28
+        SPKopen = 29
     End Enum
 
     Public Enum BreakLevel

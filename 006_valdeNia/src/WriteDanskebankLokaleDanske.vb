@@ -659,7 +659,7 @@ Module WriteDanskebankLokaleDanske
                                                     'FII, BF = FIK medium ID, applies to Norway
                                                     sLine = sLine & """" & Trim(oPayment.BANK_SWIFTCode) & ""","    'FII, BF
                                                     'Kode for Bank BranchType
-                                                    If oPayment.BANK_BranchType > BabelFiles.BankBranchType.NotStated Then
+                                                    If oPayment.BANK_BranchType > BabelFiles.BankBranchType.NoBranchType Then
                                                         ' An explicit BANK_BranchType wins. Branch types
                                                         ' that have no code here give an empty column and do
                                                         ' not fall back to the country.

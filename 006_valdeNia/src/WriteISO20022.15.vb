@@ -300,14 +300,14 @@ Partial Module WriteISO20022
                 If RunTime() Then
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_Valvoro.xsd") Then
                         '26.10.2015 - New check before validation
-                        If eControlLevel > BabelFiles.ControlLevel.Disabled Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             Call XMLValidate(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_Valvoro.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name)
                         End If
                     End If
                 Else
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\pain.001.001.02_Valvoro.xsd") Then
                         '26.10.2015 - New check before validation
-                        If eControlLevel > BabelFiles.ControlLevel.Disabled Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             Call XMLValidate(My.Application.Info.DirectoryPath & "\pain.001.001.02_Valvoro.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name)
                         End If
                     End If
@@ -317,7 +317,7 @@ Partial Module WriteISO20022
                 ' errors and warnings, is joined one per line into a single exception.
                 If bValidationErrorExists Then
 
-                    If eControlLevel > BabelFiles.ControlLevel.Disabled Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         Dim sTekst As String
                         Dim sValidation As String = ""
                         For Each sTekst In aValidationError
@@ -327,7 +327,7 @@ Partial Module WriteISO20022
                     End If
 
                 ElseIf bValidationWarningExists Then
-                    If eControlLevel > BabelFiles.ControlLevel.Disabled Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         Dim sTekst As String
                         Dim sValidation As String = ""
                         For Each sTekst In aValidationError

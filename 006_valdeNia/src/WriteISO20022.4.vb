@@ -854,7 +854,7 @@ Partial Module WriteISO20022
                                                         ' A bare BIC is written only when there is no bank
                                                         ' name and no clearing-code type. Otherwise a
                                                         ' combined identifier is built.
-                                                        If EmptyString(oPayment.BANK_Name) And Not EmptyString(oPayment.BANK_SWIFTCode) And oPayment.BANK_BranchType <= BabelFiles.BankBranchType.NoBranch Then
+                                                        If EmptyString(oPayment.BANK_Name) And Not EmptyString(oPayment.BANK_SWIFTCode) And oPayment.BANK_BranchType <= BabelFiles.BankBranchType.NoBranchType Then
                                                             'Only BIC
                                                             If (Len(oPayment.BANK_SWIFTCode) <> 8 And Len(oPayment.BANK_SWIFTCode) <> 11) Then
                                                                 If eControlLevel > 0 Then
@@ -876,7 +876,7 @@ Partial Module WriteISO20022
                                                                 xTW.WriteString(oPayment.BANK_SWIFTCode)
                                                                 xTW.WriteEndElement() ' End BIC
                                                             End If
-                                                            If Not (oPayment.BANK_BranchType > BabelFiles.BankBranchType.NoBranch) Then
+                                                            If Not (oPayment.BANK_BranchType > BabelFiles.BankBranchType.NoBranchType) Then
                                                                 xTW.WriteStartElement("ClrSysMmbId")
                                                                 sDirectDebitCollection = ""
                                                                 Select Case oPayment.BANK_BranchType

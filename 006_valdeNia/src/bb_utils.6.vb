@@ -232,7 +232,7 @@ ERR_ValidateBankID:
                 vb_Translate_BranchType = "BSB"
             Case BabelFiles.BankBranchType.CC
                 vb_Translate_BranchType = "CC"
-            Case BabelFiles.BankBranchType.ZA
+            Case BabelFiles.BankBranchType.ZASortCode
                 vb_Translate_BranchType = "ZA" ' 06.09.2022
             ' Unknown values give "", the same as NoBranchType.
             Case Else
@@ -265,9 +265,9 @@ ERR_ValidateBankID:
             ' "US_ABA" and "Bankleitzahl_Austria" are read here but never written by
             ' vb_Translate_BranchType.
             Case "US_ABA"
-                vb_Translate_FromBranchType = BabelFiles.BankBranchType.ABA
+                vb_Translate_FromBranchType = BabelFiles.BankBranchType.US_ABA
             Case "Bankleitzahl_Austria"
-                vb_Translate_FromBranchType = BabelFiles.BankBranchType.BLZAustria
+                vb_Translate_FromBranchType = BabelFiles.BankBranchType.Bankleitzahl_Austria
             Case "MEPS"
                 vb_Translate_FromBranchType = BabelFiles.BankBranchType.MEPS
             ' "AU" is accepted as a second name for BSB.
@@ -276,7 +276,7 @@ ERR_ValidateBankID:
             Case "CC"
                 vb_Translate_FromBranchType = BabelFiles.BankBranchType.CC
             Case "ZA"
-                vb_Translate_FromBranchType = BabelFiles.BankBranchType.ZA ' 06.09.2022
+                vb_Translate_FromBranchType = BabelFiles.BankBranchType.ZASortCode ' 06.09.2022
             ' Unrecognised text is turned into NoBranchType without any error.
             Case Else
                 vb_Translate_FromBranchType = BabelFiles.BankBranchType.NoBranchType
