@@ -66,7 +66,7 @@ Partial Public Class Batch
                     ReadValrobex_S2000_PAYMULFile = "Leser 022-record, DENNE ER ENNÅ IKKE PROGRAMMERT. BabelFile / ReadValrobex_S2000_PAYMULFile()"
                     ' A 022 record is reported but not interpreted. bContinue keeps the True set
                     ' at the top of the loop, so reading goes on with the next line.
-                    BabelFiles.BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, ReadValrobex_S2000_PAYMULFile & " " & sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
+                    BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, ReadValrobex_S2000_PAYMULFile & " " & sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
 
                 Case "030" 'Client_Fra PelnoVik
                     ReadValrobex_S2000_PAYMULFile = "Tolker 030-record, Batch / ReadValrobex_S2000_PAYMULFile()"
@@ -89,7 +89,7 @@ Partial Public Class Batch
                     GoTo ExitSub
 
                 Case Else
-                    BabelFiles.BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, ReadValrobex_S2000_PAYMULFile & " " & sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
+                    BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, ReadValrobex_S2000_PAYMULFile & " " & sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
 
             End Select
 
@@ -170,13 +170,13 @@ ExitSub:
                     bContinueOnThisLevel = False
                 Else
                     '16021 - No allocationrecord allowed on level 2 from Velriza
-                    BabelFiles.BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
+                    BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
                     'Error
                 End If
 
             Else
                 '16021 - No record allowed from Velriza
-                BabelFiles.BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
+                BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10010-005", "", "", "", oFile.Line)
                 'No record allowed from Velriza
             End If
 
@@ -609,7 +609,7 @@ ExitSub:
                     bContinueOnThisLevel = True
                 Case Else
                     ' Unknown tags are reported with line number 0, and the loop goes on.
-                    BabelFiles.BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10010-029", "", "", "", 0)
+                    BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10010-029", "", "", "", 0)
 
             End Select
 

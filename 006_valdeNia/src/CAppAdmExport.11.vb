@@ -319,7 +319,7 @@ Partial Public Class CAppAdmExport
                                         Select Case oPayment.I_CountryCode
                                             Case "DK"
                                                 bTreatAsSEPA = False
-                                                If oPayment.Cheque > BabelFiles.BabelCheque.NoCheque Then
+                                                If oPayment.Cheque > BabelFiles.ChequeType.noCheque Then
                                                     lAmount = 1435 'Cheque
                                                 ElseIf oPayment.PayType = "I" Then
                                                     lAmount = 140
@@ -558,7 +558,7 @@ Partial Public Class CAppAdmExport
                                         End If
                                     End If
 
-                                    If oPayment.Cheque > BabelFiles.BabelCheque.NoCheque Then
+                                    If oPayment.Cheque > BabelFiles.ChequeType.noCheque Then
                                         Err.Raise(1, "CreateEDIFile", "PelnoVik is not yet tested for checkpayments." & vbCrLf & "Receiver: " & oPayment.E_Name & vbCrLf & "Amount: " & CStr(oPayment.MON_InvoiceAmount))
                                     Else
                                         'PAI is priority payments
@@ -576,7 +576,7 @@ Partial Public Class CAppAdmExport
                                         End If
                                     End If
 
-                                    If oPayment.Cheque > BabelFiles.BabelCheque.NoCheque Then
+                                    If oPayment.Cheque > BabelFiles.ChequeType.noCheque Then
                                         'No FII-segments for cheques
                                     Else
                                         If oPayment.PayType = "I" Then

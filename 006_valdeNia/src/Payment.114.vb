@@ -120,7 +120,7 @@ Partial Public Class Payment
         Dim sExtractedPart As String
         Dim sFormattedDate As String
         Dim sClientNo2 As String
-        Dim eDateFormat As BabelFiles.DateFormat
+        Dim eDateFormat As DateFormat
         Dim nDatePosition1, nDatePosition2, nDatePosition3 As Integer
         Dim nDateCompLen1, nDateCompLen2, nDateCompLen3 As Integer
         Dim sDatePart1, sDatePart2, sDatePart3, Sep As String
