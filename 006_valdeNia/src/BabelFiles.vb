@@ -3901,8 +3901,21 @@ ErrorRemoveEmptyCollections:
         MatchedOnSupplier = 3
     End Enum
 
+    Public Enum NotificationParty
+        I_Debitor = 4
+    End Enum
+
     Public Enum PayCode
         FasterPayment_GB = 178
+    End Enum
+
+    ''' <summary>
+    ''' Velriza's incoming pay codes, one member each (Payment.66.vb).
+    ''' </summary>
+    Public Enum PayType
+        bbIncomingPayTypeVelrizaGiro = 5001
+        bbIncomingPayTypeVelrizaOCR = 5004
+        bbIncomingPayTypeVelrizaWiregiro = 5005
     End Enum
 
     Public Enum PaymentMethod
