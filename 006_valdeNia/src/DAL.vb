@@ -4,7 +4,7 @@ Option Explicit On
 
 Imports valdeNia.DAL
 Imports System.Data.SqlClient
-Imports BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Public Class DAL
 

@@ -1,7 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
-Imports BabelFiles
+Imports valdeNia.BabelFiles
 Imports Scripting
 
 Partial Public Class Payment

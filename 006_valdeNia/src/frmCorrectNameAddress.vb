@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Windows.Forms
-Imports BabelFiles
+Imports valdeNia.BabelFiles
 Friend Class frmCorrectNameAddress
 	Inherits System.Windows.Forms.Form
 	
