@@ -848,11 +848,21 @@ Namespace MSXML2
             End Get
         End Property
 
-        ' The node at index (from 0), or Nothing past the end.
-        Default Public ReadOnly Property item(ByVal index As Integer) As IXMLDOMNode
+        ' The node at index (from 0), or Nothing past the end. item is a function here, not a
+        ' property, so that get_item (the accessor name that upgraded code calls) can exist too;
+        ' list(i) goes through the default property itemAt.
+        Public Function item(ByVal index As Integer) As IXMLDOMNode
+            If index < 0 OrElse index >= length Then Return Nothing
+            Return Wrap(If(moFixed IsNot Nothing, moFixed(index), moLive(index)))
+        End Function
+
+        Public Function get_item(ByVal index As Integer) As IXMLDOMNode
+            Return item(index)
+        End Function
+
+        Default Public ReadOnly Property itemAt(ByVal index As Integer) As IXMLDOMNode
             Get
-                If index < 0 OrElse index >= length Then Return Nothing
-                Return Wrap(If(moFixed IsNot Nothing, moFixed(index), moLive(index)))
+                Return item(index)
             End Get
         End Property
 
@@ -893,10 +903,19 @@ Namespace MSXML2
             End Get
         End Property
 
-        Default Public ReadOnly Property item(ByVal index As Integer) As IXMLDOMNode
+        ' As in IXMLDOMNodeList: item and get_item are functions, itemAt the default property.
+        Public Function item(ByVal index As Integer) As IXMLDOMNode
+            If index < 0 OrElse index >= moAttributes.Count Then Return Nothing
+            Return Wrap(moAttributes(index))
+        End Function
+
+        Public Function get_item(ByVal index As Integer) As IXMLDOMNode
+            Return item(index)
+        End Function
+
+        Default Public ReadOnly Property itemAt(ByVal index As Integer) As IXMLDOMNode
             Get
-                If index < 0 OrElse index >= moAttributes.Count Then Return Nothing
-                Return Wrap(moAttributes(index))
+                Return item(index)
             End Get
         End Property
 

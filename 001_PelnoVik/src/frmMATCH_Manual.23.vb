@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Windows.Forms
-Imports VB6 = Microsoft.VisualBasic.Compatibility
+Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Partial Friend Class frmMATCH_Manual
 	Inherits System.Windows.Forms.Form
 
