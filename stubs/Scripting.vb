@@ -63,11 +63,8 @@ Namespace Scripting
         RamDisk = 5
     End Enum
 
-    Public Enum CompareMethod
-        BinaryCompare = 0
-        TextCompare = 1
-        DatabaseCompare = 2
-    End Enum
+    ' (The type library's CompareMethod is left out: files that import Scripting use VB's
+    ' CompareMethod.Text, which a Scripting.CompareMethod would hide.)
 
     ' Shared helpers: path mapping, the VB error numbers the COM object raised, the encodings.
     Friend Module FsoHelpers
