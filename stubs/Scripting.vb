@@ -12,6 +12,9 @@
 ' - IOMode ForReading / ForWriting / ForAppending and the Create flag of OpenTextFile: opening a
 '   missing file without Create raises error 53 (File not found).
 ' - DeleteFile, CopyFile and MoveFile take wildcards in the last part of the source path.
+' - No file handle stays open: a stream for reading takes the whole file at open, a stream for
+'   writing opens the file for each write. VB6 code often drops a stream without Close (the COM
+'   object closed its file at once) and then reads, moves or reopens the file.
 ' Paths: VB6-era callers build paths with "\"; on a system whose separator is "/" every path
 ' given to these classes has its "\" turned into "/" before it reaches System.IO (see ToLocal).
 Option Strict Off
@@ -463,8 +466,11 @@ Namespace Scripting
         ' Reading: the whole file decoded at open, and a position in it.
         Private msText As String
         Private mnPos As Integer
-        ' Writing: the open file and its encoding.
-        Private moStream As FileStream
+        ' Writing: the file and its encoding. The file is opened for each write and closed again
+        ' at once, so that no handle stays open: VB6 code often drops a stream without Close (the
+        ' COM object closed its file right then), and the file is then read, moved or opened
+        ' again, which an open handle would block under Mono's sharing rules.
+        Private msPath As String
         Private moEncoding As Encoding
         Private mbReading As Boolean
         Private mbClosed As Boolean
@@ -503,16 +509,13 @@ Namespace Scripting
             Dim ts As New TextStream()
             ts.mbReading = False
             ts.moEncoding = EncodingFor(eFormat)
-            If bAppend Then
-                ts.moStream = New FileStream(sLocalPath, FileMode.Append, FileAccess.Write, FileShare.ReadWrite Or FileShare.Delete)
-            Else
-                ts.moStream = New FileStream(sLocalPath, FileMode.Create, FileAccess.Write, FileShare.ReadWrite Or FileShare.Delete)
-            End If
-            If eFormat = Tristate.TristateTrue AndAlso ts.moStream.Length = 0 Then
-                ' A Unicode file written from its start gets the byte order mark.
-                ts.moStream.Write(New Byte() {&HFF, &HFE}, 0, 2)
-                ts.moStream.Flush()
-            End If
+            ts.msPath = Path.GetFullPath(sLocalPath)
+            Using fs As New FileStream(ts.msPath, If(bAppend, FileMode.Append, FileMode.Create), FileAccess.Write, FileShare.ReadWrite Or FileShare.Delete)
+                If eFormat = Tristate.TristateTrue AndAlso fs.Length = 0 Then
+                    ' A Unicode file written from its start gets the byte order mark.
+                    fs.Write(New Byte() {&HFF, &HFE}, 0, 2)
+                End If
+            End Using
             Return ts
         End Function
 
@@ -633,10 +636,9 @@ Namespace Scripting
                 RaiseError(errInvalidCall, "Invalid procedure call or argument")
                 Return
             End Try
-            moStream.Write(aBytes, 0, aBytes.Length)
-            ' Written through at once: VB6 code often drops the stream without Close, and the COM
-            ' object closed the file right then.
-            moStream.Flush()
+            Using fs As New FileStream(msPath, FileMode.Append, FileAccess.Write, FileShare.ReadWrite Or FileShare.Delete)
+                fs.Write(aBytes, 0, aBytes.Length)
+            End Using
             For Each c As Char In s
                 If c = ControlChars.Lf Then
                     mnLine += 1
@@ -667,10 +669,6 @@ Namespace Scripting
         Public Sub Close()
             If mbClosed Then Return
             mbClosed = True
-            If moStream IsNot Nothing Then
-                moStream.Dispose()
-                moStream = Nothing
-            End If
             msText = Nothing
         End Sub
 
