@@ -1207,6 +1207,7 @@ Namespace MSXML2
             oSettings.DtdProcessing = DtdProcessing.Parse
             oSettings.XmlResolver = If(mbResolveExternals, New XmlUrlResolver(), Nothing)
             oSettings.IgnoreWhitespace = False
+            oSettings.CloseInput = True
             If bValidate Then
                 Dim oSet As XmlSchemaSet = SchemaSet()
                 If oSet IsNot Nothing Then
