@@ -5,7 +5,6 @@ Option Explicit On
 
 Imports System.Math
 Imports System
-Imports System.DateTime
 Imports System.Net.Mail
 Imports System.Security.Cryptography
 Imports System.Reflection
