@@ -210,16 +210,17 @@ Partial Module Start
                             MsgBox("In BB_DatabasepathInitiate, ACCESS2016=True" & sDatabaseValue, MsgBoxStyle.Information, "DEBUG")
                         End If
                         ' The unnumbered ACCESS2016, SQL_SERVER and BB_CONNECTIONSTRING entries
-                        ' are set from the chosen company's numbered ones.
-                        System.Configuration.ConfigurationManager.AppSettings("ACCESS2016") = "TRUE"
+                        ' are set from the chosen company's numbered ones, in the environment as
+                        ' BabelBase is (AppSettings is read-only).
+                        SetEnvironment("ACCESS2016", "TRUE")
                         ' access2016 found in ConfigFile
-                        System.Configuration.ConfigurationManager.AppSettings("SQL_SERVER") = "FALSE"
+                        SetEnvironment("SQL_SERVER", "FALSE")
                         sDatabaseValue = System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING" & lCompanyNo.ToString)
                         If bDEBUG Then
                             MsgBox("In BB_DatabasepathInitiate, (Access2016) sDatabaseValue=" & sDatabaseValue, MsgBoxStyle.Information, "DEBUG")
                         End If
                         SetEnvironment("BabelBase", sDatabaseValue)
-                        System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING") = sDatabaseValue
+                        SetEnvironment("BB_CONNECTIONSTRING", sDatabaseValue)
 
                         sLicenseValue = System.Configuration.ConfigurationManager.AppSettings("LICENSEPATH" & lCompanyNo.ToString)
                         SetEnvironment("BabelLicense", sLicenseValue)
@@ -227,7 +228,7 @@ Partial Module Start
                         sBBName = System.Configuration.ConfigurationManager.AppSettings("COMPANYNAME" & lCompanyNo.ToString)
                     Else
                         ' Access
-                        System.Configuration.ConfigurationManager.AppSettings("SQL_SERVER") = "FALSE"
+                        SetEnvironment("SQL_SERVER", "FALSE")
                         ' access found in ConfigFile
                         sDatabaseValue = System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING" & lCompanyNo.ToString)
                         If bDEBUG Then
@@ -249,10 +250,10 @@ Partial Module Start
                     ' On the SQL Server route BabelBase is not set here, only BB_CONNECTIONSTRING
                     ' and BabelLicense. The closing SetEnvironment calls further down do not run
                     ' for config-file companies.
-                    System.Configuration.ConfigurationManager.AppSettings("SQL_SERVER") = "TRUE"
+                    SetEnvironment("SQL_SERVER", "TRUE")
                     ' SQL-server found in ConfigFile
                     sDatabaseValue = System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING" & lCompanyNo.ToString)
-                    System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING") = sDatabaseValue
+                    SetEnvironment("BB_CONNECTIONSTRING", sDatabaseValue)
 
                     sLicenseValue = System.Configuration.ConfigurationManager.AppSettings("LICENSEPATH" & lCompanyNo.ToString)
                     SetEnvironment("BabelLicense", sLicenseValue)
@@ -364,18 +365,18 @@ Partial Module Start
                     ' check if Access2016
 
                     If System.Configuration.ConfigurationManager.AppSettings("ACCESS2016" & lCompanyNo.ToString) = "TRUE" Then
-                        System.Configuration.ConfigurationManager.AppSettings("ACCESS2016") = "TRUE"
-                        System.Configuration.ConfigurationManager.AppSettings("SQL_SERVER") = "FALSE"
+                        SetEnvironment("ACCESS2016", "TRUE")
+                        SetEnvironment("SQL_SERVER", "FALSE")
                         sDatabaseValue = System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING" & lCompanyNo.ToString)
                         SetEnvironment("BabelBase", sDatabaseValue)
-                        System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING") = sDatabaseValue
+                        SetEnvironment("BB_CONNECTIONSTRING", sDatabaseValue)
 
                         sLicenseValue = System.Configuration.ConfigurationManager.AppSettings("LICENSEPATH" & lCompanyNo.ToString)
                         SetEnvironment("BabelLicense", sLicenseValue)
 
                         sBBName = System.Configuration.ConfigurationManager.AppSettings("COMPANYNAME" & lCompanyNo.ToString)
                     Else
-                        System.Configuration.ConfigurationManager.AppSettings("SQL_SERVER") = "FALSE"
+                        SetEnvironment("SQL_SERVER", "FALSE")
                         ' access found in ConfigFile
                         sDatabaseValue = System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING" & lCompanyNo.ToString)
                         SetEnvironment("BabelBase", sDatabaseValue)
@@ -386,10 +387,10 @@ Partial Module Start
                         sBBName = System.Configuration.ConfigurationManager.AppSettings("COMPANYNAME" & lCompanyNo.ToString)
                     End If
                 Else
-                    System.Configuration.ConfigurationManager.AppSettings("SQL_SERVER") = "TRUE"
+                    SetEnvironment("SQL_SERVER", "TRUE")
                     ' SQL-server found in ConfigFile
                     sDatabaseValue = System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING" & lCompanyNo.ToString)
-                    System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING") = sDatabaseValue
+                    SetEnvironment("BB_CONNECTIONSTRING", sDatabaseValue)
 
                     sLicenseValue = System.Configuration.ConfigurationManager.AppSettings("LICENSEPATH" & lCompanyNo.ToString)
                     SetEnvironment("BabelLicense", sLicenseValue)

@@ -470,7 +470,7 @@ errTranslateToSignedAmount:
             ' SQL_SERVER is tested first, so it wins if both flags are true. With neither flag
             ' set, the Jet 4.0 provider is used.
             If BB_UseSQLServer() Then
-                sReturnString = ConfigurationManager.AppSettings("BB_CONNECTIONSTRING")
+                sReturnString = If(GetEnvironment("BB_CONNECTIONSTRING"), ConfigurationManager.AppSettings("BB_CONNECTIONSTRING"))
                 ' Typical ConnectionString: "Provider=SQLNCLI11;Server=...;Database=...;UID=...;PWD=...;"
                 If Not EmptyString(sReturnString) Then
                     ' The password is stored as "PWD=crypted<cipher>crypted", matched
@@ -515,7 +515,7 @@ errTranslateToSignedAmount:
     Public Function BB_UseSQLServer() As Boolean
         Dim bSQLServer As Boolean = False
         Dim sValue As String = ""
-        sValue = ConfigurationManager.AppSettings("SQL_SERVER")
+        sValue = If(GetEnvironment("SQL_SERVER"), ConfigurationManager.AppSettings("SQL_SERVER"))
         If Not sValue Is Nothing Then
             bSQLServer = CBool(sValue)
         End If
@@ -526,7 +526,7 @@ errTranslateToSignedAmount:
     Public Function BB_UseAccess2016() As Boolean
         Dim bAccess2016 As Boolean = False
         Dim sValue As String = ""
-        sValue = ConfigurationManager.AppSettings("ACCESS2016")
+        sValue = If(GetEnvironment("ACCESS2016"), ConfigurationManager.AppSettings("ACCESS2016"))
         If Not sValue Is Nothing Then
             bAccess2016 = CBool(sValue)
         End If

@@ -266,26 +266,13 @@ CloseClipboardForError:
     End Function
     Public Function SetEnvironment(ByRef sName As String, ByRef sValue As String) As String
 
-        SetEnvironment = SetEnvironmentVariable(sName, sValue)
+        Environment.SetEnvironmentVariable(sName, sValue)
 
     End Function
     Public Function GetEnvironment(ByRef sName As String) As String
 
-        Dim lLength As Integer
-        Dim sBuffer As String
-        Dim lResult As Integer
-
-        'Get the buffer length
-        lLength = GetEnvironmentVariable(sName, sBuffer, 0)
-
-        ' The first call with size 0 returns the buffer size needed including the terminating
-        ' null; the second returns the length without it, which Left keeps. A missing variable
-        ' gives 0 here and the function returns Nothing.
-        If lLength > 0 Then
-            sBuffer = New String(" "c, lLength)
-            lResult = GetEnvironmentVariable(sName, sBuffer, lLength)
-            GetEnvironment = Left(sBuffer, lResult)
-        End If
+        ' A missing variable gives Nothing.
+        GetEnvironment = Environment.GetEnvironmentVariable(sName)
 
     End Function
     Public Function ValidateIBAN(ByRef sIBANNo As String, Optional ByRef bShowErrorMessage As Boolean = True) As Boolean
