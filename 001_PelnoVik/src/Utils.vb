@@ -95,7 +95,7 @@ Public Const FILE_ATTRIBUTE_COMPRESSED As Integer = &H800      '  0x00000800
     Private Const GWL_HINSTANCE As Short = (-6)
     Private Const GWL_HWNDPARENT As Short = (-8)
     Private Const GWL_ID As Short = (-12)
-    Private Const GWL_STYLE As Short = (-16)
+    Public Const GWL_STYLE As Short = (-16)
     Private Const GWL_USERDATA As Short = (-21)
     Private Const GWL_WNDPROC As Short = (-4)
 

@@ -219,7 +219,7 @@ Partial Friend Class frmStart
             ' And binds tighter than Or, so this reads (S and not SEB) or not RunTime().
             If CInt(InStr(oLicense.LicServicesAvailable, "S")) And (Not CInt(InStr(oLicense.LicServicesAvailable, "SEB"))) Or (Not RunTime()) Then
                 mnuSupportTool.Visible = True
-                mnuSupportFIleAnalyzis.Visible = True  'Support file analyzis
+                _mnuSupportFIleAnalyzis.Visible = True  'Support file analyzis
                 Toolbar_SupportTools.Visible = True
             End If
 
@@ -538,7 +538,7 @@ Load_Error:
         ' Mail is sent only after the user answers Yes.
         nRet = MsgBox(LRS(60070), MsgBoxStyle.Question + MsgBoxStyle.YesNo, LRS(60040)) 'Meldingen vil bli sendt til support
         If nRet = MsgBoxResult.Yes Then
-            bMailSentOK = SendSupportMail(aFilesArray, sMsg, "")
+            SendSupportMail(aFilesArray, sMsg, "")
         End If
 
     End Sub
