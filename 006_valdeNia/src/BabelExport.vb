@@ -105,7 +105,10 @@ Partial Public Class BabelExport
         End Set
     End Property
 
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
         Set(ByVal Value As BabelFiles)
             oBabelFiles = Value
         End Set

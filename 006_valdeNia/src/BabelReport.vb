@@ -77,7 +77,10 @@ Imports DataDynamics.ActiveReports
             bReportOnSelectedItems = Value
         End Set
     End Property
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
         Set(ByVal Value As BabelFiles)
             oBabelFiles = Value
         End Set
@@ -609,7 +612,7 @@ Imports DataDynamics.ActiveReports
                                 oClient.tmpFlag = 9
 
                                 For Each oFBackAccount In oClient.Accounts
-                                    sAccount = oFBackAccount.AccountNo
+                                    sAccount = oFBackAccount.Account
 
                                     For Each oFile In oBabelFiles
                                         For Each oBatch In oFile.Batches

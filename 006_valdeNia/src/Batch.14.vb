@@ -33,6 +33,7 @@ Partial Public Class Batch
             Dim oaccount As Account
             Dim bAccountFound As Boolean
             Dim sPayType As String
+            Dim sI_Account, sImportLineERF As String
 
             bHeaderPerformed = False
             sFormatType = "ExcelXLS"

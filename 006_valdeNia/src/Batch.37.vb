@@ -393,7 +393,7 @@ Partial Public Class Batch
     End Function
     Private Function ReadRENLENEX_SG_Giro_Return() As String
         'UPGRADED 16.05.2016
-        Dim bSeekingEOF, bEOF, bContinue, bReturnValue As Boolean
+        Dim bSeekingEOF, bEOF, bContinue, bReturnValue, bMultiFiles As Boolean
         Dim oPayment As Payment
         Dim sLine As String
 

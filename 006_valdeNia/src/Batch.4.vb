@@ -223,7 +223,7 @@ Partial Public Class Batch
                     If bProfileInUse Then
                         ' What is the FilenameOut_ID?
                         'UPGRADE_WARNING: Couldn't resolve default property of object CheckAccountNo(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-                        oPayment.VB_FilenameOut_ID = CheckAccountNo(sAccountNo, , oProfile)
+                        oPayment.VB_FilenameOut_ID = CheckAccountNo(sAccountNo, "", oProfile)
                         oPayment.VB_Profile = oProfile
                         oInvoice.VB_Profile = oProfile
                     End If

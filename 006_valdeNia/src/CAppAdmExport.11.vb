@@ -751,7 +751,7 @@ ERR_Renamed:
         ' Str adds a leading space for positive numbers, and Trim removes it before the text is
         ' parsed as a date.
         sTemp = Trim$(Str(iTemp))
-        datDate = vbDateString(sTemp)
+        datDate = StringToDate(sTemp)
         iQuarter_start = DateDiff(Microsoft.VisualBasic.DateInterval.Year, datDate, Now)
 
         YearsApart = iQuarter_start

@@ -292,7 +292,7 @@ Partial Public Class DAL
                                             End If
                                         End If
                                     End If
-                                    sCurrencyCodeParam = Pelbevia_ParseManually(sResult)
+                                    sCurrencyCodeParam = Pelbevia_ParseManuallyKundeNavn(sResult)
 
                                     If EmptyString(sXMLKunde) Then
                                         sXMLKunde = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "utf-8" & Chr(34) & "?>" & vbCrLf & _

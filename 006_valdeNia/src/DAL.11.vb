@@ -376,7 +376,7 @@ Partial Public Class DAL
                             MsgBox("sResult: " & sResultString)
                         End If
 
-                        aResult = Naviga_ParseManually(sResultString)
+                        aResult = ZENRITEC_ParseManually(sResultString)
 
                         ' Opprett en XML-streng som har elementer som feltene våre
                         ' E F T E R F Y L L I N G A V E N S K E M A, må vi bruke namespace (ISO) ved henting av feltverdier

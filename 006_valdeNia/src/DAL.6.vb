@@ -546,7 +546,7 @@ Partial Public Class DAL
                             ' Missing days
                             iDayCount = 0
                             Do
-                                Dim lRet As Integer = 4
+                                Dim lRet As DateInterval = 4
                                 Dim xx As Double = -1
                                 ' DateInterval value 4 is Day, so each pass moves the date back
                                 ' one day, and the first date queried is already the day before

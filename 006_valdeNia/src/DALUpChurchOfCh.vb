@@ -114,7 +114,7 @@ Partial Public Class DAL
 						bFirstRecordRead = False
 						bLastRecordRead = False
 						lNumberOfRecordsRead = 0
-						RunWCF_GARRALIXMySoft(sSearchName, sLocalSQL, sTmp)
+						RunWCF_GARRALIXTorsaVex(sSearchName, sLocalSQL, sTmp)
 					Case "Pelbevia"
 						bReader_HasRows = False
 						bFirstRecordRead = False

@@ -471,7 +471,7 @@ Partial Public Class Payment
             ' Runs on every pass. The payment date becomes today, with DateSerial dropping the
             ' time of day.
             If Me.oCargo.Special = "VELRETEC" Then
-                Me.sI_ACCOUNT = TreatVelreTec(Me.oProfile, Me.sMON_InvoiceCurrency, Me.sBANK_BranchNo, Me.eBank_BranchType)
+                Me.sI_ACCOUNT = TreatLormemexAutomotive(Me.oProfile, Me.sMON_InvoiceCurrency, Me.sBANK_BranchNo, Me.eBank_BranchType)
                 dDate_Payment = DateSerial(Year(Now), Month(Now), Microsoft.VisualBasic.DateAndTime.Day(Now))
             End If
 

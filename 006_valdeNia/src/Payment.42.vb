@@ -24,7 +24,7 @@ Partial Public Class Payment
 
         sI_Account = oCargo.I_Account
         ' DateSerial drops the time part, so the payment date is today at midnight.
-        dDate_Payment = DateSerial(Year(Now), Month(Now), Day(Now))
+        dDate_Payment = DateSerial(Year(Now), Month(Now), DateAndTime.Day(Now))
         sE_Name = Left(Trim(vb_Utils.xDelim(sImportLineBuffer, ";", 1, "", "", "")), 20)
         sE_Adr1 = Left(Trim(vb_Utils.xDelim(sImportLineBuffer, ";", 16, "", "", "")), 35)
         If oCargo.Temp <> "SupplierPayments" Then

@@ -2320,7 +2320,7 @@ Module ReadRecords
         Read_SG_ZenvaLia_FactoringRecord = sImportRecord
 
     End Function
-    Public Function Read_0004889_ValmevelCustomerRecord(ByRef oFile As Scripting.TextStream, ByRef sClientNo As String, ByRef bResetLineCounter As Boolean) As String
+    Public Function Read_0004889_ValmevelCustomerRecord(ByRef oFile As Scripting.TextStream, ByRef sClientNo As String, Optional ByRef bResetLineCounter As Boolean = False) As String
         Static lLineCounter As Integer
 
         'bResetLineCounter should be set to True on the first call for the import file
@@ -2358,7 +2358,7 @@ Module ReadRecords
 
         Read_0004889_ValmevelCustomerRecord = sImportRecord
     End Function
-    Public Function Read_0004193_PeldeRoCustomerRecord(ByRef oFile As Scripting.TextStream, ByRef sClientNo As String, ByRef bResetLineCounter As Boolean) As String
+    Public Function Read_0004193_PeldeRoCustomerRecord(ByRef oFile As Scripting.TextStream, ByRef sClientNo As String, Optional ByRef bResetLineCounter As Boolean = False) As String
         Static lLineCounter As Integer
 
         'bResetLineCounter should be set to True on the first call for the import file

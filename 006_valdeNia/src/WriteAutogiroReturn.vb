@@ -365,7 +365,7 @@ Module WriteAutogiroReturn
         Catch ex As Exception
             ' oPayment is the last payment the loops reached and is Nothing if the error came
             ' before them.
-            Throw New Payment.PaymentException("Function: WriteAutogiroReturnFile" & vbCrLf & ex.Message, ex, oPayment, , sFilenameOut)
+            Throw New Payment.PaymentException("Function: WriteAutogiroReturnFile" & vbCrLf & ex.Message, ex, oPayment, "", sFilenameOut)
 
         Finally
             If Not a Is Nothing Then

@@ -120,7 +120,7 @@ Partial Module WriteISO20022
             oXMLDocument.PreserveWhitespace = True
             cNode = oXMLDocument.CreateXmlDeclaration("1.0", "UTF-8", "yes")
 
-            sVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".", 1, -1, CompareMethod.Text)
+            sVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".", 1, -1, CompareMethod.Text)
 
             ' Create main nodes
             oXMLElement = oXMLDocument.CreateElement("Document")

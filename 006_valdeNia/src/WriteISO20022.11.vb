@@ -58,10 +58,10 @@ Partial Module WriteISO20022
             xDec = xDoc.CreateXmlDeclaration("1.0", "UTF-8", "yes")
 
 
-            'Reads the file version from vbbabel.dll
+            'Reads the file version from valdeNia.dll
             'This is the version number for the entire solution, not just the current dll
             '15/04/2021 It looks like this hides partial version numbers
-            Dim sVbBabelVersion As String = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".", , , CompareMethod.Text)
+            Dim sVbBabelVersion As String = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".", , , CompareMethod.Text)
             'Pain.002.001.03
             '<Document xmlns="urn:iso:std:iso:20022:tech:xsd:pain.002.001.03" xmlns:xsi="http://www.w3.org/2001/XMLSchema-instance" xsi:schemaLocation="urn:iso:std:iso:20022:tech:xsd:pain.002.001.03 pain.002.001.03.xsd">
             '   <CstmrPmtStsRpt>

@@ -103,10 +103,10 @@ Partial Module WriteISO20022
             'XML declaration is of the form <?xml version="1.0" encoding="UTF-8"?>
             oXMLDeclaration = oXmldoc.CreateXmlDeclaration("1.0", "UTF-8", "yes")
 
-            ' GetVersionInfo throws when vbbabel.dll is missing from the application folder, and
+            ' GetVersionInfo throws when valdeNia.dll is missing from the application folder, and
             ' the Catch below turns that into a PaymentException before any file is written.
             ' Replace turns every ".0." in the product version into a single ".".
-            FromBabelSoftware = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+            FromBabelSoftware = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
 
             'Add an element "Document"
             oAppNode = oXmldoc.CreateElement("Document")

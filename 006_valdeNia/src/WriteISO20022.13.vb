@@ -164,7 +164,7 @@ Partial Module WriteISO20022
             oXmlDocument.InsertBefore(oXmlDeclaration, oXmlDocument.DocumentElement)
 
             If RunTime() Then
-                Dim oFileInfo As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll")
+                Dim oFileInfo As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll")
                 ' Temporary. remove .0. from 3.0.0.0 for interim versions
                 sVersion = Replace(oFileInfo.ProductVersion, ".0.", ".")
             Else

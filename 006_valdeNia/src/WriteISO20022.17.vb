@@ -113,7 +113,7 @@ Partial Module WriteISO20022
 
             ' Check versioning ----------------
             ' Get current DLL version
-            sAddDays = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+            sAddDays = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
 
             ' ---------------------------------
 

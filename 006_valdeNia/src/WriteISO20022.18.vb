@@ -102,7 +102,7 @@ Partial Module WriteISO20022
 
             xmlDec = oXMLDoc.CreateXmlDeclaration("1.0", "UTF-8", "yes")
 
-            sVersionString = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+            sVersionString = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
             oXMLRoot = oXMLDoc.CreateElement("Document")
             ' DocumentElement is still Nothing here, so InsertBefore appends the declaration.
             ' Appending the root afterwards keeps the declaration first in the output.

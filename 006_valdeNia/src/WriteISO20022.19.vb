@@ -139,7 +139,7 @@ Partial Module WriteISO20022
                 ' indentation added.
                 oDocument.PreserveWhitespace = True
                 oXDecl = oDocument.CreateXmlDeclaration("1.0", "UTF-8", "yes")
-                sTmp = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdenia.dll").ProductVersion, ".0.", ".", , , vbTextCompare)
+                sTmp = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".", , , vbTextCompare)
 
                 oXDoc = oDocument.CreateElement("Document")
                 ' With no document element yet, InsertBefore adds the declaration at the end.

@@ -137,7 +137,7 @@ Partial Module WriteISO20022
             xmlDeclaration = oXMLDocument.CreateXmlDeclaration("1.0", "UTF-8", "yes")
 
             ' Avoiding hardcoding of version
-            sTmpString3 = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".", , , vbTextCompare)
+            sTmpString3 = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".", , , vbTextCompare)
 
             oMessage = oXMLDocument.CreateElement("Document")
             ' DocumentElement is still Nothing at this point, so InsertBefore appends. The

@@ -134,7 +134,7 @@ Partial Module WriteISO20022
             ' XML Declaration:
             XMLDec = xmlDOC.CreateXmlDeclaration("1.0", "UTF-8", "yes")
 
-            sVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+            sVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
 
             ' Create root element and add it to the document:
             xmlBody = xmlDOC.CreateElement("Document")
@@ -563,7 +563,7 @@ Partial Module WriteISO20022
                                             ' is the customer or account key matched against
                                             ' invoices; row 1 is the amount as text, read with
                                             ' CDbl.
-                                            aArray = Bama_CreateCustomerPostingArray(oPayment, sMyLocalNoMatchAccount)
+                                            aArray = Alretix_CreateCustomerPostingArray(oPayment, sMyLocalNoMatchAccount)
 
                                             If EmptyString(sI_SWIFTCode) Then
                                                 Err.Raise(15144, "WriteISO_Camt_054_001_02", LRS(15144, " ", Nothing, Nothing) & vbCrLf & sTxt & vbCrLf & sTxt)

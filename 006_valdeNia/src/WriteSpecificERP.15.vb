@@ -55,7 +55,7 @@ Partial Module WriteSpecificERP
         Dim sOldClientNo As String
 
         'UTF8 without BOM
-        Dim oEncoding As Encoding
+        Dim oEncoding As System.Text.Encoding
         ' No BOM is written at the start of the file.
         oEncoding = New UTF8Encoding(False)
         Dim swOUT As System.IO.StreamWriter

@@ -1,6 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
+Imports System.Windows.Forms
 
 Imports System.Xml.Schema
 Imports System.Data.SqlClient
@@ -14,7 +15,10 @@ Public Class bbViewer
     Private oBabelFiles As BabelFiles
     Private iReturn As Integer
 
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
 
         Set(ByVal value As BabelFiles)
             oBabelFiles = value

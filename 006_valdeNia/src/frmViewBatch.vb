@@ -1,6 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
+Imports System.Windows.Forms
 
 Imports Microsoft.VisualBasic.Compatibility
 Imports valdeNia.BabelFiles
@@ -354,6 +355,7 @@ Public Class frmViewBatch
     ''' </summary>
     Private Function FindViewColumnsPayment(ByVal iImportFmt As BabelFiles.FileType, ByVal sStatusCode As String) As Object(,)
         Dim bDone As Boolean
+        Dim oViewArray(,) As Object
         bDone = False
         Do Until bDone
 
@@ -361,50 +363,51 @@ Public Class frmViewBatch
             '   Row 1: ColumnName, numeric column number or AliasName
             '   Row 2: Columnheading
             '   Row 3: Printwidth
-            ReDim FindViewColumnsPayment(3, 5)
+            ReDim oViewArray(3, 5)
             ' Index 3 holds "A" only for I_Account; it is empty for every other column.
-            FindViewColumnsPayment(0, 0) = "I_Account"
-            FindViewColumnsPayment(1, 0) = LRS(60076) 'Account
-            FindViewColumnsPayment(2, 0) = "100"
-            FindViewColumnsPayment(3, 0) = "A"
+            oViewArray(0, 0) = "I_Account"
+            oViewArray(1, 0) = LRS(60076) 'Account
+            oViewArray(2, 0) = "100"
+            oViewArray(3, 0) = "A"
 
-            FindViewColumnsPayment(0, 1) = "Date_Payment"
-            FindViewColumnsPayment(1, 1) = LRS(60065)
-            FindViewColumnsPayment(2, 1) = "70"
-            FindViewColumnsPayment(3, 1) = ""
+            oViewArray(0, 1) = "Date_Payment"
+            oViewArray(1, 1) = LRS(60065)
+            oViewArray(2, 1) = "70"
+            oViewArray(3, 1) = ""
 
             ' Status code "02" swaps the invoice amount and currency for the transferred amount
             ' and currency. Amount and currency columns stay at positions 2 and 3 either way.
             If sStatusCode = "02" Then
-                FindViewColumnsPayment(0, 2) = "MON_TransferredAmount"
+                oViewArray(0, 2) = "MON_TransferredAmount"
             Else
-                FindViewColumnsPayment(0, 2) = "MON_InvoiceAmount"
+                oViewArray(0, 2) = "MON_InvoiceAmount"
             End If
-            FindViewColumnsPayment(1, 2) = LRS(40021)
-            FindViewColumnsPayment(2, 2) = "90"
-            FindViewColumnsPayment(3, 2) = ""
+            oViewArray(1, 2) = LRS(40021)
+            oViewArray(2, 2) = "90"
+            oViewArray(3, 2) = ""
 
             If sStatusCode = "02" Then
-                FindViewColumnsPayment(0, 3) = "MON_TransferCurrency"
+                oViewArray(0, 3) = "MON_TransferCurrency"
             Else
-                FindViewColumnsPayment(0, 3) = "MON_InvoiceCurrency"
+                oViewArray(0, 3) = "MON_InvoiceCurrency"
             End If
-            FindViewColumnsPayment(1, 3) = LRS(60066) 'Currency
-            FindViewColumnsPayment(2, 3) = "40"
-            FindViewColumnsPayment(3, 3) = ""
+            oViewArray(1, 3) = LRS(60066) 'Currency
+            oViewArray(2, 3) = "40"
+            oViewArray(3, 3) = ""
 
-            FindViewColumnsPayment(0, 4) = "E_Name"
-            FindViewColumnsPayment(1, 4) = LRS(60086) 'Payee
-            FindViewColumnsPayment(2, 4) = "180"
-            FindViewColumnsPayment(3, 4) = ""
+            oViewArray(0, 4) = "E_Name"
+            oViewArray(1, 4) = LRS(60086) 'Payee
+            oViewArray(2, 4) = "180"
+            oViewArray(3, 4) = ""
 
-            FindViewColumnsPayment(0, 5) = "E_Account"
-            FindViewColumnsPayment(1, 5) = LRS(60076) 'Account
-            FindViewColumnsPayment(2, 5) = "200"
-            FindViewColumnsPayment(3, 5) = ""
+            oViewArray(0, 5) = "E_Account"
+            oViewArray(1, 5) = LRS(60076) 'Account
+            oViewArray(2, 5) = "200"
+            oViewArray(3, 5) = ""
 
             bDone = True
         Loop
+        FindViewColumnsPayment = oViewArray
 
     End Function
     Private Sub cmdReport_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdReport.Click

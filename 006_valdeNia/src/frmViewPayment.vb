@@ -1,4 +1,5 @@
 Option Compare Text
+Imports System.Windows.Forms
 Public Class frmViewPayment
 	Private oBabelFiles As BabelFiles
 	Private frmViewSearch As frmViewFilter

@@ -7,6 +7,10 @@ Imports System.Windows.Forms
 Partial Public Class rp_504_Cremul_Matched
     Inherits DataDynamics.ActiveReports.ActiveReport
 
+    ' The place FetchData has reached in the collections, kept between its calls.
+    Private lBabelFilesCounter, lOldBabelFilesCounter, lBatchCounter, lPaymentCounter, lInvoiceCounter, lInvoiceSumCounter As Long
+    Private sOldStatus, sOldMyFreetext As String
+
     ''' <summary>
     ''' Runs once per report row. The counters live outside this method and keep their values
     ''' between calls, so each call resumes the walk where the previous row stopped and returns one

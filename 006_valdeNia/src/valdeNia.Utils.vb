@@ -428,7 +428,7 @@ errValidateIBAN:
     ''' set). Returns TristateUseDefault when the format is valid but the checksum fails, and
     ''' TristateFalse when the text is not in IBAN form.
     ''' </summary>
-    Public Function IsIBANNumber(ByRef sAccountNo As String, ByRef bValidateAsWell As Boolean, Optional ByRef bShowErrorMessage As Boolean = True, Optional ByRef sErrorMessage As String = "") As Scripting.Tristate
+    Public Function IsIBANNumber(ByRef sAccountNo As String, Optional ByRef bValidateAsWell As Boolean = False, Optional ByRef bShowErrorMessage As Boolean = True, Optional ByRef sErrorMessage As String = "") As Scripting.Tristate
         Dim iCharCode As Short
         Dim bIsOK As Boolean
         Dim bValidatedOK As Boolean

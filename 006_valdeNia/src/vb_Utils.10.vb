@@ -639,8 +639,8 @@ ERR_TransformDnBNORReference:
                                     ' Called with 1 and then 2 for the same credit row and target
                                     ' row; the flag is cleared afterwards so the unmatching loop
                                     ' below skips this row.
-                                    bFoundCreditAccount = SGFinanceAddInvoice(oPayment, iaArray, iCounter, iLowestInvoicePosition, 1, sAccountType)
-                                    bFoundCreditAccount = SGFinanceAddInvoice(oPayment, iaArray, iCounter, iLowestInvoicePosition, 2, sAccountType)
+                                    bFoundCreditAccount = NorreRixAddInvoice(oPayment, iaArray, iCounter, iLowestInvoicePosition, 1, sAccountType)
+                                    bFoundCreditAccount = NorreRixAddInvoice(oPayment, iaArray, iCounter, iLowestInvoicePosition, 2, sAccountType)
                                     iaArray(5, iCounter) = ""
                                 End If
                             Else

@@ -400,7 +400,7 @@ NextTest:
         AddCDV7Digit = Trim(Str(iSvar))
     End Function
     '
-    Function PadLeft(ByVal sVariable As String, ByRef iLength As Short, ByRef sType As String) As String
+    Function PadLeft(ByVal sVariable As String, ByRef iLength As Short, Optional ByRef sType As String = " ") As String
         If Len(Trim(sVariable)) > iLength Then
             ' Longer input is cut to its leftmost iLength characters. Only the first character of
             ' sType pads, and an empty sType makes CChar throw.
@@ -413,7 +413,7 @@ NextTest:
 
     End Function
     '
-    Function PadRight(ByVal sVariable As String, ByRef iLength As Short, ByRef sType As String) As String
+    Function PadRight(ByVal sVariable As String, ByRef iLength As Short, Optional ByRef sType As String = " ") As String
         If Len(Trim(sVariable)) > iLength Then
             PadRight = Left(LTrim(sVariable), CInt(iLength))
         Else
@@ -476,7 +476,7 @@ NextTest:
     '              - support for minus sign at end of string
     '              - support if no decimalSeperator is included
     '              01.02.05 - made the thousandindicator = - berore the amount =Norway
-    Function ConvertToAmount(ByRef sAmount As String, ByRef sPossibleThousandSep As String, ByRef sPossibleDecimalSep As String, Optional ByRef bSigned As Boolean = True, Optional ByVal bCheckISO20022Amount As Boolean = False) As String
+    Function ConvertToAmount(ByRef sAmount As String, Optional ByRef sPossibleThousandSep As String = "", Optional ByRef sPossibleDecimalSep As String = ".", Optional ByRef bSigned As Boolean = True, Optional ByVal bCheckISO20022Amount As Boolean = False) As String
         Dim sReturnValue As String = ""
         Dim sAmountCents As String = ""
         Dim sAmountKroner As String

@@ -143,6 +143,11 @@ Partial Module vb_Utils
     Private Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
     Private Declare Function DrawMenuBar Lib "user32" (ByVal hwnd As Integer) As Integer
     Private Declare Function GetWindowLong Lib "user32" Alias "GetWindowLongA" (ByVal hwnd As Integer, ByVal nIndex As Integer) As Integer
+    Private Const GWL_STYLE As Integer = -16
+    Private Const WS_BORDER As Integer = &H800000
+    Private Const WS_CAPTION As Integer = &HC00000
+    Private Const HWND_TOPMOST As Integer = -1
+    Private Const HWND_NOTOPMOST As Integer = -2
 
     Private Declare Function SetEnvironmentVariable Lib "kernel32" Alias "SetEnvironmentVariableA" (ByVal lpName As String, ByVal lpvalue As String) As Integer
     Private Declare Function GetEnvironmentVariable Lib "kernel32" Alias "GetEnvironmentVariableA" (ByVal lpName As String, ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
@@ -197,7 +202,7 @@ Partial Module vb_Utils
 
     End Sub
 
-    Public Function xDelim(ByRef sInString As String, ByRef sDelimiter As String, ByRef iFieldNo As Short, Optional ByRef sSurround As String = "", Optional ByRef sFilename As String = "", Optional ByRef sFieldname As String = "") As String
+    Public Function xDelim(ByRef sInString As String, Optional ByRef sDelimiter As String = """", Optional ByRef iFieldNo As Short = 1, Optional ByRef sSurround As String = "", Optional ByRef sFilename As String = "", Optional ByRef sFieldname As String = "") As String
         ' Finner et element i en datastreng.
         ' Eks: stringen "NO;07830085;2922,12;NOK;0500352071" vil med iFieldNo = 4 gi svaret "NOK"
         ' Stringverdien mellom to semikolon, countet som "ellementer" er en streng
@@ -209,6 +214,7 @@ Partial Module vb_Utils
         ' blir tolket. Det som returneres er en string som starter med en linefeed og slutter på CR
 
         ' 09.07.02 - Lagt inn strip
+        ' With the string alone it gives what stands before the first quote: a MergeCriteria without its "/d date.
 
         Dim i As Short
         Dim iNoOfFields As Short
