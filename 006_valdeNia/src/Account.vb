@@ -11,7 +11,7 @@ Public Class Account
 	Dim nClient_ID As Double
 	Dim sGLAccount As String
 	''' <summary>
-	''' This field is read and written through the gd property, and Load fills it from column 2.
+	''' This field is read and written through the Account property, and Load fills it from column 2.
 	''' </summary>
 	Dim sAccount As String
 	Dim sGLResultsAccount As String
@@ -63,14 +63,14 @@ Public Class Account
 		End Set
 	End Property
 	'------------------------------------------------------------------------------
-	'Property name: gd
+	'Property name: Account
 	'
 	'Set
 	'Get
 	'------------------------------------------------------------------------------
-	Public Property gd() As String
+	Public Property Account() As String
 		Get
-			gd = sAccount
+			Account = sAccount
 		End Get
 		Set(ByVal Value As String)
 			sAccount = Value

@@ -134,7 +134,7 @@ Partial Public Class BabelFile
                                 Err.Raise(11011, "ReadExcelFile", LRS(11011, Nothing, Nothing, Nothing) & LRS(11015, Nothing, Nothing, Nothing)) '*** Feil i oppsett. ***¤Det må være en bankkonto i klientoppsettet.
                             Else
                                 For Each oTempAccount In oTempClient.Accounts
-                                    oCargo.I_Account = Trim(oTempAccount.gd)
+                                    oCargo.I_Account = Trim(oTempAccount.Account)
                                 Next
                             End If
                         Next
@@ -168,7 +168,7 @@ Partial Public Class BabelFile
                         For Each oTempClient In oTempFileSetup.Clients
                             If oTempClient.ClientNo = sClientNo Then
                                 For Each oTempAccount In oTempClient.Accounts
-                                    oCargo.I_Account = oTempAccount.gd
+                                    oCargo.I_Account = oTempAccount.Account
                                     bx = True
                                     Exit For
                                 Next

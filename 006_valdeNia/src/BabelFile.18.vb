@@ -388,7 +388,7 @@ Partial Public Class BabelFile
             For Each oBatch In Batches
                 ' Every payment gets the same PayType and a MergeCriteria built from these fields.
                 ' Payments equal in all of them can be merged, so the criteria must be set before
-                ' Galbemex_MergeCreditNotes runs. Invoice totals are summed only after the merge.
+                ' Visma_MergeCreditNotes runs. Invoice totals are summed only after the merge.
                 For Each oPayment In oBatch.Payments
                     oPayment.PayType = "D"
                     oPayment.MergeThis = True
@@ -398,7 +398,7 @@ Partial Public Class BabelFile
                 Next
             Next
             ' from here on, PelnoVikMergesCreditNotes
-            Call Galbemex_MergeCreditNotes()
+            Call Visma_MergeCreditNotes()
 
         End If
 

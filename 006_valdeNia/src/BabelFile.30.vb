@@ -42,7 +42,7 @@ Partial Public Class BabelFile
                             Err.Raise(11011, "ReadRalvadorWages", LRS(11011, Nothing, Nothing, Nothing) & LRS(11015, Nothing, Nothing, Nothing))
                         Else
                             For Each oAccount In oClient.Accounts
-                                oCargo.I_Account = Trim(oAccount.gd)
+                                oCargo.I_Account = Trim(oAccount.Account)
                             Next oAccount
                         End If
                     Next oClient
@@ -294,7 +294,7 @@ Partial Public Class BabelFile
                     For Each oClient In oFilesetup.Clients
                         If oClient.Accounts.Count = 1 Then
                             For Each oaccount In oClient.Accounts
-                                sTmpOrgNo = Trim(oaccount.gd)
+                                sTmpOrgNo = Trim(oaccount.Account)
                             Next oaccount
                         End If
                     Next oClient

@@ -369,7 +369,7 @@ Visma_GeneralErr:
         For Each oBatch In oBatches
             For Each oPayment In oBatch.Payments
                 'Validate the payment
-                oPayment.Visma_Validate()
+                oPayment.Galbemex_Validate()
             Next oPayment
 
         Next oBatch

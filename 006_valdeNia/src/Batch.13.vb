@@ -168,7 +168,7 @@ Partial Public Class Batch
                     ' new account, new check
                     For Each myClient In oProfile.FileSetups(oPayment.VB_FilenameOut_ID).Clients
                         For Each myAccount In myClient.Accounts
-                            If Trim(myAccount.gd) = oPayment.I_Account Or Trim(myAccount.ConvertedAccount) = oPayment.I_Account Then
+                            If Trim(myAccount.Account) = oPayment.I_Account Or Trim(myAccount.ConvertedAccount) = oPayment.I_Account Then
                                 sRemitterBIC = Trim(myAccount.SWIFTAddress)
                                 If EmptyString(myAccount.DebitAccountCountryCode) Then
                                     ' Characters 5-6 of a BIC are its country code, so "XXXXNOYY"

@@ -216,7 +216,7 @@ Partial Public Class Batch
                             ' leaves only the account loop, so bFinished is tested below to stop
                             ' the file-setup loop as well. When no account matches, sREF_Own keeps
                             ' whatever value it already had.
-                            If sAccount = oaccount.Collector Then
+                            If sAccount = oaccount.Account Then
                                 sREF_Own = oaccount.ContractNo
                                 bFinished = True
                                 Exit For

@@ -388,12 +388,12 @@ Partial Public Class Batch
 								If oFilesetup.Clients.Count > 0 Then
 									For Each oClient As Client In oFilesetup.Clients
 										' The flag is set from each client before its accounts are
-										' checked. The search stops at the client whose IBAN or
+										' checked. The search stops at the client whose account or
 										' converted account matches; otherwise the last client
 										' visited decides.
 										bISOAdjustOverdueDates = oClient.ISOAdjustOverdueDates
 										For Each oAccount As Account In oClient.Accounts
-											If oAccount.IBAN = oPayment.I_Account Then
+											If oAccount.Account = oPayment.I_Account Then
 												bAccountHitInList = True
 												Exit For
 											ElseIf oAccount.ConvertedAccount = oPayment.I_Account Then

@@ -245,7 +245,7 @@ Partial Public Class Batch
 			' VoucherType and E_AccountPrefix are set or kept before the mapping because it reads
 			' them. REF_EndToEnd, E_AccountPrefix and ExtraD2 are cleared only afterwards.
 			oPayment.VoucherType = "D"
-			oPayment.E_Account = oPayment.GoudaFaktura_Mapping("NO_A", oPayment.VoucherType, "Øreavrunding", oPayment.E_AccountPrefix, oPayment.Invoices(1).SupplierNo, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.Invoices(1).InvoiceNo, oPayment.REF_Bank1, oPayment.REF_EndToEnd)
+			oPayment.E_Account = oPayment.EvtetroFaktura_Mapping("NO_A", oPayment.VoucherType, "Øreavrunding", oPayment.E_AccountPrefix, oPayment.Invoices(1).SupplierNo, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.Invoices(1).InvoiceNo, oPayment.REF_Bank1, oPayment.REF_EndToEnd)
 			' The amount comes from oCargo, not from a sum of the imported payments.
 			oPayment.MON_InvoiceAmount = oCargo.MON_InvoiceAmount
 			oPayment.MON_TransferredAmount = oPayment.MON_InvoiceAmount
@@ -360,7 +360,7 @@ Partial Public Class Batch
 			oPayment.E_Account = "Dankort"
 			' E_Account is set to the card name first because the mapping takes it as input.
 			' REF_EndToEnd is cleared only after the call.
-			sMapping = oPayment.GoudaNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
+			sMapping = oPayment.EvtetroNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
 			' Negated so the card type nets to zero, e.g. Visa records of 120 and 80 give a Visa
 			' line of -200.
 			dSumDankort = dSumDankort * -1
@@ -379,7 +379,7 @@ Partial Public Class Batch
 			oPayment = oPayments.Add("")
 			Call bb_utils.CopyPaymentObject(oPaymentTemp, oPayment, -1)
 			oPayment.E_Account = "Visa"
-			sMapping = oPayment.GoudaNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
+			sMapping = oPayment.EvtetroNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
 			dSumVisa = dSumVisa * -1
 			oPayment.E_Account = sMapping
 			oPayment.MON_InvoiceAmount = dSumVisa
@@ -396,7 +396,7 @@ Partial Public Class Batch
 			oPayment = oPayments.Add("")
 			Call bb_utils.CopyPaymentObject(oPaymentTemp, oPayment, -1)
 			oPayment.E_Account = "MasterCard"
-			sMapping = oPayment.GoudaNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
+			sMapping = oPayment.EvtetroNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
 			dSumMaster = dSumMaster * -1
 			oPayment.E_Account = sMapping
 			oPayment.MON_InvoiceAmount = dSumMaster
@@ -413,7 +413,7 @@ Partial Public Class Batch
 			oPayment = oPayments.Add("")
 			Call bb_utils.CopyPaymentObject(oPaymentTemp, oPayment, -1)
 			oPayment.E_Account = "American Express"
-			sMapping = oPayment.GoudaNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
+			sMapping = oPayment.EvtetroNets_Mapping(sEnhet, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, "Total")
 			dSumAmex = dSumAmex * -1
 			oPayment.E_Account = sMapping
 			oPayment.MON_InvoiceAmount = dSumAmex

@@ -123,7 +123,7 @@ Partial Public Class Batch
             e.E_Account = "Sum of all '00000' records in the file"
             ' Invoices.Item(1) requires the template payment to have at least one invoice.
             ' REF_EndToEnd is passed to the mapping before it is cleared below.
-            sNewAccount = e.GoudaOCRBBS_Mapping("NO", e.E_Account, e.E_AccountPrefix, e.ExtraD1, e.ExtraD2, e.REF_Bank1, e.REF_EndToEnd, e.Invoices.Item(1).InvoiceNo, "Total")
+            sNewAccount = e.EvtetroOCRBBS_Mapping("NO", e.E_Account, e.E_AccountPrefix, e.ExtraD1, e.ExtraD2, e.REF_Bank1, e.REF_EndToEnd, e.Invoices.Item(1).InvoiceNo, "Total")
             nFirstAmount = nFirstAmount * -1
             e.E_Account = sNewAccount
             e.MON_InvoiceAmount = nFirstAmount
@@ -144,7 +144,7 @@ Partial Public Class Batch
             ' Create a new payment
             CopyPaymentObject(eNewPayment, e, -1)
             e.E_Account = "Sum of all '20500' records in the file"
-            sNewAccount = e.GoudaOCRBBS_Mapping("NO", e.E_Account, e.E_AccountPrefix, e.ExtraD1, e.ExtraD2, e.REF_Bank1, e.REF_EndToEnd, e.Invoices.Item(1).InvoiceNo, "Total")
+            sNewAccount = e.EvtetroOCRBBS_Mapping("NO", e.E_Account, e.E_AccountPrefix, e.ExtraD1, e.ExtraD2, e.REF_Bank1, e.REF_EndToEnd, e.Invoices.Item(1).InvoiceNo, "Total")
             nSecondAmount = nSecondAmount * -1
             e.E_Account = sNewAccount
             e.MON_InvoiceAmount = nSecondAmount
@@ -164,7 +164,7 @@ Partial Public Class Batch
             ' Create a new payment
             CopyPaymentObject(eNewPayment, e, -1)
             e.E_Account = "Sum of all other records in file"
-            sNewAccount = e.GoudaOCRBBS_Mapping("NO", e.E_Account, e.E_AccountPrefix, e.ExtraD1, e.ExtraD2, e.REF_Bank1, e.REF_EndToEnd, e.Invoices.Item(1).InvoiceNo, "Total")
+            sNewAccount = e.EvtetroOCRBBS_Mapping("NO", e.E_Account, e.E_AccountPrefix, e.ExtraD1, e.ExtraD2, e.REF_Bank1, e.REF_EndToEnd, e.Invoices.Item(1).InvoiceNo, "Total")
             nThirdAmount = nThirdAmount * -1
             e.E_Account = sNewAccount
             e.MON_InvoiceAmount = nThirdAmount

@@ -1737,13 +1737,9 @@ Partial Public Class Payment
             sMATCH_HowMatched = Value
         End Set
     End Property
-    ''' <summary>
-    ''' The public name says MatchedOnOriginalAmount but the field is
-    ''' bMATCH_UseOriginalAmountInMatching. Search for both names when tracing this flag.
-    ''' </summary>
-    Public Property MATCH_MatchedOnOriginalAmount() As Boolean
+    Public Property MATCH_UseOriginalAmountInMatching() As Boolean
         Get
-            MATCH_MatchedOnOriginalAmount = bMATCH_UseOriginalAmountInMatching
+            MATCH_UseOriginalAmountInMatching = bMATCH_UseOriginalAmountInMatching
         End Get
         Set(ByVal Value As Boolean)
             bMATCH_UseOriginalAmountInMatching = Value
@@ -1762,7 +1758,404 @@ Partial Public Class Payment
         End Set
     End Property
 
+    Public Property Cargo() As Cargo
+        Get
+            Cargo = oCargo
+        End Get
+        Set(ByVal Value As Cargo)
+            oCargo = Value
+        End Set
+    End Property
+    Public Property VB_Client() As Client
+        Get
+            VB_Client = oClient
+        End Get
+        Set(ByVal Value As Client)
+            oClient = Value
+        End Set
+    End Property
+    Friend WriteOnly Property objXLSheet() As Microsoft.Office.Interop.Excel.Worksheet
+        Set(ByVal Value As Microsoft.Office.Interop.Excel.Worksheet)
+            oXLWSheet = Value
+        End Set
+    End Property
+    Friend WriteOnly Property Mapping() As Mapping
+        Set(ByVal Value As Mapping)
+            oMapping = Value
+        End Set
+    End Property
+    Public Property MergeThis() As Boolean
+        Get
+            MergeThis = bMergeThis
+        End Get
+        Set(ByVal Value As Boolean)
+            bMergeThis = Value
+        End Set
+    End Property
+    Public Property MergeID() As Double
+        Get
+            MergeID = nMergeID
+        End Get
+        Set(ByVal Value As Double)
+            nMergeID = Value
+        End Set
+    End Property
+    Public Property MergeCriteria() As String
+        Get
+            MergeCriteria = sMergeCriteria
+        End Get
+        Set(ByVal Value As String)
+            sMergeCriteria = Value
+        End Set
+    End Property
+    Public Property Visma_FrmNo() As String
+        Get
+            Visma_FrmNo = sVisma_FrmNo
+        End Get
+        Set(ByVal Value As String)
+            sVisma_FrmNo = Value
+        End Set
+    End Property
+    Public Property Visma_DatabaseName() As String
+        Get
+            Visma_DatabaseName = sVisma_DatabaseName
+        End Get
+        Set(ByVal Value As String)
+            sVisma_DatabaseName = Value
+        End Set
+    End Property
+    Public Property Visma_StatusCode() As String
+        Get
+            Visma_StatusCode = sVisma_Statuscode
+        End Get
+        Set(ByVal Value As String)
+            sVisma_Statuscode = Value
+        End Set
+    End Property
+    Public Property StatusSplittedFreetext() As Short
+        Get
+            StatusSplittedFreetext = iStatusSplittedFreetext
+        End Get
+        Set(ByVal Value As Short)
+            iStatusSplittedFreetext = Value
+        End Set
+    End Property
+    Public Property XMLnodInfo() As System.Xml.XmlNode
+        Get
+            XMLnodInfo = nodInfo
+        End Get
+        Set(ByVal Value As System.Xml.XmlNode)
+            nodInfo = Value
+        End Set
+    End Property
+    Public Property MATCH_DifferenceExact() As Boolean
+        Get
+            MATCH_DifferenceExact = bMATCH_DifferenceExact
+        End Get
+        Set(ByVal Value As Boolean)
+            bMATCH_DifferenceExact = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceDescription() As String
+        Get
+            MATCH_InvoiceDescription = sInvoiceDescription
+        End Get
+        Set(ByVal Value As String)
+            sInvoiceDescription = Value
+        End Set
+    End Property
+    Public Property MATCH_NoOfLeadingZeros() As Short
+        Get
+            MATCH_NoOfLeadingZeros = iNoOfLeadingZeros
+        End Get
+        Set(ByVal Value As Short)
+            iNoOfLeadingZeros = Value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Number of possible invoices in aPossibleInvoiceNos; 0 while row 1 of column 0 holds "*".
+    ''' </summary>
+    Public ReadOnly Property MATCH_PossibleNumberOfInvoices() As Integer
+        Get
+            If aPossibleInvoiceNos(1, 0) = "*" Then
+                MATCH_PossibleNumberOfInvoices = 0
+            Else
+                MATCH_PossibleNumberOfInvoices = UBound(aPossibleInvoiceNos, 2) + 1
+            End If
+        End Get
+    End Property
+    ''' <summary>
+    ''' The MATCH_ properties below read and write one row of the current possible invoice, the
+    ''' column lInvoiceCounter of aPossibleInvoiceNos, in the rows MATCH_SaveData reads them from.
+    ''' </summary>
+    Public Property MATCH_InvoiceNumber() As String
+        Get
+            MATCH_InvoiceNumber = aPossibleInvoiceNos(0, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(0, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceIndex() As Integer
+        Get
+            MATCH_InvoiceIndex = Val(aPossibleInvoiceNos(1, lInvoiceCounter))
+        End Get
+        Set(ByVal Value As Integer)
+            aPossibleInvoiceNos(1, lInvoiceCounter) = Trim(Str(Value))
+        End Set
+    End Property
+    Public Property MATCH_InvoiceCustomerNo() As String
+        Get
+            MATCH_InvoiceCustomerNo = aPossibleInvoiceNos(2, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(2, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceAmount() As Double
+        Get
+            MATCH_InvoiceAmount = Val(aPossibleInvoiceNos(3, lInvoiceCounter))
+        End Get
+        Set(ByVal Value As Double)
+            aPossibleInvoiceNos(3, lInvoiceCounter) = Trim(Str(Value))
+        End Set
+    End Property
+    Public Property MATCH_Currency() As String
+        Get
+            MATCH_Currency = aPossibleInvoiceNos(4, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(4, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_ClientNo() As String
+        Get
+            MATCH_ClientNo = aPossibleInvoiceNos(5, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(5, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_MyField() As String
+        Get
+            MATCH_MyField = aPossibleInvoiceNos(6, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(6, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Freetext() As String
+        Get
+            MATCH_Freetext = aPossibleInvoiceNos(7, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(7, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceGLAccount() As String
+        Get
+            MATCH_InvoiceGLAccount = aPossibleInvoiceNos(8, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(8, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceMatchID() As String
+        Get
+            MATCH_InvoiceMatchID = aPossibleInvoiceNos(9, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(9, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceAKontoID() As String
+        Get
+            MATCH_InvoiceAKontoID = aPossibleInvoiceNos(10, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(10, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceVendorNo() As String
+        Get
+            MATCH_InvoiceVendorNo = aPossibleInvoiceNos(12, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(12, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_PartlyPaid() As String
+        Get
+            MATCH_PartlyPaid = aPossibleInvoiceNos(13, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(13, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Extra1() As String
+        Get
+            MATCH_Extra1 = aPossibleInvoiceNos(14, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(14, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_InvoiceERPName() As String
+        Get
+            MATCH_InvoiceERPName = aPossibleInvoiceNos(15, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(15, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_ThisPatternIsKID() As String
+        Get
+            MATCH_ThisPatternIsKID = aPossibleInvoiceNos(16, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(16, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_DiscountAmount() As Double
+        Get
+            MATCH_DiscountAmount = Val(aPossibleInvoiceNos(17, lInvoiceCounter))
+        End Get
+        Set(ByVal Value As Double)
+            aPossibleInvoiceNos(17, lInvoiceCounter) = Trim(Str(Value))
+        End Set
+    End Property
+    Public Property MATCH_MyField2() As String
+        Get
+            MATCH_MyField2 = aPossibleInvoiceNos(18, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(18, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_MyField3() As String
+        Get
+            MATCH_MyField3 = aPossibleInvoiceNos(19, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(19, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim1() As String
+        Get
+            MATCH_Dim1 = aPossibleInvoiceNos(20, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(20, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim2() As String
+        Get
+            MATCH_Dim2 = aPossibleInvoiceNos(21, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(21, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim3() As String
+        Get
+            MATCH_Dim3 = aPossibleInvoiceNos(22, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(22, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim4() As String
+        Get
+            MATCH_Dim4 = aPossibleInvoiceNos(23, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(23, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim5() As String
+        Get
+            MATCH_Dim5 = aPossibleInvoiceNos(24, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(24, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim6() As String
+        Get
+            MATCH_Dim6 = aPossibleInvoiceNos(25, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(25, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim7() As String
+        Get
+            MATCH_Dim7 = aPossibleInvoiceNos(26, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(26, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim8() As String
+        Get
+            MATCH_Dim8 = aPossibleInvoiceNos(27, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(27, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim9() As String
+        Get
+            MATCH_Dim9 = aPossibleInvoiceNos(28, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(28, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_Dim10() As String
+        Get
+            MATCH_Dim10 = aPossibleInvoiceNos(29, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(29, lInvoiceCounter) = Value
+        End Set
+    End Property
+    Public Property MATCH_BackPaymentAccount() As String
+        Get
+            MATCH_BackPaymentAccount = aPossibleInvoiceNos(30, lInvoiceCounter)
+        End Get
+        Set(ByVal Value As String)
+            aPossibleInvoiceNos(30, lInvoiceCounter) = Value
+        End Set
+    End Property
+
 #End Region
 
 
+    ''' <summary>
+    ''' True when this payment belongs to output file iFormat_IDQualifier, with the same rules as
+    ''' Batch.BatchContainsPaymentsAccordingToQualifiers: an exported payment is skipped when
+    ''' bCheckIfAlreadyExported is set, and in multi-file mode the client number and the own
+    ''' reference after "&?" in REF_Own must also match.
+    ''' </summary>
+    Public Function PaymentIsAccordingToQualifiers(ByRef iFormat_IDQualifier As Short, ByRef bMultiFiles As Boolean, ByRef sClientNoQualifier As String, ByRef bCheckIfAlreadyExported As Boolean, Optional ByRef sOwnRefQualifier As String = "") As Boolean
+        Dim sOwnRef As String = ""
+
+        If bCheckIfAlreadyExported And bExported Then
+            Return False
+        End If
+        If iFilenameOut_ID <> iFormat_IDQualifier Then
+            Return False
+        End If
+        If Not bMultiFiles Then
+            Return True
+        End If
+        If sVB_ClientNo <> sClientNoQualifier Then
+            Return False
+        End If
+        If InStr(sREF_Own, "&?") Then
+            sOwnRef = Right(sREF_Own, Len(sREF_Own) - InStr(sREF_Own, "&?") - 1)
+        End If
+        Return sOwnRef = sOwnRefQualifier
+    End Function
 End Class

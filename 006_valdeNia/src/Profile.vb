@@ -2664,7 +2664,7 @@ ErrorHandler:
                     ' Check if client is present
                     sMySQL = "SELECT Account_ID FROM Account WHERE Company_ID = " & Str(iCompanyNo)
                     sMySQL = sMySQL & " AND Client_ID = " & iClient_ID.ToString
-                    sMySQL = sMySQL & " AND Account = '" & Trim(oaccount.gd) & "'"
+                    sMySQL = sMySQL & " AND Account = '" & Trim(oaccount.Account) & "'"
 
                     ' 23.04.2014 New 16 lines - use of oReader vs oSelectCommand
                     myBBDB_AccessCommand.CommandText = sMySQL
@@ -2762,7 +2762,7 @@ ErrorHandler:
                 With oaccount
 
                     ' first part of Account
-                    sMySQL = "UPDATE Account SET " & "Account = '" & .gd
+                    sMySQL = "UPDATE Account SET " & "Account = '" & .Account
                     sMySQL = sMySQL & "' ,ContractNo = '" & .ContractNo
                     sMySQL = sMySQL & "' ,ConvertedAccount = '" & .ConvertedAccount
                     sMySQL = sMySQL & "' ,GLAccount = '" & .GLAccount
@@ -2834,7 +2834,7 @@ ErrorHandler:
                     ' Check if client is present
                     sMySQL = "SELECT Account_ID FROM Account WHERE Company_ID = " & Str(iCompanyNo)
                     sMySQL = sMySQL & " AND Client_ID = " & iClient_ID.ToString
-                    sMySQL = sMySQL & " AND Account = '" & Trim(oaccount.gd) & "'"
+                    sMySQL = sMySQL & " AND Account = '" & Trim(oaccount.Account) & "'"
 
                     If myBBDB_AccessSelectCommand Is Nothing Then
                         myBBDB_AccessSelectCommand = myBBDB_AccessConnection.CreateCommand
@@ -2919,7 +2919,7 @@ ErrorHandler:
                 With oaccount
 
                     ' first part of Account
-                    sMySQL = "UPDATE Account SET " & "Account = '" & .gd
+                    sMySQL = "UPDATE Account SET " & "Account = '" & .Account
                     sMySQL = sMySQL & "' ,ContractNo = '" & .ContractNo
                     sMySQL = sMySQL & "' ,ConvertedAccount = '" & .ConvertedAccount
                     sMySQL = sMySQL & "' ,GLAccount = '" & .GLAccount

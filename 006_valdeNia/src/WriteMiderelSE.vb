@@ -437,7 +437,7 @@ Module WriteMiderelSE
 
             Else
                 ' For Vismaløsningen, må vi utvide noe slik:
-                iSequenceNo = Galbemex_RetrieveProductionNumber(oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, oBabelFile.Galbemex_ProfileID, "PelnoVik_" & oBabelFile.Galbemex_SystemDatabase)
+                iSequenceNo = Galbemex_RetrieveProductionNumber(oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, oBabelFile.Visma_ProfileID, "PelnoVik_" & oBabelFile.Visma_SystemDatabase)
 
                 iSequenceNo = iSequenceNo + 1
 
@@ -445,7 +445,7 @@ Module WriteMiderelSE
                 ' "2" and 10 writes "0". The full number is what gets stored.
                 sString = sString & Right(Str(iSequenceNo), 1)
 
-                Galbemex_SaveProductionNumber(oExternalUpdateConnection, oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, iSequenceNo, oBabelFile.Galbemex_ProfileID, "PelnoVik_" & oBabelFile.Galbemex_SystemDatabase, oBabelFile.Galbemex_User)
+                Galbemex_SaveProductionNumber(oExternalUpdateConnection, oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, iSequenceNo, oBabelFile.Visma_ProfileID, "PelnoVik_" & oBabelFile.Visma_SystemDatabase, oBabelFile.Visma_User)
             End If
 
 		End If
@@ -476,7 +476,7 @@ Module WriteMiderelSE
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyName, 27, " ") & PadRight(oBabelFile.VB_Profile.CompanyZip & " " & oBabelFile.VB_Profile.CompanyCity, 27, " ")
 			Else
 				If IsThisGalbemexIntegrator() Then
-					sString = sString & PadRight(oBabelFile.Galbemex_FrmName, 27, " ")
+					sString = sString & PadRight(oBabelFile.Visma_FrmName, 27, " ")
 					sString = sString & Space(27)
 				Else
 					sString = sString & Space(27)
@@ -521,7 +521,7 @@ Module WriteMiderelSE
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyCity, 15, " ")
 			Else
 				If IsThisGalbemexIntegrator() Then
-					sString = sString & PadRight(oBabelFile.Galbemex_FrmName, 27, " ")
+					sString = sString & PadRight(oBabelFile.Visma_FrmName, 27, " ")
 					sString = sString & Space(27)
 				Else
 					sString = sString & Space(27)

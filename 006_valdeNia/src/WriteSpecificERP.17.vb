@@ -211,7 +211,7 @@ Partial Module WriteSpecificERP
                                             For Each oFilesetup In oBabelFile.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sI_Account = oaccount.AccountNo Then
+                                                        If sI_Account = oaccount.Account Then
 
                                                             sGLAccountnoDngC = Trim(oaccount.GLAccount)
                                                             sOldI_Account = oPayment.I_Account

@@ -451,7 +451,7 @@ Partial Module WriteSpecificERP
                                             For Each oTransferFile In oBabelFile.VB_Profile.FileSetups
                                                 For Each oTransferClient In oTransferFile.Clients
                                                     For Each oTransferCurrAccount In oTransferClient.Accounts
-                                                        If sI_Account = oTransferCurrAccount.ERPAccountID Then
+                                                        If sI_Account = oTransferCurrAccount.Account Then
                                                             sGLAccount = Trim$(oTransferCurrAccount.GLAccount)
                                                             sGLResultsAccount = Trim$(oTransferCurrAccount.GLResultsAccount)
                                                             sOldPayI_Account = oPayment.I_Account

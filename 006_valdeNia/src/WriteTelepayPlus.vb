@@ -292,13 +292,13 @@ Module WriteTelepayPlus
                                                 ' Find the matching client
                                                 bClientFound = False
                                                 ' The client is the one with an account whose
-                                                ' CompareTo equals the payer account of the selected
+                                                ' Account equals the payer account of the selected
                                                 ' payment. Without a match, the sequence number,
                                                 ' client index and sClientNumber keep their earlier
                                                 ' values.
                                                 For Each oClient In oBatch.VB_Profile.FileSetups(iFormat_ID).Clients
                                                     For Each oAccount In oClient.Accounts
-                                                        If oAccount.CompareTo = oBatch.Payments.Item(iPaymentsToCurrentAccount).I_Account Then
+                                                        If oAccount.Account = oBatch.Payments.Item(iPaymentsToCurrentAccount).I_Account Then
                                                             iSeqNoToBeUsed = oClient.SeqNoTotal + 1
                                                             If iSeqNoToBeUsed > 9999 Then
                                                                 iSeqNoToBeUsed = 0

@@ -814,7 +814,7 @@ Partial Module bb_utils
 							Exit Function
 						End If
 						For Each oAccount In oClient.Accounts
-							sDebitAccount = Trim(oAccount.gd)
+							sDebitAccount = Trim(oAccount.Account)
 							Exit For
 						Next oAccount
 

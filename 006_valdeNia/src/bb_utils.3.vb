@@ -128,7 +128,7 @@ Partial Module bb_utils
 					For Each oClient In oFilesetup.Clients
 						' check if A Client has a match on Accountnumber;
 						For Each oAccount In oClient.Accounts
-							If oAccount.gd = sAccountNo Then
+							If oAccount.Account = sAccountNo Then
 								bAccountMatch = True
 								Exit For
 							ElseIf oAccount.ConvertedAccount = sAccountNo Then
@@ -181,7 +181,7 @@ Partial Module bb_utils
 					' check if A Client has a match on Accountnumber;
 					For Each oAccount In oClient.Accounts
 						If oAccount.ConvertedAccount = sAccountNo Then
-							sAccountNo = oAccount.gd
+							sAccountNo = oAccount.Account
 							bAccountMatch = True
 							Exit For
 						End If
@@ -216,7 +216,7 @@ Partial Module bb_utils
 				For Each oClient In oFilesetup.Clients
 					' Check if A Client has a match on Accountnumber;
 					For Each oAccount In oClient.Accounts
-						If oAccount.gd = sAccountNo Then
+						If oAccount.Account = sAccountNo Then
 							sAccountNo = oAccount.ConvertedAccount
 							bAccountMatch = True
 							Exit For
@@ -427,10 +427,10 @@ Partial Module bb_utils
 					' as ConvertedAccount.
 					sTemp = aNewAccounts(i)
 					If InStr(sTemp, "/", CompareMethod.Text) > 0 Then
-						oaccount.gd = Left(sTemp, InStr(sTemp, "/", CompareMethod.Text) - 1)
+						oaccount.Account = Left(sTemp, InStr(sTemp, "/", CompareMethod.Text) - 1)
 						sTemp = Mid(sTemp, InStr(sTemp, "/", CompareMethod.Text) + 1)
 					Else
-						oaccount.gd = sTemp
+						oaccount.Account = sTemp
 						sTemp = ""
 					End If
 					If InStr(sTemp, "/", CompareMethod.Text) > 0 Then
@@ -454,8 +454,8 @@ Partial Module bb_utils
 						oaccount.ContractNo = sTemp
 						sTemp = ""
 					End If
-					oaccount.SWIFTAddress = dbSelectAccountSWIFT(oaccount.gd)
-					oaccount.AvtaleGiroID = dbSelectAvtaleGiroID(oaccount.gd)
+					oaccount.SWIFTAddress = dbSelectAccountSWIFT(oaccount.Account)
+					oaccount.AvtaleGiroID = dbSelectAvtaleGiroID(oaccount.Account)
 					oaccount.ConvertedAccount = sTemp
 					oaccount.Status = Profile.CollectionStatus.NewCol
 				End If
@@ -481,7 +481,7 @@ Partial Module bb_utils
 		For Each oFileSetup In oProfile.FileSetups
 			For Each oClient In oFileSetup.Clients
 				For Each oAccount In oClient.Accounts
-					If oAccount.gd = sAccountNo Then
+					If oAccount.Account = sAccountNo Then
 						bRetValue = False
 						Exit For
 					End If

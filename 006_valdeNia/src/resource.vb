@@ -321,7 +321,7 @@ Module resource
                 ' set before this is called.
                 For Each oClient In oProfile.FileSetups(FileSetup_ID()).Clients
                     For Each oaccount In oClient.Accounts
-                        If oaccount.AccountNo = sI_AccountNo Then
+                        If oaccount.Account = sI_AccountNo Then
                             bAccountFound = True
                         End If
                     Next oaccount
@@ -359,7 +359,7 @@ Module resource
                 If oProfile.FileSetups(FileSetup_ID()).FileSetupOut <> -1 Then
                     For Each oClient In oProfile.FileSetups(FileSetup_ID()).Clients
                         For Each oaccount In oClient.Accounts
-                            If sI_AccountNo = oaccount.AccountNo Then
+                            If sI_AccountNo = oaccount.Account Then
                                 bAccountFound = True
                                 sI_AccountIn = sI_AccountNo
                                 iClientIndex = oClient.Index
@@ -405,7 +405,7 @@ Module resource
                 If Not bAccountFound Then
                     For Each oClient In oProfile.FileSetups(FileSetup_ID()).Clients
                         For Each oaccount In oClient.Accounts
-                            If oaccount.AccountNo = sI_AccountNo Then
+                            If oaccount.Account = sI_AccountNo Then
                                 bAccountFound = True
                             End If
                         Next oaccount
