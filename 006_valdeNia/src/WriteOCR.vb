@@ -593,6 +593,225 @@ Module WriteOCR
     End Function
 
     ''' <summary>
+    ''' Writes every unexported payment whose VB_FilenameOut_ID equals iFormat_ID as an OCR file,
+    ''' one transaction (records 30 and 31) per invoice, in one OCR batch per Batch; with
+    ''' bMultiFiles only payments of sClientNo. An existing file is continued after its trailer is
+    ''' removed. With bFalseOCR only payments whose IsOCR equals bOCRTransactions are written, the
+    ''' Avtale-ID comes from the profile account and non-OCR payments give only their final
+    ''' invoices. OCR_FBO batches follow as FBO records. bUseMatch_ID writes MATCH_ID as the KID.
+    ''' Returns False only when the existing file is not an OCR file.
+    ''' </summary>
+    Public Function WriteOCRFile(ByRef oBabelFiles As BabelFiles, ByRef bMultiFiles As Boolean, ByRef sFilenameOut As String, ByRef iFormat_ID As Short, ByRef sI_Account As String, ByRef sAdditionalID As String, ByRef sClientNo As String, ByRef bFalseOCR As Boolean, ByRef bOCRTransactions As Boolean, ByRef sSpecial As String, Optional ByRef bUseMatch_ID As Boolean = False) As Boolean
+
+        Dim oFs As Scripting.FileSystemObject
+        Dim oTsOut As Scripting.TextStream
+        Dim oTsOutNew, oTsOutTemp As Scripting.TextStream
+        Dim sLine As String
+        Dim oBabelFile As BabelFile
+        Dim oBatch As Batch
+        Dim oPayment As Payment
+        Dim oInvoice As Invoice
+        Dim oFileSetup As FileSetup
+        Dim oClient As Client
+        Dim oaccount As Account
+        Dim nTransactionNo As Double
+        Dim nFBOTransactionNo As Double
+        Dim bFileHeaderWritten As Boolean = False
+        Dim bFileStartWritten As Boolean = False
+        Dim bBatchWritten As Boolean
+        Dim bAnyFBO As Boolean = False
+        Dim sContractNo As String
+        Dim sGroupNumber As String
+        Dim dProductionDate As Date
+        Dim i As Short
+
+        Try
+            oFs = New Scripting.FileSystemObject
+            nBatchSumAmount = 0
+            nBatchNoRecords = 0
+            nBatchNoTransactions = 0
+            nFileSumAmount = 0
+            nFileNoRecords = 0
+            nFileNoTransactions = 0
+            dProductionDate = DateSerial(1990, 1, 1)
+
+            If oFs.FileExists(sFilenameOut) Then
+                ' The trailer is taken off and its totals carried on, as in WriteGalratorOCRFile.
+                bFileStartWritten = True
+                Dim bAppend As Boolean = False
+                Dim nFileLength As Double = 0
+                Dim sTempFilename As String = Left(sFilenameOut, InStrRev(sFilenameOut, "\") - 1) & "\BBFile.tmp"
+                oTsOut = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForReading, False)
+                Do While Not oTsOut.AtEndOfStream
+                    nFileLength = nFileLength + 1
+                    oTsOut.SkipLine()
+                Loop
+                oTsOut.Close()
+                oTsOut = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForReading, False)
+                Do While oTsOut.Line < nFileLength - 1
+                    oTsOut.SkipLine()
+                Loop
+                For i = 1 To 0 Step -1
+                    If oTsOut.AtEndOfStream Then Exit For
+                    sLine = oTsOut.ReadLine
+                    If Left(sLine, 8) = "NY000089" Then
+                        nFileLength = nFileLength - i
+                        bAppend = True
+                        Exit For
+                    End If
+                Next i
+                oTsOut.Close()
+                oTsOut = Nothing
+                If Not bAppend Then
+                    MsgBox("The existing file," & sFilenameOut & ", is not an OCR-file")
+                    Return False
+                End If
+                oFs.CopyFile(sFilenameOut, sTempFilename, True)
+                oFs.DeleteFile(sFilenameOut, False)
+                oTsOutTemp = oFs.OpenTextFile(sTempFilename, Scripting.IOMode.ForReading, False)
+                oTsOutNew = oFs.CreateTextFile(sFilenameOut, True, False)
+                Do While oTsOutTemp.Line <= nFileLength - 1
+                    oTsOutNew.WriteLine(oTsOutTemp.ReadLine())
+                Loop
+                sLine = oTsOutTemp.ReadLine()
+                nFileNoTransactions = Val(Mid(sLine, 9, 8))
+                nFileNoRecords = Val(Mid(sLine, 17, 8)) - 1
+                nFileSumAmount = Val(Mid(sLine, 25, 17))
+                oTsOutTemp.Close()
+                oTsOutNew.Close()
+                oFs.DeleteFile(sTempFilename, False)
+            End If
+
+            oTsOut = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForAppending, True)
+
+            For Each oBabelFile In oBabelFiles
+                For Each oBatch In oBabelFile.Batches
+                    If oBatch.FormatType = "OCR_FBO" Then
+                        bAnyFBO = True
+                    Else
+                        bBatchWritten = False
+                        nTransactionNo = 0
+                        For Each oPayment In oBatch.Payments
+                            If OCRPaymentIsExported(oPayment, iFormat_ID, bMultiFiles, sClientNo, bFalseOCR, bOCRTransactions) Then
+                                If Not bBatchWritten Then
+                                    If Not bFileStartWritten And Not bFileHeaderWritten Then
+                                        oTsOut.WriteLine(Wr_OCRFileStart(oBabelFile, sAdditionalID, bFalseOCR, bOCRTransactions, sSpecial, sClientNo))
+                                        bFileHeaderWritten = True
+                                    End If
+                                    sContractNo = ""
+                                    sGroupNumber = ""
+                                    If bFalseOCR Then
+                                        ' The Avtale-ID is the first profile account of this
+                                        ' I_Account that has a ContractNo.
+                                        For Each oFileSetup In oBatch.VB_Profile.FileSetups
+                                            For Each oClient In oFileSetup.Clients
+                                                For Each oaccount In oClient.Accounts
+                                                    If oaccount.Account = oPayment.I_Account And Len(oaccount.ContractNo) > 0 Then
+                                                        sContractNo = oaccount.ContractNo
+                                                        Exit For
+                                                    End If
+                                                Next oaccount
+                                                If Len(sContractNo) > 0 Then Exit For
+                                            Next oClient
+                                            If Len(sContractNo) > 0 Then Exit For
+                                        Next oFileSetup
+                                        If Len(sContractNo) = 0 Then
+                                            Err.Raise(35023, , LRS(35023, oPayment.I_Account, "Avtale-ID") & vbCrLf & LRS(35004, "OCR") & vbCrLf & LRS(35005, sFilenameOut) & vbCrLf & vbCrLf & LRS(10017))
+                                        End If
+                                        sGroupNumber = "99" & VB6.Format(StringToDate(oBatch.DATE_Production), "DD") & "9" & PadLeft(Trim(Str(oBatch.Index)), 5, "0")
+                                        ' A 9-character REF_Own is used as the Avtale-ID instead.
+                                        If Len(oBatch.REF_Own) = 9 Then
+                                            sContractNo = ""
+                                        End If
+                                    End If
+                                    oTsOut.WriteLine(Wr_OCRBatchStart(oBatch, Not bFalseOCR, sContractNo, False, "", sSpecial))
+                                    bBatchWritten = True
+                                End If
+                                For Each oInvoice In oPayment.Invoices
+                                    If Not (bFalseOCR And Not bOCRTransactions And Not oInvoice.MATCH_Final) Then
+                                        nTransactionNo = nTransactionNo + 1
+                                        oTsOut.WriteLine(Wr_OCRPayOne(oPayment, oInvoice, nTransactionNo, sGroupNumber, bFalseOCR, bOCRTransactions, sSpecial, bUseMatch_ID))
+                                        oTsOut.WriteLine(Wr_OCRPayTwo(oPayment, oInvoice, nTransactionNo, bFalseOCR, bOCRTransactions, sSpecial))
+                                    End If
+                                Next oInvoice
+                                oPayment.Exported = True
+                            End If
+                        Next oPayment
+                        If bBatchWritten Then
+                            oTsOut.WriteLine(Wr_OCRBatchEnd(oBatch, False))
+                            If StringToDate(oBatch.DATE_Production) > dProductionDate Then dProductionDate = StringToDate(oBatch.DATE_Production)
+                        End If
+                    End If
+                Next oBatch
+            Next oBabelFile
+
+            If bAnyFBO Then
+                ' FBO batches take the payments of sI_Account.
+                For Each oBabelFile In oBabelFiles
+                    For Each oBatch In oBabelFile.Batches
+                        If oBatch.FormatType = "OCR_FBO" Then
+                            bBatchWritten = False
+                            nFBOTransactionNo = 0
+                            For Each oPayment In oBatch.Payments
+                                If oPayment.I_Account = sI_Account And Not oPayment.Exported Then
+                                    If Not bFileStartWritten And Not bFileHeaderWritten Then
+                                        oTsOut.WriteLine(Wr_OCRFileStart(oBabelFile, sAdditionalID, bFalseOCR, bOCRTransactions, sSpecial, sClientNo))
+                                        bFileHeaderWritten = True
+                                    End If
+                                    If Not bBatchWritten Then
+                                        oTsOut.WriteLine(Wr_OCRBatchStart(oBatch, True, "", True, "", sSpecial))
+                                        bBatchWritten = True
+                                    End If
+                                    nFBOTransactionNo = nFBOTransactionNo + 1
+                                    oTsOut.WriteLine(Wr_FBO(oPayment, nFBOTransactionNo))
+                                    oPayment.Exported = True
+                                End If
+                            Next oPayment
+                            If bBatchWritten Then
+                                oTsOut.WriteLine(Wr_OCRBatchEnd(oBatch, True))
+                            End If
+                        End If
+                    Next oBatch
+                Next oBabelFile
+            End If
+
+            ' A new file with nothing in it is removed again.
+            If nFileNoRecords > 0 Then
+                oTsOut.WriteLine(Wr_OCRFileEnd(dProductionDate))
+                oTsOut.Close()
+                oTsOut = Nothing
+            Else
+                oTsOut.Close()
+                oTsOut = Nothing
+                oFs.DeleteFile(sFilenameOut)
+            End If
+
+        Catch ex As Exception
+            If Not oTsOut Is Nothing Then
+                oTsOut.Close()
+                oTsOut = Nothing
+            End If
+            Throw New Payment.PaymentException("Function: WriteOCRFile" & vbCrLf & ex.Message, ex, oPayment, "", sFilenameOut)
+        End Try
+
+        Return True
+
+    End Function
+    ''' <summary>
+    ''' The selection of WriteOCRFile: routed to iFormat_ID, not exported, of sClientNo with
+    ''' bMultiFiles, and with bFalseOCR an OCR payment exactly when bOCRTransactions is set.
+    ''' </summary>
+    Private Function OCRPaymentIsExported(ByVal oPayment As Payment, ByVal iFormat_ID As Short, ByVal bMultiFiles As Boolean, ByVal sClientNo As String, ByVal bFalseOCR As Boolean, ByVal bOCRTransactions As Boolean) As Boolean
+        If oPayment.VB_FilenameOut_ID <> iFormat_ID Or oPayment.Exported Then
+            Return False
+        End If
+        If bMultiFiles And oPayment.VB_ClientNo <> sClientNo Then
+            Return False
+        End If
+        Return Not bFalseOCR Or (IsOCR(oPayment.PayCode) = bOCRTransactions)
+    End Function
+
+    ''' <summary>
     ''' Writes every unexported final-matched invoice whose payment has VB_FilenameOut_ID equal to
     ''' iFormat_ID: OCR batches first, then OCR_FBO batches, which may go to a separate FBO_ file.
     ''' Returns False only when an existing file has no trailer in its last two lines; other errors
