@@ -25,7 +25,7 @@ Namespace XLedger_Export
         ''' service sends exactly that value back.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomerSchema", ReplyAction:="*")>  _
-        Function GetCustomerSchema(ByVal request As PelnoVik.XLedger_Export.GetCustomerSchemaRequest) As PelnoVik.XLedger_Export.GetCustomerSchemaResponse
+        Function GetCustomerSchema(ByVal request As XLedger_Export.GetCustomerSchemaRequest) As XLedger_Export.GetCustomerSchemaResponse
         
         ''' <summary>
         ''' Parameters travel inside the request object and results inside the response object,
@@ -36,7 +36,7 @@ Namespace XLedger_Export
         ''' aborted rather than closed, since Close on a faulted channel throws again.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomerData", ReplyAction:="*")>  _
-        Function GetCustomerData(ByVal request As PelnoVik.XLedger_Export.GetCustomerDataRequest) As PelnoVik.XLedger_Export.GetCustomerDataResponse
+        Function GetCustomerData(ByVal request As XLedger_Export.GetCustomerDataRequest) As XLedger_Export.GetCustomerDataResponse
         
         ''' <summary>
         ''' GetCustomers2Schema and GetCustomers2Data are operations separate from GetCustomerSchema
@@ -45,7 +45,7 @@ Namespace XLedger_Export
         ''' call site.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomers2Schema", ReplyAction:="*")>  _
-        Function GetCustomers2Schema(ByVal request As PelnoVik.XLedger_Export.GetCustomers2SchemaRequest) As PelnoVik.XLedger_Export.GetCustomers2SchemaResponse
+        Function GetCustomers2Schema(ByVal request As XLedger_Export.GetCustomers2SchemaRequest) As XLedger_Export.GetCustomers2SchemaResponse
         
         ''' <summary>
         ''' Schema and Data operations come in pairs that share one stem, and each half has its own
@@ -53,31 +53,31 @@ Namespace XLedger_Export
         ''' other pair, even where the stems are similar.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomers2Data", ReplyAction:="*")>  _
-        Function GetCustomers2Data(ByVal request As PelnoVik.XLedger_Export.GetCustomers2DataRequest) As PelnoVik.XLedger_Export.GetCustomers2DataResponse
+        Function GetCustomers2Data(ByVal request As XLedger_Export.GetCustomers2DataRequest) As XLedger_Export.GetCustomers2DataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomerBalanceSchema", ReplyAction:="*")>  _
-        Function GetCustomerBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetCustomerBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetCustomerBalanceSchemaResponse
+        Function GetCustomerBalanceSchema(ByVal request As XLedger_Export.GetCustomerBalanceSchemaRequest) As XLedger_Export.GetCustomerBalanceSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomerBalanceData", ReplyAction:="*")>  _
-        Function GetCustomerBalanceData(ByVal request As PelnoVik.XLedger_Export.GetCustomerBalanceDataRequest) As PelnoVik.XLedger_Export.GetCustomerBalanceDataResponse
+        Function GetCustomerBalanceData(ByVal request As XLedger_Export.GetCustomerBalanceDataRequest) As XLedger_Export.GetCustomerBalanceDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomerTransactionsSchema", ReplyAction:="*")>  _
-        Function GetCustomerTransactionsSchema(ByVal request As PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaRequest) As PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaResponse
+        Function GetCustomerTransactionsSchema(ByVal request As XLedger_Export.GetCustomerTransactionsSchemaRequest) As XLedger_Export.GetCustomerTransactionsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetCustomerTransactionsData", ReplyAction:="*")>  _
-        Function GetCustomerTransactionsData(ByVal request As PelnoVik.XLedger_Export.GetCustomerTransactionsDataRequest) As PelnoVik.XLedger_Export.GetCustomerTransactionsDataResponse
+        Function GetCustomerTransactionsData(ByVal request As XLedger_Export.GetCustomerTransactionsDataRequest) As XLedger_Export.GetCustomerTransactionsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetDebtCollectionItemsSchema", ReplyAction:="*")>  _
-        Function GetDebtCollectionItemsSchema(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaResponse
+        Function GetDebtCollectionItemsSchema(ByVal request As XLedger_Export.GetDebtCollectionItemsSchemaRequest) As XLedger_Export.GetDebtCollectionItemsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetDebtCollectionItemsData", ReplyAction:="*")>  _
-        Function GetDebtCollectionItemsData(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemsDataRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemsDataResponse
+        Function GetDebtCollectionItemsData(ByVal request As XLedger_Export.GetDebtCollectionItemsDataRequest) As XLedger_Export.GetDebtCollectionItemsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetDebtPaymentItemsSchema", ReplyAction:="*")>  _
-        Function GetDebtPaymentItemsSchema(ByVal request As PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaRequest) As PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaResponse
+        Function GetDebtPaymentItemsSchema(ByVal request As XLedger_Export.GetDebtPaymentItemsSchemaRequest) As XLedger_Export.GetDebtPaymentItemsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetDebtPaymentItemsData", ReplyAction:="*")>  _
-        Function GetDebtPaymentItemsData(ByVal request As PelnoVik.XLedger_Export.GetDebtPaymentItemsDataRequest) As PelnoVik.XLedger_Export.GetDebtPaymentItemsDataResponse
+        Function GetDebtPaymentItemsData(ByVal request As XLedger_Export.GetDebtPaymentItemsDataRequest) As XLedger_Export.GetDebtPaymentItemsDataResponse
         
         ''' <summary>
         ''' This action differs from GetDebtCollectionItemsSchema only by "Details", and WCF
@@ -86,43 +86,43 @@ Namespace XLedger_Export
         ''' before any call is sent.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetDebtCollectionItemDetailsSchema", ReplyAction:="*")>  _
-        Function GetDebtCollectionItemDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaResponse
+        Function GetDebtCollectionItemDetailsSchema(ByVal request As XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest) As XLedger_Export.GetDebtCollectionItemDetailsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetDebtCollectionItemDetailsData", ReplyAction:="*")>  _
-        Function GetDebtCollectionItemDetailsData(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataResponse
+        Function GetDebtCollectionItemDetailsData(ByVal request As XLedger_Export.GetDebtCollectionItemDetailsDataRequest) As XLedger_Export.GetDebtCollectionItemDetailsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeeSchema", ReplyAction:="*")>  _
-        Function GetEmployeeSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeeSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeeSchemaResponse
+        Function GetEmployeeSchema(ByVal request As XLedger_Export.GetEmployeeSchemaRequest) As XLedger_Export.GetEmployeeSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeeData", ReplyAction:="*")>  _
-        Function GetEmployeeData(ByVal request As PelnoVik.XLedger_Export.GetEmployeeDataRequest) As PelnoVik.XLedger_Export.GetEmployeeDataResponse
+        Function GetEmployeeData(ByVal request As XLedger_Export.GetEmployeeDataRequest) As XLedger_Export.GetEmployeeDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeeBalanceSchema", ReplyAction:="*")>  _
-        Function GetEmployeeBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaResponse
+        Function GetEmployeeBalanceSchema(ByVal request As XLedger_Export.GetEmployeeBalanceSchemaRequest) As XLedger_Export.GetEmployeeBalanceSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeeBalanceData", ReplyAction:="*")>  _
-        Function GetEmployeeBalanceData(ByVal request As PelnoVik.XLedger_Export.GetEmployeeBalanceDataRequest) As PelnoVik.XLedger_Export.GetEmployeeBalanceDataResponse
+        Function GetEmployeeBalanceData(ByVal request As XLedger_Export.GetEmployeeBalanceDataRequest) As XLedger_Export.GetEmployeeBalanceDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeePositionSchema", ReplyAction:="*")>  _
-        Function GetEmployeePositionSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeePositionSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeePositionSchemaResponse
+        Function GetEmployeePositionSchema(ByVal request As XLedger_Export.GetEmployeePositionSchemaRequest) As XLedger_Export.GetEmployeePositionSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeePositionData", ReplyAction:="*")>  _
-        Function GetEmployeePositionData(ByVal request As PelnoVik.XLedger_Export.GetEmployeePositionDataRequest) As PelnoVik.XLedger_Export.GetEmployeePositionDataResponse
+        Function GetEmployeePositionData(ByVal request As XLedger_Export.GetEmployeePositionDataRequest) As XLedger_Export.GetEmployeePositionDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetExchangeRateSchema", ReplyAction:="*")>  _
-        Function GetExchangeRateSchema(ByVal request As PelnoVik.XLedger_Export.GetExchangeRateSchemaRequest) As PelnoVik.XLedger_Export.GetExchangeRateSchemaResponse
+        Function GetExchangeRateSchema(ByVal request As XLedger_Export.GetExchangeRateSchemaRequest) As XLedger_Export.GetExchangeRateSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetExchangeRateData", ReplyAction:="*")>  _
-        Function GetExchangeRateData(ByVal request As PelnoVik.XLedger_Export.GetExchangeRateDataRequest) As PelnoVik.XLedger_Export.GetExchangeRateDataResponse
+        Function GetExchangeRateData(ByVal request As XLedger_Export.GetExchangeRateDataRequest) As XLedger_Export.GetExchangeRateDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetFileImportsSchema", ReplyAction:="*")>  _
-        Function GetFileImportsSchema(ByVal request As PelnoVik.XLedger_Export.GetFileImportsSchemaRequest) As PelnoVik.XLedger_Export.GetFileImportsSchemaResponse
+        Function GetFileImportsSchema(ByVal request As XLedger_Export.GetFileImportsSchemaRequest) As XLedger_Export.GetFileImportsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetFileImportsData", ReplyAction:="*")>  _
-        Function GetFileImportsData(ByVal request As PelnoVik.XLedger_Export.GetFileImportsDataRequest) As PelnoVik.XLedger_Export.GetFileImportsDataResponse
+        Function GetFileImportsData(ByVal request As XLedger_Export.GetFileImportsDataRequest) As XLedger_Export.GetFileImportsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetGeneralLedgerSchema", ReplyAction:="*")>  _
-        Function GetGeneralLedgerSchema(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerSchemaRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerSchemaResponse
+        Function GetGeneralLedgerSchema(ByVal request As XLedger_Export.GetGeneralLedgerSchemaRequest) As XLedger_Export.GetGeneralLedgerSchemaResponse
         
         ''' <summary>
         ''' A data response larger than the binding's maxReceivedMessageSize fails on receipt with a
@@ -130,31 +130,31 @@ Namespace XLedger_Export
         ''' range a ledger query covers can therefore start failing with no change to this code.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetGeneralLedgerData", ReplyAction:="*")>  _
-        Function GetGeneralLedgerData(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerDataRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerDataResponse
+        Function GetGeneralLedgerData(ByVal request As XLedger_Export.GetGeneralLedgerDataRequest) As XLedger_Export.GetGeneralLedgerDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetGeneralLedgerBalanceSchema", ReplyAction:="*")>  _
-        Function GetGeneralLedgerBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaResponse
+        Function GetGeneralLedgerBalanceSchema(ByVal request As XLedger_Export.GetGeneralLedgerBalanceSchemaRequest) As XLedger_Export.GetGeneralLedgerBalanceSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetGeneralLedgerBalanceData", ReplyAction:="*")>  _
-        Function GetGeneralLedgerBalanceData(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataResponse
+        Function GetGeneralLedgerBalanceData(ByVal request As XLedger_Export.GetGeneralLedgerBalanceDataRequest) As XLedger_Export.GetGeneralLedgerBalanceDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetGeneralLedgerProfitAndLossSchema", ReplyAction:="*")>  _
-        Function GetGeneralLedgerProfitAndLossSchema(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaResponse
+        Function GetGeneralLedgerProfitAndLossSchema(ByVal request As XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest) As XLedger_Export.GetGeneralLedgerProfitAndLossSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetGeneralLedgerProfitAndLossData", ReplyAction:="*")>  _
-        Function GetGeneralLedgerProfitAndLossData(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataResponse
+        Function GetGeneralLedgerProfitAndLossData(ByVal request As XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest) As XLedger_Export.GetGeneralLedgerProfitAndLossDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetJournalHeadersSchema", ReplyAction:="*")>  _
-        Function GetJournalHeadersSchema(ByVal request As PelnoVik.XLedger_Export.GetJournalHeadersSchemaRequest) As PelnoVik.XLedger_Export.GetJournalHeadersSchemaResponse
+        Function GetJournalHeadersSchema(ByVal request As XLedger_Export.GetJournalHeadersSchemaRequest) As XLedger_Export.GetJournalHeadersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetJournalHeadersData", ReplyAction:="*")>  _
-        Function GetJournalHeadersData(ByVal request As PelnoVik.XLedger_Export.GetJournalHeadersDataRequest) As PelnoVik.XLedger_Export.GetJournalHeadersDataResponse
+        Function GetJournalHeadersData(ByVal request As XLedger_Export.GetJournalHeadersDataRequest) As XLedger_Export.GetJournalHeadersDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetLinkValuesSchema", ReplyAction:="*")>  _
-        Function GetLinkValuesSchema(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesSchemaRequest) As PelnoVik.XLedger_Export.GetLinkValuesSchemaResponse
+        Function GetLinkValuesSchema(ByVal request As XLedger_Export.GetLinkValuesSchemaRequest) As XLedger_Export.GetLinkValuesSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetLinkValuesData", ReplyAction:="*")>  _
-        Function GetLinkValuesData(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesDataRequest) As PelnoVik.XLedger_Export.GetLinkValuesDataResponse
+        Function GetLinkValuesData(ByVal request As XLedger_Export.GetLinkValuesDataRequest) As XLedger_Export.GetLinkValuesDataResponse
         
         ''' <summary>
         ''' The ByProjectAccess variant has its own action and messages, separate from
@@ -162,38 +162,38 @@ Namespace XLedger_Export
         ''' setting a value on a shared request type.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetLinkValuesByProjectAccessSchema", ReplyAction:="*")>  _
-        Function GetLinkValuesByProjectAccessSchema(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest) As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaResponse
+        Function GetLinkValuesByProjectAccessSchema(ByVal request As XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest) As XLedger_Export.GetLinkValuesByProjectAccessSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetLinkValuesByProjectAccessData", ReplyAction:="*")>  _
-        Function GetLinkValuesByProjectAccessData(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataRequest) As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataResponse
+        Function GetLinkValuesByProjectAccessData(ByVal request As XLedger_Export.GetLinkValuesByProjectAccessDataRequest) As XLedger_Export.GetLinkValuesByProjectAccessDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectsSchema", ReplyAction:="*")>  _
-        Function GetObjectsSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectsSchemaRequest) As PelnoVik.XLedger_Export.GetObjectsSchemaResponse
+        Function GetObjectsSchema(ByVal request As XLedger_Export.GetObjectsSchemaRequest) As XLedger_Export.GetObjectsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectsData", ReplyAction:="*")>  _
-        Function GetObjectsData(ByVal request As PelnoVik.XLedger_Export.GetObjectsDataRequest) As PelnoVik.XLedger_Export.GetObjectsDataResponse
+        Function GetObjectsData(ByVal request As XLedger_Export.GetObjectsDataRequest) As XLedger_Export.GetObjectsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectValuesSchema", ReplyAction:="*")>  _
-        Function GetObjectValuesSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesSchemaRequest) As PelnoVik.XLedger_Export.GetObjectValuesSchemaResponse
+        Function GetObjectValuesSchema(ByVal request As XLedger_Export.GetObjectValuesSchemaRequest) As XLedger_Export.GetObjectValuesSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectValuesData", ReplyAction:="*")>  _
-        Function GetObjectValuesData(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesDataRequest) As PelnoVik.XLedger_Export.GetObjectValuesDataResponse
+        Function GetObjectValuesData(ByVal request As XLedger_Export.GetObjectValuesDataRequest) As XLedger_Export.GetObjectValuesDataResponse
         
         ''' <summary>
         ''' The Customers and Suppliers variants of ObjectValues are separate operations, each with
         ''' its own messages. A caller that handles one cannot pass its request to another.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectValuesCustomersSchema", ReplyAction:="*")>  _
-        Function GetObjectValuesCustomersSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaRequest) As PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaResponse
+        Function GetObjectValuesCustomersSchema(ByVal request As XLedger_Export.GetObjectValuesCustomersSchemaRequest) As XLedger_Export.GetObjectValuesCustomersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectValuesCustomersData", ReplyAction:="*")>  _
-        Function GetObjectValuesCustomersData(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesCustomersDataRequest) As PelnoVik.XLedger_Export.GetObjectValuesCustomersDataResponse
+        Function GetObjectValuesCustomersData(ByVal request As XLedger_Export.GetObjectValuesCustomersDataRequest) As XLedger_Export.GetObjectValuesCustomersDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectValuesSuppliersSchema", ReplyAction:="*")>  _
-        Function GetObjectValuesSuppliersSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaRequest) As PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaResponse
+        Function GetObjectValuesSuppliersSchema(ByVal request As XLedger_Export.GetObjectValuesSuppliersSchemaRequest) As XLedger_Export.GetObjectValuesSuppliersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetObjectValuesSuppliersData", ReplyAction:="*")>  _
-        Function GetObjectValuesSuppliersData(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataRequest) As PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataResponse
+        Function GetObjectValuesSuppliersData(ByVal request As XLedger_Export.GetObjectValuesSuppliersDataRequest) As XLedger_Export.GetObjectValuesSuppliersDataResponse
         
         ''' <summary>
         ''' The open-item operations named AR, DG, APAging and ARAging are four independent pairs.
@@ -201,74 +201,74 @@ Namespace XLedger_Export
         ''' a response from another.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsARSchema", ReplyAction:="*")>  _
-        Function GetOpenItemsARSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsARSchemaResponse
+        Function GetOpenItemsARSchema(ByVal request As XLedger_Export.GetOpenItemsARSchemaRequest) As XLedger_Export.GetOpenItemsARSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsARData", ReplyAction:="*")>  _
-        Function GetOpenItemsARData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsARDataResponse
+        Function GetOpenItemsARData(ByVal request As XLedger_Export.GetOpenItemsARDataRequest) As XLedger_Export.GetOpenItemsARDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsDGSchema", ReplyAction:="*")>  _
-        Function GetOpenItemsDGSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsDGSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsDGSchemaResponse
+        Function GetOpenItemsDGSchema(ByVal request As XLedger_Export.GetOpenItemsDGSchemaRequest) As XLedger_Export.GetOpenItemsDGSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsDGData", ReplyAction:="*")>  _
-        Function GetOpenItemsDGData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsDGDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsDGDataResponse
+        Function GetOpenItemsDGData(ByVal request As XLedger_Export.GetOpenItemsDGDataRequest) As XLedger_Export.GetOpenItemsDGDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOrderDetailsSchema", ReplyAction:="*")>  _
-        Function GetOrderDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetOrderDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetOrderDetailsSchemaResponse
+        Function GetOrderDetailsSchema(ByVal request As XLedger_Export.GetOrderDetailsSchemaRequest) As XLedger_Export.GetOrderDetailsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOrderDetailsData", ReplyAction:="*")>  _
-        Function GetOrderDetailsData(ByVal request As PelnoVik.XLedger_Export.GetOrderDetailsDataRequest) As PelnoVik.XLedger_Export.GetOrderDetailsDataResponse
+        Function GetOrderDetailsData(ByVal request As XLedger_Export.GetOrderDetailsDataRequest) As XLedger_Export.GetOrderDetailsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPayrollRatesSimpleSchema", ReplyAction:="*")>  _
-        Function GetPayrollRatesSimpleSchema(ByVal request As PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaRequest) As PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaResponse
+        Function GetPayrollRatesSimpleSchema(ByVal request As XLedger_Export.GetPayrollRatesSimpleSchemaRequest) As XLedger_Export.GetPayrollRatesSimpleSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPayrollRatesSimpleData", ReplyAction:="*")>  _
-        Function GetPayrollRatesSimpleData(ByVal request As PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataRequest) As PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataResponse
+        Function GetPayrollRatesSimpleData(ByVal request As XLedger_Export.GetPayrollRatesSimpleDataRequest) As XLedger_Export.GetPayrollRatesSimpleDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPayrollSummarySchema", ReplyAction:="*")>  _
-        Function GetPayrollSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetPayrollSummarySchemaRequest) As PelnoVik.XLedger_Export.GetPayrollSummarySchemaResponse
+        Function GetPayrollSummarySchema(ByVal request As XLedger_Export.GetPayrollSummarySchemaRequest) As XLedger_Export.GetPayrollSummarySchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPayrollSummaryData", ReplyAction:="*")>  _
-        Function GetPayrollSummaryData(ByVal request As PelnoVik.XLedger_Export.GetPayrollSummaryDataRequest) As PelnoVik.XLedger_Export.GetPayrollSummaryDataResponse
+        Function GetPayrollSummaryData(ByVal request As XLedger_Export.GetPayrollSummaryDataRequest) As XLedger_Export.GetPayrollSummaryDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPriceListSchema", ReplyAction:="*")>  _
-        Function GetPriceListSchema(ByVal request As PelnoVik.XLedger_Export.GetPriceListSchemaRequest) As PelnoVik.XLedger_Export.GetPriceListSchemaResponse
+        Function GetPriceListSchema(ByVal request As XLedger_Export.GetPriceListSchemaRequest) As XLedger_Export.GetPriceListSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPriceListData", ReplyAction:="*")>  _
-        Function GetPriceListData(ByVal request As PelnoVik.XLedger_Export.GetPriceListDataRequest) As PelnoVik.XLedger_Export.GetPriceListDataResponse
+        Function GetPriceListData(ByVal request As XLedger_Export.GetPriceListDataRequest) As XLedger_Export.GetPriceListDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetProductSchema", ReplyAction:="*")>  _
-        Function GetProductSchema(ByVal request As PelnoVik.XLedger_Export.GetProductSchemaRequest) As PelnoVik.XLedger_Export.GetProductSchemaResponse
+        Function GetProductSchema(ByVal request As XLedger_Export.GetProductSchemaRequest) As XLedger_Export.GetProductSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetProductData", ReplyAction:="*")>  _
-        Function GetProductData(ByVal request As PelnoVik.XLedger_Export.GetProductDataRequest) As PelnoVik.XLedger_Export.GetProductDataResponse
+        Function GetProductData(ByVal request As XLedger_Export.GetProductDataRequest) As XLedger_Export.GetProductDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetProjectSchema", ReplyAction:="*")>  _
-        Function GetProjectSchema(ByVal request As PelnoVik.XLedger_Export.GetProjectSchemaRequest) As PelnoVik.XLedger_Export.GetProjectSchemaResponse
+        Function GetProjectSchema(ByVal request As XLedger_Export.GetProjectSchemaRequest) As XLedger_Export.GetProjectSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetProjectData", ReplyAction:="*")>  _
-        Function GetProjectData(ByVal request As PelnoVik.XLedger_Export.GetProjectDataRequest) As PelnoVik.XLedger_Export.GetProjectDataResponse
+        Function GetProjectData(ByVal request As XLedger_Export.GetProjectDataRequest) As XLedger_Export.GetProjectDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetProjectSummarySchema", ReplyAction:="*")>  _
-        Function GetProjectSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetProjectSummarySchemaRequest) As PelnoVik.XLedger_Export.GetProjectSummarySchemaResponse
+        Function GetProjectSummarySchema(ByVal request As XLedger_Export.GetProjectSummarySchemaRequest) As XLedger_Export.GetProjectSummarySchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetProjectSummaryData", ReplyAction:="*")>  _
-        Function GetProjectSummaryData(ByVal request As PelnoVik.XLedger_Export.GetProjectSummaryDataRequest) As PelnoVik.XLedger_Export.GetProjectSummaryDataResponse
+        Function GetProjectSummaryData(ByVal request As XLedger_Export.GetProjectSummaryDataRequest) As XLedger_Export.GetProjectSummaryDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesOrdersSchema", ReplyAction:="*")>  _
-        Function GetSalesOrdersSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersSchemaRequest) As PelnoVik.XLedger_Export.GetSalesOrdersSchemaResponse
+        Function GetSalesOrdersSchema(ByVal request As XLedger_Export.GetSalesOrdersSchemaRequest) As XLedger_Export.GetSalesOrdersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesOrdersData", ReplyAction:="*")>  _
-        Function GetSalesOrdersData(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersDataRequest) As PelnoVik.XLedger_Export.GetSalesOrdersDataResponse
+        Function GetSalesOrdersData(ByVal request As XLedger_Export.GetSalesOrdersDataRequest) As XLedger_Export.GetSalesOrdersDataResponse
         
         ''' <summary>
         ''' The Simple variant is its own operation with its own action. It is not an option of
         ''' GetSalesOrdersData, and its response type differs from that one.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesOrdersSimpleSchema", ReplyAction:="*")>  _
-        Function GetSalesOrdersSimpleSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaRequest) As PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaResponse
+        Function GetSalesOrdersSimpleSchema(ByVal request As XLedger_Export.GetSalesOrdersSimpleSchemaRequest) As XLedger_Export.GetSalesOrdersSimpleSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesOrdersSimpleData", ReplyAction:="*")>  _
-        Function GetSalesOrdersSimpleData(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataRequest) As PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataResponse
+        Function GetSalesOrdersSimpleData(ByVal request As XLedger_Export.GetSalesOrdersSimpleDataRequest) As XLedger_Export.GetSalesOrdersSimpleDataResponse
         
         ''' <summary>
         ''' GetSalesOrderDetails, GetOrderDetails and GetSoDetails are three distinct operations.
@@ -276,34 +276,34 @@ Namespace XLedger_Export
         ''' by its own action string.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesOrderDetailsSchema", ReplyAction:="*")>  _
-        Function GetSalesOrderDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaResponse
+        Function GetSalesOrderDetailsSchema(ByVal request As XLedger_Export.GetSalesOrderDetailsSchemaRequest) As XLedger_Export.GetSalesOrderDetailsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesOrderDetailsData", ReplyAction:="*")>  _
-        Function GetSalesOrderDetailsData(ByVal request As PelnoVik.XLedger_Export.GetSalesOrderDetailsDataRequest) As PelnoVik.XLedger_Export.GetSalesOrderDetailsDataResponse
+        Function GetSalesOrderDetailsData(ByVal request As XLedger_Export.GetSalesOrderDetailsDataRequest) As XLedger_Export.GetSalesOrderDetailsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSimpleAccountBalanceSchema", ReplyAction:="*")>  _
-        Function GetSimpleAccountBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaResponse
+        Function GetSimpleAccountBalanceSchema(ByVal request As XLedger_Export.GetSimpleAccountBalanceSchemaRequest) As XLedger_Export.GetSimpleAccountBalanceSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSimpleAccountBalanceData", ReplyAction:="*")>  _
-        Function GetSimpleAccountBalanceData(ByVal request As PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataRequest) As PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataResponse
+        Function GetSimpleAccountBalanceData(ByVal request As XLedger_Export.GetSimpleAccountBalanceDataRequest) As XLedger_Export.GetSimpleAccountBalanceDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSoDetailsSchema", ReplyAction:="*")>  _
-        Function GetSoDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetSoDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetSoDetailsSchemaResponse
+        Function GetSoDetailsSchema(ByVal request As XLedger_Export.GetSoDetailsSchemaRequest) As XLedger_Export.GetSoDetailsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSoDetailsData", ReplyAction:="*")>  _
-        Function GetSoDetailsData(ByVal request As PelnoVik.XLedger_Export.GetSoDetailsDataRequest) As PelnoVik.XLedger_Export.GetSoDetailsDataResponse
+        Function GetSoDetailsData(ByVal request As XLedger_Export.GetSoDetailsDataRequest) As XLedger_Export.GetSoDetailsDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSuppliersSchema", ReplyAction:="*")>  _
-        Function GetSuppliersSchema(ByVal request As PelnoVik.XLedger_Export.GetSuppliersSchemaRequest) As PelnoVik.XLedger_Export.GetSuppliersSchemaResponse
+        Function GetSuppliersSchema(ByVal request As XLedger_Export.GetSuppliersSchemaRequest) As XLedger_Export.GetSuppliersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSuppliersData", ReplyAction:="*")>  _
-        Function GetSuppliersData(ByVal request As PelnoVik.XLedger_Export.GetSuppliersDataRequest) As PelnoVik.XLedger_Export.GetSuppliersDataResponse
+        Function GetSuppliersData(ByVal request As XLedger_Export.GetSuppliersDataRequest) As XLedger_Export.GetSuppliersDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSupplierTransactionsSchema", ReplyAction:="*")>  _
-        Function GetSupplierTransactionsSchema(ByVal request As PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaRequest) As PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaResponse
+        Function GetSupplierTransactionsSchema(ByVal request As XLedger_Export.GetSupplierTransactionsSchemaRequest) As XLedger_Export.GetSupplierTransactionsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSupplierTransactionsData", ReplyAction:="*")>  _
-        Function GetSupplierTransactionsData(ByVal request As PelnoVik.XLedger_Export.GetSupplierTransactionsDataRequest) As PelnoVik.XLedger_Export.GetSupplierTransactionsDataResponse
+        Function GetSupplierTransactionsData(ByVal request As XLedger_Export.GetSupplierTransactionsDataRequest) As XLedger_Export.GetSupplierTransactionsDataResponse
         
         ''' <summary>
         ''' The action text and the type names must stay spelled as the service defines them.
@@ -311,34 +311,34 @@ Namespace XLedger_Export
         ''' call. Changing it in the type names alone breaks every caller that uses them.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTaxAssesmentSchema", ReplyAction:="*")>  _
-        Function GetTaxAssesmentSchema(ByVal request As PelnoVik.XLedger_Export.GetTaxAssesmentSchemaRequest) As PelnoVik.XLedger_Export.GetTaxAssesmentSchemaResponse
+        Function GetTaxAssesmentSchema(ByVal request As XLedger_Export.GetTaxAssesmentSchemaRequest) As XLedger_Export.GetTaxAssesmentSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTaxAssesmentData", ReplyAction:="*")>  _
-        Function GetTaxAssesmentData(ByVal request As PelnoVik.XLedger_Export.GetTaxAssesmentDataRequest) As PelnoVik.XLedger_Export.GetTaxAssesmentDataResponse
+        Function GetTaxAssesmentData(ByVal request As XLedger_Export.GetTaxAssesmentDataRequest) As XLedger_Export.GetTaxAssesmentDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTimesheetEntriesSchema", ReplyAction:="*")>  _
-        Function GetTimesheetEntriesSchema(ByVal request As PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaRequest) As PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaResponse
+        Function GetTimesheetEntriesSchema(ByVal request As XLedger_Export.GetTimesheetEntriesSchemaRequest) As XLedger_Export.GetTimesheetEntriesSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTimesheetEntriesData", ReplyAction:="*")>  _
-        Function GetTimesheetEntriesData(ByVal request As PelnoVik.XLedger_Export.GetTimesheetEntriesDataRequest) As PelnoVik.XLedger_Export.GetTimesheetEntriesDataResponse
+        Function GetTimesheetEntriesData(ByVal request As XLedger_Export.GetTimesheetEntriesDataRequest) As XLedger_Export.GetTimesheetEntriesDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTimesheetSummarySchema", ReplyAction:="*")>  _
-        Function GetTimesheetSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetTimesheetSummarySchemaRequest) As PelnoVik.XLedger_Export.GetTimesheetSummarySchemaResponse
+        Function GetTimesheetSummarySchema(ByVal request As XLedger_Export.GetTimesheetSummarySchemaRequest) As XLedger_Export.GetTimesheetSummarySchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTimesheetSummaryData", ReplyAction:="*")>  _
-        Function GetTimesheetSummaryData(ByVal request As PelnoVik.XLedger_Export.GetTimesheetSummaryDataRequest) As PelnoVik.XLedger_Export.GetTimesheetSummaryDataResponse
+        Function GetTimesheetSummaryData(ByVal request As XLedger_Export.GetTimesheetSummaryDataRequest) As XLedger_Export.GetTimesheetSummaryDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetWorkOrdersSchema", ReplyAction:="*")>  _
-        Function GetWorkOrdersSchema(ByVal request As PelnoVik.XLedger_Export.GetWorkOrdersSchemaRequest) As PelnoVik.XLedger_Export.GetWorkOrdersSchemaResponse
+        Function GetWorkOrdersSchema(ByVal request As XLedger_Export.GetWorkOrdersSchemaRequest) As XLedger_Export.GetWorkOrdersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetWorkOrdersData", ReplyAction:="*")>  _
-        Function GetWorkOrdersData(ByVal request As PelnoVik.XLedger_Export.GetWorkOrdersDataRequest) As PelnoVik.XLedger_Export.GetWorkOrdersDataResponse
+        Function GetWorkOrdersData(ByVal request As XLedger_Export.GetWorkOrdersDataRequest) As XLedger_Export.GetWorkOrdersDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetXCubeSchema", ReplyAction:="*")>  _
-        Function GetXCubeSchema(ByVal request As PelnoVik.XLedger_Export.GetXCubeSchemaRequest) As PelnoVik.XLedger_Export.GetXCubeSchemaResponse
+        Function GetXCubeSchema(ByVal request As XLedger_Export.GetXCubeSchemaRequest) As XLedger_Export.GetXCubeSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetXCubeData", ReplyAction:="*")>  _
-        Function GetXCubeData(ByVal request As PelnoVik.XLedger_Export.GetXCubeDataRequest) As PelnoVik.XLedger_Export.GetXCubeDataResponse
+        Function GetXCubeData(ByVal request As XLedger_Export.GetXCubeDataRequest) As XLedger_Export.GetXCubeDataResponse
         
         ''' <summary>
         ''' Dispatch uses only the action string, so the position of a member in this interface has
@@ -346,74 +346,74 @@ Namespace XLedger_Export
         ''' attribute stays with its own method.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTaskSummarySchema", ReplyAction:="*")>  _
-        Function GetTaskSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetTaskSummarySchemaRequest) As PelnoVik.XLedger_Export.GetTaskSummarySchemaResponse
+        Function GetTaskSummarySchema(ByVal request As XLedger_Export.GetTaskSummarySchemaRequest) As XLedger_Export.GetTaskSummarySchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetTaskSummaryData", ReplyAction:="*")>  _
-        Function GetTaskSummaryData(ByVal request As PelnoVik.XLedger_Export.GetTaskSummaryDataRequest) As PelnoVik.XLedger_Export.GetTaskSummaryDataResponse
+        Function GetTaskSummaryData(ByVal request As XLedger_Export.GetTaskSummaryDataRequest) As XLedger_Export.GetTaskSummaryDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetApprovalTasksSummarySchema", ReplyAction:="*")>  _
-        Function GetApprovalTasksSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaRequest) As PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaResponse
+        Function GetApprovalTasksSummarySchema(ByVal request As XLedger_Export.GetApprovalTasksSummarySchemaRequest) As XLedger_Export.GetApprovalTasksSummarySchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetApprovalTasksSummaryData", ReplyAction:="*")>  _
-        Function GetApprovalTasksSummaryData(ByVal request As PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataRequest) As PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataResponse
+        Function GetApprovalTasksSummaryData(ByVal request As XLedger_Export.GetApprovalTasksSummaryDataRequest) As XLedger_Export.GetApprovalTasksSummaryDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetBankDisposalSchema", ReplyAction:="*")>  _
-        Function GetBankDisposalSchema(ByVal request As PelnoVik.XLedger_Export.GetBankDisposalSchemaRequest) As PelnoVik.XLedger_Export.GetBankDisposalSchemaResponse
+        Function GetBankDisposalSchema(ByVal request As XLedger_Export.GetBankDisposalSchemaRequest) As XLedger_Export.GetBankDisposalSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetBankDisposalData", ReplyAction:="*")>  _
-        Function GetBankDisposalData(ByVal request As PelnoVik.XLedger_Export.GetBankDisposalDataRequest) As PelnoVik.XLedger_Export.GetBankDisposalDataResponse
+        Function GetBankDisposalData(ByVal request As XLedger_Export.GetBankDisposalDataRequest) As XLedger_Export.GetBankDisposalDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetFinancialRatioSchema", ReplyAction:="*")>  _
-        Function GetFinancialRatioSchema(ByVal request As PelnoVik.XLedger_Export.GetFinancialRatioSchemaRequest) As PelnoVik.XLedger_Export.GetFinancialRatioSchemaResponse
+        Function GetFinancialRatioSchema(ByVal request As XLedger_Export.GetFinancialRatioSchemaRequest) As XLedger_Export.GetFinancialRatioSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetFinancialRatioData", ReplyAction:="*")>  _
-        Function GetFinancialRatioData(ByVal request As PelnoVik.XLedger_Export.GetFinancialRatioDataRequest) As PelnoVik.XLedger_Export.GetFinancialRatioDataResponse
+        Function GetFinancialRatioData(ByVal request As XLedger_Export.GetFinancialRatioDataRequest) As XLedger_Export.GetFinancialRatioDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsAPAgingSchema", ReplyAction:="*")>  _
-        Function GetOpenItemsAPAgingSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaResponse
+        Function GetOpenItemsAPAgingSchema(ByVal request As XLedger_Export.GetOpenItemsAPAgingSchemaRequest) As XLedger_Export.GetOpenItemsAPAgingSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsAPAgingData", ReplyAction:="*")>  _
-        Function GetOpenItemsAPAgingData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataResponse
+        Function GetOpenItemsAPAgingData(ByVal request As XLedger_Export.GetOpenItemsAPAgingDataRequest) As XLedger_Export.GetOpenItemsAPAgingDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsARAgingSchema", ReplyAction:="*")>  _
-        Function GetOpenItemsARAgingSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaResponse
+        Function GetOpenItemsARAgingSchema(ByVal request As XLedger_Export.GetOpenItemsARAgingSchemaRequest) As XLedger_Export.GetOpenItemsARAgingSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetOpenItemsARAgingData", ReplyAction:="*")>  _
-        Function GetOpenItemsARAgingData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARAgingDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsARAgingDataResponse
+        Function GetOpenItemsARAgingData(ByVal request As XLedger_Export.GetOpenItemsARAgingDataRequest) As XLedger_Export.GetOpenItemsARAgingDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEntitiesSchema", ReplyAction:="*")>  _
-        Function GetEntitiesSchema(ByVal request As PelnoVik.XLedger_Export.GetEntitiesSchemaRequest) As PelnoVik.XLedger_Export.GetEntitiesSchemaResponse
+        Function GetEntitiesSchema(ByVal request As XLedger_Export.GetEntitiesSchemaRequest) As XLedger_Export.GetEntitiesSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEntitiesData", ReplyAction:="*")>  _
-        Function GetEntitiesData(ByVal request As PelnoVik.XLedger_Export.GetEntitiesDataRequest) As PelnoVik.XLedger_Export.GetEntitiesDataResponse
+        Function GetEntitiesData(ByVal request As XLedger_Export.GetEntitiesDataRequest) As XLedger_Export.GetEntitiesDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeeDetailsSchema", ReplyAction:="*")>  _
-        Function GetEmployeeDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaResponse
+        Function GetEmployeeDetailsSchema(ByVal request As XLedger_Export.GetEmployeeDetailsSchemaRequest) As XLedger_Export.GetEmployeeDetailsSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetEmployeeDetailsData", ReplyAction:="*")>  _
-        Function GetEmployeeDetailsData(ByVal request As PelnoVik.XLedger_Export.GetEmployeeDetailsDataRequest) As PelnoVik.XLedger_Export.GetEmployeeDetailsDataResponse
+        Function GetEmployeeDetailsData(ByVal request As XLedger_Export.GetEmployeeDetailsDataRequest) As XLedger_Export.GetEmployeeDetailsDataResponse
         
         ''' <summary>
         ''' GetUsers and GetNewUsers are separate operations with separate messages and actions.
         ''' Results from one pair are not interchangeable with results from the other.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetUsersSchema", ReplyAction:="*")>  _
-        Function GetUsersSchema(ByVal request As PelnoVik.XLedger_Export.GetUsersSchemaRequest) As PelnoVik.XLedger_Export.GetUsersSchemaResponse
+        Function GetUsersSchema(ByVal request As XLedger_Export.GetUsersSchemaRequest) As XLedger_Export.GetUsersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetUsersData", ReplyAction:="*")>  _
-        Function GetUsersData(ByVal request As PelnoVik.XLedger_Export.GetUsersDataRequest) As PelnoVik.XLedger_Export.GetUsersDataResponse
+        Function GetUsersData(ByVal request As XLedger_Export.GetUsersDataRequest) As XLedger_Export.GetUsersDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesTaxSchema", ReplyAction:="*")>  _
-        Function GetSalesTaxSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesTaxSchemaRequest) As PelnoVik.XLedger_Export.GetSalesTaxSchemaResponse
+        Function GetSalesTaxSchema(ByVal request As XLedger_Export.GetSalesTaxSchemaRequest) As XLedger_Export.GetSalesTaxSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetSalesTaxData", ReplyAction:="*")>  _
-        Function GetSalesTaxData(ByVal request As PelnoVik.XLedger_Export.GetSalesTaxDataRequest) As PelnoVik.XLedger_Export.GetSalesTaxDataResponse
+        Function GetSalesTaxData(ByVal request As XLedger_Export.GetSalesTaxDataRequest) As XLedger_Export.GetSalesTaxDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetNewUsersSchema", ReplyAction:="*")>  _
-        Function GetNewUsersSchema(ByVal request As PelnoVik.XLedger_Export.GetNewUsersSchemaRequest) As PelnoVik.XLedger_Export.GetNewUsersSchemaResponse
+        Function GetNewUsersSchema(ByVal request As XLedger_Export.GetNewUsersSchemaRequest) As XLedger_Export.GetNewUsersSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetNewUsersData", ReplyAction:="*")>  _
-        Function GetNewUsersData(ByVal request As PelnoVik.XLedger_Export.GetNewUsersDataRequest) As PelnoVik.XLedger_Export.GetNewUsersDataResponse
+        Function GetNewUsersData(ByVal request As XLedger_Export.GetNewUsersDataRequest) As XLedger_Export.GetNewUsersDataResponse
         
         ''' <summary>
         ''' Every call goes out over the same endpoint and binding named through ConfigurationName.
@@ -421,13 +421,13 @@ Namespace XLedger_Export
         ''' all the others in the contract.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPaymentApproversSchema", ReplyAction:="*")>  _
-        Function GetPaymentApproversSchema(ByVal request As PelnoVik.XLedger_Export.GetPaymentApproversSchemaRequest) As PelnoVik.XLedger_Export.GetPaymentApproversSchemaResponse
+        Function GetPaymentApproversSchema(ByVal request As XLedger_Export.GetPaymentApproversSchemaRequest) As XLedger_Export.GetPaymentApproversSchemaResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetPaymentApproversData", ReplyAction:="*")>  _
-        Function GetPaymentApproversData(ByVal request As PelnoVik.XLedger_Export.GetPaymentApproversDataRequest) As PelnoVik.XLedger_Export.GetPaymentApproversDataResponse
+        Function GetPaymentApproversData(ByVal request As XLedger_Export.GetPaymentApproversDataRequest) As XLedger_Export.GetPaymentApproversDataResponse
         
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetBudgetDetailsSchema", ReplyAction:="*")>  _
-        Function GetBudgetDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetBudgetDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetBudgetDetailsSchemaResponse
+        Function GetBudgetDetailsSchema(ByVal request As XLedger_Export.GetBudgetDetailsSchemaRequest) As XLedger_Export.GetBudgetDetailsSchemaResponse
         
         ''' <summary>
         ''' An operation added to this interface needs a unique action that the service actually
@@ -435,7 +435,7 @@ Namespace XLedger_Export
         ''' still compiles and only fails at call time, with a fault from the service.
         ''' </summary>
         <System.ServiceModel.OperationContractAttribute(Action:="http://ws.xledger.net/GetBudgetDetailsData", ReplyAction:="*")>  _
-        Function GetBudgetDetailsData(ByVal request As PelnoVik.XLedger_Export.GetBudgetDetailsDataRequest) As PelnoVik.XLedger_Export.GetBudgetDetailsDataResponse
+        Function GetBudgetDetailsData(ByVal request As XLedger_Export.GetBudgetDetailsDataRequest) As XLedger_Export.GetBudgetDetailsDataResponse
         
     End Interface
     

@@ -13,8 +13,8 @@ Namespace XLedger_Authentication
     <System.Diagnostics.DebuggerStepThroughAttribute(),  _
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")>  _
     Public Class AuthenticationSoapClient
-        Inherits System.ServiceModel.ClientBase(Of PelnoVik.XLedger_Authentication.AuthenticationSoap)
-        Implements PelnoVik.XLedger_Authentication.AuthenticationSoap
+        Inherits System.ServiceModel.ClientBase(Of XLedger_Authentication.AuthenticationSoap)
+        Implements XLedger_Authentication.AuthenticationSoap
 
         ''' <summary>
         ''' These constructors only pass through to ClientBase. The endpoint, binding and address
@@ -41,7 +41,7 @@ Namespace XLedger_Authentication
         End Sub
 
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function LogonKey(ByVal request As PelnoVik.XLedger_Authentication.LogonKeyRequest) As PelnoVik.XLedger_Authentication.LogonKeyResponse Implements PelnoVik.XLedger_Authentication.AuthenticationSoap.LogonKey
+        Public Function LogonKey(ByVal request As XLedger_Authentication.LogonKeyRequest) As XLedger_Authentication.LogonKeyResponse Implements XLedger_Authentication.AuthenticationSoap.LogonKey
             Return MyBase.Channel.LogonKey(request)
         End Function
 
@@ -50,19 +50,19 @@ Namespace XLedger_Authentication
         ''' response wrapper is discarded.
         ''' </summary>
         Public Function LogonKey(ByVal sLogonID As String, ByVal sPassword As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Authentication.LogonKeyRequest = New PelnoVik.XLedger_Authentication.LogonKeyRequest()
-            inValue.Body = New PelnoVik.XLedger_Authentication.LogonKeyRequestBody()
+            Dim inValue As XLedger_Authentication.LogonKeyRequest = New XLedger_Authentication.LogonKeyRequest()
+            inValue.Body = New XLedger_Authentication.LogonKeyRequestBody()
             inValue.Body.sLogonID = sLogonID
             inValue.Body.sPassword = sPassword
             inValue.Body.sApplication = sApplication
             ' The cast to the contract makes the call go through the interface implementation
             ' above, which forwards to the channel.
-            Dim retVal As PelnoVik.XLedger_Authentication.LogonKeyResponse = CType(Me,PelnoVik.XLedger_Authentication.AuthenticationSoap).LogonKey(inValue)
+            Dim retVal As XLedger_Authentication.LogonKeyResponse = CType(Me,XLedger_Authentication.AuthenticationSoap).LogonKey(inValue)
             Return retVal.Body.LogonKeyResult
         End Function
 
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function LogonTicket(ByVal request As PelnoVik.XLedger_Authentication.LogonTicketRequest) As PelnoVik.XLedger_Authentication.LogonTicketResponse Implements PelnoVik.XLedger_Authentication.AuthenticationSoap.LogonTicket
+        Public Function LogonTicket(ByVal request As XLedger_Authentication.LogonTicketRequest) As XLedger_Authentication.LogonTicketResponse Implements XLedger_Authentication.AuthenticationSoap.LogonTicket
             Return MyBase.Channel.LogonTicket(request)
         End Function
 
@@ -70,17 +70,17 @@ Namespace XLedger_Authentication
         ''' Same wrapping as LogonKey, but sKey is sent in place of the password.
         ''' </summary>
         Public Function LogonTicket(ByVal sLogonID As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Authentication.LogonTicketRequest = New PelnoVik.XLedger_Authentication.LogonTicketRequest()
-            inValue.Body = New PelnoVik.XLedger_Authentication.LogonTicketRequestBody()
+            Dim inValue As XLedger_Authentication.LogonTicketRequest = New XLedger_Authentication.LogonTicketRequest()
+            inValue.Body = New XLedger_Authentication.LogonTicketRequestBody()
             inValue.Body.sLogonID = sLogonID
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Authentication.LogonTicketResponse = CType(Me,PelnoVik.XLedger_Authentication.AuthenticationSoap).LogonTicket(inValue)
+            Dim retVal As XLedger_Authentication.LogonTicketResponse = CType(Me,XLedger_Authentication.AuthenticationSoap).LogonTicket(inValue)
             Return retVal.Body.LogonTicketResult
         End Function
 
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function LogonRoleAccess(ByVal request As PelnoVik.XLedger_Authentication.LogonRoleAccessRequest) As PelnoVik.XLedger_Authentication.LogonRoleAccessResponse Implements PelnoVik.XLedger_Authentication.AuthenticationSoap.LogonRoleAccess
+        Public Function LogonRoleAccess(ByVal request As XLedger_Authentication.LogonRoleAccessRequest) As XLedger_Authentication.LogonRoleAccessResponse Implements XLedger_Authentication.AuthenticationSoap.LogonRoleAccess
             Return MyBase.Channel.LogonRoleAccess(request)
         End Function
 
@@ -89,13 +89,13 @@ Namespace XLedger_Authentication
         ''' response body is returned.
         ''' </summary>
         Public Function LogonRoleAccess(ByVal sLogonID As String, ByVal sKey As String, ByVal lRoleID As Long, ByVal sApplication As String) As Boolean
-            Dim inValue As PelnoVik.XLedger_Authentication.LogonRoleAccessRequest = New PelnoVik.XLedger_Authentication.LogonRoleAccessRequest()
-            inValue.Body = New PelnoVik.XLedger_Authentication.LogonRoleAccessRequestBody()
+            Dim inValue As XLedger_Authentication.LogonRoleAccessRequest = New XLedger_Authentication.LogonRoleAccessRequest()
+            inValue.Body = New XLedger_Authentication.LogonRoleAccessRequestBody()
             inValue.Body.sLogonID = sLogonID
             inValue.Body.sKey = sKey
             inValue.Body.lRoleID = lRoleID
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Authentication.LogonRoleAccessResponse = CType(Me,PelnoVik.XLedger_Authentication.AuthenticationSoap).LogonRoleAccess(inValue)
+            Dim retVal As XLedger_Authentication.LogonRoleAccessResponse = CType(Me,XLedger_Authentication.AuthenticationSoap).LogonRoleAccess(inValue)
             Return retVal.Body.LogonRoleAccessResult
         End Function
     End Class

@@ -112,7 +112,7 @@ Public Class GetTimesheetSummaryDataRequestBody
     
     '''<remarks/>
     <System.Runtime.Serialization.DataMemberAttribute(Order:=25)>  _
-    Public eOption As PelnoVik.XLedger_Export.DataOption
+    Public eOption As XLedger_Export.DataOption
     
     ''' <summary>
     ''' Leaves every field at its default. Null strings are left out of the message because of
@@ -130,7 +130,7 @@ Public Class GetTimesheetSummaryDataRequestBody
     ''' adding or moving a member. Nothing is checked here: a dDateFrom later than dDateTo, or an
     ''' empty credential, is passed on unchanged.
     ''' </summary>
-    Public Sub New(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lPMProjectFilter As Long, ByVal lPMFieldFlag As Long, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal bShowEmployeeManager As Boolean, ByVal bShowEmployee As Boolean, ByVal bShowProjectGroup As Boolean, ByVal bShowProjectManager As Boolean, ByVal bShowProject As Boolean, ByVal bShowSubledger As Boolean, ByVal bShowAssignment As Boolean, ByVal bShowActivity As Boolean, ByVal bShowObject As Boolean, ByVal bShowObjectValue As Boolean, ByVal bShowTimeType As Boolean, ByVal bShowGLObject1 As Boolean, ByVal bShowGLObject2 As Boolean, ByVal bShowXGL As Boolean, ByVal bShowHours As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption)
+    Public Sub New(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lPMProjectFilter As Long, ByVal lPMFieldFlag As Long, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal bShowEmployeeManager As Boolean, ByVal bShowEmployee As Boolean, ByVal bShowProjectGroup As Boolean, ByVal bShowProjectManager As Boolean, ByVal bShowProject As Boolean, ByVal bShowSubledger As Boolean, ByVal bShowAssignment As Boolean, ByVal bShowActivity As Boolean, ByVal bShowObject As Boolean, ByVal bShowObjectValue As Boolean, ByVal bShowTimeType As Boolean, ByVal bShowGLObject1 As Boolean, ByVal bShowGLObject2 As Boolean, ByVal bShowXGL As Boolean, ByVal bShowHours As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption)
         MyBase.New
         ' Passing Nothing for sUserName, sKey, sApplication, sFreeText or sFilter drops that
         ' element from the message. An empty string still sends it.

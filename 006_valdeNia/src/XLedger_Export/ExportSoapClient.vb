@@ -10,8 +10,8 @@ Namespace XLedger_Export
     <System.Diagnostics.DebuggerStepThroughAttribute(),  _ 
      System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")>  _
     Public Class ExportSoapClient
-        Inherits System.ServiceModel.ClientBase(Of PelnoVik.XLedger_Export.ExportSoap)
-        Implements PelnoVik.XLedger_Export.ExportSoap
+        Inherits System.ServiceModel.ClientBase(Of XLedger_Export.ExportSoap)
+        Implements XLedger_Export.ExportSoap
         
         ''' <summary>
         ''' Takes the endpoint for the ExportSoap contract from the application configuration file.
@@ -65,7 +65,7 @@ Namespace XLedger_Export
         ''' defaults. The other hidden overloads in this class follow the same rule.
         ''' </summary>
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomerSchema(ByVal request As PelnoVik.XLedger_Export.GetCustomerSchemaRequest) As PelnoVik.XLedger_Export.GetCustomerSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomerSchema
+        Public Function GetCustomerSchema(ByVal request As XLedger_Export.GetCustomerSchemaRequest) As XLedger_Export.GetCustomerSchemaResponse Implements XLedger_Export.ExportSoap.GetCustomerSchema
             ' MyBase.Channel is created on first access and shared by every later call on this
             ' instance. ClientBase opens the client on that first call if Open was not called.
             ' After that the binding, endpoint address, timeouts and ClientCredentials can no
@@ -81,9 +81,9 @@ Namespace XLedger_Export
         ''' data makes two round trips on the same channel.
         ''' </summary>
         Public Function GetCustomerSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomerSchemaRequest = New PelnoVik.XLedger_Export.GetCustomerSchemaRequest()
+            Dim inValue As XLedger_Export.GetCustomerSchemaRequest = New XLedger_Export.GetCustomerSchemaRequest()
             ' Every assignment below writes through Body, so this step must come before them.
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomerSchemaRequestBody()
+            inValue.Body = New XLedger_Export.GetCustomerSchemaRequestBody()
             ' User name, key and application go into the message body on every call. They are not
             ' passed through ClientCredentials, so setting ClientCredentials on this client does
             ' not supply them, and each call has to pass them again.
@@ -94,7 +94,7 @@ Namespace XLedger_Export
             ' request-taking overload above. A call made here and a direct call with a hand-built
             ' request therefore go through the same code to the channel. Every plain overload in
             ' this class dispatches the same way.
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomerSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomerSchema(inValue)
+            Dim retVal As XLedger_Export.GetCustomerSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomerSchema(inValue)
             ' The result string is returned exactly as the reply carries it. If the result element
             ' is absent or nil it arrives as Nothing; if it is present but empty it arrives as an
             ' empty string. Callers must test for both before parsing. This holds for every plain
@@ -103,7 +103,7 @@ Namespace XLedger_Export
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomerData(ByVal request As PelnoVik.XLedger_Export.GetCustomerDataRequest) As PelnoVik.XLedger_Export.GetCustomerDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomerData
+        Public Function GetCustomerData(ByVal request As XLedger_Export.GetCustomerDataRequest) As XLedger_Export.GetCustomerDataResponse Implements XLedger_Export.ExportSoap.GetCustomerData
             Return MyBase.Channel.GetCustomerData(request)
         End Function
         
@@ -113,9 +113,9 @@ Namespace XLedger_Export
         ''' accepted values are decided by the service. iEntityCode is an Integer, so it is always
         ''' sent. The strings go as given, including Nothing or empty.
         ''' </summary>
-        Public Function GetCustomerData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomerDataRequest = New PelnoVik.XLedger_Export.GetCustomerDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomerDataRequestBody()
+        Public Function GetCustomerData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetCustomerDataRequest = New XLedger_Export.GetCustomerDataRequest()
+            inValue.Body = New XLedger_Export.GetCustomerDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -123,27 +123,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomerDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomerData(inValue)
+            Dim retVal As XLedger_Export.GetCustomerDataResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomerData(inValue)
             Return retVal.Body.GetCustomerDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomers2Schema(ByVal request As PelnoVik.XLedger_Export.GetCustomers2SchemaRequest) As PelnoVik.XLedger_Export.GetCustomers2SchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomers2Schema
+        Public Function GetCustomers2Schema(ByVal request As XLedger_Export.GetCustomers2SchemaRequest) As XLedger_Export.GetCustomers2SchemaResponse Implements XLedger_Export.ExportSoap.GetCustomers2Schema
             Return MyBase.Channel.GetCustomers2Schema(request)
         End Function
         
         Public Function GetCustomers2Schema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomers2SchemaRequest = New PelnoVik.XLedger_Export.GetCustomers2SchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomers2SchemaRequestBody()
+            Dim inValue As XLedger_Export.GetCustomers2SchemaRequest = New XLedger_Export.GetCustomers2SchemaRequest()
+            inValue.Body = New XLedger_Export.GetCustomers2SchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomers2SchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomers2Schema(inValue)
+            Dim retVal As XLedger_Export.GetCustomers2SchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomers2Schema(inValue)
             Return retVal.Body.GetCustomers2SchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomers2Data(ByVal request As PelnoVik.XLedger_Export.GetCustomers2DataRequest) As PelnoVik.XLedger_Export.GetCustomers2DataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomers2Data
+        Public Function GetCustomers2Data(ByVal request As XLedger_Export.GetCustomers2DataRequest) As XLedger_Export.GetCustomers2DataResponse Implements XLedger_Export.ExportSoap.GetCustomers2Data
             Return MyBase.Channel.GetCustomers2Data(request)
         End Function
         
@@ -151,9 +151,9 @@ Namespace XLedger_Export
         ''' Same arguments as GetCustomerData, sent to a separate operation with its own result. The
         ''' two results are independent strings.
         ''' </summary>
-        Public Function GetCustomers2Data(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomers2DataRequest = New PelnoVik.XLedger_Export.GetCustomers2DataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomers2DataRequestBody()
+        Public Function GetCustomers2Data(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetCustomers2DataRequest = New XLedger_Export.GetCustomers2DataRequest()
+            inValue.Body = New XLedger_Export.GetCustomers2DataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -161,36 +161,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomers2DataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomers2Data(inValue)
+            Dim retVal As XLedger_Export.GetCustomers2DataResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomers2Data(inValue)
             Return retVal.Body.GetCustomers2DataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomerBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetCustomerBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetCustomerBalanceSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomerBalanceSchema
+        Public Function GetCustomerBalanceSchema(ByVal request As XLedger_Export.GetCustomerBalanceSchemaRequest) As XLedger_Export.GetCustomerBalanceSchemaResponse Implements XLedger_Export.ExportSoap.GetCustomerBalanceSchema
             Return MyBase.Channel.GetCustomerBalanceSchema(request)
         End Function
         
         Public Function GetCustomerBalanceSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomerBalanceSchemaRequest = New PelnoVik.XLedger_Export.GetCustomerBalanceSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomerBalanceSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetCustomerBalanceSchemaRequest = New XLedger_Export.GetCustomerBalanceSchemaRequest()
+            inValue.Body = New XLedger_Export.GetCustomerBalanceSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomerBalanceSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomerBalanceSchema(inValue)
+            Dim retVal As XLedger_Export.GetCustomerBalanceSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomerBalanceSchema(inValue)
             Return retVal.Body.GetCustomerBalanceSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomerBalanceData(ByVal request As PelnoVik.XLedger_Export.GetCustomerBalanceDataRequest) As PelnoVik.XLedger_Export.GetCustomerBalanceDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomerBalanceData
+        Public Function GetCustomerBalanceData(ByVal request As XLedger_Export.GetCustomerBalanceDataRequest) As XLedger_Export.GetCustomerBalanceDataResponse Implements XLedger_Export.ExportSoap.GetCustomerBalanceData
             Return MyBase.Channel.GetCustomerBalanceData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetCustomerBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomerBalanceDataRequest = New PelnoVik.XLedger_Export.GetCustomerBalanceDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomerBalanceDataRequestBody()
+        Public Function GetCustomerBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetCustomerBalanceDataRequest = New XLedger_Export.GetCustomerBalanceDataRequest()
+            inValue.Body = New XLedger_Export.GetCustomerBalanceDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -198,27 +198,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomerBalanceDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomerBalanceData(inValue)
+            Dim retVal As XLedger_Export.GetCustomerBalanceDataResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomerBalanceData(inValue)
             Return retVal.Body.GetCustomerBalanceDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomerTransactionsSchema(ByVal request As PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaRequest) As PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomerTransactionsSchema
+        Public Function GetCustomerTransactionsSchema(ByVal request As XLedger_Export.GetCustomerTransactionsSchemaRequest) As XLedger_Export.GetCustomerTransactionsSchemaResponse Implements XLedger_Export.ExportSoap.GetCustomerTransactionsSchema
             Return MyBase.Channel.GetCustomerTransactionsSchema(request)
         End Function
         
         Public Function GetCustomerTransactionsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaRequest = New PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetCustomerTransactionsSchemaRequest = New XLedger_Export.GetCustomerTransactionsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetCustomerTransactionsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomerTransactionsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomerTransactionsSchema(inValue)
+            Dim retVal As XLedger_Export.GetCustomerTransactionsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomerTransactionsSchema(inValue)
             Return retVal.Body.GetCustomerTransactionsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetCustomerTransactionsData(ByVal request As PelnoVik.XLedger_Export.GetCustomerTransactionsDataRequest) As PelnoVik.XLedger_Export.GetCustomerTransactionsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetCustomerTransactionsData
+        Public Function GetCustomerTransactionsData(ByVal request As XLedger_Export.GetCustomerTransactionsDataRequest) As XLedger_Export.GetCustomerTransactionsDataResponse Implements XLedger_Export.ExportSoap.GetCustomerTransactionsData
             Return MyBase.Channel.GetCustomerTransactionsData(request)
         End Function
         
@@ -226,9 +226,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. No date range is taken here; any narrowing by date has to go
         ''' through sFilter or sFreeText if the service supports it there.
         ''' </summary>
-        Public Function GetCustomerTransactionsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetCustomerTransactionsDataRequest = New PelnoVik.XLedger_Export.GetCustomerTransactionsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetCustomerTransactionsDataRequestBody()
+        Public Function GetCustomerTransactionsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetCustomerTransactionsDataRequest = New XLedger_Export.GetCustomerTransactionsDataRequest()
+            inValue.Body = New XLedger_Export.GetCustomerTransactionsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -236,27 +236,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetCustomerTransactionsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetCustomerTransactionsData(inValue)
+            Dim retVal As XLedger_Export.GetCustomerTransactionsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetCustomerTransactionsData(inValue)
             Return retVal.Body.GetCustomerTransactionsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetDebtCollectionItemsSchema(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetDebtCollectionItemsSchema
+        Public Function GetDebtCollectionItemsSchema(ByVal request As XLedger_Export.GetDebtCollectionItemsSchemaRequest) As XLedger_Export.GetDebtCollectionItemsSchemaResponse Implements XLedger_Export.ExportSoap.GetDebtCollectionItemsSchema
             Return MyBase.Channel.GetDebtCollectionItemsSchema(request)
         End Function
         
         Public Function GetDebtCollectionItemsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaRequest = New PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetDebtCollectionItemsSchemaRequest = New XLedger_Export.GetDebtCollectionItemsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetDebtCollectionItemsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetDebtCollectionItemsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetDebtCollectionItemsSchema(inValue)
+            Dim retVal As XLedger_Export.GetDebtCollectionItemsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetDebtCollectionItemsSchema(inValue)
             Return retVal.Body.GetDebtCollectionItemsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetDebtCollectionItemsData(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemsDataRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetDebtCollectionItemsData
+        Public Function GetDebtCollectionItemsData(ByVal request As XLedger_Export.GetDebtCollectionItemsDataRequest) As XLedger_Export.GetDebtCollectionItemsDataResponse Implements XLedger_Export.ExportSoap.GetDebtCollectionItemsData
             Return MyBase.Channel.GetDebtCollectionItemsData(request)
         End Function
         
@@ -266,9 +266,9 @@ Namespace XLedger_Export
         ''' after the service has done the work. Keep that limit in mind when asking for file
         ''' content.
         ''' </summary>
-        Public Function GetDebtCollectionItemsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bIncludeFileContent As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetDebtCollectionItemsDataRequest = New PelnoVik.XLedger_Export.GetDebtCollectionItemsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetDebtCollectionItemsDataRequestBody()
+        Public Function GetDebtCollectionItemsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bIncludeFileContent As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetDebtCollectionItemsDataRequest = New XLedger_Export.GetDebtCollectionItemsDataRequest()
+            inValue.Body = New XLedger_Export.GetDebtCollectionItemsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -277,27 +277,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetDebtCollectionItemsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetDebtCollectionItemsData(inValue)
+            Dim retVal As XLedger_Export.GetDebtCollectionItemsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetDebtCollectionItemsData(inValue)
             Return retVal.Body.GetDebtCollectionItemsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetDebtPaymentItemsSchema(ByVal request As PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaRequest) As PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetDebtPaymentItemsSchema
+        Public Function GetDebtPaymentItemsSchema(ByVal request As XLedger_Export.GetDebtPaymentItemsSchemaRequest) As XLedger_Export.GetDebtPaymentItemsSchemaResponse Implements XLedger_Export.ExportSoap.GetDebtPaymentItemsSchema
             Return MyBase.Channel.GetDebtPaymentItemsSchema(request)
         End Function
         
         Public Function GetDebtPaymentItemsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaRequest = New PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetDebtPaymentItemsSchemaRequest = New XLedger_Export.GetDebtPaymentItemsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetDebtPaymentItemsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetDebtPaymentItemsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetDebtPaymentItemsSchema(inValue)
+            Dim retVal As XLedger_Export.GetDebtPaymentItemsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetDebtPaymentItemsSchema(inValue)
             Return retVal.Body.GetDebtPaymentItemsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetDebtPaymentItemsData(ByVal request As PelnoVik.XLedger_Export.GetDebtPaymentItemsDataRequest) As PelnoVik.XLedger_Export.GetDebtPaymentItemsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetDebtPaymentItemsData
+        Public Function GetDebtPaymentItemsData(ByVal request As XLedger_Export.GetDebtPaymentItemsDataRequest) As XLedger_Export.GetDebtPaymentItemsDataResponse Implements XLedger_Export.ExportSoap.GetDebtPaymentItemsData
             Return MyBase.Channel.GetDebtPaymentItemsData(request)
         End Function
         
@@ -305,9 +305,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. Unlike the debt collection calls it takes no
         ''' bIncludeFileContent.
         ''' </summary>
-        Public Function GetDebtPaymentItemsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetDebtPaymentItemsDataRequest = New PelnoVik.XLedger_Export.GetDebtPaymentItemsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetDebtPaymentItemsDataRequestBody()
+        Public Function GetDebtPaymentItemsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetDebtPaymentItemsDataRequest = New XLedger_Export.GetDebtPaymentItemsDataRequest()
+            inValue.Body = New XLedger_Export.GetDebtPaymentItemsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -315,27 +315,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetDebtPaymentItemsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetDebtPaymentItemsData(inValue)
+            Dim retVal As XLedger_Export.GetDebtPaymentItemsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetDebtPaymentItemsData(inValue)
             Return retVal.Body.GetDebtPaymentItemsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetDebtCollectionItemDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetDebtCollectionItemDetailsSchema
+        Public Function GetDebtCollectionItemDetailsSchema(ByVal request As XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest) As XLedger_Export.GetDebtCollectionItemDetailsSchemaResponse Implements XLedger_Export.ExportSoap.GetDebtCollectionItemDetailsSchema
             Return MyBase.Channel.GetDebtCollectionItemDetailsSchema(request)
         End Function
         
         Public Function GetDebtCollectionItemDetailsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest = New PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest = New XLedger_Export.GetDebtCollectionItemDetailsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetDebtCollectionItemDetailsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetDebtCollectionItemDetailsSchema(inValue)
+            Dim retVal As XLedger_Export.GetDebtCollectionItemDetailsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetDebtCollectionItemDetailsSchema(inValue)
             Return retVal.Body.GetDebtCollectionItemDetailsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetDebtCollectionItemDetailsData(ByVal request As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataRequest) As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetDebtCollectionItemDetailsData
+        Public Function GetDebtCollectionItemDetailsData(ByVal request As XLedger_Export.GetDebtCollectionItemDetailsDataRequest) As XLedger_Export.GetDebtCollectionItemDetailsDataResponse Implements XLedger_Export.ExportSoap.GetDebtCollectionItemDetailsData
             Return MyBase.Channel.GetDebtCollectionItemDetailsData(request)
         End Function
         
@@ -344,9 +344,9 @@ Namespace XLedger_Export
         ''' bIncludeFileContent. The same limit on received message size applies to the reply, and
         ''' it is set on the binding, not here.
         ''' </summary>
-        Public Function GetDebtCollectionItemDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bIncludeFileContent As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataRequest = New PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataRequestBody()
+        Public Function GetDebtCollectionItemDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bIncludeFileContent As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetDebtCollectionItemDetailsDataRequest = New XLedger_Export.GetDebtCollectionItemDetailsDataRequest()
+            inValue.Body = New XLedger_Export.GetDebtCollectionItemDetailsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -355,27 +355,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetDebtCollectionItemDetailsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetDebtCollectionItemDetailsData(inValue)
+            Dim retVal As XLedger_Export.GetDebtCollectionItemDetailsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetDebtCollectionItemDetailsData(inValue)
             Return retVal.Body.GetDebtCollectionItemDetailsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeeSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeeSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeeSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeeSchema
+        Public Function GetEmployeeSchema(ByVal request As XLedger_Export.GetEmployeeSchemaRequest) As XLedger_Export.GetEmployeeSchemaResponse Implements XLedger_Export.ExportSoap.GetEmployeeSchema
             Return MyBase.Channel.GetEmployeeSchema(request)
         End Function
         
         Public Function GetEmployeeSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeeSchemaRequest = New PelnoVik.XLedger_Export.GetEmployeeSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeeSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetEmployeeSchemaRequest = New XLedger_Export.GetEmployeeSchemaRequest()
+            inValue.Body = New XLedger_Export.GetEmployeeSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeeSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeeSchema(inValue)
+            Dim retVal As XLedger_Export.GetEmployeeSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeeSchema(inValue)
             Return retVal.Body.GetEmployeeSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeeData(ByVal request As PelnoVik.XLedger_Export.GetEmployeeDataRequest) As PelnoVik.XLedger_Export.GetEmployeeDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeeData
+        Public Function GetEmployeeData(ByVal request As XLedger_Export.GetEmployeeDataRequest) As XLedger_Export.GetEmployeeDataResponse Implements XLedger_Export.ExportSoap.GetEmployeeData
             Return MyBase.Channel.GetEmployeeData(request)
         End Function
         
@@ -385,9 +385,9 @@ Namespace XLedger_Export
         ''' whether a time-zone offset is written into the message. A Local value and an Unspecified
         ''' value with the same clock time can therefore reach the service as different instants.
         ''' </summary>
-        Public Function GetEmployeeData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeeDataRequest = New PelnoVik.XLedger_Export.GetEmployeeDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeeDataRequestBody()
+        Public Function GetEmployeeData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetEmployeeDataRequest = New XLedger_Export.GetEmployeeDataRequest()
+            inValue.Body = New XLedger_Export.GetEmployeeDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -397,27 +397,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeeDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeeData(inValue)
+            Dim retVal As XLedger_Export.GetEmployeeDataResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeeData(inValue)
             Return retVal.Body.GetEmployeeDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeeBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeeBalanceSchema
+        Public Function GetEmployeeBalanceSchema(ByVal request As XLedger_Export.GetEmployeeBalanceSchemaRequest) As XLedger_Export.GetEmployeeBalanceSchemaResponse Implements XLedger_Export.ExportSoap.GetEmployeeBalanceSchema
             Return MyBase.Channel.GetEmployeeBalanceSchema(request)
         End Function
         
         Public Function GetEmployeeBalanceSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaRequest = New PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetEmployeeBalanceSchemaRequest = New XLedger_Export.GetEmployeeBalanceSchemaRequest()
+            inValue.Body = New XLedger_Export.GetEmployeeBalanceSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeeBalanceSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeeBalanceSchema(inValue)
+            Dim retVal As XLedger_Export.GetEmployeeBalanceSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeeBalanceSchema(inValue)
             Return retVal.Body.GetEmployeeBalanceSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeeBalanceData(ByVal request As PelnoVik.XLedger_Export.GetEmployeeBalanceDataRequest) As PelnoVik.XLedger_Export.GetEmployeeBalanceDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeeBalanceData
+        Public Function GetEmployeeBalanceData(ByVal request As XLedger_Export.GetEmployeeBalanceDataRequest) As XLedger_Export.GetEmployeeBalanceDataResponse Implements XLedger_Export.ExportSoap.GetEmployeeBalanceData
             Return MyBase.Channel.GetEmployeeBalanceData(request)
         End Function
         
@@ -426,9 +426,9 @@ Namespace XLedger_Export
         ''' is checked here. Values out of the range the service accepts, or a start period after
         ''' the end period, reach the service as given.
         ''' </summary>
-        Public Function GetEmployeeBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal iFiscalYear As Integer, ByVal iPeriodFrom As Integer, ByVal iPeriodTo As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeeBalanceDataRequest = New PelnoVik.XLedger_Export.GetEmployeeBalanceDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeeBalanceDataRequestBody()
+        Public Function GetEmployeeBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal iFiscalYear As Integer, ByVal iPeriodFrom As Integer, ByVal iPeriodTo As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetEmployeeBalanceDataRequest = New XLedger_Export.GetEmployeeBalanceDataRequest()
+            inValue.Body = New XLedger_Export.GetEmployeeBalanceDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -439,27 +439,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeeBalanceDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeeBalanceData(inValue)
+            Dim retVal As XLedger_Export.GetEmployeeBalanceDataResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeeBalanceData(inValue)
             Return retVal.Body.GetEmployeeBalanceDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeePositionSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeePositionSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeePositionSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeePositionSchema
+        Public Function GetEmployeePositionSchema(ByVal request As XLedger_Export.GetEmployeePositionSchemaRequest) As XLedger_Export.GetEmployeePositionSchemaResponse Implements XLedger_Export.ExportSoap.GetEmployeePositionSchema
             Return MyBase.Channel.GetEmployeePositionSchema(request)
         End Function
         
         Public Function GetEmployeePositionSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeePositionSchemaRequest = New PelnoVik.XLedger_Export.GetEmployeePositionSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeePositionSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetEmployeePositionSchemaRequest = New XLedger_Export.GetEmployeePositionSchemaRequest()
+            inValue.Body = New XLedger_Export.GetEmployeePositionSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeePositionSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeePositionSchema(inValue)
+            Dim retVal As XLedger_Export.GetEmployeePositionSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeePositionSchema(inValue)
             Return retVal.Body.GetEmployeePositionSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeePositionData(ByVal request As PelnoVik.XLedger_Export.GetEmployeePositionDataRequest) As PelnoVik.XLedger_Export.GetEmployeePositionDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeePositionData
+        Public Function GetEmployeePositionData(ByVal request As XLedger_Export.GetEmployeePositionDataRequest) As XLedger_Export.GetEmployeePositionDataResponse Implements XLedger_Export.ExportSoap.GetEmployeePositionData
             Return MyBase.Channel.GetEmployeePositionData(request)
         End Function
         
@@ -468,9 +468,9 @@ Namespace XLedger_Export
         ''' Date goes as Date.MinValue, and the Kind of each value decides whether an offset is
         ''' written. No check here that the range runs forward.
         ''' </summary>
-        Public Function GetEmployeePositionData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeePositionDataRequest = New PelnoVik.XLedger_Export.GetEmployeePositionDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeePositionDataRequestBody()
+        Public Function GetEmployeePositionData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetEmployeePositionDataRequest = New XLedger_Export.GetEmployeePositionDataRequest()
+            inValue.Body = New XLedger_Export.GetEmployeePositionDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -480,27 +480,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeePositionDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeePositionData(inValue)
+            Dim retVal As XLedger_Export.GetEmployeePositionDataResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeePositionData(inValue)
             Return retVal.Body.GetEmployeePositionDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetExchangeRateSchema(ByVal request As PelnoVik.XLedger_Export.GetExchangeRateSchemaRequest) As PelnoVik.XLedger_Export.GetExchangeRateSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetExchangeRateSchema
+        Public Function GetExchangeRateSchema(ByVal request As XLedger_Export.GetExchangeRateSchemaRequest) As XLedger_Export.GetExchangeRateSchemaResponse Implements XLedger_Export.ExportSoap.GetExchangeRateSchema
             Return MyBase.Channel.GetExchangeRateSchema(request)
         End Function
         
         Public Function GetExchangeRateSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetExchangeRateSchemaRequest = New PelnoVik.XLedger_Export.GetExchangeRateSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetExchangeRateSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetExchangeRateSchemaRequest = New XLedger_Export.GetExchangeRateSchemaRequest()
+            inValue.Body = New XLedger_Export.GetExchangeRateSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetExchangeRateSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetExchangeRateSchema(inValue)
+            Dim retVal As XLedger_Export.GetExchangeRateSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetExchangeRateSchema(inValue)
             Return retVal.Body.GetExchangeRateSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetExchangeRateData(ByVal request As PelnoVik.XLedger_Export.GetExchangeRateDataRequest) As PelnoVik.XLedger_Export.GetExchangeRateDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetExchangeRateData
+        Public Function GetExchangeRateData(ByVal request As XLedger_Export.GetExchangeRateDataRequest) As XLedger_Export.GetExchangeRateDataResponse Implements XLedger_Export.ExportSoap.GetExchangeRateData
             Return MyBase.Channel.GetExchangeRateData(request)
         End Function
         
@@ -508,9 +508,9 @@ Namespace XLedger_Export
         ''' sExchangeTypeID comes between the entity code and free text and is sent as given.
         ''' Otherwise the arguments follow the usual data pattern.
         ''' </summary>
-        Public Function GetExchangeRateData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sExchangeTypeID As String, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetExchangeRateDataRequest = New PelnoVik.XLedger_Export.GetExchangeRateDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetExchangeRateDataRequestBody()
+        Public Function GetExchangeRateData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sExchangeTypeID As String, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetExchangeRateDataRequest = New XLedger_Export.GetExchangeRateDataRequest()
+            inValue.Body = New XLedger_Export.GetExchangeRateDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -519,36 +519,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetExchangeRateDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetExchangeRateData(inValue)
+            Dim retVal As XLedger_Export.GetExchangeRateDataResponse = CType(Me,XLedger_Export.ExportSoap).GetExchangeRateData(inValue)
             Return retVal.Body.GetExchangeRateDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetFileImportsSchema(ByVal request As PelnoVik.XLedger_Export.GetFileImportsSchemaRequest) As PelnoVik.XLedger_Export.GetFileImportsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetFileImportsSchema
+        Public Function GetFileImportsSchema(ByVal request As XLedger_Export.GetFileImportsSchemaRequest) As XLedger_Export.GetFileImportsSchemaResponse Implements XLedger_Export.ExportSoap.GetFileImportsSchema
             Return MyBase.Channel.GetFileImportsSchema(request)
         End Function
         
         Public Function GetFileImportsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetFileImportsSchemaRequest = New PelnoVik.XLedger_Export.GetFileImportsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetFileImportsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetFileImportsSchemaRequest = New XLedger_Export.GetFileImportsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetFileImportsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetFileImportsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetFileImportsSchema(inValue)
+            Dim retVal As XLedger_Export.GetFileImportsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetFileImportsSchema(inValue)
             Return retVal.Body.GetFileImportsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetFileImportsData(ByVal request As PelnoVik.XLedger_Export.GetFileImportsDataRequest) As PelnoVik.XLedger_Export.GetFileImportsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetFileImportsData
+        Public Function GetFileImportsData(ByVal request As XLedger_Export.GetFileImportsDataRequest) As XLedger_Export.GetFileImportsDataResponse Implements XLedger_Export.ExportSoap.GetFileImportsData
             Return MyBase.Channel.GetFileImportsData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetFileImportsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetFileImportsDataRequest = New PelnoVik.XLedger_Export.GetFileImportsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetFileImportsDataRequestBody()
+        Public Function GetFileImportsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetFileImportsDataRequest = New XLedger_Export.GetFileImportsDataRequest()
+            inValue.Body = New XLedger_Export.GetFileImportsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -556,27 +556,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetFileImportsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetFileImportsData(inValue)
+            Dim retVal As XLedger_Export.GetFileImportsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetFileImportsData(inValue)
             Return retVal.Body.GetFileImportsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetGeneralLedgerSchema(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerSchemaRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetGeneralLedgerSchema
+        Public Function GetGeneralLedgerSchema(ByVal request As XLedger_Export.GetGeneralLedgerSchemaRequest) As XLedger_Export.GetGeneralLedgerSchemaResponse Implements XLedger_Export.ExportSoap.GetGeneralLedgerSchema
             Return MyBase.Channel.GetGeneralLedgerSchema(request)
         End Function
         
         Public Function GetGeneralLedgerSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetGeneralLedgerSchemaRequest = New PelnoVik.XLedger_Export.GetGeneralLedgerSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetGeneralLedgerSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetGeneralLedgerSchemaRequest = New XLedger_Export.GetGeneralLedgerSchemaRequest()
+            inValue.Body = New XLedger_Export.GetGeneralLedgerSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetGeneralLedgerSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetGeneralLedgerSchema(inValue)
+            Dim retVal As XLedger_Export.GetGeneralLedgerSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetGeneralLedgerSchema(inValue)
             Return retVal.Body.GetGeneralLedgerSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetGeneralLedgerData(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerDataRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetGeneralLedgerData
+        Public Function GetGeneralLedgerData(ByVal request As XLedger_Export.GetGeneralLedgerDataRequest) As XLedger_Export.GetGeneralLedgerDataResponse Implements XLedger_Export.ExportSoap.GetGeneralLedgerData
             Return MyBase.Channel.GetGeneralLedgerData(request)
         End Function
         
@@ -584,9 +584,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. It takes no date or period arguments; any narrowing goes
         ''' through sFilter or sFreeText.
         ''' </summary>
-        Public Function GetGeneralLedgerData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetGeneralLedgerDataRequest = New PelnoVik.XLedger_Export.GetGeneralLedgerDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetGeneralLedgerDataRequestBody()
+        Public Function GetGeneralLedgerData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetGeneralLedgerDataRequest = New XLedger_Export.GetGeneralLedgerDataRequest()
+            inValue.Body = New XLedger_Export.GetGeneralLedgerDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -594,27 +594,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetGeneralLedgerDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetGeneralLedgerData(inValue)
+            Dim retVal As XLedger_Export.GetGeneralLedgerDataResponse = CType(Me,XLedger_Export.ExportSoap).GetGeneralLedgerData(inValue)
             Return retVal.Body.GetGeneralLedgerDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetGeneralLedgerBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetGeneralLedgerBalanceSchema
+        Public Function GetGeneralLedgerBalanceSchema(ByVal request As XLedger_Export.GetGeneralLedgerBalanceSchemaRequest) As XLedger_Export.GetGeneralLedgerBalanceSchemaResponse Implements XLedger_Export.ExportSoap.GetGeneralLedgerBalanceSchema
             Return MyBase.Channel.GetGeneralLedgerBalanceSchema(request)
         End Function
         
         Public Function GetGeneralLedgerBalanceSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaRequest = New PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetGeneralLedgerBalanceSchemaRequest = New XLedger_Export.GetGeneralLedgerBalanceSchemaRequest()
+            inValue.Body = New XLedger_Export.GetGeneralLedgerBalanceSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetGeneralLedgerBalanceSchema(inValue)
+            Dim retVal As XLedger_Export.GetGeneralLedgerBalanceSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetGeneralLedgerBalanceSchema(inValue)
             Return retVal.Body.GetGeneralLedgerBalanceSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetGeneralLedgerBalanceData(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetGeneralLedgerBalanceData
+        Public Function GetGeneralLedgerBalanceData(ByVal request As XLedger_Export.GetGeneralLedgerBalanceDataRequest) As XLedger_Export.GetGeneralLedgerBalanceDataResponse Implements XLedger_Export.ExportSoap.GetGeneralLedgerBalanceData
             Return MyBase.Channel.GetGeneralLedgerBalanceData(request)
         End Function
         
@@ -622,9 +622,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. It takes no fiscal year or period arguments, unlike
         ''' GetEmployeeBalanceData.
         ''' </summary>
-        Public Function GetGeneralLedgerBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataRequest = New PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataRequestBody()
+        Public Function GetGeneralLedgerBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetGeneralLedgerBalanceDataRequest = New XLedger_Export.GetGeneralLedgerBalanceDataRequest()
+            inValue.Body = New XLedger_Export.GetGeneralLedgerBalanceDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -632,36 +632,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetGeneralLedgerBalanceDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetGeneralLedgerBalanceData(inValue)
+            Dim retVal As XLedger_Export.GetGeneralLedgerBalanceDataResponse = CType(Me,XLedger_Export.ExportSoap).GetGeneralLedgerBalanceData(inValue)
             Return retVal.Body.GetGeneralLedgerBalanceDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetGeneralLedgerProfitAndLossSchema(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetGeneralLedgerProfitAndLossSchema
+        Public Function GetGeneralLedgerProfitAndLossSchema(ByVal request As XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest) As XLedger_Export.GetGeneralLedgerProfitAndLossSchemaResponse Implements XLedger_Export.ExportSoap.GetGeneralLedgerProfitAndLossSchema
             Return MyBase.Channel.GetGeneralLedgerProfitAndLossSchema(request)
         End Function
         
         Public Function GetGeneralLedgerProfitAndLossSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest = New PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest = New XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequest()
+            inValue.Body = New XLedger_Export.GetGeneralLedgerProfitAndLossSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetGeneralLedgerProfitAndLossSchema(inValue)
+            Dim retVal As XLedger_Export.GetGeneralLedgerProfitAndLossSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetGeneralLedgerProfitAndLossSchema(inValue)
             Return retVal.Body.GetGeneralLedgerProfitAndLossSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetGeneralLedgerProfitAndLossData(ByVal request As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest) As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetGeneralLedgerProfitAndLossData
+        Public Function GetGeneralLedgerProfitAndLossData(ByVal request As XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest) As XLedger_Export.GetGeneralLedgerProfitAndLossDataResponse Implements XLedger_Export.ExportSoap.GetGeneralLedgerProfitAndLossData
             Return MyBase.Channel.GetGeneralLedgerProfitAndLossData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape, with no date or period arguments.
         ''' </summary>
-        Public Function GetGeneralLedgerProfitAndLossData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest = New PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataRequestBody()
+        Public Function GetGeneralLedgerProfitAndLossData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest = New XLedger_Export.GetGeneralLedgerProfitAndLossDataRequest()
+            inValue.Body = New XLedger_Export.GetGeneralLedgerProfitAndLossDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -669,27 +669,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetGeneralLedgerProfitAndLossDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetGeneralLedgerProfitAndLossData(inValue)
+            Dim retVal As XLedger_Export.GetGeneralLedgerProfitAndLossDataResponse = CType(Me,XLedger_Export.ExportSoap).GetGeneralLedgerProfitAndLossData(inValue)
             Return retVal.Body.GetGeneralLedgerProfitAndLossDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetJournalHeadersSchema(ByVal request As PelnoVik.XLedger_Export.GetJournalHeadersSchemaRequest) As PelnoVik.XLedger_Export.GetJournalHeadersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetJournalHeadersSchema
+        Public Function GetJournalHeadersSchema(ByVal request As XLedger_Export.GetJournalHeadersSchemaRequest) As XLedger_Export.GetJournalHeadersSchemaResponse Implements XLedger_Export.ExportSoap.GetJournalHeadersSchema
             Return MyBase.Channel.GetJournalHeadersSchema(request)
         End Function
         
         Public Function GetJournalHeadersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetJournalHeadersSchemaRequest = New PelnoVik.XLedger_Export.GetJournalHeadersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetJournalHeadersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetJournalHeadersSchemaRequest = New XLedger_Export.GetJournalHeadersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetJournalHeadersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetJournalHeadersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetJournalHeadersSchema(inValue)
+            Dim retVal As XLedger_Export.GetJournalHeadersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetJournalHeadersSchema(inValue)
             Return retVal.Body.GetJournalHeadersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetJournalHeadersData(ByVal request As PelnoVik.XLedger_Export.GetJournalHeadersDataRequest) As PelnoVik.XLedger_Export.GetJournalHeadersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetJournalHeadersData
+        Public Function GetJournalHeadersData(ByVal request As XLedger_Export.GetJournalHeadersDataRequest) As XLedger_Export.GetJournalHeadersDataResponse Implements XLedger_Export.ExportSoap.GetJournalHeadersData
             Return MyBase.Channel.GetJournalHeadersData(request)
         End Function
         
@@ -698,9 +698,9 @@ Namespace XLedger_Export
         ''' free text. The reply size is bounded by the binding's maximum received message size. An
         ''' oversized reply throws, not returns a partial string.
         ''' </summary>
-        Public Function GetJournalHeadersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bIncludeFileContent As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetJournalHeadersDataRequest = New PelnoVik.XLedger_Export.GetJournalHeadersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetJournalHeadersDataRequestBody()
+        Public Function GetJournalHeadersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bIncludeFileContent As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetJournalHeadersDataRequest = New XLedger_Export.GetJournalHeadersDataRequest()
+            inValue.Body = New XLedger_Export.GetJournalHeadersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -709,27 +709,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetJournalHeadersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetJournalHeadersData(inValue)
+            Dim retVal As XLedger_Export.GetJournalHeadersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetJournalHeadersData(inValue)
             Return retVal.Body.GetJournalHeadersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetLinkValuesSchema(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesSchemaRequest) As PelnoVik.XLedger_Export.GetLinkValuesSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetLinkValuesSchema
+        Public Function GetLinkValuesSchema(ByVal request As XLedger_Export.GetLinkValuesSchemaRequest) As XLedger_Export.GetLinkValuesSchemaResponse Implements XLedger_Export.ExportSoap.GetLinkValuesSchema
             Return MyBase.Channel.GetLinkValuesSchema(request)
         End Function
         
         Public Function GetLinkValuesSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetLinkValuesSchemaRequest = New PelnoVik.XLedger_Export.GetLinkValuesSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetLinkValuesSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetLinkValuesSchemaRequest = New XLedger_Export.GetLinkValuesSchemaRequest()
+            inValue.Body = New XLedger_Export.GetLinkValuesSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetLinkValuesSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetLinkValuesSchema(inValue)
+            Dim retVal As XLedger_Export.GetLinkValuesSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetLinkValuesSchema(inValue)
             Return retVal.Body.GetLinkValuesSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetLinkValuesData(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesDataRequest) As PelnoVik.XLedger_Export.GetLinkValuesDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetLinkValuesData
+        Public Function GetLinkValuesData(ByVal request As XLedger_Export.GetLinkValuesDataRequest) As XLedger_Export.GetLinkValuesDataResponse Implements XLedger_Export.ExportSoap.GetLinkValuesData
             Return MyBase.Channel.GetLinkValuesData(request)
         End Function
         
@@ -737,9 +737,9 @@ Namespace XLedger_Export
         ''' bExpand comes between the entity code and free text and is always sent as True or False.
         ''' The rest follows the usual data pattern.
         ''' </summary>
-        Public Function GetLinkValuesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bExpand As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetLinkValuesDataRequest = New PelnoVik.XLedger_Export.GetLinkValuesDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetLinkValuesDataRequestBody()
+        Public Function GetLinkValuesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal bExpand As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetLinkValuesDataRequest = New XLedger_Export.GetLinkValuesDataRequest()
+            inValue.Body = New XLedger_Export.GetLinkValuesDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -748,36 +748,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetLinkValuesDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetLinkValuesData(inValue)
+            Dim retVal As XLedger_Export.GetLinkValuesDataResponse = CType(Me,XLedger_Export.ExportSoap).GetLinkValuesData(inValue)
             Return retVal.Body.GetLinkValuesDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetLinkValuesByProjectAccessSchema(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest) As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetLinkValuesByProjectAccessSchema
+        Public Function GetLinkValuesByProjectAccessSchema(ByVal request As XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest) As XLedger_Export.GetLinkValuesByProjectAccessSchemaResponse Implements XLedger_Export.ExportSoap.GetLinkValuesByProjectAccessSchema
             Return MyBase.Channel.GetLinkValuesByProjectAccessSchema(request)
         End Function
         
         Public Function GetLinkValuesByProjectAccessSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest = New PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest = New XLedger_Export.GetLinkValuesByProjectAccessSchemaRequest()
+            inValue.Body = New XLedger_Export.GetLinkValuesByProjectAccessSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetLinkValuesByProjectAccessSchema(inValue)
+            Dim retVal As XLedger_Export.GetLinkValuesByProjectAccessSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetLinkValuesByProjectAccessSchema(inValue)
             Return retVal.Body.GetLinkValuesByProjectAccessSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetLinkValuesByProjectAccessData(ByVal request As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataRequest) As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetLinkValuesByProjectAccessData
+        Public Function GetLinkValuesByProjectAccessData(ByVal request As XLedger_Export.GetLinkValuesByProjectAccessDataRequest) As XLedger_Export.GetLinkValuesByProjectAccessDataResponse Implements XLedger_Export.ExportSoap.GetLinkValuesByProjectAccessData
             Return MyBase.Channel.GetLinkValuesByProjectAccessData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape. Unlike GetLinkValuesData it has no bExpand.
         ''' </summary>
-        Public Function GetLinkValuesByProjectAccessData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataRequest = New PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataRequestBody()
+        Public Function GetLinkValuesByProjectAccessData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetLinkValuesByProjectAccessDataRequest = New XLedger_Export.GetLinkValuesByProjectAccessDataRequest()
+            inValue.Body = New XLedger_Export.GetLinkValuesByProjectAccessDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -785,36 +785,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetLinkValuesByProjectAccessDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetLinkValuesByProjectAccessData(inValue)
+            Dim retVal As XLedger_Export.GetLinkValuesByProjectAccessDataResponse = CType(Me,XLedger_Export.ExportSoap).GetLinkValuesByProjectAccessData(inValue)
             Return retVal.Body.GetLinkValuesByProjectAccessDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectsSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectsSchemaRequest) As PelnoVik.XLedger_Export.GetObjectsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectsSchema
+        Public Function GetObjectsSchema(ByVal request As XLedger_Export.GetObjectsSchemaRequest) As XLedger_Export.GetObjectsSchemaResponse Implements XLedger_Export.ExportSoap.GetObjectsSchema
             Return MyBase.Channel.GetObjectsSchema(request)
         End Function
         
         Public Function GetObjectsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectsSchemaRequest = New PelnoVik.XLedger_Export.GetObjectsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetObjectsSchemaRequest = New XLedger_Export.GetObjectsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetObjectsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectsSchema(inValue)
+            Dim retVal As XLedger_Export.GetObjectsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectsSchema(inValue)
             Return retVal.Body.GetObjectsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectsData(ByVal request As PelnoVik.XLedger_Export.GetObjectsDataRequest) As PelnoVik.XLedger_Export.GetObjectsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectsData
+        Public Function GetObjectsData(ByVal request As XLedger_Export.GetObjectsDataRequest) As XLedger_Export.GetObjectsDataResponse Implements XLedger_Export.ExportSoap.GetObjectsData
             Return MyBase.Channel.GetObjectsData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetObjectsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectsDataRequest = New PelnoVik.XLedger_Export.GetObjectsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectsDataRequestBody()
+        Public Function GetObjectsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetObjectsDataRequest = New XLedger_Export.GetObjectsDataRequest()
+            inValue.Body = New XLedger_Export.GetObjectsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -822,27 +822,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectsData(inValue)
+            Dim retVal As XLedger_Export.GetObjectsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectsData(inValue)
             Return retVal.Body.GetObjectsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectValuesSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesSchemaRequest) As PelnoVik.XLedger_Export.GetObjectValuesSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectValuesSchema
+        Public Function GetObjectValuesSchema(ByVal request As XLedger_Export.GetObjectValuesSchemaRequest) As XLedger_Export.GetObjectValuesSchemaResponse Implements XLedger_Export.ExportSoap.GetObjectValuesSchema
             Return MyBase.Channel.GetObjectValuesSchema(request)
         End Function
         
         Public Function GetObjectValuesSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectValuesSchemaRequest = New PelnoVik.XLedger_Export.GetObjectValuesSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectValuesSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetObjectValuesSchemaRequest = New XLedger_Export.GetObjectValuesSchemaRequest()
+            inValue.Body = New XLedger_Export.GetObjectValuesSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectValuesSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectValuesSchema(inValue)
+            Dim retVal As XLedger_Export.GetObjectValuesSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectValuesSchema(inValue)
             Return retVal.Body.GetObjectValuesSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectValuesData(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesDataRequest) As PelnoVik.XLedger_Export.GetObjectValuesDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectValuesData
+        Public Function GetObjectValuesData(ByVal request As XLedger_Export.GetObjectValuesDataRequest) As XLedger_Export.GetObjectValuesDataResponse Implements XLedger_Export.ExportSoap.GetObjectValuesData
             Return MyBase.Channel.GetObjectValuesData(request)
         End Function
         
@@ -850,9 +850,9 @@ Namespace XLedger_Export
         ''' sObjectID comes after the entity code and is sent as given. GetObjectValuesCustomersData
         ''' and GetObjectValuesSuppliersData take no such argument.
         ''' </summary>
-        Public Function GetObjectValuesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sObjectID As String, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectValuesDataRequest = New PelnoVik.XLedger_Export.GetObjectValuesDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectValuesDataRequestBody()
+        Public Function GetObjectValuesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sObjectID As String, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetObjectValuesDataRequest = New XLedger_Export.GetObjectValuesDataRequest()
+            inValue.Body = New XLedger_Export.GetObjectValuesDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -861,36 +861,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectValuesDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectValuesData(inValue)
+            Dim retVal As XLedger_Export.GetObjectValuesDataResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectValuesData(inValue)
             Return retVal.Body.GetObjectValuesDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectValuesCustomersSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaRequest) As PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectValuesCustomersSchema
+        Public Function GetObjectValuesCustomersSchema(ByVal request As XLedger_Export.GetObjectValuesCustomersSchemaRequest) As XLedger_Export.GetObjectValuesCustomersSchemaResponse Implements XLedger_Export.ExportSoap.GetObjectValuesCustomersSchema
             Return MyBase.Channel.GetObjectValuesCustomersSchema(request)
         End Function
         
         Public Function GetObjectValuesCustomersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaRequest = New PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetObjectValuesCustomersSchemaRequest = New XLedger_Export.GetObjectValuesCustomersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetObjectValuesCustomersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectValuesCustomersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectValuesCustomersSchema(inValue)
+            Dim retVal As XLedger_Export.GetObjectValuesCustomersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectValuesCustomersSchema(inValue)
             Return retVal.Body.GetObjectValuesCustomersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectValuesCustomersData(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesCustomersDataRequest) As PelnoVik.XLedger_Export.GetObjectValuesCustomersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectValuesCustomersData
+        Public Function GetObjectValuesCustomersData(ByVal request As XLedger_Export.GetObjectValuesCustomersDataRequest) As XLedger_Export.GetObjectValuesCustomersDataResponse Implements XLedger_Export.ExportSoap.GetObjectValuesCustomersData
             Return MyBase.Channel.GetObjectValuesCustomersData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape. No sObjectID is taken, unlike GetObjectValuesData.
         ''' </summary>
-        Public Function GetObjectValuesCustomersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectValuesCustomersDataRequest = New PelnoVik.XLedger_Export.GetObjectValuesCustomersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectValuesCustomersDataRequestBody()
+        Public Function GetObjectValuesCustomersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetObjectValuesCustomersDataRequest = New XLedger_Export.GetObjectValuesCustomersDataRequest()
+            inValue.Body = New XLedger_Export.GetObjectValuesCustomersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -898,36 +898,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectValuesCustomersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectValuesCustomersData(inValue)
+            Dim retVal As XLedger_Export.GetObjectValuesCustomersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectValuesCustomersData(inValue)
             Return retVal.Body.GetObjectValuesCustomersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectValuesSuppliersSchema(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaRequest) As PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectValuesSuppliersSchema
+        Public Function GetObjectValuesSuppliersSchema(ByVal request As XLedger_Export.GetObjectValuesSuppliersSchemaRequest) As XLedger_Export.GetObjectValuesSuppliersSchemaResponse Implements XLedger_Export.ExportSoap.GetObjectValuesSuppliersSchema
             Return MyBase.Channel.GetObjectValuesSuppliersSchema(request)
         End Function
         
         Public Function GetObjectValuesSuppliersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaRequest = New PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetObjectValuesSuppliersSchemaRequest = New XLedger_Export.GetObjectValuesSuppliersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetObjectValuesSuppliersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectValuesSuppliersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectValuesSuppliersSchema(inValue)
+            Dim retVal As XLedger_Export.GetObjectValuesSuppliersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectValuesSuppliersSchema(inValue)
             Return retVal.Body.GetObjectValuesSuppliersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetObjectValuesSuppliersData(ByVal request As PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataRequest) As PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetObjectValuesSuppliersData
+        Public Function GetObjectValuesSuppliersData(ByVal request As XLedger_Export.GetObjectValuesSuppliersDataRequest) As XLedger_Export.GetObjectValuesSuppliersDataResponse Implements XLedger_Export.ExportSoap.GetObjectValuesSuppliersData
             Return MyBase.Channel.GetObjectValuesSuppliersData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape, matching GetObjectValuesCustomersData argument for argument.
         ''' </summary>
-        Public Function GetObjectValuesSuppliersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataRequest = New PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataRequestBody()
+        Public Function GetObjectValuesSuppliersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetObjectValuesSuppliersDataRequest = New XLedger_Export.GetObjectValuesSuppliersDataRequest()
+            inValue.Body = New XLedger_Export.GetObjectValuesSuppliersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -935,36 +935,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetObjectValuesSuppliersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetObjectValuesSuppliersData(inValue)
+            Dim retVal As XLedger_Export.GetObjectValuesSuppliersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetObjectValuesSuppliersData(inValue)
             Return retVal.Body.GetObjectValuesSuppliersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsARSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsARSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsARSchema
+        Public Function GetOpenItemsARSchema(ByVal request As XLedger_Export.GetOpenItemsARSchemaRequest) As XLedger_Export.GetOpenItemsARSchemaResponse Implements XLedger_Export.ExportSoap.GetOpenItemsARSchema
             Return MyBase.Channel.GetOpenItemsARSchema(request)
         End Function
         
         Public Function GetOpenItemsARSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsARSchemaRequest = New PelnoVik.XLedger_Export.GetOpenItemsARSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsARSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetOpenItemsARSchemaRequest = New XLedger_Export.GetOpenItemsARSchemaRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsARSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsARSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsARSchema(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsARSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsARSchema(inValue)
             Return retVal.Body.GetOpenItemsARSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsARData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsARDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsARData
+        Public Function GetOpenItemsARData(ByVal request As XLedger_Export.GetOpenItemsARDataRequest) As XLedger_Export.GetOpenItemsARDataResponse Implements XLedger_Export.ExportSoap.GetOpenItemsARData
             Return MyBase.Channel.GetOpenItemsARData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetOpenItemsARData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsARDataRequest = New PelnoVik.XLedger_Export.GetOpenItemsARDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsARDataRequestBody()
+        Public Function GetOpenItemsARData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetOpenItemsARDataRequest = New XLedger_Export.GetOpenItemsARDataRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsARDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -972,36 +972,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsARDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsARData(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsARDataResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsARData(inValue)
             Return retVal.Body.GetOpenItemsARDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsDGSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsDGSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsDGSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsDGSchema
+        Public Function GetOpenItemsDGSchema(ByVal request As XLedger_Export.GetOpenItemsDGSchemaRequest) As XLedger_Export.GetOpenItemsDGSchemaResponse Implements XLedger_Export.ExportSoap.GetOpenItemsDGSchema
             Return MyBase.Channel.GetOpenItemsDGSchema(request)
         End Function
         
         Public Function GetOpenItemsDGSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsDGSchemaRequest = New PelnoVik.XLedger_Export.GetOpenItemsDGSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsDGSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetOpenItemsDGSchemaRequest = New XLedger_Export.GetOpenItemsDGSchemaRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsDGSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsDGSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsDGSchema(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsDGSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsDGSchema(inValue)
             Return retVal.Body.GetOpenItemsDGSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsDGData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsDGDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsDGDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsDGData
+        Public Function GetOpenItemsDGData(ByVal request As XLedger_Export.GetOpenItemsDGDataRequest) As XLedger_Export.GetOpenItemsDGDataResponse Implements XLedger_Export.ExportSoap.GetOpenItemsDGData
             Return MyBase.Channel.GetOpenItemsDGData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape, matching GetOpenItemsARData argument for argument.
         ''' </summary>
-        Public Function GetOpenItemsDGData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsDGDataRequest = New PelnoVik.XLedger_Export.GetOpenItemsDGDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsDGDataRequestBody()
+        Public Function GetOpenItemsDGData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetOpenItemsDGDataRequest = New XLedger_Export.GetOpenItemsDGDataRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsDGDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1009,27 +1009,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsDGDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsDGData(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsDGDataResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsDGData(inValue)
             Return retVal.Body.GetOpenItemsDGDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOrderDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetOrderDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetOrderDetailsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOrderDetailsSchema
+        Public Function GetOrderDetailsSchema(ByVal request As XLedger_Export.GetOrderDetailsSchemaRequest) As XLedger_Export.GetOrderDetailsSchemaResponse Implements XLedger_Export.ExportSoap.GetOrderDetailsSchema
             Return MyBase.Channel.GetOrderDetailsSchema(request)
         End Function
         
         Public Function GetOrderDetailsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOrderDetailsSchemaRequest = New PelnoVik.XLedger_Export.GetOrderDetailsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOrderDetailsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetOrderDetailsSchemaRequest = New XLedger_Export.GetOrderDetailsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetOrderDetailsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetOrderDetailsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOrderDetailsSchema(inValue)
+            Dim retVal As XLedger_Export.GetOrderDetailsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetOrderDetailsSchema(inValue)
             Return retVal.Body.GetOrderDetailsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOrderDetailsData(ByVal request As PelnoVik.XLedger_Export.GetOrderDetailsDataRequest) As PelnoVik.XLedger_Export.GetOrderDetailsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOrderDetailsData
+        Public Function GetOrderDetailsData(ByVal request As XLedger_Export.GetOrderDetailsDataRequest) As XLedger_Export.GetOrderDetailsDataResponse Implements XLedger_Export.ExportSoap.GetOrderDetailsData
             Return MyBase.Channel.GetOrderDetailsData(request)
         End Function
         
@@ -1039,9 +1039,9 @@ Namespace XLedger_Export
         ''' offset written into the message. Free text, filter and option follow as in the other
         ''' data calls.
         ''' </summary>
-        Public Function GetOrderDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOrderDetailsDataRequest = New PelnoVik.XLedger_Export.GetOrderDetailsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOrderDetailsDataRequestBody()
+        Public Function GetOrderDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetOrderDetailsDataRequest = New XLedger_Export.GetOrderDetailsDataRequest()
+            inValue.Body = New XLedger_Export.GetOrderDetailsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1051,27 +1051,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetOrderDetailsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOrderDetailsData(inValue)
+            Dim retVal As XLedger_Export.GetOrderDetailsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetOrderDetailsData(inValue)
             Return retVal.Body.GetOrderDetailsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPayrollRatesSimpleSchema(ByVal request As PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaRequest) As PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPayrollRatesSimpleSchema
+        Public Function GetPayrollRatesSimpleSchema(ByVal request As XLedger_Export.GetPayrollRatesSimpleSchemaRequest) As XLedger_Export.GetPayrollRatesSimpleSchemaResponse Implements XLedger_Export.ExportSoap.GetPayrollRatesSimpleSchema
             Return MyBase.Channel.GetPayrollRatesSimpleSchema(request)
         End Function
         
         Public Function GetPayrollRatesSimpleSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaRequest = New PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetPayrollRatesSimpleSchemaRequest = New XLedger_Export.GetPayrollRatesSimpleSchemaRequest()
+            inValue.Body = New XLedger_Export.GetPayrollRatesSimpleSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetPayrollRatesSimpleSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPayrollRatesSimpleSchema(inValue)
+            Dim retVal As XLedger_Export.GetPayrollRatesSimpleSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetPayrollRatesSimpleSchema(inValue)
             Return retVal.Body.GetPayrollRatesSimpleSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPayrollRatesSimpleData(ByVal request As PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataRequest) As PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPayrollRatesSimpleData
+        Public Function GetPayrollRatesSimpleData(ByVal request As XLedger_Export.GetPayrollRatesSimpleDataRequest) As XLedger_Export.GetPayrollRatesSimpleDataResponse Implements XLedger_Export.ExportSoap.GetPayrollRatesSimpleData
             Return MyBase.Channel.GetPayrollRatesSimpleData(request)
         End Function
         
@@ -1080,35 +1080,35 @@ Namespace XLedger_Export
         ''' text and filter after the credentials.
         ''' </summary>
         Public Function GetPayrollRatesSimpleData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataRequest = New PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataRequestBody()
+            Dim inValue As XLedger_Export.GetPayrollRatesSimpleDataRequest = New XLedger_Export.GetPayrollRatesSimpleDataRequest()
+            inValue.Body = New XLedger_Export.GetPayrollRatesSimpleDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
             inValue.Body.iEntityCode = iEntityCode
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetPayrollRatesSimpleDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPayrollRatesSimpleData(inValue)
+            Dim retVal As XLedger_Export.GetPayrollRatesSimpleDataResponse = CType(Me,XLedger_Export.ExportSoap).GetPayrollRatesSimpleData(inValue)
             Return retVal.Body.GetPayrollRatesSimpleDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPayrollSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetPayrollSummarySchemaRequest) As PelnoVik.XLedger_Export.GetPayrollSummarySchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPayrollSummarySchema
+        Public Function GetPayrollSummarySchema(ByVal request As XLedger_Export.GetPayrollSummarySchemaRequest) As XLedger_Export.GetPayrollSummarySchemaResponse Implements XLedger_Export.ExportSoap.GetPayrollSummarySchema
             Return MyBase.Channel.GetPayrollSummarySchema(request)
         End Function
         
         Public Function GetPayrollSummarySchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPayrollSummarySchemaRequest = New PelnoVik.XLedger_Export.GetPayrollSummarySchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPayrollSummarySchemaRequestBody()
+            Dim inValue As XLedger_Export.GetPayrollSummarySchemaRequest = New XLedger_Export.GetPayrollSummarySchemaRequest()
+            inValue.Body = New XLedger_Export.GetPayrollSummarySchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetPayrollSummarySchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPayrollSummarySchema(inValue)
+            Dim retVal As XLedger_Export.GetPayrollSummarySchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetPayrollSummarySchema(inValue)
             Return retVal.Body.GetPayrollSummarySchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPayrollSummaryData(ByVal request As PelnoVik.XLedger_Export.GetPayrollSummaryDataRequest) As PelnoVik.XLedger_Export.GetPayrollSummaryDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPayrollSummaryData
+        Public Function GetPayrollSummaryData(ByVal request As XLedger_Export.GetPayrollSummaryDataRequest) As XLedger_Export.GetPayrollSummaryDataResponse Implements XLedger_Export.ExportSoap.GetPayrollSummaryData
             Return MyBase.Channel.GetPayrollSummaryData(request)
         End Function
         
@@ -1119,8 +1119,8 @@ Namespace XLedger_Export
         ''' empty value widens or narrows the selection is the service's decision.
         ''' </summary>
         Public Function GetPayrollSummaryData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal sEmployeeId As String, ByVal sPD As String, ByVal sAccount As String, ByVal bPaymentPeriod As Boolean, ByVal bShowEmployee As Boolean, ByVal bShowEmployeeId As Boolean, ByVal bShowPosition As Boolean, ByVal bShowPD As Boolean, ByVal bShowAccount As Boolean, ByVal bShowGLAnalysis As Boolean, ByVal bShowProposal As Boolean, ByVal bShowSequences As Boolean, ByVal bShowGenerated As Boolean) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPayrollSummaryDataRequest = New PelnoVik.XLedger_Export.GetPayrollSummaryDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPayrollSummaryDataRequestBody()
+            Dim inValue As XLedger_Export.GetPayrollSummaryDataRequest = New XLedger_Export.GetPayrollSummaryDataRequest()
+            inValue.Body = New XLedger_Export.GetPayrollSummaryDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1144,36 +1144,36 @@ Namespace XLedger_Export
             inValue.Body.bShowProposal = bShowProposal
             inValue.Body.bShowSequences = bShowSequences
             inValue.Body.bShowGenerated = bShowGenerated
-            Dim retVal As PelnoVik.XLedger_Export.GetPayrollSummaryDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPayrollSummaryData(inValue)
+            Dim retVal As XLedger_Export.GetPayrollSummaryDataResponse = CType(Me,XLedger_Export.ExportSoap).GetPayrollSummaryData(inValue)
             Return retVal.Body.GetPayrollSummaryDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPriceListSchema(ByVal request As PelnoVik.XLedger_Export.GetPriceListSchemaRequest) As PelnoVik.XLedger_Export.GetPriceListSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPriceListSchema
+        Public Function GetPriceListSchema(ByVal request As XLedger_Export.GetPriceListSchemaRequest) As XLedger_Export.GetPriceListSchemaResponse Implements XLedger_Export.ExportSoap.GetPriceListSchema
             Return MyBase.Channel.GetPriceListSchema(request)
         End Function
         
         Public Function GetPriceListSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPriceListSchemaRequest = New PelnoVik.XLedger_Export.GetPriceListSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPriceListSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetPriceListSchemaRequest = New XLedger_Export.GetPriceListSchemaRequest()
+            inValue.Body = New XLedger_Export.GetPriceListSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetPriceListSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPriceListSchema(inValue)
+            Dim retVal As XLedger_Export.GetPriceListSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetPriceListSchema(inValue)
             Return retVal.Body.GetPriceListSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPriceListData(ByVal request As PelnoVik.XLedger_Export.GetPriceListDataRequest) As PelnoVik.XLedger_Export.GetPriceListDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPriceListData
+        Public Function GetPriceListData(ByVal request As XLedger_Export.GetPriceListDataRequest) As XLedger_Export.GetPriceListDataResponse Implements XLedger_Export.ExportSoap.GetPriceListData
             Return MyBase.Channel.GetPriceListData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetPriceListData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPriceListDataRequest = New PelnoVik.XLedger_Export.GetPriceListDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPriceListDataRequestBody()
+        Public Function GetPriceListData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetPriceListDataRequest = New XLedger_Export.GetPriceListDataRequest()
+            inValue.Body = New XLedger_Export.GetPriceListDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1181,36 +1181,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetPriceListDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPriceListData(inValue)
+            Dim retVal As XLedger_Export.GetPriceListDataResponse = CType(Me,XLedger_Export.ExportSoap).GetPriceListData(inValue)
             Return retVal.Body.GetPriceListDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetProductSchema(ByVal request As PelnoVik.XLedger_Export.GetProductSchemaRequest) As PelnoVik.XLedger_Export.GetProductSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetProductSchema
+        Public Function GetProductSchema(ByVal request As XLedger_Export.GetProductSchemaRequest) As XLedger_Export.GetProductSchemaResponse Implements XLedger_Export.ExportSoap.GetProductSchema
             Return MyBase.Channel.GetProductSchema(request)
         End Function
         
         Public Function GetProductSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetProductSchemaRequest = New PelnoVik.XLedger_Export.GetProductSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetProductSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetProductSchemaRequest = New XLedger_Export.GetProductSchemaRequest()
+            inValue.Body = New XLedger_Export.GetProductSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetProductSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetProductSchema(inValue)
+            Dim retVal As XLedger_Export.GetProductSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetProductSchema(inValue)
             Return retVal.Body.GetProductSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetProductData(ByVal request As PelnoVik.XLedger_Export.GetProductDataRequest) As PelnoVik.XLedger_Export.GetProductDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetProductData
+        Public Function GetProductData(ByVal request As XLedger_Export.GetProductDataRequest) As XLedger_Export.GetProductDataResponse Implements XLedger_Export.ExportSoap.GetProductData
             Return MyBase.Channel.GetProductData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetProductData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetProductDataRequest = New PelnoVik.XLedger_Export.GetProductDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetProductDataRequestBody()
+        Public Function GetProductData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetProductDataRequest = New XLedger_Export.GetProductDataRequest()
+            inValue.Body = New XLedger_Export.GetProductDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1218,27 +1218,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetProductDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetProductData(inValue)
+            Dim retVal As XLedger_Export.GetProductDataResponse = CType(Me,XLedger_Export.ExportSoap).GetProductData(inValue)
             Return retVal.Body.GetProductDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetProjectSchema(ByVal request As PelnoVik.XLedger_Export.GetProjectSchemaRequest) As PelnoVik.XLedger_Export.GetProjectSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetProjectSchema
+        Public Function GetProjectSchema(ByVal request As XLedger_Export.GetProjectSchemaRequest) As XLedger_Export.GetProjectSchemaResponse Implements XLedger_Export.ExportSoap.GetProjectSchema
             Return MyBase.Channel.GetProjectSchema(request)
         End Function
         
         Public Function GetProjectSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetProjectSchemaRequest = New PelnoVik.XLedger_Export.GetProjectSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetProjectSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetProjectSchemaRequest = New XLedger_Export.GetProjectSchemaRequest()
+            inValue.Body = New XLedger_Export.GetProjectSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetProjectSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetProjectSchema(inValue)
+            Dim retVal As XLedger_Export.GetProjectSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetProjectSchema(inValue)
             Return retVal.Body.GetProjectSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetProjectData(ByVal request As PelnoVik.XLedger_Export.GetProjectDataRequest) As PelnoVik.XLedger_Export.GetProjectDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetProjectData
+        Public Function GetProjectData(ByVal request As XLedger_Export.GetProjectDataRequest) As XLedger_Export.GetProjectDataResponse Implements XLedger_Export.ExportSoap.GetProjectData
             Return MyBase.Channel.GetProjectData(request)
         End Function
         
@@ -1246,9 +1246,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. The many selection flags of GetProjectSummaryData are not
         ''' part of this call.
         ''' </summary>
-        Public Function GetProjectData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetProjectDataRequest = New PelnoVik.XLedger_Export.GetProjectDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetProjectDataRequestBody()
+        Public Function GetProjectData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetProjectDataRequest = New XLedger_Export.GetProjectDataRequest()
+            inValue.Body = New XLedger_Export.GetProjectDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1256,27 +1256,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetProjectDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetProjectData(inValue)
+            Dim retVal As XLedger_Export.GetProjectDataResponse = CType(Me,XLedger_Export.ExportSoap).GetProjectData(inValue)
             Return retVal.Body.GetProjectDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetProjectSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetProjectSummarySchemaRequest) As PelnoVik.XLedger_Export.GetProjectSummarySchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetProjectSummarySchema
+        Public Function GetProjectSummarySchema(ByVal request As XLedger_Export.GetProjectSummarySchemaRequest) As XLedger_Export.GetProjectSummarySchemaResponse Implements XLedger_Export.ExportSoap.GetProjectSummarySchema
             Return MyBase.Channel.GetProjectSummarySchema(request)
         End Function
         
         Public Function GetProjectSummarySchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetProjectSummarySchemaRequest = New PelnoVik.XLedger_Export.GetProjectSummarySchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetProjectSummarySchemaRequestBody()
+            Dim inValue As XLedger_Export.GetProjectSummarySchemaRequest = New XLedger_Export.GetProjectSummarySchemaRequest()
+            inValue.Body = New XLedger_Export.GetProjectSummarySchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetProjectSummarySchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetProjectSummarySchema(inValue)
+            Dim retVal As XLedger_Export.GetProjectSummarySchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetProjectSummarySchema(inValue)
             Return retVal.Body.GetProjectSummarySchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetProjectSummaryData(ByVal request As PelnoVik.XLedger_Export.GetProjectSummaryDataRequest) As PelnoVik.XLedger_Export.GetProjectSummaryDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetProjectSummaryData
+        Public Function GetProjectSummaryData(ByVal request As XLedger_Export.GetProjectSummaryDataRequest) As XLedger_Export.GetProjectSummaryDataResponse Implements XLedger_Export.ExportSoap.GetProjectSummaryData
             Return MyBase.Channel.GetProjectSummaryData(request)
         End Function
         
@@ -1288,9 +1288,9 @@ Namespace XLedger_Export
         ''' bShowHours:=True, guards against that. Each flag is sent as True or False; the method
         ''' cannot leave one out.
         ''' </summary>
-        Public Function GetProjectSummaryData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lPMProjectFilter As Long, ByVal lPMQryInvoiceFilter As Long, ByVal lPMFieldFlag As Long, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal bShowProjectGroup As Boolean, ByVal bShowProjectManager As Boolean, ByVal bShowProject As Boolean, ByVal bShowSubledger As Boolean, ByVal bShowGLObject1 As Boolean, ByVal bShowGLObject2 As Boolean, ByVal bShowXGL As Boolean, ByVal bShowHours As Boolean, ByVal bShowPlanning As Boolean, ByVal bShowHoursMargin As Boolean, ByVal bShowExpenseLedger As Boolean, ByVal bShowPurchase As Boolean, ByVal bShowInvoiceTypes As Boolean, ByVal bShowInvoicing As Boolean, ByVal bShowEstimate As Boolean, ByVal bShowCompletion As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetProjectSummaryDataRequest = New PelnoVik.XLedger_Export.GetProjectSummaryDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetProjectSummaryDataRequestBody()
+        Public Function GetProjectSummaryData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lPMProjectFilter As Long, ByVal lPMQryInvoiceFilter As Long, ByVal lPMFieldFlag As Long, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal bShowProjectGroup As Boolean, ByVal bShowProjectManager As Boolean, ByVal bShowProject As Boolean, ByVal bShowSubledger As Boolean, ByVal bShowGLObject1 As Boolean, ByVal bShowGLObject2 As Boolean, ByVal bShowXGL As Boolean, ByVal bShowHours As Boolean, ByVal bShowPlanning As Boolean, ByVal bShowHoursMargin As Boolean, ByVal bShowExpenseLedger As Boolean, ByVal bShowPurchase As Boolean, ByVal bShowInvoiceTypes As Boolean, ByVal bShowInvoicing As Boolean, ByVal bShowEstimate As Boolean, ByVal bShowCompletion As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetProjectSummaryDataRequest = New XLedger_Export.GetProjectSummaryDataRequest()
+            inValue.Body = New XLedger_Export.GetProjectSummaryDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1327,27 +1327,27 @@ Namespace XLedger_Export
             ' As with the other data calls, the reply body is read straight into the returned
             ' string. If the result element is missing, Nothing comes back rather than an
             ' exception.
-            Dim retVal As PelnoVik.XLedger_Export.GetProjectSummaryDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetProjectSummaryData(inValue)
+            Dim retVal As XLedger_Export.GetProjectSummaryDataResponse = CType(Me,XLedger_Export.ExportSoap).GetProjectSummaryData(inValue)
             Return retVal.Body.GetProjectSummaryDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesOrdersSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersSchemaRequest) As PelnoVik.XLedger_Export.GetSalesOrdersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesOrdersSchema
+        Public Function GetSalesOrdersSchema(ByVal request As XLedger_Export.GetSalesOrdersSchemaRequest) As XLedger_Export.GetSalesOrdersSchemaResponse Implements XLedger_Export.ExportSoap.GetSalesOrdersSchema
             Return MyBase.Channel.GetSalesOrdersSchema(request)
         End Function
         
         Public Function GetSalesOrdersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesOrdersSchemaRequest = New PelnoVik.XLedger_Export.GetSalesOrdersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesOrdersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSalesOrdersSchemaRequest = New XLedger_Export.GetSalesOrdersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSalesOrdersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesOrdersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesOrdersSchema(inValue)
+            Dim retVal As XLedger_Export.GetSalesOrdersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesOrdersSchema(inValue)
             Return retVal.Body.GetSalesOrdersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesOrdersData(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersDataRequest) As PelnoVik.XLedger_Export.GetSalesOrdersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesOrdersData
+        Public Function GetSalesOrdersData(ByVal request As XLedger_Export.GetSalesOrdersDataRequest) As XLedger_Export.GetSalesOrdersDataResponse Implements XLedger_Export.ExportSoap.GetSalesOrdersData
             Return MyBase.Channel.GetSalesOrdersData(request)
         End Function
         
@@ -1358,9 +1358,9 @@ Namespace XLedger_Export
         ''' caller wanting an open range must choose a value for that end. sExtSysOrderNo is sent as
         ''' given.
         ''' </summary>
-        Public Function GetSalesOrdersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lOrderNoFrom As Long, ByVal lOrderNoTo As Long, ByVal lInvoiceNoFrom As Long, ByVal lInvoiceNoTo As Long, ByVal dInvoceDateFrom As Date, ByVal dInvoceDateTo As Date, ByVal sExtSysOrderNo As String, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesOrdersDataRequest = New PelnoVik.XLedger_Export.GetSalesOrdersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesOrdersDataRequestBody()
+        Public Function GetSalesOrdersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lOrderNoFrom As Long, ByVal lOrderNoTo As Long, ByVal lInvoiceNoFrom As Long, ByVal lInvoiceNoTo As Long, ByVal dInvoceDateFrom As Date, ByVal dInvoceDateTo As Date, ByVal sExtSysOrderNo As String, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetSalesOrdersDataRequest = New XLedger_Export.GetSalesOrdersDataRequest()
+            inValue.Body = New XLedger_Export.GetSalesOrdersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1377,27 +1377,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesOrdersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesOrdersData(inValue)
+            Dim retVal As XLedger_Export.GetSalesOrdersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesOrdersData(inValue)
             Return retVal.Body.GetSalesOrdersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesOrdersSimpleSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaRequest) As PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesOrdersSimpleSchema
+        Public Function GetSalesOrdersSimpleSchema(ByVal request As XLedger_Export.GetSalesOrdersSimpleSchemaRequest) As XLedger_Export.GetSalesOrdersSimpleSchemaResponse Implements XLedger_Export.ExportSoap.GetSalesOrdersSimpleSchema
             Return MyBase.Channel.GetSalesOrdersSimpleSchema(request)
         End Function
         
         Public Function GetSalesOrdersSimpleSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaRequest = New PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSalesOrdersSimpleSchemaRequest = New XLedger_Export.GetSalesOrdersSimpleSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSalesOrdersSimpleSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesOrdersSimpleSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesOrdersSimpleSchema(inValue)
+            Dim retVal As XLedger_Export.GetSalesOrdersSimpleSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesOrdersSimpleSchema(inValue)
             Return retVal.Body.GetSalesOrdersSimpleSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesOrdersSimpleData(ByVal request As PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataRequest) As PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesOrdersSimpleData
+        Public Function GetSalesOrdersSimpleData(ByVal request As XLedger_Export.GetSalesOrdersSimpleDataRequest) As XLedger_Export.GetSalesOrdersSimpleDataResponse Implements XLedger_Export.ExportSoap.GetSalesOrdersSimpleData
             Return MyBase.Channel.GetSalesOrdersSimpleData(request)
         End Function
         
@@ -1405,9 +1405,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. None of the number or date ranges of GetSalesOrdersData are
         ''' taken here.
         ''' </summary>
-        Public Function GetSalesOrdersSimpleData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataRequest = New PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataRequestBody()
+        Public Function GetSalesOrdersSimpleData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetSalesOrdersSimpleDataRequest = New XLedger_Export.GetSalesOrdersSimpleDataRequest()
+            inValue.Body = New XLedger_Export.GetSalesOrdersSimpleDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1415,36 +1415,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesOrdersSimpleDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesOrdersSimpleData(inValue)
+            Dim retVal As XLedger_Export.GetSalesOrdersSimpleDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesOrdersSimpleData(inValue)
             Return retVal.Body.GetSalesOrdersSimpleDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesOrderDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesOrderDetailsSchema
+        Public Function GetSalesOrderDetailsSchema(ByVal request As XLedger_Export.GetSalesOrderDetailsSchemaRequest) As XLedger_Export.GetSalesOrderDetailsSchemaResponse Implements XLedger_Export.ExportSoap.GetSalesOrderDetailsSchema
             Return MyBase.Channel.GetSalesOrderDetailsSchema(request)
         End Function
         
         Public Function GetSalesOrderDetailsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaRequest = New PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSalesOrderDetailsSchemaRequest = New XLedger_Export.GetSalesOrderDetailsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSalesOrderDetailsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesOrderDetailsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesOrderDetailsSchema(inValue)
+            Dim retVal As XLedger_Export.GetSalesOrderDetailsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesOrderDetailsSchema(inValue)
             Return retVal.Body.GetSalesOrderDetailsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesOrderDetailsData(ByVal request As PelnoVik.XLedger_Export.GetSalesOrderDetailsDataRequest) As PelnoVik.XLedger_Export.GetSalesOrderDetailsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesOrderDetailsData
+        Public Function GetSalesOrderDetailsData(ByVal request As XLedger_Export.GetSalesOrderDetailsDataRequest) As XLedger_Export.GetSalesOrderDetailsDataResponse Implements XLedger_Export.ExportSoap.GetSalesOrderDetailsData
             Return MyBase.Channel.GetSalesOrderDetailsData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetSalesOrderDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesOrderDetailsDataRequest = New PelnoVik.XLedger_Export.GetSalesOrderDetailsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesOrderDetailsDataRequestBody()
+        Public Function GetSalesOrderDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetSalesOrderDetailsDataRequest = New XLedger_Export.GetSalesOrderDetailsDataRequest()
+            inValue.Body = New XLedger_Export.GetSalesOrderDetailsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1452,36 +1452,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesOrderDetailsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesOrderDetailsData(inValue)
+            Dim retVal As XLedger_Export.GetSalesOrderDetailsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesOrderDetailsData(inValue)
             Return retVal.Body.GetSalesOrderDetailsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSimpleAccountBalanceSchema(ByVal request As PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaRequest) As PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSimpleAccountBalanceSchema
+        Public Function GetSimpleAccountBalanceSchema(ByVal request As XLedger_Export.GetSimpleAccountBalanceSchemaRequest) As XLedger_Export.GetSimpleAccountBalanceSchemaResponse Implements XLedger_Export.ExportSoap.GetSimpleAccountBalanceSchema
             Return MyBase.Channel.GetSimpleAccountBalanceSchema(request)
         End Function
         
         Public Function GetSimpleAccountBalanceSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaRequest = New PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSimpleAccountBalanceSchemaRequest = New XLedger_Export.GetSimpleAccountBalanceSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSimpleAccountBalanceSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSimpleAccountBalanceSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSimpleAccountBalanceSchema(inValue)
+            Dim retVal As XLedger_Export.GetSimpleAccountBalanceSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSimpleAccountBalanceSchema(inValue)
             Return retVal.Body.GetSimpleAccountBalanceSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSimpleAccountBalanceData(ByVal request As PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataRequest) As PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSimpleAccountBalanceData
+        Public Function GetSimpleAccountBalanceData(ByVal request As XLedger_Export.GetSimpleAccountBalanceDataRequest) As XLedger_Export.GetSimpleAccountBalanceDataResponse Implements XLedger_Export.ExportSoap.GetSimpleAccountBalanceData
             Return MyBase.Channel.GetSimpleAccountBalanceData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetSimpleAccountBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataRequest = New PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataRequestBody()
+        Public Function GetSimpleAccountBalanceData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetSimpleAccountBalanceDataRequest = New XLedger_Export.GetSimpleAccountBalanceDataRequest()
+            inValue.Body = New XLedger_Export.GetSimpleAccountBalanceDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1489,27 +1489,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetSimpleAccountBalanceDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSimpleAccountBalanceData(inValue)
+            Dim retVal As XLedger_Export.GetSimpleAccountBalanceDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSimpleAccountBalanceData(inValue)
             Return retVal.Body.GetSimpleAccountBalanceDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSoDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetSoDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetSoDetailsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSoDetailsSchema
+        Public Function GetSoDetailsSchema(ByVal request As XLedger_Export.GetSoDetailsSchemaRequest) As XLedger_Export.GetSoDetailsSchemaResponse Implements XLedger_Export.ExportSoap.GetSoDetailsSchema
             Return MyBase.Channel.GetSoDetailsSchema(request)
         End Function
         
         Public Function GetSoDetailsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSoDetailsSchemaRequest = New PelnoVik.XLedger_Export.GetSoDetailsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSoDetailsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSoDetailsSchemaRequest = New XLedger_Export.GetSoDetailsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSoDetailsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSoDetailsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSoDetailsSchema(inValue)
+            Dim retVal As XLedger_Export.GetSoDetailsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSoDetailsSchema(inValue)
             Return retVal.Body.GetSoDetailsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSoDetailsData(ByVal request As PelnoVik.XLedger_Export.GetSoDetailsDataRequest) As PelnoVik.XLedger_Export.GetSoDetailsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSoDetailsData
+        Public Function GetSoDetailsData(ByVal request As XLedger_Export.GetSoDetailsDataRequest) As XLedger_Export.GetSoDetailsDataResponse Implements XLedger_Export.ExportSoap.GetSoDetailsData
             Return MyBase.Channel.GetSoDetailsData(request)
         End Function
         
@@ -1517,9 +1517,9 @@ Namespace XLedger_Export
         ''' The usual data call shape, separate from GetSalesOrderDetailsData and returning its own
         ''' string.
         ''' </summary>
-        Public Function GetSoDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSoDetailsDataRequest = New PelnoVik.XLedger_Export.GetSoDetailsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSoDetailsDataRequestBody()
+        Public Function GetSoDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetSoDetailsDataRequest = New XLedger_Export.GetSoDetailsDataRequest()
+            inValue.Body = New XLedger_Export.GetSoDetailsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1527,36 +1527,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetSoDetailsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSoDetailsData(inValue)
+            Dim retVal As XLedger_Export.GetSoDetailsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSoDetailsData(inValue)
             Return retVal.Body.GetSoDetailsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSuppliersSchema(ByVal request As PelnoVik.XLedger_Export.GetSuppliersSchemaRequest) As PelnoVik.XLedger_Export.GetSuppliersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSuppliersSchema
+        Public Function GetSuppliersSchema(ByVal request As XLedger_Export.GetSuppliersSchemaRequest) As XLedger_Export.GetSuppliersSchemaResponse Implements XLedger_Export.ExportSoap.GetSuppliersSchema
             Return MyBase.Channel.GetSuppliersSchema(request)
         End Function
         
         Public Function GetSuppliersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSuppliersSchemaRequest = New PelnoVik.XLedger_Export.GetSuppliersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSuppliersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSuppliersSchemaRequest = New XLedger_Export.GetSuppliersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSuppliersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSuppliersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSuppliersSchema(inValue)
+            Dim retVal As XLedger_Export.GetSuppliersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSuppliersSchema(inValue)
             Return retVal.Body.GetSuppliersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSuppliersData(ByVal request As PelnoVik.XLedger_Export.GetSuppliersDataRequest) As PelnoVik.XLedger_Export.GetSuppliersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSuppliersData
+        Public Function GetSuppliersData(ByVal request As XLedger_Export.GetSuppliersDataRequest) As XLedger_Export.GetSuppliersDataResponse Implements XLedger_Export.ExportSoap.GetSuppliersData
             Return MyBase.Channel.GetSuppliersData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetSuppliersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSuppliersDataRequest = New PelnoVik.XLedger_Export.GetSuppliersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSuppliersDataRequestBody()
+        Public Function GetSuppliersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetSuppliersDataRequest = New XLedger_Export.GetSuppliersDataRequest()
+            inValue.Body = New XLedger_Export.GetSuppliersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1564,36 +1564,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetSuppliersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSuppliersData(inValue)
+            Dim retVal As XLedger_Export.GetSuppliersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSuppliersData(inValue)
             Return retVal.Body.GetSuppliersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSupplierTransactionsSchema(ByVal request As PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaRequest) As PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSupplierTransactionsSchema
+        Public Function GetSupplierTransactionsSchema(ByVal request As XLedger_Export.GetSupplierTransactionsSchemaRequest) As XLedger_Export.GetSupplierTransactionsSchemaResponse Implements XLedger_Export.ExportSoap.GetSupplierTransactionsSchema
             Return MyBase.Channel.GetSupplierTransactionsSchema(request)
         End Function
         
         Public Function GetSupplierTransactionsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaRequest = New PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSupplierTransactionsSchemaRequest = New XLedger_Export.GetSupplierTransactionsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSupplierTransactionsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSupplierTransactionsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSupplierTransactionsSchema(inValue)
+            Dim retVal As XLedger_Export.GetSupplierTransactionsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSupplierTransactionsSchema(inValue)
             Return retVal.Body.GetSupplierTransactionsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSupplierTransactionsData(ByVal request As PelnoVik.XLedger_Export.GetSupplierTransactionsDataRequest) As PelnoVik.XLedger_Export.GetSupplierTransactionsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSupplierTransactionsData
+        Public Function GetSupplierTransactionsData(ByVal request As XLedger_Export.GetSupplierTransactionsDataRequest) As XLedger_Export.GetSupplierTransactionsDataResponse Implements XLedger_Export.ExportSoap.GetSupplierTransactionsData
             Return MyBase.Channel.GetSupplierTransactionsData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape, matching GetCustomerTransactionsData argument for argument.
         ''' </summary>
-        Public Function GetSupplierTransactionsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSupplierTransactionsDataRequest = New PelnoVik.XLedger_Export.GetSupplierTransactionsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSupplierTransactionsDataRequestBody()
+        Public Function GetSupplierTransactionsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetSupplierTransactionsDataRequest = New XLedger_Export.GetSupplierTransactionsDataRequest()
+            inValue.Body = New XLedger_Export.GetSupplierTransactionsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1601,27 +1601,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetSupplierTransactionsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSupplierTransactionsData(inValue)
+            Dim retVal As XLedger_Export.GetSupplierTransactionsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSupplierTransactionsData(inValue)
             Return retVal.Body.GetSupplierTransactionsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTaxAssesmentSchema(ByVal request As PelnoVik.XLedger_Export.GetTaxAssesmentSchemaRequest) As PelnoVik.XLedger_Export.GetTaxAssesmentSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTaxAssesmentSchema
+        Public Function GetTaxAssesmentSchema(ByVal request As XLedger_Export.GetTaxAssesmentSchemaRequest) As XLedger_Export.GetTaxAssesmentSchemaResponse Implements XLedger_Export.ExportSoap.GetTaxAssesmentSchema
             Return MyBase.Channel.GetTaxAssesmentSchema(request)
         End Function
         
         Public Function GetTaxAssesmentSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTaxAssesmentSchemaRequest = New PelnoVik.XLedger_Export.GetTaxAssesmentSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTaxAssesmentSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetTaxAssesmentSchemaRequest = New XLedger_Export.GetTaxAssesmentSchemaRequest()
+            inValue.Body = New XLedger_Export.GetTaxAssesmentSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetTaxAssesmentSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTaxAssesmentSchema(inValue)
+            Dim retVal As XLedger_Export.GetTaxAssesmentSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetTaxAssesmentSchema(inValue)
             Return retVal.Body.GetTaxAssesmentSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTaxAssesmentData(ByVal request As PelnoVik.XLedger_Export.GetTaxAssesmentDataRequest) As PelnoVik.XLedger_Export.GetTaxAssesmentDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTaxAssesmentData
+        Public Function GetTaxAssesmentData(ByVal request As XLedger_Export.GetTaxAssesmentDataRequest) As XLedger_Export.GetTaxAssesmentDataResponse Implements XLedger_Export.ExportSoap.GetTaxAssesmentData
             Return MyBase.Channel.GetTaxAssesmentData(request)
         End Function
         
@@ -1630,34 +1630,34 @@ Namespace XLedger_Export
         ''' text, filter or option. The fiscal year is a plain Integer with no local check.
         ''' </summary>
         Public Function GetTaxAssesmentData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal iFiscalYear As Integer) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTaxAssesmentDataRequest = New PelnoVik.XLedger_Export.GetTaxAssesmentDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTaxAssesmentDataRequestBody()
+            Dim inValue As XLedger_Export.GetTaxAssesmentDataRequest = New XLedger_Export.GetTaxAssesmentDataRequest()
+            inValue.Body = New XLedger_Export.GetTaxAssesmentDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
             inValue.Body.iEntityCode = iEntityCode
             inValue.Body.iFiscalYear = iFiscalYear
-            Dim retVal As PelnoVik.XLedger_Export.GetTaxAssesmentDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTaxAssesmentData(inValue)
+            Dim retVal As XLedger_Export.GetTaxAssesmentDataResponse = CType(Me,XLedger_Export.ExportSoap).GetTaxAssesmentData(inValue)
             Return retVal.Body.GetTaxAssesmentDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTimesheetEntriesSchema(ByVal request As PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaRequest) As PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTimesheetEntriesSchema
+        Public Function GetTimesheetEntriesSchema(ByVal request As XLedger_Export.GetTimesheetEntriesSchemaRequest) As XLedger_Export.GetTimesheetEntriesSchemaResponse Implements XLedger_Export.ExportSoap.GetTimesheetEntriesSchema
             Return MyBase.Channel.GetTimesheetEntriesSchema(request)
         End Function
         
         Public Function GetTimesheetEntriesSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaRequest = New PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetTimesheetEntriesSchemaRequest = New XLedger_Export.GetTimesheetEntriesSchemaRequest()
+            inValue.Body = New XLedger_Export.GetTimesheetEntriesSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetTimesheetEntriesSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTimesheetEntriesSchema(inValue)
+            Dim retVal As XLedger_Export.GetTimesheetEntriesSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetTimesheetEntriesSchema(inValue)
             Return retVal.Body.GetTimesheetEntriesSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTimesheetEntriesData(ByVal request As PelnoVik.XLedger_Export.GetTimesheetEntriesDataRequest) As PelnoVik.XLedger_Export.GetTimesheetEntriesDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTimesheetEntriesData
+        Public Function GetTimesheetEntriesData(ByVal request As XLedger_Export.GetTimesheetEntriesDataRequest) As XLedger_Export.GetTimesheetEntriesDataResponse Implements XLedger_Export.ExportSoap.GetTimesheetEntriesData
             Return MyBase.Channel.GetTimesheetEntriesData(request)
         End Function
         
@@ -1666,9 +1666,9 @@ Namespace XLedger_Export
         ''' rules. Both are sent, an unset value is Date.MinValue, no order check is made here, and
         ''' the Kind controls the written offset.
         ''' </summary>
-        Public Function GetTimesheetEntriesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTimesheetEntriesDataRequest = New PelnoVik.XLedger_Export.GetTimesheetEntriesDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTimesheetEntriesDataRequestBody()
+        Public Function GetTimesheetEntriesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetTimesheetEntriesDataRequest = New XLedger_Export.GetTimesheetEntriesDataRequest()
+            inValue.Body = New XLedger_Export.GetTimesheetEntriesDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1678,27 +1678,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetTimesheetEntriesDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTimesheetEntriesData(inValue)
+            Dim retVal As XLedger_Export.GetTimesheetEntriesDataResponse = CType(Me,XLedger_Export.ExportSoap).GetTimesheetEntriesData(inValue)
             Return retVal.Body.GetTimesheetEntriesDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTimesheetSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetTimesheetSummarySchemaRequest) As PelnoVik.XLedger_Export.GetTimesheetSummarySchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTimesheetSummarySchema
+        Public Function GetTimesheetSummarySchema(ByVal request As XLedger_Export.GetTimesheetSummarySchemaRequest) As XLedger_Export.GetTimesheetSummarySchemaResponse Implements XLedger_Export.ExportSoap.GetTimesheetSummarySchema
             Return MyBase.Channel.GetTimesheetSummarySchema(request)
         End Function
         
         Public Function GetTimesheetSummarySchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTimesheetSummarySchemaRequest = New PelnoVik.XLedger_Export.GetTimesheetSummarySchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTimesheetSummarySchemaRequestBody()
+            Dim inValue As XLedger_Export.GetTimesheetSummarySchemaRequest = New XLedger_Export.GetTimesheetSummarySchemaRequest()
+            inValue.Body = New XLedger_Export.GetTimesheetSummarySchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetTimesheetSummarySchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTimesheetSummarySchema(inValue)
+            Dim retVal As XLedger_Export.GetTimesheetSummarySchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetTimesheetSummarySchema(inValue)
             Return retVal.Body.GetTimesheetSummarySchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTimesheetSummaryData(ByVal request As PelnoVik.XLedger_Export.GetTimesheetSummaryDataRequest) As PelnoVik.XLedger_Export.GetTimesheetSummaryDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTimesheetSummaryData
+        Public Function GetTimesheetSummaryData(ByVal request As XLedger_Export.GetTimesheetSummaryDataRequest) As XLedger_Export.GetTimesheetSummaryDataResponse Implements XLedger_Export.ExportSoap.GetTimesheetSummaryData
             Return MyBase.Channel.GetTimesheetSummaryData(request)
         End Function
         
@@ -1710,9 +1710,9 @@ Namespace XLedger_Export
         ''' the two lists differ in length and order. A call cannot be copied from one method to the
         ''' other by position.
         ''' </summary>
-        Public Function GetTimesheetSummaryData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lPMProjectFilter As Long, ByVal lPMFieldFlag As Long, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal bShowEmployeeManager As Boolean, ByVal bShowEmployee As Boolean, ByVal bShowProjectGroup As Boolean, ByVal bShowProjectManager As Boolean, ByVal bShowProject As Boolean, ByVal bShowSubledger As Boolean, ByVal bShowAssignment As Boolean, ByVal bShowActivity As Boolean, ByVal bShowObject As Boolean, ByVal bShowObjectValue As Boolean, ByVal bShowTimeType As Boolean, ByVal bShowGLObject1 As Boolean, ByVal bShowGLObject2 As Boolean, ByVal bShowXGL As Boolean, ByVal bShowHours As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTimesheetSummaryDataRequest = New PelnoVik.XLedger_Export.GetTimesheetSummaryDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTimesheetSummaryDataRequestBody()
+        Public Function GetTimesheetSummaryData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal lPMProjectFilter As Long, ByVal lPMFieldFlag As Long, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal bShowEmployeeManager As Boolean, ByVal bShowEmployee As Boolean, ByVal bShowProjectGroup As Boolean, ByVal bShowProjectManager As Boolean, ByVal bShowProject As Boolean, ByVal bShowSubledger As Boolean, ByVal bShowAssignment As Boolean, ByVal bShowActivity As Boolean, ByVal bShowObject As Boolean, ByVal bShowObjectValue As Boolean, ByVal bShowTimeType As Boolean, ByVal bShowGLObject1 As Boolean, ByVal bShowGLObject2 As Boolean, ByVal bShowXGL As Boolean, ByVal bShowHours As Boolean, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetTimesheetSummaryDataRequest = New XLedger_Export.GetTimesheetSummaryDataRequest()
+            inValue.Body = New XLedger_Export.GetTimesheetSummaryDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1741,27 +1741,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetTimesheetSummaryDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTimesheetSummaryData(inValue)
+            Dim retVal As XLedger_Export.GetTimesheetSummaryDataResponse = CType(Me,XLedger_Export.ExportSoap).GetTimesheetSummaryData(inValue)
             Return retVal.Body.GetTimesheetSummaryDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetWorkOrdersSchema(ByVal request As PelnoVik.XLedger_Export.GetWorkOrdersSchemaRequest) As PelnoVik.XLedger_Export.GetWorkOrdersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetWorkOrdersSchema
+        Public Function GetWorkOrdersSchema(ByVal request As XLedger_Export.GetWorkOrdersSchemaRequest) As XLedger_Export.GetWorkOrdersSchemaResponse Implements XLedger_Export.ExportSoap.GetWorkOrdersSchema
             Return MyBase.Channel.GetWorkOrdersSchema(request)
         End Function
         
         Public Function GetWorkOrdersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetWorkOrdersSchemaRequest = New PelnoVik.XLedger_Export.GetWorkOrdersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetWorkOrdersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetWorkOrdersSchemaRequest = New XLedger_Export.GetWorkOrdersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetWorkOrdersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetWorkOrdersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetWorkOrdersSchema(inValue)
+            Dim retVal As XLedger_Export.GetWorkOrdersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetWorkOrdersSchema(inValue)
             Return retVal.Body.GetWorkOrdersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetWorkOrdersData(ByVal request As PelnoVik.XLedger_Export.GetWorkOrdersDataRequest) As PelnoVik.XLedger_Export.GetWorkOrdersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetWorkOrdersData
+        Public Function GetWorkOrdersData(ByVal request As XLedger_Export.GetWorkOrdersDataRequest) As XLedger_Export.GetWorkOrdersDataResponse Implements XLedger_Export.ExportSoap.GetWorkOrdersData
             Return MyBase.Channel.GetWorkOrdersData(request)
         End Function
         
@@ -1769,9 +1769,9 @@ Namespace XLedger_Export
         ''' Takes one Date, dDate, not a range. As a value type it is always sent, and an unset one
         ''' goes as Date.MinValue. Free text, filter and option follow as usual.
         ''' </summary>
-        Public Function GetWorkOrdersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDate As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetWorkOrdersDataRequest = New PelnoVik.XLedger_Export.GetWorkOrdersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetWorkOrdersDataRequestBody()
+        Public Function GetWorkOrdersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDate As Date, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetWorkOrdersDataRequest = New XLedger_Export.GetWorkOrdersDataRequest()
+            inValue.Body = New XLedger_Export.GetWorkOrdersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1780,27 +1780,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetWorkOrdersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetWorkOrdersData(inValue)
+            Dim retVal As XLedger_Export.GetWorkOrdersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetWorkOrdersData(inValue)
             Return retVal.Body.GetWorkOrdersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetXCubeSchema(ByVal request As PelnoVik.XLedger_Export.GetXCubeSchemaRequest) As PelnoVik.XLedger_Export.GetXCubeSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetXCubeSchema
+        Public Function GetXCubeSchema(ByVal request As XLedger_Export.GetXCubeSchemaRequest) As XLedger_Export.GetXCubeSchemaResponse Implements XLedger_Export.ExportSoap.GetXCubeSchema
             Return MyBase.Channel.GetXCubeSchema(request)
         End Function
         
         Public Function GetXCubeSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetXCubeSchemaRequest = New PelnoVik.XLedger_Export.GetXCubeSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetXCubeSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetXCubeSchemaRequest = New XLedger_Export.GetXCubeSchemaRequest()
+            inValue.Body = New XLedger_Export.GetXCubeSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetXCubeSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetXCubeSchema(inValue)
+            Dim retVal As XLedger_Export.GetXCubeSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetXCubeSchema(inValue)
             Return retVal.Body.GetXCubeSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetXCubeData(ByVal request As PelnoVik.XLedger_Export.GetXCubeDataRequest) As PelnoVik.XLedger_Export.GetXCubeDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetXCubeData
+        Public Function GetXCubeData(ByVal request As XLedger_Export.GetXCubeDataRequest) As XLedger_Export.GetXCubeDataResponse Implements XLedger_Export.ExportSoap.GetXCubeData
             Return MyBase.Channel.GetXCubeData(request)
         End Function
         
@@ -1810,8 +1810,8 @@ Namespace XLedger_Export
         ''' sTemplate is sent as given. There is no free text and no option, only sFilter.
         ''' </summary>
         Public Function GetXCubeData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sTemplate As String, ByVal sPeriodFrom As String, ByVal sPeriodTo As String, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetXCubeDataRequest = New PelnoVik.XLedger_Export.GetXCubeDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetXCubeDataRequestBody()
+            Dim inValue As XLedger_Export.GetXCubeDataRequest = New XLedger_Export.GetXCubeDataRequest()
+            inValue.Body = New XLedger_Export.GetXCubeDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1820,27 +1820,27 @@ Namespace XLedger_Export
             inValue.Body.sPeriodFrom = sPeriodFrom
             inValue.Body.sPeriodTo = sPeriodTo
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetXCubeDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetXCubeData(inValue)
+            Dim retVal As XLedger_Export.GetXCubeDataResponse = CType(Me,XLedger_Export.ExportSoap).GetXCubeData(inValue)
             Return retVal.Body.GetXCubeDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTaskSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetTaskSummarySchemaRequest) As PelnoVik.XLedger_Export.GetTaskSummarySchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTaskSummarySchema
+        Public Function GetTaskSummarySchema(ByVal request As XLedger_Export.GetTaskSummarySchemaRequest) As XLedger_Export.GetTaskSummarySchemaResponse Implements XLedger_Export.ExportSoap.GetTaskSummarySchema
             Return MyBase.Channel.GetTaskSummarySchema(request)
         End Function
         
         Public Function GetTaskSummarySchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTaskSummarySchemaRequest = New PelnoVik.XLedger_Export.GetTaskSummarySchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTaskSummarySchemaRequestBody()
+            Dim inValue As XLedger_Export.GetTaskSummarySchemaRequest = New XLedger_Export.GetTaskSummarySchemaRequest()
+            inValue.Body = New XLedger_Export.GetTaskSummarySchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetTaskSummarySchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTaskSummarySchema(inValue)
+            Dim retVal As XLedger_Export.GetTaskSummarySchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetTaskSummarySchema(inValue)
             Return retVal.Body.GetTaskSummarySchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetTaskSummaryData(ByVal request As PelnoVik.XLedger_Export.GetTaskSummaryDataRequest) As PelnoVik.XLedger_Export.GetTaskSummaryDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetTaskSummaryData
+        Public Function GetTaskSummaryData(ByVal request As XLedger_Export.GetTaskSummaryDataRequest) As XLedger_Export.GetTaskSummaryDataResponse Implements XLedger_Export.ExportSoap.GetTaskSummaryData
             Return MyBase.Channel.GetTaskSummaryData(request)
         End Function
         
@@ -1850,8 +1850,8 @@ Namespace XLedger_Export
         ''' False. lRsMenuGrp is passed through unchanged.
         ''' </summary>
         Public Function GetTaskSummaryData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sUserID As String, ByVal lRsMenuGrp As Long, ByVal bPerOwner As Boolean, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetTaskSummaryDataRequest = New PelnoVik.XLedger_Export.GetTaskSummaryDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetTaskSummaryDataRequestBody()
+            Dim inValue As XLedger_Export.GetTaskSummaryDataRequest = New XLedger_Export.GetTaskSummaryDataRequest()
+            inValue.Body = New XLedger_Export.GetTaskSummaryDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1860,27 +1860,27 @@ Namespace XLedger_Export
             inValue.Body.lRsMenuGrp = lRsMenuGrp
             inValue.Body.bPerOwner = bPerOwner
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetTaskSummaryDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetTaskSummaryData(inValue)
+            Dim retVal As XLedger_Export.GetTaskSummaryDataResponse = CType(Me,XLedger_Export.ExportSoap).GetTaskSummaryData(inValue)
             Return retVal.Body.GetTaskSummaryDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetApprovalTasksSummarySchema(ByVal request As PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaRequest) As PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetApprovalTasksSummarySchema
+        Public Function GetApprovalTasksSummarySchema(ByVal request As XLedger_Export.GetApprovalTasksSummarySchemaRequest) As XLedger_Export.GetApprovalTasksSummarySchemaResponse Implements XLedger_Export.ExportSoap.GetApprovalTasksSummarySchema
             Return MyBase.Channel.GetApprovalTasksSummarySchema(request)
         End Function
         
         Public Function GetApprovalTasksSummarySchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaRequest = New PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaRequestBody()
+            Dim inValue As XLedger_Export.GetApprovalTasksSummarySchemaRequest = New XLedger_Export.GetApprovalTasksSummarySchemaRequest()
+            inValue.Body = New XLedger_Export.GetApprovalTasksSummarySchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetApprovalTasksSummarySchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetApprovalTasksSummarySchema(inValue)
+            Dim retVal As XLedger_Export.GetApprovalTasksSummarySchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetApprovalTasksSummarySchema(inValue)
             Return retVal.Body.GetApprovalTasksSummarySchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetApprovalTasksSummaryData(ByVal request As PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataRequest) As PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetApprovalTasksSummaryData
+        Public Function GetApprovalTasksSummaryData(ByVal request As XLedger_Export.GetApprovalTasksSummaryDataRequest) As XLedger_Export.GetApprovalTasksSummaryDataResponse Implements XLedger_Export.ExportSoap.GetApprovalTasksSummaryData
             Return MyBase.Channel.GetApprovalTasksSummaryData(request)
         End Function
         
@@ -1890,8 +1890,8 @@ Namespace XLedger_Export
         ''' may still compile, because sRoleCode is a String.
         ''' </summary>
         Public Function GetApprovalTasksSummaryData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sUserID As String, ByVal lRsMenuGrp As Long, ByVal sRoleCode As String, ByVal bPerOwner As Boolean, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataRequest = New PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataRequestBody()
+            Dim inValue As XLedger_Export.GetApprovalTasksSummaryDataRequest = New XLedger_Export.GetApprovalTasksSummaryDataRequest()
+            inValue.Body = New XLedger_Export.GetApprovalTasksSummaryDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -1901,27 +1901,27 @@ Namespace XLedger_Export
             inValue.Body.sRoleCode = sRoleCode
             inValue.Body.bPerOwner = bPerOwner
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetApprovalTasksSummaryDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetApprovalTasksSummaryData(inValue)
+            Dim retVal As XLedger_Export.GetApprovalTasksSummaryDataResponse = CType(Me,XLedger_Export.ExportSoap).GetApprovalTasksSummaryData(inValue)
             Return retVal.Body.GetApprovalTasksSummaryDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetBankDisposalSchema(ByVal request As PelnoVik.XLedger_Export.GetBankDisposalSchemaRequest) As PelnoVik.XLedger_Export.GetBankDisposalSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetBankDisposalSchema
+        Public Function GetBankDisposalSchema(ByVal request As XLedger_Export.GetBankDisposalSchemaRequest) As XLedger_Export.GetBankDisposalSchemaResponse Implements XLedger_Export.ExportSoap.GetBankDisposalSchema
             Return MyBase.Channel.GetBankDisposalSchema(request)
         End Function
         
         Public Function GetBankDisposalSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetBankDisposalSchemaRequest = New PelnoVik.XLedger_Export.GetBankDisposalSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetBankDisposalSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetBankDisposalSchemaRequest = New XLedger_Export.GetBankDisposalSchemaRequest()
+            inValue.Body = New XLedger_Export.GetBankDisposalSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetBankDisposalSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetBankDisposalSchema(inValue)
+            Dim retVal As XLedger_Export.GetBankDisposalSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetBankDisposalSchema(inValue)
             Return retVal.Body.GetBankDisposalSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetBankDisposalData(ByVal request As PelnoVik.XLedger_Export.GetBankDisposalDataRequest) As PelnoVik.XLedger_Export.GetBankDisposalDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetBankDisposalData
+        Public Function GetBankDisposalData(ByVal request As XLedger_Export.GetBankDisposalDataRequest) As XLedger_Export.GetBankDisposalDataResponse Implements XLedger_Export.ExportSoap.GetBankDisposalData
             Return MyBase.Channel.GetBankDisposalData(request)
         End Function
         
@@ -1930,34 +1930,34 @@ Namespace XLedger_Export
         ''' the result by free text or option here.
         ''' </summary>
         Public Function GetBankDisposalData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetBankDisposalDataRequest = New PelnoVik.XLedger_Export.GetBankDisposalDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetBankDisposalDataRequestBody()
+            Dim inValue As XLedger_Export.GetBankDisposalDataRequest = New XLedger_Export.GetBankDisposalDataRequest()
+            inValue.Body = New XLedger_Export.GetBankDisposalDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
             inValue.Body.iEntityCode = iEntityCode
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetBankDisposalDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetBankDisposalData(inValue)
+            Dim retVal As XLedger_Export.GetBankDisposalDataResponse = CType(Me,XLedger_Export.ExportSoap).GetBankDisposalData(inValue)
             Return retVal.Body.GetBankDisposalDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetFinancialRatioSchema(ByVal request As PelnoVik.XLedger_Export.GetFinancialRatioSchemaRequest) As PelnoVik.XLedger_Export.GetFinancialRatioSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetFinancialRatioSchema
+        Public Function GetFinancialRatioSchema(ByVal request As XLedger_Export.GetFinancialRatioSchemaRequest) As XLedger_Export.GetFinancialRatioSchemaResponse Implements XLedger_Export.ExportSoap.GetFinancialRatioSchema
             Return MyBase.Channel.GetFinancialRatioSchema(request)
         End Function
         
         Public Function GetFinancialRatioSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetFinancialRatioSchemaRequest = New PelnoVik.XLedger_Export.GetFinancialRatioSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetFinancialRatioSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetFinancialRatioSchemaRequest = New XLedger_Export.GetFinancialRatioSchemaRequest()
+            inValue.Body = New XLedger_Export.GetFinancialRatioSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetFinancialRatioSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetFinancialRatioSchema(inValue)
+            Dim retVal As XLedger_Export.GetFinancialRatioSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetFinancialRatioSchema(inValue)
             Return retVal.Body.GetFinancialRatioSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetFinancialRatioData(ByVal request As PelnoVik.XLedger_Export.GetFinancialRatioDataRequest) As PelnoVik.XLedger_Export.GetFinancialRatioDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetFinancialRatioData
+        Public Function GetFinancialRatioData(ByVal request As XLedger_Export.GetFinancialRatioDataRequest) As XLedger_Export.GetFinancialRatioDataResponse Implements XLedger_Export.ExportSoap.GetFinancialRatioData
             Return MyBase.Channel.GetFinancialRatioData(request)
         End Function
         
@@ -1966,34 +1966,34 @@ Namespace XLedger_Export
         ''' option.
         ''' </summary>
         Public Function GetFinancialRatioData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetFinancialRatioDataRequest = New PelnoVik.XLedger_Export.GetFinancialRatioDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetFinancialRatioDataRequestBody()
+            Dim inValue As XLedger_Export.GetFinancialRatioDataRequest = New XLedger_Export.GetFinancialRatioDataRequest()
+            inValue.Body = New XLedger_Export.GetFinancialRatioDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
             inValue.Body.iEntityCode = iEntityCode
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetFinancialRatioDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetFinancialRatioData(inValue)
+            Dim retVal As XLedger_Export.GetFinancialRatioDataResponse = CType(Me,XLedger_Export.ExportSoap).GetFinancialRatioData(inValue)
             Return retVal.Body.GetFinancialRatioDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsAPAgingSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsAPAgingSchema
+        Public Function GetOpenItemsAPAgingSchema(ByVal request As XLedger_Export.GetOpenItemsAPAgingSchemaRequest) As XLedger_Export.GetOpenItemsAPAgingSchemaResponse Implements XLedger_Export.ExportSoap.GetOpenItemsAPAgingSchema
             Return MyBase.Channel.GetOpenItemsAPAgingSchema(request)
         End Function
         
         Public Function GetOpenItemsAPAgingSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaRequest = New PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetOpenItemsAPAgingSchemaRequest = New XLedger_Export.GetOpenItemsAPAgingSchemaRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsAPAgingSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsAPAgingSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsAPAgingSchema(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsAPAgingSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsAPAgingSchema(inValue)
             Return retVal.Body.GetOpenItemsAPAgingSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsAPAgingData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsAPAgingData
+        Public Function GetOpenItemsAPAgingData(ByVal request As XLedger_Export.GetOpenItemsAPAgingDataRequest) As XLedger_Export.GetOpenItemsAPAgingDataResponse Implements XLedger_Export.ExportSoap.GetOpenItemsAPAgingData
             Return MyBase.Channel.GetOpenItemsAPAgingData(request)
         End Function
         
@@ -2003,8 +2003,8 @@ Namespace XLedger_Export
         ''' each other.
         ''' </summary>
         Public Function GetOpenItemsAPAgingData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sClientId As String, ByVal sSubledgerId As String, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataRequest = New PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataRequestBody()
+            Dim inValue As XLedger_Export.GetOpenItemsAPAgingDataRequest = New XLedger_Export.GetOpenItemsAPAgingDataRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsAPAgingDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2012,27 +2012,27 @@ Namespace XLedger_Export
             inValue.Body.sClientId = sClientId
             inValue.Body.sSubledgerId = sSubledgerId
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsAPAgingDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsAPAgingData(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsAPAgingDataResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsAPAgingData(inValue)
             Return retVal.Body.GetOpenItemsAPAgingDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsARAgingSchema(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaRequest) As PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsARAgingSchema
+        Public Function GetOpenItemsARAgingSchema(ByVal request As XLedger_Export.GetOpenItemsARAgingSchemaRequest) As XLedger_Export.GetOpenItemsARAgingSchemaResponse Implements XLedger_Export.ExportSoap.GetOpenItemsARAgingSchema
             Return MyBase.Channel.GetOpenItemsARAgingSchema(request)
         End Function
         
         Public Function GetOpenItemsARAgingSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaRequest = New PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetOpenItemsARAgingSchemaRequest = New XLedger_Export.GetOpenItemsARAgingSchemaRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsARAgingSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsARAgingSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsARAgingSchema(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsARAgingSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsARAgingSchema(inValue)
             Return retVal.Body.GetOpenItemsARAgingSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetOpenItemsARAgingData(ByVal request As PelnoVik.XLedger_Export.GetOpenItemsARAgingDataRequest) As PelnoVik.XLedger_Export.GetOpenItemsARAgingDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetOpenItemsARAgingData
+        Public Function GetOpenItemsARAgingData(ByVal request As XLedger_Export.GetOpenItemsARAgingDataRequest) As XLedger_Export.GetOpenItemsARAgingDataResponse Implements XLedger_Export.ExportSoap.GetOpenItemsARAgingData
             Return MyBase.Channel.GetOpenItemsARAgingData(request)
         End Function
         
@@ -2042,8 +2042,8 @@ Namespace XLedger_Export
         ''' identical positions.
         ''' </summary>
         Public Function GetOpenItemsARAgingData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sClientId As String, ByVal sSubledgerId As String, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetOpenItemsARAgingDataRequest = New PelnoVik.XLedger_Export.GetOpenItemsARAgingDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetOpenItemsARAgingDataRequestBody()
+            Dim inValue As XLedger_Export.GetOpenItemsARAgingDataRequest = New XLedger_Export.GetOpenItemsARAgingDataRequest()
+            inValue.Body = New XLedger_Export.GetOpenItemsARAgingDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2051,27 +2051,27 @@ Namespace XLedger_Export
             inValue.Body.sClientId = sClientId
             inValue.Body.sSubledgerId = sSubledgerId
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetOpenItemsARAgingDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetOpenItemsARAgingData(inValue)
+            Dim retVal As XLedger_Export.GetOpenItemsARAgingDataResponse = CType(Me,XLedger_Export.ExportSoap).GetOpenItemsARAgingData(inValue)
             Return retVal.Body.GetOpenItemsARAgingDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEntitiesSchema(ByVal request As PelnoVik.XLedger_Export.GetEntitiesSchemaRequest) As PelnoVik.XLedger_Export.GetEntitiesSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEntitiesSchema
+        Public Function GetEntitiesSchema(ByVal request As XLedger_Export.GetEntitiesSchemaRequest) As XLedger_Export.GetEntitiesSchemaResponse Implements XLedger_Export.ExportSoap.GetEntitiesSchema
             Return MyBase.Channel.GetEntitiesSchema(request)
         End Function
         
         Public Function GetEntitiesSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEntitiesSchemaRequest = New PelnoVik.XLedger_Export.GetEntitiesSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEntitiesSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetEntitiesSchemaRequest = New XLedger_Export.GetEntitiesSchemaRequest()
+            inValue.Body = New XLedger_Export.GetEntitiesSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetEntitiesSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEntitiesSchema(inValue)
+            Dim retVal As XLedger_Export.GetEntitiesSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetEntitiesSchema(inValue)
             Return retVal.Body.GetEntitiesSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEntitiesData(ByVal request As PelnoVik.XLedger_Export.GetEntitiesDataRequest) As PelnoVik.XLedger_Export.GetEntitiesDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEntitiesData
+        Public Function GetEntitiesData(ByVal request As XLedger_Export.GetEntitiesDataRequest) As XLedger_Export.GetEntitiesDataResponse Implements XLedger_Export.ExportSoap.GetEntitiesData
             Return MyBase.Channel.GetEntitiesData(request)
         End Function
         
@@ -2079,9 +2079,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. It still takes an iEntityCode, which is sent like in every
         ''' other data call.
         ''' </summary>
-        Public Function GetEntitiesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEntitiesDataRequest = New PelnoVik.XLedger_Export.GetEntitiesDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEntitiesDataRequestBody()
+        Public Function GetEntitiesData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetEntitiesDataRequest = New XLedger_Export.GetEntitiesDataRequest()
+            inValue.Body = New XLedger_Export.GetEntitiesDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2089,27 +2089,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetEntitiesDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEntitiesData(inValue)
+            Dim retVal As XLedger_Export.GetEntitiesDataResponse = CType(Me,XLedger_Export.ExportSoap).GetEntitiesData(inValue)
             Return retVal.Body.GetEntitiesDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeeDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeeDetailsSchema
+        Public Function GetEmployeeDetailsSchema(ByVal request As XLedger_Export.GetEmployeeDetailsSchemaRequest) As XLedger_Export.GetEmployeeDetailsSchemaResponse Implements XLedger_Export.ExportSoap.GetEmployeeDetailsSchema
             Return MyBase.Channel.GetEmployeeDetailsSchema(request)
         End Function
         
         Public Function GetEmployeeDetailsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaRequest = New PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetEmployeeDetailsSchemaRequest = New XLedger_Export.GetEmployeeDetailsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetEmployeeDetailsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeeDetailsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeeDetailsSchema(inValue)
+            Dim retVal As XLedger_Export.GetEmployeeDetailsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeeDetailsSchema(inValue)
             Return retVal.Body.GetEmployeeDetailsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetEmployeeDetailsData(ByVal request As PelnoVik.XLedger_Export.GetEmployeeDetailsDataRequest) As PelnoVik.XLedger_Export.GetEmployeeDetailsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetEmployeeDetailsData
+        Public Function GetEmployeeDetailsData(ByVal request As XLedger_Export.GetEmployeeDetailsDataRequest) As XLedger_Export.GetEmployeeDetailsDataResponse Implements XLedger_Export.ExportSoap.GetEmployeeDetailsData
             Return MyBase.Channel.GetEmployeeDetailsData(request)
         End Function
         
@@ -2117,9 +2117,9 @@ Namespace XLedger_Export
         ''' The usual data call shape. It takes no date range, unlike GetEmployeeData and
         ''' GetEmployeePositionData.
         ''' </summary>
-        Public Function GetEmployeeDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetEmployeeDetailsDataRequest = New PelnoVik.XLedger_Export.GetEmployeeDetailsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetEmployeeDetailsDataRequestBody()
+        Public Function GetEmployeeDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetEmployeeDetailsDataRequest = New XLedger_Export.GetEmployeeDetailsDataRequest()
+            inValue.Body = New XLedger_Export.GetEmployeeDetailsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2127,36 +2127,36 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetEmployeeDetailsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetEmployeeDetailsData(inValue)
+            Dim retVal As XLedger_Export.GetEmployeeDetailsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetEmployeeDetailsData(inValue)
             Return retVal.Body.GetEmployeeDetailsDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetUsersSchema(ByVal request As PelnoVik.XLedger_Export.GetUsersSchemaRequest) As PelnoVik.XLedger_Export.GetUsersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetUsersSchema
+        Public Function GetUsersSchema(ByVal request As XLedger_Export.GetUsersSchemaRequest) As XLedger_Export.GetUsersSchemaResponse Implements XLedger_Export.ExportSoap.GetUsersSchema
             Return MyBase.Channel.GetUsersSchema(request)
         End Function
         
         Public Function GetUsersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetUsersSchemaRequest = New PelnoVik.XLedger_Export.GetUsersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetUsersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetUsersSchemaRequest = New XLedger_Export.GetUsersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetUsersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetUsersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetUsersSchema(inValue)
+            Dim retVal As XLedger_Export.GetUsersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetUsersSchema(inValue)
             Return retVal.Body.GetUsersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetUsersData(ByVal request As PelnoVik.XLedger_Export.GetUsersDataRequest) As PelnoVik.XLedger_Export.GetUsersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetUsersData
+        Public Function GetUsersData(ByVal request As XLedger_Export.GetUsersDataRequest) As XLedger_Export.GetUsersDataResponse Implements XLedger_Export.ExportSoap.GetUsersData
             Return MyBase.Channel.GetUsersData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape. It takes no date range, unlike GetNewUsersData.
         ''' </summary>
-        Public Function GetUsersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetUsersDataRequest = New PelnoVik.XLedger_Export.GetUsersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetUsersDataRequestBody()
+        Public Function GetUsersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetUsersDataRequest = New XLedger_Export.GetUsersDataRequest()
+            inValue.Body = New XLedger_Export.GetUsersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2164,27 +2164,27 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetUsersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetUsersData(inValue)
+            Dim retVal As XLedger_Export.GetUsersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetUsersData(inValue)
             Return retVal.Body.GetUsersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesTaxSchema(ByVal request As PelnoVik.XLedger_Export.GetSalesTaxSchemaRequest) As PelnoVik.XLedger_Export.GetSalesTaxSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesTaxSchema
+        Public Function GetSalesTaxSchema(ByVal request As XLedger_Export.GetSalesTaxSchemaRequest) As XLedger_Export.GetSalesTaxSchemaResponse Implements XLedger_Export.ExportSoap.GetSalesTaxSchema
             Return MyBase.Channel.GetSalesTaxSchema(request)
         End Function
         
         Public Function GetSalesTaxSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesTaxSchemaRequest = New PelnoVik.XLedger_Export.GetSalesTaxSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesTaxSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetSalesTaxSchemaRequest = New XLedger_Export.GetSalesTaxSchemaRequest()
+            inValue.Body = New XLedger_Export.GetSalesTaxSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesTaxSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesTaxSchema(inValue)
+            Dim retVal As XLedger_Export.GetSalesTaxSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesTaxSchema(inValue)
             Return retVal.Body.GetSalesTaxSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetSalesTaxData(ByVal request As PelnoVik.XLedger_Export.GetSalesTaxDataRequest) As PelnoVik.XLedger_Export.GetSalesTaxDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetSalesTaxData
+        Public Function GetSalesTaxData(ByVal request As XLedger_Export.GetSalesTaxDataRequest) As XLedger_Export.GetSalesTaxDataResponse Implements XLedger_Export.ExportSoap.GetSalesTaxData
             Return MyBase.Channel.GetSalesTaxData(request)
         End Function
         
@@ -2194,35 +2194,35 @@ Namespace XLedger_Export
         ''' Date.MinValue.
         ''' </summary>
         Public Function GetSalesTaxData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dFrom As Date, ByVal dTo As Date) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetSalesTaxDataRequest = New PelnoVik.XLedger_Export.GetSalesTaxDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetSalesTaxDataRequestBody()
+            Dim inValue As XLedger_Export.GetSalesTaxDataRequest = New XLedger_Export.GetSalesTaxDataRequest()
+            inValue.Body = New XLedger_Export.GetSalesTaxDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
             inValue.Body.iEntityCode = iEntityCode
             inValue.Body.dFrom = dFrom
             inValue.Body.dTo = dTo
-            Dim retVal As PelnoVik.XLedger_Export.GetSalesTaxDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetSalesTaxData(inValue)
+            Dim retVal As XLedger_Export.GetSalesTaxDataResponse = CType(Me,XLedger_Export.ExportSoap).GetSalesTaxData(inValue)
             Return retVal.Body.GetSalesTaxDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetNewUsersSchema(ByVal request As PelnoVik.XLedger_Export.GetNewUsersSchemaRequest) As PelnoVik.XLedger_Export.GetNewUsersSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetNewUsersSchema
+        Public Function GetNewUsersSchema(ByVal request As XLedger_Export.GetNewUsersSchemaRequest) As XLedger_Export.GetNewUsersSchemaResponse Implements XLedger_Export.ExportSoap.GetNewUsersSchema
             Return MyBase.Channel.GetNewUsersSchema(request)
         End Function
         
         Public Function GetNewUsersSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetNewUsersSchemaRequest = New PelnoVik.XLedger_Export.GetNewUsersSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetNewUsersSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetNewUsersSchemaRequest = New XLedger_Export.GetNewUsersSchemaRequest()
+            inValue.Body = New XLedger_Export.GetNewUsersSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetNewUsersSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetNewUsersSchema(inValue)
+            Dim retVal As XLedger_Export.GetNewUsersSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetNewUsersSchema(inValue)
             Return retVal.Body.GetNewUsersSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetNewUsersData(ByVal request As PelnoVik.XLedger_Export.GetNewUsersDataRequest) As PelnoVik.XLedger_Export.GetNewUsersDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetNewUsersData
+        Public Function GetNewUsersData(ByVal request As XLedger_Export.GetNewUsersDataRequest) As XLedger_Export.GetNewUsersDataResponse Implements XLedger_Export.ExportSoap.GetNewUsersData
             Return MyBase.Channel.GetNewUsersData(request)
         End Function
         
@@ -2232,8 +2232,8 @@ Namespace XLedger_Export
         ''' an unset one is Date.MinValue.
         ''' </summary>
         Public Function GetNewUsersData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetNewUsersDataRequest = New PelnoVik.XLedger_Export.GetNewUsersDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetNewUsersDataRequestBody()
+            Dim inValue As XLedger_Export.GetNewUsersDataRequest = New XLedger_Export.GetNewUsersDataRequest()
+            inValue.Body = New XLedger_Export.GetNewUsersDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2242,27 +2242,27 @@ Namespace XLedger_Export
             inValue.Body.dDateTo = dDateTo
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetNewUsersDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetNewUsersData(inValue)
+            Dim retVal As XLedger_Export.GetNewUsersDataResponse = CType(Me,XLedger_Export.ExportSoap).GetNewUsersData(inValue)
             Return retVal.Body.GetNewUsersDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPaymentApproversSchema(ByVal request As PelnoVik.XLedger_Export.GetPaymentApproversSchemaRequest) As PelnoVik.XLedger_Export.GetPaymentApproversSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPaymentApproversSchema
+        Public Function GetPaymentApproversSchema(ByVal request As XLedger_Export.GetPaymentApproversSchemaRequest) As XLedger_Export.GetPaymentApproversSchemaResponse Implements XLedger_Export.ExportSoap.GetPaymentApproversSchema
             Return MyBase.Channel.GetPaymentApproversSchema(request)
         End Function
         
         Public Function GetPaymentApproversSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPaymentApproversSchemaRequest = New PelnoVik.XLedger_Export.GetPaymentApproversSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPaymentApproversSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetPaymentApproversSchemaRequest = New XLedger_Export.GetPaymentApproversSchemaRequest()
+            inValue.Body = New XLedger_Export.GetPaymentApproversSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetPaymentApproversSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPaymentApproversSchema(inValue)
+            Dim retVal As XLedger_Export.GetPaymentApproversSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetPaymentApproversSchema(inValue)
             Return retVal.Body.GetPaymentApproversSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetPaymentApproversData(ByVal request As PelnoVik.XLedger_Export.GetPaymentApproversDataRequest) As PelnoVik.XLedger_Export.GetPaymentApproversDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetPaymentApproversData
+        Public Function GetPaymentApproversData(ByVal request As XLedger_Export.GetPaymentApproversDataRequest) As XLedger_Export.GetPaymentApproversDataResponse Implements XLedger_Export.ExportSoap.GetPaymentApproversData
             Return MyBase.Channel.GetPaymentApproversData(request)
         End Function
         
@@ -2271,8 +2271,8 @@ Namespace XLedger_Export
         ''' bounds are value types and always go into the message.
         ''' </summary>
         Public Function GetPaymentApproversData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal dDateFrom As Date, ByVal dDateTo As Date, ByVal sFreeText As String, ByVal sFilter As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetPaymentApproversDataRequest = New PelnoVik.XLedger_Export.GetPaymentApproversDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetPaymentApproversDataRequestBody()
+            Dim inValue As XLedger_Export.GetPaymentApproversDataRequest = New XLedger_Export.GetPaymentApproversDataRequest()
+            inValue.Body = New XLedger_Export.GetPaymentApproversDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2281,36 +2281,36 @@ Namespace XLedger_Export
             inValue.Body.dDateTo = dDateTo
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
-            Dim retVal As PelnoVik.XLedger_Export.GetPaymentApproversDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetPaymentApproversData(inValue)
+            Dim retVal As XLedger_Export.GetPaymentApproversDataResponse = CType(Me,XLedger_Export.ExportSoap).GetPaymentApproversData(inValue)
             Return retVal.Body.GetPaymentApproversDataResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetBudgetDetailsSchema(ByVal request As PelnoVik.XLedger_Export.GetBudgetDetailsSchemaRequest) As PelnoVik.XLedger_Export.GetBudgetDetailsSchemaResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetBudgetDetailsSchema
+        Public Function GetBudgetDetailsSchema(ByVal request As XLedger_Export.GetBudgetDetailsSchemaRequest) As XLedger_Export.GetBudgetDetailsSchemaResponse Implements XLedger_Export.ExportSoap.GetBudgetDetailsSchema
             Return MyBase.Channel.GetBudgetDetailsSchema(request)
         End Function
         
         Public Function GetBudgetDetailsSchema(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetBudgetDetailsSchemaRequest = New PelnoVik.XLedger_Export.GetBudgetDetailsSchemaRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetBudgetDetailsSchemaRequestBody()
+            Dim inValue As XLedger_Export.GetBudgetDetailsSchemaRequest = New XLedger_Export.GetBudgetDetailsSchemaRequest()
+            inValue.Body = New XLedger_Export.GetBudgetDetailsSchemaRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
-            Dim retVal As PelnoVik.XLedger_Export.GetBudgetDetailsSchemaResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetBudgetDetailsSchema(inValue)
+            Dim retVal As XLedger_Export.GetBudgetDetailsSchemaResponse = CType(Me,XLedger_Export.ExportSoap).GetBudgetDetailsSchema(inValue)
             Return retVal.Body.GetBudgetDetailsSchemaResult
         End Function
         
         <System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)>  _
-        Public Function GetBudgetDetailsData(ByVal request As PelnoVik.XLedger_Export.GetBudgetDetailsDataRequest) As PelnoVik.XLedger_Export.GetBudgetDetailsDataResponse Implements PelnoVik.XLedger_Export.ExportSoap.GetBudgetDetailsData
+        Public Function GetBudgetDetailsData(ByVal request As XLedger_Export.GetBudgetDetailsDataRequest) As XLedger_Export.GetBudgetDetailsDataResponse Implements XLedger_Export.ExportSoap.GetBudgetDetailsData
             Return MyBase.Channel.GetBudgetDetailsData(request)
         End Function
         
         ''' <summary>
         ''' The usual data call shape: entity code, free text, filter and option.
         ''' </summary>
-        Public Function GetBudgetDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As PelnoVik.XLedger_Export.DataOption) As String
-            Dim inValue As PelnoVik.XLedger_Export.GetBudgetDetailsDataRequest = New PelnoVik.XLedger_Export.GetBudgetDetailsDataRequest()
-            inValue.Body = New PelnoVik.XLedger_Export.GetBudgetDetailsDataRequestBody()
+        Public Function GetBudgetDetailsData(ByVal sUserName As String, ByVal sKey As String, ByVal sApplication As String, ByVal iEntityCode As Integer, ByVal sFreeText As String, ByVal sFilter As String, ByVal eOption As XLedger_Export.DataOption) As String
+            Dim inValue As XLedger_Export.GetBudgetDetailsDataRequest = New XLedger_Export.GetBudgetDetailsDataRequest()
+            inValue.Body = New XLedger_Export.GetBudgetDetailsDataRequestBody()
             inValue.Body.sUserName = sUserName
             inValue.Body.sKey = sKey
             inValue.Body.sApplication = sApplication
@@ -2318,7 +2318,7 @@ Namespace XLedger_Export
             inValue.Body.sFreeText = sFreeText
             inValue.Body.sFilter = sFilter
             inValue.Body.eOption = eOption
-            Dim retVal As PelnoVik.XLedger_Export.GetBudgetDetailsDataResponse = CType(Me,PelnoVik.XLedger_Export.ExportSoap).GetBudgetDetailsData(inValue)
+            Dim retVal As XLedger_Export.GetBudgetDetailsDataResponse = CType(Me,XLedger_Export.ExportSoap).GetBudgetDetailsData(inValue)
             Return retVal.Body.GetBudgetDetailsDataResult
         End Function
     End Class
