@@ -756,7 +756,7 @@ Imports DataDynamics.ActiveReports
                         Case 990 '(Clients)
                             myReport = New rp_990_Clients
                         Case 992 '(Visma detail)
-                            myReport = New rp_992_VismaDetail
+                            myReport = New rp_992_GalbemexDetail
                             bTotalReport = True
                         Case 1001 '(Autogiro)
                             myReport = New rp_1001_Matched_KID
