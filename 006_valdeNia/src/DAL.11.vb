@@ -386,21 +386,21 @@ Partial Public Class DAL
                         If Not aResult Is Nothing Then
                             For nIndex = 0 To aResult.GetUpperBound(0)
 
-                                sVendorNo = Naviga_ExtractFieldInfo(aResult(nIndex), "CustomerNo")
-                                sCustName = Trim(RemoveIllegalXMLCharacters(Naviga_ExtractFieldInfo(aResult(nIndex), "CustomerName")))
-                                sVouchNo = Naviga_ExtractFieldInfo(aResult(nIndex), "ID")
-                                sReference = Naviga_ExtractFieldInfo(aResult(nIndex), "ExternalRef")
+                                sVendorNo = ZENRITEC_ExtractFieldInfo(aResult(nIndex), "CustomerNo")
+                                sCustName = Trim(RemoveIllegalXMLCharacters(ZENRITEC_ExtractFieldInfo(aResult(nIndex), "CustomerName")))
+                                sVouchNo = ZENRITEC_ExtractFieldInfo(aResult(nIndex), "ID")
+                                sReference = ZENRITEC_ExtractFieldInfo(aResult(nIndex), "ExternalRef")
                                 ' Same dot-to-comma swap as in the Unit4 parsing, so CDbl
                                 ' reads the decimals under a comma-decimal culture.
-                                sTmp1 = Trim(Naviga_ExtractFieldInfo(aResult(nIndex), "Balance").Replace(".", ","))
+                                sTmp1 = Trim(ZENRITEC_ExtractFieldInfo(aResult(nIndex), "Balance").Replace(".", ","))
                                 nBalance = CDbl(sTmp1)
-                                sTmp1 = Trim(Naviga_ExtractFieldInfo(aResult(nIndex), "TotalAmount").Replace(".", ","))
+                                sTmp1 = Trim(ZENRITEC_ExtractFieldInfo(aResult(nIndex), "TotalAmount").Replace(".", ","))
                                 nTotalAmount = CDbl(sTmp1)
                                 ' Left, unlike Substring, accepts shorter strings. The dashes
                                 ' are kept here, e.g. "2019-01-03".
-                                sDueDate = Trim(Left(Naviga_ExtractFieldInfo(aResult(nIndex), "DueDate"), constBBRET_Address2))
-                                sCurrency = Naviga_ExtractFieldInfo(aResult(nIndex), "CurrencyCode")
-                                sCustomerAddress = RemoveIllegalXMLCharacters(Naviga_ExtractFieldInfo(aResult(nIndex), "Address"))
+                                sDueDate = Trim(Left(ZENRITEC_ExtractFieldInfo(aResult(nIndex), "DueDate"), constBBRET_Address2))
+                                sCurrency = ZENRITEC_ExtractFieldInfo(aResult(nIndex), "CurrencyCode")
+                                sCustomerAddress = RemoveIllegalXMLCharacters(ZENRITEC_ExtractFieldInfo(aResult(nIndex), "Address"))
 
                                 bHandleThisItem = True
 

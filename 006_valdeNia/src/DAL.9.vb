@@ -97,12 +97,12 @@ Partial Public Class DAL
                                 For iFieldNo = 0 To aField.GetUpperBound(0)
                                     iRecordCount = iRecordCount + 1
 
-                                    sCustomerNo = ABAX_ExtractFieldInfo(aField(iFieldNo), "BBRET_CustomerNo")
+                                    sCustomerNo = ZENRITEC_ExtractFieldInfo(aField(iFieldNo), "BBRET_CustomerNo")
                                     sMatchCode = "NOK"
-                                    sCustomerName = RemoveIllegalXMLCharacters(ABAX_ExtractFieldInfo(aField(iFieldNo), "BBRET_Name"))
-                                    sCustomerAdr1 = RemoveIllegalXMLCharacters(ABAX_ExtractFieldInfo(aField(iFieldNo), "BBRET_Adr2"))
-                                    sCustomerCity = ABAX_ExtractFieldInfo(aField(iFieldNo), "BBRET_City")
-                                    sCustomerZip = ABAX_ExtractFieldInfo(aField(iFieldNo), "BBRET_Zip")
+                                    sCustomerName = RemoveIllegalXMLCharacters(ZENRITEC_ExtractFieldInfo(aField(iFieldNo), "BBRET_Name"))
+                                    sCustomerAdr1 = RemoveIllegalXMLCharacters(ZENRITEC_ExtractFieldInfo(aField(iFieldNo), "BBRET_Adr2"))
+                                    sCustomerCity = ZENRITEC_ExtractFieldInfo(aField(iFieldNo), "BBRET_City")
+                                    sCustomerZip = ZENRITEC_ExtractFieldInfo(aField(iFieldNo), "BBRET_Zip")
 
                                     bLastMatch = True
 
@@ -146,29 +146,29 @@ Partial Public Class DAL
                             ' The bank account search returns only customer numbers and names.
                             ' Each hit is looked up again by customer number to get its address.
                             sCriteria = "BBRET_CustomerNo"
-                            sField = ABAX_ExtractFieldInfo(aCustomerNo(i), "BBRET_CustomerNo")
+                            sField = ZENRITEC_ExtractFieldInfo(aCustomerNo(i), "BBRET_CustomerNo")
                             If sVTF = "CremulSokBankkonto" Then
                                 aResult = GARRALIX_CremulSokBetaler(sCriteria, sField)
                             End If
 
-                            sCustomerNo = ABAX_ExtractFieldInfo(aCustomerNo(i), "BBRET_CustomerNo")
+                            sCustomerNo = ZENRITEC_ExtractFieldInfo(aCustomerNo(i), "BBRET_CustomerNo")
                             sMatchCode = "NOK"
 
                             ' Name and address pass through RemoveIllegalXMLCharacters before
                             ' going into the element text. Customer number, zip and city are
                             ' inserted as returned.
-                            sCustomerName = RemoveIllegalXMLCharacters(ABAX_ExtractFieldInfo(aCustomerNo(i), "BBRET_Name"))
+                            sCustomerName = RemoveIllegalXMLCharacters(ZENRITEC_ExtractFieldInfo(aCustomerNo(i), "BBRET_Name"))
                             If sVTF = "CremulSokBankkonto" Then
                                 ' Only the first record of the second lookup supplies the address.
                                 ' If that lookup returns Nothing, this line throws and the call
                                 ' ends in error 11151.
-                                sCustomerAdr1 = RemoveIllegalXMLCharacters(ABAX_ExtractFieldInfo(aResult(0), "BBRET_Adr2"))
-                                sCustomerCity = ABAX_ExtractFieldInfo(aResult(0), "BBRET_City")
-                                sCustomerZip = ABAX_ExtractFieldInfo(aResult(0), "BBRET_Zip")
+                                sCustomerAdr1 = RemoveIllegalXMLCharacters(ZENRITEC_ExtractFieldInfo(aResult(0), "BBRET_Adr2"))
+                                sCustomerCity = ZENRITEC_ExtractFieldInfo(aResult(0), "BBRET_City")
+                                sCustomerZip = ZENRITEC_ExtractFieldInfo(aResult(0), "BBRET_Zip")
                             Else
-                                sCustomerAdr1 = RemoveIllegalXMLCharacters(ABAX_ExtractFieldInfo(aCustomerNo(i), "BBRET_Adr2"))
-                                sCustomerCity = ABAX_ExtractFieldInfo(aCustomerNo(i), "BBRET_City")
-                                sCustomerZip = ABAX_ExtractFieldInfo(aCustomerNo(i), "BBRET_Zip")
+                                sCustomerAdr1 = RemoveIllegalXMLCharacters(ZENRITEC_ExtractFieldInfo(aCustomerNo(i), "BBRET_Adr2"))
+                                sCustomerCity = ZENRITEC_ExtractFieldInfo(aCustomerNo(i), "BBRET_City")
+                                sCustomerZip = ZENRITEC_ExtractFieldInfo(aCustomerNo(i), "BBRET_Zip")
                             End If
 
 

@@ -167,6 +167,18 @@ Public Class ReaderWCF
         GetOrdinal = iFieldNo
     End Function
 
+    ''' <summary>
+    ''' The name of field iFieldNo: its BB_FieldName where the mapping gives one, else its
+    ''' FieldName. GetOrdinal and GetERPName take either form back.
+    ''' </summary>
+    Public Function GetName(ByVal iFieldNo As Integer) As String
+        If VB_Utils.EmptyString(aFields(3, iFieldNo)) Then
+            GetName = aFields(0, iFieldNo)
+        Else
+            GetName = aFields(3, iFieldNo)
+        End If
+    End Function
+
     'R: 29.2.2012
     'O: sett tilbake MB format
     'Returnerer format

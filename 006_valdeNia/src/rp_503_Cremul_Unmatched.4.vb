@@ -23,7 +23,7 @@ Partial Public Class rp_503_Cremul_Unmatched
         oDataSource = New DataDynamics.ActiveReports.DataSources.OleDBDataSource
         If bLog Then
             oBabelLog.Heading = "PelnoVik info: "
-            oBabelLog.AddLogEvent("Report_503:  Start of Detail.Format. Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+            oBabelLog.AddLogEvent("Report_503:  Start of Detail.Format. Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
         End If
 
         ' Added 10.08.2010:
@@ -58,14 +58,14 @@ Partial Public Class rp_503_Cremul_Unmatched
 
             If bLog Then
                 oBabelLog.Heading = "PelnoVik info: "
-                oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext (report from database). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext (report from database). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
             End If
             oDataSource.SQL = sSQL
             oFreetextSub.DataSource = oDataSource
             SubRptVoucherFreetext.Report = oFreetextSub
             If bLog Then
                 oBabelLog.Heading = "PelnoVik info: "
-                oBabelLog.AddLogEvent("Report_503:  After running subReportFreetext (report from database). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                oBabelLog.AddLogEvent("Report_503:  After running subReportFreetext (report from database). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
             End If
 
             ' Postings that are not valid are printed in grey.
@@ -107,7 +107,7 @@ Partial Public Class rp_503_Cremul_Unmatched
                     End If
                     If bLog Then
                         oBabelLog.Heading = "PelnoVik info: "
-                        oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext (report on collections). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                        oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext (report on collections). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
                     End If
                     ' The text reaches the subreport through Text with ReportFromDatabase off. The
                     ' Company query only gives the subreport a data source on the same connection.
@@ -118,7 +118,7 @@ Partial Public Class rp_503_Cremul_Unmatched
                     SubRptVoucherFreetext.Report = oFreetextSub
                     If bLog Then
                         oBabelLog.Heading = "PelnoVik info: "
-                        oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext (report on collections). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                        oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext (report on collections). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
                     End If
                 Else
                     'nothing to display
@@ -148,7 +148,7 @@ Partial Public Class rp_503_Cremul_Unmatched
         End If
         If bLog Then
             oBabelLog.Heading = "PelnoVik info: "
-            oBabelLog.AddLogEvent("Report_503:  End of Detial.Format. Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+            oBabelLog.AddLogEvent("Report_503:  End of Detial.Format. Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
         End If
     End Sub
     Private Sub grFreetextHeader_Format(ByVal sender As System.Object, ByVal eArgs As System.EventArgs) Handles grFreetextHeader.Format
@@ -181,7 +181,7 @@ Partial Public Class rp_503_Cremul_Unmatched
 
             If bLog Then
                 oBabelLog.Heading = "PelnoVik info: "
-                oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext - text on statement (report on database). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext - text on statement (report on database). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
             End If
 
             oDataSource.SQL = sSQL
@@ -190,7 +190,7 @@ Partial Public Class rp_503_Cremul_Unmatched
 
             If bLog Then
                 oBabelLog.Heading = "PelnoVik info: "
-                oBabelLog.AddLogEvent("Report_503:  After running subReportFreetext - text on statement (report on database). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                oBabelLog.AddLogEvent("Report_503:  After running subReportFreetext - text on statement (report on database). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
             End If
         Else
             ' Text_I_Statement wins when both texts are filled. Text_E_Statement is used only when
@@ -215,14 +215,14 @@ Partial Public Class rp_503_Cremul_Unmatched
 
                 If bLog Then
                     oBabelLog.Heading = "PelnoVik info: "
-                    oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext - text on statement (report on collections). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                    oBabelLog.AddLogEvent("Report_503:  Before running subReportFreetext - text on statement (report on collections). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
                 End If
                 oFreetextSub.DataSource = oDataSource
                 Me.SubRptStatementText.Visible = True
                 Me.SubRptStatementText.Report = oFreetextSub
                 If bLog Then
                     oBabelLog.Heading = "PelnoVik info: "
-                    oBabelLog.AddLogEvent("Report_503:  After running subReportFreetext - text on statement (report on collections). Logcounter = " & nLogCounter.ToString, TracingLevel.Verbose)
+                    oBabelLog.AddLogEvent("Report_503:  After running subReportFreetext - text on statement (report on collections). Logcounter = " & nLogCounter.ToString, TraceEventType.Verbose)
                 End If
             Else
                 ' clear
@@ -331,7 +331,7 @@ Partial Public Class rp_503_Cremul_Unmatched
     Private Sub rptPrint_ReportEnd(ByVal sender As System.Object, ByVal eArgs As System.EventArgs) Handles Me.ReportEnd
         If bLog Then
             oBabelLog.Heading = "PelnoVik info: "
-            oBabelLog.AddLogEvent("Report_503:  In rptPrint_ReportEnd.", TracingLevel.Verbose)
+            oBabelLog.AddLogEvent("Report_503:  In rptPrint_ReportEnd.", TraceEventType.Verbose)
         End If
         If bPrintReport Then
             ' Option Compare Text makes this comparison case-insensitive, so "default" also keeps

@@ -501,6 +501,64 @@ Module vbEDI_utils
 
     End Function
 
+    ''' <summary>
+    ''' Splits sSegment into its values and names each after its mapping node nodSegment: value t
+    ''' of data element g is the t-th T element under TG(g*10), e.g. TG010/T1153. Every value is
+    ''' checked against the tag settings, and a currency code (T6345) against nodValidCurrencyCodes
+    ''' when that list is given. The values are kept for GetSegmentInfo as 3 x n: TG name, T name
+    ''' and value; values the mapping has no element for are left out. Faults are raised.
+    ''' </summary>
+    Public Function CheckSegment(ByRef sSegment As String, ByRef nodSegment As MSXML2.IXMLDOMElement, ByRef lLINCounter As Integer, ByRef lSEQCounter As Integer, ByRef sFilename As String, ByRef nodValidCurrencyCodes As MSXML2.IXMLDOMElement, ByRef bRemoveEscapeChar As Boolean) As Boolean
+        Dim aValues(,) As String
+        Dim nodTagGroup As MSXML2.IXMLDOMElement
+        Dim nodTag As MSXML2.IXMLDOMElement
+        Dim sTagGroupName As String
+        Dim iTagNumber As Short
+        Dim iEscapeChars As Short
+        Dim iCount As Integer = -1
+        Dim x As Integer
+        Dim i As Integer
+        Dim bFound As Boolean
+
+        aValues = BuildArray(sSegment, bRemoveEscapeChar)
+        aSegmentInfo = New String(2, -1) {}
+        For x = 0 To UBound(aValues, 2)
+            If aValues(0, x) <> "-1" Then
+                sTagGroupName = "TG" & VB6.Format(Val(aValues(0, x)) * 10, "000")
+                nodTagGroup = nodSegment.selectSingleNode(sTagGroupName)
+                If Not nodTagGroup Is Nothing Then
+                    If nodTagGroup.childNodes.length >= Val(aValues(1, x)) Then
+                        nodTag = nodTagGroup.childNodes.item(CInt(Val(aValues(1, x))) - 1)
+                        iTagNumber = CShort(Val(VB.Right(nodTag.nodeName, 4)))
+                        iEscapeChars = CShort(Val(aValues(3, x)))
+                        CheckSettings(iTagNumber, aValues(2, x), nodSegment.nodeName, lLINCounter, lSEQCounter, sFilename, nodTag, iEscapeChars, sTagGroupName)
+                        If iTagNumber = 6345 And Not nodValidCurrencyCodes Is Nothing Then
+                            If nodValidCurrencyCodes.hasChildNodes Then
+                                bFound = False
+                                For i = 0 To nodValidCurrencyCodes.childNodes.length - 1
+                                    If nodValidCurrencyCodes.childNodes.item(i).nodeName = aValues(2, x) Or nodValidCurrencyCodes.childNodes.item(i).text = aValues(2, x) Then
+                                        bFound = True
+                                        Exit For
+                                    End If
+                                Next i
+                                If Not bFound Then
+                                    Err.Raise(vbObjectError + 15044, , LRS(15044, aValues(2, x), Nothing, Nothing) & vbCrLf & LRS(15030, sFilename, Nothing, Nothing) & vbCrLf & LRS(15031, Str(lLINCounter), Nothing, Nothing) & vbCrLf & LRS(15032, Str(lSEQCounter), Nothing, Nothing) & vbCrLf & LRS(15036, nodSegment.nodeName, Nothing, Nothing))
+                                End If
+                            End If
+                        End If
+                        iCount = iCount + 1
+                        ReDim Preserve aSegmentInfo(2, iCount)
+                        aSegmentInfo(0, iCount) = sTagGroupName
+                        aSegmentInfo(1, iCount) = nodTag.nodeName
+                        aSegmentInfo(2, iCount) = aValues(2, x)
+                    End If
+                End If
+            End If
+        Next x
+
+        CheckSegment = True
+
+    End Function
     Public Function GetSegmentInfo() As String(,)
         GetSegmentInfo = VB6.CopyArray(aSegmentInfo)
     End Function
