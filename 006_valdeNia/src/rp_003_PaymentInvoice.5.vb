@@ -6,6 +6,11 @@ Imports DataDynamics.ActiveReports.Document
 Partial Public Class rp_003_PaymentInvoice
     Inherits DataDynamics.ActiveReports.ActiveReport
 
+    ' The place FetchData has reached in the collections, kept between its calls.
+    Private lBabelFilePointer, lOldBabelFilePointer, lBatchPointer, lPaymentPointer, lInvoicePointer As Long
+    Private sLastI_Account, sOldREF_Bank1 As String
+    Private bBabelFileHasError, bBatchHasError, bErrorWithoutInvoice As Boolean
+
     ''' <summary>
     ''' Called once per report row. On the object path each call returns exactly one invoice: the
     ''' file, batch, payment and invoice pointers live outside this method, so the next call resumes

@@ -4,6 +4,11 @@ Option Explicit On
 Partial Public Class rp_603_AML_Report
     Inherits DataDynamics.ActiveReports.ActiveReport
 
+    ' The place FetchData has reached in the collections, kept between its calls.
+    Private lStructLevel1, lStructLevel2, lStructLevel3, lStructLevel4, lLastStructLevel1, lLine As Long
+    Private sOldAccountNo, sOld_REF_Own As String
+    Private bHasErrorsOnBabelFileLevel, bHasErrorsOnBatchLevel, bHasErrorsOnPaymentLevel As Boolean
+
     ''' <summary>
     ''' Called by ActiveReports once per detail row. When rows come from oBabelFiles, each call
     ''' moves a cursor one invoice forward and returns that one invoice. The cursor is lStructLevel1
