@@ -803,4 +803,156 @@ ERR_NOT_SPLITTED_ON_FREETEXT:
 
     End Function
 
+    ''' <summary>
+    ''' Matches the payment on the possible invoices that a lookup identified (MATCH_ID in row 9,
+    ''' 10, 8 or 12). They are added as new final invoices, as MATCH_OnAccount adds its rows,
+    ''' when their amounts add up to the payment's invoice amount within nRounding, or to the
+    ''' originally paid amount with bUseOriginalAmount or MATCH_UseOriginalAmountInMatching. With
+    ''' bManual every row with an amount is added, whatever the sum. A row whose client (row 5)
+    ''' differs from a given sClientNo is added unmatched with two notes, and the payment is then
+    ''' partly matched. Returns True when the payment ends matched. bAddInvoices False only tests.
+    ''' </summary>
+    Public Function MATCH_OnInvoiceNo(ByVal bAddInvoices As Boolean, ByVal sClientNo As String, ByVal bManual As Boolean, ByVal nRounding As Double, ByVal bUseOriginalAmount As Boolean) As Boolean
+        Dim oInvoice As Invoice
+        Dim oFreetext As Freetext
+        Dim i As Integer
+        Dim nSum As Double = 0
+        Dim nAmountToMatch As Double
+        Dim bAnyRow As Boolean = False
+        Dim bAllMatched As Boolean = True
+        Dim aUse() As Boolean
+
+        If bMATCH_ErrorInValuta Then
+            sMATCH_ErrorText = "Can't match the payment, because at least 1 of the open items is in a different currency than the payment."
+            Return False
+        End If
+        If aPossibleInvoiceNos(1, 0) = "*" Then
+            Return False
+        End If
+
+        ReDim aUse(UBound(aPossibleInvoiceNos, 2))
+        For i = 0 To UBound(aPossibleInvoiceNos, 2)
+            If bManual Then
+                aUse(i) = Len(aPossibleInvoiceNos(3, i)) > 0
+            Else
+                aUse(i) = Len(aPossibleInvoiceNos(9, i)) > 0 Or Len(aPossibleInvoiceNos(10, i)) > 0 Or Len(aPossibleInvoiceNos(8, i)) > 0 Or Len(aPossibleInvoiceNos(12, i)) > 0
+            End If
+            If aUse(i) Then
+                bAnyRow = True
+                nSum = nSum + Val(aPossibleInvoiceNos(3, i))
+            End If
+        Next i
+        If Not bAnyRow Then
+            Return False
+        End If
+
+        If Not bManual Then
+            If bUseOriginalAmount Or bMATCH_UseOriginalAmountInMatching Then
+                nAmountToMatch = nMON_OriginallyPaidAmount
+            Else
+                nAmountToMatch = nMON_InvoiceAmount
+            End If
+            If System.Math.Abs(nSum - nAmountToMatch) > nRounding Then
+                Return False
+            End If
+        End If
+
+        If Not bAddInvoices Then
+            Return True
+        End If
+
+        ' Earlier invoices lose their final mark, so afterwards only the rows added here are final.
+        For Each oInvoice In oInvoices
+            oInvoice.MATCH_Final = False
+        Next oInvoice
+        For i = 0 To UBound(aPossibleInvoiceNos, 2)
+            If aUse(i) Then
+                oInvoice = oInvoices.Add()
+                oInvoice.objFile = oFile
+                oInvoice.VB_Profile = oProfile
+                oInvoice.MON_InvoiceAmount = Val(aPossibleInvoiceNos(3, i))
+                If nMON_InvoiceAmount = nMON_TransferredAmount Then
+                    oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
+                End If
+                oInvoice.MON_DiscountAmount = Val(aPossibleInvoiceNos(17, i))
+                oInvoice.InvoiceNo = aPossibleInvoiceNos(0, i)
+                If Len(aPossibleInvoiceNos(2, i)) > 0 Then
+                    oInvoice.CustomerNo = aPossibleInvoiceNos(2, i)
+                ElseIf Len(aPossibleInvoiceNos(12, i)) > 0 Then
+                    oInvoice.CustomerNo = aPossibleInvoiceNos(12, i)
+                End If
+                oInvoice.MATCH_ClientNo = aPossibleInvoiceNos(5, i)
+                oInvoice.MyField = aPossibleInvoiceNos(6, i)
+                oInvoice.Extra1 = aPossibleInvoiceNos(14, i)
+                oInvoice.MATCH_ERPName = aPossibleInvoiceNos(15, i)
+                oInvoice.MyField2 = aPossibleInvoiceNos(18, i)
+                oInvoice.MyField3 = aPossibleInvoiceNos(19, i)
+                oInvoice.Dim1 = aPossibleInvoiceNos(20, i)
+                oInvoice.Dim2 = aPossibleInvoiceNos(21, i)
+                oInvoice.Dim3 = aPossibleInvoiceNos(22, i)
+                oInvoice.Dim4 = aPossibleInvoiceNos(23, i)
+                oInvoice.Dim5 = aPossibleInvoiceNos(24, i)
+                oInvoice.Dim6 = aPossibleInvoiceNos(25, i)
+                oInvoice.Dim7 = aPossibleInvoiceNos(26, i)
+                oInvoice.Dim8 = aPossibleInvoiceNos(27, i)
+                oInvoice.Dim9 = aPossibleInvoiceNos(28, i)
+                oInvoice.Dim10 = aPossibleInvoiceNos(29, i)
+                oInvoice.BackPaymentAccount = aPossibleInvoiceNos(30, i)
+                oInvoice.StatusCode = "02"
+                oInvoice.MATCH_PartlyPaid = aPossibleInvoiceNos(13, i) = "TRUE"
+                ' The ERP id is taken from row 9, then 10, then 8, then 12, as in MATCH_SaveData.
+                If Len(aPossibleInvoiceNos(9, i)) > 0 Then
+                    oInvoice.MATCH_ID = aPossibleInvoiceNos(9, i)
+                    If Len(aPossibleInvoiceNos(2, i)) = 0 And Len(aPossibleInvoiceNos(12, i)) > 0 Then
+                        oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnSupplier
+                    Else
+                        oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnInvoice
+                    End If
+                ElseIf Len(aPossibleInvoiceNos(10, i)) > 0 Then
+                    oInvoice.MATCH_ID = aPossibleInvoiceNos(10, i)
+                    If Len(aPossibleInvoiceNos(2, i)) = 0 And Len(aPossibleInvoiceNos(12, i)) > 0 Then
+                        oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnSupplier
+                    Else
+                        oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnCustomer
+                    End If
+                ElseIf Len(aPossibleInvoiceNos(8, i)) > 0 Then
+                    oInvoice.MATCH_ID = aPossibleInvoiceNos(8, i)
+                    oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnGL
+                ElseIf Len(aPossibleInvoiceNos(12, i)) > 0 Then
+                    oInvoice.MATCH_ID = aPossibleInvoiceNos(12, i)
+                    oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnSupplier
+                End If
+                If Len(aPossibleInvoiceNos(7, i)) > 0 Then
+                    oFreetext = oInvoice.Freetexts.Add
+                    oFreetext.Qualifier = 4
+                    oFreetext.Text = aPossibleInvoiceNos(7, i)
+                End If
+                oInvoice.ImportFormat = iImportFormat
+                oInvoice.MATCH_Original = False
+                oInvoice.MATCH_Final = True
+                If Len(Trim(sClientNo)) = 0 Or sClientNo = aPossibleInvoiceNos(5, i) Then
+                    ' A row without an ERP id, such as a difference line, stays an unmatched line.
+                    oInvoice.MATCH_Matched = Not EmptyString(oInvoice.MATCH_ID)
+                Else
+                    oInvoice.MATCH_Matched = False
+                    bAllMatched = False
+                    oFreetext = oInvoice.Freetexts.Add
+                    oFreetext.Qualifier = 3
+                    oFreetext.Text = "Faktura: " & aPossibleInvoiceNos(0, i) & " Beløp: " & VB6.Format(Val(aPossibleInvoiceNos(3, i)) / 100, "##,##0.00")
+                    oFreetext = oInvoice.Freetexts.Add
+                    oFreetext.Qualifier = 3
+                    oFreetext.Text = "Fakturaen står åpen på kunde: " & aPossibleInvoiceNos(2, i) & ", på klient: " & aPossibleInvoiceNos(5, i)
+                End If
+            End If
+        Next i
+
+        If bAllMatched Then
+            eMATCH_Matched = BabelFiles.MatchStatus.Matched
+        Else
+            eMATCH_Matched = BabelFiles.MatchStatus.PartlyMatched
+        End If
+        Return bAllMatched
+
+    End Function
+
 End Class
