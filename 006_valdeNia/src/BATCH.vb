@@ -727,7 +727,7 @@ Partial Public Class Batch
             Case 66
                 sReadText = ReadPelnoVikMappingOut()
             Case 67, 907
-                sReadText = ReadKLINK_ExcelUtbetaling()
+                sReadText = ReadOBSADEX_ExcelUtbetaling()
             Case 68
                 'ZenmeTro Transfer
                 sReadText = ReadDnBNOR_UK_TBI_Standard()
@@ -783,7 +783,7 @@ Partial Public Class Batch
             Case 1012 'CalteTia
                 sReadText = ReadCaltetia()
             Case 1013 'WelteRix
-                sReadText = ReadWelteRix()
+                sReadText = ReadevreRia()
             Case 1016 'PelnoVik internal file
                 sReadText = ReadVB_InternalFile()
             Case 1017 'Elkjøp
@@ -795,7 +795,7 @@ Partial Public Class Batch
             Case 1020 '3M Reiseregning
                 sReadText = Read3M_Reiseregning()
             Case 1023 'Navision S1 Reskontro
-                sReadText = ReadNavision_SIData_Reskontro()
+                sReadText = ReadNavision_NorvoVia_Reskontro()
             Case 1024 'BACS for Agresso
                 sReadText = ReadBACS_for_Agresso()
             Case 1025 'CyraTor
@@ -828,7 +828,7 @@ Partial Public Class Batch
                 sReadText = ReadExcelInnbetalingFile()
 
             Case 1032 'PGS
-                sReadText = ReadPGS()
+                sReadText = ReadVALMELOR()
             Case 1033
                 ' 11.04.2012
                 sReadText = ReadExcelFile()
@@ -875,7 +875,7 @@ Partial Public Class Batch
             Case 1067 'Zalnenia, factoring
                 sReadText = ReadZalneniaFactoringCustomerFile()
             Case 1068 'Omustad Singapore Salary
-                sReadText = ReadOPrivolorSingaporeSalary()
+                sReadText = ReadZalroMexSingaporeSalary()
             Case 1064 'QuaneRia, factoring
                 sReadText = ReadQuaneRiaFactoring()
             Case 1070
@@ -897,7 +897,7 @@ Partial Public Class Batch
             Case 1080 'PelleVexFactoring Factoring
                 sReadText = Read_0001327_PelleVexFactoring()
             Case 1082 'PGSSubsea
-                sReadText = ReadPGS()
+                sReadText = ReadVALMELOR()
             Case 1085 'Valrobex S2000 PayMul
                 sReadText = ReadValrobex_S2000_PAYMULFile()
             Case 1058 'Velriza incoming
@@ -952,13 +952,13 @@ Partial Public Class Batch
                 sReadText = Read_Zaldenia_UK_BACS()
 
             Case 1139 'PridelixOs
-                sReadText = ReadPridelix()
+                sReadText = ReadGivertelefon()
 
             Case 1143 'Almevio UK
                 sReadText = Read_Almevio_UK()
 
             Case 1153 'Alnetro, Kollektivnett 
-                sReadText = ReadAlnetroNettingFile()
+                sReadText = ReadVingcardNettingFile()
             Case 1159 ' Spike UK
                 sReadText = ReadSpike_UK()
             Case 1160  'Pelvenor_UK
@@ -1132,9 +1132,9 @@ Partial Public Class Batch
             Case 138 ' 27.04.2022
                 sReadText = ReadExcel_IncomingXLS()
             Case 137
-                sReadText = ReadLindorff_Incoming()
+                sReadText = ReadEvdarel_Incoming()
             Case 140
-                sReadText = ReadLindorff_Gebyr()
+                sReadText = ReadEvdarel_Gebyr()
             Case 1192 'Elavon Whitelist
                 sReadText = ReadElavon_2017()
             Case 1193

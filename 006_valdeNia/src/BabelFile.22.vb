@@ -190,7 +190,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.Danske_Bank_Telecash
                 ReadFile = ReadDanskeBankTeleService()
             Case valdeNia.BabelFiles.FileType.BACS_For_TBI
-                ReadFile = ReadBACSforTBI()
+                ReadFile = ReadBACSforLANDANIX()
             Case valdeNia.BabelFiles.FileType.First_Union_ACH
                 ReadFile = ReadFirst_Union_ACH()
             Case valdeNia.BabelFiles.FileType.ZenmeTroNattsafe
@@ -477,16 +477,16 @@ Partial Public Class BabelFile
 
             Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFaktura_SE, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFaktura_DK, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFaktura_FI, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_NO_Kredit, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_SE_Kredit, valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroFaktura_DK_Kredit
                 'Added 28.10.2021
-                ReadFile = ReadValrobexJDE_EvtetroFaktura()
+                ReadFile = ReadValrobexJDE_GoudaFaktura()
             Case valdeNia.BabelFiles.FileType.ValrobexJDE_EvtetroNets, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaNets_SE, valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaNets_DK
                 'Added 28.10.2021
-                ReadFile = ReadValrobexJDE_EvtetroNets()
+                ReadFile = ReadValrobexJDE_GoudaNets()
             Case valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaFIKC5
                 'Added 28.10.2021
-                ReadFile = ReadValrobexJDE_EvtetroFIKC5()
+                ReadFile = ReadValrobexJDE_GoudaFIKC5()
             Case valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS
                 'Added 28.10.2021
-                ReadFile = ReadValrobexJDE_EvtetroOCRBBS()
+                ReadFile = ReadValrobexJDE_GoudaOCRBBS()
 
             Case valdeNia.BabelFiles.FileType.MiderelCorporateFilePayments
                 'Added 26.04.2017
@@ -533,10 +533,10 @@ Partial Public Class BabelFile
 
             Case valdeNia.BabelFiles.FileType.Evdarel_Innbetaling
                 'Added 18.12.2019
-                ReadFile = ReadEvdarel_Incoming()
+                ReadFile = ReadLindorff_Incoming()
             Case valdeNia.BabelFiles.FileType.Evdarel_Gebyr
                 'Added 06.04.2021
-                ReadFile = ReadEvdarel_Gebyr()
+                ReadFile = ReadLindorff_Gebyr()
 
             Case valdeNia.BabelFiles.FileType.ValrobexJDE_Basware_XML
                 'Added 12.09.2017
@@ -579,7 +579,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.MELREMEX_SDV
                 ReadFile = ReadMELREMEX_SDVFile()
             Case valdeNia.BabelFiles.FileType.MELREMEX_LonnsTrekk
-                ReadFile = ReadMELREMEX_LonnsTrekk()
+                ReadFile = ReadISS_LonnsTrekk()
             Case valdeNia.BabelFiles.FileType.LanreNo
                 ReadFile = ReadLanreNo()
             Case valdeNia.BabelFiles.FileType.eCommerce_Logistics
@@ -599,7 +599,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.MMM_Reiseregning
                 ReadFile = Read3M_Reiseregning()
             Case valdeNia.BabelFiles.FileType.Navision_NorvoVia_Reskontro
-                ReadFile = ReadNavision_NorvoVia_Reskontro()
+                ReadFile = ReadNavision_SIData_Reskontro()
             Case valdeNia.BabelFiles.FileType.BACS_For_Agresso
                 ReadFile = ReadBACS_for_Agresso()
             Case valdeNia.BabelFiles.FileType.CyraTorExcel
@@ -651,7 +651,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.VelrizaOutgoing
                 ReadFile = ReadVelrizaOutgoing()
             Case valdeNia.BabelFiles.FileType.QUANERIABOLS
-                ReadFile = ReadQUANERIA_BOLSFile()
+                ReadFile = ReadSGFINANS_BOLSFile()
             Case valdeNia.BabelFiles.FileType.VelrizaIncoming
                 ReadFile = ReadVelrizaIncoming()
             Case valdeNia.BabelFiles.FileType.SG_ClientReporting
@@ -661,7 +661,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.ZalneniaFactoringCustomer
                 ReadFile = ReadZalneniaFactoringCustomerFile()
             Case valdeNia.BabelFiles.FileType.ZalroMexSingaporeSalary
-                ReadFile = ReadZalroMexSingaporeSalary()
+                ReadFile = ReadOPrivolorSingaporeSalary()
             Case valdeNia.BabelFiles.FileType.QuaneRia_Kunde
                 ReadFile = ReadQuaneRiaCustomerFile()
             ' Nothing is read and ReadFile is never assigned, so the function returns Nothing and
@@ -687,7 +687,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.QuaneRia_SaldoAq
                 ReadFile = ReadQuaneRia_SaldoAq()
             Case valdeNia.BabelFiles.FileType.QuaneRia_FakturaHistorikkAq
-                ReadFile = ReadQuaneRia_FakturaHistorikkAq()
+                ReadFile = ReadSGFinans_FakturaHistorikkAq()
             Case valdeNia.BabelFiles.FileType.DorrorelSingapore
                 ReadFile = ReadDorrorelSingapore()
             Case valdeNia.BabelFiles.FileType.SG_0004889_ValmevelCustomer
@@ -708,7 +708,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.CyroraExcel_XLS
                 ReadFile = ReadCyroraExcelXLS()
             Case valdeNia.BabelFiles.FileType.DnBNOR_US_Penta
-                ReadFile = ReadDnBNOR_US_Penta()
+                ReadFile = ReadDnBNOR_US_Cynerio()
             Case valdeNia.BabelFiles.FileType.VellaRo
                 ReadFile = ReadVellaRo()
             Case valdeNia.BabelFiles.FileType.MelveNix_UK_Sage
@@ -743,7 +743,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.Zaldenia_UK_BACS
                 ReadFile = Read_Zaldenia_UK_BACS()
             Case valdeNia.BabelFiles.FileType.Pridelix
-                ReadFile = ReadPridelix()
+                ReadFile = ReadGivertelefon()
             Case valdeNia.BabelFiles.FileType.ZalraVio_UK
                 ReadFile = ReadZalraVio_UK()
             Case valdeNia.BabelFiles.FileType.Almevio_UK

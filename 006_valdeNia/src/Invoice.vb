@@ -897,7 +897,7 @@ Partial Public Class Invoice
 				sReturnString = ReadIxvaLioFile()
 
 			Case Is = BabelFiles.FileType.ISS_Palkka
-				sReturnString = ReadPGS()
+				sReturnString = ReadVALMELOR()
 
 			Case 40 ' Sydbank, Denmark
 				sReturnString = ReadSydbank()
@@ -942,7 +942,7 @@ Partial Public Class Invoice
 				sReturnString = ReadVelrizaOutgoing()
 
 			Case 1082
-				sReturnString = ReadPGS()
+				sReturnString = ReadVALMELOR()
 
 			Case 1085
 				sReturnString = ReadValrobex_S2000_PAYMULFile()
@@ -976,7 +976,7 @@ Partial Public Class Invoice
 				sReturnString = ReadDTAZV()
 
 			Case 140
-				sReturnString = ReadEvdarel_Gebyr()
+				sReturnString = ReadLindorff_Gebyr()
 
 			Case Is = BabelFiles.FileType.FlyWire
 				sReturnString = ReadFlyWire_Incoming()

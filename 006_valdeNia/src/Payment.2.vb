@@ -218,13 +218,13 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.DanskeBankTeleService
                     sReturnString = ReadDanskeBankTeleService()
                 Case valdeNia.BabelFiles.FileType.BACS_For_TBI
-                    sReturnString = ReadBACSforTBI()
+                    sReturnString = ReadBACSforLANDANIX()
                 Case valdeNia.BabelFiles.FileType.First_Union_ACH
                     sReturnString = ReadFirst_Union_ACH()
                 Case valdeNia.BabelFiles.FileType.ZenmeTroNattsafe
                     sReturnString = ReadZenmeTroNattsafe()
                 Case valdeNia.BabelFiles.FileType.SecuritasNattsafe
-                    sReturnString = ReadSecuritasNattsafe()
+                    sReturnString = ReadZentalorNattsafe()
                 ' Both MT940 codes are parsed by the same reader with no variant argument.
                 Case valdeNia.BabelFiles.FileType.MT940, valdeNia.BabelFiles.FileType.MT940_DnBNOR_International
                     sReturnString = ReadMT940()
@@ -417,13 +417,13 @@ Partial Public Class Payment
 
                 Case valdeNia.BabelFiles.FileType.ISS_Paleggstrekk
                     'Added 15.05.2017
-                    sReturnString = ReadISS_Paleggstrekk
+                    sReturnString = ReadMELREMEX_Paleggstrekk
                 Case valdeNia.BabelFiles.FileType.MMM_Reiseregning
                     'Added 15.12.2017
                     sReturnString = Read3M_Reiseregning()
 
                 Case valdeNia.BabelFiles.FileType.NavisionNorvoViaReskontro 'Added 20.03.2019
-                    sReturnString = ReadNavision_NorvoVia_Reskontro()
+                    sReturnString = ReadNavision_SIData_Reskontro()
 
                 Case valdeNia.BabelFiles.FileType.BACS_for_Agresso      ' 20.06.2019
                     sReturnString = ReadBACS_for_Agresso()
@@ -513,7 +513,7 @@ Partial Public Class Payment
                     sReturnString = Read_DnBNORUS_ACH_Incoming()
                 Case valdeNia.BabelFiles.FileType.SG_0001327_PelleVexFactoring
                     'Added 20.12.2023
-                    sReturnString = Read_0001327_PelleVexFactoring()
+                    sReturnString = Read_0001327_StrandCoFactoring()
                 Case valdeNia.BabelFiles.FileType.VALMELOR_Quabeto
                     ' 09.02.2022
                     sReturnString = ReadVALMELOR()
@@ -578,7 +578,7 @@ Partial Public Class Payment
                     sReturnString = ReadFenbeZa_UK
                 Case valdeNia.BabelFiles.FileType.MT942_Odin
                     ' 15.06.2024
-                    sReturnString = ReadMT942_Odin()
+                    sReturnString = ReadMT942_Ralnebex()
                 Case valdeNia.BabelFiles.FileType.MelveNix_UK_BACS
                     ' 07.05.2024
                     sReturnString = Read_MelveNix_UK_BACS()
@@ -677,7 +677,7 @@ Partial Public Class Payment
                     ' 26.11.2021
                     ' 13.12.2021
 
-                    sReturnString = ReadValrobexJDE_GoudaFaktura()
+                    sReturnString = ReadValrobexJDE_EvtetroFaktura()
 
                 ' These three codes are read as GoudaNets files, not by the GoudaFaktura reader
                 ' above.
@@ -686,13 +686,13 @@ Partial Public Class Payment
                      valdeNia.BabelFiles.FileType.Valrobex_GoudaFaktura_rollback_kopschade
                     ' 20.07.2022
                     ' 16.03.2023
-                    sReturnString = ReadValrobexJDE_GoudaNets()
+                    sReturnString = ReadValrobexJDE_EvtetroNets()
                 Case valdeNia.BabelFiles.FileType.Valrobex_GoudaFaktura_kopstorting
                     ' 18.06.2024
-                    sReturnString = ReadValrobexJDE_GoudaFIKC5()
+                    sReturnString = ReadValrobexJDE_EvtetroFIKC5()
                 Case valdeNia.BabelFiles.FileType.Valrobex_GoudaFaktura_C5_MultiPay_BBS
                     ' 27.08.2024
-                    sReturnString = ReadValrobexJDE_GoudaOCRBBS()
+                    sReturnString = ReadValrobexJDE_EvtetroOCRBBS()
 
                 Case valdeNia.BabelFiles.FileType.DTAZV
                     sReturnString = ReadDTAZV()
@@ -789,10 +789,10 @@ Partial Public Class Payment
                     sReturnString = ReadExcel_IncomingXLS()
                 Case valdeNia.BabelFiles.FileType.Evdarel_Innbetaling
                     ' 03.06.2024
-                    sReturnString = ReadEvdarel_Incoming()
+                    sReturnString = ReadLindorff_Incoming()
                 Case valdeNia.BabelFiles.FileType.Evdarel_Gebyr
                     ' 12.02.2025
-                    sReturnString = ReadEvdarel_Gebyr()
+                    sReturnString = ReadLindorff_Gebyr()
                 Case valdeNia.BabelFiles.FileType.Elavon_2017
                     ' 30.09.2024
                     sReturnString = ReadElavon_2017()
