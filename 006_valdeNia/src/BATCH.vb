@@ -1163,4 +1163,35 @@ Partial Public Class Batch
 
     End Function
 
+    ''' <summary>
+    ''' The dispatcher above names these readers, but the program holds no reader of their
+    ''' formats at this level: reading one raises 35026, as a format without a reader does.
+    ''' </summary>
+    Private Function ReadTGS_UK() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadDOF_Supplier() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadDOF_Salary() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadLanroVik_BACS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadISS_Paleggstrekk() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function Read3M_Reiseregning() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadFentaNor() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function Read_SG_ZenvaLia_Factoring() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadFaroe_UK() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
 End Class

@@ -858,4 +858,44 @@ Partial Public Class BabelFile
 
 #End Region
 
+    ''' <summary>
+    ''' The dispatcher above names these readers, but the program holds no reader of their
+    ''' formats at this level: reading one raises 35026, as a format without a reader does.
+    ''' </summary>
+    Private Function ReadExcelXLS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadVelsavo() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadZenvaDex() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadQuatavia() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadBelbefen_BACS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadLanroVik_BACS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadCalnoTix() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadDrataLio() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadElraLor() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadLanreNo() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadMELREMEX_SDVFile() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
+    Private Function ReadVellaRo() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
+    End Function
 End Class

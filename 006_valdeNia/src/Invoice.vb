@@ -734,14 +734,14 @@ Partial Public Class Invoice
 				sReturnString = ReadTelepayFile()
 
 			Case BabelFiles.FileType.Telepay2
-				' Telepay2 and Telepay2_Div share one reader and differ only in this argument: ""
-				' here, "+" for the Div variant.
+				' Telepay2 and Telepay2_Div invoice records (BETFOR21-23) are read by the Telepay
+				' reader; the Div variant differs only at the payment level.
 				Dim s As String = ""
-				sReturnString = ReadTelepay2File(s)
+				sReturnString = ReadTelepayFile()
 
 			Case BabelFiles.FileType.Telepay2_Div
 				Dim s As String = "+"
-				sReturnString = ReadTelepay2File(s)
+				sReturnString = ReadTelepayFile()
 
 			Case BabelFiles.FileType.Telepay_DnBNOR_Valroza
 				' NOT IN USE, 25.03.2011
@@ -1184,4 +1184,38 @@ Partial Public Class Invoice
 
 	End Function
 
+	''' <summary>
+	''' The dispatcher above names these readers, but the program holds no reader of their
+	''' formats at this level: reading one raises 35026, as a format without a reader does.
+	''' </summary>
+	Private Function ReadDirremFile() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadLM_Domestic_Finland() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadKLINK_ExcelUtbetaling() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadCaltetia() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadWelteRix() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadFentaNor() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadValrobex_S2000_PAYMULFile() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadDnBNOR_US_Penta() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function Read_MelveNix_UK_Sage() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadRalvadorWages() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
 End Class

@@ -851,4 +851,47 @@ Partial Public Class Payment
 
 
     End Function
+    ''' <summary>
+    ''' The dispatcher above names these readers, but the program holds no reader of their
+    ''' formats at this level: reading one raises 35026, as a format without a reader does.
+    ''' </summary>
+    Private Function ReadISS_SDVFile() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadExcelFile() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadExcelXLS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadNSA() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadValrobexJDE_Aditro() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadValrobexJDE_INPAS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadCalvoRa_UK() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadObvoNex_Moorbrook() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function Read_0004193_PeldetiaRammeCustomer() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadDOF_Supplier() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadDOF_Salary() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadLanroVik_BACS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadQuatavia() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
 End Class
