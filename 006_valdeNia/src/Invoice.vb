@@ -1206,16 +1206,7 @@ Partial Public Class Invoice
 	Private Function ReadFentaNor() As String
 		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
 	End Function
-	Private Function ReadValrobex_S2000_PAYMULFile() As String
-		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
-	End Function
 	Private Function ReadDnBNOR_US_Penta() As String
-		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
-	End Function
-	Private Function Read_MelveNix_UK_Sage() As String
-		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
-	End Function
-	Private Function ReadRalvadorWages() As String
 		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
 	End Function
 End Class
