@@ -832,7 +832,7 @@ Partial Public Class Invoice
 
 				'XNET - 16.11.2013 - Added the last to get same dataformatformat as other incoming electronic payments
 			Case BabelFiles.FileType.Klink_Excelutbetaling, BabelFiles.FileType.Klink_Excelutbetaling_Mulitpayments_XLSX, BabelFiles.FileType.MELVENIX_Klink_Excel_utbetlaling
-				sReturnString = ReadKLINK_ExcelUtbetaling()
+				sReturnString = ReadOBSADEX_ExcelUtbetaling()
 
 			Case BabelFiles.FileType.ZenmeTro_TBI_UK
 				sReturnString = ReadDnBNOR_UK_TBI_Standard()
@@ -952,7 +952,7 @@ Partial Public Class Invoice
 				' Just create a OneTime format for eventual formats needed;
 
 			Case BabelFiles.FileType.DnBNORUS_CCD_AR, BabelFiles.FileType.DnBNORUS_CCD_AR_Multi, BabelFiles.FileType.DnBNORUS_CCD_AR_EUR
-				sReturnString = ReadDnBNOR_US_Penta()
+				sReturnString = ReadCalviNo_US_Penta()
 
 			Case Is = BabelFiles.FileType.RECSingapore
 				sReturnString = ReadRECSingapore()
@@ -1194,9 +1194,6 @@ Partial Public Class Invoice
 	Private Function ReadLM_Domestic_Finland() As String
 		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
 	End Function
-	Private Function ReadKLINK_ExcelUtbetaling() As String
-		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
-	End Function
 	Private Function ReadCaltetia() As String
 		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
 	End Function
@@ -1204,9 +1201,6 @@ Partial Public Class Invoice
 		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
 	End Function
 	Private Function ReadFentaNor() As String
-		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
-	End Function
-	Private Function ReadDnBNOR_US_Penta() As String
 		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
 	End Function
 End Class
