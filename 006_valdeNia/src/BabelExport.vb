@@ -105,7 +105,10 @@ Partial Public Class BabelExport
         End Set
     End Property
 
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
         Set(ByVal Value As BabelFiles)
             oBabelFiles = Value
         End Set
@@ -411,7 +414,7 @@ Partial Public Class BabelExport
                 Case "EVSAREL"
                     TreatEvsarelTerminkontrakt(oBabelFiles)
                 Case "SOLVETRO_INNBETALINGER"
-                    If iExportFormat = BabelFiles.FileType.NavigaIncoming Then
+                    If iExportFormat = valdeNia.BabelFiles.FileType.NavigaIncoming Then
                         SOLVETRO_MergeNavigaCreditNotes(oBabelFiles)
                     End If
                 Case "VISMA_COLLECTORS"
@@ -420,35 +423,35 @@ Partial Public Class BabelExport
 
             Select Case iExportFormat
 
-                Case BabelFiles.FileType.OCR
+                Case valdeNia.BabelFiles.FileType.OCR
                     bReturnValue = WriteOCRFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo, False, True, sSpecial)
-                Case BabelFiles.FileType.OCR_Simulated
+                Case valdeNia.BabelFiles.FileType.OCR_Simulated
                     ' OCR records made from payments that were not OCR payments
                     bReturnValue = WriteOCRFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo, True, False, sSpecial)
-                Case BabelFiles.FileType.OCR_Simulated_KID
+                Case valdeNia.BabelFiles.FileType.OCR_Simulated_KID
                     bReturnValue = WriteOCRFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo, True, True, sSpecial)
-                Case BabelFiles.FileType.AutoGiro
+                Case valdeNia.BabelFiles.FileType.AutoGiro
                     bReturnValue = WriteAutogiroReturnFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.Dirrem
+                Case valdeNia.BabelFiles.FileType.Dirrem
                     bReturnValue = WriteDirRemFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.Telepay, BabelFiles.FileType.TelepayTBIO, BabelFiles.FileType.Telepay_BETFOR0099, BabelFiles.FileType.TelepayUNIX
-                    bReturnValue = WriteTelepayFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, iExportFormat = BabelFiles.FileType.Telepay_BETFOR0099, iExportFormat = BabelFiles.FileType.TelepayTBIO, iExportFormat = BabelFiles.FileType.TelepayUNIX, nSequenceNumberStart, nSequenceNumberEnd, sVB_ClientNo, sSpecial)
-                Case BabelFiles.FileType.PostbOCROld
+                Case valdeNia.BabelFiles.FileType.Telepay, valdeNia.BabelFiles.FileType.TelepayTBIO, valdeNia.BabelFiles.FileType.Telepay_BETFOR0099, valdeNia.BabelFiles.FileType.TelepayUNIX
+                    bReturnValue = WriteTelepayFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, iExportFormat = valdeNia.BabelFiles.FileType.Telepay_BETFOR0099, iExportFormat = valdeNia.BabelFiles.FileType.TelepayTBIO, iExportFormat = valdeNia.BabelFiles.FileType.TelepayUNIX, nSequenceNumberStart, nSequenceNumberEnd, sVB_ClientNo, sSpecial)
+                Case valdeNia.BabelFiles.FileType.PostbOCROld
                     bReturnValue = WritePostbOCROldFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.AutogiroEngangs
+                Case valdeNia.BabelFiles.FileType.AutogiroEngangs
                     bReturnValue = WriteAutogiroEngangsFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.ErhvervsGiro_Udbetaling
+                Case valdeNia.BabelFiles.FileType.ErhvervsGiro_Udbetaling
                     bReturnValue = WriteErhvervsgiroUtbet(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID, iVB_FilenameInNo, sVB_CompanyNo, False)
-                Case BabelFiles.FileType.Leverantorsbetalningar
+                Case valdeNia.BabelFiles.FileType.Leverantorsbetalningar
                     bReturnValue = WriteLeverantorsBetalningar(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID, iExportFormat)
-                Case BabelFiles.FileType.Valvoro_DK_Domestic
+                Case valdeNia.BabelFiles.FileType.Valvoro_DK_Domestic
                     bReturnValue = WriteValvoro_DK_Domestic(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.HDP_Citibank
+                Case valdeNia.BabelFiles.FileType.HDP_Citibank
                     bReturnValue = WriteHDP_CitibankFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo)
-                Case BabelFiles.FileType.MiderelUnitel
+                Case valdeNia.BabelFiles.FileType.MiderelUnitel
                     bReturnValue = WriteMiderelUnitel(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.TBIXML, BabelFiles.FileType.TBI_General, BabelFiles.FileType.TBI_FI, BabelFiles.FileType.TBI_ACH, BabelFiles.FileType.TBI_Salary, BabelFiles.FileType.TBI_Reference, BabelFiles.FileType.tbi_local, _
-                     BabelFiles.FileType.CREMUL, BabelFiles.FileType.PAYMUL, BabelFiles.FileType.BANSTA, BabelFiles.FileType.DEBMUL, BabelFiles.FileType.CONTRL, BabelFiles.FileType.COACSU, BabelFiles.FileType.BANSTA_Negative
+                Case valdeNia.BabelFiles.FileType.TBIXML, valdeNia.BabelFiles.FileType.TBI_General, valdeNia.BabelFiles.FileType.TBI_FI, valdeNia.BabelFiles.FileType.TBI_ACH, valdeNia.BabelFiles.FileType.TBI_Salary, valdeNia.BabelFiles.FileType.TBI_Reference, valdeNia.BabelFiles.FileType.tbi_local, _
+                     valdeNia.BabelFiles.FileType.CREMUL, valdeNia.BabelFiles.FileType.PAYMUL, valdeNia.BabelFiles.FileType.BANSTA, valdeNia.BabelFiles.FileType.DEBMUL, valdeNia.BabelFiles.FileType.CONTRL, valdeNia.BabelFiles.FileType.COACSU, valdeNia.BabelFiles.FileType.BANSTA_Negative
                     ' EDIFACT and the TBI XML files are made by CEdi2Xml, which picks its writer by
                     ' the format's name.
                     oEdi2Xml = New CEdi2Xml
@@ -465,279 +468,279 @@ Partial Public Class BabelExport
                     oEdi2Xml.I_Account = sVB_I_Account
                     oEdi2Xml.ClientNo = sVB_ClientNo
                     bReturnValue = oEdi2Xml.Export()
-                Case BabelFiles.FileType.OCR_Postgirot
+                Case valdeNia.BabelFiles.FileType.OCR_Postgirot
                     bReturnValue = WriteOCRPostgirotFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo)
-                Case BabelFiles.FileType.Czech_payments_Citibank
+                Case valdeNia.BabelFiles.FileType.Czech_payments_Citibank
                     bReturnValue = WriteCzech_Payments_CitibankFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo)
-                Case BabelFiles.FileType.ShipNet
+                Case valdeNia.BabelFiles.FileType.ShipNet
                     bReturnValue = WriteShipNetFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.DanskeBankTeleService
+                Case valdeNia.BabelFiles.FileType.DanskeBankTeleService
                     bReturnValue = WriteDanskeBankFI(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Navision_for_SI_Data
+                Case valdeNia.BabelFiles.FileType.Navision_for_SI_Data
                     bReturnValue = WriteNavision_for_SI_Data(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, bPostAgainstObservationAccount, sSpecial)
-                Case BabelFiles.FileType.MT940
+                Case valdeNia.BabelFiles.FileType.MT940
                     bReturnValue = WriteMT940File(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, eBank, sSpecial)
-                Case BabelFiles.FileType.MT101
+                Case valdeNia.BabelFiles.FileType.MT101
                     bReturnValue = WriteMT101File(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, eBank, sSpecial)
-                Case BabelFiles.FileType.DanskeBankLokaleDanske
+                Case valdeNia.BabelFiles.FileType.DanskeBankLokaleDanske
                     bReturnValue = WriteDanskeBankCMBOCMUO(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, eBank, sSpecial)
-                Case BabelFiles.FileType.DanskeBankColDebitor
+                Case valdeNia.BabelFiles.FileType.DanskeBankColDebitor
                     bReturnValue = WriteDanskeBankColDebitor(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.DanskeBankFinland
+                Case valdeNia.BabelFiles.FileType.DanskeBankFinland
                     bReturnValue = WriteDanskeBankCMFI(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.DanskeBankSweden
+                Case valdeNia.BabelFiles.FileType.DanskeBankSweden
                     bReturnValue = WriteDanskeBankCMSI(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Swedbank_SUS
+                Case valdeNia.BabelFiles.FileType.Swedbank_SUS
                     bReturnValue = WriteSwedbank_SUS(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Telepay2
+                Case valdeNia.BabelFiles.FileType.Telepay2
                     bReturnValue = WriteTelepay2File(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, False, False, nSequenceNumberStart, nSequenceNumberEnd, sVB_ClientNo, sSpecial, eBank, oExternalUpdateConnection, oExternalReadConnection)
-                Case BabelFiles.FileType.TelepayPlus
+                Case valdeNia.BabelFiles.FileType.TelepayPlus
                     bReturnValue = WriteTelepayPlusFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, False, False, nSequenceNumberStart, nSequenceNumberEnd, sVB_ClientNo, sSpecial, eBank, iExportFormat, False)
-                Case BabelFiles.FileType.PBS
+                Case valdeNia.BabelFiles.FileType.PBS
                     bReturnValue = WritePBSFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.Bellin_TRDB_RAXCM
+                Case valdeNia.BabelFiles.FileType.Bellin_TRDB_RAXCM
                     bReturnValue = WriteBellinTreasury(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID)
-                Case BabelFiles.FileType.Bankdata_DK
+                Case valdeNia.BabelFiles.FileType.Bankdata_DK
                     bReturnValue = WriteBankdata_DK(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Bankdata_DK_45, BabelFiles.FileType.Bankdata_DK_4_45
+                Case valdeNia.BabelFiles.FileType.Bankdata_DK_45, valdeNia.BabelFiles.FileType.Bankdata_DK_4_45
                     bReturnValue = WriteBankdata_DK_45(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.SEB_Screen
+                Case valdeNia.BabelFiles.FileType.SEB_Screen
                     bReturnValue = WriteSEBScreenFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, nSequenceNumberStart, nSequenceNumberEnd, bFILE_OverWrite, bFILE_WarningIfExists)
-                Case BabelFiles.FileType.SEBScreen_International
+                Case valdeNia.BabelFiles.FileType.SEBScreen_International
                     bReturnValue = WriteSEBScreen_International(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.SEBScreen_Denmark
+                Case valdeNia.BabelFiles.FileType.SEBScreen_Denmark
                     bReturnValue = WriteSEBScreen_DK(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.SEBScreen_Germany
+                Case valdeNia.BabelFiles.FileType.SEBScreen_Germany
                     bReturnValue = WriteSEBScreen_Germany(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.BOLS
+                Case valdeNia.BabelFiles.FileType.BOLS
                     bReturnValue = WriteBolsFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID)
-                Case BabelFiles.FileType.QUANERIABOLS
+                Case valdeNia.BabelFiles.FileType.QUANERIABOLS
                     bReturnValue = WriteQUANERIA_BOLSFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID)
-                Case BabelFiles.FileType.Nacha
+                Case valdeNia.BabelFiles.FileType.Nacha
                     bReturnValue = WriteNachaUS(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_CompanyNo)
-                Case BabelFiles.FileType.HB_GlobalOnline_MT101
+                Case valdeNia.BabelFiles.FileType.HB_GlobalOnline_MT101
                     bReturnValue = WriteHBGlobalOnline_MT101File(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_Branch, sVersion, nSequenceNumberStart, nSequenceNumberEnd)
-                Case BabelFiles.FileType.BAILockBox, BabelFiles.FileType.BAILockBoxACH, BabelFiles.FileType.BAILockBoxMT940
+                Case valdeNia.BabelFiles.FileType.BAILockBox, valdeNia.BabelFiles.FileType.BAILockBoxACH, valdeNia.BabelFiles.FileType.BAILockBoxMT940
                     bReturnValue = WriteBAILockBoxDnBNOR(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_CompanyNo, iExportFormat)
-                Case BabelFiles.FileType.BgMax
+                Case valdeNia.BabelFiles.FileType.BgMax
                     bReturnValue = WriteBGMaxFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.StandardSeparatedExport
+                Case valdeNia.BabelFiles.FileType.StandardSeparatedExport
                     bReturnValue = WriteStandardSeparated(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sSpecial)
-                Case BabelFiles.FileType.Valvoro_Bankavstemming
+                Case valdeNia.BabelFiles.FileType.Valvoro_Bankavstemming
                     bReturnValue = WriteValvoro_Bankavst(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_CompanyNo)
-                Case BabelFiles.FileType.GiroDirekt_Plusgiro
+                Case valdeNia.BabelFiles.FileType.GiroDirekt_Plusgiro
                     bReturnValue = WriteGiroDirektFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID, sVB_CompanyNo)
-                Case BabelFiles.FileType.DTAZV
+                Case valdeNia.BabelFiles.FileType.DTAZV
                     bReturnValue = Write_DTAZVFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_ClientNo, sSpecial, sVB_CompanyNo)
-                Case BabelFiles.FileType.Excel_Export
+                Case valdeNia.BabelFiles.FileType.Excel_Export
                     bReturnValue = Write_ExcelFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Pain001, BabelFiles.FileType.Pain002, BabelFiles.FileType.Camt053, BabelFiles.FileType.Camt054
+                Case valdeNia.BabelFiles.FileType.Pain001, valdeNia.BabelFiles.FileType.Pain002, valdeNia.BabelFiles.FileType.Camt053, valdeNia.BabelFiles.FileType.Camt054
                     bReturnValue = WriteISO_20022(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank, iExportFormat)
-                Case BabelFiles.FileType.GenericXML
+                Case valdeNia.BabelFiles.FileType.GenericXML
                     bReturnValue = WriteGenericXML(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sSpecial)
-                Case BabelFiles.FileType.GenericText
+                Case valdeNia.BabelFiles.FileType.GenericText
                     bReturnValue = WriteGenericText(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sSpecial, bFILE_OverWrite, bLog, oBabelLog)
-                Case BabelFiles.FileType.Avtalegiro
+                Case valdeNia.BabelFiles.FileType.Avtalegiro
                     bReturnValue = WriteAvtalegiroFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.Miderel_SE_Plusgirot_FakturabetalningService
+                Case valdeNia.BabelFiles.FileType.Miderel_SE_Plusgirot_FakturabetalningService
                     bReturnValue = WriteMiderel_SE_Plusgirot_Fakturabetalning(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_AdditionalID, sVB_ClientNo, oExternalUpdateConnection, oExternalReadConnection)
-                Case BabelFiles.FileType.Total_IN
+                Case valdeNia.BabelFiles.FileType.Total_IN
                     bReturnValue = WriteTotalInFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.SEB_Sisu
+                Case valdeNia.BabelFiles.FileType.SEB_Sisu
                     bReturnValue = WriteSEB_Sisu(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID)
-                Case BabelFiles.FileType.MiderelCorporateFilePayments
+                Case valdeNia.BabelFiles.FileType.MiderelCorporateFilePayments
                     bReturnValue = WriteCorporateFilePayments(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, iVB_FilenameInNo, sVB_CompanyNo, sVB_AdditionalID, sVB_ClientNo)
-                Case BabelFiles.FileType.KAR_kontovask_Nets_AccountOwner, BabelFiles.FileType.KAR_kontovask_Nets_AccountPayment
+                Case valdeNia.BabelFiles.FileType.KAR_kontovask_Nets_AccountOwner, valdeNia.BabelFiles.FileType.KAR_kontovask_Nets_AccountPayment
                     bReturnValue = WriteKAR_Kontovask_Nets(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iExportFormat)
-                Case BabelFiles.FileType.Valrobex_kontovask
+                Case valdeNia.BabelFiles.FileType.Valrobex_kontovask
                     bReturnValue = WriteValrobex_Kontovask(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.BGAutogiro
+                Case valdeNia.BabelFiles.FileType.BGAutogiro
                     bReturnValue = WriteBGAutogiroFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_AdditionalID, sSpecial)
-                Case BabelFiles.FileType.JPMorgan_Norway
+                Case valdeNia.BabelFiles.FileType.JPMorgan_Norway
                     bReturnValue = WriteJPMorgan_Norway(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_CompanyNo, sVB_ClientNo, sVB_REF_Own)
-                Case BabelFiles.FileType.HSBC_SG_ACH
+                Case valdeNia.BabelFiles.FileType.HSBC_SG_ACH
                     bReturnValue = WriteHSBC_SG_ACH(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_CompanyNo, sVB_Branch)
-                Case BabelFiles.FileType.RENLENEX_SG
+                Case valdeNia.BabelFiles.FileType.RENLENEX_SG
                     bReturnValue = WriteRENLENEX_SG_Giro(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_CompanyNo, sVB_Branch)
-                Case BabelFiles.FileType.PowerOfficeGo
+                Case valdeNia.BabelFiles.FileType.PowerOfficeGo
                     bReturnValue = Write_PowerOfficeGo(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.NavigaIncoming
-                    bReturnValue = Write_NavigaIncoming(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sSpecial, sVB_ClientNo, eTypeofRecords = BabelFiles.TypeofRecords.OCRonly)
+                Case valdeNia.BabelFiles.FileType.NavigaIncoming
+                    bReturnValue = Write_NavigaIncoming(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sSpecial, sVB_ClientNo, eTypeofRecords = valdeNia.BabelFiles.TypeofRecords.OCRonly)
                     If UCase(sSpecial) = "SOLVETRO_INNBETALINGER" And bReturnValue Then
                         SOLVETRO_Backup(sFILE_Name, oBabelFiles.VB_Profile.BackupPath)
                     End If
-                Case BabelFiles.FileType.SI_XML
+                Case valdeNia.BabelFiles.FileType.SI_XML
                     bReturnValue = WriteSI_Invoice(oBabelFiles, bVB_MultiFiles, iVB_Format_ID, sFILE_Name, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.SGClientCSVOCROnly
-                    bReturnValue = WriteSGClientCSV(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, BabelFiles.TypeofRecords.OCRonly)
-                Case BabelFiles.FileType.SGClientCSVNotOCR
-                    bReturnValue = WriteSGClientCSV(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, BabelFiles.TypeofRecords.NotOcr)
-                Case BabelFiles.FileType.SG_DirekteBetalingsbrev
+                Case valdeNia.BabelFiles.FileType.SGClientCSVOCROnly
+                    bReturnValue = WriteSGClientCSV(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, valdeNia.BabelFiles.TypeofRecords.OCRonly)
+                Case valdeNia.BabelFiles.FileType.SGClientCSVNotOCR
+                    bReturnValue = WriteSGClientCSV(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, valdeNia.BabelFiles.TypeofRecords.NotOcr)
+                Case valdeNia.BabelFiles.FileType.SG_DirekteBetalingsbrev
                     bReturnValue = WriteSG_DirekteBetalingsbrev(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, eTypeofRecords)
-                Case BabelFiles.FileType.SG_SaldoFil_Aq_CSV, BabelFiles.FileType.SG_SaldoFil_Aq_Fixed, BabelFiles.FileType.SG_SaldoFil_Kunde
+                Case valdeNia.BabelFiles.FileType.SG_SaldoFil_Aq_CSV, valdeNia.BabelFiles.FileType.SG_SaldoFil_Aq_Fixed, valdeNia.BabelFiles.FileType.SG_SaldoFil_Kunde
                     bReturnValue = WriteQuaneRia_SaldoKunde(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iExportFormat, sSpecial)
-                Case BabelFiles.FileType.SG_FakturaHistorikFil_Aq, BabelFiles.FileType.SG_FakturaHistorikkFil_Kunde, BabelFiles.FileType.SG_FakturaFil_Aq_CSV
+                Case valdeNia.BabelFiles.FileType.SG_FakturaHistorikFil_Aq, valdeNia.BabelFiles.FileType.SG_FakturaHistorikkFil_Kunde, valdeNia.BabelFiles.FileType.SG_FakturaFil_Aq_CSV
                     bReturnValue = WriteQuaneRia_FakturaHistorikkKunde(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iExportFormat)
-                Case BabelFiles.FileType.SG_0000778_TalviRa, BabelFiles.FileType.SG_0000127_MelnoVexFactoring, BabelFiles.FileType.SG_0001327_PelleVexFactoring, BabelFiles.FileType.SG_0004889_ValmevelFactoring, BabelFiles.FileType.SG_0004193_PeldeRoFactoring, BabelFiles.FileType.SG_0001471_DalrorelFactoring, BabelFiles.FileType.SG_ZenvaLia_Factoring, BabelFiles.FileType.SG_0001217_ZennonoFactoring, BabelFiles.FileType.SG_0000032_TalviRaSYD
+                Case valdeNia.BabelFiles.FileType.SG_0000778_TalviRa, valdeNia.BabelFiles.FileType.SG_0000127_MelnoVexFactoring, valdeNia.BabelFiles.FileType.SG_0001327_PelleVexFactoring, valdeNia.BabelFiles.FileType.SG_0004889_ValmevelFactoring, valdeNia.BabelFiles.FileType.SG_0004193_PeldeRoFactoring, valdeNia.BabelFiles.FileType.SG_0001471_DalrorelFactoring, valdeNia.BabelFiles.FileType.SG_ZenvaLia_Factoring, valdeNia.BabelFiles.FileType.SG_0001217_ZennonoFactoring, valdeNia.BabelFiles.FileType.SG_0000032_TalviRaSYD
                     bReturnValue = WriteSGFinans_Fakturafil(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.SG_0000127_MelnoVexCustomer, BabelFiles.FileType.SG_0001471_DalrorelCustomer
+                Case valdeNia.BabelFiles.FileType.SG_0000127_MelnoVexCustomer, valdeNia.BabelFiles.FileType.SG_0001471_DalrorelCustomer
                     bReturnValue = WriteSGFinans_Kundefil(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sSpecial)
-                Case BabelFiles.FileType.Database_Innbetaling
+                Case valdeNia.BabelFiles.FileType.Database_Innbetaling
                     bReturnValue = WriteDatabase_Innbetaling(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, eTypeofRecords)
-                Case BabelFiles.FileType.PelnoVik_BackPayment
+                Case valdeNia.BabelFiles.FileType.PelnoVik_BackPayment
                     bReturnValue = PrepareAndWriteBackpaymentFile(oBabelFiles)
-                Case BabelFiles.FileType.OneTimeFormat
+                Case valdeNia.BabelFiles.FileType.OneTimeFormat
                     bReturnValue = WriteOneTimeFormat(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iExportFormat)
-                Case BabelFiles.FileType.ReportOnly
+                Case valdeNia.BabelFiles.FileType.ReportOnly
                     ' Nothing is written; the reports are made by the caller.
                     bReturnValue = True
-                Case BabelFiles.FileType.CREMULIntern
+                Case valdeNia.BabelFiles.FileType.CREMULIntern
                     bReturnValue = WriteCREMULInternFile(oBabelFiles, sFILE_Name)
-                Case BabelFiles.FileType.ISS_SDV
+                Case valdeNia.BabelFiles.FileType.ISS_SDV
                     bReturnValue = WriteExcelCSV_SDV(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sSpecial)
-                Case BabelFiles.FileType.LHLEkstern
+                Case valdeNia.BabelFiles.FileType.LHLEkstern
                     bReturnValue = WriteGARRALIXEkstern(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.SRI_AccessReturn
+                Case valdeNia.BabelFiles.FileType.SRI_AccessReturn
                     bReturnValue = WriteQUARAREL_AccessReturn(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.BriraRix
+                Case valdeNia.BabelFiles.FileType.BriraRix
                     bReturnValue = WriteWinOrg(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.QXLOCR
+                Case valdeNia.BabelFiles.FileType.QXLOCR
                     bReturnValue = WriteQXLOCR(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.pgs
+                Case valdeNia.BabelFiles.FileType.pgs
                     bReturnValue = WriteVALMELORReturn(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Visma_Global, BabelFiles.FileType.WritePolitietsFellesForbund_Visma_Global
+                Case valdeNia.BabelFiles.FileType.Visma_Global, valdeNia.BabelFiles.FileType.WritePolitietsFellesForbund_Visma_Global
                     bReturnValue = WriteVisma_Global(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iVB_FilenameInNo, sSpecial)
-                Case BabelFiles.FileType.Visma_Business
-                    bReturnValue = WriteVisma_Business(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, eTypeofRecords = BabelFiles.TypeofRecords.OCRonly)
-                Case BabelFiles.FileType.Albelio_XML
+                Case valdeNia.BabelFiles.FileType.Visma_Business
+                    bReturnValue = WriteVisma_Business(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, eTypeofRecords = valdeNia.BabelFiles.TypeofRecords.OCRonly)
+                Case valdeNia.BabelFiles.FileType.Albelio_XML
                     bReturnValue = WriteAlbelio_XML(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.VelraRa
+                Case valdeNia.BabelFiles.FileType.VelraRa
                     bReturnValue = WriteVelraRa(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.Garnoto_K90, BabelFiles.FileType.Garnoto_K90_Utland, BabelFiles.FileType.Garnoto_K90GL
+                Case valdeNia.BabelFiles.FileType.Garnoto_K90, valdeNia.BabelFiles.FileType.Garnoto_K90_Utland, valdeNia.BabelFiles.FileType.Garnoto_K90GL
                     bReturnValue = WriteGarnoto_K90(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, eTypeofRecords, bPostAgainstObservationAccount)
-                Case BabelFiles.FileType.VelrizaIncomingOCR
+                Case valdeNia.BabelFiles.FileType.VelrizaIncomingOCR
                     bReturnValue = WriteVelrizaIncomingOCR(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo, nNoOfTransactionsExported, nAmountExported)
-                Case BabelFiles.FileType.SI_SIRI
+                Case valdeNia.BabelFiles.FileType.SI_SIRI
                     bReturnValue = WriteSI_SIRI(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, eTypeofRecords)
-                Case BabelFiles.FileType.Politiets_CSV
+                Case valdeNia.BabelFiles.FileType.Politiets_CSV
                     bReturnValue = WritePolitiets_CSV(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.AIG_Account
+                Case valdeNia.BabelFiles.FileType.AIG_Account
                     bReturnValue = WriteLANVORA_Kontoinfo(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID)
-                Case BabelFiles.FileType.CyroroInnbet
+                Case valdeNia.BabelFiles.FileType.CyroroInnbet
                     bReturnValue = WriteCyroro(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Zalvozo_fondene
+                Case valdeNia.BabelFiles.FileType.Zalvozo_fondene
                     bReturnValue = WriteZalvozo_fondene(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.Velvirel
+                Case valdeNia.BabelFiles.FileType.Velvirel
                     bReturnValue = WriteVelvirel(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, eTypeofRecords)
-                Case BabelFiles.FileType.Zenrevel_Retur
+                Case valdeNia.BabelFiles.FileType.Zenrevel_Retur
                     bReturnValue = WriteZenrevelRetur(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Silver_XML
+                Case valdeNia.BabelFiles.FileType.Silver_XML
                     bReturnValue = WriteSilver_XML(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.Valrobex_S2000_BANSTA
+                Case valdeNia.BabelFiles.FileType.Valrobex_S2000_BANSTA
                     bReturnValue = WriteValrobex_S2000_BANSTA(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sVB_REF_Own)
-                Case BabelFiles.FileType.Valrobex_S2000_DEBMUL
+                Case valdeNia.BabelFiles.FileType.Valrobex_S2000_DEBMUL
                     bReturnValue = WriteValrobex_S2000_DEBMUL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sVB_REF_Own)
-                Case BabelFiles.FileType.Valrobex_S2000_CREMUL
+                Case valdeNia.BabelFiles.FileType.Valrobex_S2000_CREMUL
                     bReturnValue = WriteValrobex_S2000_CREMUL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sVB_REF_Own, bLog, oBabelLog, sSpecial)
-                Case BabelFiles.FileType.Valrobex_S2000_CONTRL
+                Case valdeNia.BabelFiles.FileType.Valrobex_S2000_CONTRL
                     bReturnValue = WriteValrobex_S2000_CONTRL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sVB_REF_Own)
-                Case BabelFiles.FileType.Valrobex_S2000_FINSTA
+                Case valdeNia.BabelFiles.FileType.Valrobex_S2000_FINSTA
                     bReturnValue = WriteValrobex_S2000_FINSTA(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sVB_REF_Own)
-                Case BabelFiles.FileType.Axapta_Hands
+                Case valdeNia.BabelFiles.FileType.Axapta_Hands
                     bReturnValue = WriteAxapta_ColumbusITandHands(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, "HANDS")
-                Case BabelFiles.FileType.RalnoFen_CREMUL
+                Case valdeNia.BabelFiles.FileType.RalnoFen_CREMUL
                     bReturnValue = WriteRalnoFen_CREMUL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, sVB_REF_Own, bLog, oBabelLog, sSpecial)
-                Case BabelFiles.FileType.Formula_B9000, BabelFiles.FileType.Navision_DradeVio
+                Case valdeNia.BabelFiles.FileType.Formula_B9000, valdeNia.BabelFiles.FileType.Navision_DradeVio
                     bReturnValue = WriteFormula_B900BPelnoVik_InnbetalingFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iExportFormat, sSpecial)
-                Case BabelFiles.FileType.Valrobex_Utbytte
+                Case valdeNia.BabelFiles.FileType.Valrobex_Utbytte
                     bReturnValue = WriteValrobexUtbytteReturn(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.EvdarelInkasso_TNT
+                Case valdeNia.BabelFiles.FileType.EvdarelInkasso_TNT
                     bReturnValue = WriteEvdarelInkasso_TNT(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.INS2000, BabelFiles.FileType.NHC_Philippines
-                    bReturnValue = WriteINS2000(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iExportFormat = BabelFiles.FileType.NHC_Philippines)
-                Case BabelFiles.FileType.OdinFakeExport
+                Case valdeNia.BabelFiles.FileType.INS2000, valdeNia.BabelFiles.FileType.NHC_Philippines
+                    bReturnValue = WriteINS2000(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iExportFormat = valdeNia.BabelFiles.FileType.NHC_Philippines)
+                Case valdeNia.BabelFiles.FileType.OdinFakeExport
                     bReturnValue = WriteRalnebexFakeExport(oBabelFiles)
-                Case BabelFiles.FileType.XML_Gardavex
+                Case valdeNia.BabelFiles.FileType.XML_Gardavex
                     GardavexAddTotalsToFenvirexFile(oBabelFiles)
                     bReturnValue = WriteXML_Gardavex(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo, sSpecial)
-                Case BabelFiles.FileType.AccountControl
+                Case valdeNia.BabelFiles.FileType.AccountControl
                     bReturnValue = WriteAccountControl(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Garnenix_XLS
+                Case valdeNia.BabelFiles.FileType.Garnenix_XLS
                     bReturnValue = Write_GarnenixXLSFile(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.DRADERA_Ax
+                Case valdeNia.BabelFiles.FileType.DRADERA_Ax
                     bReturnValue = WriteDRADERA_Ax(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.CremulSplitted
+                Case valdeNia.BabelFiles.FileType.CremulSplitted
                     bReturnValue = Write_CremulSplitted(oBabelFiles, sFILE_Name, iVB_Format_ID, bFILE_OverWrite, bFILE_WarningIfExists)
-                Case BabelFiles.FileType.eFaktura_b2b_Splitted
+                Case valdeNia.BabelFiles.FileType.eFaktura_b2b_Splitted
                     bReturnValue = Write_eFaktura_b2b_Splitted(oBabelFiles, sFILE_Name, iVB_Format_ID, bFILE_OverWrite, bFILE_WarningIfExists)
-                Case BabelFiles.FileType.Wachovia_820_Receivables
+                Case valdeNia.BabelFiles.FileType.Wachovia_820_Receivables
                     bReturnValue = WriteWachovia_820_Receivables(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sVB_CompanyNo, nSequenceNumberStart, nSequenceNumberEnd)
-                Case BabelFiles.FileType.eGlobal
+                Case valdeNia.BabelFiles.FileType.eGlobal
                     bReturnValue = WriteeGlobal(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.Connect_WCF
+                Case valdeNia.BabelFiles.FileType.Connect_WCF
                     bReturnValue = WriteConnect_WCF_Inkasso(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_ClientNo, sSpecial, bPostAgainstObservationAccount)
-                Case BabelFiles.FileType.Connect_WCF_Remit
+                Case valdeNia.BabelFiles.FileType.Connect_WCF_Remit
                     bReturnValue = WriteConnect_WCF_Remit_Update(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Valletec_IFS
+                Case valdeNia.BabelFiles.FileType.Valletec_IFS
                     bReturnValue = WriteValletecIFS(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.Ins2000_Instech_InPayment
+                Case valdeNia.BabelFiles.FileType.Ins2000_Instech_InPayment
                     bReturnValue = WriteIns2000_InPayment(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.Archer_US_CSV
+                Case valdeNia.BabelFiles.FileType.Archer_US_CSV
                     bReturnValue = Write_Archer_US_CSV(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sSpecial)
-                Case BabelFiles.FileType.MellaRio
+                Case valdeNia.BabelFiles.FileType.MellaRio
                     bReturnValue = WriteMellaRio_XML(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.NetSuite
+                Case valdeNia.BabelFiles.FileType.NetSuite
                     bReturnValue = Write_NetSuite_csv(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, sSpecial)
-                Case BabelFiles.FileType.MySoftCRM
+                Case valdeNia.BabelFiles.FileType.MySoftCRM
                     bReturnValue = WriteMySoftCRM(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.XLedger
+                Case valdeNia.BabelFiles.FileType.XLedger
                     bReturnValue = WriteXLedger(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iVB_FilenameInNo, sSpecial)
-                Case BabelFiles.FileType.ApticIPCXML
+                Case valdeNia.BabelFiles.FileType.ApticIPCXML
                     bReturnValue = WriteApticIPCXML(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, bPostAgainstObservationAccount, sSpecial, sVB_ClientNo)
-                Case BabelFiles.FileType.Maconomy
+                Case valdeNia.BabelFiles.FileType.Maconomy
                     bReturnValue = WriteMaconomy(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo, iVB_FilenameInNo, sSpecial, eTypeofRecords)
-                Case BabelFiles.FileType.RennoRen_Matched
+                Case valdeNia.BabelFiles.FileType.RennoRen_Matched
                     bReturnValue = WriteRennoRen_MatchedToKAF(oBabelFiles, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.RennoRen_UnMatched
+                Case valdeNia.BabelFiles.FileType.RennoRen_UnMatched
                     bReturnValue = WriteRennoRen_UnMatched(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_ClientNo)
-                Case BabelFiles.FileType.Auth002_Melvario
+                Case valdeNia.BabelFiles.FileType.Auth002_Melvario
                     bReturnValue = WriteAuth002_Melvario(oBabelFileExport, oBabelFiles, bVB_MultiFiles, iVB_Format_ID, sFILE_Name, sVB_I_Account, sVB_ClientNo, iExportFormat)
-                Case BabelFiles.FileType.ValrobexJDE_Basware, BabelFiles.FileType.ValrobexJDE_Basware_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_Basware, valdeNia.BabelFiles.FileType.ValrobexJDE_Basware_XML
                     bReturnValue = WriteValrobexJDE_Basware_SUGL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, "Basware")
-                Case BabelFiles.FileType.ValrobexJDE_FileNet, BabelFiles.FileType.ValrobexJDE_FileNet_XLedger
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_FileNet, valdeNia.BabelFiles.FileType.ValrobexJDE_FileNet_XLedger
                     bReturnValue = WriteValrobexJDE_Basware_SUGL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, "FileNet")
                     If bReturnValue Then
                         bReturnValue = WriteValrobexJDE_Filenet_Address(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
                     End If
-                Case BabelFiles.FileType.ValrobexJDE_P2000, BabelFiles.FileType.ValrobexJDE_P2000_NY, BabelFiles.FileType.ValrobexJDE_P2000_XLedger
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_P2000, valdeNia.BabelFiles.FileType.ValrobexJDE_P2000_NY, valdeNia.BabelFiles.FileType.ValrobexJDE_P2000_XLedger
                     bReturnValue = WriteValrobexJDE_Basware_SUGL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, "P2000")
-                Case BabelFiles.FileType.ValrobexJDE_HB01, BabelFiles.FileType.ValrobexJDE_HB01_H1, BabelFiles.FileType.ValrobexJDE_CSV_S12, BabelFiles.FileType.ValrobexF2100_SE_DK
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_HB01, valdeNia.BabelFiles.FileType.ValrobexJDE_HB01_H1, valdeNia.BabelFiles.FileType.ValrobexJDE_CSV_S12, valdeNia.BabelFiles.FileType.ValrobexF2100_SE_DK
                     bReturnValue = WriteValrobexJDE_S12GL(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.ValrobexJDE_GL02b, BabelFiles.FileType.ValrobexJDE_F2100_SE_DK_GL02b, BabelFiles.FileType.ValrobexJDE_GL02b_Input
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_GL02b, valdeNia.BabelFiles.FileType.ValrobexJDE_F2100_SE_DK_GL02b, valdeNia.BabelFiles.FileType.ValrobexJDE_GL02b_Input
                     bReturnValue = WriteValrobexJDE_GL02b(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.ValrobexJDE_GL02_SYS
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_GL02_SYS
                     bReturnValue = WriteValrobexJDE_GL02_SYS(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
-                Case BabelFiles.FileType.ValrobexJDE_GL02_SYSandAP02
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_GL02_SYSandAP02
                     ' The GL02-SYS writer leaves the AP payments for the AP02 writer.
                     bReturnValue = WriteValrobexJDE_GL02_SYS(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own)
                     If bReturnValue Then
                         bReturnValue = WriteValrobexJDE_AP02(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_REF_Own, False)
                     End If
-                Case BabelFiles.FileType.ValrobexJDE_Accounts_XML, BabelFiles.FileType.ValrobexJDE_XLedger_Accounts_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_Accounts_XML, valdeNia.BabelFiles.FileType.ValrobexJDE_XLedger_Accounts_XML
                     bReturnValue = WriteValrobexJDE_Accounts(oBabelFiles, bVB_MultiFiles, sFILE_Name)
-                Case BabelFiles.FileType.ValrobexJDE_Costcenters_XML, BabelFiles.FileType.ValrobexJDE_XLedger_Costcenters_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_Costcenters_XML, valdeNia.BabelFiles.FileType.ValrobexJDE_XLedger_Costcenters_XML
                     bReturnValue = WriteValrobexJDE_Costcenters(oBabelFiles, bVB_MultiFiles, sFILE_Name)
-                Case BabelFiles.FileType.ValrobexJDE_Suppliers_XML, BabelFiles.FileType.ValrobexJDE_XLedger_Suppliers_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_Suppliers_XML, valdeNia.BabelFiles.FileType.ValrobexJDE_XLedger_Suppliers_XML
                     bReturnValue = WriteValrobexJDE_Suppliers(oBabelFiles, bVB_MultiFiles, sFILE_Name)
-                Case BabelFiles.FileType.ValrobexJDE_UAccounts_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_UAccounts_XML
                     bReturnValue = WriteValrobexJDE_UAccounts(oBabelFiles, bVB_MultiFiles, sFILE_Name)
-                Case BabelFiles.FileType.ValrobexJDE_UnderRegnskap_XML, BabelFiles.FileType.ValrobexJDE_XLedger_Underregnskap_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_UnderRegnskap_XML, valdeNia.BabelFiles.FileType.ValrobexJDE_XLedger_Underregnskap_XML
                     bReturnValue = WriteValrobexJDE_UnderRegnskap(oBabelFiles, bVB_MultiFiles, sFILE_Name)
-                Case BabelFiles.FileType.ValrobexJDE_Users_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_Users_XML
                     bReturnValue = WriteValrobexJDE_Users(oBabelFiles, bVB_MultiFiles, sFILE_Name)
-                Case BabelFiles.FileType.ValrobexJDE_AdvancedPermissions_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_AdvancedPermissions_XML
                     bReturnValue = WriteValrobexJDE_AdvancedPermissions(oBabelFiles, bVB_MultiFiles, sFILE_Name)
-                Case BabelFiles.FileType.ValrobexJDE_AdvancedPermissionsXLedger_XML
+                Case valdeNia.BabelFiles.FileType.ValrobexJDE_AdvancedPermissionsXLedger_XML
                     bReturnValue = WriteValrobexJDE_AdvancedPermissions_XLedger(oBabelFiles, bVB_MultiFiles, sFILE_Name)
 
                 Case Else

@@ -77,7 +77,10 @@ Imports DataDynamics.ActiveReports
             bReportOnSelectedItems = Value
         End Set
     End Property
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
         Set(ByVal Value As BabelFiles)
             oBabelFiles = Value
         End Set

@@ -122,7 +122,10 @@ Public Class CEdi2Xml
             lBabelFile_ID = Value
         End Set
     End Property
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oImportObject
+        End Get
         Set(ByVal Value As BabelFiles)
             oImportObject = Value
         End Set

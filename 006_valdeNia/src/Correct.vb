@@ -31,7 +31,10 @@ Imports valdeNia.BabelFiles
     'BabelFiles.Add(o_newBabelFiles)
     ' Add added after import of file
     '-------------------------------------------------------------------------
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
         Set(Value As BabelFiles)
             oBabelFiles = Value
         End Set

@@ -14,7 +14,10 @@ Public Class bbViewer
     Private oBabelFiles As BabelFiles
     Private iReturn As Integer
 
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
 
         Set(ByVal value As BabelFiles)
             oBabelFiles = value

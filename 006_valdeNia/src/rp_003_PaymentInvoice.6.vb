@@ -174,7 +174,10 @@ Partial Public Class rp_003_PaymentInvoice
             EmptyReport = bEmptyReport
         End Get
     End Property
-    Public WriteOnly Property BabelFiles() As BabelFiles
+    Public Property BabelFiles() As BabelFiles
+        Get
+            BabelFiles = oBabelFiles
+        End Get
         Set(ByVal Value As BabelFiles)
             oBabelFiles = Value
         End Set

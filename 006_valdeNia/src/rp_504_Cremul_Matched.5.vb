@@ -294,7 +294,10 @@ Partial Public Class rp_504_Cremul_Matched
          EmptyReport = bEmptyReport
       End Get
    End Property
-   Public WriteOnly Property BabelFiles() As BabelFiles
+   Public Property BabelFiles() As BabelFiles
+      Get
+         BabelFiles = oBabelFiles
+      End Get
       Set(ByVal Value As BabelFiles)
          oBabelFiles = Value
       End Set
