@@ -1,6 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
+Imports System.Windows.Forms
 
 Public Class frmViewFilter
     Inherits System.Windows.Forms.Form
