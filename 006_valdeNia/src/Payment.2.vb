@@ -4,6 +4,153 @@ Option Explicit On
 Partial Public Class Payment
 
     ''' <summary>
+    ''' sData is the line already read by the caller; it becomes the first line the format reader
+    ''' works on. Returns the next unread line. A FileSetup_ID of -1 marks the payment as not
+    ''' using the profile.
+    ''' </summary>
+    Friend Function Import(ByRef sData As Object) As String
+        sImportLineBuffer = CStr(sData)
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadFile()
+    End Function
+    ''' <summary>
+    ''' The XML and EDI imports read from the nodes passed in and return the reader's Boolean.
+    ''' </summary>
+    Friend Function ImportEDI(ByRef oSEQ As MSXML2.IXMLDOMNode, ByRef oEDIMapping As MSXML2.IXMLDOMElement, ByRef bJustAddMoreInvoices As Boolean) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadEDIFile(oSEQ, oEDIMapping, bJustAddMoreInvoices)
+    End Function
+    Friend Function ImportINS2000(ByRef nodPayment As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadINS2000(nodPayment)
+    End Function
+    Friend Function ImportBambora_XML(ByRef nodePayment As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadBambora_XML(nodePayment)
+    End Function
+    Friend Function ImportKlarna_XML(ByRef nodePayment As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadKlarna_XML(nodePayment)
+    End Function
+    Friend Function ImportAdyen_XML(ByRef nodePayment As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadAdyen_XML(nodePayment)
+    End Function
+    Friend Function ImportPayex_XML(ByRef nodePayment As System.Xml.XmlNode, ByVal nsMgr As System.Xml.XmlNamespaceManager) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadPayex_XML(nodePayment, nsMgr)
+    End Function
+    Friend Function ImporteFaktura_e2b(ByRef nodePayment As System.Xml.XmlNode, ByVal nsMgr As System.Xml.XmlNamespaceManager) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadeFaktura_e2b(nodePayment, nsMgr)
+    End Function
+    Friend Function ImporteGlobal(ByVal nodPayment As MSXML2.IXMLDOMNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadeGlobal(nodPayment)
+    End Function
+    Friend Function ImportTellerXML(ByRef nodMerchant As MSXML2.IXMLDOMNode, ByRef nodPos_Detail As MSXML2.IXMLDOMNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadTellerXML(nodMerchant, nodPos_Detail)
+    End Function
+    Friend Function ImportTellerXMLNew(ByRef nodBatch As MSXML2.IXMLDOMNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadTellerXMLNew(nodBatch)
+    End Function
+    Friend Function ImportTellerXMLNew_2015(ByVal nodBatch As MSXML2.IXMLDOMNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadTellerXMLNew_2015(nodBatch)
+    End Function
+    Friend Function ImportTellerXMLNew_2015_DetailedImport(ByVal nodBatch As MSXML2.IXMLDOMNode, ByVal nodTransaction As MSXML2.IXMLDOMNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadTellerXMLNew_2015_DetailedImport(nodBatch, nodTransaction)
+    End Function
+    Friend Function ImportTellerCardXML(ByVal nodBatch As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadTellerCardXML(nodBatch)
+    End Function
+    Friend Function ImportCyveNia_XML_Nets(ByVal nodBatch As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadCyveNia_XML_Nets(nodBatch)
+    End Function
+    Friend Function ImportVippsXML(ByVal nodBatch As System.Xml.XmlNode, Optional ByVal nodTransactionFromBatch As System.Xml.XmlNode = Nothing) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadVippsXML(nodBatch, nodTransactionFromBatch)
+    End Function
+    Friend Function ImportSIXML(ByVal nodPayment As System.Xml.XmlNode, ByVal nsMgr As System.Xml.XmlNamespaceManager) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadSIXML(nodPayment, nsMgr)
+    End Function
+    Friend Function ImportValrobexJDE_Basware_XML(ByVal nodInvoice As MSXML2.IXMLDOMNode, ByVal nodRow As MSXML2.IXMLDOMNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadValrobexJDE_Basware_XML(nodInvoice, nodRow)
+    End Function
+    Friend Function ImportValrobexJDE_Basware_GL02_XML(ByVal nodInvoice As System.Xml.XmlNode, ByVal nodRow As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadValrobexJDE_Basware_GL02_XML(nodInvoice, nodRow)
+    End Function
+    Friend Function ImportValrobexJDE_Xledger_Accounts_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadValrobexJDE_XLedger_Accounts_XML(nodInvoice)
+    End Function
+    Friend Function ImportValrobexJDE_Xledger_Costcenters_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadValrobexJDE_XLedger_Costcenters_XML(nodInvoice)
+    End Function
+    Friend Function ImportValrobexJDE_Xledger_Underregnskap_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadValrobexJDE_XLedger_Underregnskap_XML(nodInvoice)
+    End Function
+    Friend Function ImportValrobexJDE_Xledger_Suppliers_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
+        If FileSetup_ID() = -1 Then
+            bProfileInUse = False
+        End If
+        Return ReadValrobexJDE_XLedger_Suppliers_XML(nodInvoice)
+    End Function
+    ''' <summary>
     ''' Picks the reader for iImportFormat, runs it and returns its string unchanged. The first Case
     ''' that matches wins, so if two FileType members share a value, only the earlier branch runs.
     ''' Any failure inside the Select, including an unknown code, reaches the caller as a
@@ -71,13 +218,13 @@ Partial Public Class Payment
                 Case valdeNia.BabelFiles.FileType.DanskeBankTeleService
                     sReturnString = ReadDanskeBankTeleService()
                 Case valdeNia.BabelFiles.FileType.BACS_For_TBI
-                    sReturnString = ReadBACSforTBI()
+                    sReturnString = ReadBACSforLANDANIX()
                 Case valdeNia.BabelFiles.FileType.First_Union_ACH
                     sReturnString = ReadFirst_Union_ACH()
                 Case valdeNia.BabelFiles.FileType.ZenmeTroNattsafe
                     sReturnString = ReadZenmeTroNattsafe()
                 Case valdeNia.BabelFiles.FileType.SecuritasNattsafe
-                    sReturnString = ReadSecuritasNattsafe()
+                    sReturnString = ReadZentalorNattsafe()
                 ' Both MT940 codes are parsed by the same reader with no variant argument.
                 Case valdeNia.BabelFiles.FileType.MT940, valdeNia.BabelFiles.FileType.MT940_DnBNOR_International
                     sReturnString = ReadMT940()
@@ -270,13 +417,13 @@ Partial Public Class Payment
 
                 Case valdeNia.BabelFiles.FileType.ISS_Paleggstrekk
                     'Added 15.05.2017
-                    sReturnString = ReadISS_Paleggstrekk
+                    sReturnString = ReadMELREMEX_Paleggstrekk
                 Case valdeNia.BabelFiles.FileType.MMM_Reiseregning
                     'Added 15.12.2017
                     sReturnString = Read3M_Reiseregning()
 
                 Case valdeNia.BabelFiles.FileType.NavisionNorvoViaReskontro 'Added 20.03.2019
-                    sReturnString = ReadNavision_NorvoVia_Reskontro()
+                    sReturnString = ReadNavision_SIData_Reskontro()
 
                 Case valdeNia.BabelFiles.FileType.BACS_for_Agresso      ' 20.06.2019
                     sReturnString = ReadBACS_for_Agresso()
@@ -366,7 +513,7 @@ Partial Public Class Payment
                     sReturnString = Read_DnBNORUS_ACH_Incoming()
                 Case valdeNia.BabelFiles.FileType.SG_0001327_PelleVexFactoring
                     'Added 20.12.2023
-                    sReturnString = Read_0001327_PelleVexFactoring()
+                    sReturnString = Read_0001327_StrandCoFactoring()
                 Case valdeNia.BabelFiles.FileType.VALMELOR_Quabeto
                     ' 09.02.2022
                     sReturnString = ReadVALMELOR()
@@ -431,7 +578,7 @@ Partial Public Class Payment
                     sReturnString = ReadFenbeZa_UK
                 Case valdeNia.BabelFiles.FileType.MT942_Odin
                     ' 15.06.2024
-                    sReturnString = ReadMT942_Odin()
+                    sReturnString = ReadMT942_Ralnebex()
                 Case valdeNia.BabelFiles.FileType.MelveNix_UK_BACS
                     ' 07.05.2024
                     sReturnString = Read_MelveNix_UK_BACS()
@@ -530,7 +677,7 @@ Partial Public Class Payment
                     ' 26.11.2021
                     ' 13.12.2021
 
-                    sReturnString = ReadValrobexJDE_GoudaFaktura()
+                    sReturnString = ReadValrobexJDE_EvtetroFaktura()
 
                 ' These three codes are read as GoudaNets files, not by the GoudaFaktura reader
                 ' above.
@@ -539,13 +686,13 @@ Partial Public Class Payment
                      valdeNia.BabelFiles.FileType.Valrobex_GoudaFaktura_rollback_kopschade
                     ' 20.07.2022
                     ' 16.03.2023
-                    sReturnString = ReadValrobexJDE_GoudaNets()
+                    sReturnString = ReadValrobexJDE_EvtetroNets()
                 Case valdeNia.BabelFiles.FileType.Valrobex_GoudaFaktura_kopstorting
                     ' 18.06.2024
-                    sReturnString = ReadValrobexJDE_GoudaFIKC5()
+                    sReturnString = ReadValrobexJDE_EvtetroFIKC5()
                 Case valdeNia.BabelFiles.FileType.Valrobex_GoudaFaktura_C5_MultiPay_BBS
                     ' 27.08.2024
-                    sReturnString = ReadValrobexJDE_GoudaOCRBBS()
+                    sReturnString = ReadValrobexJDE_EvtetroOCRBBS()
 
                 Case valdeNia.BabelFiles.FileType.DTAZV
                     sReturnString = ReadDTAZV()
@@ -642,10 +789,10 @@ Partial Public Class Payment
                     sReturnString = ReadExcel_IncomingXLS()
                 Case valdeNia.BabelFiles.FileType.Evdarel_Innbetaling
                     ' 03.06.2024
-                    sReturnString = ReadEvdarel_Incoming()
+                    sReturnString = ReadLindorff_Incoming()
                 Case valdeNia.BabelFiles.FileType.Evdarel_Gebyr
                     ' 12.02.2025
-                    sReturnString = ReadEvdarel_Gebyr()
+                    sReturnString = ReadLindorff_Gebyr()
                 Case valdeNia.BabelFiles.FileType.Elavon_2017
                     ' 30.09.2024
                     sReturnString = ReadElavon_2017()
@@ -703,5 +850,48 @@ Partial Public Class Payment
         Return sReturnString
 
 
+    End Function
+    ''' <summary>
+    ''' The dispatcher above names these readers, but the program holds no reader of their
+    ''' formats at this level: reading one raises 35026, as a format without a reader does.
+    ''' </summary>
+    Private Function ReadISS_SDVFile() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadExcelFile() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadExcelXLS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadNSA() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadValrobexJDE_Aditro() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadValrobexJDE_INPAS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadCalvoRa_UK() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadObvoNex_Moorbrook() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function Read_0004193_PeldetiaRammeCustomer() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadDOF_Supplier() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadDOF_Salary() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadLanroVik_BACS() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+    End Function
+    Private Function ReadQuatavia() As String
+        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
     End Function
 End Class

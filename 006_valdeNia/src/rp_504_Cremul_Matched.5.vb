@@ -295,9 +295,9 @@ Partial Public Class rp_504_Cremul_Matched
       End Get
    End Property
    Public Property BabelFiles() As BabelFiles
-       Get
-           BabelFiles = oBabelFiles
-       End Get
+      Get
+         BabelFiles = oBabelFiles
+      End Get
       Set(ByVal Value As BabelFiles)
          oBabelFiles = Value
       End Set
