@@ -1468,4 +1468,16 @@ L43:
         Err.Raise(Err.Number, "CreateDnBNOR_EDIFile", Err.Description)
     End Function
 
+    ''' <summary>
+    ''' The GIS code of a payment's status in the BANSTA reply: 02 (processed) gives 1, and any other
+    ''' status gives 3, as in the other BANSTA writer of this class.
+    ''' </summary>
+    Private Function GalbemexFokusConvertBANSTACode(ByVal sStatusCode As String) As String
+        If sStatusCode = "02" Then
+            GalbemexFokusConvertBANSTACode = "1"
+        Else
+            GalbemexFokusConvertBANSTACode = "3"
+        End If
+    End Function
+
 End Class
