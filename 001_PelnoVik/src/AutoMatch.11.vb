@@ -795,7 +795,7 @@ Partial Module AutoMatch
 
                                     oMyERPDal.SQL = sSQL
                                     If Not sSQL.ToUpper.Contains("NOT IN USE") Then
-                                        If oMyERPDal.Provider = DAL.ProviderType.OracleDatabase Then
+                                        If oMyERPDal.Provider = DAL.ProviderType.OracleClient Then
                                             oMyERPDal.Reader_Execute()
                                         Else
                                             If oMyERPDal.ExecuteNonQuery Then

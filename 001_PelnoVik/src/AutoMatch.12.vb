@@ -22,7 +22,7 @@ Partial Module AutoMatch
         Try
             ' open database 
             oERPDal = New valdeNia.DAL
-            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oERPDal.ConnectToDB() Then
                 Throw New System.Exception(oERPDal.ErrorMessage)
             End If
@@ -61,7 +61,7 @@ Partial Module AutoMatch
                         ' The outer reader on oERPDal is still open here, so each group's query
                         ' runs on its own connection, which is closed before the next group.
                         oERPDalLine = New valdeNia.DAL
-                        oERPDalLine.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+                        oERPDalLine.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                         If Not oERPDalLine.ConnectToDB() Then
                             Throw New System.Exception(oERPDalLine.ErrorMessage)
                         End If
@@ -138,7 +138,7 @@ Partial Module AutoMatch
         Try
             ' open database 
             oERPDal = New valdeNia.DAL
-            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oERPDal.ConnectToDB() Then
                 Throw New System.Exception(oERPDal.ErrorMessage)
             End If
@@ -246,7 +246,7 @@ Partial Module AutoMatch
 
         oDalResetValues = Nothing
         oDalResetValues = New valdeNia.DAL
-        oDalResetValues.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+        oDalResetValues.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oDalResetValues.ConnectToDB() Then
             Throw New System.Exception(oDalResetValues.ErrorMessage)
         End If

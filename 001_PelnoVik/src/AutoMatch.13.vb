@@ -165,7 +165,7 @@ Partial Module AutoMatch
             If bNeedWriteToDB Then
                 If sSpecial = "EVDEMEX_FASE2" Then
                     oMyBBDal = New valdeNia.DAL
-                    oMyBBDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                    oMyBBDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                     oMyBBDal.Company_ID = lCompanyNo
                     oMyBBDal.DBProfile_ID = oClient.DBProfile_ID
                     If oMyBBDal.ConnectToDB() = False Then
@@ -437,8 +437,8 @@ Partial Module AutoMatch
                                                 sVoucherType = aERPArray(i, 1, 0)
                                                 sOffsetAccountType = aERPArray(i, 2, 0)
                                                 oMyERPDal = New valdeNia.DAL
-                                                oMyERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.ClientMatching
-                                                oMyERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+                                                oMyERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.Automatic
+                                                oMyERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 
                                                 oMyERPDal.CreateArrayForReturnvalues(aERPArray)
                                                 oMyERPDal.Company_ID = lCompanyNo

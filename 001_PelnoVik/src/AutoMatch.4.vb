@@ -73,7 +73,7 @@ Partial Module AutoMatch
 						For i = 1 To oPayment.MATCH_PossibleNumberOfInvoices
 
 							oMyERPDal2 = New valdeNia.DAL
-							oMyERPDal2.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+							oMyERPDal2.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 							oMyERPDal2.Company_ID = lCompanyNo
 							oMyERPDal2.DBProfile_ID = oClient.DBProfile_ID
 							' Profile 99 is always mapped to profile 1 for the database
@@ -108,7 +108,7 @@ Partial Module AutoMatch
 									' Hit from BackOffice database, now
 									' Open up PelnoVik ERP database
 									oMyERPDal3 = New valdeNia.DAL
-									oMyERPDal3.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+									oMyERPDal3.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 									oMyERPDal3.Company_ID = lCompanyNo
 									oMyERPDal3.DBProfile_ID = oClient.DBProfile_ID
 									If oClient.DBProfile_ID = 99 Then

@@ -346,7 +346,7 @@ Partial Module AutoMatch
                             oDal1 = New valdeNia.DAL
 
                             ' Connect to database
-                            oDal1.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                            oDal1.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
                             oDal1.Company_ID = lSPCompany_ID
                             oDal1.DBProfile_ID = oClient.DBProfile_ID
                             ' Profile 99 is mapped to profile 1; every other client profile is
@@ -389,7 +389,7 @@ Partial Module AutoMatch
                                     oDal2 = New valdeNia.DAL
 
                                     ' Connect to database
-                                    oDal2.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                                    oDal2.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
                                     oDal2.Company_ID = lSPCompany_ID
                                     oDal2.DBProfile_ID = oClient.DBProfile_ID
                                     If oClient.DBProfile_ID = 99 Then

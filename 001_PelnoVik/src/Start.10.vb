@@ -545,7 +545,7 @@ Partial Module Start
             sCompany_ID = "1"
             ' Create a new connection
             oDALMaster = New valdeNia.DAL
-            oDALMaster.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDALMaster.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
 
             If Not oDALMaster.ConnectToDB() Then

@@ -36,7 +36,7 @@ Partial Module Start
             ' The reading connection must open before anything else happens. If it fails, the DAL
             ' error text is thrown and no table is touched.
             oDBBackToPelnoVikHelpDatabase = New valdeNia.DAL
-            oDBBackToPelnoVikHelpDatabase.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVikDatabase
+            oDBBackToPelnoVikHelpDatabase.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If oDBBackToPelnoVikHelpDatabase.ConnectToDB() = False Then
                 Throw New Exception(oDBBackToPelnoVikHelpDatabase.ErrorMessage)
             End If
@@ -45,7 +45,7 @@ Partial Module Start
             ' stepping through its reader loop. The reading object therefore stays on its current
             ' result set while each row is written back.
             oUpdateBackToPelnoVikHelpDatabase = New valdeNia.DAL
-            oUpdateBackToPelnoVikHelpDatabase.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVikDatabase
+            oUpdateBackToPelnoVikHelpDatabase.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If oUpdateBackToPelnoVikHelpDatabase.ConnectToDB() = False Then
                 Throw New Exception(oUpdateBackToPelnoVikHelpDatabase.ErrorMessage)
             End If

@@ -56,7 +56,7 @@ Partial Module Start
                 bVisma_OK = True
                 oMYDal_VB = New valdeNia.DAL ' Dataconnection
                 oMYDal_VB.Provider = valdeNia.DAL.ProviderType.SqlClient
-                oMYDal_VB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                oMYDal_VB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                 If EmptyString(sDefaultDatabase) Then
                     oMYDal_VB.Connectionstring = sConString
                 Else
@@ -97,7 +97,7 @@ Partial Module Start
                 bVisma_OK = True
                 oMYDal_VB = New valdeNia.DAL ' Dataconnection
                 oMYDal_VB.Provider = valdeNia.DAL.ProviderType.ODBC
-                oMYDal_VB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                oMYDal_VB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                 If EmptyString(sDefaultDatabase) Then
                     oMYDal_VB.Connectionstring = sConString
                 Else

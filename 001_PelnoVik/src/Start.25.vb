@@ -467,7 +467,7 @@ Partial Module Start
             sNumberOfApps = "1"
 
             oMyDal2 = New valdeNia.DAL
-            oMyDal2.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oMyDal2.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal2.ConnectToDB() Then
                 Throw New System.Exception(oMyDal2.ErrorMessage)
             End If

@@ -470,8 +470,8 @@ ErrorVisma_Formats:
 
         ' Connect to the SQLServer-catalog
         oServerDal = New valdeNia.DAL
-        oServerDal.Provider = valdeNia.DAL.ProviderType.ADO_NET
-        oServerDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+        oServerDal.Provider = valdeNia.DAL.ProviderType.OleDb
+        oServerDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         oServerDal.Connectionstring = sNewServer
         If oServerDal.ConnectToDB() = False Then
             Throw New Exception(oServerDal.ErrorMessage)
@@ -503,8 +503,8 @@ ErrorVisma_Formats:
         ' A second connection is opened with the new catalog as Initial Catalog, so the script
         ' batches run against it.
         oServerDal = New valdeNia.DAL
-        oServerDal.Provider = valdeNia.DAL.ProviderType.ADO_NET
-        oServerDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+        oServerDal.Provider = valdeNia.DAL.ProviderType.OleDb
+        oServerDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         sNewServer = sNewServer & ";Initial Catalog=" & sNewCatalog
         oServerDal.Connectionstring = sNewServer
         If oServerDal.ConnectToDB() = False Then

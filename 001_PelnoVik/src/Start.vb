@@ -31,7 +31,7 @@ Partial Module Start
         Try
 
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = DAL.DatabaseType.PelnoVik_DB
+            oDb.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oDb.ConnectToDB() Then
                 Throw New Exception(oDb.ErrorMessage)
             End If
@@ -97,7 +97,7 @@ Partial Module Start
         Try
 
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = DAL.DatabaseType.PelnoVik_DB
+            oDb.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oDb.ConnectToDB() Then
                 Throw New Exception(oDb.ErrorMessage)
             End If
@@ -128,7 +128,7 @@ Partial Module Start
                     oDb.Close()
                     oDb = Nothing
                     oDb = New valdeNia.DAL
-                    oDb.TypeOfDB = DAL.DatabaseType.PelnoVik_DB
+                    oDb.TypeOfDB = DAL.DatabaseType.BBDB
                     If Not oDb.ConnectToDB() Then
                         Throw New Exception(oDb.ErrorMessage)
                     End If
@@ -224,7 +224,7 @@ Partial Module Start
 
             If iClient_ID > -1 Then
                 oDb = New valdeNia.DAL
-                oDb.TypeOfDB = DAL.DatabaseType.PelnoVik_DB
+                oDb.TypeOfDB = DAL.DatabaseType.BBDB
                 If Not oDb.ConnectToDB() Then
                     Throw New Exception(oDb.ErrorMessage)
                 End If
@@ -578,7 +578,7 @@ Partial Module Start
 
         If oDb Is Nothing Then
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = DAL.DatabaseType.PelnoVik_DB
+            oDb.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oDb.ConnectToDB() Then
                 Throw New Exception(oDb.ErrorMessage)
             End If

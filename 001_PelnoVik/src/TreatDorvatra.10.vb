@@ -66,7 +66,7 @@ Partial Module TreatDorvatra
             aAccountArray = bb_utils.GetERPDBInfo(iCompanyNo, 5, -1)
 
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = DAL.DatabaseType.ERPDB
             oDB.Company_ID = iCompanyNo
             oDB.DBProfile_ID = 1
             ' A failed connection throws with the DAL message instead of returning False.
@@ -386,7 +386,7 @@ Partial Module TreatDorvatra
                 sConnectionString = Replace(UCase(sConnectionString), "=PWD", "=" & sPWD) 'Password
 
                 oDB = New valdeNia.DAL
-                oDB.TypeOfDB = DAL.DatabaseType.SQLServer
+                oDB.TypeOfDB = DAL.DatabaseType.ERPDB
                 oDB.Company_ID = iCompany_ID
                 oDB.DBProfile_ID = 1
                 If Not oDB.ConnectToDB() Then
@@ -503,7 +503,7 @@ Partial Module TreatDorvatra
                 sConnectionString = Replace(UCase(sConnectionString), "=PWD", "=" & sPWD) 'Password
 
                 oDB = New valdeNia.DAL
-                oDB.TypeOfDB = DAL.DatabaseType.SQLServer
+                oDB.TypeOfDB = DAL.DatabaseType.ERPDB
                 oDB.Company_ID = iCompany_ID
                 oDB.DBProfile_ID = 1
                 If bDEBUG Then

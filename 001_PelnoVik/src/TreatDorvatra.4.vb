@@ -426,7 +426,7 @@ Partial Module TreatDorvatra
             sConnectionString = Replace(sConnectionString, "=PWD", "=" & sPWD, , , vbTextCompare)
 
             oVismaDal = New valdeNia.DAL
-            oVismaDal.TypeOfDB = valdeNia.DAL.DatabaseType.MSSQL_SERVER
+            oVismaDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 
             oVismaDal.Connectionstring = sConnectionString
             oVismaDal.Provider = CInt(aERPInfoArray(i, 9, 0))
@@ -540,7 +540,7 @@ Partial Module TreatDorvatra
 
                 ' Open SQL server connection
                 oVismaDal = New valdeNia.DAL
-                oVismaDal.TypeOfDB = valdeNia.DAL.DatabaseType.MSSQL_SERVER
+                oVismaDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
                 oVismaDal.Company_ID = lCounter
                 oVismaDal.DBProfile_ID = 1
                 If Not oVismaDal.ConnectToDB() Then

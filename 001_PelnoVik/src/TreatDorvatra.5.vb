@@ -47,7 +47,7 @@ Partial Module TreatDorvatra
             bShowMsg = False
 
             oERPDB = New valdeNia.DAL
-            oERPDB.TypeOfDB = valdeNia.DAL.DatabaseType.MSSql
+            oERPDB.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             oERPDB.Company_ID = 1
             oERPDB.DBProfile_ID = 1
             ' A failed connection surfaces with the DAL's own message, wrapped in the handler
@@ -390,7 +390,7 @@ Partial Module TreatDorvatra
             ' Without that SQL nothing is converted and the function still returns True.
             If Not vb_Utils.EmptyString(sERPSQL) Then
                 oERPDB = New valdeNia.DAL
-                oERPDB.TypeOfDB = valdeNia.DAL.DatabaseType.MSSql
+                oERPDB.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
                 oERPDB.Company_ID = lERPDB_CompNo
                 oERPDB.DBProfile_ID = 1
 

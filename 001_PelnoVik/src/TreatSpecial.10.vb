@@ -64,11 +64,11 @@ Partial Module TreatSpecial
                     cnMisalio = New DAL
 
                     ' 2012.04.23
-                    cnMisalio.TypeOfDB = DAL.DatabaseType.MSSQL
-                    cnMisalio.TypeOfMatching = DAL.MatchingType.MatchOnCustomerNo
+                    cnMisalio.TypeOfDB = DAL.DatabaseType.ERPDB
+                    cnMisalio.TypeOfMatching = DAL.MatchingType.Automatic
 
 
-                    cnMisalio.TypeOfDB = DAL.DatabaseType.MSSQL
+                    cnMisalio.TypeOfDB = DAL.DatabaseType.ERPDB
                     cnMisalio.CreateArrayForReturnvalues(aQueryArray)
                     cnMisalio.Company_ID = iCompany_ID
                     ' oClient is a module-level field, not a parameter.

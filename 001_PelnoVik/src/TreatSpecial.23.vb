@@ -342,8 +342,8 @@ errCode:
 
             If oBabelFiles.Count > 0 Then
                 oDAL = New valdeNia.DAL
-                oDAL.TypeOfMatching = valdeNia.DAL.MatchingType.MatchPayments
-                oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                oDAL.TypeOfMatching = valdeNia.DAL.MatchingType.Automatic
+                oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 
                 oDAL.Company_ID = oBabelFiles.Item(1).VB_Profile.Company_ID.ToString
                 oDAL.DBProfile_ID = 1

@@ -50,8 +50,8 @@ Partial Module TreatSpecial
 
             ' Both connections use the same fixed company and profile IDs.
             oClientDatabase = New DAL
-            oClientDatabase.TypeOfMatching = DAL.MatchingType.Basic
-            oClientDatabase.TypeOfDB = DAL.DatabaseType.Oracle
+            oClientDatabase.TypeOfMatching = DAL.MatchingType.Not_Specified
+            oClientDatabase.TypeOfDB = DAL.DatabaseType.ERPDB
             oClientDatabase.Company_ID = lCompany_ID
             oClientDatabase.DBProfile_ID = 1
 
@@ -67,8 +67,8 @@ Partial Module TreatSpecial
             ' oClientDatabase. It gets its own DAL rather than resetting oClientDatabase.SQL in
             ' the middle of that loop.
             oClientDatabaseSource = New DAL()
-            oClientDatabaseSource.TypeOfMatching = DAL.MatchingType.Basic
-            oClientDatabaseSource.TypeOfDB = DAL.DatabaseType.Oracle
+            oClientDatabaseSource.TypeOfMatching = DAL.MatchingType.Not_Specified
+            oClientDatabaseSource.TypeOfDB = DAL.DatabaseType.ERPDB
             oClientDatabaseSource.Company_ID = lCompany_ID
             oClientDatabaseSource.DBProfile_ID = 1
 

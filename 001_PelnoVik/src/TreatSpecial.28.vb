@@ -76,7 +76,7 @@ Partial Module TreatSpecial
             sConnectionString = Replace(UCase(sConnectionString), "=PWD", "=" & sErpPWD)
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Oracle_database
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             oMyDal.Connectionstring = sConnectionString
             ' When RunTime() is true, a DSN in the connection string selects ODBC. In every other
             ' case OLE is used.
@@ -84,10 +84,10 @@ Partial Module TreatSpecial
                 If sConnectionString.IndexOf("DSN=", 0) > -1 Then
                     oMyDal.Provider = valdeNia.DAL.ProviderType.ODBC
                 Else
-                    oMyDal.Provider = valdeNia.DAL.ProviderType.OLE
+                    oMyDal.Provider = valdeNia.DAL.ProviderType.OleDb
                 End If
             Else
-                oMyDal.Provider = valdeNia.DAL.ProviderType.OLE
+                oMyDal.Provider = valdeNia.DAL.ProviderType.OleDb
             End If
 
             oMyDal.Company_ID = i

@@ -416,7 +416,7 @@ ERR_TreatExtractKIDFromFreetext:
         iDALFromCompanyNo = 1
         oDal = New valdeNia.DAL
         oDal.TypeOfMatching = DAL.MatchingType.Manual
-        oDal.TypeOfDB = DAL.DatabaseType.Aquatt_ACCESS
+        oDal.TypeOfDB = DAL.DatabaseType.ERPDB
         oDal.Company_ID = iDALFromCompanyNo
         'UPGRADE_WARNING: Couldn't resolve default property of object oClient.DBProfile_ID. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
         oDal.DBProfile_ID = oClient.DBProfile_ID

@@ -52,7 +52,7 @@ Partial Module TreatSpecial
 
             bIsOK = True 'Assume everything will be OK
             rs = New valdeNia.DAL
-            rs.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            rs.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If rs.ConnectToDB() = False Then
                 Throw New System.Exception(rs.ErrorMessage)
             End If
@@ -195,7 +195,7 @@ Partial Module TreatSpecial
             End If
 
             rs2 = New valdeNia.DAL
-            rs2.TypeOfDB = valdeNia.DAL.DatabaseType.PostgreSQL
+            rs2.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             rs2.Company_ID = nCompany_ID
             rs2.DBProfile_ID = 1
             If rs2.ConnectToDB() = False Then
@@ -203,7 +203,7 @@ Partial Module TreatSpecial
             End If
 
             rs3 = New valdeNia.DAL
-            rs3.TypeOfDB = valdeNia.DAL.DatabaseType.PostgreSQL
+            rs3.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             rs3.Company_ID = nCompany_ID
             rs3.DBProfile_ID = 1
             If rs3.ConnectToDB() = False Then

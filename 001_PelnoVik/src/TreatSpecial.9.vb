@@ -24,7 +24,7 @@ Partial Module TreatSpecial
             ReDim aReturnArray(2, 0)
 
             oDAL = New valdeNia.DAL
-            oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDAL.ConnectToDB() Then
                 Throw New Exception(oDAL.ErrorMessage)
             End If

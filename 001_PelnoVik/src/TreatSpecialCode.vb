@@ -138,7 +138,7 @@ Partial Module TreatSpecial
             i = 1
             bExported = True
             myDAL = New valdeNia.DAL
-            myDAL.TypeOfDB = valdeNia.DAL.DatabaseType.Postgre_SQL
+            myDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not myDAL.ConnectToDB() Then
                 Throw New System.Exception(myDAL.ErrorMessage)
             End If

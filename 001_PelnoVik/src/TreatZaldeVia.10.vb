@@ -115,7 +115,7 @@ Partial Module TreatZaldeVia
 
             oDal = New valdeNia.DAL
             oDal.Provider = aReturnArray(0, 9, 0)
-            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             oDal.Connectionstring = sI_SQL
 
             ' A failed connection is raised as an exception, so these functions report failure by
@@ -242,7 +242,7 @@ Partial Module TreatZaldeVia
 
             oDal = New valdeNia.DAL
             oDal.Provider = aReturnArray(0, 9, 0)
-            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             oDal.Connectionstring = sI_SQL
 
             If Not oDal.ConnectToDB() Then

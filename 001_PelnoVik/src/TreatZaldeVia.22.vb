@@ -42,7 +42,7 @@ Partial Module TreatZaldeVia
             sConnectionString = aConnections(0, 0, 0)
 
             oMyDal.Provider = aConnections(0, 9, 0)
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             oMyDal.Company_ID = 1
             oMyDal.DBProfile_ID = 1
             oMyDal.Connectionstring = sConnectionString

@@ -149,7 +149,7 @@ Partial Module TreatZaldeVia
             If Not EmptyString(sPath) Then
                 'Set the values (client) for the DAL-object
                 oDAL = New DAL
-                oDAL.TypeOfMatching = DAL.MatchingType.AutomaticMatching
+                oDAL.TypeOfMatching = DAL.MatchingType.Automatic
                 oDAL.TypeOfDB = DAL.DatabaseType.ERPDB
                 oDAL.CreateArrayForReturnvalues(aERPArray)
 

@@ -495,7 +495,7 @@ TreatFentedex_Return_Err:
 
             ' Connect to my own database
             dal = New valdeNia.DAL()
-            dal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            dal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not dal.ConnectToDB() Then
                 Throw New System.Exception(dal.ErrorMessage)
             End If

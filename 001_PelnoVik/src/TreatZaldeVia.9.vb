@@ -21,7 +21,7 @@ Partial Module TreatZaldeVia
         Try
             oDAL = New valdeNia.DAL
 
-            oDAL.TypeOfDB = DAL.DatabaseType.SQLServer
+            oDAL.TypeOfDB = DAL.DatabaseType.BBDB
 
             If Not oDAL.ConnectToDB() Then
                 Throw New System.Exception(oDAL.ErrorMessage)

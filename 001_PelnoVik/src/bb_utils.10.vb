@@ -155,7 +155,7 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
             End If
@@ -251,7 +251,7 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
             End If
@@ -349,7 +349,7 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
             End If
@@ -402,7 +402,7 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
             End If
@@ -456,7 +456,7 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
             End If
@@ -509,7 +509,7 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
             End If
@@ -561,7 +561,7 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
             End If

@@ -630,7 +630,7 @@ BarsEkstraher:
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
 
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)

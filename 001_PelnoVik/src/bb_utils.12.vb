@@ -20,7 +20,7 @@ Partial Module bb_utils
 
             'Open connection to the database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQLServer
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
@@ -103,7 +103,7 @@ Partial Module bb_utils
 
             'Open connection to the database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQLServer
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
@@ -178,7 +178,7 @@ Partial Module bb_utils
 
             'Open connection to the database
             oMyDAL = New valdeNia.DAL
-            oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQLServer
+            oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not oMyDAL.ConnectToDB() Then
                 Throw New Exception(oMyDAL.ErrorMessage)
@@ -246,7 +246,7 @@ Partial Module bb_utils
 
             'Open connection to the database
             oMyDAL = New valdeNia.DAL
-            oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQLServer
+            oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not oMyDAL.ConnectToDB() Then
                 Throw New Exception(oMyDAL.ErrorMessage)
@@ -308,7 +308,7 @@ Partial Module bb_utils
 
             'Open connection to the database
             oMyDAL = New valdeNia.DAL
-            oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQLServer
+            oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not oMyDAL.ConnectToDB() Then
                 Throw New Exception(oMyDAL.ErrorMessage)
@@ -367,7 +367,7 @@ Partial Module bb_utils
 
             'Open connection to the database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQLServer
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
@@ -455,7 +455,7 @@ Partial Module bb_utils
 
             'Open connection to the database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQLServer
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
@@ -545,7 +545,7 @@ Partial Module bb_utils
                     oMyDal = New valdeNia.DAL
                     oMyDal.Company_ID = 1
                     oMyDal.DBProfile_ID = 1
-                    oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Visma_Enterprise
+                    oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 
                     If Not oMyDal.ConnectToDB() Then
                         Throw New System.Exception(oMyDal.ErrorMessage)

@@ -315,7 +315,7 @@ Partial Module bb_utils
             sUserID = Environ("Username")
 
             dbProfile = New valdeNia.DAL
-            dbProfile.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_DB
+            dbProfile.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             ' A failed connection is thrown as an exception. The Catch below then wraps it with
             ' the function name.
             If dbProfile.ConnectToDB() = False Then
@@ -416,7 +416,7 @@ Partial Module bb_utils
             sUserID = Environ("Username")
 
             dbProfile = New valdeNia.DAL
-            dbProfile.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_DB
+            dbProfile.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If dbProfile.ConnectToDB() = False Then
                 Throw New System.Exception(dbProfile.ErrorMessage) '?
             End If
@@ -475,7 +475,7 @@ Partial Module bb_utils
         Try
 
             dbProfile = New valdeNia.DAL
-            dbProfile.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_DB
+            dbProfile.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If dbProfile.ConnectToDB() = False Then
                 Throw New System.Exception(dbProfile.ErrorMessage) '?
             End If

@@ -46,7 +46,7 @@ Partial Module bb_utils
 
             'Find account
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If oDb.ConnectToDB() = False Then
                 Throw New Exception(oDb.ErrorMessage)
             End If
@@ -66,7 +66,7 @@ Partial Module bb_utils
                 oDb.SQL = sSQL
                 If oDb.Reader_Execute Then
                     oDbb = New valdeNia.DAL
-                    oDbb.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+                    oDbb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                     If oDbb.ConnectToDB() = False Then
                         Throw New Exception(oDbb.ErrorMessage)
                     End If
@@ -172,7 +172,7 @@ Partial Module bb_utils
             Else
                 'Update values
                 oDbb = New valdeNia.DAL
-                oDbb.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+                oDbb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                 If oDbb.ConnectToDB() = False Then
                     Throw New Exception(oDbb.ErrorMessage)
                 End If
@@ -355,7 +355,7 @@ Partial Module bb_utils
         Try
 
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If oDb.ConnectToDB() = False Then
                 Throw New Exception(oDb.ErrorMessage)
             End If

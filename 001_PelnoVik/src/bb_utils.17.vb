@@ -340,7 +340,7 @@ errTranslateToSignedAmount:
 
         Try
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDb.ConnectToDB() Then
                 Throw New Exception(oDb.ErrorMessage)
             End If
@@ -409,7 +409,7 @@ errTranslateToSignedAmount:
 
         Try
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDb.ConnectToDB() Then
                 Throw New Exception(oDb.ErrorMessage)
             End If

@@ -221,7 +221,7 @@ Partial Module bb_utils
 
         Try
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_DB
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
 
             ' A failed connection is turned into an exception so the Catch closes the DAL and adds
             ' the function name.

@@ -167,7 +167,7 @@ RetrieveZipAndCityFromTheAddress_Err:
 
         Try
             dt = New valdeNia.DAL
-            dt.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik
+            dt.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not dt.ConnectToDB() Then
                 Throw New System.Exception(dt.ErrorMessage)
@@ -288,7 +288,7 @@ RetrieveZipAndCityFromTheAddress_Err:
             bEmptyArray = True
 
             dt = New valdeNia.DAL
-            dt.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik
+            dt.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not dt.ConnectToDB() Then
                 Throw New System.Exception(dt.ErrorMessage)
@@ -375,7 +375,7 @@ RetrieveZipAndCityFromTheAddress_Err:
             bEmptyArray = True
 
             dt = New valdeNia.DAL
-            dt.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik
+            dt.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not dt.ConnectToDB() Then
                 Throw New System.Exception(dt.ErrorMessage)
@@ -445,7 +445,7 @@ RetrieveZipAndCityFromTheAddress_Err:
             bEmptyArray = True
 
             dt = New valdeNia.DAL
-            dt.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik
+            dt.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not dt.ConnectToDB() Then
                 Throw New System.Exception(dt.ErrorMessage)
@@ -566,7 +566,7 @@ RetrieveZipAndCityFromTheAddress_Err:
             bEmptyArray = True
 
             dt = New valdeNia.DAL
-            dt.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik
+            dt.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not dt.ConnectToDB() Then
                 Throw New System.Exception(dt.ErrorMessage)
@@ -655,7 +655,7 @@ RetrieveZipAndCityFromTheAddress_Err:
         Try
 
             dt = New valdeNia.DAL
-            dt.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik
+            dt.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not dt.ConnectToDB() Then
                 Throw New System.Exception(dt.ErrorMessage)
@@ -701,7 +701,7 @@ RetrieveZipAndCityFromTheAddress_Err:
         Try
 
             dt = New valdeNia.DAL
-            dt.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik
+            dt.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If Not dt.ConnectToDB() Then
                 Throw New System.Exception(dt.ErrorMessage)

@@ -92,7 +92,7 @@ Partial Module bb_utils
             If Not EmptyString(sIdentifier) Then
 
                 oMyDal = New valdeNia.DAL
-                oMyDal.TypeOfDB = DAL.DatabaseType.MSSQL
+                oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
                 If Not oMyDal.ConnectToDB() Then
                     Throw New System.Exception(oMyDal.ErrorMessage)
                 End If
@@ -100,7 +100,7 @@ Partial Module bb_utils
                 ' The second connection is used for writes. In the start-of-profile branch, the
                 ' insert runs while the reader on the first connection is still open.
                 oMyDal1 = New valdeNia.DAL
-                oMyDal1.TypeOfDB = DAL.DatabaseType.MSSQL
+                oMyDal1.TypeOfDB = DAL.DatabaseType.BBDB
                 If Not oMyDal1.ConnectToDB() Then
                     Throw New System.Exception(oMyDal1.ErrorMessage)
                 End If
@@ -327,13 +327,13 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.MSSQL
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
 
             oMyDal1 = New valdeNia.DAL
-            oMyDal1.TypeOfDB = DAL.DatabaseType.MSSQL
+            oMyDal1.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal1.ConnectToDB() Then
                 Throw New System.Exception(oMyDal1.ErrorMessage)
             End If
@@ -413,13 +413,13 @@ Partial Module bb_utils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.MSSQL
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
 
             oMyDal1 = New valdeNia.DAL
-            oMyDal1.TypeOfDB = DAL.DatabaseType.MSSQL
+            oMyDal1.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal1.ConnectToDB() Then
                 Throw New System.Exception(oMyDal1.ErrorMessage)
             End If

@@ -18,7 +18,7 @@ Partial Module bb_utils
 
             sCompany_ID = "1"
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -75,7 +75,7 @@ Partial Module bb_utils
 
             sCompany_ID = "1"
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -130,7 +130,7 @@ Partial Module bb_utils
 
             sCompany_ID = "1"
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -186,7 +186,7 @@ Partial Module bb_utils
 
             sCompany_ID = "1"
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -252,7 +252,7 @@ Partial Module bb_utils
 
             sCompany_ID = "1"
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -303,7 +303,7 @@ Partial Module bb_utils
         Try
 
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -459,7 +459,7 @@ Partial Module bb_utils
         Try
 
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -540,7 +540,7 @@ Partial Module bb_utils
         Try
 
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If
@@ -606,7 +606,7 @@ Partial Module bb_utils
                         ' DBProfile_ID is read again below, so the query list is read over a
                         ' separate connection.
                         oERPDB = New valdeNia.DAL
-                        oERPDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                        oERPDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                         If Not oERPDB.ConnectToDB() Then
                             Err.Raise(Err.Number, "GetERPDBInfo", oDB.ErrorMessage)
                         End If
@@ -630,7 +630,7 @@ Partial Module bb_utils
                                 ' A third connection is used for query lines because oERPDB's
                                 ' reader stays open while its queries are walked.
                                 oERPQLDB = New valdeNia.DAL
-                                oERPQLDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                                oERPQLDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                                 If Not oERPQLDB.ConnectToDB() Then
                                     Err.Raise(Err.Number, "GetERPDBInfo", oDB.ErrorMessage)
                                 End If
@@ -760,7 +760,7 @@ Partial Module bb_utils
         Try
 
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDB.ConnectToDB() Then
                 Throw New System.Exception(oDB.ErrorMessage)
             End If

@@ -102,7 +102,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -166,7 +166,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -220,7 +220,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -270,7 +270,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -335,7 +335,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -384,7 +384,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -457,7 +457,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -510,7 +510,7 @@ Partial Module bb_utils
 
             'Connect to the PelnoVik database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.PelnoVik_
+            oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -613,7 +613,7 @@ Partial Module bb_utils
 
             'Connect to the ERP database
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = DAL.DatabaseType.Erp_System
+            oMyDal.TypeOfDB = DAL.DatabaseType.ERPDB
             oMyDal.Company_ID = lCompanyNo
             ' The ERP connection uses the client's DB profile, so oClient must not be Nothing.
             oMyDal.DBProfile_ID = oClient.DBProfile_ID

@@ -104,7 +104,7 @@ Friend Class frmArchiveSetup
 				Case 3
 					oMyDal.Provider = valdeNia.DAL.ProviderType.SQLClient
 				Case 4
-					oMyDal.Provider = valdeNia.DAL.ProviderType.SQLMobile
+					oMyDal.Provider = valdeNia.DAL.ProviderType.SqlServerCe_3_5
 			End Select
 			oMyDal.Connectionstring = txtConnstring.Text
 			oMyDal.UserID = txtUserID.Text
@@ -167,7 +167,7 @@ Friend Class frmArchiveSetup
 			oMyDal = New valdeNia.DAL
 			' The settings live in the program's Access database, not in the archive database
 			' being configured.
-			oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+			oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 			If oMyDal.ConnectToDB() = False Then
 				Throw New System.Exception(oMyDal.ErrorMessage)
 			End If
@@ -241,7 +241,7 @@ Friend Class frmArchiveSetup
 
             If oMyDal Is Nothing Then
                 oMyDal = New valdeNia.DAL
-                oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+                oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                 If oMyDal.ConnectToDB() = False Then
                     Throw New Exception(oMyDal.ErrorMessage)
                 End If

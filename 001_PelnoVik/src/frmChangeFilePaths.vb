@@ -49,7 +49,7 @@ Friend Class frmChangeFilePaths
             ' next Save reconnect.
             If oMyBBDal Is Nothing Then
                 oMyBBDal = New valdeNia.DAL
-                oMyBBDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+                oMyBBDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                 If Not oMyBBDal.ConnectToDB() Then
                     Throw New Exception(oMyBBDal.ErrorMessage)
                 End If

@@ -112,7 +112,7 @@ Friend Class frmDebug
         On Error GoTo L6
         ' Test open database
         oDB = New valdeNia.DAL
-        oDB.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+        oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oDB.ConnectToDB() Then
             Err.Raise(1000, , oDB.ErrorMessage)
             Throw New Exception(oDB.ErrorMessage)

@@ -29,7 +29,7 @@ Friend Class frmLabels
 
             'Connect to the database
             oDal = New valdeNia.DAL
-            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             ' A failed connect is turned into an exception so the cleanup in Catch runs.
             If Not oDal.ConnectToDB() Then
                 Throw New Exception(oDal.ErrorMessage)

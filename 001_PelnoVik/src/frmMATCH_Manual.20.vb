@@ -1068,7 +1068,7 @@ Partial Friend Class frmMATCH_Manual
 
                         If Not bOKToContinue Then
                             oDAL_DoubleMatch = New valdeNia.DAL
-                            oDAL_DoubleMatch.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_SQL_Server
+                            oDAL_DoubleMatch.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                             If Not oDAL_DoubleMatch.ConnectToDB() Then
                                 Throw New System.Exception(oDAL_DoubleMatch.ErrorMessage)
                             End If

@@ -92,7 +92,7 @@ Partial Friend Class frmMATCH_Manual
 
             'Connect to the database
             rs = New DAL
-            rs.TypeOfDB = DAL.DatabaseType.PELNOVIK_DB
+            rs.TypeOfDB = DAL.DatabaseType.BBDB
             If Not rs.ConnectToDB() Then
                 Throw New Exception(rs.ErrorMessage)
             End If
@@ -231,7 +231,7 @@ Partial Friend Class frmMATCH_Manual
                     'RUN THE STATEMENT, and act according to the number of records found
                     'XNET 20.01.2014
                     rstMatch = New DAL
-                    rstMatch.TypeOfDB = DAL.DatabaseType.DB_ALL
+                    rstMatch.TypeOfDB = DAL.DatabaseType.ERPDB
                     rstMatch.Company_ID = CInt(oPayment.VB_Profile.Company_ID)
                     rstMatch.DBProfile_ID = 1 'Change to variable if havardware others than #1 is used
                     ' A connection failure throws. The Catch below closes both readers and

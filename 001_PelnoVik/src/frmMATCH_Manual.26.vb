@@ -41,7 +41,7 @@ Partial Friend Class frmMATCH_Manual
         Try
 
             oDal = New valdeNia.DAL
-            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDal.ConnectToDB Then
                 Throw New Exception(oDal.ErrorMessage)
             End If

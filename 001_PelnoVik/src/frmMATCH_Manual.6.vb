@@ -175,7 +175,7 @@ Partial Friend Class frmMATCH_Manual
             If sSpecial = "GARDAVEX_HAMAR" Then
                 'Check if GARTEVO's DB-structure is intact
                 oGARTEVODal = New DAL
-                oGARTEVODal.TypeOfDB = DAL.DatabaseType.Access
+                oGARTEVODal.TypeOfDB = DAL.DatabaseType.BBDB
                 bReturnValue = oGARTEVODal.ConnectToDB()
                 If Not bReturnValue Then
                     Throw New Exception(oGARTEVODal.ErrorMessage)

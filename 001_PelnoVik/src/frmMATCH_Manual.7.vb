@@ -302,7 +302,7 @@ Partial Friend Class frmMATCH_Manual
             lCompanyNo = "1"
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.MsSQLServer
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -374,7 +374,7 @@ Partial Friend Class frmMATCH_Manual
             ' True.
             If lBabelFileIndex > 0 And lBatchIndex > 0 And lPaymentIndex > 0 Then
                 oMyDal = New valdeNia.DAL
-                oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.MsSQLServer
+                oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
                 If Not oMyDal.ConnectToDB() Then
                     Throw New System.Exception(oMyDal.ErrorMessage)

@@ -60,7 +60,7 @@ Partial Friend Class frmMATCH_Manual
 						If oERPDal Is Nothing Then
 							oERPDal = New valdeNia.DAL
 							oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
-							oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.ManualMatching
+							oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 							If Not vb_Utils.EmptyString(sUID) Then
 								oERPDal.UserID = sUID
 							End If
@@ -140,7 +140,7 @@ Partial Friend Class frmMATCH_Manual
 								If iERPArrayIndex = 0 Then
 									oERPDal1 = New valdeNia.DAL
 									oERPDal1.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
-									oERPDal1.TypeOfMatching = valdeNia.DAL.MatchingType.ManualMatching
+									oERPDal1.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 									If Not vb_Utils.EmptyString(sUID) Then
 										oERPDal1.UserID = sUID
 									End If
@@ -165,7 +165,7 @@ Partial Friend Class frmMATCH_Manual
 								ElseIf iERPArrayIndex = 1 Then
 									oERPDal2 = New valdeNia.DAL
 									oERPDal2.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
-									oERPDal2.TypeOfMatching = valdeNia.DAL.MatchingType.ManualMatching
+									oERPDal2.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 									If Not vb_Utils.EmptyString(sUID) Then
 										oERPDal2.UserID = sUID
 									End If
@@ -187,7 +187,7 @@ Partial Friend Class frmMATCH_Manual
 								ElseIf iERPArrayIndex = 2 Then
 									oERPDal3 = New valdeNia.DAL
 									oERPDal3.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
-									oERPDal3.TypeOfMatching = valdeNia.DAL.MatchingType.ManualMatching
+									oERPDal3.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 									If Not vb_Utils.EmptyString(sUID) Then
 										oERPDal3.UserID = sUID
 									End If
@@ -209,7 +209,7 @@ Partial Friend Class frmMATCH_Manual
 								ElseIf iERPArrayIndex = 3 Then
 									oERPDal4 = New valdeNia.DAL
 									oERPDal4.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
-									oERPDal4.TypeOfMatching = valdeNia.DAL.MatchingType.ManualMatching
+									oERPDal4.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 									If Not vb_Utils.EmptyString(sUID) Then
 										oERPDal4.UserID = sUID
 									End If
@@ -231,7 +231,7 @@ Partial Friend Class frmMATCH_Manual
 								ElseIf iERPArrayIndex = 4 Then
 									oERPDal5 = New valdeNia.DAL
 									oERPDal5.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
-									oERPDal5.TypeOfMatching = valdeNia.DAL.MatchingType.ManualMatching
+									oERPDal5.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 									If Not vb_Utils.EmptyString(sUID) Then
 										oERPDal5.UserID = sUID
 									End If

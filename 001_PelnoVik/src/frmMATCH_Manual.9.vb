@@ -90,8 +90,8 @@ Partial Friend Class frmMATCH_Manual
 
                         ' Open connection to SQL
                         oERPDal = New valdeNia.DAL
-                        oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.MSSQL
-                        oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.CollectorMatching
+                        oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
+                        oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 
                         If Not EmptyString(sUser) Then
                             oERPDal.UserID = sUser
@@ -156,10 +156,10 @@ Partial Friend Class frmMATCH_Manual
 
                             ' Open connection to SQL
                             oERPDal = New valdeNia.DAL
-                            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.MSSQL
+                            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 
                             'USE or TEMPORARY IF
-                            oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.ManualmatchingTempCollector
+                            oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 
 
                             If Not EmptyString(sUser) Then

@@ -92,7 +92,7 @@ Friend Class frmMATCH_ManualeMail
             Dim sCompany_ID As String = "1"
 
             dbNotification = New valdeNia.DAL
-            dbNotification.TypeOfDB = DAL.DatabaseType.SQLServer
+            dbNotification.TypeOfDB = DAL.DatabaseType.BBDB
             If dbNotification.ConnectToDB() = False Then
                 Throw New System.Exception(dbNotification.ErrorMessage)
             End If
@@ -163,7 +163,7 @@ Friend Class frmMATCH_ManualeMail
 
             ' Connect to db
             dbManualSetup = New valdeNia.DAL
-            dbManualSetup.TypeOfDB = DAL.DatabaseType.SQLServer
+            dbManualSetup.TypeOfDB = DAL.DatabaseType.BBDB
             If dbManualSetup.ConnectToDB() = False Then
                 Throw New System.Exception(dbManualSetup.ErrorMessage)
             End If

@@ -11,7 +11,7 @@ Public Class frmSQL
         Dim nCounter As Long = 0
 
         oDAL = New valdeNia.DAL
-        oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+        oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If oDAL.ConnectToDB() = False Then
             Throw New Exception(oDAL.ErrorMessage)
         End If
@@ -125,7 +125,7 @@ Public Class frmSQL
         Try
 
             oDAL = New valdeNia.DAL
-            oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If oDAL.ConnectToDB() = False Then
                 Throw New Exception(oDAL.ErrorMessage)
             End If

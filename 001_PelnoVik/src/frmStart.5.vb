@@ -410,7 +410,7 @@ ErrorFromFilename:
         Dim bRecordLock As Boolean
 
         DALpayment = New valdeNia.DAL
-        DALpayment.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+        DALpayment.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If DALpayment.ConnectToDB() = False Then
             Throw New System.Exception(DALpayment.ErrorMessage)
         End If
@@ -522,7 +522,7 @@ ErrorFromFilename:
             sCompany_ID = "1"
 
             myDal = New valdeNia.DAL
-            myDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            myDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
             If myDal.ConnectToDB() = False Then
                 Throw New System.Exception(myDal.ErrorMessage)

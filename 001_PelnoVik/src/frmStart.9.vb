@@ -360,7 +360,7 @@ Partial Friend Class frmStart
             sConnectionString = aERPDB(0, 0, 0)
             oMyDal = New valdeNia.DAL
             oMyDal.Provider = aERPDB(0, 9, 0)
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
             oMyDal.Connectionstring = sConnectionString
             If Not oMyDal.ConnectToDB() Then
                 Throw New Exception(oMyDal.ErrorMessage)
@@ -473,7 +473,7 @@ Partial Friend Class frmStart
             If System.IO.File.Exists(sFilenameAccounts) Then
                 'Open DB
                 oMyDal = New valdeNia.DAL
-                oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+                oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                 If Not oMyDal.ConnectToDB() Then
                     Throw New Exception(oMyDal.ErrorMessage)
                 End If

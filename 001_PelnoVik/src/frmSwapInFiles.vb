@@ -24,7 +24,7 @@ Friend Class frmSwapInFiles
             iSwapID = CShort(Val(txtSwapID.Text))
             'Open connection to database
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDb.ConnectToDB() Then
                 Throw New Exception(oDb.ErrorMessage)
             End If
@@ -73,7 +73,7 @@ ERR_Renamed:
 
         'Open connection to database
         oDb = New valdeNia.DAL
-        oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+        oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oDb.ConnectToDB() Then
             Throw New Exception(oDb.ErrorMessage)
         End If
@@ -121,7 +121,7 @@ ERR_Renamed:
 
         'Open connection to database
         oDb = New valdeNia.DAL
-        oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+        oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oDb.ConnectToDB() Then
             Throw New Exception(oDb.ErrorMessage)
         End If
@@ -211,7 +211,7 @@ ERR_Renamed:
 
             'Open connection to database
             oDb = New valdeNia.DAL
-            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+            oDb.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oDb.ConnectToDB() Then
                 Throw New Exception(oDb.ErrorMessage)
             End If

@@ -28,7 +28,7 @@ Module DatabaseUtils
             ReDim sBanks(1, 0)
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -83,7 +83,7 @@ Module DatabaseUtils
         Try
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If
@@ -134,7 +134,7 @@ Module DatabaseUtils
             Dim iNotification_ID As Int16 = 0
 
             oMyDal = New valdeNia.DAL
-            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+            oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
             If Not oMyDal.ConnectToDB() Then
                 Throw New System.Exception(oMyDal.ErrorMessage)
             End If

@@ -125,7 +125,7 @@ Imports Microsoft.VisualBasic
         On Error GoTo saveErr
 
         oMyDal = New valdeNia.DAL
-        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oMyDal.ConnectToDB() Then
             Throw New Exception(oMyDal.ErrorMessage)
         End If
@@ -562,7 +562,7 @@ saveErr:
         End If
 
         oMyDal = New valdeNia.DAL
-        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oMyDal.ConnectToDB() Then
             Throw New Exception(oMyDal.ErrorMessage)
         End If
@@ -938,7 +938,7 @@ saveErr:
 
 				End If
 				oMyERPDal.Password = frmDatabase.txtPassword.Text
-				oMyERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERP_Database
+				oMyERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 
 				If Not oMyERPDal.ConnectToDB() Then
 					MsgBox("Can't connect to the database. Reason: " & vbCrLf & oMyERPDal.ErrorMessage & vbCrLf & vbCrLf & "Please try again.",MsgBoxStyle.Exclamation)

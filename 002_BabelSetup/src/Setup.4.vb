@@ -215,7 +215,7 @@ Partial Module Setup
 
         ' XNET 06.10.2011
         oEmail = New valdeNia.DAL
-        oEmail.TypeOfDB = valdeNia.DAL.DatabaseType.PelnoVik_
+        oEmail.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         ' If the database cannot be opened, this throws before the dialog is shown.
         If Not oEmail.ConnectToDB() Then
             Throw New Exception(oEmail.ErrorMessage)

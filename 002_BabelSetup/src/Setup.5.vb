@@ -80,7 +80,7 @@ Partial Friend Module Setup
         Dim iCount As Integer = 0
 
         myDal = New valdeNia.DAL
-        myDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+        myDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not myDal.ConnectToDB() Then
             Throw New Exception(myDal.ErrorMessage)
         End If

@@ -241,7 +241,7 @@ Friend Class frmAccountOCRSettings
     Private Sub frmAccountOCRSettings_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         'Open a connection to the database
         oMyDal = New valdeNia.DAL
-        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQLServer
+        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oMyDal.ConnectToDB() Then
             Throw New Exception(oMyDal.ErrorMessage)
         End If

@@ -688,7 +688,7 @@ Friend Class frmClientAutoBook
         Dim i As Integer = 0
 
         oMyDal = New valdeNia.DAL
-        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
 
         ' Without a connection every later handler fails, so loading stops here.

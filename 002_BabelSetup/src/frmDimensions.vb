@@ -163,7 +163,7 @@ Public Class frmDimensions
         Dim s As String
 
         oMyDal = New valdeNia.DAL
-        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oMyDal.ConnectToDB() Then
             Throw New Exception(oMyDal.ErrorMessage)
         End If

@@ -366,7 +366,7 @@ Friend Partial Class frmFilter
 
         ' Find the last filter_id
         oMyDal = New valdeNia.DAL
-        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+        oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oMyDal.ConnectToDB() Then
             Throw New System.Exception(oMyDal.ErrorMessage)
         End If

@@ -274,7 +274,7 @@ optValidation_Click_Error:
 
         'Connect to our Access ERP-db
         oMyBBDal = New valdeNia.DAL
-        oMyBBDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERP_DB
+        oMyBBDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         ' A failed connection aborts loading the form with the DAL's own error message.
         If Not oMyBBDal.ConnectToDB() Then
             Throw New Exception(oMyBBDal.ErrorMessage)

@@ -116,7 +116,7 @@ Public Class frmSpecifyFileContent
 
 		' A failed connection throws with the DAL's message, before any query runs.
 		oMyDAL = New valdeNia.DAL
-		oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.SQL_Server
+		oMyDAL.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 		If Not oMyDAL.ConnectToDB() Then
 			Throw New System.Exception(oMyDAL.ErrorMessage)
 		End If

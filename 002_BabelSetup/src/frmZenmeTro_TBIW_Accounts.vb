@@ -30,7 +30,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 
 		sMySQL = "SELECT * From Filesetup"
 		oMyDal = New valdeNia.DAL
-		oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+		oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
 		If Not oMyDal.ConnectToDB() Then
 			Throw New Exception(oMyDal.ErrorMessage)
@@ -92,7 +92,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 					' This is a second connection, kept apart from oMyDal, whose reader is still
 					' walking the FileSetup rows while ClientFormat is queried and written here.
 					oMySQLDal = New valdeNia.DAL
-					oMySQLDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+					oMySQLDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 					If Not oMySQLDal.ConnectToDB() Then
 						Throw New Exception(oMySQLDal.ErrorMessage)
 					End If
@@ -301,7 +301,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 		Dim sMySQL As String
 
 		oMyDal = New valdeNia.DAL
-		oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.Access
+		oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
 
 		If Not oMyDal.ConnectToDB() Then
 			Throw New Exception(oMyDal.ErrorMessage)

@@ -627,7 +627,7 @@ CreateArchiveDBError:
 		iDatabase = iDatabaseType
 
 		oMyArchiveDAL = New valdeNia.DAL
-		oMyArchiveDAL.TypeOfDB = DAL.DatabaseType.SQLServer
+		oMyArchiveDAL.TypeOfDB = DAL.DatabaseType.ArchiveDB
 		oMyArchiveDAL.Company_ID = 1
 		If oMyArchiveDAL.ConnectToDB() = False Then
 			Throw New Exception(oMyArchiveDAL.ErrorMessage)
@@ -636,7 +636,7 @@ CreateArchiveDBError:
 		oMyArchiveDAL.TEST_UseCommitFromOutside = True
 
 		oMyArchiveSelectDAL = New valdeNia.DAL
-		oMyArchiveSelectDAL.TypeOfDB = DAL.DatabaseType.SQLServer
+		oMyArchiveSelectDAL.TypeOfDB = DAL.DatabaseType.ArchiveDB
 		oMyArchiveSelectDAL.Company_ID = 1
 		oMyArchiveSelectDAL.TEST_UseCommitFromOutside = True
 
