@@ -339,7 +339,7 @@ CREATE TABLE [Account] (
   [Dim8] TEXT COLLATE NOCASE,
   [Dim9] TEXT COLLATE NOCASE,
   [Dim10] TEXT COLLATE NOCASE,
-  [Company_ID] INTEGER DEFAULT 0,
+  [Company_ID] TEXT COLLATE NOCASE,
   [GLResultsDim1] TEXT COLLATE NOCASE,
   [GLResultsDim2] TEXT COLLATE NOCASE,
   [GLResultsDim3] TEXT COLLATE NOCASE,
@@ -762,8 +762,9 @@ CREATE TABLE [Batch] (
   [No_Of_Records] INTEGER DEFAULT 0,
   [ImportFormat] INTEGER DEFAULT 0,
   [IsSEPAPaymentSet] BIT DEFAULT 0,
-  [ThisIsTBIO] TEXT COLLATE NOCASE,
-  [ProfileInUse] TEXT COLLATE NOCASE,
+  [ThisIsTBIO] BIT DEFAULT 0,
+  [Payment_ID] INTEGER DEFAULT 0,
+  [ProfileInUse] BIT DEFAULT 0,
   PRIMARY KEY (Company_ID, BabelFile_ID, Batch_ID)
 );
 
@@ -901,7 +902,7 @@ CREATE TABLE [Payment] (
   [REF_Own_BabelFile_BBGenerated] TEXT COLLATE NOCASE,
   [REF_Own_Batch_BBGenerated] TEXT COLLATE NOCASE,
   [KIDPayment] TEXT COLLATE NOCASE,
-  [ProfileInUse] TEXT COLLATE NOCASE,
+  [ProfileInUse] BIT DEFAULT 0,
   PRIMARY KEY (Company_ID, BabelFile_ID, Batch_ID, Payment_ID)
 );
 

@@ -89,6 +89,8 @@ Namespace JetStandIn
             Dim sFile As String = ""
             If b.ContainsKey("Data Source") Then sFile = CStr(b("Data Source"))
             If Path.DirectorySeparatorChar = "/"c Then sFile = sFile.Replace("\"c, "/"c)
+            ' A file named without a folder lies beside the program.
+            If sFile <> "" AndAlso Not Path.IsPathRooted(sFile) Then sFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sFile)
             Return sFile
         End Function
 

@@ -48,6 +48,12 @@ Namespace JetStandIn
                     Case "w"c
                         If IsWord(t(i), "TRUE") AndAlso Not AfterDot(t, i) Then
                             t(i).Text = "-1" : t(i).Kind = "n"c
+                            ' A Yes/No column holds any number but 0 as True: X = True is X <> 0.
+                            Dim p As Integer = PrevSolid(t, i)
+                            If p > 0 AndAlso (t(p).Text = "=" OrElse t(p).Text = "<>") AndAlso Not Assignment(t, p) Then
+                                t(p).Text = If(t(p).Text = "=", "<>", "=")
+                                t(i).Text = "0"
+                            End If
                         ElseIf IsWord(t(i), "FALSE") AndAlso Not AfterDot(t, i) Then
                             t(i).Text = "0" : t(i).Kind = "n"c
                         End If
@@ -205,12 +211,26 @@ Namespace JetStandIn
                     End While
                     k = "p"c
                 Else
+                    ' <>, <= and >= are one token.
+                    If (c = "<"c OrElse c = ">"c) AndAlso j < s.Length AndAlso (s(j) = ">"c OrElse s(j) = "="c) AndAlso s(j) <> c Then j += 1
                     k = "p"c
                 End If
                 t.Add(New Tok(s.Substring(i, j - i), k))
                 i = j
             End While
             Return t
+        End Function
+
+        ' Whether the = at p sets a column (SET a = ..., b = ...) rather than compares.
+        Private Function Assignment(ByVal t As List(Of Tok), ByVal p As Integer) As Boolean
+            Dim j As Integer = PrevSolid(t, p)
+            While j > 0 AndAlso (t(j).Kind = "w"c OrElse t(j).Kind = "b"c OrElse t(j).Text = ".")
+                Dim k As Integer = PrevSolid(t, j)
+                If k < 0 OrElse Not (t(k).Text = "." OrElse (t(j).Text = "." AndAlso (t(k).Kind = "w"c OrElse t(k).Kind = "b"c))) Then Exit While
+                j = k
+            End While
+            Dim q As Integer = PrevSolid(t, j)
+            Return q >= 0 AndAlso (IsWord(t(q), "SET") OrElse t(q).Text = ",")
         End Function
 
         Private Function IsDateText(ByVal s As String) As Boolean
