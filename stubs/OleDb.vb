@@ -11,6 +11,21 @@ Imports JetStandIn
 
 Namespace Global.System.Data.OleDb
 
+    ' The factory the DAL opens the program's own database through. (Mono's DbProviderFactories
+    ' always gives its own, unimplemented, factory for "System.Data.OleDb", whatever the config.)
+    Public NotInheritable Class OleDbFactory
+        Inherits JetFactory
+
+        Public Shared Shadows ReadOnly Instance As New OleDbFactory
+
+        Public Overrides Function CreateConnection() As DbConnection
+            Return New OleDbConnection
+        End Function
+        Public Overrides Function CreateCommand() As DbCommand
+            Return New OleDbCommand
+        End Function
+    End Class
+
     Public Class OleDbConnection
         Inherits JetConnection
 

@@ -368,7 +368,7 @@ Partial Module TreatSpecial
                 If myOLEDBReader.Read() Then
                     ' The payment row is located by the file, batch and payment IDs taken from the
                     ' first lookup, not by reference.
-                    If oPayment.RetrieveData(bSQLServer, myOLEDBReader, mySEB_AccessConnection, False, iCompanyNo, iBabelFile_ID, iBatch_ID, iPayment_ID, True) Then
+                    If oPayment.RetrieveData(bSQLServer, myOLEDBReader.Link, mySEB_AccessConnection.Link, False, iCompanyNo, iBabelFile_ID, iBatch_ID, iPayment_ID, True) Then
                         'All is well
                         bContinue = True
                     Else

@@ -526,7 +526,7 @@ Partial Module TreatSpecial
                 If oPayREADER.Read Then
 
                     'Fill the payment object
-                    If oPayment.RetrieveData(bSQLServer, oPayREADER, my_AccessConnection, False, iCompanyNo, nBabelFile_ID, nBatch_ID, nPayment_ID, True) Then
+                    If oPayment.RetrieveData(bSQLServer, oPayREADER.Link, my_AccessConnection.Link, False, iCompanyNo, nBabelFile_ID, nBatch_ID, nPayment_ID, True) Then
                         bReturnValue = True
                     Else
                         'No such Payment found

@@ -130,7 +130,7 @@ Partial Public Class DAL
 
             ' The settings database is always opened through OleDb, whatever eProviderType the
             ' profile later selects.
-            Dim factory As DbProviderFactory = DbProviderFactories.GetFactory("System.Data.OleDb")
+            Dim factory As DbProviderFactory = System.Data.OleDb.OleDbFactory.Instance
 
             cnProfile = factory.CreateConnection
 
@@ -279,7 +279,7 @@ Partial Public Class DAL
                 Throw New Exception(LRS(70009))
             End If
 
-            Dim factory As DbProviderFactory = DbProviderFactories.GetFactory("System.Data.OleDb")
+            Dim factory As DbProviderFactory = System.Data.OleDb.OleDbFactory.Instance
 
             cnDatabase = factory.CreateConnection
 
