@@ -100,6 +100,11 @@ Namespace JetStandIn
             ' As Jet: a missing database file is an error, not a new database.
             Inner.ConnectionString = "Data Source=" & FileName() & ";Version=3;FailIfMissing=True"
             Inner.Open()
+            ' As Jet lets one connection commit while another reads, SQLite's write-ahead log.
+            Using c As DbCommand = Inner.CreateCommand
+                c.CommandText = "PRAGMA journal_mode=WAL"
+                c.ExecuteNonQuery()
+            End Using
         End Sub
 
         Public Overrides Sub Close()
