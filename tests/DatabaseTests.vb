@@ -1,0 +1,81 @@
+' The program's own database, through the core's own code: a profile saved and loaded back, and
+' imported payments saved and read back for matching, on a new database made from the schema
+' that ships with the program.
+Imports Xunit
+
+Public Class DatabaseTests
+
+    ' A new database from Profile.sql, named as the program's start names it (BabelBase), with
+    ' the bank that the profile's file setup points at.
+    Private Shared Sub NewDatabase()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & sFile
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql"))
+                k.ExecuteNonQuery()
+                k.CommandText = "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1)"
+                k.ExecuteNonQuery()
+            End Using
+        End Using
+        valdeNia.vb_Utils.SetEnvironment("BabelBase", sFile)
+    End Sub
+
+    Private Shared Function NewProfile() As valdeNia.Profile
+        Dim oProfile As New valdeNia.Profile
+        oProfile.CompanyName = "Nordlys"
+        oProfile.Status = valdeNia.Profile.CollectionStatus.NewCol
+        Dim oFileSetup As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oFileSetup.ShortName = "OCR in"
+        oFileSetup.Status = valdeNia.Profile.CollectionStatus.NewCol
+        Dim oClient As valdeNia.Client = oFileSetup.Clients.Add()
+        oClient.ClientNo = "1001"
+        oClient.Name = "Client one"
+        oClient.Status = valdeNia.Profile.CollectionStatus.NewCol
+        Dim oAccount As valdeNia.Account = oClient.Accounts.Add()
+        oAccount.gd = "12345678903"
+        oAccount.Status = valdeNia.Profile.CollectionStatus.NewCol
+        Return oProfile
+    End Function
+
+    <Fact>
+    Public Sub ProfileSavedIsLoadedBack()
+        NewDatabase()
+        Assert.True(NewProfile().Save(1))
+
+        Dim oLoaded As New valdeNia.Profile
+        oLoaded.Load(1)
+        Assert.Equal("Nordlys", oLoaded.CompanyName)
+        Assert.Equal("OCR in", oLoaded.FileSetups(1).ShortName)
+        Assert.Equal("1001", oLoaded.FileSetups(1).Clients(1).ClientNo)
+        Assert.Equal("12345678903", oLoaded.FileSetups(1).Clients(1).Accounts(1).gd)
+    End Sub
+
+    <Fact>
+    Public Sub ImportedPaymentsAreSavedAndReadBackForMatching()
+        NewDatabase()
+        Dim oProfile As valdeNia.Profile = NewProfile()
+        oProfile.Save(1)
+        oProfile.Load(1)
+
+        Dim oBabelFiles As New valdeNia.BabelFiles
+        oBabelFiles.VB_Profile = oProfile
+        Dim oBabelFile As valdeNia.BabelFile = oBabelFiles.Add()
+        oBabelFile.VB_Profile = oProfile
+        Dim oPayment As valdeNia.Payment = oBabelFile.Batches.Add().Payments.Add()
+        oPayment.E_Name = "Payer"
+        oPayment.MON_InvoiceAmount = 12500
+        oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+        Assert.True(oBabelFiles.MATCH_SaveData(False, False, False))
+
+        Dim oRead As New valdeNia.BabelFiles
+        oRead.VB_Profile = oProfile
+        Assert.True(oRead.MATCH_RetrieveData(False, 1, False, False))
+        Dim oBack As valdeNia.Payment = oRead(1).Batches(1).Payments(1)
+        Assert.Equal("Payer", oBack.E_Name)
+        Assert.Equal(12500.0, oBack.MON_InvoiceAmount)
+        Assert.Equal(12500.0, oBack.Invoices(1).MON_InvoiceAmount)
+    End Sub
+
+End Class
