@@ -95,8 +95,29 @@ CREATE TABLE [Format] (
   [Name] TEXT COLLATE NOCASE,
   [EnumID] INTEGER DEFAULT 0,
   [Format_ID] INTEGER DEFAULT 0,
-  [PaymentOut] TEXT COLLATE NOCASE,
-  [FromAccountingSystem] TEXT COLLATE NOCASE
+  [Type] TEXT COLLATE NOCASE,
+  [Country] TEXT COLLATE NOCASE,
+  [Version] TEXT COLLATE NOCASE,
+  [TextFileImp1] TEXT COLLATE NOCASE,
+  [TextFileImp2] TEXT COLLATE NOCASE,
+  [TextFileImp3] TEXT COLLATE NOCASE,
+  [TextFileExp1] TEXT COLLATE NOCASE,
+  [TextFileExp2] TEXT COLLATE NOCASE,
+  [TextFileExp3] TEXT COLLATE NOCASE,
+  [LabelFileImp1] TEXT COLLATE NOCASE,
+  [LabelFileImp2] TEXT COLLATE NOCASE,
+  [LabelFileImp3] TEXT COLLATE NOCASE,
+  [LabelFileExp1] TEXT COLLATE NOCASE,
+  [LabelFileExp2] TEXT COLLATE NOCASE,
+  [LabelFileExp3] TEXT COLLATE NOCASE,
+  [CtrlAccount] BIT DEFAULT 0,
+  [CtrlNegative] BIT DEFAULT 0,
+  [CtrlZip] BIT DEFAULT 0,
+  [DnBNORTBI] BIT DEFAULT 0,
+  [InfoNewClient] BIT DEFAULT 0,
+  [KeepBatch] BIT DEFAULT 0,
+  [FromAccountingSystem] BIT DEFAULT 0,
+  [PaymentOut] BIT DEFAULT 0
 );
 
 CREATE TABLE [FileSetup] (
@@ -339,7 +360,7 @@ CREATE TABLE [Account] (
   [Dim8] TEXT COLLATE NOCASE,
   [Dim9] TEXT COLLATE NOCASE,
   [Dim10] TEXT COLLATE NOCASE,
-  [Company_ID] TEXT COLLATE NOCASE,
+  [Company_ID] INTEGER DEFAULT 0,
   [GLResultsDim1] TEXT COLLATE NOCASE,
   [GLResultsDim2] TEXT COLLATE NOCASE,
   [GLResultsDim3] TEXT COLLATE NOCASE,
@@ -511,12 +532,22 @@ CREATE TABLE [Match_DiffAccounts] (
 );
 
 CREATE TABLE [Match_Manual] (
-  [ActivateStatistics] TEXT COLLATE NOCASE,
+  [ActivateStatistics] BIT DEFAULT 0,
   [Company_ID] INTEGER DEFAULT 0,
-  [UseCommitTrans] TEXT COLLATE NOCASE,
+  [UseCommitTrans] BIT DEFAULT 0,
   [eMailSubject] TEXT COLLATE NOCASE,
   [eMailAddress] TEXT COLLATE NOCASE,
-  [eMailAttachment] TEXT COLLATE NOCASE
+  [eMailAttachment] BIT DEFAULT 0,
+  [MatchedColumns] TEXT COLLATE NOCASE,
+  [ColumnsToEnterData] TEXT COLLATE NOCASE,
+  [PWStatistics] TEXT COLLATE NOCASE,
+  [JumpToNext] BIT DEFAULT 0,
+  [ActivateOmit] BIT DEFAULT 0,
+  [DeductMatched] BIT DEFAULT 0,
+  [AllowDifferenceInCurrency] BIT DEFAULT 0,
+  [ValidateMatching] BIT DEFAULT 0,
+  [ReportDeviations] BIT DEFAULT 0,
+  [HistoryDays] INTEGER DEFAULT 0
 );
 
 CREATE TABLE [ManualMenuItem] (
