@@ -205,8 +205,26 @@ Namespace JetStandIn
         Public Overrides Function GetOrdinal(ByVal name As String) As Integer
             Return Inner.GetOrdinal(name)
         End Function
+        ' The OLE DB type name Jet gives for the column: from its declared type, or for a
+        ' computed column from its value.
         Public Overrides Function GetDataTypeName(ByVal ordinal As Integer) As String
-            Return Inner.GetDataTypeName(ordinal)
+            Dim sType As String = Inner.GetDataTypeName(ordinal)
+            sType = If(sType, "").ToUpperInvariant
+            Select Case True
+                Case sType.StartsWith("BIT"), sType.StartsWith("BOOL") : Return "DBTYPE_BOOL"
+                Case sType.StartsWith("SMALLINT") : Return "DBTYPE_I2"
+                Case sType.StartsWith("TINYINT") : Return "DBTYPE_UI1"
+                Case sType.StartsWith("INT") : Return "DBTYPE_I4"
+                Case sType.StartsWith("DOUBLE"), sType.StartsWith("REAL"), sType.StartsWith("FLOAT") : Return "DBTYPE_R8"
+                Case sType.StartsWith("DATE") : Return "DBTYPE_DATE"
+                Case sType.StartsWith("TEXT"), sType.Contains("CHAR") : Return "DBTYPE_WVARCHAR"
+            End Select
+            Dim o As Object = Inner.GetValue(ordinal)
+            If TypeOf o Is Long OrElse TypeOf o Is Integer Then Return "DBTYPE_I4"
+            If TypeOf o Is Double OrElse TypeOf o Is Decimal Then Return "DBTYPE_R8"
+            If TypeOf o Is Boolean Then Return "DBTYPE_BOOL"
+            If TypeOf o Is DateTime Then Return "DBTYPE_DATE"
+            Return "DBTYPE_WVARCHAR"
         End Function
         Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
             Return Inner.GetFieldType(ordinal)
