@@ -4,6 +4,14 @@ Option Explicit On
 Partial Module vb_Utils
 
     ''' <summary>
+    ''' VB's Day, here by name: the program's project import of System.Windows.Forms makes a plain
+    ''' Day its enum Day.
+    ''' </summary>
+    Public Function Day(ByVal DateValue As Date) As Integer
+        Return DateAndTime.Day(DateValue)
+    End Function
+
+    ''' <summary>
     ''' Returns True for a closed day in the given country; weekends count only when bWeekendsAsWell
     ''' is True. The country code is upper-cased before matching. The arguments are ByRef but are
     ''' never assigned here.

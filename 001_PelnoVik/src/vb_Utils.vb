@@ -210,19 +210,28 @@ Partial Module vb_Utils
 
     End Sub
     Public Function ProfileGetItem(ByRef lpSectionName As String, ByRef lpKeyName As String, ByRef defaultValue As String, ByRef inifile As String) As String
-        Dim lRet As Integer
-        Dim t As String
-        Dim lSize As Integer
+        Dim sSection As String = ""
+        Dim sLine As String
 
-        t = Space$(2048)
-        lSize = Len(t)
-        ' Values longer than the 2048-character buffer come back cut short. A missing key yields
-        ' defaultValue.
-        lRet = GetPrivateProfileString(lpSectionName, lpKeyName, defaultValue, t, lSize, inifile)
-        ' When lRet is 0 the result is never assigned, so an empty or missing value with an empty
-        ' default returns Nothing rather than "".
-        If lRet Then
-            ProfileGetItem = Left$(t, lRet)
+        ' Read as Windows reads an INI file: [section] and key=value lines, names matched without
+        ' regard to case. A missing file, section or key yields defaultValue; an empty result
+        ' returns Nothing rather than "".
+        ProfileGetItem = defaultValue
+        If System.IO.File.Exists(inifile) Then
+            For Each sLine In System.IO.File.ReadAllLines(inifile, System.Text.Encoding.Default)
+                sLine = Trim(sLine)
+                If Left(sLine, 1) = "[" And Right(sLine, 1) = "]" Then
+                    sSection = Mid(sLine, 2, Len(sLine) - 2)
+                ElseIf InStr(sLine, "=") > 0 And StrComp(sSection, lpSectionName, CompareMethod.Text) = 0 Then
+                    If StrComp(Trim(Left(sLine, InStr(sLine, "=") - 1)), lpKeyName, CompareMethod.Text) = 0 Then
+                        ProfileGetItem = Trim(Mid(sLine, InStr(sLine, "=") + 1))
+                        Exit For
+                    End If
+                End If
+            Next
+        End If
+        If ProfileGetItem = "" Then
+            ProfileGetItem = Nothing
         End If
     End Function
     Public Sub ProfileDeleteItem(ByRef lpSectionName As String, ByRef lpKeyName As String, ByRef inifile As String)
