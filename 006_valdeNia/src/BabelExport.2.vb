@@ -598,7 +598,7 @@ errUSPrepare:
                                     ' file-setup loops keep going and the last matching client
                                     ' wins. When no account matches, iClient_ID keeps the value
                                     ' found for an earlier payment.
-                                    If oaccount.AccountNo = oPayment.I_Account Then
+                                    If oaccount.Account = oPayment.I_Account Then
                                         iClient_ID = oClient.Client_ID
                                         Exit For
                                     End If

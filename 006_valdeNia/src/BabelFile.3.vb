@@ -86,7 +86,7 @@ Partial Public Class BabelFile
         Dim lastpayment As Boolean
         Dim sDate As String
 
-        sImportLineBuffer = ReadRecords.ReadSGFINANS_BOLSRecord(oFile)
+        sImportLineBuffer = ReadRecords.ReadQUANERIA_BOLSRecord(oFile)
         Do While True
             ' A BOLS header line is passed as it stands to the batch, which reads the payments
             ' under it.
@@ -113,7 +113,7 @@ Partial Public Class BabelFile
             End If
 
             If lastpayment Then
-                sImportLineBuffer = ReadRecords.ReadSGFINANS_BOLSRecord(oFile)
+                sImportLineBuffer = ReadRecords.ReadQUANERIA_BOLSRecord(oFile)
             End If
 
             If lastbatch Then

@@ -612,7 +612,7 @@ Imports DataDynamics.ActiveReports
                                 oClient.tmpFlag = 9
 
                                 For Each oFBackAccount In oClient.Accounts
-                                    sAccount = oFBackAccount.AccountNo
+                                    sAccount = oFBackAccount.Account
 
                                     For Each oFile In oBabelFiles
                                         For Each oBatch In oFile.Batches

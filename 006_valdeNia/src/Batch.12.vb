@@ -279,13 +279,13 @@ Partial Public Class Batch
                             oCargo.PayCode = "902"
                             ' The caption line itself is not imported. The first record after it
                             ' is read with the Vingcard reader.
-                            sImportLineBuffer = ReadRecords.ReadVingcardRecord(oFile, False)
+                            sImportLineBuffer = ReadRecords.ReadAlnetroRecord(oFile, False)
                             BRecord = True
                             Exit Do
                         ElseIf VB.Left(sImportLineBuffer, 16) = "INVOICES PAYABLE" Then
                             ' Utlegg
                             oCargo.PayCode = "901"
-                            sImportLineBuffer = ReadRecords.ReadVingcardRecord(oFile, False)
+                            sImportLineBuffer = ReadRecords.ReadAlnetroRecord(oFile, False)
                             BRecord = True
                             Exit Do
                         End If
@@ -330,7 +330,7 @@ Partial Public Class Batch
             If oFile.AtEndOfStream Then Exit Do
             If sImportLineBuffer = vbNullString Or sImportLineBuffer = "ERROR" Then Exit Do
 
-            sImportLineBuffer = ReadRecords.ReadVingcardRecord(oFile, False)
+            sImportLineBuffer = ReadRecords.ReadAlnetroRecord(oFile, False)
 
         Loop
 

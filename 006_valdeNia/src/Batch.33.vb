@@ -484,7 +484,7 @@ Partial Public Class Batch
 				oPayment.E_Account = "Sum of all records in file"
 				' The mapping reads E_Account and REF_EndToEnd, so the label is set before this
 				' call and the reference is cleared only after it.
-				sSumAccount = oPayment.GoudaFIKC5_Mapping(sMapping, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, oPayment.Invoices(1).InvoiceNo, "Sum of all records in file")
+				sSumAccount = oPayment.EvtetroFIKC5_Mapping(sMapping, oPayment.E_Account, oPayment.E_AccountPrefix, oPayment.ExtraD1, oPayment.ExtraD2, oPayment.REF_Bank1, oPayment.REF_EndToEnd, oPayment.Invoices(1).InvoiceNo, "Sum of all records in file")
 				' Negated so the group and its line net to zero, e.g. records of 100 and 250 give
 				' a line of -350.
 				dSumGoudaFIKC5 = dSumGoudaFIKC5 * -1

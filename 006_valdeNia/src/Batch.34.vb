@@ -499,7 +499,7 @@ ERR_ReadSyronex:
                     ' Find first SendersReference in ClientsCollection
                     For Each oClient In oFileSetup.Clients
                         For Each oaccount In oClient.Accounts
-                            If sAccount = oaccount.AccountNo Then
+                            If sAccount = oaccount.Account Then
                                 oCargo.BANK_I_SWIFTCode = UCase(oaccount.SWIFTAddress)
                                 oCargo.I_Account = sAccount
                                 Exit For

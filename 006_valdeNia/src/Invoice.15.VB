@@ -513,7 +513,7 @@ Partial Public Class Invoice
         End If
 
         If Not Me.oFile.AtEndOfStream Then
-            Me.sImportLineBuffer = ReadCalviNo_US_PentaRecord(Me.oFile)
+            Me.sImportLineBuffer = ReadDnBNOR_US_PentaRecord(Me.oFile)
         Else
             Me.sImportLineBuffer = ""
         End If

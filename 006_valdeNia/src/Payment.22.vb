@@ -116,7 +116,7 @@ Partial Public Class Payment
                 'Readrecord will then handle EOF
             End If
         Else
-            sImportLineBuffer = ReadRecords.ReadZentalorNattsafeRecord(oFile)
+            sImportLineBuffer = ReadRecords.ReadSecuritasNattsafeRecord(oFile)
         End If
 
         'XNET - 05.03.2013 - Start

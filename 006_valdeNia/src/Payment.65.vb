@@ -128,7 +128,7 @@ Partial Public Class Payment
             If bContinue Then
                 ' Continue to read next record
                 ' ------------------------
-                sImportLineBuffer = ReadRecords.Read_0001327_StrandCoFakturaRecord(oFile, sVB_ClientNo, False)
+                sImportLineBuffer = ReadRecords.Read_0001327_PelleVexFakturaRecord(oFile, sVB_ClientNo, False)
             End If
 
             ' The loop body always runs exactly once, so each call handles one record and leaves

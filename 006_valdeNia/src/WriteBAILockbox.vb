@@ -651,7 +651,7 @@ Module WriteBAILockbox
 			For Each oClient In oFilesetup.Clients
 				For Each oaccount In oClient.Accounts
 					' Find any substition
-                    If oaccount.AccountNo = Trim(RemoveLeadingCharacters(Replace(oPayment.I_Account, "561001100", "", , , CompareMethod.Text), "0")) Then
+                    If oaccount.Account = Trim(RemoveLeadingCharacters(Replace(oPayment.I_Account, "561001100", "", , , CompareMethod.Text), "0")) Then
                         sLockboxNo = oaccount.ContractNo
                         If Len(sLockboxNo) > 0 Then
                             bFound = True

@@ -1677,7 +1677,7 @@ Module WriteDanskebankLokaleDanske
                                                 For Each oaccount In oClient.Accounts
                                                     ' An account matches either its AccountNo or, when
                                                     ' one is set, its trimmed ConvertedAccount.
-                                                    If oaccount.AccountNo = oPayment.I_Account Then
+                                                    If oaccount.Account = oPayment.I_Account Then
                                                         lClientFound = True
                                                     ElseIf Not EmptyString(oaccount.ConvertedAccount) And Trim(oaccount.ConvertedAccount) = oPayment.I_Account Then
                                                         lClientFound = True

@@ -58,12 +58,12 @@ Partial Module WriteISO20022
                 Select Case eBank
                     Case BabelFiles.Bank.Citibank, BabelFiles.Bank.Ing_Bank_NL, BabelFiles.Bank.BankOfCyprus, BabelFiles.Bank.ZENMETRO_FI, BabelFiles.Bank.UBS_Bank_Switzerland, BabelFiles.Bank.DnBNOR_SE, BabelFiles.Bank.ZenmeTro, BabelFiles.Bank.Valvoro, BabelFiles.Bank.Danske_Bank_NO, BabelFiles.Bank.Sparebank1, BabelFiles.Bank.Swedbank, BabelFiles.Bank.BITS_NorwegianStandard, BabelFiles.Bank.HSBC_SG
 
-                        WriteISO_20022 = WriteISO_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
+                        WriteISO_20022 = WriteISO_20022SEB_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
 
                     ' These banks call the same writer as the list above.
                     Case BabelFiles.Bank.SEB_Finland, BabelFiles.Bank.JyskeBank, BabelFiles.Bank.SEB_SE, BabelFiles.Bank.SEB_NO, BabelFiles.Bank.BBS
 
-                        WriteISO_20022 = WriteISO_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
+                        WriteISO_20022 = WriteISO_20022SEB_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
 
                     Case BabelFiles.Bank.DnBNOR_D
 
@@ -83,14 +83,14 @@ Partial Module WriteISO20022
                         WriteISO_20022 = WriteISO_NordeaeGateway_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
 
                     Case BabelFiles.Bank.Miderel_CorporateAccess, BabelFiles.Bank.Miderel_DK, BabelFiles.Bank.Miderel_NO
-                        WriteISO_20022 = WriteISO_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
+                        WriteISO_20022 = WriteISO_20022SEB_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
                     Case Else
 
                         ' Danske Bank variants missing from the lists above are caught here. Any
                         ' other bank throws, so the caller must handle the exception, and no file
                         ' is written.
                         If IsDanskeBank(eBank) Then
-                            WriteISO_20022 = WriteISO_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
+                            WriteISO_20022 = WriteISO_20022SEB_Pain_001_001_03(oBabelFiles, bVB_MultiFiles, sFILE_Name, iVB_Format_ID, sVB_I_Account, sVB_AdditionalID, sVB_CompanyNo, sVB_Branch, sVB_ClientNo, sSpecial, eBank)
                         Else
 
                             '15156=No validation-function for %1.

@@ -1049,7 +1049,7 @@ Module WriteOCR
                             For Each oFileSetup In oBatch.VB_Profile.FileSetups
                                 For Each oClient In oFileSetup.Clients
                                     For Each oaccount In oClient.Accounts
-                                        If oaccount.AccountNo = oBatch.Payments(1).I_Account Then
+                                        If oaccount.Account = oBatch.Payments(1).I_Account Then
                                             sContractNo = oaccount.ContractNo
                                             If Len(sContractNo) > 0 Then
                                                 bContractFound = True
@@ -1077,7 +1077,7 @@ Module WriteOCR
                                             Else
                                                 'No ConvertedAccount match - use the client number
                                                 If Not EmptyString(oBatch.Payments(1).VB_ClientNo) Then
-                                                    If oBatch.Payments(1).VB_ClientNo = oClient.ClientNo And oClient.ClientNo = oaccount.AccountNo Then
+                                                    If oBatch.Payments(1).VB_ClientNo = oClient.ClientNo And oClient.ClientNo = oaccount.Account Then
                                                         sContractNo = oaccount.ContractNo
                                                         If Len(sContractNo) > 0 Then
                                                             bContractFound = True

@@ -646,7 +646,7 @@ Partial Module WriteSpecial
                                     sInvoiceNo = oPayment.REF_Bank2
 
                                     ' Write the transaction
-                                    sLine = WriteDalnerix_Transaction(TransformDnBNORReference(sDate), TransformDnBNORReference(sBatchNo), TransformDnBNORReference(sInvoiceNo), oPayment, sMessageId, sFilenameOut)
+                                    sLine = WriteComarch_Transaction(TransformDnBNORReference(sDate), TransformDnBNORReference(sBatchNo), TransformDnBNORReference(sInvoiceNo), oPayment, sMessageId, sFilenameOut)
                                     oFile.WriteLine(sLine)
                                 End If
                             Next oPayment

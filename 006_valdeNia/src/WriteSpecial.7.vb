@@ -567,7 +567,7 @@ Partial Module WriteSpecial
     End Function
 
     ''' <summary>
-    ''' Writes one line per payment of the set through WriteCyroroTransaction, selected by the
+    ''' Writes one line per payment of the set through WriteProfundoTransaction, selected by the
     ''' same test as WritePolitiets_CSV, and marks each payment exported.
     ''' </summary>
     Public Function WriteCyroro(ByRef oBabelFiles As BabelFiles, ByRef bMultiFiles As Boolean, ByRef sFilenameOut As String, ByRef iFormat_ID As Short, ByRef sI_Account As String, ByRef sOwnRef As String) As Boolean
@@ -716,14 +716,14 @@ Partial Module WriteSpecial
                                         ' For PayType "I" the zip is passed empty and E_Adr3 takes
                                         ' the city position. The unique id always comes from
                                         ' Invoices.Item(1), however many invoices the payment has.
-                                        sLine = WriteCyroroTransaction(sName, sAdr1, sAdr2, sAdr3, sZip, (oPayment.E_CountryCode), nAmountNOK, dateValue, (oPayment.E_Account), (oPayment.I_Account), (oPayment.PayCode), sText, oPayment.Invoices.Item(1).Unique_Id)
+                                        sLine = WriteProfundoTransaction(sName, sAdr1, sAdr2, sAdr3, sZip, (oPayment.E_CountryCode), nAmountNOK, dateValue, (oPayment.E_Account), (oPayment.I_Account), (oPayment.PayCode), sText, oPayment.Invoices.Item(1).Unique_Id)
                                     Else
                                         sZip = oPayment.E_Zip
                                         sCity = oPayment.E_City
                                         ' Other pay types pass E_Zip and E_City. sZip is reset for
                                         ' every payment, so an "I" payment never inherits the zip
                                         ' of an earlier one.
-                                        sLine = WriteCyroroTransaction(sName, sAdr1, sAdr2, sCity, sZip, (oPayment.E_CountryCode), nAmountNOK, dateValue, (oPayment.E_Account), (oPayment.I_Account), (oPayment.PayCode), sText, oPayment.Invoices.Item(1).Unique_Id)
+                                        sLine = WriteProfundoTransaction(sName, sAdr1, sAdr2, sCity, sZip, (oPayment.E_CountryCode), nAmountNOK, dateValue, (oPayment.E_Account), (oPayment.I_Account), (oPayment.PayCode), sText, oPayment.Invoices.Item(1).Unique_Id)
                                     End If
 
                                     'Write the line

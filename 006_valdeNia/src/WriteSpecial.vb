@@ -397,7 +397,7 @@ Partial Module WriteSpecial
                                                     ' The parentheses pass copies, so the callee cannot
                                                     ' change sAccount_Interim or sTempBirthno even
                                                     ' through a ByRef parameter.
-                                                    sLine = WriteGARRALIXTransaction(UCase(oBabel.Special), sName, sAdr1, sAdr2, sZip, nAmount, dDate, TransformDnBNORReference(sREF_Own), sREF_Own2, oPayment.I_Account, oPayment.E_Account, TransformDnBNORReference(sREF_Bank1), TransformDnBNORReference(sREF_Bank4), sText, oPayment.PayCode, oPayment, (sAccount_Interim), (sTempBirthno), oInvoice)
+                                                    sLine = WriteLHLTransaction(UCase(oBabel.Special), sName, sAdr1, sAdr2, sZip, nAmount, dDate, TransformDnBNORReference(sREF_Own), sREF_Own2, oPayment.I_Account, oPayment.E_Account, TransformDnBNORReference(sREF_Bank1), TransformDnBNORReference(sREF_Bank4), sText, oPayment.PayCode, oPayment, (sAccount_Interim), (sTempBirthno), oInvoice)
                                                     If Len(sLine) > 0 Then  ' XokNET 04.10.2014 - added if len > 0
                                                         oFile.WriteLine(sLine)
                                                     End If
@@ -408,7 +408,7 @@ Partial Module WriteSpecial
                                         ' Other specials write one line per payment built from the
                                         ' first invoice, so each payment is expected to have at
                                         ' least one invoice.
-                                        sLine = WriteGARRALIXTransaction(UCase(oBabel.Special), sName, sAdr1, sAdr2, sZip, nAmount, dDate, sREF_Own, sREF_Own2, oPayment.I_Account, oPayment.E_Account, sREF_Bank1, sREF_Bank4, sText, oPayment.PayCode, oPayment, (sAccount_Interim), (sTempBirthno), oPayment.Invoices(1))
+                                        sLine = WriteLHLTransaction(UCase(oBabel.Special), sName, sAdr1, sAdr2, sZip, nAmount, dDate, sREF_Own, sREF_Own2, oPayment.I_Account, oPayment.E_Account, sREF_Bank1, sREF_Bank4, sText, oPayment.PayCode, oPayment, (sAccount_Interim), (sTempBirthno), oPayment.Invoices(1))
                                         If Len(sLine) > 0 Then  ' XokNET 04.10.2014 - added if len > 0
                                             oFile.WriteLine(sLine)
                                         End If

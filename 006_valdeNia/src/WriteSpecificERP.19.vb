@@ -167,7 +167,7 @@ Partial Module WriteSpecificERP
                 End If
                 If Format(Date.Today, "yyyyMMdd").Substring(0, 6) = "201605" Then MsgBox("Skal skrive Batch_header, først bygge opp SQL.")
 
-                sMySQL = WriteSI_SIRIBatchRecord(sBatchRef)
+                sMySQL = WritePRIROTRABatchRecord(sBatchRef)
                 oMyERPDAL.SQL = sMySQL
 
                 If Format(Date.Today, "yyyyMMdd").Substring(0, 6) = "201605" Then MsgBox("Nå skal oppdateringen av batchheader skje!")
@@ -367,7 +367,7 @@ Partial Module WriteSpecificERP
                                                 lStatusCounter = 20
                                                 If bFirstGruppe Then MsgBox("Kaller på funksjonen UpdateSI_SIRIBuntRecord")
                                             End If
-                                            sMySQL = UpdateSI_SIRIBuntRecord(sBatchRef, nBuntNo, nBuntAmount, nBuntCounterCurr)
+                                            sMySQL = UpdatePRIROTRABuntRecord(sBatchRef, nBuntNo, nBuntAmount, nBuntCounterCurr)
 
                                             oMyERPDAL.SQL = sMySQL
 
@@ -427,7 +427,7 @@ Partial Module WriteSpecificERP
                                             lStatusCounter = 50
                                             If bFirstGruppe Then MsgBox("Kaller på funksjonen WriteSI_SIRIBuntRecord")
                                         End If
-                                        sMySQL = WriteSI_SIRIBuntRecord(oBatch, oBatch.MON_InvoiceAmount, sBatchRef, nBuntNo)
+                                        sMySQL = WritePRIROTRABuntRecord(oBatch, oBatch.MON_InvoiceAmount, sBatchRef, nBuntNo)
                                         oMyERPDAL.SQL = sMySQL
 
                                         If Format(Date.Today, "yyyyMMdd").Substring(0, 6) = "201605" Then
@@ -552,7 +552,7 @@ Partial Module WriteSpecificERP
                                                 lStatusCounter = 80
                                                 If bFirstGruppe Then MsgBox("Kaller på funksjonen WriteSI_SIRIDetailRecord")
                                             End If
-                                            sMySQL = WriteSI_SIRIDetailRecord(oPayment, oInvoice, eTypeofRecords, Trim(Str(nBuntCounterCurr)), nBuntNo,
+                                            sMySQL = WritePRIROTRADetailRecord(oPayment, oInvoice, eTypeofRecords, Trim(Str(nBuntCounterCurr)), nBuntNo,
                                                             sFreetext, sClientVoucherNo)
                                             oMyERPDAL.SQL = sMySQL
 
@@ -624,7 +624,7 @@ Partial Module WriteSpecificERP
                                                             lStatusCounter = 120
                                                             If bFirstGruppe Then MsgBox("Kaller på funksjonen WriteSI_SIRIDetailRecord")
                                                         End If
-                                                        sMySQL = WriteSI_SIRIDetailRecord(oPayment, oInvoice, eTypeofRecords, Trim(Str(nBuntCounterCurr)), nBuntNo,
+                                                        sMySQL = WritePRIROTRADetailRecord(oPayment, oInvoice, eTypeofRecords, Trim(Str(nBuntCounterCurr)), nBuntNo,
                                                                     sFreetext, sClientVoucherNo)
                                                         oMyERPDAL.SQL = sMySQL
 
@@ -707,7 +707,7 @@ Partial Module WriteSpecificERP
             End If
             ' denne trengs egentlig ikke hvis EKTE bunt, men tar med for sikkerhets skyld
             If nBuntCounterCurr > 0 Then
-                sMySQL = UpdateSI_SIRIBuntRecord(sBatchRef, nBuntNo, nBuntAmount, nBuntCounterCurr)
+                sMySQL = UpdatePRIROTRABuntRecord(sBatchRef, nBuntNo, nBuntAmount, nBuntCounterCurr)
                 oMyERPDAL.SQL = sMySQL
 
                 If Format(Date.Today, "yyyyMMdd").Substring(0, 6) = "201605" Then
@@ -737,7 +737,7 @@ Partial Module WriteSpecificERP
                 lStatusCounter = 180
                 MsgBox("Bygge SQL for å oppdatere siste Batch")
             End If
-            sMySQL = UpdateSI_SIRIBatchRecord(sBatchRef, nTotalAmountNegative, nTotalAmountPositive, iDetailno)
+            sMySQL = UpdatePRIROTRABatchRecord(sBatchRef, nTotalAmountNegative, nTotalAmountPositive, iDetailno)
             oMyERPDAL.SQL = sMySQL
 
             If Format(Date.Today, "yyyyMMdd").Substring(0, 6) = "201605" Then

@@ -461,7 +461,7 @@ Partial Module WriteSpecificERP
                                     For Each oInvoice In oPayment.Invoices
                                         'This must be one line per invoice, and not per payment
                                         If oInvoice.MATCH_Final Then
-                                            sSQL = WriteVelvirelDetailRecord(oPayment, oInvoice, eTypeofRecords, Trim(Str(iNB)), sFreeInvNo, oClient, oBabel.EDI_MessageNo, oDalEDI)
+                                            sSQL = WriteEurosoftDetailRecord(oPayment, oInvoice, eTypeofRecords, Trim(Str(iNB)), sFreeInvNo, oClient, oBabel.EDI_MessageNo, oDalEDI)
 
                                             'Send Detail record to Velvirel
                                             oVelvirelDAL.SQL = sSQL

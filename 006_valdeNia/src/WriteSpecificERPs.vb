@@ -287,7 +287,7 @@ Partial Module WriteSpecificERP
                                             For Each oFs In oBabel.VB_Profile.FileSetups
                                                 For Each oClientX In oFs.Clients
                                                     For Each oAccount In oClientX.Accounts
-                                                        If sI_Account = oAccount.AccountNo Then
+                                                        If sI_Account = oAccount.Account Then
                                                             sGLAccount = Trim$(oAccount.GLAccount)
                                                             'if we have one profile in use, we have to rewrite the variables
                                                             sOldI_Account = oPayment.I_Account

@@ -144,7 +144,7 @@ Partial Public Class BabelFile
 		'04.10.2012 - Added Do while
 		Do While Not oFile.AtEndOfStream
 
-			sImportLineBuffer = ReadDnBNOR_US_CynerioRecord(oFile)
+			sImportLineBuffer = ReadDnBNOR_US_PentaRecord(oFile)
 
 			' Only an 85-character record is treated as the GL header. Account is taken from 1-34,
 			' sender from 70-79, and date from 80-85 as YYMMDD, with the century always 20.
@@ -160,7 +160,7 @@ Partial Public Class BabelFile
 
 				' Reads the first transaction after the header, because Import expects its first
 				' line already in the buffer.
-				sImportLineBuffer = ReadDnBNOR_US_CynerioRecord(oFile)
+				sImportLineBuffer = ReadDnBNOR_US_PentaRecord(oFile)
 				bGL = True
 			Else
 				BabelError.BabelImportError(iImportFormat, FilenameIn, sImportLineBuffer, "10010-005")
