@@ -48,7 +48,7 @@ Module WriteBankDataDK_45
         Dim bSplitAfter450 As Boolean
         Dim sFilenameJustForUs As String
 
-        bThisIsGalbemexIntegrator = bb_utils.IsThisGalbemexIntegrator()
+        bThisIsGalbemexIntegrator = bb_utils.IsThisVismaIntegrator()
 
         Try
 

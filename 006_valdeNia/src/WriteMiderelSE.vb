@@ -431,7 +431,7 @@ Module WriteMiderelSE
             ' Outside the integrator setup the sequence digit is always "1". In that setup the
             ' stored number is read, incremented and saved back before the header is returned, so
             ' both connections must be supplied.
-            If Not IsThisGalbemexIntegrator() Then
+            If Not IsThisVismaIntegrator() Then
 
                 sString = sString & "1"
 
@@ -475,7 +475,7 @@ Module WriteMiderelSE
 				' setup supplies only the name, and otherwise both fields are blank.
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyName, 27, " ") & PadRight(oBabelFile.VB_Profile.CompanyZip & " " & oBabelFile.VB_Profile.CompanyCity, 27, " ")
 			Else
-				If IsThisGalbemexIntegrator() Then
+				If IsThisVismaIntegrator() Then
 					sString = sString & PadRight(oBabelFile.Visma_FrmName, 27, " ")
 					sString = sString & Space(27)
 				Else
@@ -520,7 +520,7 @@ Module WriteMiderelSE
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyAdr1, 27, " ")
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyCity, 15, " ")
 			Else
-				If IsThisGalbemexIntegrator() Then
+				If IsThisVismaIntegrator() Then
 					sString = sString & PadRight(oBabelFile.Visma_FrmName, 27, " ")
 					sString = sString & Space(27)
 				Else
@@ -535,7 +535,7 @@ Module WriteMiderelSE
 			
 			' The sender id comes from the integrator's IDENT_Sender, else sCompanyNo, else the
 			' batch's I_EnterpriseNo.
-			If IsThisGalbemexIntegrator() Then
+			If IsThisVismaIntegrator() Then
 				sString = sString & PadRight(oBabelFile.IDENT_Sender, 10, " ")
 			Else
 				If Not EmptyString(sCompanyNo) Then

@@ -7,7 +7,7 @@ Partial Public Class rp_003_PaymentInvoice
     Inherits DataDynamics.ActiveReports.ActiveReport
 
     ' The place FetchData has reached in the collections, kept between its calls.
-    Private lBabelFilePointer, lOldBabelFilePointer, lBatchPointer, lPaymentPointer, lInvoicePointer As Long
+    Private lBabelFilePointer, lOldBabelFilePointer, lBatchPointer, lPaymentPointer, lInvoicePointer, lCounter As Long
     Private sLastI_Account, sOldREF_Bank1 As String
     Private bBabelFileHasError, bBatchHasError, bErrorWithoutInvoice As Boolean
 
