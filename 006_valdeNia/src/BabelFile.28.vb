@@ -108,7 +108,7 @@ Partial Public Class BabelFile
         lCounter = 0
 
         ' The first record is read before the loop. Every later line comes back through Import.
-        sImportLineBuffer = Read_BrabeRo_FactoringRecord(oFile, True)
+        sImportLineBuffer = ReadRecords.Read_SG_ZenvaLia_FactoringRecord(oFile, True)
 
         Do While True
 

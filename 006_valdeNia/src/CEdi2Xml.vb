@@ -290,8 +290,8 @@ Public Class CEdi2Xml
                 bReturnValue = WriteTBIXMLFile(oImportObject, sOutputPath, sVB_Version, UCase(sFormat))
             Case Else
                 ' The loop body ends with Exit For, so at most one EDI file is created per call.
-                ' If there are no batches, nothing is written and False is returned.
-                For iCounter = 0 To oImportObject.Batches.Count - 1
+                ' If there are no files, nothing is written and False is returned.
+                For iCounter = 0 To oImportObject.Count - 1
                     ' This overrides any value set through FilenameInNo before InitExport reads
                     ' it.
                     iFilenameInNo = 1

@@ -240,7 +240,7 @@ Partial Public Class Invoice
 
         End With
 
-        sImportLineBuffer = ReadCyberCityRecord(oFile)
+        sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile)
 
         ReadCyberCity = sImportLineBuffer
 

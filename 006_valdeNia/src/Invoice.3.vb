@@ -85,7 +85,7 @@ Partial Public Class Invoice
                 sFreetext = xDelim(.sImportLineBuffer, ",", 1)
                 oFreetext = oFreetexts.Add()
                 oFreetext.Text = Left(PadRight(sFreetext, 40, " "), 40)
-                sImportLineBuffer = ReadRecords.ReadCompuwareRecord(oFile)
+                sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile)
             End If
         End With
 
@@ -124,7 +124,7 @@ Partial Public Class Invoice
 
                 End If
 
-                sImportLineBuffer = ReadRecords.ReadSeaTruckRecord(oFile)
+                sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile)
 
             End If
 

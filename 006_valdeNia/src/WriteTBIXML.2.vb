@@ -466,4 +466,13 @@ Module WriteTBIXML
 
     End Function
 
+    ''' <summary>
+    ''' The TBI XML writer that CEdi2Xml.Export calls for its TBI formats: neither it nor the layout
+    ''' of the file it makes stands in the files, so such an export raises 10019, the error of a
+    ''' format without a writer.
+    ''' </summary>
+    Public Function WriteTBIXMLFile(ByVal oBabelFiles As BabelFiles, ByVal sOutputPath As String, ByVal sVB_Version As String, ByVal sFormat As String) As Boolean
+        Err.Raise(10019, "WriteTBIXMLFile", LRS(10019))
+    End Function
+
 End Module
