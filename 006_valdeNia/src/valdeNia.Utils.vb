@@ -261,7 +261,7 @@ CloseAndExit:
         ' Sets the System Environment for (BAATH.DLL) -> Batch.
         '--------------------------------------------------------
 
-        SetEnvironment = CStr(SetEnvironmentVariable(sName, sValue))
+        Environment.SetEnvironmentVariable(sName, sValue)
 
     End Function
     Public Function GetEnvironment(ByRef sName As String) As String
@@ -273,14 +273,9 @@ CloseAndExit:
         ' Gets the SysTem Environment for (BAATH.DLL) -> Batch.
         '--------------------------------------------------------
 
-        iLen = GetEnvironmentVariable(sName, sValue, 0)
-        If iLen > 0 Then
-            sValue = New String(Chr(32), iLen)
-            ' The second call returns the length without the null (3 for "abc"), and Left trims
-            ' the buffer to it. An unset variable skips this and returns sValue unassigned.
-            i = GetEnvironmentVariable(sName, sValue, iLen)
-            sValue = Microsoft.VisualBasic.Left(sValue, i)
-        End If
+        ' The process environment, where the program's start hands its settings on. A missing
+        ' variable gives Nothing.
+        sValue = Environment.GetEnvironmentVariable(sName)
         GetEnvironment = sValue
 
     End Function
