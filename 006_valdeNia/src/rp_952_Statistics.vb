@@ -149,8 +149,8 @@ Public Class rp_952_Statistics
     End Sub
 
     Private Sub Detail_Format(ByVal sender As Object, ByVal e As System.EventArgs) Handles Detail.Format
-        Dim oRpSub As New rp_Sub_952_AutoMatch
-        Dim oDs As New DataDynamics.ActiveReports.DataSources.OleDBDataSource
+        Dim oRpSub As rp_Sub_952_AutoMatch
+        Dim oDs As DataDynamics.ActiveReports.DataSources.OleDBDataSource
         Dim sSQL As String
         Dim iPos As Integer
 
@@ -164,6 +164,8 @@ Public Class rp_952_Statistics
                 sSQL = Mid(sSQL, iPos + Len("FROM [Statistics] WHERE "))
                 iPos = InStr(sSQL, " AND InfoType")
                 If iPos > 0 Then sSQL = Left(sSQL, iPos - 1)
+                oRpSub = New rp_Sub_952_AutoMatch
+                oDs = New DataDynamics.ActiveReports.DataSources.OleDBDataSource
                 oDs.ConnectionString = CType(DataSource, DataDynamics.ActiveReports.DataSources.OleDBDataSource).ConnectionString
                 oDs.SQL = "SELECT Type, ClientNo, SUM(NoOfPayments) AS TypeCount, SUM(Amount)/100 AS TypeAmount, SUM(Proposed) AS TypeProposed, SUM(Finally) AS TypeFinal " & _
                     "FROM [Statistics] WHERE " & sSQL & " AND Type <> 'Open item' AND InfoType = 'Auto' GROUP BY Type, ClientNo ORDER BY Type, ClientNo"
