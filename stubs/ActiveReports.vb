@@ -839,14 +839,14 @@ End Namespace
 
 Namespace DataDynamics.ActiveReports.DataSources
 
-    ''' <summary>An SQL query over an OLE DB connection, read through the provider factory registered for System.Data.OleDb.</summary>
+    ''' <summary>An SQL query over an OLE DB connection, read through the program's Jet stand-in (stubs/Jet).</summary>
     Public Class OleDBDataSource
         Public Property ConnectionString As String = ""
         Public Property SQL As String = ""
 
         ' The column names (Nothing for a repeated name) and the rows.
         Friend Function ReadRows(ByRef aNames() As String) As List(Of Object())
-            Dim oFactory As System.Data.Common.DbProviderFactory = System.Data.Common.DbProviderFactories.GetFactory("System.Data.OleDb")
+            Dim oFactory As System.Data.Common.DbProviderFactory = JetStandIn.JetFactory.Instance
             Dim aRows As New List(Of Object())
             Dim aSeen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             Dim i As Integer
