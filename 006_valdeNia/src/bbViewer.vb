@@ -1,6 +1,7 @@
 Option Compare Text
 Option Strict Off
 Option Explicit On
+Imports System.Windows.Forms
 
 Imports System.Xml.Schema
 Imports System.Data.SqlClient
