@@ -6,7 +6,8 @@ Imports Xunit
 Public Class DatabaseTests
 
     ' A new database from Profile.sql, named as the program's start names it (BabelBase), with
-    ' the bank that the profile's file setup points at.
+    ' the bank that the profile's file setup points at and the company the licence set up (saving
+    ' company details reads the licence, which stays in force: the tests begin behind it).
     Private Shared Sub NewDatabase()
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
@@ -17,15 +18,16 @@ Public Class DatabaseTests
                 k.ExecuteNonQuery()
                 k.CommandText = "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1)"
                 k.ExecuteNonQuery()
+                k.CommandText = "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys')"
+                k.ExecuteNonQuery()
             End Using
         End Using
-        valdeNia.vb_Utils.SetEnvironment("BabelBase", sFile)
+        Environment.SetEnvironmentVariable("BabelBase", sFile)
     End Sub
 
     Private Shared Function NewProfile() As valdeNia.Profile
         Dim oProfile As New valdeNia.Profile
-        oProfile.CompanyName = "Nordlys"
-        oProfile.Status = valdeNia.Profile.CollectionStatus.NewCol
+        oProfile.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
         Dim oFileSetup As valdeNia.FileSetup = oProfile.FileSetups.Add()
         oFileSetup.ShortName = "OCR in"
         oFileSetup.Status = valdeNia.Profile.CollectionStatus.NewCol
@@ -34,7 +36,7 @@ Public Class DatabaseTests
         oClient.Name = "Client one"
         oClient.Status = valdeNia.Profile.CollectionStatus.NewCol
         Dim oAccount As valdeNia.Account = oClient.Accounts.Add()
-        oAccount.gd = "12345678903"
+        oAccount.Account = "12345678903"
         oAccount.Status = valdeNia.Profile.CollectionStatus.NewCol
         Return oProfile
     End Function
@@ -49,7 +51,7 @@ Public Class DatabaseTests
         Assert.Equal("Nordlys", oLoaded.CompanyName)
         Assert.Equal("OCR in", oLoaded.FileSetups(1).ShortName)
         Assert.Equal("1001", oLoaded.FileSetups(1).Clients(1).ClientNo)
-        Assert.Equal("12345678903", oLoaded.FileSetups(1).Clients(1).Accounts(1).gd)
+        Assert.Equal("12345678903", oLoaded.FileSetups(1).Clients(1).Accounts(1).Account)
     End Sub
 
     <Fact>

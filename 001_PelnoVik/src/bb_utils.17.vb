@@ -466,7 +466,7 @@ errTranslateToSignedAmount:
 
         ' A non-empty BBDB_CONNECTIONSTRING is returned as it stands, without password decryption,
         ' and takes priority over SQL_SERVER and ACCESS2016.
-        If EmptyString(ConfigurationManager.AppSettings("BBDB_CONNECTIONSTRING")) Then
+        If EmptyString((ConfigurationManager.AppSettings("BBDB_CONNECTIONSTRING"))) Then
             ' SQL_SERVER is tested first, so it wins if both flags are true. With neither flag
             ' set, the Jet 4.0 provider is used.
             If BB_UseSQLServer() Then

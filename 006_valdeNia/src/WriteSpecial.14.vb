@@ -442,4 +442,12 @@ Partial Module WriteSpecial
     End Function
 
 
+    ''' <summary>
+    ''' The lookup that fills an EVDAREL invoice's Extra1 fields (read by the record writers) is not
+    ''' in the sources: such an invoice stops the export with this message.
+    ''' </summary>
+    Private Function RetrieveEvdarelInfo(ByVal oPayment As Payment) As Boolean
+        Throw New NotSupportedException("RetrieveEvdarelInfo: the EVDAREL invoice lookup is not in the sources.")
+    End Function
+
 End Module
