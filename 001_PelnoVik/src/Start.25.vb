@@ -456,7 +456,7 @@ Partial Module Start
         Dim sError As String
         Dim i As Integer
         Dim iButtonPressed As Integer
-        Dim pidSupportMail As frmSupportMail
+        Dim pidSupportMail As frmSupportMail_New
         Dim oMyDal2 As valdeNia.DAL = Nothing
         Dim sSQL As String = ""
         Dim sNumberOfApps As String = ""
@@ -501,7 +501,7 @@ Partial Module Start
                         oMail.EMail_SMTP = True
                         ' _________
                         ' first, if SMTP=true, we use a new form in order to collect Name/Phone/Comments from user
-                        pidSupportMail = New frmSupportMail
+                        pidSupportMail = New frmSupportMail_New
                         pidSupportMail.lblComments.Text = LRS(61001) ' comments/description 
                         pidSupportMail.lblName.Text = LRS(61002)
                         pidSupportMail.lblPhone.Text = LRS(61003)

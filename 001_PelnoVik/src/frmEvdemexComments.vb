@@ -21,8 +21,10 @@ Public Class frmEvdemexComments
     Public Sub InitialMode(ByVal b As Boolean)
         bInitialPresentation = b
     End Sub
-    Private Sub frmEvdemexComments_Load()
-
+    Private Sub frmEvdemexComments_Load() Handles MyBase.Load
+        ' The lists offer the texts handed in through ExternalTexts and InternalTexts, in their order.
+        If Not aExternalTexts Is Nothing Then cmbExternal.Items.AddRange(aExternalTexts)
+        If Not aInternalTexts Is Nothing Then cmbInternal.Items.AddRange(aInternalTexts)
     End Sub
     Public Sub ExternalTexts(ByVal a() As String)
         aExternalTexts = a

@@ -894,6 +894,10 @@ cmbProfileGroupFillErr:
 
     End Sub
 
+    Private Sub mnuSQLPassword_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSQLPassword.Click
+        frmVisma_SQLPassword.ShowDialog()
+    End Sub
+
     Private Sub mnuReportSetup_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuReportSetup.Click
         Dim oFrmReportSetup As frmVisma_ReportSetup
         oFrmReportSetup = New frmVisma_ReportSetup
