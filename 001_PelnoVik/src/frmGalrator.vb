@@ -33,7 +33,7 @@ Friend Class frmGalrator
                 Next oAccount
             Next oClient
         Next oFileSetup
-        If lstResult.Items.Count = 0 Then lstResult.Items.Add(LRS(35207))
+        If lstResult.Items.Count = 0 Then lstResult.Items.Add("Ingen treff")
     End Sub
 
 End Class
