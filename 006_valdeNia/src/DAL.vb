@@ -1098,7 +1098,7 @@ Partial Public Class DAL
                 End Select
                 ' GetFactory throws when the named provider is not registered, for example
                 ' SqlServerCe 3.5 if it is not installed. That exception lands in the Catch below.
-                factory = If(sProvider = "System.Data.OleDb", System.Data.OleDb.OleDbFactory.Instance, System.Data.Common.DbProviderFactories.GetFactory(sProvider))
+                factory = If(sProvider = "System.Data.OleDb", System.Data.OleDb.OleDbFactory.Instance, If(sProvider = "System.Data.SqlClient", SqlServerStandIn.SqlServerFactory.Instance, System.Data.Common.DbProviderFactories.GetFactory(sProvider)))
 
 
                 ConnERP = factory.CreateConnection()
