@@ -25,17 +25,32 @@ Public Class DatabaseTests
         Environment.SetEnvironmentVariable("BabelBase", sFile)
     End Sub
 
+    ' A profile as the setup screens build it: a pair of file setups, each naming the other as its
+    ' out setup, and a client and account that the screens number themselves.
     Private Shared Function NewProfile() As valdeNia.Profile
         Dim oProfile As New valdeNia.Profile
         oProfile.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
         Dim oFileSetup As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oFileSetup.FileSetup_ID = oProfile.FileSetups.Count
+        oFileSetup.FileSetupOut = oProfile.FileSetups.Count + 1
         oFileSetup.ShortName = "OCR in"
         oFileSetup.Status = valdeNia.Profile.CollectionStatus.NewCol
+        Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oReturn.FileSetup_ID = oProfile.FileSetups.Count
+        oReturn.FileSetupOut = oFileSetup.FileSetup_ID
+        oReturn.ShortName = "OCR out"
+        oReturn.Status = valdeNia.Profile.CollectionStatus.NewCol
         Dim oClient As valdeNia.Client = oFileSetup.Clients.Add()
+        oClient.Client_ID = 1
+        oClient.ClientFormat_ID = 1
+        oClient.FormatIn = oFileSetup.FileSetup_ID
+        oClient.FormatOut = oReturn.FileSetup_ID
         oClient.ClientNo = "1001"
         oClient.Name = "Client one"
         oClient.Status = valdeNia.Profile.CollectionStatus.NewCol
         Dim oAccount As valdeNia.Account = oClient.Accounts.Add()
+        oAccount.Client_ID = oClient.Client_ID
+        oAccount.Account_ID = 1
         oAccount.Account = "12345678903"
         oAccount.Status = valdeNia.Profile.CollectionStatus.NewCol
         Return oProfile
@@ -50,6 +65,7 @@ Public Class DatabaseTests
         oLoaded.Load(1)
         Assert.Equal("Nordlys", oLoaded.CompanyName)
         Assert.Equal("OCR in", oLoaded.FileSetups(1).ShortName)
+        Assert.Equal(2S, oLoaded.FileSetups(1).FileSetupOut)
         Assert.Equal("1001", oLoaded.FileSetups(1).Clients(1).ClientNo)
         Assert.Equal("12345678903", oLoaded.FileSetups(1).Clients(1).Accounts(1).Account)
     End Sub
@@ -65,10 +81,16 @@ Public Class DatabaseTests
         oBabelFiles.VB_Profile = oProfile
         Dim oBabelFile As valdeNia.BabelFile = oBabelFiles.Add()
         oBabelFile.VB_Profile = oProfile
-        Dim oPayment As valdeNia.Payment = oBabelFile.Batches.Add().Payments.Add()
+        oBabelFile.CreateBatches()
+        Dim oBatch As valdeNia.Batch = oBabelFile.Batches.Add()
+        oBatch.VB_Profile = oProfile
+        Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+        oPayment.VB_Profile = oProfile
         oPayment.E_Name = "Payer"
         oPayment.MON_InvoiceAmount = 12500
-        oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+        Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+        oInvoice.VB_Profile = oProfile
+        oInvoice.MON_InvoiceAmount = 12500
         Assert.True(oBabelFiles.MATCH_SaveData(False, False, False))
 
         Dim oRead As New valdeNia.BabelFiles
