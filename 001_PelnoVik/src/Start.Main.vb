@@ -41,7 +41,7 @@ Partial Module Start
                 aProfiles(0) = Trim(Command())
                 oProfile = New valdeNia.Profile
                 oProfile.Load(1)
-                ImportExport(aProfiles, oProfile, 1, False, True, Nothing, False, False, False, frmStart.Instance, "", False, True, True)
+                ImportExport(aProfiles, oProfile, 1, True, True, Nothing, False, False, False, Nothing, "", True, True, False)
             Else
                 System.Windows.Forms.Application.Run(frmStart.Instance)
             End If
