@@ -5,7 +5,7 @@ Imports System.IO
 Imports vbBabel.Loader
 Imports Microsoft.Win32
 Imports valdeNia
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 Imports Microsoft.VisualBasic
 
 

@@ -5,7 +5,7 @@ Option Explicit On
 Imports valdeNia
 Imports vbBabel.Loader
 Imports Microsoft.Win32
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 ''' <summary>
 ''' All queries are fixed to Company_ID 1. The dbGet routines leave their result open on the

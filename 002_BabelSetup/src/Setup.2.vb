@@ -207,7 +207,7 @@ Partial Module Setup
                                         'Must add a new Send profile
                                         If iCounter > 1 Then
                                             oFilesetup = oProfile.FileSetups.Add(oProfile.FileSetups.Count.ToString)
-                                            oFilesetup.Status = valdeNia.Profile.CollectionStatus.New_Renamed
+                                            oFilesetup.Status = valdeNia.Profile.CollectionStatus.NewCol
                                             oFilesetup.FileSetup_ID = oProfile.FileSetups.Count
                                             oFilesetup.Bank_ID = 0
                                             oFilesetup.FromAccountingSystem = False

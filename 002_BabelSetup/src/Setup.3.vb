@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 Imports Microsoft.VisualBasic.Compatibility
-Imports vbBabel.BabelFiles
+Imports valdeNia.BabelFiles
 
 Partial Module Setup
 
@@ -375,7 +375,7 @@ Partial Module Setup
     Function FindOutFormats(Optional ByRef lReturnProfile As Boolean = False) As Short()
         Dim aFileSetupsToProcessOld(,) As Integer
         Dim oClient As Object
-        Dim iSetupOut, iSetupOut_ID, iTempSetupOut As Short
+        Dim iSetupOut, iSetupOut_ID, iTempSetupOut, iTempSetupOut_ID As Short
         Dim iSetupToProcess_ID, iSetupToProcessOld, iTempSetupToProcess, iTempSetupToProcess_ID As Short
         Dim i As Short
         Dim lSetupCounter As Short

@@ -91,9 +91,9 @@ Partial Module Setup
                 oProfile.FileSetups.Setup_CurrentReturn = CShort(oFilesetup.FileSetup_ID)
                 MarkInvolvedFileSetups()
             End If
-            ' Edited setups are marked ChangeComplete, whereas new ones are marked Changed.
-            oFilesetup.Status = valdeNia.Profile.CollectionStatus.ChangeComplete
-            oProfile.Status = valdeNia.Profile.CollectionStatus.ChangeComplete
+            ' Edited setups are marked Changed, as new ones are.
+            oFilesetup.Status = valdeNia.Profile.CollectionStatus.Changed
+            oProfile.Status = valdeNia.Profile.CollectionStatus.Changed
 
         End If
 
@@ -231,10 +231,10 @@ Partial Module Setup
                     If oEmail.Reader_GetString("EMail_Adress", True) <> "" Then
                         .txtMailAddresses.Text = .txtMailAddresses.Text & ";" & oEmail.Reader_GetString("EMail_Adress", True)
                     Else
-                        For i = 0 To .lstDnBNOR.Items.Count - 1
+                        For i = 0 To .lstCalviNo.Items.Count - 1
 
-                            If .lstDnBNOR.Items(i) = oEmail.Reader_GetString("Name", True) Then
-                                .lstDnBNOR.SetItemChecked(i, True)
+                            If .lstCalviNo.Items(i) = oEmail.Reader_GetString("Name", True) Then
+                                .lstCalviNo.SetItemChecked(i, True)
                             End If
                         Next i
 
@@ -273,11 +273,11 @@ Partial Module Setup
         If oFilesetup.NotificationMail Then
             frmZenmeTro_TBIW_MailPrint.chkMail.CheckState = CheckState.Checked
             frmZenmeTro_TBIW_MailPrint.txtMailAddresses.Enabled = True
-            frmZenmeTro_TBIW_MailPrint.lstDnBNOR.Enabled = True
+            frmZenmeTro_TBIW_MailPrint.lstCalviNo.Enabled = True
         Else
             frmZenmeTro_TBIW_MailPrint.chkMail.CheckState = CheckState.Unchecked
             frmZenmeTro_TBIW_MailPrint.txtMailAddresses.Enabled = False
-            frmZenmeTro_TBIW_MailPrint.lstDnBNOR.Enabled = False
+            frmZenmeTro_TBIW_MailPrint.lstCalviNo.Enabled = False
         End If
 
         If oFilesetup.NotificationPrint Then
@@ -626,18 +626,18 @@ Partial Module Setup
                     ' Checked list items are appended after the typed addresses, and an empty
                     ' element 0 is replaced rather than kept. For example, "a@x;b@y" plus a
                     ' checked "Ops" gives {"a@x","b@y","Ops"}. No text and no checks leave {""}.
-                    For i = 0 To .lstDnBNOR.Items.Count - 1
-                        If .lstDnBNOR.GetItemChecked(i) Then
+                    For i = 0 To .lstCalviNo.Items.Count - 1
+                        If .lstCalviNo.GetItemChecked(i) Then
                             If UBound(aAccountArray) = 0 Then
                                 If EmptyString(aAccountArray(0)) Then
-                                    aAccountArray(0) = .lstDnBNOR.Items(i).ToString
+                                    aAccountArray(0) = .lstCalviNo.Items(i).ToString
                                 Else
                                     ReDim Preserve aAccountArray(UBound(aAccountArray) + 1)
-                                    aAccountArray(UBound(aAccountArray)) = .lstDnBNOR.Items(i).ToString
+                                    aAccountArray(UBound(aAccountArray)) = .lstCalviNo.Items(i).ToString
                                 End If
                             Else
                                 ReDim Preserve aAccountArray(UBound(aAccountArray) + 1)
-                                aAccountArray(UBound(aAccountArray)) = .lstDnBNOR.Items(i).ToString
+                                aAccountArray(UBound(aAccountArray)) = .lstCalviNo.Items(i).ToString
                             End If
                         End If
                     Next i

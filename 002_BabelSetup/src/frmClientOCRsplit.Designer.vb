@@ -27,6 +27,7 @@ Partial Friend Class frmClientOCRsplit
 	Public WithEvents lblValue As System.Windows.Forms.Label
 	Public WithEvents lblLength As System.Windows.Forms.Label
 	Public WithEvents lblStart As System.Windows.Forms.Label
+	Public WithEvents gridClients As System.Windows.Forms.DataGridView
 	'NOTE: The following procedure is required by the Windows Form Designer
 	'It can be modified using the Windows Form Designer.
 	'Do not modify it using the code editor.
@@ -40,7 +41,16 @@ Partial Friend Class frmClientOCRsplit
         Me.lblValue = New System.Windows.Forms.Label()
         Me.lblLength = New System.Windows.Forms.Label()
         Me.lblStart = New System.Windows.Forms.Label()
+        Me.gridClients = New System.Windows.Forms.DataGridView()
+        CType(Me.gridClients, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
+        '
+        'gridClients
+        '
+        Me.gridClients.Location = New System.Drawing.Point(8, 8)
+        Me.gridClients.Name = "gridClients"
+        Me.gridClients.Size = New System.Drawing.Size(475, 344)
+        Me.gridClients.TabIndex = 0
         '
         'cmdCancel
         '
@@ -130,11 +140,13 @@ Partial Friend Class frmClientOCRsplit
         Me.Controls.Add(Me.lblValue)
         Me.Controls.Add(Me.lblLength)
         Me.Controls.Add(Me.lblStart)
+        Me.Controls.Add(Me.gridClients)
         Me.Cursor = System.Windows.Forms.Cursors.Default
         Me.Location = New System.Drawing.Point(4, 23)
         Me.Name = "frmClientOCRsplit"
         Me.RightToLeft = System.Windows.Forms.RightToLeft.No
         Me.Text = "Klienter"
+        CType(Me.gridClients, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub

@@ -16,7 +16,7 @@ Friend Class frmClientOCRsplit
         ' marks the split setup as abandoned.
         If MsgBox(lrs_Setup.LRS(60011, Nothing, Nothing, Nothing), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, lrs_Setup.LRS(60016, Nothing, Nothing, Nothing)) = MsgBoxResult.Yes Then
             ClientOCRsplit.bOCRSplitStatus = False
-            Me.Close()
+            Me.Hide()
         Else
 
         End If
@@ -38,9 +38,15 @@ Friend Class frmClientOCRsplit
         ' Save closes the form only when bOCRSplitStatus is already True; otherwise the click does
         ' nothing.
         If ClientOCRsplit.bOCRSplitStatus Then
-            Me.Close()
+            Me.Hide()
         End If
 
 
+    End Sub
+    Private Sub gridClients_CellValueChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.DataGridViewCellEventArgs) Handles gridClients.CellValueChanged
+        ' A changed value is what Save stores.
+        If Me.Visible Then
+            ClientOCRsplit.bOCRSplitStatus = True
+        End If
     End Sub
 End Class

@@ -571,6 +571,7 @@ Partial Friend Class frmClientSettings
             frmAccountDetail.Close()
             frmClientDetailISO20022.Close()
 
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Me.Close()
 
         End If

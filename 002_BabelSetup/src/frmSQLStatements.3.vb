@@ -264,7 +264,7 @@ ErrorCheck:
             oFrmSQL.txtDescription.Text = Trim(sQueryDescription)
         End If
 
-        ShowForm(oFrmSQL, vbModal, Me)
+        ShowForm(oFrmSQL, 1, Me)
 
         ' Save any changes;
         If oFrmSQL.AnythingChanged() Then
