@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.IO
-Imports vbBabel.Loader
+Imports valdeNia.Loader
 Imports Microsoft.Win32
 Imports valdeNia
 Imports valdeNia.BabelFiles

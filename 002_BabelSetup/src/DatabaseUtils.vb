@@ -3,7 +3,7 @@ Option Explicit On
 
 
 Imports valdeNia
-Imports vbBabel.Loader
+Imports valdeNia.Loader
 Imports Microsoft.Win32
 Imports valdeNia.BabelFiles
 
