@@ -48,7 +48,7 @@ Imports Microsoft.VisualBasic
 	End Property
 	Sub Class_Initialize_Renamed()
 
-		If RunTime() Then
+		If vb_Utils.RunTime() Then
 		Else
 			'Add startup code for compiled dll here
 		End If

@@ -132,7 +132,7 @@ Partial Friend Class frmClientSettings
         DatabaseUtils.dbGetClientNotifications(oMyDal, iClient_ID, False)
         lstNotifications.Items.Clear()
         Do While oMyDal.Reader_ReadRecord
-            lstNotifications.Items.Add(New _MyListBoxItem(PadRight(Left(oMyDal.Reader_GetString("Name", True), 30), 30, " ") & vbTab & oMyDal.Reader_GetString("EMail_Adress", True), CInt(oMyDal.Reader_GetString("Notification_ID", True))))
+            lstNotifications.Items.Add(New _MyListBoxItem(PadRight(Microsoft.VisualBasic.Left(oMyDal.Reader_GetString("Name", True), 30), 30, " ") & vbTab & oMyDal.Reader_GetString("EMail_Adress", True), CInt(oMyDal.Reader_GetString("Notification_ID", True))))
         Loop
 
         DatabaseUtils.dbGetClients(oMyDal, iClient_ID)

@@ -112,7 +112,7 @@ Partial Friend Class frmSQLStatements
         ' Icon files are numbered by 1-based list position. The first rule uses find_1.bmp, and
         ' with no selection (index -1) the name becomes find_0.bmp. Trim removes the leading space
         ' that Str adds, so Str(3) gives "3".
-        If RunTime() Then
+        If vb_Utils.RunTime() Then
             sPath = My.Application.Info.DirectoryPath & "\Graphics"
             sTargetPath = My.Application.Info.DirectoryPath
         Else
@@ -264,7 +264,7 @@ ErrorCheck:
             oFrmSQL.txtDescription.Text = Trim(sQueryDescription)
         End If
 
-        ShowForm(oFrmSQL, 1, Me)
+        VB6.ShowForm(oFrmSQL, 1, Me)
 
         ' Save any changes;
         If oFrmSQL.AnythingChanged() Then
@@ -412,7 +412,7 @@ ErrorCheck:
     Public Sub IconRename(ByRef iOldIndex As Short, ByRef iNewIndex As Short)
         Dim sPath As String
 
-        If RunTime() Then
+        If vb_Utils.RunTime() Then
             sPath = My.Application.Info.DirectoryPath
         Else
             sPath = "c:\projects\pelnovik\graphics"

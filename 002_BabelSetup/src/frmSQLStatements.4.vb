@@ -567,7 +567,7 @@ Partial Friend Class frmSQLStatements
 		On Error GoTo ErrorShowRulesIcon
 		' When RunTime() is false, pictures come from a fixed graphics folder instead of the
 		' application directory.
-		If RunTime() Then
+		If vb_Utils.RunTime() Then
             sFilename = My.Application.Info.DirectoryPath
         Else
 			sFilename = "c:\projects\pelnovik\graphics"

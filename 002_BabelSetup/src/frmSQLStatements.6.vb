@@ -4,7 +4,7 @@ Imports VB = Microsoft.VisualBasic
 Partial Friend Class frmSQLStatements
     Inherits System.Windows.Forms.Form
 #Region "Variable decleration"
-	
+	Private Const WM_SETREDRAW As Integer = 11
 #End Region
 
     Private Sub txtWriSQL_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtWriSQL.TextChanged

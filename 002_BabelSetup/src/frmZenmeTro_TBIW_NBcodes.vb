@@ -70,7 +70,7 @@ Friend Class frmZenmeTro_TBIW_NBcodes
 			' Only the first two characters of each entry are compared, so every entry must start
 			' with its two-digit code. Trim removes the leading space that Str puts before a
 			' positive number.
-			If sMyCode = Left(cmbCode.Text, 2) Then
+			If sMyCode = Microsoft.VisualBasic.Left(cmbCode.Text, 2) Then
 				txtExplanation.Text = oFilesetup.ExplanationNB
 				bFound = True
 				Exit For
@@ -99,7 +99,7 @@ Friend Class frmZenmeTro_TBIW_NBcodes
 	Private Sub SaveInfo()
 		If cmbCode.SelectedIndex > 0 Then
 			' CInt throws if the entry does not start with digits.
-			oFilesetup.CodeNB = CInt(Left(cmbCode.Text, 2))
+			oFilesetup.CodeNB = CInt(Microsoft.VisualBasic.Left(cmbCode.Text, 2))
 			oFilesetup.ExplanationNB = Trim(txtExplanation.Text)
 			oFilesetup.CodeNBCurrencyOnly = chkForCurrencyOnly.Checked
 		Else
