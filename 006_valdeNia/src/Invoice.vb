@@ -734,14 +734,14 @@ Partial Public Class Invoice
 				sReturnString = ReadTelepayFile()
 
 			Case BabelFiles.FileType.Telepay2
-				' Telepay2 and Telepay2_Div share one reader and differ only in this argument: ""
-				' here, "+" for the Div variant.
+				' Telepay2 and Telepay2_Div invoice records (BETFOR21-23) are read by the Telepay
+				' reader; the Div variant differs only at the payment level.
 				Dim s As String = ""
-				sReturnString = ReadTelepay2File(s)
+				sReturnString = ReadTelepayFile()
 
 			Case BabelFiles.FileType.Telepay2_Div
 				Dim s As String = "+"
-				sReturnString = ReadTelepay2File(s)
+				sReturnString = ReadTelepayFile()
 
 			Case BabelFiles.FileType.Telepay_DnBNOR_Valroza
 				' NOT IN USE, 25.03.2011
@@ -832,7 +832,7 @@ Partial Public Class Invoice
 
 				'XNET - 16.11.2013 - Added the last to get same dataformatformat as other incoming electronic payments
 			Case BabelFiles.FileType.Klink_Excelutbetaling, BabelFiles.FileType.Klink_Excelutbetaling_Mulitpayments_XLSX, BabelFiles.FileType.MELVENIX_Klink_Excel_utbetlaling
-				sReturnString = ReadKLINK_ExcelUtbetaling()
+				sReturnString = ReadOBSADEX_ExcelUtbetaling()
 
 			Case BabelFiles.FileType.ZenmeTro_TBI_UK
 				sReturnString = ReadDnBNOR_UK_TBI_Standard()
@@ -897,7 +897,7 @@ Partial Public Class Invoice
 				sReturnString = ReadIxvaLioFile()
 
 			Case Is = BabelFiles.FileType.ISS_Palkka
-				sReturnString = ReadPGS()
+				sReturnString = ReadVALMELOR()
 
 			Case 40 ' Sydbank, Denmark
 				sReturnString = ReadSydbank()
@@ -942,7 +942,7 @@ Partial Public Class Invoice
 				sReturnString = ReadVelrizaOutgoing()
 
 			Case 1082
-				sReturnString = ReadPGS()
+				sReturnString = ReadVALMELOR()
 
 			Case 1085
 				sReturnString = ReadValrobex_S2000_PAYMULFile()
@@ -952,7 +952,7 @@ Partial Public Class Invoice
 				' Just create a OneTime format for eventual formats needed;
 
 			Case BabelFiles.FileType.DnBNORUS_CCD_AR, BabelFiles.FileType.DnBNORUS_CCD_AR_Multi, BabelFiles.FileType.DnBNORUS_CCD_AR_EUR
-				sReturnString = ReadDnBNOR_US_Penta()
+				sReturnString = ReadCalviNo_US_Penta()
 
 			Case Is = BabelFiles.FileType.RECSingapore
 				sReturnString = ReadRECSingapore()
@@ -976,7 +976,7 @@ Partial Public Class Invoice
 				sReturnString = ReadDTAZV()
 
 			Case 140
-				sReturnString = ReadEvdarel_Gebyr()
+				sReturnString = ReadLindorff_Gebyr()
 
 			Case Is = BabelFiles.FileType.FlyWire
 				sReturnString = ReadFlyWire_Incoming()
@@ -1184,4 +1184,23 @@ Partial Public Class Invoice
 
 	End Function
 
+	''' <summary>
+	''' The dispatcher above names these readers, but the program holds no reader of their
+	''' formats at this level: reading one raises 35026, as a format without a reader does.
+	''' </summary>
+	Private Function ReadDirremFile() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadLM_Domestic_Finland() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadCaltetia() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadWelteRix() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
+	Private Function ReadFentaNor() As String
+		Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+	End Function
 End Class
