@@ -93,7 +93,7 @@ Friend Class frmAccountDetail
 		Dim Cancel As Boolean = eventArgs.Cancel
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
 		
-		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
 			Cancel = True 'DON'T LET THE USER UNLOAD
 			cmdCancel_Click(CmdCancel, New System.EventArgs())
 		End If

@@ -101,7 +101,7 @@ Friend Class frmClientDetail
         ' Closing from the title bar or with Alt+F4 is cancelled and sent through the Cancel
         ' button path, which hides the form instead of disposing it. Other close reasons, such as
         ' application shutdown, are let through.
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             Cancel = True
             cmdCancel_Click(CmdCancel, New System.EventArgs())
         End If

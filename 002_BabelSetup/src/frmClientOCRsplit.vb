@@ -24,7 +24,7 @@ Friend Class frmClientOCRsplit
     Private Sub frmClientOCRsplit_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Only user-initiated closes ask for confirmation; shutdown or owner closes go through
         ' silently and leave bOCRSplitStatus unchanged.
-        Select Case eventArgs.CloseReason
+        Select Case If(Me.Visible, eventArgs.CloseReason, System.Windows.Forms.CloseReason.None)
             Case System.Windows.Forms.CloseReason.UserClosing
                 If MsgBox(lrs_Setup.LRS(60011, Nothing, Nothing, Nothing), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, lrs_Setup.LRS(60016, Nothing, Nothing, Nothing)) = MsgBoxResult.Yes Then
                     ClientOCRsplit.bOCRSplitStatus = False

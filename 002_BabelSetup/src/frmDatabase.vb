@@ -106,7 +106,7 @@ Friend Class frmDatabase
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
 
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             lblTestConnection.Text = ""
         End If
 

@@ -67,7 +67,7 @@ Friend Class frmDiffAccountDetail
     Private Sub frmDiffAccountDetail_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             Cancel = True
             cmdCancel_Click(CmdCancel, New System.EventArgs())
         End If

@@ -133,7 +133,7 @@ NextStep:
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
         ' Only a close by the user asks for confirmation; other close reasons keep the incoming
         ' Cancel value.
-        Select Case UnloadMode
+        Select Case If(Me.Visible, UnloadMode, System.Windows.Forms.CloseReason.None)
             Case System.Windows.Forms.CloseReason.UserClosing 'The user clicks the Close button
                 If MsgBox(LRS(60011, Nothing, Nothing, Nothing), MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, LRS(60016, Nothing, Nothing, Nothing)) = MsgBoxResult.Yes Then
                     lblResult.Text = ""

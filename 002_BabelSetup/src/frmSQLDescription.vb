@@ -59,7 +59,7 @@ Friend Class frmSQLDescription
 		Dim Cancel As Boolean = eventArgs.Cancel
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
 
-		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
 			' A user close never closes the form; it runs the Cancel logic, which only hides it,
 			' so the caller can still read AnythingChanged.
 			Cancel = True

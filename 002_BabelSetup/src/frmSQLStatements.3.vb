@@ -346,7 +346,7 @@ ErrorCheck:
         ' Cancel is read and written back unchanged, so this handler never blocks closing.
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             Dim bRuleChanged As Boolean
             bRuleChanged = CheckIfRuleIsChanged(lstMatchingRules.SelectedIndex)
 

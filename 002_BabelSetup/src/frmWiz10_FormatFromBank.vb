@@ -85,7 +85,7 @@ Friend Class frmWiz10_FormatFromBank
 	Private Sub frmWiz10_FormatFromBank_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 		Dim Cancel As Boolean = eventArgs.Cancel
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
 			' Closing the window runs the same path as Cancel.
 			cmdCancel_Click(CmdCancel, New System.EventArgs())
 		End If

@@ -220,7 +220,7 @@ Friend Class frmWiz11_FilenameFromBank
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
         ' Closing with the window button follows the Cancel path. Other close reasons do not. The
         ' Cancel flag is written back unchanged.
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             cmdCancel_Click(CmdCancel, New System.EventArgs())
         End If
         eventArgs.Cancel = Cancel

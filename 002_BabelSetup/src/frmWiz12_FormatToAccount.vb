@@ -49,7 +49,7 @@ Friend Class frmWiz12_FormatToAccount
 
     Private Sub frmWiz12_FormatToAccount_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
-        Select Case eventArgs.CloseReason
+        Select Case If(Me.Visible, eventArgs.CloseReason, System.Windows.Forms.CloseReason.None)
             ' Closing from the window's close box goes the same way as Cancel.
             Case System.Windows.Forms.CloseReason.UserClosing
                 cmdCancel_Click(CmdCancel, New System.EventArgs())

@@ -203,7 +203,7 @@ Friend Class frmWiz13_FilenameToAccount
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
         ' Only a user close goes through the cancel path. Cancel is written back unchanged, so the
         ' close is not vetoed here.
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             cmdCancel_Click(CmdCancel, New System.EventArgs())
         End If
         eventArgs.Cancel = Cancel

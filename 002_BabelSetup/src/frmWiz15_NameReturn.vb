@@ -135,7 +135,7 @@ Friend Class frmWiz15_NameReturn
 
 		' Only a user close, such as the title-bar X, is treated like Cancel. Closes from code
 		' pass through untouched.
-		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
 			cmdCancel_Click(CmdCancel, New System.EventArgs())
 		End If
 

@@ -260,7 +260,7 @@ Friend Class frmWiz1_Company
 
         ' Closing with the window's own close button is treated the same as Cancel. Other close
         ' reasons skip the cancel handler. eventArgs.Cancel is written back unchanged.
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             Call cmdCancel_Click(CmdCancel, New System.EventArgs())
         End If
         eventArgs.Cancel = Cancel

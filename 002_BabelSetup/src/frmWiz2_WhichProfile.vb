@@ -44,7 +44,7 @@ Friend Class frmWiz2_WhichProfile
 	Private Sub frmWiz2_WhichProfile_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 		Dim Cancel As Boolean = eventArgs.Cancel
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
 			' Closing from the title bar is treated as Cancel, so the wizard gets the same -99
 			' move as the Cancel button.
 			cmdCancel_Click(CmdCancel, New System.EventArgs())

@@ -97,7 +97,7 @@ Friend Class frmWiz3_FormatFromAccount
 	Private Sub frmWiz3_FormatFromAccount_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 		Dim Cancel As Boolean = eventArgs.Cancel
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
 			' Closing the window by the user is treated as Cancel. Hide in the buttons does not
 			' raise this event.
 			Call cmdCancel_Click(CmdCancel, New System.EventArgs())

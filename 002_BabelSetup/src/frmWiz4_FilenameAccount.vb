@@ -117,7 +117,7 @@ Friend Class frmWiz4_FilenameAccount
 	Private Sub frmWiz4_FilenameAccount_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             ' Closing by the user goes the same way as the cancel button.
             Call cmdCancel_Click(CmdCancel, New System.EventArgs())
         End If

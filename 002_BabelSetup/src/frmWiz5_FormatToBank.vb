@@ -47,7 +47,7 @@ Friend Class frmWiz5_FormatToBank
 		Dim Cancel As Boolean = eventArgs.Cancel
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
 		
-		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+		If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
 			cmdCancel_Click(CmdCancel, New System.EventArgs())
 		End If
 		eventArgs.Cancel = Cancel

@@ -133,7 +133,7 @@ Friend Class frmWiz6_FilenameToBank
     Private Sub frmWiz6_FilenameToBank_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-        Select Case UnloadMode
+        Select Case If(Me.Visible, UnloadMode, System.Windows.Forms.CloseReason.None)
             ' Closing with the window button goes through the Cancel path. eventArgs.Cancel is
             ' restored unchanged, so the close still goes ahead.
             Case System.Windows.Forms.CloseReason.UserClosing

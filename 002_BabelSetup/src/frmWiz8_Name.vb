@@ -109,7 +109,7 @@ Friend Class frmWiz8_Name
 	Private Sub frmWiz8_Name_FormClosing(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 		Dim Cancel As Boolean = eventArgs.Cancel
 		Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-		Select Case UnloadMode
+		Select Case If(Me.Visible, UnloadMode, System.Windows.Forms.CloseReason.None)
 			Case System.Windows.Forms.CloseReason.UserClosing
 				cmdCancel_Click(CmdCancel, New System.EventArgs())
 		End Select

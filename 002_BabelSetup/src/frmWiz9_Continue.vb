@@ -45,7 +45,7 @@ Friend Class frmWiz9_Continue
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
         ' Closing from the title bar goes through the cancel path, while other close reasons skip
         ' WizardMove. Cancel is written back unchanged, so the close is never blocked here.
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             Call cmdCancel_Click(CmdCancel, New System.EventArgs())
         End If
         eventArgs.Cancel = Cancel
