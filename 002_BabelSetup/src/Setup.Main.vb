@@ -207,6 +207,11 @@ Partial Module Setup
                 ShowWizardPage(frmWiz8_Name)
 
             Case 9
+                ' The page's own rule (optEnd_CheckedChanged): with End chosen, Finish stands in
+                ' Next's place. The designer checks End before it hides Finish.
+                frmWiz9_Continue.CmdFinish.Visible = frmWiz9_Continue.optEnd.Checked
+                frmWiz9_Continue.CmdFinish.Enabled = frmWiz9_Continue.optEnd.Checked
+                frmWiz9_Continue.CmdNext.Visible = Not frmWiz9_Continue.optEnd.Checked
                 ShowWizardPage(frmWiz9_Continue)
 
             Case 10
