@@ -68,6 +68,9 @@ Partial Friend Class frmClientSettings
         If Not ClientSelected() Then
             Exit Sub
         End If
+        ' Profiles can be chosen for any client shown; autobookings belong to a stored client.
+        cmdSelectProfiles.Enabled = True
+        cmdAutoBookings.Enabled = lstClients.Items(lstClients.SelectedIndex).itemdata > 0
         If lstClients.Items(lstClients.SelectedIndex).itemdata = iClient_ID Then
             Exit Sub
         End If
