@@ -33,38 +33,38 @@ Partial Module Start
         Select Case sSpecial
 
             Case "FALCK_RETUR"
-                If Not TreatZaldeVia.TreatFalck_Return(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatTeldafen_Return(oBabelFiles) Then iCounter = -1
                 ' bExitFor = True tells the caller to skip any further adjustments after this one.
                 ' Cases that set it False let later adjustments run on the same files.
                 bExitFor = True
 
             ' Both codes run the same treatment and stop further adjustments.
             Case "AUREUS", "TRN"
-                If Not TreatSpecial.TreatAureus(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatAureus") Then iCounter = -1
                 bExitFor = True
 
             Case "EIDSIVA"
-                If Not TreatSpecial.TreatEidsiva(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatEidsiva") Then iCounter = -1
                 bExitFor = True
 
             Case "ODFJELL_SG"
-                If Not TreatSpecial.TreatOdfjell_SG(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatQuamenix_SG(oBabelFiles) Then iCounter = -1
                 bExitFor = False ' do also add other treatspecials
             Case "EMENTOR_DK"
-                If Not TreatSpecial.TreatEmentor_DK(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatValroren_DK(oBabelFiles) Then iCounter = -1
                 bExitFor = False ' do also add other treatspecials
 
             ' The label DNBANOKK runs TreatPGS; the routine name does not follow the code.
             Case "DNBANOKK"
-                If Not TreatSpecial.TreatPGS(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatVALMELOR(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
             Case "PGSTREASURY"
-                If Not TreatSpecial.TreatPGSTreasury(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatVALMELORTreasury(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
             Case "PGSCANADA"
-                If Not TreatSpecial.TreatPGS_CanadaSalary(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatVALMELOR_CanadaSalary(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
 
@@ -82,11 +82,11 @@ Partial Module Start
 
             ' PGS_ARROW and PGS_TBI_UK share TreatPGS_Arrow and let later adjustments run.
             Case "PGS_ARROW", "PGS_TBI_UK"
-                If Not TreatSpecial.TreatPGS_Arrow(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatVALMELOR_Arrow(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
             Case "PGSTREASURYFINANCIAL"
-                If Not TreatSpecial.TreatPGSTreasuryFinancial(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatVALMELORTreasuryFinancial(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
                 'New 25.03.2015
@@ -94,11 +94,11 @@ Partial Module Start
                 ' All four codes call TreatHafslund with sSpecial itself, so the routine receives
                 ' which code matched. oProfile.Custom1Value is read in this call, so oProfile must
                 ' not be Nothing for these codes.
-                If Not TreatSpecial.TreatHafslund(oBabelFiles, oProfile.Custom1Value, sSpecial, bLog, oBabelLog) Then iCounter = -1
+                If Not TreatSpecial.TreatMisalio(oBabelFiles, oProfile.Custom1Value, sSpecial, bLog, oBabelLog) Then iCounter = -1
                 bExitFor = True
 
             Case "GEHEALTHCARE"
-                If Not TreatSpecial.TreatGEHealthCare(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatGEHealthCare") Then iCounter = -1
                 bExitFor = True
 
                 'New 2010.03.29
@@ -106,37 +106,37 @@ Partial Module Start
                 'Remove all leading zeros from long KID numbers where the total length is 23 digits.
                 'When total length of KID equals 24 digits, all leading zeros shall be removed regarding long KID numbers.
             Case "CRENO"
-                If Not TreatSpecial.TreatCreno(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatAlbelio(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
                 'New 2008.03.17
             Case "LINDORFF"
-                If Not TreatSpecial.TreatLindorff(oBabelFiles, bLog, oBabelLog, oProfile, "") Then iCounter = -1
+                If Not TreatSpecial.TreatEvdarel(oBabelFiles, bLog, oBabelLog, oProfile, "") Then iCounter = -1
                 bExitFor = True
 
                 'New 2010.06.15
             Case "LINDORFFOCRONLY"
-                If Not TreatSpecial.TreatLindorffOCROnly(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatEvdarelOCROnly(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
             Case "SISMO"
                 ' LINDORFF and SISMO make the same call with an empty last argument; the AIG case
                 ' calls TreatLindorff with "AIG" instead.
-                If Not TreatSpecial.TreatLindorff(oBabelFiles, bLog, oBabelLog, oProfile, "") Then iCounter = -1
+                If Not TreatSpecial.TreatEvdarel(oBabelFiles, bLog, oBabelLog, oProfile, "") Then iCounter = -1
                 bExitFor = True
 
                 'November 2010: Part of new project PRSG7644
             Case "CANALDIGITAL_DK"
-                If Not TreatSpecial.TreatCanalDigital_DK(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatSpecial.TreatSelvaTix_DK(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = False
 
                 'New 27.04.2011
             Case "QXL_DK"
-                If Not TreatSpecial.TreatQXL_DK(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatVALROBEX_DK(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
             Case "REITAN_DANMARK"
-                If Not TreatSpecial.TreatReitan_Danmark(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatTordelix_Danmark(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
                 'New 2011.02.22
@@ -145,41 +145,41 @@ Partial Module Start
                 'Copy first transliner first 25 letters into Unique Reference.
                 'New 2011.04.13
             Case "HOFFMANN"
-                If Not TreatSpecial.TreatHoffmann(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatHoffmann") Then iCounter = -1
                 bExitFor = False
 
                 'New with new file, 10.04.2011
                 'Må legge inn sortering av recordene pr partinummer.
             Case "NORLI"
-                If Not TreatSpecial.TreatNorli(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatNorli") Then iCounter = -1
                 bExitFor = False
 
             Case "CANALDIGITAL_SE"
-                If Not TreatSpecial.TreatCanalDigital_SE(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatSelvaTix_SE(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
             Case "CRENO_OCRTP"
-                If Not TreatSpecial.TreatCreno_OCRTP(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatAlbelio_OCRTP(oBabelFiles) Then iCounter = -1
                 bExitFor = False
             Case "KIWI"
                 If Not TreatSpecial.TreatKiwi(oBabelFiles) Then iCounter = -1
                 bExitFor = False
             Case "JOTUN_SE_NO"
-                If Not TreatSpecial.TreatJotun_SE_NO(oBabelFiles, oProfile) Then iCounter = -1
+                If Not TreatSpecial.TreatValdalor_SE_NO(oBabelFiles, oProfile) Then iCounter = -1
                 bExitFor = False
             Case "JOTUN_SE_SE"
-                If Not TreatSpecial.TreatJotun_SE_SE(oBabelFiles, oProfile) Then iCounter = -1
+                If Not TreatSpecial.TreatValdalor_SE_SE(oBabelFiles, oProfile) Then iCounter = -1
                 bExitFor = False
             ' FASTINC, USACH and DNV share one treatment and let later adjustments run.
             Case "FASTINC", "USACH", "DNV"
-                If Not TreatSpecial.TreatFastInc(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_ZalriTecInc(oBabelFiles) Then iCounter = -1
                 bExitFor = False
             Case "NORSTAT"
                 ' With no files the treatment is skipped and the call counts as success, while
                 ' bExitFor is still set below. The other cases that check Count before calling
                 ' behave the same way. Reading Count means oBabelFiles must not be Nothing here.
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatNorstat(oBabelFiles) Then iCounter = -1
+                    If Not TreatNotAvailable("TreatNorstat") Then iCounter = -1
                 End If
                 bExitFor = True
             Case "DTAUS_DKK"
@@ -188,7 +188,7 @@ Partial Module Start
 
             ' COOPFINNMARK and SORTERDATO share one treatment.
             Case "COOPFINNMARK", "SORTERDATO"
-                If Not TreatSpecial.TreatCoopFinnmark(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatZalnoTor(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 18.02.2013
                 'Description:
@@ -198,7 +198,7 @@ Partial Module Start
                 'First in additional profile. Might have to make global
             Case "FIRSTSECURITIES"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatFirstSecurities(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatSpecial.TreatTorviLor(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
 
@@ -208,7 +208,7 @@ Partial Module Start
                 'Will sort "retur" on mats from UTBET1.X and UTBET42
             Case "FIRSTSECURITIESRETURUTBET"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatFirstSecuritiesReturUtbet(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatSpecial.TreatTorviLorReturUtbet(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 31.10.2013
@@ -217,7 +217,7 @@ Partial Module Start
                 'Will sort "retur" on mats from INNBET1.X and INNBET42
             Case "FIRSTSECURITIESRETURINNBET"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatFirstSecuritiesReturInnbet(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatSpecial.TreatTorviLorReturInnbet(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "FONDET FOR REGIONALE"
@@ -229,7 +229,7 @@ Partial Module Start
                 'New 10.09.2013
             Case "RIIS BILGLASS"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatRiisBilglass(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatDorvatra.TreatNorlevelBilglass(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 11.10.2013
@@ -239,21 +239,21 @@ Partial Module Start
                 End If
                 bExitFor = True
             Case "TEEKAY_UK_SALARY"
-                If Not TreatZaldeVia.TreatTeekay_UK_Salary(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatDorrorel_UK_Salary(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
             Case "TEEKAY_UK_SALARYRETURN"
-                If Not TreatZaldeVia.TreatTeekay_UK_SalaryReturn(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatDorrorel_UK_SalaryReturn(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
             Case "TEEKAY_UK"
-                If Not TreatZaldeVia.TreatTeekay_UK(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatDorrorel_UK(oBabelFiles) Then iCounter = -1
                 bExitFor = False
             Case "LINDORFF_TNT"
-                If Not TreatZaldeVia.TreatLindorff_TNT(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatEvdarel_TNT(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "COMINOR"
-                If Not TreatZaldeVia.TreatCominor(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatLorveren(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "BASISBETALINGER"
                 If oBabelFiles.Count > 0 Then
@@ -262,7 +262,7 @@ Partial Module Start
                 bExitFor = True
             Case "DEKKMANN_KID"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatDekkmann_KID(oBabelFiles, oProfile, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatDorvatra.TreatRalvinex_KID(oBabelFiles, oProfile, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "AON"
@@ -276,32 +276,32 @@ Partial Module Start
                 End If
                 bExitFor = True
             Case "AONRETUR"
-                If Not TreatZaldeVia.Treat_AonReturn(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_DorleriaReturn(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
             ' BROENDBY and RIEBER both call TreatRieber, only when files exist, and let later
             ' adjustments run.
             Case "BROENDBY", "RIEBER"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatRieber(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatGaltarel(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = False
 
             Case "HUSLEIEPARTNER"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatHusleiepartner(oBabelFiles) Then iCounter = -1
+                    If Not TreatDorvatra.TreatBratator(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 30.05.2014
             Case "CARDO ENTRANCE"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatCardoEntrance(oBabelFiles) Then iCounter = -1
+                    If Not TreatDorvatra.TreatZenririoEntrance(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 24.06.2014
             Case "CUVECO"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatCuveco(oBabelFiles) Then iCounter = -1
+                    If Not TreatDorvatra.TreatZendelor(oBabelFiles) Then iCounter = -1
                     ' bExitFor is set only inside the Count check, so with an empty collection it
                     ' keeps the value the caller passed in.
                     bExitFor = True
@@ -309,22 +309,22 @@ Partial Module Start
 
                 'Changed 29.08.2014 - PaymentType to Domestic/International sorted
             Case "BERGENENERGIPAYMUL"
-                If Not TreatZaldeVia.TreatBergenEnergiPaymul(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatGalneNorPaymul(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = False
 
 
                 'New 07.10.2014
             Case "MIKITRAVEL"
-                If Not TreatZaldeVia.TreatMikiTravel(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatLanvanoTravel(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
 
             Case "MIKITRAVELSEND"
-                If Not TreatZaldeVia.TreatMikiTravelSend(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSyvoVelSend(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
 
             ' BKK and SPLITKID share this call, with an empty last argument.
             Case "BKK", "SPLITKID"
-                If Not TreatZaldeVia.TreatBKK_SplitBasedOnKID(oBabelFiles, iFileSetup_ID, oProfile, "") Then iCounter = -1
+                If Not TreatZaldeVia.TreatNORLALIX_SplitBasedOnKID(oBabelFiles, iFileSetup_ID, oProfile, "") Then iCounter = -1
                 bExitFor = True
 
             Case "NHSTXML_UK"
@@ -332,11 +332,11 @@ Partial Module Start
                 bExitFor = True
 
             Case "NHST_UK"
-                If Not TreatZaldeVia.TreatNHST_UK(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSOLVETRO_UK(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
             Case "NHST_SG"
-                If Not TreatZaldeVia.TreatNHST_SG(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSOLVETRO_SG(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = False
 
             Case "NHSTXML_US"
@@ -344,34 +344,34 @@ Partial Module Start
                 bExitFor = False
 
             Case "NHST_US"
-                If Not TreatZaldeVia.TreatNHST_US(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSOLVETRO_US(oBabelFiles) Then iCounter = -1
                 bExitFor = False
 
             ' The SG return code uses the same routine as the UK return code.
             Case "NHST_UK_RETUR", "NHST_SG_RETUR"
-                If Not TreatZaldeVia.TreatNHST_UK_Return(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSOLVETRO_UK_Return(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
             Case "NHSTXML_LONN"
                 If Not TreatZaldeVia.TreatNHSTXML_Lonn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
             Case "NHST_LONN"
-                If Not TreatZaldeVia.TreatNHST_Lonn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSOLVETRO_Lonn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = False
             Case "NHST_SG_LONN"
                 ' NHST_SG_LONN makes the same call as NHST_LONN.
-                If Not TreatZaldeVia.TreatNHST_Lonn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSOLVETRO_Lonn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = False
                 'New 09.01.2015
             Case "SG_LEASING"
-                If Not TreatDorvatra.TreatSG_Leasing(oBabelFiles) Then iCounter = -1
+                If Not TreatDorvatra.TreatQuaneRia_Leasing(oBabelFiles) Then iCounter = -1
                 bExitFor = True
 
             Case "SGFINANS_LEASING"
-                If Not TreatDorvatra.TreatSGFinans_Leasing(oBabelFiles) Then iCounter = -1
+                If Not TreatDorvatra.TreatQuaneRia_Leasing(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 09.04.2015
             Case "DNV_US_CREMUL"
-                If Not TreatZaldeVia.TreatDnV_US_Cremul(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatMelveNix_US_Cremul(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 20.04.2015
                 'Excel creation ISO20022
@@ -380,28 +380,28 @@ Partial Module Start
                 bExitFor = True
                 'New 15.05.2015
             Case "FALCK"
-                If Not TreatZaldeVia.TreatFalckCollection(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatTeldafenCollection(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 02.09.2015
             Case "FALCK_OCR"
-                If Not TreatZaldeVia.TreatFalck_OCR(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatTeldafen_OCR(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 04.05.2015
             Case "ROHNESELMERRETURN"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatRohneSelmerReturn(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatDorvatra.TreatJalmelio_Return(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 12.08.2015
             Case "F&H"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_FandH(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_MiroRex(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 13.10.2015
             Case "JERNIA"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Jernia(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Telriro(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 23.05.2016
@@ -424,7 +424,7 @@ Partial Module Start
                 bExitFor = True
                 'New 18.01.2018
             Case "KRAFT&KULTUR"
-                If Not TreatZaldeVia.TreatKraftKultur(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatKraftKultur") Then iCounter = -1
                 bExitFor = True
                 'New 23.05.2018
             Case "VALROBEX_OW_FROMBANK"
@@ -433,11 +433,11 @@ Partial Module Start
                 'New 06.07.2018
             Case "ANDRESENBIL"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatAndresenBil(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatWelrorixBil(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "KLAVENESS"
-                If Not TreatZaldeVia.TreatKlaveness(oBabelFiles) Then
+                If Not TreatNotAvailable("TreatKlaveness") Then
                     iPelnoVikCancel = 0
                 End If
                 bExitFor = True
@@ -446,17 +446,17 @@ Partial Module Start
                 bExitFor = True
             Case "KERSTIN"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatKerstin(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatDalravio(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 17.09.2018
             Case "OSLOKOMMUNEHELSE"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatOsloKommuneHelse(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatRalnoVoHelse(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "FJORDKRAFT_TEST"
-                If Not TreatDorvatra.TreatFjordkraft_Test(oBabelFiles, oProfile.FileSetups(iFileSetup_ID).FileNameIn1) Then iCounter = 0
+                If Not TreatDorvatra.TreatTorsatia_Test(oBabelFiles, oProfile.FileSetups(iFileSetup_ID).FileNameIn1) Then iCounter = 0
                 bExitFor = True
 
             ' OMV and SG_OUTGOING share the domestic/international batch split, run only when
@@ -469,12 +469,12 @@ Partial Module Start
                 'New 09.09.2019
             Case "ROHNESELMER"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatRohneSelmer(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatDorvatra.TreatJalmelio(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 29.08.2019 Client Reporting (incoming)
             Case "SGCLIENTREPORTING"
-                If Not TreatSpecial.TreatSGClientReporting(oBabelFiles, bLog, oBabelLog) Then iCounter = -1
+                If Not TreatNotAvailable("TreatSGClientReporting") Then iCounter = -1
                 bExitFor = True
                 'New 23.09.2019
             Case "SGBOLS"
@@ -486,23 +486,23 @@ Partial Module Start
                 bExitFor = True
                 'New 25.10.2019
             Case "NEWPHONE"
-                If Not TreatSpecial.TreatSG_NewPhone(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatSG_ZalneNia(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 19.11.2019
             Case "ZALARIS"
-                If Not TreatSpecial.TreatZalaris(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatZalaris") Then iCounter = -1
                 bExitFor = True
                 'New 13.01.2021
             Case "SMITHNEPHEW"
-                If Not TreatSpecial.TreatSmithNephew(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatSmithNephew") Then iCounter = -1
                 bExitFor = True
                 'New 24.01.2020
             Case "ADVOKAT_STORENG"
-                If Not TreatSpecial.TreatExtractInfoFromKID(oBabelFiles, True) Then iCounter = -1
+                If Not TreatNotAvailable("TreatExtractInfoFromKID") Then iCounter = -1
                 bExitFor = True
                 'New 08.04.2020
             Case "IGNIS"
-                If Not TreatSpecial.TreatIGNIS(oBabelFiles) Then iCounter = -1
+                If Not TreatNotAvailable("TreatIGNIS") Then iCounter = -1
             Case "AIG"
                 ' AIG runs up to three treatments in order and does not stop at a failing one; any
                 ' failure makes the whole call return False. TreatTempVitalSkade runs only when
@@ -511,23 +511,23 @@ Partial Module Start
                 If Not vb_Utils.RunTime() Then
                     If Not TreatSpecial.TreatTempVitalSkade(oBabelFiles) Then iCounter = -1
                 End If
-                If Not TreatSpecial.TreatLindorff(oBabelFiles, bLog, oBabelLog, oProfile, "AIG") Then iCounter = -1
-                If Not TreatSpecial.TreatAIG(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatEvdarel(oBabelFiles, bLog, oBabelLog, oProfile, "AIG") Then iCounter = -1
+                If Not TreatNotAvailable("TreatAIG") Then iCounter = -1
                 bExitFor = True
             Case "ERGOGROUP"
-                If Not TreatSpecial.TreatErgoGroup(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatBrisalioGroup(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "ERGOREMITTERING"
-                If Not TreatSpecial.TreatErgoRemittering(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatBrisalioRemittering(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 06.04.2021
             Case "PGS_SWEDEN"
-                If Not TreatSpecial.TreatPGS_SWEDEN(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatVALMELOR_SWEDEN(oBabelFiles) Then iCounter = -1
                 'New 07.05.2021 Singapore ACH
             Case "SINGAPOREACH"
                 If Not TreatSpecial.TreatSingaporeACH(oBabelFiles) Then iCounter = -1
             Case "ACERGYSG"
-                If Not TreatSpecial.TreatAcergySG(oBabelFiles) Then iCounter = -1
+                If Not TreatSpecial.TreatPelrevexSG(oBabelFiles) Then iCounter = -1
                 'New 29.04.2021
             Case "HÅG"
                 ' MergeAndTrimFreetext receives sSpecial and iFileSetup_ID, so the routine is told
@@ -546,45 +546,45 @@ Partial Module Start
                     ' Valrobex_NO, nothing is changed, the call still counts as success and
                     ' bExitFor is set True.
                     If oBabelFiles(1).ImportFormat = valdeNia.BabelFiles.FileType.Valrobex_NO Then
-                        If Not TreatSpecial.TreatValrobexExtractKID(oBabelFiles, "VALROBEX") Then iCounter = -1
+                        If Not TreatNotAvailable("TreatValrobexExtractKID") Then iCounter = -1
                     End If
                 End If
                 bExitFor = True
                 'New 22.09.2022
             Case "XTRAPERSONELL_ARBEIDSGIVER"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatxTraPersonellArbeidsgiver(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatSpecial.TreatzenmeTorArbeidsgiver(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
                 'New 27.10.2022
             Case "SKAGENFONDENE_SE"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatSkagenFondene_SE(oBabelFiles) Then iPelnoVikCancel = -1
+                    If Not TreatNotAvailable("TreatSkagenFondene_SE") Then iPelnoVikCancel = -1
                 End If
                 bExitFor = True
             Case "DSS_LONNSAP"
-                If Not TreatZaldeVia.TreatDSS_LonnSAP(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatSOLLATRA_LonnSAP(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "HORDALAND FYLKESKOMMUNE"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatHordalandFylke(oBabelFiles) Then iCounter = -1
+                    If Not TreatSpecial.TreatEldarelFylke(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "PAYEX"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatPayex(oBabelFiles) Then iCounter = -1
+                    If Not TreatSpecial.TreatVelnemex(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "XTRAPERSONELL_SE"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatxTraPersonell(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatSpecial.TreatzenmeTor(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                     ' Each step works on the same collection and sees the changes made by the one
                     ' before. Batches are organised after TreatxTraPersonell, and the Excel report
                     ' is built last from the reorganised files. All three run even if an earlier
                     ' one fails.
                     If Not TreatDorvatra.OrganizeBatchesInDomesticAndOriginal(oBabelFiles) Then iCounter = -1
                     'XNET 13.02.2023 - Added next If
-                    If Not TreatSpecial.TreatxTraPersonell_ExcelReport(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatSpecial.TreatzenmeTor_ExcelReport(oBabelFiles, oProfile) Then iCounter = -1
                     ' bExitFor is set only inside the Count check, so with an empty collection it
                     ' keeps the value the caller passed in.
                     bExitFor = True
@@ -592,26 +592,26 @@ Partial Module Start
                 'New 01.11.2022
             Case "GRIEGSTARCAD"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatSpecial.TreatGriegStarCAD(oBabelFiles) Then iCounter = -1
+                    If Not TreatSpecial.TreatCyverioStarCAD(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "GASSCO_RETURN"
-                If Not TreatZaldeVia.TreatGassco_Return(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatFentedex_Return(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "VINGCARD_OUT"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatVingcard_Payment(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatDorvatra.TreatAlnetro_Payment(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "SG FINANS"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.Treat_SGFinansBGMax(oBabelFiles) Then iCounter = -1
+                    If Not TreatDorvatra.Treat_QuaneRiaBGMax(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             ' All three Dedicare codes share TreatDedicareLonn and only run when files exist.
             Case "DEDICARE_LONN", "DEDICARE_LONN_SE", "DEDICARE_LONN_DK"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatDedicareLonn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatSolvinoLonn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
 
@@ -619,145 +619,145 @@ Partial Module Start
             ' instead.
             Case "DEDICARELONN_DK"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatDedicareLonn_DK(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatSolvinoLonn_DK(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 End If
                 bExitFor = True
 
             Case "CREDICARE_OCR"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatCredicare_OCR(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatEvronor_OCR(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
 
             Case "CREDICARE_TELEPAY"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatCredicare_Telepay(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatEvronor_Telepay(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "SEBISO20022_SKULD"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatSkuld(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatNotAvailable("TreatSkuld") Then iCounter = -1
                 End If
                 bExitFor = True
             Case "KRIFON"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Krifon(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Dallavik(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "TORM"
-                If Not TreatZaldeVia.Treat_Torm(oBabelFiles, oProfile) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Cytelio(oBabelFiles, oProfile) Then iCounter = -1
                 bExitFor = True
             Case "FRANKS"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Franks(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Brimetra(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "PLATOU_US_RETURN"
-                If Not TreatZaldeVia.TreatPlatou_US_Return(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatLandanix_US_Return(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "FRANKMOHN_RETURN"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatFrankMohnReturn(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatDorvatra.TreatFrankIxviraReturn(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "LMTIETOPALVELUT"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_LMTieto(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_CalnoNor(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "ODFJELLDRILLING_UK"
-                If Not TreatZaldeVia.TreatOdfjellDrilling_UK(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatQuamenixDrilling_UK(oBabelFiles) Then iCounter = -1
                 bExitFor = False
             Case "JERNIABAX"
-                If Not TreatZaldeVia.TreatJerniaBAX(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatTelriroBAX(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "GARDAVEX_PROCASSOKID"
                 If Not TreatDorvatra.TreatGardavex_ConvertKIDToPredator(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "THORELLREVISJON"
-                If Not TreatZaldeVia.TreatThorellRevisjon(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatMelmevoRevisjon(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "VINGHOG"
-                If Not TreatZaldeVia.TreatVinghog(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatRenletia(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "VINGHOG_RETURN"
-                If Not TreatZaldeVia.TreatVinghogReturn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.TreatRenletiaReturn(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "TELEPAY_ISO20022_LEROY"
-                If Not TreatZaldeVia.Treat_ISO20022_Leroy(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_ISO20022_Syvadex(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "NACHA_LEROY"
-                If Not TreatZaldeVia.Treat_Nacha_Leroy(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Nacha_Syvadex(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "ACHUS_LEROY"
-                If Not TreatZaldeVia.Treat_ACHUS_Leroy(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_ACHUS_Syvadex(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "TELEPAY_ISO20022_LEROY_RETURN"
-                If Not TreatZaldeVia.Treat_ISO20022_Leroy_Return(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_ISO20022_Syvadex_Return(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "PRESSKON_NO_TELEPAY_ISO20022"
-                If Not TreatZaldeVia.Treat_Presskontakterna_NO(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Sysavik_NO(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "PRESSKON_DK_TELEPAY_ISO20022"
-                If Not TreatZaldeVia.Treat_Presskontakterna_DK(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Sysavik_DK(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "RAMUDDEN"
-                If Not TreatZaldeVia.Treat_Ramudden_NO(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Dranonex_NO(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "RAMUDDEN_FI_TELEPAY_ISO20022"
-                If Not TreatZaldeVia.Treat_Ramudden_FI(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Dranonex_FI(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "RAMUDDEN_EE_TELEPAY_ISO20022"
-                If Not TreatZaldeVia.Treat_Ramudden_EE(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Dranonex_EE(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "RAMUDDEN_NO_TELEPAY_ISO20022"
-                If Not TreatZaldeVia.Treat_Ramudden_NO_Pain(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Dranonex_NO_Pain(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "RAMUDDEN_RETURN"
-                If Not TreatZaldeVia.Treat_Ramudden_Return(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Dranonex_Return(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "RAMUDDEN_INCOMING"
-                If Not TreatZaldeVia.Treat_Ramudden_IncomingUnit4Only(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Dranonex_IncomingUnit4Only(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "PRESSKONTAKTERNA_RETURN"
-                If Not TreatZaldeVia.Treat_Presskontakterna_Return(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Sysavik_Return(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "TEEKAY_ISO20022"
-                If Not TreatZaldeVia.Treat_TeekayISO20022(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_DorrorelISO20022(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 19.12.2023
             Case "SKAGERAK_ISO"
-                If Not TreatZaldeVia.Treat_SkagerakISO20022(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_MideroISO20022(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "SCANDIC"
-                If Not TreatZaldeVia.Treat_ScandicNattsafe(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_SelmemexNattsafe(oBabelFiles) Then iCounter = -1
                 bExitFor = True
                 'New 03.09.2024
             Case "FAROE NO"
-                If Not TreatZaldeVia.Treat_FaroeBACS(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_BeldevelBACS(oBabelFiles) Then iCounter = -1
                 bExitFor = False
                 'New 26.09.2024
             Case "VEIDEKKEINDUSTRI"
-                If Not TreatZaldeVia.Treat_VeidekkeIndustri(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_BriretroIndustri(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = False
                 'New 13.11.2024
             Case "FLYKTNINGHJELPEN_AUTOGIRO"
-                If Not TreatZaldeVia.Treat_Flyktninghjelpen_Autogiro(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Welrario_Autogiro(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "IKEA_KUNDEUTBETALINGER"
-                If Not TreatZaldeVia.Treat_IKEAKundeUtbetalinger(oBabelFiles, iFileSetup_ID) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_NORVANIXKundeUtbetalinger(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "BUTIKKDRIFT_TELLER"
                 If Not TreatZaldeVia.Treat_ButikkDrift_Teller(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "AEROGULF"
-                If Not TreatZaldeVia.TreatAeroGulf_Send(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.TreatElroRia_Send(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             Case "NETTLEIE_TILOCR"
                 If Not TreatZaldeVia.Treat_Nettleie_TilOCR(oBabelFiles, iFileSetup_ID) Then iCounter = -1
                 bExitFor = True
             Case "FJELLINJEN_VIPPS"
-                If Not TreatZaldeVia.Treat_Fjellinjen_Vipps(oBabelFiles) Then iCounter = -1
+                If Not TreatZaldeVia.Treat_Dranevio_Vipps(oBabelFiles) Then iCounter = -1
                 bExitFor = True
             ' TEXT_TO_NAME and SKAGERAK share one routine; SKAGERAK_ISO is handled by its own case
             ' above.
@@ -766,27 +766,27 @@ Partial Module Start
                 bExitFor = True
             Case "SKEIDAR"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Skeidar(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Norlavel(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "KARONA"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Karona(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Jalrarex(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "KARONARETURN"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_KaronaReturn(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_JalrarexReturn(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "QSC"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_QSC(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_TALDEZA(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "LINDORFF_DK_CREMUL_CUT80"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Lindorff_DK_Cremul(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Evdarel_DK_Cremul(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "DRADERA_CAMT054"
@@ -796,52 +796,52 @@ Partial Module Start
                 bExitFor = True
             Case "ABAX_SWEDEN_INCOMING"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_ABAXInvoiceNo(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_ZENRITECInvoiceNo(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "ABAX_SWEDEN_OUTGOING"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_ABAX_SwedenOutgoing(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_ZENRITEC_SwedenOutgoing(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "ABAX_FINLAND_OUTGOING"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_ABAX_FinlandOutgoing(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_ZENRITEC_FinlandOutgoing(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "ABAX_DENMARK_OUTGOING"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_ABAX_DenmarkOutgoing(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_ZENRITEC_DenmarkOutgoing(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "ABAX_POLAND_OUTGOING"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_ABAX_PolandOutgoing(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_ZENRITEC_PolandOutgoing(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "NAVAMEDIC_OUTGOING"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_NavamedicOutgoing(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_SelsaviaOutgoing(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "HAKON_OCR"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatZENMETROHakon(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatZENMETROBrilato(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "FJORDKRAFT_FEILFAKT"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatFjordkraft_Feilfakt(oBabelFiles) Then iCounter = -1
+                    If Not TreatDorvatra.TreatTorsatia_Feilfakt(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "PELAGIA"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Pelagia(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Lorroren(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "GEORGJENSEN"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_GeorgJensen(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_SytaLor(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "VALROBEX_GAUDA"
@@ -851,17 +851,17 @@ Partial Module Start
                 bExitFor = True
             Case "HELSEVEST_TELLER"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.Treat_HelseVestTeller(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatDorvatra.Treat_SelbeTraTeller(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "FREUDENBERG_SALARY"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.Treat_FreudenbergSalary(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatDorvatra.Treat_AlterioSalary(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "NFR"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.Treat_ForskningraadetStructured(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatDorvatra.Treat_QuatetiaStructured(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "EVRITOR_ADYEN"
@@ -875,60 +875,60 @@ Partial Module Start
                 bExitFor = True
             Case "RAGNSELLS_DOMESTIC"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_RagnSellsDomestic(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_SelraTraDomestic(oBabelFiles, oProfile) Then iCounter = -1
                 End If
             Case "VIDEOTEL_FASTER"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_VideotelFasterPayments(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_BelbefenFasterPayments(oBabelFiles, oProfile) Then iCounter = -1
                 End If
             Case "ZENMETRO_AUTOLEASE"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_ZENMETRO_Autolease(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_ZENMETRO_Soltanex(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "HOEGHAUTOLINERS_SINGAPORE_OUTG"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_HoeghAutoliners_SingaporeOutgoing(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_VelrinoAutoliners_SingaporeOutgoing(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "VEGFINANS_REGNR"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_VegFinans_Regnr(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_CyraTix_Regnr(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "BERGANS_DE_INCOMING"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_BergansDEIncoming(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_GaldenixDEIncoming(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "MOELVEN_INDUSTRIER"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_Moelven_Industrier(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_Seldenix_Industrier(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "EUROFINANS"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.Treat_EuroFinans(oBabelFiles, oProfile) Then iCounter = -1
+                    If Not TreatZaldeVia.Treat_RennoRen(oBabelFiles, oProfile) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "VOKKS_TELEPAY"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatVOKKS_Telepay(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatBRIRIRIA_Telepay(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "VOKKS_CREMUL"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatVOKKS_Cremul(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatBRIRIRIA_Cremul(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "NEMOQ"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatNemoq(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatGalravex(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "COLLICARE_DK"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatColliCare_DK(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatPelreTia_DK(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "ICELAND_PRIORITY"
@@ -938,27 +938,27 @@ Partial Module Start
                 bExitFor = False
             Case "MODHI_SIFAKTURA"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatDorvatra.TreatModhi_SIFaktura(oBabelFiles) Then iCounter = -1
+                    If Not TreatDorvatra.TreatRalraren_SIFaktura(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "GRIEG"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatGriegShipBroker(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatCyverioShipBroker(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "MODENA_ISO"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatModenaISO(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatPelvazaISO(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = False
             Case "CAPPELENDAMM"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatCappelenDamm(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatZallaNix(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
             Case "DNBFINANSNO"
                 If oBabelFiles.Count > 0 Then
-                    If Not TreatZaldeVia.TreatZENMETROFinansNO(oBabelFiles) Then iCounter = -1
+                    If Not TreatZaldeVia.TreatObbeRenNO(oBabelFiles) Then iCounter = -1
                 End If
                 bExitFor = True
         End Select
