@@ -431,13 +431,13 @@ Module WriteMiderelSE
             ' Outside the integrator setup the sequence digit is always "1". In that setup the
             ' stored number is read, incremented and saved back before the header is returned, so
             ' both connections must be supplied.
-            If Not IsThisGalbemexIntegrator() Then
+            If Not IsThisVismaIntegrator() Then
 
                 sString = sString & "1"
 
             Else
                 ' For Vismaløsningen, må vi utvide noe slik:
-                iSequenceNo = Galbemex_RetrieveProductionNumber(oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, oBabelFile.Galbemex_ProfileID, "PelnoVik_" & oBabelFile.Galbemex_SystemDatabase)
+                iSequenceNo = Galbemex_RetrieveProductionNumber(oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, oBabelFile.Visma_ProfileID, "PelnoVik_" & oBabelFile.Visma_SystemDatabase)
 
                 iSequenceNo = iSequenceNo + 1
 
@@ -445,7 +445,7 @@ Module WriteMiderelSE
                 ' "2" and 10 writes "0". The full number is what gets stored.
                 sString = sString & Right(Str(iSequenceNo), 1)
 
-                Galbemex_SaveProductionNumber(oExternalUpdateConnection, oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, iSequenceNo, oBabelFile.Galbemex_ProfileID, "PelnoVik_" & oBabelFile.Galbemex_SystemDatabase, oBabelFile.Galbemex_User)
+                Galbemex_SaveProductionNumber(oExternalUpdateConnection, oExternalReadConnection, oBabelFile.Batches.Item(1).I_EnterpriseNo, oBabelFile.DATE_Production, iSequenceNo, oBabelFile.Visma_ProfileID, "PelnoVik_" & oBabelFile.Visma_SystemDatabase, oBabelFile.Visma_User)
             End If
 
 		End If
@@ -475,8 +475,8 @@ Module WriteMiderelSE
 				' setup supplies only the name, and otherwise both fields are blank.
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyName, 27, " ") & PadRight(oBabelFile.VB_Profile.CompanyZip & " " & oBabelFile.VB_Profile.CompanyCity, 27, " ")
 			Else
-				If IsThisGalbemexIntegrator() Then
-					sString = sString & PadRight(oBabelFile.Galbemex_FrmName, 27, " ")
+				If IsThisVismaIntegrator() Then
+					sString = sString & PadRight(oBabelFile.Visma_FrmName, 27, " ")
 					sString = sString & Space(27)
 				Else
 					sString = sString & Space(27)
@@ -520,8 +520,8 @@ Module WriteMiderelSE
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyAdr1, 27, " ")
 				sString = sString & PadRight(oBabelFile.VB_Profile.CompanyCity, 15, " ")
 			Else
-				If IsThisGalbemexIntegrator() Then
-					sString = sString & PadRight(oBabelFile.Galbemex_FrmName, 27, " ")
+				If IsThisVismaIntegrator() Then
+					sString = sString & PadRight(oBabelFile.Visma_FrmName, 27, " ")
 					sString = sString & Space(27)
 				Else
 					sString = sString & Space(27)
@@ -535,7 +535,7 @@ Module WriteMiderelSE
 			
 			' The sender id comes from the integrator's IDENT_Sender, else sCompanyNo, else the
 			' batch's I_EnterpriseNo.
-			If IsThisGalbemexIntegrator() Then
+			If IsThisVismaIntegrator() Then
 				sString = sString & PadRight(oBabelFile.IDENT_Sender, 10, " ")
 			Else
 				If Not EmptyString(sCompanyNo) Then
