@@ -3,10 +3,6 @@ Option Explicit On
 Imports valdeNia
 
 Partial Module TreatDorvatra
-    Dim oBabelFile As BabelFile
-    Dim oBatch As Batch
-    Dim oPayment As Payment
-    Dim oInvoice As Invoice
 
     Public Function TreatDraraLia(ByVal oBabelFiles As BabelFiles) As Boolean
         Try

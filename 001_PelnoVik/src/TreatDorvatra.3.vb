@@ -6,8 +6,6 @@ Imports valdeNia
 
 Partial Module TreatDorvatra
 
-    Private oFreeText As Freetext
-    Private oFilesetup As FileSetup
 
     ''' <summary>
     ''' Writes Gardavex GL import lines by appending to sFilenameOut. With bGLBank set, it writes two

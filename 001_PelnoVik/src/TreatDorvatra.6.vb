@@ -7,9 +7,6 @@ Imports valdeNia
 
 Partial Module TreatDorvatra
 
-    Private oProfile As Profile
-    Private oClient As Client
-    Private oaccount As Account
 
     ''' <summary>
     ''' Checks and completes the ledger system for each final invoice, then rejects any payment
