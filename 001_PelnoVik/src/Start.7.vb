@@ -105,8 +105,8 @@ Partial Module Start
                             ' Only filesetups whose own Enum_ID, or that of their
                             ' FileSetupOut, is 15 or 71 are matched against the list.
                             If oFilesetup.Enum_ID = 15 Or oProfile.FileSetups(oFilesetup.FileSetupOut).Enum_ID = 15 Or oFilesetup.Enum_ID = 71 Or oProfile.FileSetups(oFilesetup.FileSetupOut).Enum_ID = 71 Then
-                                oFilesetup.Status = valdeNia.Profile.CollectionStatus.Change
-                                oProfile.Status = valdeNia.Profile.CollectionStatus.New_Renamed
+                                oFilesetup.Status = valdeNia.Profile.CollectionStatus.Changed
+                                oProfile.Status = valdeNia.Profile.CollectionStatus.NewCol
                                 ' A filesetup with no clients gets a client numbered
                                 ' sLastClient, with the profile's company name and number.
                                 If oFilesetup.Clients.Count = 0 Then
@@ -116,7 +116,7 @@ Partial Module Start
 
                                 For Each oClient In oFilesetup.Clients
                                     ' Clients that are not already new are marked unchanged.
-                                    If oClient.Status <> valdeNia.Profile.CollectionStatus.New_Renamed Then
+                                    If oClient.Status <> valdeNia.Profile.CollectionStatus.NewCol Then
                                         oClient.Status = valdeNia.Profile.CollectionStatus.NoChange
                                     End If
                                     For Each oAccount In oClient.Accounts
@@ -177,7 +177,7 @@ Partial Module Start
                                             oAccount.Account = aDebAcc(0, lCounter)
                                             oAccount.SWIFTAddress = aDebAcc(1, lCounter)
                                             oAccount.CurrencyCode = aDebAcc(2, lCounter)
-                                            oAccount.Status = Profile.CollectionStatus.New_Renamed
+                                            oAccount.Status = Profile.CollectionStatus.NewCol
                                             aDebAcc(3, lCounter) = "OK"
                                         End If
                                     Next

@@ -108,7 +108,7 @@ Partial Module TreatDorvatra
                     sAllSQLCustomerNo = Replace(sSQL, "BB_InvoiceIdentifier", Replace(RemoveLeadingCharacters(Mid(sUnique_Id, 7, 7), "0"), "'", "''"), 1, -1, CompareMethod.Text)
                     ' The invoice number is characters 7 to 13 of the KID with leading zeros
                     ' removed, so "0012345" becomes "12345".
-                    sAllSQLCustomerNo = Replace$(sAllSQLCustomerNo, "BB_ClientNo", Replace(sClientNo, "'", "''"), , , vbText)
+                    sAllSQLCustomerNo = Replace$(sAllSQLCustomerNo, "BB_ClientNo", Replace(sClientNo, "'", "''"), , , CompareMethod.Text)
                     sLog = sLog & " - " & RemoveLeadingCharacters(Mid(sUnique_Id, 7, 7), "0")
 
                     ' sAllSQLCustomerNo holds the single-invoice lookup here, not the customer

@@ -418,7 +418,7 @@ Partial Module TreatDorvatra
                 For Each oProfileFilesetup In oBabelFile.VB_Profile.FileSetups
                     For Each oClient In oProfileFilesetup.Clients
                         oClient.VoucherNo = sVoucherNo
-                        oClient.Status = valdeNia.Profile.CollectionStatus.Change
+                        oClient.Status = valdeNia.Profile.CollectionStatus.Changed
                     Next oClient
 
                     ' ChangeUnder on the file setups and profile marks the changed clients

@@ -269,7 +269,7 @@ Partial Module TreatDorvatra
                                         ' OK
 
                                         oInvoice.Unique_Id = sTmp
-                                        bSplitOK = SplitKIDperInvoiceForSGFinance(oInvoice.Unique_Id, oPayment)
+                                        bSplitOK = SplitKIDperInvoiceForNorreRix(oInvoice.Unique_Id, oPayment)
                                         If bSplitOK Then
                                         Else
                                         End If

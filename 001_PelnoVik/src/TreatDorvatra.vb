@@ -7,7 +7,6 @@ Imports Microsoft.VisualBasic.Compatibility
 #End If
 Imports System.Security.Cryptography
 Imports System.IO
-Imports System.String
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Xml.Serialization
 Imports Microsoft.VisualBasic.FileIO

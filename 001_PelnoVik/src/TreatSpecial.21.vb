@@ -47,52 +47,52 @@ Partial Module TreatSpecial
                     sZip = oPayment.E_Zip
 
                     ' Apostrophes are removed from the name only, not from the address lines.
-                    sName = Replace(sName, Chr$(39), vbNullString)
+                    sName = Replace(sName, Chr(39), vbNullString)
                     ' XNET 23.11.2011 - special characters used by WinScanner
-                    If InStr(UCase(sName), Chr$(91)) > 0 Then
-                        sName = Replace(sName, Chr$(91), "Æ")
+                    If InStr(UCase(sName), Chr(91)) > 0 Then
+                        sName = Replace(sName, Chr(91), "Æ")
                     End If
-                    If InStr(UCase(sAdr1), Chr$(91)) > 0 Then
-                        sAdr1 = Replace(sAdr1, Chr$(91), "Æ")
+                    If InStr(UCase(sAdr1), Chr(91)) > 0 Then
+                        sAdr1 = Replace(sAdr1, Chr(91), "Æ")
                     End If
-                    If InStr(UCase(sAdr2), Chr$(91)) > 0 Then
-                        sAdr2 = Replace(sAdr2, Chr$(91), "Æ")
+                    If InStr(UCase(sAdr2), Chr(91)) > 0 Then
+                        sAdr2 = Replace(sAdr2, Chr(91), "Æ")
                     End If
-                    If InStr(UCase(sName), Chr$(93)) > 0 Then
-                        sName = Replace(sName, Chr$(93), "Å")
+                    If InStr(UCase(sName), Chr(93)) > 0 Then
+                        sName = Replace(sName, Chr(93), "Å")
                     End If
-                    If InStr(UCase(sAdr1), Chr$(93)) > 0 Then
-                        sAdr1 = Replace(sAdr1, Chr$(93), "Å")
+                    If InStr(UCase(sAdr1), Chr(93)) > 0 Then
+                        sAdr1 = Replace(sAdr1, Chr(93), "Å")
                     End If
-                    If InStr(UCase(sAdr2), Chr$(93)) > 0 Then
-                        sAdr2 = Replace(sAdr2, Chr$(93), "Å")
+                    If InStr(UCase(sAdr2), Chr(93)) > 0 Then
+                        sAdr2 = Replace(sAdr2, Chr(93), "Å")
                     End If
-                    If InStr(UCase(sName), Chr$(92)) > 0 Then
-                        sName = Replace(sName, Chr$(92), "Ø")
+                    If InStr(UCase(sName), Chr(92)) > 0 Then
+                        sName = Replace(sName, Chr(92), "Ø")
                     End If
-                    If InStr(UCase(sAdr1), Chr$(92)) > 0 Then
-                        sAdr1 = Replace(sAdr1, Chr$(92), "Ø")
+                    If InStr(UCase(sAdr1), Chr(92)) > 0 Then
+                        sAdr1 = Replace(sAdr1, Chr(92), "Ø")
                     End If
-                    If InStr(UCase(sAdr2), Chr$(92)) > 0 Then
-                        sAdr2 = Replace(sAdr2, Chr$(92), "Ø")
+                    If InStr(UCase(sAdr2), Chr(92)) > 0 Then
+                        sAdr2 = Replace(sAdr2, Chr(92), "Ø")
                     End If
-                    If InStr(UCase(sName), Chr$(64)) > 0 Then
-                        sName = Replace(sName, Chr$(64), "Ø")
+                    If InStr(UCase(sName), Chr(64)) > 0 Then
+                        sName = Replace(sName, Chr(64), "Ø")
                     End If
-                    If InStr(UCase(sAdr1), Chr$(64)) > 0 Then
-                        sAdr1 = Replace(sAdr1, Chr$(64), "Ø")
+                    If InStr(UCase(sAdr1), Chr(64)) > 0 Then
+                        sAdr1 = Replace(sAdr1, Chr(64), "Ø")
                     End If
-                    If InStr(UCase(sAdr2), Chr$(64)) > 0 Then
-                        sAdr2 = Replace(sAdr2, Chr$(64), "Ø")
+                    If InStr(UCase(sAdr2), Chr(64)) > 0 Then
+                        sAdr2 = Replace(sAdr2, Chr(64), "Ø")
                     End If
-                    If InStr(UCase(sName), Chr$(36)) > 0 Then
-                        sName = Replace(sName, Chr$(36), "Å")
+                    If InStr(UCase(sName), Chr(36)) > 0 Then
+                        sName = Replace(sName, Chr(36), "Å")
                     End If
-                    If InStr(UCase(sAdr1), Chr$(36)) > 0 Then
-                        sAdr1 = Replace(sAdr1, Chr$(36), "Å")
+                    If InStr(UCase(sAdr1), Chr(36)) > 0 Then
+                        sAdr1 = Replace(sAdr1, Chr(36), "Å")
                     End If
-                    If InStr(UCase(sAdr2), Chr$(36)) > 0 Then
-                        sAdr2 = Replace(sAdr2, Chr$(36), "Å")
+                    If InStr(UCase(sAdr2), Chr(36)) > 0 Then
+                        sAdr2 = Replace(sAdr2, Chr(36), "Å")
                     End If
                     ' If firmname at the beginning of name
                     If Left(UCase(sName), 3) = "AS " Then

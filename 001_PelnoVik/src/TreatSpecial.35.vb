@@ -134,6 +134,7 @@ Partial Module TreatSpecial
         ' Brukes ihvertfall av Valvoro (global) og UTF
         ' *** Husk hvis du legger til tegn bak på lange tekster så må du ta bort tegn i "folgende tekst"
 
+        Dim frmDiminishFreetext As New valdeNia.frmDiminishFreetext
         FormvbStyle(frmDiminishFreetext, "", 0, 110)
 
         frmDiminishFreetext.Text = LRSCommon(64045)

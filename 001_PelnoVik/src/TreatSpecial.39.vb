@@ -3,6 +3,8 @@ Option Explicit On
 
 Imports Microsoft.VisualBasic.Compatibility
 Partial Module TreatSpecial
+    ' Read by TreatNorviraBI; nothing in this program sets it, so it stays False.
+    Private gbAnnotatedOutput As Boolean
 	' XNET 25.10.2011
 	
 	''' <summary>
@@ -306,8 +308,8 @@ ERR_TREAT_SPECIAL:
             For Each oBatch In oBabelFile.Batches
                 For Each oPayment In oBatch.Payments
                     'Sett DATE_Payment til dagens dato hvis den er tidligere
-                    If Val(oPayment.DATE_Payment) < Val(Year(Now()) & Right("0" & Month(Now()), 2) & Right("0" & Day(Now()), 2)) Then
-                        oPayment.DATE_Payment = Year(Now()) & Right("0" & Month(Now()), 2) & Right("0" & Day(Now()), 2) 'set to today
+                    If Val(oPayment.DATE_Payment) < Val(Year(Now()) & Right("0" & Month(Now()), 2) & Right("0" & DateAndTime.Day(Now()), 2)) Then
+                        oPayment.DATE_Payment = Year(Now()) & Right("0" & Month(Now()), 2) & Right("0" & DateAndTime.Day(Now()), 2) 'set to today
                     End If
 
                     oPayment.PayCode = "150"  ' Set to domestic payment code

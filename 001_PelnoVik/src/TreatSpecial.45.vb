@@ -88,7 +88,7 @@ Partial Module TreatSpecial
                 bShowFromParty = False
                 ' bShowFromParty depends on the output format of the FileSetupOut linked to
                 ' iFileSetup_ID, not on the import format.
-                If IsTelepay(oBabelFile.VB_Profile.FileSetups(oBabelFile.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut).Enum_ID) Then
+                If valdeNia.bb_utils.IsTelepay(oBabelFile.VB_Profile.FileSetups(oBabelFile.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut).Enum_ID) Then
                     bShowFromParty = True
                 End If
                 For Each oBatch In oBabelFile.Batches
@@ -106,7 +106,7 @@ Partial Module TreatSpecial
                                 ' overrides. A later layer replaces an earlier one, so the order
                                 ' of these blocks decides the result.
                                 bProduceReturnStructure = True
-                                If Not IsISO20022ReturnFile(oBatch.ImportFormat) Then
+                                If Not valdeNia.bb_utils.IsISO20022ReturnFile(oBatch.ImportFormat) Then
                                     bProduceReturnStructure = False
                                 Else
                                     ' 07.08.2008 - this goes only for SEB

@@ -173,7 +173,7 @@ Partial Module TreatSpecial
 
             If oDataReader.HasRows = True Then
                 If oDataReader.Read() Then
-                    If oPayment.RetrieveData(bSQLServer, oDataReader, my_AccessConnection, False, iCompanyNo, lBabelFile_ID, lBatch_ID, lPayment_ID, True) Then
+                    If oPayment.RetrieveData(bSQLServer, oDataReader.Link, my_AccessConnection.Link, False, iCompanyNo, lBabelFile_ID, lBatch_ID, lPayment_ID, True) Then
                         bOK = True
                     Else
                         bOK = False

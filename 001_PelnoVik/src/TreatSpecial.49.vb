@@ -75,11 +75,11 @@ Partial Module TreatSpecial
                             'Ralraren AS / Ralraren Norge
                             sDepartmentId = Ralraren_RemoveIllegalCharacters(oBabelFile.VB_Profile.CompanyName)
                             'Due to name-change from Ralraren Norge to Ralraren AS
-                            If Format(Date.Today, "yyyyMMdd").Substring(0, 8) = "20220920" Then '24 hours after name-change
+                            If Strings.Format(Date.Today, "yyyyMMdd").Substring(0, 8) = "20220920" Then '24 hours after name-change
                                 sDepartmentId = sDepartmentId & "a's"
                                 sDepartmentId = Ralraren_RemoveIllegalCharacters(sDepartmentId)
                             End If
-                            If Format(Date.Today, "yyyyMMdd").Substring(0, 8) = "20210706" Then '24 hours after name-change
+                            If Strings.Format(Date.Today, "yyyyMMdd").Substring(0, 8) = "20210706" Then '24 hours after name-change
                                 sDepartmentId = "Ralraren Norge"
                             End If
                         End If
@@ -201,7 +201,7 @@ Partial Module TreatSpecial
                                         ' formats as "1234,50" and is sent as 1234.50. The
                                         ' pattern has no grouping, so no thousands separators
                                         ' appear.
-                                        sStringToSend = sStringToSend & """Amount"":" & Replace(Format(oInvoice.MON_InvoiceAmount, "####0.00"), ",", ".") & ","
+                                        sStringToSend = sStringToSend & """Amount"":" & Replace(Strings.Format(oInvoice.MON_InvoiceAmount, "####0.00"), ",", ".") & ","
                                         sTmp = oPayment.DATE_Payment
                                         ' DATE_Payment is read as yyyyMMdd, so "YYYYMMDD"
                                         ' becomes "YYYY-MM-DDT01:01:01.0000001+02:00". The
@@ -586,7 +586,7 @@ Partial Module TreatSpecial
                                     End If
                                     ' The amount is quoted here, unlike the unquoted JSON
                                     ' number sent to the service.
-                                    sStringToSend = sStringToSend & """" & Replace(Format(oInvoice.MON_InvoiceAmount, "####0.00"), ",", ".") & ""","
+                                    sStringToSend = sStringToSend & """" & Replace(Strings.Format(oInvoice.MON_InvoiceAmount, "####0.00"), ",", ".") & ""","
                                     sTmp = oPayment.DATE_Payment
                                     sTmp = Left(sTmp, 4) & "-" & Mid(sTmp, 5, 2) & "-" & Mid(sTmp, 7, 2) & "T01:01:01.0000001+02:00"
                                     sStringToSend = sStringToSend & """" & sTmp & ""","

@@ -50,8 +50,8 @@ Partial Module TreatZaldeVia
                 Do
                     ' Reading stops at the first row with an empty name in column 1, or after row
                     ' 200. The empty row is still stored in the last slot before the exit.
-                    sName = Replace(xlWorkSheet.Cells(lCounter, 1).Value, ";", ",") ' Substitute any semicolons to avoid error
-                    sAccount = Replace(xlWorkSheet.Cells(lCounter, 2).Value, ";", ",")
+                    sName = Strings.Replace(xlWorkSheet.Cells(lCounter, 1).Value, ";", ",") ' Substitute any semicolons to avoid error
+                    sAccount = Strings.Replace(xlWorkSheet.Cells(lCounter, 2).Value, ";", ",")
                     aAccArray(0, lCounter - 1) = sName
                     aAccArray(1, lCounter - 1) = sAccount
                     If sName = "" Then

@@ -55,7 +55,7 @@ Module vbSecurity
             ' The setup strings must match the enum member names exactly. An unknown name throws
             ' ArgumentException.
             pgp.Cypher = System.Enum.Parse(GetType(CypherAlgorithm), oFilesetup.secCypher)
-            pgp.Hash = System.Enum.Parse(GetType(HashAlgorithm), oFilesetup.secHash)
+            pgp.Hash = System.Enum.Parse(GetType(DidiSoft.Pgp.HashAlgorithm), oFilesetup.secHash)
             pgp.Compression = System.Enum.Parse(GetType(CompressionAlgorithm), oFilesetup.secCompression)
             pgp.EncryptFile(sNameTMP, keys, "", sFilenameToPGP, True, False)
         End If

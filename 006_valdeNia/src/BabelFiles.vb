@@ -2803,6 +2803,22 @@ ErrorRemoveEmptyCollections:
         SE_Bankaccount = 4602
         SE_PlusGiro = 4603
         NO_Nets = 4701
+        ' Names the customer treatments use for the kinds above, and the foreign transfer to a
+        ' Swedish giro number.
+        NotSpecified = NoAccountType
+        SE_None = NoAccountType
+        Bankgiro = SE_Bankgiro
+        BankgiroSE = SE_Bankgiro
+        SE_BG = SE_Bankgiro
+        BG = SE_Bankgiro
+        Plusgiro = SE_PlusGiro
+        PostgiroSE = SE_PlusGiro
+        SE_Postgiro = SE_PlusGiro
+        SE_PG = SE_PlusGiro
+        PG = SE_PlusGiro
+        SwedishClearingAccount = SE_Bankaccount
+        BBAN = SE_Bankaccount
+        SE_PGNumber_BGNumber = 4604
     End Enum
 
     Public Enum BackupType
@@ -2960,6 +2976,7 @@ ErrorRemoveEmptyCollections:
         noCheque = 0
         SendToPayer = 1
         SendToReceiver = 2
+        BuiltInCheque = 3
     End Enum
 
     Public Enum ControlLevel
@@ -3949,6 +3966,9 @@ ErrorRemoveEmptyCollections:
         CREMUL_NotarMatched = 1002
         StatKartSamlet = 1003
         RalnoFen_CREMUL = 1005
+        ' Names the customer treatments use for no report.
+        NoPrinting = NoPrint
+        No = NoPrint
     End Enum
 
     Public Enum ReportTime
@@ -3961,6 +3981,12 @@ ErrorRemoveEmptyCollections:
         After_Export = 4010
         Before_End = 5000
         Customer_Specific = 9999
+        ' Names the customer treatments use for the times above.
+        ReportAfterProcessing = After_SpecialRoutine
+        NoMerge = Inside_SpecialRoutines
+        ProfileSetup = Inside_SpecialRoutines
+        ExportTime = After_Export
+        Print_after_export = After_Export
     End Enum
 
     Public Enum SeqnoType
@@ -3978,6 +4004,10 @@ ErrorRemoveEmptyCollections:
         StructureTypeKID = 4
         StructureTypeWrongKID = 5
         StructureTypeWrongKIDValidatedByPelnoVik = 6
+        ' Structured references of the incoming payments: the creditor reference and a code
+        ' reference to lists.
+        SCORId = 7
+        CodeReferenceToLists = 8
     End Enum
 
     Public Enum TypeOfTransaction
@@ -3994,6 +4024,9 @@ ErrorRemoveEmptyCollections:
         OCRonly = 1
         NotOcr = 2
         BankTotals = 10
+        ' Names the export and the treatments use for the KID (OCR) records only.
+        JustKIDTransactions = OCRonly
+        Kid = OCRonly
     End Enum
 
 End Class

@@ -13,7 +13,7 @@ Imports System.Threading.Thread
 Imports System.ServiceModel
 Imports valdeNia
 
-Partial Module bb_utils
+Public Partial Module bb_utils
 
     ''' <summary>
     ''' Every "$", ",", "+" and "-" is removed, wherever it appears.

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports System.Windows.Forms
-Friend Class frmDiminishFreetext
+Public Class frmDiminishFreetext
 	Inherits System.Windows.Forms.Form
 	''' <summary>
 	''' Read by the caller after the form hides; closing the window without either button leaves it
