@@ -433,7 +433,7 @@ ERR_Renamed:
         End If
 
         If bReturnValue Then
-            bb_utils.ExportDecryptedFile(aFilesArray(1, 0), sFilenameOut, False)
+            valdeNia.bb_utils.ExportDecryptedFile(aFilesArray(1, 0), sFilenameOut, False)
         End If
 
         Exit Sub
