@@ -4,7 +4,6 @@ Option Explicit On
 Imports System.Text.RegularExpressions
 Imports valdeNia.BabelFiles
 Imports System.Xml.XPath
-Imports System.String
 Imports System.Reflection
 
 Partial Module AutoMatch

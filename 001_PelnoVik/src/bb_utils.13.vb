@@ -5,7 +5,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6.Support
 Partial Module bb_utils
 
     'XNET 10.01.2012
-    Public Function CheckForValidCharacters(ByVal sString As String, ByVal bAllowSmallChar As Boolean, ByVal bAllowCapitalizedChar As Boolean, ByVal bAllowNorwegianChar As Boolean, ByVal bAllowDigits As Boolean, ByVal sOtherValidCharacters As String, Optional ByVal bAddAnEOnSpecialConversion As Boolean = False, Optional ByRef sIllegalCharactersReplaced As String = "", Optional ByRef bTransformXMLCharacters As Boolean = False) As String
+    Public Function CheckForValidCharacters(ByVal sString As String, ByVal bAllowSmallChar As Boolean, ByVal bAllowCapitalizedChar As Boolean, ByVal bAllowNorwegianChar As Boolean, ByVal bAllowDigits As Boolean, Optional ByVal sOtherValidCharacters As String = "", Optional ByVal bAddAnEOnSpecialConversion As Boolean = False, Optional ByRef sIllegalCharactersReplaced As String = "", Optional ByRef bTransformXMLCharacters As Boolean = False) As String
         'Oppdatert fra IB_BB - All updates is done there.
         Dim sString2 As String = ""
         Dim sLetter As String = ""

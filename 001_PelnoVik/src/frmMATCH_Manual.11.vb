@@ -824,14 +824,14 @@ Partial Friend Class frmMATCH_Manual
 
                             If sSpecial = "LINDORFF" Then
                                 myComboBoxCell = CType(myRow.Cells.Item(lColMatchedPayCode), System.Windows.Forms.DataGridViewComboBoxCell)
-                                Call Lindorff_PopulateWithRole(myComboBoxCell, oInvoice.Extra1)
+                                Call Evdarel_PopulateWithRole(myComboBoxCell, oInvoice.Extra1)
                             End If
 
                             If sSpecial = "LINDORFF" Then
                                 myComboBoxCell = CType(myRow.Cells.Item(lColMatchedRole), System.Windows.Forms.DataGridViewComboBoxCell)
                                 iCounter = 0
                                 If Not EmptyString(oInvoice.InvoiceNo) Then
-                                    myComboBoxCell.Items.Add(LindorffGetDifferentRoles_New(myComboBoxCell, oInvoice.InvoiceNo, oInvoice.MyField))
+                                    myComboBoxCell.Items.Add(EvdarelGetDifferentRoles_New(myComboBoxCell, oInvoice.InvoiceNo, oInvoice.MyField))
                                     ' The combo cell is set to index 0 after its single item is
                                     ' added.
                                     myComboBoxCell.Value = iCounter

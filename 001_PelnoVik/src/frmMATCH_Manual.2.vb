@@ -49,6 +49,7 @@ Partial Friend Class frmMATCH_Manual
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call.
+        cmbGARTEVOSetCode = cmbSISMOSetCode
 
     End Sub
 

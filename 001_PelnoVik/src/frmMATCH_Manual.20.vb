@@ -1189,7 +1189,7 @@ Partial Friend Class frmMATCH_Manual
                     ElseIf bSaveOK And sSpecial = "VISMA_COLLECTORS" Then
                         bValidatePaymentOK = True
                         'If not valid, reset the match
-                        If Not Validate_VismaCollectorsPostingPayment(oPayment, False, False) Then
+                        If Not Validate_GalriNoPostingPayment(oPayment, False, False) Then
                             bSaveOK = False
                             bValidatePaymentOK = False
                             ' The match was already applied by the matching call, so it is undone

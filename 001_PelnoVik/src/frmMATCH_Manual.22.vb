@@ -132,7 +132,7 @@ ErrorChangeAmo:
 	''' gridERP_row is read here, not set, so it must already point at the row the menu acts on.
 	''' Nothing happens without a discount column.
 	''' </summary>
-	Public Sub mnuDiscountAmountgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+	Public Sub mnuDiscountAmountgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuDiscountAmountgridERP.Click
 		Dim nDiscount As Double
 		With gridERP
 			If lCol_DiscountAmount > 0 Then
@@ -146,7 +146,7 @@ ErrorChangeAmo:
 		ShowLastMacthedPayment()
 	End Sub
 
-	Public Sub mnuQuaneRiaExCollectioInterestgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+	Public Sub mnuQuaneRiaExCollectioInterestgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuQuaneRiaExCollectioInterestgridERP.Click
 		Dim nHovedstol As Double
 		With gridERP
 			' EVDEMEX_FASE2 copies ERP column 2 into MyField3 of matched row 1, only when matched

@@ -218,7 +218,7 @@ Partial Friend Class frmMATCH_Manual
 	''' Splits the selected grid row into three spreads: the full amount as principal ("Hovedstol"),
 	''' then zero-amount interest ("Renter") and VAT ("MVA") rows to be filled in.
 	''' </summary>
-	Public Sub mnuQuaneRiaExCollectioInterestANDVATgridERP_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuQuaneRiaExCollectioInterestANDVATgridERP_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuQuaneRiaExCollectioInterestAndVATgridERP.Click
 		Dim dAmount As Double
 
 
@@ -257,7 +257,7 @@ Partial Friend Class frmMATCH_Manual
 	''' Books the debit minus credit total of the selected row under the rule for the active
 	''' special. The code string "1" to "8" tells UpdateSpreads which menu entry was used.
 	''' </summary>
-	Public Sub mnuSpecialgridERP1_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP1_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP1.Click
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
 		Dim sTmp As String
@@ -341,7 +341,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP2_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP2_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP2.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
@@ -379,7 +379,7 @@ Partial Friend Class frmMATCH_Manual
 
 
 			sTmp = ""
-			sTmp = SGFEQ_RetrieveKontraktsnumber()
+			sTmp = QUARONIA_RetrieveKontraktsnumber()
 			' "Kontr.nr." means no contract number was found. The description passed below still
 			' includes sTmp, so in that case it carries this text.
 			If sTmp = "Kontr.nr." Then
@@ -396,7 +396,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP3_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP3_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP3.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
@@ -415,7 +415,7 @@ Partial Friend Class frmMATCH_Manual
 			End If
 
 			sTmp = ""
-			sTmp = SGFEQ_RetrieveKontraktsnumber()
+			sTmp = QUARONIA_RetrieveKontraktsnumber()
 			' "Kontr.nr." means no contract number was found. The description passed below still
 			' includes sTmp, so in that case it carries this text.
 			If sTmp = "Kontr.nr." Then
@@ -432,7 +432,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP4_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP4_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP4.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
@@ -451,7 +451,7 @@ Partial Friend Class frmMATCH_Manual
 			End If
 
 			sTmp = ""
-			sTmp = SGFEQ_RetrieveKontraktsnumber()
+			sTmp = QUARONIA_RetrieveKontraktsnumber()
 			' "Kontr.nr." means no contract number was found. The description passed below still
 			' includes sTmp, so in that case it carries this text.
 			If sTmp = "Kontr.nr." Then
@@ -466,7 +466,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP5_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP5_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP5.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
@@ -490,7 +490,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP6_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP6_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP6.Click
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
 		Dim sTmp As String
@@ -540,7 +540,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP7_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP7_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP7.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
@@ -559,7 +559,7 @@ Partial Friend Class frmMATCH_Manual
 			End If
 
 			sTmp = ""
-			sTmp = SGFEQ_RetrieveKontraktsnumber()
+			sTmp = QUARONIA_RetrieveKontraktsnumber()
 			' "Kontr.nr." means no contract number was found. The description passed below still
 			' includes sTmp, so in that case it carries this text.
 			If sTmp = "Kontr.nr." Then
@@ -575,7 +575,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP8_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP8_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP8.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
@@ -598,7 +598,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 	End Sub
-	Public Sub mnuSpecialgridERP9_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP9_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP9.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double
@@ -609,7 +609,7 @@ Partial Friend Class frmMATCH_Manual
 		dCreditAmount = TotalCredit()
 
 	End Sub
-	Public Sub mnuSpecialgridERP10_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
+	Public Sub mnuSpecialgridERP10_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles mnuSpecialgridERP10.Click
 
 		Dim dDebitAmount As Double
 		Dim dCreditAmount As Double

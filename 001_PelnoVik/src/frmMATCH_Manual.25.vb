@@ -141,7 +141,7 @@ Partial Friend Class frmMATCH_Manual
         End Select
 
     End Function
-    Public Sub mnuPartPaymentgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Public Sub mnuPartPaymentgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPartPaymentgridERP.Click
         ' Make Partial payment
         Dim nSumDebit As Double
         Dim nSumCredit As Double
@@ -199,7 +199,7 @@ Partial Friend Class frmMATCH_Manual
 
     End Sub
 
-    Public Sub mnuMatchItemgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Public Sub mnuMatchItemgridERP_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuMatchItemgridERP.Click
         If sSpecial = "BELSATRA" Then
             ' This customer passes "SaksKID" so UpdateSpreads can apply its own rule.
             UpdateSpreads(1, gridERP_row, 0, 0, False, "SaksKID", False, False, "", 0, "", "")
@@ -222,7 +222,7 @@ Partial Friend Class frmMATCH_Manual
 
     End Sub
 
-    Public Sub mnuAddRTVPost_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Public Sub mnuAddRTVPost_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuAddRTVPost.Click
         ' The flag is raised only for the duration of this call, so UpdateSpreads can tell that it
         ' came from the right-click menu. This path uses the grid's current row rather than
         ' gridERP_row.

@@ -11,7 +11,6 @@ Partial Friend Class frmMATCH_Manual
     Private oGARTEVODal As valdeNia.DAL
 
     'Toolbar constants
-    Const EM_GETTHUMB As Integer = 190
 
     ''' <summary>
     ''' Loads client, posting accounts, KID texts, ERP connection and search names for the given
