@@ -16,137 +16,6 @@ Imports valdeNia
 Partial Module bb_utils
 
     ''' <summary>
-    ''' Encodes the whole number in sInstring as base 36 and left-pads it with "0". A longer result
-    ''' is returned whole, not cut. For example, "1295" with 4 gives "00ZZ".
-    ''' </summary>
-    Public Function Visma_AlphaNumString(ByVal sInstring As String, ByVal iNoOfSignsToReturn As Integer) As String
-        ' make an alphanumeric string of sInstring, add leading zeroes if sInstring too short
-        ' probably used in bankless Telepay, where alphanumeric coding is used
-        Dim sString As String = ""
-
-        sString = AlphaEncode(sInstring)
-        Visma_AlphaNumString = sString.PadLeft(iNoOfSignsToReturn, "0")
-
-    End Function
-    ''' <summary>
-    ''' Value must convert with CLng, so a non-numeric string throws. Digits run 0-9 then A-Z, and a
-    ''' negative number gets a leading "-".
-    ''' </summary>
-    Private Function AlphaEncode(ByRef Value As String) As String
-        ' General: 
-        ' used in Bankless Avtalegiro 
-        ' If value is going to be encoded as an extended decimal 
-        ' then it will have more digits (longer) than the base. 
-        ' The base 36 uses the numbers 0 to 9 and the Alphabet from A to Z 
-        ' to build up larger numbers. In other words if we encode 
-        ' a number with base 36 the number will be smaller. 
-        ' This code assumes value is an integer number 
-
-        ' Symbols used to represent digits in number to be encoded 
-        Dim sDigits() As Char = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ".ToCharArray()
-        ' The new Alphabet system contains 36 numbers, so the base 36 is 
-        ' used to calculate the value of the number to be encoded 
-        Dim sBase As Long = 36
-        ' Codified string, base 36 representation of value. 
-        Dim strCodifiedString As String = String.Empty
-        ' Value translated into long as it will be used in numeric calculations 
-        Dim lngValue As Long = CLng(Value)
-        ' As some numeric calculations will return remainders then value will 
-        ' be used to hold the remaining integer number to be divided again until
-        ' it's reduced to zero 
-        Dim lngRemainder As Long
-        Dim bIsNegative As Boolean = False
-
-        If lngValue < 0 Then
-            bIsNegative = True
-            lngValue = Math.Abs(lngValue)
-        End If
-
-        ' Zero must be handled here, because the loop below would produce an empty string for it.
-        If lngValue < sBase Then
-            strCodifiedString = CStr(sDigits(CInt(lngValue)))
-        Else
-            ' Calculating the corresponding number for the actual 
-            ' value according to the number base was chosen. 
-            Do While Not lngValue = 0
-                lngRemainder = CLng(lngValue Mod sBase)
-                strCodifiedString = sDigits((CInt(lngRemainder))) & strCodifiedString
-                ' "/" yields a Double, so Truncate restores the integer quotient.
-                lngValue = CLng(Math.Truncate(lngValue / sBase))
-            Loop
-        End If
-        If bIsNegative Then
-            strCodifiedString = "-" & strCodifiedString
-        End If
-        Return strCodifiedString
-    End Function
-    ''' <summary>
-    ''' Case and surrounding spaces are ignored. For example, "00zz" gives 1295 and "-10" gives -36,
-    ''' while an empty string gives 0.
-    ''' </summary>
-    Public Function AlphaDecode(ByVal AlphaDecimal As String) As Long
-        ' General: 
-        ' Takes alphanumericstring (used in BabelPayment_Telepay and introduced in Avtalegiro) into 
-        ' number 
-        ' If value is going to be decoded as an decimal 
-        ' It will have less digits (longer) than the base. 
-        ' The base 36 uses the numbers 0 to 9 and the Alphabet from A to Z 
-        ' to build up larger numbers. In other words if we decode 
-        ' a number with base 36 the number will be smaller. 
-        ' This code assumes value is an integer number 
-        Dim lReturnValue As Long = 0
-        Dim bIsNegative As Boolean = False
-        Dim sDigits() As Char = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ".ToCharArray()
-        Dim sBase As Long = 36
-        Dim sTmp As String = AlphaDecimal.ToUpper.Trim
-
-        ' A "-" anywhere makes the result negative. A lone "-" does not, and it is cleaned away to
-        ' give 0.
-        If sTmp.Contains("-") Then
-            ' 20.02.2013 - changed next line from endsWith() to contains()
-            If sTmp.Length > 1 Then
-                bIsNegative = True
-            End If
-        End If
-
-        'Get rid of possible invalid characters
-        If sTmp.IndexOfAny("$,+-".ToCharArray()) > -1 Then
-            sTmp = CleanValue(sTmp)
-        End If
-
-
-        'Get rid of leading zeros
-        sTmp = TrimLeadingZeros(sTmp)
-
-        For iCounter As Integer = 0 To sTmp.Length - 1
-            Dim value As Char = Convert.ToChar(sTmp.Substring(iCounter, 1))
-            Dim digit As Integer = Array.IndexOf(sDigits, value)
-
-            ' A digit's weight is 36 raised to its position counted from the right.
-            Dim iExp As Long = sTmp.Length - iCounter - 1
-            ' Math.Pow works in Double, and Convert.ToInt64 rounds the result back to Long.
-            Dim lValue As Long = Convert.ToInt64(digit * Math.Pow(sBase, iExp))
-            lReturnValue += lValue
-        Next
-
-        If bIsNegative Then
-            lReturnValue = (lReturnValue * -1)
-        End If
-        Return lReturnValue
-    End Function
-    ''' <summary>
-    ''' At least one character is always kept, so "000" becomes "0" rather than empty.
-    ''' </summary>
-    Private Function TrimLeadingZeros(ByVal Value As String) As String
-        'Get rid of leading zeros
-        Dim sTmp As String
-        sTmp = Value
-        Do While (sTmp.Length > 1) AndAlso VB.Left(sTmp, 1) = "0"
-            sTmp = VB.Mid(sTmp, 2)
-        Loop
-        Return sTmp
-    End Function
-    ''' <summary>
     ''' Every "$", ",", "+" and "-" is removed, wherever it appears.
     ''' </summary>
     Public Function CleanValue(ByVal DecimalValue As String) As String
@@ -638,5 +507,29 @@ Partial Module bb_utils
         Next lBabelFile_Counter
 
     End Function
+
+    ''' <summary>
+    ''' Writes the payload of a bank file that comes wrapped in an envelope (the base64 text in its
+    ''' Content element, gzip-packed when its Compressed element says true) to sFilenameOut, and
+    ''' sets bDecrypted. A file with no Content element is left alone and bDecrypted keeps its value.
+    ''' </summary>
+    Public Sub ExportDecryptedFile(ByVal sFilenameIn As String, ByVal sFilenameOut As String, ByRef bDecrypted As Boolean)
+        Dim sFile As String = System.IO.File.ReadAllText(sFilenameIn)
+        Dim iStart As Integer = sFile.IndexOf("<Content>", StringComparison.OrdinalIgnoreCase)
+        Dim iEnd As Integer = sFile.IndexOf("</Content>", StringComparison.OrdinalIgnoreCase)
+        Dim aContent() As Byte
+
+        If iStart < 0 Or iEnd < iStart Then Exit Sub
+        aContent = Convert.FromBase64String(sFile.Substring(iStart + 9, iEnd - iStart - 9))
+        iStart = sFile.IndexOf("<Compressed>", StringComparison.OrdinalIgnoreCase)
+        iEnd = sFile.IndexOf("</Compressed>", StringComparison.OrdinalIgnoreCase)
+        If iStart >= 0 And iEnd > iStart Then
+            If sFile.Substring(iStart + 12, iEnd - iStart - 12).Trim.ToUpper = "TRUE" Then
+                aContent = GZIPDeCompress(aContent)
+            End If
+        End If
+        System.IO.File.WriteAllBytes(sFilenameOut, aContent)
+        bDecrypted = True
+    End Sub
 
 End Module
