@@ -3004,6 +3004,14 @@ ErrorRemoveEmptyCollections:
         UTF_8WithBOM = 3
     End Enum
 
+    ''' <summary>
+    ''' Error numbers raised on the files' contents: an account that fits no pattern (its message is
+    ''' text 60152).
+    ''' </summary>
+    Public Enum FileErrors
+        InvalidAccount = 60152
+    End Enum
+
     Public Enum FileType
         Unknown = 0
         OCR = 1
@@ -3891,6 +3899,13 @@ ErrorRemoveEmptyCollections:
         ProposedMatched = 1
         PartlyMatched = 2
         Matched = 3
+        ' Names the matching rules use for the states above: the proposals and the part match.
+        Unmatched = NotMatched
+        Suggested = ProposedMatched
+        MatchedOnAmount = ProposedMatched
+        AddressMatched = ProposedMatched
+        ManyDistributed = ProposedMatched
+        Part_Matched = PartlyMatched
     End Enum
 
     Public Enum MatchType
@@ -3899,6 +3914,16 @@ ErrorRemoveEmptyCollections:
         MatchedOnCustomer = 1
         MatchedOnGL = 2
         MatchedOnSupplier = 3
+        ' Matched is the invoice match, MatchedOnA_Account the posting on the customer's account;
+        ' the special rules' own kinds have numbers of their own.
+        Matched = MatchedOnInvoice
+        MatchedOnA_Account = MatchedOnCustomer
+        MatchedOnKID = 4
+        ExactOCR = 5
+        ByEmptySpecialMatch = 6
+        MatchedOnLevel2AndKID = 7
+        MatchedOnCredit = 8
+        Matched_on_Amount = 9
     End Enum
 
     Public Enum NotificationParty

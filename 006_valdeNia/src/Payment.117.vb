@@ -148,8 +148,8 @@ Partial Public Class Payment
         Public Sub New(ByVal Message As String,
                        ByVal Inner As Exception,
                        ByVal ErrorPayment As Payment,
-                       ByVal LastLineRead As String,
-                       ByVal FilenameImported As String)
+                       Optional ByVal LastLineRead As String = "",
+                       Optional ByVal FilenameImported As String = "")
             MyBase.New(Message, Inner)
             Me.oErrorPayment = ErrorPayment
             Me.sLastLineRead = LastLineRead

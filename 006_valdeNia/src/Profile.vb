@@ -94,6 +94,11 @@ Imports valdeNia.Constants
         Changed = 3
         NewCol = 4
         Deleted = 5
+        ' Names the numbering of payments uses: a part of the profile changed, a record to save,
+        ' and nothing left to save once saved.
+        ChangePartOfProfile = ChangeUnder
+        ChangeOrSaveRecord = Changed
+        UnGetRead = NoChange
     End Enum
     Public Property FileSetups() As FileSetups
         Get
