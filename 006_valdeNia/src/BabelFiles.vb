@@ -3905,7 +3905,12 @@ ErrorRemoveEmptyCollections:
         MatchedOnAmount = ProposedMatched
         AddressMatched = ProposedMatched
         ManyDistributed = ProposedMatched
+        Proposed = ProposedMatched
         Part_Matched = PartlyMatched
+        ' Left to manual matching: counted with the partly matched items.
+        Manual = PartlyMatched
+        Manually = PartlyMatched
+        PartlyMatchedByUser = PartlyMatched
     End Enum
 
     Public Enum MatchType
@@ -3914,16 +3919,34 @@ ErrorRemoveEmptyCollections:
         MatchedOnCustomer = 1
         MatchedOnGL = 2
         MatchedOnSupplier = 3
-        ' Matched is the invoice match, MatchedOnA_Account the posting on the customer's account;
-        ' the special rules' own kinds have numbers of their own.
+        ' Names the rules use for the kinds above (None is an open invoice, Matched the invoice
+        ' match, the account names the posting on the customer's account); the special rules'
+        ' own kinds have numbers of their own.
+        None = OpenInvoice
         Matched = MatchedOnInvoice
+        MatchedOnInvoiceNo = MatchedOnInvoice
         MatchedOnA_Account = MatchedOnCustomer
+        MatchedOnAccount = MatchedOnCustomer
+        MatchedOnGLAccount = MatchedOnGL
         MatchedOnKID = 4
         ExactOCR = 5
         ByEmptySpecialMatch = 6
         MatchedOnLevel2AndKID = 7
         MatchedOnCredit = 8
         Matched_on_Amount = 9
+        MatchedExact = 10
+        MatchedNotMatched = 11
+        MatchedOnClient = 12
+        MatchedOnCustomerAndInvoiceNo = 13
+        MatchedOnCustomerIDAndInvoiceNo = 14
+        MatchedOnOCR = 15
+        MatchedOnPelnoVikID = 16
+        MatchedOnProprietary = 17
+        MatchedOnUnique_Id = 18
+        MultiReference = 19
+        [Partial] = 20
+        PartlyMatchedOnClientAndInvoice = 21
+        ByVirtualInvoiceNo = 22
     End Enum
 
     Public Enum NotificationParty
