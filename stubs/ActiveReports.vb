@@ -903,6 +903,11 @@ Namespace DataDynamics.ActiveReports.Document
             Name = sName
         End Sub
 
+        ''' <summary>Lets go of the printed pages.</summary>
+        Public Sub Dispose()
+            Pages.Clear()
+        End Sub
+
         ''' <summary>Prints the pages as plain text on the printer named in Printer, or the default one.</summary>
         Public Function Print(ByVal bShowPrintDialog As Boolean, ByVal bShowPrintProgressDialog As Boolean, ByVal bUsePrintingThread As Boolean) As Boolean
             Dim iPage As Integer = 0

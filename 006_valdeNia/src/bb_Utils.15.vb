@@ -457,7 +457,7 @@ TranslateToSignedAmount_Err:
 
         ' BBDB_CONNECTIONSTRING takes priority over every other setting and is used verbatim, so
         ' its password is never decrypted.
-        If Not EmptyString(ConfigurationManager.AppSettings.Item("BBDB_CONNECTIONSTRING")) Then
+        If Not EmptyString((ConfigurationManager.AppSettings.Item("BBDB_CONNECTIONSTRING"))) Then
             sConnectionString = ConfigurationManager.AppSettings.Item("BBDB_CONNECTIONSTRING")
         Else
 

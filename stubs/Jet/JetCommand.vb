@@ -102,7 +102,7 @@ Namespace JetStandIn
 
         Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
             Dim c As DbCommand = Inner()
-            Return New JetDataReader(c.ExecuteReader(behavior))
+            Return New JetDataReader(c.ExecuteReader(behavior), c)
         End Function
     End Class
 
@@ -110,13 +110,17 @@ Namespace JetStandIn
         Inherits DbDataReader
 
         Friend ReadOnly Inner As DbDataReader
+        ' The SQLite command of the rows: SQLite holds its read lock until the command is disposed.
+        Private ReadOnly oCommand As DbCommand
 
-        Friend Sub New(ByVal oInner As DbDataReader)
+        Friend Sub New(ByVal oInner As DbDataReader, ByVal oInnerCommand As DbCommand)
             Inner = oInner
+            oCommand = oInnerCommand
         End Sub
         ' Shares the other's rows (the same reader under another part's type).
         Protected Sub New(ByVal oOther As JetDataReader)
             Inner = oOther.Inner
+            oCommand = oOther.oCommand
         End Sub
 
         Public ReadOnly Property Link As JetLink
@@ -265,6 +269,7 @@ Namespace JetStandIn
         End Function
         Public Overrides Sub Close()
             Inner.Close()
+            oCommand.Dispose()
         End Sub
         Public Overrides Function GetEnumerator() As IEnumerator
             Return New DbEnumerator(Me)
