@@ -98,7 +98,7 @@ Namespace JetStandIn
             If State = ConnectionState.Open Then Throw New InvalidOperationException("The connection is already open.")
             Inner = JetFactory.Sqlite.CreateConnection
             ' As Jet: a missing database file is an error, not a new database.
-            Inner.ConnectionString = "Data Source=" & FileName() & ";Version=3;FailIfMissing=True"
+            Inner.ConnectionString = "Data Source=" & FileName() & ";Version=3;FailIfMissing=True;Journal Mode=Wal"
             Inner.Open()
             ' As Jet lets one connection commit while another reads, SQLite's write-ahead log.
             Using c As DbCommand = Inner.CreateCommand
