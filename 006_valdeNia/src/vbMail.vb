@@ -28,7 +28,7 @@ Public Class vbMail
     Private Const mapCcList As Integer = 2
     Private Const mapBccList As Integer = 3
     Public Sub New()
-        s_eMailSMTPHost = mapOrigList
+        s_eMailSMTPHost = ""
         b_Email_SMTP = False
         aMailReceiver = Nothing
         s_Subject = ""
