@@ -253,6 +253,17 @@ Partial Public Class DAL
             End If
         End If
     End Function
+    ''' <summary>
+    ''' The address of the ERP's service: the Url= part of the ERP connection string, where the
+    ''' profile gives one (up to the next ";"), else sAddress, the service's own address.
+    ''' </summary>
+    Friend Function ERPServiceURL(ByVal sAddress As String) As String
+        Dim iPos As Integer = InStr(sERPConnectionString, "Url=", CompareMethod.Text)
+        If iPos = 0 Then Return sAddress
+        Dim sURL As String = Mid$(sERPConnectionString, iPos + 4)
+        If InStr(sURL, ";") > 0 Then sURL = Left$(sURL, InStr(sURL, ";") - 1)
+        Return sURL
+    End Function
 #End Region
 End Class
 #End If

@@ -178,7 +178,7 @@ Partial Public Class DAL
 
                         ' Path order: entity, api, tenant, environment, version, company id,
                         ' endpoint, then the filter.
-                        sURL = "https://bc-api.erp-gateway.example:7048/" & strEntity & "/api/" & strCompanyTenant & "/" & strEnv & "/" & strVersion & "/companies(" & strCompanyId & ")/" & sInvoiceNo & sFilter
+                        sURL = ERPServiceURL("https://bc-api.erp-gateway.example:7048/") & strEntity & "/api/" & strCompanyTenant & "/" & strEnv & "/" & strVersion & "/companies(" & strCompanyId & ")/" & sInvoiceNo & sFilter
                         If bDebug Then
                             MsgBox("url: " & sURL)
                         End If

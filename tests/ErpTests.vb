@@ -1,0 +1,98 @@
+Imports System.Configuration
+Imports Xunit
+
+''' <summary>
+''' The DAL's ERP lookups for matching, against the stand-in ERP services of stubs/Servers on this
+''' machine, at the ERP_Server address of tests/app.config, which the ERP profile's connection
+''' string (DB_Profile) names.
+''' </summary>
+Public Class ErpTests
+    Implements IDisposable
+
+    Private ReadOnly oCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private ReadOnly oServer As New Servers.ErpRestServer("pelnovik", "erp-secret")
+
+    Public Sub New()
+        ' The connector reads amounts as its users' machines do, with a decimal comma.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("nb-NO")
+        oServer.Start(ConfigurationManager.AppSettings("ERP_Server"))
+        oServer.Add(New Servers.ErpRestServer.Entry With {.Name = "Fjordkraft AS", .CustomerNo = "C100", .DocumentNo = "10023",
+            .Amount = 1250.5D, .CurrencyCode = "NOK", .Address = "Kaigata 3", .City = "Bergen", .PostCode = "5016",
+            .DueDate = New Date(2024, 3, 15), .PostingDate = New Date(2024, 2, 15)})
+        oServer.Add(New Servers.ErpRestServer.Entry With {.Name = "Havbruk AS", .CustomerNo = "C200", .DocumentNo = "10024",
+            .Amount = 300D, .CurrencyCode = "", .DueDate = New Date(2024, 3, 20), .PostingDate = New Date(2024, 2, 20)})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        oServer.Stop()
+        Threading.Thread.CurrentThread.CurrentCulture = oCulture
+    End Sub
+
+    ' The program's database with company 1's ERP profile 1: the ERP's web service for company
+    ' ZENRITEC_NO, user pelnovik and the password given.
+    Private Shared Function NewERPDal(ByVal sPassword As String) As valdeNia.DAL
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & sFile
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql"))
+                k.ExecuteNonQuery()
+                k.CommandText = "INSERT INTO DB_Profile (Constring1, Constring2, UID, PWD, DBProfile_ID, Name, ProviderType, DatabaseType, Company_ID) " &
+                    "VALUES (@c, '', 'pelnovik', '', 1, 'ERP', @p, 0, 1)"
+                AddParameter(k, "@c", "Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/;PWD=" & sPassword & ";Company=ZENRITEC_NO")
+                AddParameter(k, "@p", CInt(valdeNia.DAL.ProviderType.WCF))
+                k.ExecuteNonQuery()
+            End Using
+        End Using
+        Environment.SetEnvironmentVariable("BabelBase", sFile)
+        ' As the automatic matching opens its ERP lookups.
+        Dim oDal As New valdeNia.DAL
+        oDal.TypeOfMatching = valdeNia.DAL.MatchingType.Automatic
+        oDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
+        oDal.Company_ID = 1
+        oDal.DBProfile_ID = 1
+        Assert.True(oDal.ConnectToDB(), oDal.ErrorMessage & oDal.InnerException?.ToString())
+        Return oDal
+    End Function
+
+    Private Shared Sub AddParameter(ByVal k As Data.Common.DbCommand, ByVal sName As String, ByVal oValue As Object)
+        Dim p As Data.Common.DbParameter = k.CreateParameter()
+        p.ParameterName = sName
+        p.Value = oValue
+        k.Parameters.Add(p)
+    End Sub
+
+    <Fact>
+    Public Sub RestLookup_FindsTheOpenEntryOfTheInvoiceNo()
+        Dim oDal As valdeNia.DAL = NewERPDal("erp-secret")
+        oDal.SQL = "customers,""documentNo"",""10023"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Assert.True(oDal.Reader_ReadRecord())
+        Assert.Equal("10023", oDal.Reader_GetString("BBRET_InvoiceNo"))
+        Assert.Equal("125050", oDal.Reader_GetString("BBRET_Amount"))
+        Assert.Equal("C100", oDal.Reader_GetString("BBRET_CustomerNo"))
+        Assert.Equal("Fjordkraft AS", oDal.Reader_GetString("BBRET_Name"))
+        Assert.Equal("NOK", oDal.Reader_GetString("BBRET_Currency"))
+        Assert.Equal("1", oDal.Reader_GetString("BBRET_Filter"))
+        Assert.False(oDal.Reader_ReadRecord())
+    End Sub
+
+    <Fact>
+    Public Sub RestLookup_ByAmountShareGivesEachPart_AndAWrongPasswordIsReported()
+        ' "600/2": the amount looked for is a share of the payment; an entry without currency is
+        ' in the company's own.
+        Dim oDal As valdeNia.DAL = NewERPDal("erp-secret")
+        oDal.SQL = "customers,""amount"",""600/2"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Assert.True(oDal.Reader_ReadRecord())
+        Assert.Equal("10024", oDal.Reader_GetString("BBRET_InvoiceNo"))
+        Assert.Equal("NOK", oDal.Reader_GetString("BBRET_Currency"))
+
+        Dim oRefused As valdeNia.DAL = NewERPDal("wrong")
+        oRefused.SQL = "customers,""documentNo"",""10023"""
+        Assert.False(oRefused.Reader_Execute(-1))
+        Assert.Contains("401", oRefused.ErrorMessage)
+    End Sub
+
+End Class
