@@ -1243,6 +1243,11 @@ Namespace MSXML2
                 Document.RemoveAll()
                 moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0, "", 0)
                 Return False
+            Catch ex As ArgumentException
+                ' No path at all (an empty or unset name): nothing to load, as for a missing file.
+                Document.RemoveAll()
+                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0, "", 0)
+                Return False
             Catch ex As XmlSchemaException
                 Document.RemoveAll()
                 moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_INVALID, ex.Message, sUrl, ex.LineNumber, ex.LinePosition, SourceLine(sSource, ex.LineNumber), 0)

@@ -305,10 +305,10 @@ Partial Module vb_Utils
 
     End Function
     ''' <summary>
-    ''' sString is ByRef and is rewritten to "YYYY/MM/DD" before IsDate, so the caller sees the
-    ''' changed value. Years 1900 to 2100 inclusive are allowed.
+    ''' sString (YYYYMMDD) is rewritten to "YYYY/MM/DD" for IsDate; the caller's value stays as it
+    ''' was, for StringToDate to convert. Years 1900 to 2100 inclusive are allowed.
     ''' </summary>
-    Public Function StringContainsValidDate(ByRef sString As String) As Boolean
+    Public Function StringContainsValidDate(ByVal sString As String) As Boolean
         'Checks that a string can be converted to a date
 
         StringContainsValidDate = False
