@@ -21,6 +21,8 @@ Public Class ErpTests
             .DueDate = New Date(2024, 3, 15), .PostingDate = New Date(2024, 2, 15)})
         oServer.Add(New Servers.ErpRestServer.Entry With {.Name = "Havbruk AS", .CustomerNo = "C200", .DocumentNo = "10024",
             .Amount = 300D, .CurrencyCode = "", .DueDate = New Date(2024, 3, 20), .PostingDate = New Date(2024, 2, 20)})
+        oServer.Add(New Servers.ErpRestServer.Entry With {.Name = "Havbruk AS", .CustomerNo = "C200", .DocumentNo = "10019",
+            .Amount = 450D, .CurrencyCode = "NOK", .Reference = "0001001900", .Open = False, .DueDate = New Date(2024, 1, 20)})
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -28,9 +30,9 @@ Public Class ErpTests
         Threading.Thread.CurrentThread.CurrentCulture = oCulture
     End Sub
 
-    ' The program's database with company 1's ERP profile 1: the ERP's web service for company
-    ' ZENRITEC_NO, user pelnovik and the password given.
-    Private Shared Function NewERPDal(ByVal sPassword As String) As valdeNia.DAL
+    ' The program's database with company 1's ERP profile 1: a web service for user pelnovik, with
+    ' the connection string given (the service's company, password and address).
+    Private Shared Function NewERPDal(ByVal sConnection As String) As valdeNia.DAL
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
             c.ConnectionString = "Data Source=" & sFile
@@ -40,7 +42,7 @@ Public Class ErpTests
                 k.ExecuteNonQuery()
                 k.CommandText = "INSERT INTO DB_Profile (Constring1, Constring2, UID, PWD, DBProfile_ID, Name, ProviderType, DatabaseType, Company_ID) " &
                     "VALUES (@c, '', 'pelnovik', '', 1, 'ERP', @p, 0, 1)"
-                AddParameter(k, "@c", "Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/;PWD=" & sPassword & ";Company=ZENRITEC_NO")
+                AddParameter(k, "@c", sConnection)
                 AddParameter(k, "@p", CInt(valdeNia.DAL.ProviderType.WCF))
                 k.ExecuteNonQuery()
             End Using
@@ -63,9 +65,14 @@ Public Class ErpTests
         k.Parameters.Add(p)
     End Sub
 
+    ' The OData service of company ZENRITEC_NO, at the address its profile gives.
+    Private Shared Function ZenritecDal(ByVal sPassword As String) As valdeNia.DAL
+        Return NewERPDal("Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/;PWD=" & sPassword & ";Company=ZENRITEC_NO")
+    End Function
+
     <Fact>
     Public Sub RestLookup_FindsTheOpenEntryOfTheInvoiceNo()
-        Dim oDal As valdeNia.DAL = NewERPDal("erp-secret")
+        Dim oDal As valdeNia.DAL = ZenritecDal("erp-secret")
         oDal.SQL = "customers,""documentNo"",""10023"""
         Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
         Assert.True(oDal.Reader_ReadRecord())
@@ -82,17 +89,32 @@ Public Class ErpTests
     Public Sub RestLookup_ByAmountShareGivesEachPart_AndAWrongPasswordIsReported()
         ' "600/2": the amount looked for is a share of the payment; an entry without currency is
         ' in the company's own.
-        Dim oDal As valdeNia.DAL = NewERPDal("erp-secret")
+        Dim oDal As valdeNia.DAL = ZenritecDal("erp-secret")
         oDal.SQL = "customers,""amount"",""600/2"""
         Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
         Assert.True(oDal.Reader_ReadRecord())
         Assert.Equal("10024", oDal.Reader_GetString("BBRET_InvoiceNo"))
         Assert.Equal("NOK", oDal.Reader_GetString("BBRET_Currency"))
 
-        Dim oRefused As valdeNia.DAL = NewERPDal("wrong")
+        Dim oRefused As valdeNia.DAL = ZenritecDal("wrong")
         oRefused.SQL = "customers,""documentNo"",""10023"""
         Assert.False(oRefused.Reader_Execute(-1))
         Assert.Contains("401", oRefused.ErrorMessage)
+    End Sub
+
+    ' The invoice search of company SOLVETRO, at the WEBSERVICE_URL setting: an invoice found by its
+    ' customer; one that is paid comes back, filtered out.
+    <Fact>
+    Public Sub InvoiceSearch_FindsTheCustomersInvoices_AndMarksAPaidOneFilteredOut()
+        Dim oDal As valdeNia.DAL = NewERPDal("PWD=erp-secret;Company=SOLVETRO")
+        oDal.SQL = "invoices,""CustomerID"",""C200"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Dim aRows As New List(Of String)
+        Do While oDal.Reader_ReadRecord()
+            aRows.Add(oDal.Reader_GetString("BBRET_InvoiceNo") & " " & oDal.Reader_GetString("BBRET_Amount") & " " &
+                oDal.Reader_GetString("BBRET_MatchID") & " " & oDal.Reader_GetString("BBRET_Filter"))
+        Loop
+        Assert.Equal({"10024 30000  1", "10019 0 0001001900 0"}, aRows)
     End Sub
 
 End Class

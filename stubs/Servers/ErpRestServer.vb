@@ -1,10 +1,13 @@
-' Stand-in for an ERP's REST service (an OData API of open customer ledger entries, which the
-' core's DAL asks for its matching lookups: DAL.RunWCF_ZENRITEC): an HTTP server on this machine
-' (System.Net.HttpListener) at the address given to Start, which the ERP profile's connection
-' string names (Url=). It keeps the entries it is given in memory, asks for the user and password
-' it was given (Basic authentication), and answers GET .../companies(<id>)/customers?$filter=...
-' with the entries that the filter picks ("field eq value", joined by spaces or "and", and
-' "contains(field, 'text')"), as JSON, each entry's "name" first.
+' Stand-in for the ERPs' REST services of open customer entries that the core's DAL asks for its
+' matching lookups: an HTTP server on this machine (System.Net.HttpListener) at the address given
+' to Start, which the ERP profile's connection string (Url=) or the WEBSERVICE_URL setting names.
+' It keeps the entries it is given in memory, asks for the user and password it was given (Basic
+' authentication), and answers, as JSON with each entry's "name" first:
+' - GET .../companies(<id>)/customers?$filter=... (DAL.RunWCF_ZENRITEC): the entries that the
+'   OData filter picks ("field eq value", joined by spaces or "and", and "contains(field, 'text')");
+' - POST .../accounting/invoices/search with one form pair "Key=value" (DAL.RunWCF_Naviga): the
+'   entries whose InvoiceID, CustomerID, ExternalRef or InvoiceBalanceValue is the value, or whose
+'   name (NameSearchString) or address (AddressSearchString) holds it.
 Option Strict Off
 Option Explicit On
 
@@ -28,6 +31,7 @@ Namespace Servers
             Public Address As String = ""
             Public City As String = ""
             Public PostCode As String = ""
+            Public Reference As String = ""
             Public DueDate As Date
             Public PostingDate As Date
             Public Open As Boolean = True
@@ -91,6 +95,9 @@ Namespace Servers
                 iStatus = 401
                 Return "{""error"":{""message"":""Authentication failed""}}"
             End If
+            If oRequest.HttpMethod = "POST" AndAlso oRequest.Url.AbsolutePath.EndsWith("/accounting/invoices/search") Then
+                Return Search(New IO.StreamReader(oRequest.InputStream).ReadToEnd())
+            End If
             Dim oPath As Match = Regex.Match(oRequest.Url.AbsolutePath, "/companies\(([^)]*)\)/([^/]+)$")
             If Not oPath.Success OrElse oPath.Groups(2).Value <> "customers" Then
                 iStatus = 404
@@ -119,6 +126,45 @@ Namespace Servers
                 oJson.Append(",""postingDate"":").Append(Quote(e.PostingDate.ToString("yyyy-MM-dd")))
                 oJson.Append(",""open"":").Append(If(e.Open, "true", "false")).Append("}")
             Next
+            Return oJson.Append("]}").ToString()
+        End Function
+
+        ' The invoices whose field, as the form pair "Key=value" names it, is or holds the value.
+        Private Function Search(ByVal sForm As String) As String
+            Dim iEquals As Integer = sForm.IndexOf("="c)
+            If iEquals < 0 Then Throw New ArgumentException("No search: " & sForm)
+            Dim sKey As String = sForm.Substring(0, iEquals)
+            Dim sValue As String = Uri.UnescapeDataString(sForm.Substring(iEquals + 1).Replace("+", " "))
+            Dim oJson As New StringBuilder("{""items"":[")
+            Dim bFirst As Boolean = True
+            SyncLock aEntries
+                For Each e As Entry In aEntries
+                    Dim bPicked As Boolean
+                    Select Case sKey
+                        Case "InvoiceID" : bPicked = e.DocumentNo = sValue
+                        Case "CustomerID" : bPicked = e.CustomerNo = sValue
+                        Case "ExternalRef" : bPicked = e.Reference = sValue
+                        Case "InvoiceBalanceValue" : bPicked = e.Amount = Decimal.Parse(sValue, CultureInfo.InvariantCulture)
+                        Case "NameSearchString" : bPicked = e.Name.IndexOf(sValue, StringComparison.OrdinalIgnoreCase) >= 0
+                        Case "AddressSearchString" : bPicked = e.Address.IndexOf(sValue, StringComparison.OrdinalIgnoreCase) >= 0
+                        Case Else : Throw New ArgumentException("Unknown search: " & sKey)
+                    End Select
+                    If bPicked Then
+                        If Not bFirst Then oJson.Append(",")
+                        bFirst = False
+                        oJson.Append("{""name"":").Append(Quote(e.Name))
+                        oJson.Append(",""ID"":").Append(Quote(e.DocumentNo))
+                        oJson.Append(",""CustomerNo"":").Append(Quote(e.CustomerNo))
+                        oJson.Append(",""CustomerName"":").Append(Quote(e.Name))
+                        oJson.Append(",""ExternalRef"":").Append(Quote(e.Reference))
+                        oJson.Append(",""Balance"":").Append(If(e.Open, e.Amount, 0D).ToString("0.00", CultureInfo.InvariantCulture))
+                        oJson.Append(",""TotalAmount"":").Append(e.Amount.ToString("0.00", CultureInfo.InvariantCulture))
+                        oJson.Append(",""DueDate"":").Append(Quote(e.DueDate.ToString("yyyy-MM-dd")))
+                        oJson.Append(",""CurrencyCode"":").Append(Quote(e.CurrencyCode))
+                        oJson.Append(",""Address"":").Append(Quote(e.Address)).Append("}")
+                    End If
+                Next
+            End SyncLock
             Return oJson.Append("]}").ToString()
         End Function
 
