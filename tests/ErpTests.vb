@@ -1,6 +1,10 @@
 Imports System.Configuration
 Imports Xunit
 
+' The program's database is named by one setting of the process (BabelBase), which the tests that
+' use it set each to a new database: they run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The DAL's ERP lookups for matching, against the stand-in ERP services of stubs/Servers on this
 ''' machine, at the ERP_Server address of tests/app.config, which the ERP profile's connection
