@@ -339,7 +339,7 @@ Partial Module Start
     ''' exports it as a PDF to sReportPath. If the folder cannot be created, a message is shown and
     ''' no report is made.
     ''' </summary>
-    Private Sub Visma_ReportPayments(ByVal oBabel As BabelFile, ByVal sReportPath As String, ByVal sHeading As String, ByVal oMyDal As valdeNia.DAL, ByRef sBBDatabase As String)
+    Private Sub Visma_ReportPayments(ByVal oBabel As valdeNia.BabelFile, ByVal sReportPath As String, ByVal sHeading As String, ByVal oMyDal As valdeNia.DAL, ByRef sBBDatabase As String)
         ' ---------------------------------------
         ' WE HAVE PLOWED THROUGH ALL THE IMPORTED FILES
         ' PREVIEW ERROR MESSAGE AND LIST OF PAYMENTS

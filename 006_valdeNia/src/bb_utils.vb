@@ -6,7 +6,7 @@ Imports System.Security.Cryptography
 Imports System.Security.Cryptography.X509Certificates
 Imports Microsoft.Identity.Client
 
-Partial Module bb_utils
+Public Partial Module bb_utils
     Public Declare Function ExitProcess Lib "kernel32" (ByVal exitCode As Integer) As Integer
     Public Declare Sub CoUninitialize Lib "ole32" ()
     Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer

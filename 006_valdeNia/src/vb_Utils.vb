@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
 Imports Microsoft.VisualBasic.Compatibility
 
 Imports System.IO
-Partial Module vb_Utils
+Public Partial Module vb_Utils
 
     Private bValidationErrorExists As Boolean
     Private bValidationWarningExists As Boolean
