@@ -18,19 +18,19 @@ Partial Module Start
         If Not bSilent Then
             frmProgress.Show()
             bProgressShown = True
-            frmProgress.Refresh()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
     Public Sub ProgressText(ByVal sText As String)
         If bProgressShown Then
             frmProgress.lblAction1.Text = sText
-            frmProgress.Refresh()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
     Public Sub ProgressPos(ByVal iPos As Short)
         If bProgressShown Then
             frmProgress.prgActionProgress.Value = iPos
-            frmProgress.Refresh()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
     Public Sub ShowProgressBar2()
@@ -49,19 +49,19 @@ Partial Module Start
     Public Sub ProgressText2(ByVal sText As String)
         If bProgressShown Then
             frmProgress.lblProsess2.Text = sText
-            frmProgress.Refresh()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
     Public Sub ProgressText3(ByVal sText As String)
         If bProgressShown Then
             frmProgress.lblProsess3.Text = sText
-            frmProgress.Refresh()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
     Public Sub ProgressPos3(ByVal iPos As Short)
         If bProgressShown Then
             frmProgress.prgActionProsess3.Value = iPos
-            frmProgress.Refresh()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
     ''' <summary>
@@ -70,7 +70,7 @@ Partial Module Start
     Public Sub ProgressPercentage3(ByVal nFraction As Double)
         If bProgressShown Then
             frmProgress.lblPercent3.Text = Format(nFraction, "0 %")
-            frmProgress.Refresh()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
     Public Sub ProgressStop()
