@@ -112,7 +112,7 @@ Partial Friend Class frmSQLStatements
         ' Icon files are numbered by 1-based list position. The first rule uses find_1.bmp, and
         ' with no selection (index -1) the name becomes find_0.bmp. Trim removes the leading space
         ' that Str adds, so Str(3) gives "3".
-        If RunTime() Then
+        If vb_Utils.RunTime() Then
             sPath = My.Application.Info.DirectoryPath & "\Graphics"
             sTargetPath = My.Application.Info.DirectoryPath
         Else
@@ -264,7 +264,7 @@ ErrorCheck:
             oFrmSQL.txtDescription.Text = Trim(sQueryDescription)
         End If
 
-        ShowForm(oFrmSQL, vbModal, Me)
+        VB6.ShowForm(oFrmSQL, 1, Me)
 
         ' Save any changes;
         If oFrmSQL.AnythingChanged() Then
@@ -346,7 +346,7 @@ ErrorCheck:
         ' Cancel is read and written back unchanged, so this handler never blocks closing.
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing Then
+        If UnloadMode = System.Windows.Forms.CloseReason.UserClosing And Me.Visible Then
             Dim bRuleChanged As Boolean
             bRuleChanged = CheckIfRuleIsChanged(lstMatchingRules.SelectedIndex)
 
@@ -412,7 +412,7 @@ ErrorCheck:
     Public Sub IconRename(ByRef iOldIndex As Short, ByRef iNewIndex As Short)
         Dim sPath As String
 
-        If RunTime() Then
+        If vb_Utils.RunTime() Then
             sPath = My.Application.Info.DirectoryPath
         Else
             sPath = "c:\projects\pelnovik\graphics"
