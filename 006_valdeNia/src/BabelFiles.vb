@@ -2819,6 +2819,7 @@ ErrorRemoveEmptyCollections:
         SwedishClearingAccount = SE_Bankaccount
         BBAN = SE_Bankaccount
         SE_PGNumber_BGNumber = 4604
+        IBAN = 4605
     End Enum
 
     Public Enum BackupType
@@ -3012,6 +3013,10 @@ ErrorRemoveEmptyCollections:
         Canada = 211
         USA = 212
         Australia = 301
+        ' Names the country lookups use for the countries above.
+        GreatBritain = Great_Britain
+        Luxembourg = Luxemburg
+        HongKong = Hong_Kong
     End Enum
 
     Public Enum Encoding
