@@ -352,7 +352,7 @@ Partial Module Start
                                         ' BankByCode is still 0, so a bank already set on the
                                         ' file is kept.
                                         If oBabel.BankByCode = 0 Or oBabel.BankByCode = 0 Then
-                                            oBabel.BankByCode = bb_utils.Visma_BankNameToeBank(sSenderCountryCode)
+                                            oBabel.BankByCode = valdeNia.bb_utils.Visma_BankNameToeBank(sSenderCountryCode)
                                         End If
 
                                     Case 35041     ' Default currency

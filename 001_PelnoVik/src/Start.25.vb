@@ -199,7 +199,7 @@ Partial Module Start
                                         ' an invoice amount of 250.00. A NULL or empty CAm leaves
                                         ' the invoice amount at its default, and that value is
                                         ' still added to nAmount.
-                                        oInvoice.MON_InvoiceAmount = ConvertToAmountNet(oMyDal.Reader_GetString("AmountCurrency"), , ".,") * -1
+                                        oInvoice.MON_InvoiceAmount = ConvertToAmountNet(oMyDal.Reader_GetString("AmountCurrency"), "", ".,") * -1
                                     End If
                                     nAmount = nAmount + oInvoice.MON_InvoiceAmount
                                     oInvoice.StatusCode = oPayment.StatusCode
@@ -395,7 +395,7 @@ Partial Module Start
                                         oInvoice.StatusCode = oPayment.StatusCode
                                         sTmp = oMyDal.Reader_GetString("AmountCurrency")
                                         If Not EmptyString(sTmp) Then
-                                            oInvoice.MON_InvoiceAmount = ConvertToAmountNet(oMyDal.Reader_GetString("AmountCurrency"), , ".,") * -1
+                                            oInvoice.MON_InvoiceAmount = ConvertToAmountNet(oMyDal.Reader_GetString("AmountCurrency"), "", ".,") * -1
                                         End If
                                         nPaymentAmount = nPaymentAmount + oInvoice.MON_InvoiceAmount
                                         nAmount = nAmount + oInvoice.MON_InvoiceAmount

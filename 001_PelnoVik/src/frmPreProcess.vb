@@ -777,6 +777,22 @@ Public Class frmPreProcess
         Me.Close()
     End Sub
 
+    ''' <summary>
+    ''' Mails the analysed file with the errors found (line, text, sample) to the receiver typed in.
+    ''' </summary>
+    Private Sub cmdMail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim oMail As New valdeNia.vbMail
+        Dim i As Integer
+        oMail.AddReceivers(Trim(txtEMailReceiver.Text))
+        oMail.Subject = "PelnoVik: " & sFileName
+        oMail.Body = lblErrorsFound.Text & vbCrLf
+        For i = 0 To aErrArray.GetUpperBound(1)
+            oMail.Body = oMail.Body & aErrArray(2, i) & " " & aErrArray(0, i) & " " & aErrArray(1, i) & vbCrLf
+        Next i
+        oMail.AddAttachment(sFileName)
+        oMail.Send()
+    End Sub
+
     Private Sub cmdView_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdView.Click
         Dim oBabelFiles As valdeNia.BabelFiles
         Dim oBabelFile As valdeNia.BabelFile

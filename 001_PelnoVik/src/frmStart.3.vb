@@ -50,7 +50,7 @@ Partial Friend Class frmStart
                 End If
                 ' A backup is made before anything is moved. If it fails, the database is left
                 ' untouched.
-                If MakeACopyOfBBDB(Nothing, False, , False, "", 5, False) Then
+                If MakeACopyOfBBDB(Nothing, False, valdeNia.BabelFiles.BackupType.Unknown, False, "", 5, False) Then
 
                     ' The lock file is checked again after the backup because another user can
                     ' open the database while the copy is being made. Compacting a locked file
@@ -99,7 +99,7 @@ Partial Friend Class frmStart
                     MsgBox(LRS(60220), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, LRS(60221))
                     Exit Sub
                 End If
-                If MakeACopyOfBBDB(Nothing, False, , False, "", 5, False) Then
+                If MakeACopyOfBBDB(Nothing, False, valdeNia.BabelFiles.BackupType.Unknown, False, "", 5, False) Then
 
                     If oFs.FileExists(VB.Left(aDBpath, Len(aDBpath) - 4) & ".ldb") Then
                         MsgBox(LRS(60220), MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, LRS(60221))

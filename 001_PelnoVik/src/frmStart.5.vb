@@ -575,10 +575,10 @@ ErrorFromFilename:
         ' The profile is saved only on success; it is reloaded on both branches.
         If bCSOk Then
             oProfile = oCSSetupObj.Profile
-            oProfile.Save()
-            oProfile.Load()
+            oProfile.Save(1)
+            oProfile.Load(1)
         Else
-            oProfile.Load()
+            oProfile.Load(1)
         End If
 
     End Sub
@@ -599,7 +599,7 @@ ErrorFromFilename:
             ' 03.01.2017
             ' Security in BB;
         Else
-            oProfile.Load()
+            oProfile.Load(1)
         End If
 
         Me.Cursor = Cursors.Default
@@ -623,10 +623,10 @@ ErrorFromFilename:
         oCompanySetupObj.Profile = oProfile
         bCompanyOk = oCompanySetupObj.Start()
         If bCompanyOk Then
-            oProfile.Save()
-            oProfile.Load()
+            oProfile.Save(1)
+            oProfile.Load(1)
         Else
-            oProfile.Load()
+            oProfile.Load(1)
         End If
 
     End Sub

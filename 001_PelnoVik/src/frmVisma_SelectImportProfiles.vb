@@ -220,7 +220,7 @@ ErrorHandler:
     End Function
 
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
-        Dim MsgBoxRes As System.MsgBoxResult
+        Dim MsgBoxRes As MsgBoxResult
 
         MsgBoxRes = MsgBox(LRS(35135), MsgBoxStyle.YesNo, "Visma Payment (Pelnovik)")
 

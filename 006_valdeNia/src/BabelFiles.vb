@@ -2828,6 +2828,7 @@ ErrorRemoveEmptyCollections:
         BeforeExport = 3
         AfterExport = 5
         FromSetup = 10
+        Manual = 11 ' a copy the user asks for (File menu, copy the database)
     End Enum
 
     ''' <summary>
@@ -4040,6 +4041,7 @@ ErrorRemoveEmptyCollections:
         ProfileSetup = Inside_SpecialRoutines
         ExportTime = After_Export
         Print_after_export = After_Export
+        ShortDate = 0 ' a report shown on its own, at no time of a run
     End Enum
 
     Public Enum SeqnoType
@@ -4070,6 +4072,8 @@ ErrorRemoveEmptyCollections:
         TransactionType_DirectDebit = 3
         TransactionType_eInvoice = 4
         TransactionType_OutgoingAndIncoming = 5
+        Inbetal = TransactionType_Incoming
+        Kreditnota = 6 ' a credit note
     End Enum
 
     Public Enum TypeofRecords

@@ -34,6 +34,97 @@ Option Compare Text
         End Get
     End Property
 
+    ''' <summary>
+    ''' Lists the backups of the backup path in frmBackupView: in DATABASE mode the copies of the
+    ''' database (xprofile_<n>), else the backed-up files (yyyymmdd_hhmm_<setup><I/O>..._<client>_<name>).
+    ''' Copy puts the chosen one back: the database copy over the database, a file into the folder
+    ''' of its file setup's file names. eMail mails the ticked ones. ReturnValue: -1 no backups, 0
+    ''' nothing copied, 1 copied.
+    ''' </summary>
+    Public Sub Show()
+        Dim oFs As New Scripting.FileSystemObject
+        Dim oFile As Scripting.File
+        Dim frm As frmBackupView
+        Dim sParts() As String
+        Dim sTarget As String
+        Dim i As Integer
+        Dim j As Integer
+
+        iReturn = -1
+        aFileArray = Nothing
+        If Not oFs.FolderExists(sBackUpPath) Then Exit Sub
+        i = -1
+        For Each oFile In oFs.GetFolder(sBackUpPath).Files
+            If sMode <> "DATABASE" Or oFile.Name Like "xprofile_*" Then
+                i = i + 1
+                ReDim Preserve aFileArray(7, i)
+                aFileArray(0, i) = "FALSE"
+                aFileArray(1, i) = Format(oFile.DateLastModified, "yyyyMMdd")
+                aFileArray(2, i) = Format(oFile.DateLastModified, "HHmm")
+                aFileArray(3, i) = ""
+                aFileArray(4, i) = ""
+                aFileArray(5, i) = -1 ' shown as text
+                aFileArray(6, i) = oFile.Name
+                aFileArray(7, i) = oFile.Path
+                sParts = Split(oFile.Name, "_", 5)
+                If sMode <> "DATABASE" And UBound(sParts) = 4 And Len(sParts(0)) = 8 Then
+                    aFileArray(1, i) = sParts(0)
+                    aFileArray(2, i) = sParts(1)
+                    aFileArray(3, i) = sParts(2)
+                    aFileArray(4, i) = sParts(3)
+                    aFileArray(6, i) = sParts(4)
+                    If Not oProfile Is Nothing AndAlso Val(sParts(2)) > 0 AndAlso Val(sParts(2)) <= oProfile.FileSetups.Count Then
+                        aFileArray(5, i) = oProfile.FileSetups(CInt(Val(sParts(2)))).Enum_ID
+                    End If
+                End If
+            End If
+        Next oFile
+        If i < 0 Then Exit Sub
+
+        iReturn = 0
+        frm = New frmBackupView
+        frm.lblBackupPath.Text = sBackUpPath
+        frm.SetMode(sMode)
+        frm.SendFilesArray(aFileArray)
+        frm.gridFiles.Columns.Add(New System.Windows.Forms.DataGridViewCheckBoxColumn)
+        For j = 1 To 7
+            frm.gridFiles.Columns.Add("c" & j, "")
+        Next j
+        frm.gridFiles.Columns(7).Visible = False
+        For j = 0 To i
+            frm.gridFiles.Rows.Add(False, aFileArray(1, j), aFileArray(2, j), aFileArray(3, j), aFileArray(4, j), aFileArray(5, j), aFileArray(6, j), j)
+        Next j
+        frm.iRow = 0
+        Do
+            frm.ifrmReturn = 0
+            frm.ShowDialog()
+            For j = 0 To i
+                aFileArray(0, j) = IIf(frm.gridFiles.Rows(j).Cells(0).Value = True, "TRUE", "FALSE")
+            Next j
+            If frm.ifrmReturn = 4 Then
+                eMailBackup(aFileArray)
+            End If
+        Loop While frm.ifrmReturn = 4
+
+        If frm.ifrmReturn = 1 Then
+            iElementNo = Val(frm.gridFiles.Rows(frm.iRow).Cells(7).Value)
+            sPickedFile = aFileArray(7, iElementNo)
+            eImportFormat = aFileArray(5, iElementNo)
+            If sMode = "DATABASE" Then
+                sTarget = BB_DatabasePath(False, True, True)
+            Else
+                sTarget = oProfile.FileSetups(CInt(Val(aFileArray(3, iElementNo)))).FileNameIn1
+                If InStr(aFileArray(3, iElementNo), "O") > 0 Then
+                    sTarget = oProfile.FileSetups(CInt(Val(aFileArray(3, iElementNo)))).FileNameOut1
+                End If
+                sTarget = oFs.GetParentFolderName(sTarget) & "\" & aFileArray(6, iElementNo)
+            End If
+            oFs.CopyFile(sPickedFile, sTarget, True)
+            iReturn = 1
+        End If
+        frm.Close()
+    End Sub
+
     Public Sub Class_Terminate_Renamed()
 
     End Sub

@@ -1633,6 +1633,13 @@ Partial Public Class Payment
             iFilenameOut_ID = Value
         End Set
     End Property
+    ''' <summary>
+    ''' The output file of the account's client in file setup iFileSetup_ID (as an import finds it).
+    ''' </summary>
+    Public Function VB_SetFilenameOut_ID(ByRef sI_Account As String, ByRef sOwnRef As String, ByRef oProfile As Profile, ByRef iFileSetup_ID As Short) As Short
+        FileSetup_ID(iFileSetup_ID)
+        VB_SetFilenameOut_ID = CheckAccountNo(sI_Account, sOwnRef, oProfile)
+    End Function
 
     Public Property VoucherNo() As String
         Get

@@ -99,6 +99,7 @@ Imports valdeNia.Constants
         ChangePartOfProfile = ChangeUnder
         ChangeOrSaveRecord = Changed
         UnGetRead = NoChange
+        bbChanged = Changed
     End Enum
     Public Property FileSetups() As FileSetups
         Get

@@ -463,7 +463,7 @@ TranslateToSignedAmount_Err:
 
             ' Forsøk fra BB
             If BB_UseSQLServer() Then
-                sConnectionString = ConfigurationManager.AppSettings.Item("BB_CONNECTIONSTRING")
+                sConnectionString = If(GetEnvironment("BB_CONNECTIONSTRING"), ConfigurationManager.AppSettings.Item("BB_CONNECTIONSTRING"))
 
                 If Not EmptyString(sConnectionString) Then
                     If InStr(sConnectionString, "PWD=crypted", CompareMethod.Text) > 0 And bDecryptPassword Then
@@ -503,7 +503,7 @@ TranslateToSignedAmount_Err:
         Dim bReturnValue As Boolean = False
         Dim sSQLServer As String = ""
 
-        sSQLServer = ConfigurationManager.AppSettings.Item("SQL_SERVER")
+        sSQLServer = If(GetEnvironment("SQL_SERVER"), ConfigurationManager.AppSettings.Item("SQL_SERVER"))
         If sSQLServer IsNot Nothing Then
             ' A missing key means False, and a value CBool cannot convert throws.
             bReturnValue = CBool(sSQLServer)
@@ -516,7 +516,7 @@ TranslateToSignedAmount_Err:
         Dim bReturnValue As Boolean = False
         Dim sAccess2016 As String = ""
 
-        sAccess2016 = ConfigurationManager.AppSettings.Item("ACCESS2016")
+        sAccess2016 = If(GetEnvironment("ACCESS2016"), ConfigurationManager.AppSettings.Item("ACCESS2016"))
         If sAccess2016 IsNot Nothing Then
             ' A missing key means False, and a value CBool cannot convert throws.
             bReturnValue = CBool(sAccess2016)
