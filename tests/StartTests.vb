@@ -4,8 +4,8 @@
 ' or, for a company with no key, beside the program.
 Imports Xunit
 
-' The program hands its settings on through the process environment, which every test shares.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+' The program hands its settings on through the process environment, which every test shares:
+' the tests run one at a time (ErpTests.vb's CollectionBehavior).
 
 Public Class StartTests
 
