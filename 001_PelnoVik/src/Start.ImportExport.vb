@@ -3,6 +3,9 @@ Option Explicit On
 
 Imports valdeNia
 
+' The tests reach the run's entry points in this Friend module.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Tests")>
+
 Partial Module Start
 
     ''' <summary>
@@ -116,6 +119,11 @@ Partial Module Start
                         Continue For
                     End If
                     oBabelFiles = ImportBabel(aImportInformation, oProfile, bSetupSilent, bLog, oLog, bMatchSave)
+                    If bLog Then
+                        For iRun = 0 To UBound(aImportInformation, 2)
+                            oLog.AddLogEvent(aImportInformation(1, iRun), 8)
+                        Next iRun
+                    End If
                 Else
                     oForm = oOwnerForm
                     oBabelFiles = oForm.GetExportObject()
@@ -162,6 +170,11 @@ Partial Module Start
                         bReturnValue = False
                         Continue For
                     End If
+                    If bLog Then
+                        For iRun = 0 To UBound(aExportInformation, 2)
+                            oLog.AddLogEvent(aExportInformation(3, iRun), 8)
+                        Next iRun
+                    End If
 
                     If Not ExportBabel(aExportInformation, oBabelFiles, False, sSpecial, bLog, oLog, False, False, bExportStarted, bSetupSilent) Then
                         If bExportStarted Then CleanupExportfiles(aExportInformation, oProfile)
@@ -200,19 +213,6 @@ Partial Module Start
                     BB_Rename(aImportInformation, oProfile)
                 End If
 
-                If bLog Then
-                    oLog.Heading = "PelnoVik info: "
-                    If Not Array_IsEmpty(aImportInformation) Then
-                        For iRun = 0 To UBound(aImportInformation, 2)
-                            oLog.AddLogEvent(aImportInformation(1, iRun), 8)
-                        Next iRun
-                    End If
-                    If Not Array_IsEmpty(aExportInformation) Then
-                        For iRun = 0 To UBound(aExportInformation, 2)
-                            oLog.AddLogEvent(aExportInformation(3, iRun), 8)
-                        Next iRun
-                    End If
-                End If
                 If bShowProgress And Not bSetupSilent Then
                     ProgressText(LRS(60056))
                     ProgressPos(100)
