@@ -89,11 +89,11 @@ Partial Module Start
             Next
         End If
 
-        If Not EmptyString(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut.StructText) Then
-            sStart = Trim(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut.StructText)
-            iStart = oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut.StructInvoicePos
-            sEnd = Trim(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut.StructTextNegative)
-            iEnd = oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut.StructInvoicePosNegative
+        If Not EmptyString(oBabelFiles.VB_Profile.FileSetups(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut).StructText) Then
+            sStart = Trim(oBabelFiles.VB_Profile.FileSetups(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut).StructText)
+            iStart = oBabelFiles.VB_Profile.FileSetups(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut).StructInvoicePos
+            sEnd = Trim(oBabelFiles.VB_Profile.FileSetups(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut).StructTextNegative)
+            iEnd = oBabelFiles.VB_Profile.FileSetups(oBabelFiles.VB_Profile.FileSetups(iFileSetup_ID).FileSetupOut).StructInvoicePosNegative
             For Each oBabelFile In oBabelFiles
                 For Each oBatch In oBabelFile.Batches
                     For Each oPayment In oBatch.Payments
@@ -239,7 +239,7 @@ NormalExit:
         Dim bInvoiceFound As Boolean
         With oBabelFiles.VB_Profile
             ' Only runs when the file setup asks for wrong structures to be redone.
-            If .FileSetups(iFileSetup_ID).FileSetupOut.RedoWrong Then
+            If .FileSetups(.FileSetups(iFileSetup_ID).FileSetupOut).RedoWrong Then
 
                 For Each oBabelFile In oBabelFiles
                     For Each oBatch In oBabelFile.Batches
