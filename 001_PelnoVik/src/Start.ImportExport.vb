@@ -14,7 +14,8 @@ Partial Module Start
     ''' runs the setup's customer treatment (TestForTreatSpecial) and the general ones, and exports
     ''' through PrepareExport and ExportBabel to the files of its output setup, adding PGP, secure
     ''' envelope and AUTACK as that setup asks. Then it checks that every payment was exported,
-    ''' takes the backups and renames the input files not backed up to .old, and logs what it did.
+    ''' takes the backups and renames the input files not backed up to .old. It logs the files read
+    ''' and planned, and runs the setup's reports after the import, the treatments and the export.
     ''' With bImport False nothing is read from files: the payments are oOwnerForm's export object
     ''' (frmStart.GetExportObject, retrieved from matching), and after the export the matched ones
     ''' leave the matching tables when bRemoveExported, and the statistics are updated. With
@@ -129,6 +130,7 @@ Partial Module Start
                     oBabelFiles = oForm.GetExportObject()
                 End If
                 If bShowProgress And Not bSetupSilent Then ProgressPos(40)
+                RunReports(oBabelFiles, BabelFiles.ReportTime.After_Import, oFilesetup.FileSetup_ID, bLog, oLog)
 
                 ' The customer treatment first; unless it says so, the general ones follow.
                 bExitFor = False
@@ -147,6 +149,7 @@ Partial Module Start
                     bReturnValue = False
                     Continue For
                 End If
+                RunReports(oBabelFiles, BabelFiles.ReportTime.After_SpecialRoutine, oFilesetup.FileSetup_ID, bLog, oLog)
 
                 If bMatchSave Then
                     If Not oBabelFiles.MATCH_SaveData(False, False, bMatchAddToExisting, False, sSpecial, bMatchUseProfile) Then
@@ -176,6 +179,7 @@ Partial Module Start
                         Next iRun
                     End If
 
+                    RunReports(oBabelFiles, BabelFiles.ReportTime.Before_Export, oFilesetup.FileSetup_ID, bLog, oLog)
                     If Not ExportBabel(aExportInformation, oBabelFiles, False, sSpecial, bLog, oLog, False, False, bExportStarted, bSetupSilent) Then
                         If bExportStarted Then CleanupExportfiles(aExportInformation, oProfile)
                         bReturnValue = False
@@ -196,6 +200,7 @@ Partial Module Start
                         End If
                     Next iRun
                     ExportCheck(oBabelFiles, bSetupSilent, bLog, oLog)
+                    RunReports(oBabelFiles, BabelFiles.ReportTime.After_Export, oFilesetup.FileSetup_ID, bLog, oLog)
 
                     If Not bImport Then
                         Statistics_Update(oBabelFiles, False, False, bSetupSilent, bLog, oLog, sSpecial)
@@ -212,6 +217,7 @@ Partial Module Start
                 If bImport Then
                     BB_Rename(aImportInformation, oProfile)
                 End If
+                RunReports(oBabelFiles, BabelFiles.ReportTime.Before_End, oFilesetup.FileSetup_ID, bLog, oLog)
 
                 If bShowProgress And Not bSetupSilent Then
                     ProgressText(LRS(60056))
@@ -235,6 +241,20 @@ Partial Module Start
         Return bReturnValue
 
     End Function
+
+    ''' <summary>
+    ''' Runs the reports the setup asks for at eTime (the Reports table's ReportWhen).
+    ''' </summary>
+    Private Sub RunReports(ByVal oBabelFiles As BabelFiles, ByVal eTime As BabelFiles.ReportTime, ByVal iFileSetup_ID As Integer, ByVal bLog As Boolean, ByVal oLog As vbLog.vbLogging)
+        Dim oReport As New BabelReport
+
+        oReport.BabelFiles = oBabelFiles
+        oReport.VB_ReportTime = eTime
+        oReport.LoggingActivated = bLog
+        If bLog Then oReport.BabelLog = oLog
+        oReport.RunReports(iFileSetup_ID)
+
+    End Sub
 
     Private Sub ReportImportError(ByVal sMessage As String, ByVal bSilent As Boolean, ByVal bLog As Boolean, ByVal oLog As vbLog.vbLogging)
         If bLog Then
