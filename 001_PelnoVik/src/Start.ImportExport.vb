@@ -3,9 +3,6 @@ Option Explicit On
 
 Imports valdeNia
 
-' The tests reach the run's entry points in this Friend module.
-<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Tests")>
-
 Partial Module Start
 
     ''' <summary>

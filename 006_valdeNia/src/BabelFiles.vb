@@ -3026,6 +3026,14 @@ ErrorRemoveEmptyCollections:
         UTF_8WithBOM = 3
     End Enum
 
+    ''' <summary>
+    ''' Error numbers raised on the files' contents: an account that fits no pattern (its message is
+    ''' text 60152).
+    ''' </summary>
+    Public Enum FileErrors
+        InvalidAccount = 60152
+    End Enum
+
     Public Enum FileType
         Unknown = 0
         OCR = 1
@@ -3913,6 +3921,18 @@ ErrorRemoveEmptyCollections:
         ProposedMatched = 1
         PartlyMatched = 2
         Matched = 3
+        ' Names the matching rules use for the states above: the proposals and the part match.
+        Unmatched = NotMatched
+        Suggested = ProposedMatched
+        MatchedOnAmount = ProposedMatched
+        AddressMatched = ProposedMatched
+        ManyDistributed = ProposedMatched
+        Proposed = ProposedMatched
+        Part_Matched = PartlyMatched
+        ' Left to manual matching: counted with the partly matched items.
+        Manual = PartlyMatched
+        Manually = PartlyMatched
+        PartlyMatchedByUser = PartlyMatched
     End Enum
 
     Public Enum MatchType
@@ -3921,6 +3941,34 @@ ErrorRemoveEmptyCollections:
         MatchedOnCustomer = 1
         MatchedOnGL = 2
         MatchedOnSupplier = 3
+        ' Names the rules use for the kinds above (None is an open invoice, Matched the invoice
+        ' match, the account names the posting on the customer's account); the special rules'
+        ' own kinds have numbers of their own.
+        None = OpenInvoice
+        Matched = MatchedOnInvoice
+        MatchedOnInvoiceNo = MatchedOnInvoice
+        MatchedOnA_Account = MatchedOnCustomer
+        MatchedOnAccount = MatchedOnCustomer
+        MatchedOnGLAccount = MatchedOnGL
+        MatchedOnKID = 4
+        ExactOCR = 5
+        ByEmptySpecialMatch = 6
+        MatchedOnLevel2AndKID = 7
+        MatchedOnCredit = 8
+        Matched_on_Amount = 9
+        MatchedExact = 10
+        MatchedNotMatched = 11
+        MatchedOnClient = 12
+        MatchedOnCustomerAndInvoiceNo = 13
+        MatchedOnCustomerIDAndInvoiceNo = 14
+        MatchedOnOCR = 15
+        MatchedOnPelnoVikID = 16
+        MatchedOnProprietary = 17
+        MatchedOnUnique_Id = 18
+        MultiReference = 19
+        [Partial] = 20
+        PartlyMatchedOnClientAndInvoice = 21
+        ByVirtualInvoiceNo = 22
     End Enum
 
     Public Enum NotificationParty
