@@ -37,7 +37,6 @@ Partial Module Start
         Dim iRun As Short
         Dim bFirstTime As Boolean
         Dim bExitFor As Boolean
-        Dim bOK As Boolean
         Dim bSetupSilent As Boolean
         Dim bLog As Boolean
         Dim bExportStarted As Boolean
@@ -45,6 +44,17 @@ Partial Module Start
         Dim oForm As Object
         Dim sFolder As String
         Dim bReturnValue As Boolean = True
+
+        ' The bank's list of the accounts (TBIW) comes into the clients first, when the profile
+        ' names its folder.
+        If Not EmptyString(oProfile.AccountsFile) Then
+            Try
+                CheckDnBTBIW_AccountsFile(oProfile)
+            Catch ex As Exception
+                ErrorHandling(Err, ex.Message, "PelnoVik", bSilent, Not oBabelLog Is Nothing, oBabelLog, Nothing)
+                Return False
+            End Try
+        End If
 
         For iSetup = 0 To iNoOfSetups - 1
             sShortname = aSetups(iSetup)
@@ -63,7 +73,6 @@ Partial Module Start
             For Each oFilesetup In oProfile.FileSetups
                 If oFilesetup.ShortName = sShortname Then Exit For
             Next oFilesetup
-            oFilesetupOut = oProfile.FileSetups(oFilesetup.FileSetupOut)
             bSetupSilent = bSilent Or oFilesetup.Silent
 
             oLog = oBabelLog
@@ -81,6 +90,7 @@ Partial Module Start
             End If
 
             Try
+                oFilesetupOut = oProfile.FileSetups(oFilesetup.FileSetupOut)
                 If bShowProgress And Not bSetupSilent Then
                     ProgressStart(False)
                     ProgressText(LRS(60003))
