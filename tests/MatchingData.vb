@@ -29,39 +29,28 @@ Friend Module MatchingData
         Dim i As Integer
         Dim s As String
 
-        Execute(sProgram, "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1)")
-        valdeNia.vb_Utils.SetEnvironment("BabelBase", sProgram)
-        Execute(sERP, sERPRows)
-
-        Dim oProfile As New valdeNia.Profile
-        oProfile.CompanyName = "Nordlys"
-        oProfile.Status = valdeNia.Profile.CollectionStatus.NewCol
-        Dim oFileSetup As valdeNia.FileSetup = oProfile.FileSetups.Add()
-        oFileSetup.ShortName = "Innbetalinger"
-        oFileSetup.AutoMatch = True
-        oFileSetup.Status = valdeNia.Profile.CollectionStatus.NewCol
-        Dim oClient As valdeNia.Client = oFileSetup.Clients.Add()
-        oClient.ClientNo = "1001"
-        oClient.Name = "Nordlys"
-        oClient.DBProfile_ID = 1
-        oClient.Status = valdeNia.Profile.CollectionStatus.NewCol
-        Dim oAccount As valdeNia.Account = oClient.Accounts.Add()
-        oAccount.Account = ClientAccount
-        oAccount.Status = valdeNia.Profile.CollectionStatus.NewCol
-        oProfile.Save(1)
-        oProfile = New valdeNia.Profile
-        oProfile.Load(1)
-
-        s = "INSERT INTO DB_Profile (Constring1, Constring2, UID, PWD, DBProfile_ID, Name, ProviderType, DatabaseType, Company_ID) VALUES ('Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sERP & "', '', '', '', 1, 'ERP', 0, 0, 1);"
+        ' The company, file setup, client and account as the setup stores them (a new company is
+        ' saved through the licence, clients and accounts by the client setup's own SQL).
+        s = "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1);"
+        s = s & "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');"
+        s = s & "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Shortname, AutoMatch) VALUES (1, 1, 'Innbetalinger', 1); INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 1);"
+        s = s & "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name, DBProfile_ID) VALUES (1, 1, '1001', 'Nordlys', 1);"
+        s = s & "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn) VALUES (1, 1, 1, 1);"
+        s = s & "INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account) VALUES (1, 1, 1, '" & ClientAccount & "');"
+        s = s & "INSERT INTO DB_Profile (Constring1, Constring2, UID, PWD, DBProfile_ID, Name, ProviderType, DatabaseType, Company_ID) VALUES ('Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sERP & "', '', '', '', 1, 'ERP', 0, 0, 1);"
         s = s & "INSERT INTO PatternGroup (Company_ID, PatternGroup_ID, DBProfile_ID, Name) VALUES ('1', 1, 1, 'Fakturanr');"
-        s = s & "INSERT INTO Pattern (Company_ID, PatternGroup_ID, Description, Client_ID, Pattern_ID, DBProfile_ID, KID) VALUES (1, 1, '@#####@', " & oProfile.FileSetups(1).Clients(1).Client_ID & ", 1, 1, 'False');"
-        s = s & "INSERT INTO Match_DiffAccounts (DiffAccount_ID, Company_ID, Client_ID, Name, Pattern, Type, Txt, [Function]) VALUES (9, '1', " & oProfile.FileSetups(1).Clients(1).Client_ID & ", 'Observasjon', '2999', '2', 'Observasjon', 'NOMATCH');"
+        s = s & "INSERT INTO Pattern (Company_ID, PatternGroup_ID, Description, Client_ID, Pattern_ID, DBProfile_ID, KID) VALUES (1, 1, '@#####@', 1, 1, 1, 'False');"
+        s = s & "INSERT INTO Match_DiffAccounts (DiffAccount_ID, Company_ID, Client_ID, Name, Pattern, Type, Txt, [Function]) VALUES (9, '1', 1, 'Observasjon', '2999', '2', 'Observasjon', 'NOMATCH');"
         For i = 0 To UBound(aRules) Step 3
             s = s & "INSERT INTO ERPQuery (Company_ID, DBProfile_ID, ERPQuery_ID, Name, MatchType, DescGroup, Qorder, Type, SpecialMatch, UseAdjustment, ProposeMatch, UseAdjustmentFinal, CustomerNoSearch, IncludeOCR, Roundings) VALUES (1, 1, " & (i \ 3 + 1) & ", '" & aRules(i + 1) & "', '1', '1', " & (i \ 3 + 1) & ", '" & aRules(i) & "', '', 'True', 'False', 'False', 'False', 'False', '0');"
             s = s & "INSERT INTO ERPQueryLine (Company_ID, DBProfile_ID, ERPQuery_ID, ERPQueryLine_ID, QueryLine) VALUES (1, 1, " & (i \ 3 + 1) & ", 1, '" & valdeNia.vb_Utils.BBEncrypt(aRules(i + 2), 3).Replace("'", "''") & "');"
         Next i
         Execute(sProgram, s & sProgramRows)
+        Execute(sERP, sERPRows)
+        valdeNia.vb_Utils.SetEnvironment("BabelBase", sProgram)
 
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
         Return oProfile
     End Function
 

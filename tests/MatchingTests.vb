@@ -45,6 +45,7 @@ Public Class MatchingTests
         Dim oBabelFile As valdeNia.BabelFile = oBabelFiles.Add()
         oBabelFile.VB_Profile = oProfile
         oBabelFile.VB_FileSetupID = 1
+        oBabelFile.CreateBatches()
         oBabelFile.Batches.Add().VB_Profile = oProfile
         Return oBabelFiles
     End Function

@@ -91,7 +91,7 @@ ERR_Transform:
 
 
     End Function
-    Public Function EmptyString(ByRef sString As String) As Boolean
+    Public Function EmptyString(ByVal sString As String) As Boolean
         If sString Is Nothing Then
             EmptyString = True
         Else

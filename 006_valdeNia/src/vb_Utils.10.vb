@@ -109,7 +109,7 @@ ERR_TransformDnBNORReference:
 
     End Function
 
-    Public Function EmptyString(ByRef sString As String) As Boolean
+    Public Function EmptyString(ByVal sString As String) As Boolean
 
         ' Checked first because calling Trim on Nothing would throw.
         If sString Is Nothing Then

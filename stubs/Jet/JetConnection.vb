@@ -97,14 +97,12 @@ Namespace JetStandIn
         Public Overrides Sub Open()
             If State = ConnectionState.Open Then Throw New InvalidOperationException("The connection is already open.")
             Inner = JetFactory.Sqlite.CreateConnection
-            ' As Jet: a missing database file is an error, not a new database.
-            Inner.ConnectionString = "Data Source=" & FileName() & ";Version=3;FailIfMissing=True"
+            ' As Jet: a missing database file is an error, not a new database. As Jet lets one
+            ' connection commit while another reads, SQLite's write-ahead log, named in the
+            ' connection string (else each open asks for the rollback journal back, which fails
+            ' while another connection stands open).
+            Inner.ConnectionString = "Data Source=" & FileName() & ";Version=3;FailIfMissing=True;Journal Mode=WAL"
             Inner.Open()
-            ' As Jet lets one connection commit while another reads, SQLite's write-ahead log.
-            Using c As DbCommand = Inner.CreateCommand
-                c.CommandText = "PRAGMA journal_mode=WAL"
-                c.ExecuteNonQuery()
-            End Using
         End Sub
 
         Public Overrides Sub Close()
