@@ -936,6 +936,11 @@ CREATE TABLE [Payment] (
   [ProfileInUse] BIT DEFAULT 0,
   PRIMARY KEY (Company_ID, BabelFile_ID, Batch_ID, Payment_ID)
 );
+-- PaymentCounter numbers each new payment as an Access AutoNumber does (no INSERT names it; the
+-- saves after matching find a payment by it).
+CREATE TRIGGER [PaymentCounter] AFTER INSERT ON [Payment] WHEN NEW.PaymentCounter = 0 BEGIN
+  UPDATE [Payment] SET PaymentCounter = NEW.rowid WHERE rowid = NEW.rowid;
+END;
 
 CREATE TABLE [Invoice] (
   [Company_ID] INTEGER NOT NULL,
