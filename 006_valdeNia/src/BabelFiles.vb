@@ -3724,11 +3724,11 @@ ErrorRemoveEmptyCollections:
         Pain008nb = 5232
         Pain_00200103 = 5233
         PaymentSolution = 5234
-        PelnoVik_BANSTA = 5235
-        PelnoVik_CREMUL = 5236
-        PelnoVik_DEBMUL = 5237
+        PelnoVik_BANSTA = BANSTA
+        PelnoVik_CREMUL = CREMUL
+        PelnoVik_DEBMUL = DEBMUL
         PelnoVik_MO_CSV = 5238
-        PelnoVik_PAYMUL = 5239
+        PelnoVik_PAYMUL = PAYMUL
         PelnoVikDatabase = 5240
         Peppol_Eformidling_Outgoing = 5241
         Pridelix = 5242
