@@ -767,7 +767,7 @@ ERR_Init:
         Else
             ' 25.01.2011 - Removed special status, always use myProject...
             If RunTime() Then
-                ' Example: "CREMUL", "D96A", no country and suffix "ZENMETRO" give "CREMULD96ADNB.XML".
+                ' Example: "CREMUL", "D96A", country "NO" and suffix "ZENMETRO" give "CREMULD96ANOZENMETRO.XML".
                 FindMappingFileName = My.Application.Info.DirectoryPath & "\" & sFormat & sEDIVersion & sCountry & sSpecialFound & ".XML"
             Else
                 If sSpecial = "DRADERA_CAMT054" Then
