@@ -38,6 +38,7 @@ Namespace SqlServerStandIn
         Friend Inner As DbConnection
         Private sConnectionString As String = ""
         Private sDatabase As String = ""
+        Private ReadOnly aAttached As New HashSet(Of String)
 
         Public Overrides Property ConnectionString As String
             Get
@@ -66,12 +67,19 @@ Namespace SqlServerStandIn
             Inner = DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
             Inner.ConnectionString = "Data Source=:memory:;Version=3"
             Inner.Open()
-            For Each sFile As String In Directory.GetFiles(sFolder, "*.db")
-                Attach(sFile)
+            aAttached.Clear()
+            AttachNew()
+        End Sub
+
+        ' The databases made since the connection opened (by another connection) are opened too.
+        Friend Sub AttachNew()
+            For Each sFile As String In Directory.GetFiles(Folder(), "*.db")
+                If Not aAttached.Contains(Path.GetFileNameWithoutExtension(sFile).ToUpperInvariant) Then Attach(sFile)
             Next
         End Sub
 
         Friend Sub Attach(ByVal sFile As String)
+            aAttached.Add(Path.GetFileNameWithoutExtension(sFile).ToUpperInvariant)
             Using c As DbCommand = Inner.CreateCommand
                 c.CommandText = "ATTACH DATABASE '" & sFile.Replace("'", "''") & "' AS [" & Path.GetFileNameWithoutExtension(sFile) & "]"
                 c.ExecuteNonQuery()
@@ -201,6 +209,7 @@ Namespace SqlServerStandIn
             If oConnection Is Nothing OrElse oConnection.State <> ConnectionState.Open Then
                 Throw New InvalidOperationException("The connection is not open.")
             End If
+            oConnection.AttachNew()
             Dim c As DbCommand = oConnection.Inner.CreateCommand
             c.CommandText = sSQL
             For Each p As DbParameter In oParameters
@@ -225,7 +234,9 @@ Namespace SqlServerStandIn
             End Using
         End Function
         Protected Overrides Function ExecuteDbDataReader(ByVal behavior As CommandBehavior) As DbDataReader
-            Return Inner(Statement(CommandText)).ExecuteReader(behavior)
+            ' The rows as the Jet stand-in gives them: typed by the columns' declared types.
+            Dim c As DbCommand = Inner(Statement(CommandText))
+            Return New JetStandIn.JetDataReader(c.ExecuteReader(behavior), c)
         End Function
     End Class
 

@@ -274,10 +274,10 @@ Partial Module Start
                 sKind = VISMA_DetectTypeOfImportFile(aProfileArray(4, i), aProfileArray(2, i))
                 ' Path_File names a file or a pattern of files (folder\*.*)
                 sPath = aProfileArray(2, i)
-                If IO.Directory.Exists(sPath) Then sPath = IO.Path.Combine(sPath, "*.*")
+                If IO.Directory.Exists(sPath) Then sPath = sPath.TrimEnd("\"c) & "\*.*"
                 sFilename = Dir(sPath)
                 Do While Not EmptyString(sFilename)
-                    sFilename = IO.Path.Combine(IO.Path.GetDirectoryName(sPath), sFilename)
+                    sFilename = Left(sPath, InStrRev(sPath, "\")) & sFilename
                     Visma_ShowStatus(frmStart, aProfileArray(1, i) & ": " & sFilename, (i + 1) / (n + 1) * 100)
 
                     oBabelFile = oBabelFiles.Add()
