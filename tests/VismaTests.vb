@@ -19,7 +19,7 @@ Public Class VismaTests
         IO.Directory.CreateDirectory(IO.Path.Combine(sServer, "in"))
         Dim sSchema As String = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VismaBusiness.sql"))
         MatchingData.Execute(Database("VBSYS"), sSchema &
-            "INSERT INTO EftInf (PK, ActHst, BankProc) VALUES (1, 30, 0), (2, 30, 0);" &
+            "INSERT INTO EftInf (PK, ActHst, BankProc, EftDtP) VALUES (1, 30, 0, ''), (2, 30, 0, '" & WindowsPath("") & "');" &
             "INSERT INTO Frm VALUES (1, 'Nordlys AS');" &
             "INSERT INTO BB_UserAccView (Usr, UserRemittanceAccess) VALUES ('ADMIN', 'BB_UsrRmAcc');" &
             "INSERT INTO BB_UsrRmAcc (Usr, DatabaseName, FrmNo) VALUES ('ADMIN', 'F0001', 1);")
@@ -44,12 +44,14 @@ Public Class VismaTests
         Return IO.Path.Combine(sServer, sName).Replace("/"c, "\"c)
     End Function
 
-    ' The Visma command line of the job (/U or /D) for user ADMIN in company F0001 of VBSYS, SQL
-    ' sign-in with no password, version 16 (SqlClient), on the server sServer.
-    Private Function Start(ByVal sJob As String) As String
+    ' The Visma command line of the job (/U or /D, or none for the setup and its menu item sMenu)
+    ' for user ADMIN in company F0001 of VBSYS, SQL sign-in with no password, version 16
+    ' (SqlClient), on the server sServer.
+    Private Function Start(ByVal sJob As String, Optional ByVal sMenu As String = "") As String
         Dim oStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VismaStart.exe") & """ ""x;" & sJob & ";F0001;VBSYS;ADMIN;sa;;" & sServer & ";VB;16;;VismaBusiness""")
         oStart.UseShellExecute = False
         oStart.RedirectStandardOutput = True
+        oStart.EnvironmentVariables("VismaStart_Menu") = sMenu
         Using oProcess As Process = Process.Start(oStart)
             Dim sOutput As String = oProcess.StandardOutput.ReadToEnd()
             Assert.True(oProcess.WaitForExit(120000))
@@ -134,6 +136,19 @@ Public Class VismaTests
         Start("/D")
         Assert.Equal("1|1|2;2|1|2", Query(Database("F0001"), "SELECT BPmtNo, LnNo, LnSt FROM BPmtLn ORDER BY BPmtNo"))
         Assert.True(IO.File.Exists(sAnswer))
+    End Sub
+
+    ' The setup's log (menu Log): the log file in Visma's program data folder (EftInf), its lines
+    ' (ended as Windows ends them) shown newest first.
+    <Fact>
+    Public Sub SetupLog_ShowsTheLogFileNewestLineFirst()
+        NewServer()
+        NewSetup()
+        IO.File.WriteAllText(IO.Path.Combine(sServer, "Log.txt"), "20.05.2024 10:00;first run" & vbCrLf & "21.05.2024 10:00;second run" & vbCrLf)
+
+        Dim sOutput As String = Start("", "mnuLog")
+
+        Assert.Matches("LOG: " & Text.RegularExpressions.Regex.Escape(WindowsPath("Log.txt")) & "\s+21.05.2024 10:00;second run\s+20.05.2024 10:00;first run", sOutput)
     End Sub
 
     ' A Telepay return file (TBRI): BETFOR00, a BETFOR21 and BETFOR23 for each payment, BETFOR99;

@@ -572,7 +572,8 @@ SprExportImportCreateErr:
                             Dim sTemp As String = ""
                             'Format
 
-                            Dim oCBCell As New DataGridViewComboBoxCell
+                            ' The row's own cell of the combo column (Mono inserts a cell that is assigned).
+                            Dim oCBCell As DataGridViewComboBoxCell = dgvNewRow.Cells(3)
                             'Added this property so the combobox-button always gets displayed
                             oCBCell.DisplayStyle = DataGridViewComboBoxDisplayStyle.ComboBox
                             ' Each row's combo is given every format in column 0 of aFormats. A
@@ -583,7 +584,6 @@ SprExportImportCreateErr:
                             Next i
                             oCBCell.Value = oDb.Reader_GetString("FormatName", True).Trim
 
-                            dgvNewRow.Cells(3) = oCBCell
 
                             'ProfileID
                             dgvNewRow.Cells(4).Value = oDb.Reader_GetString("ProfileID")
