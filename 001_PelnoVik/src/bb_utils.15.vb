@@ -217,7 +217,7 @@ Partial Module bb_utils
                     Else
                         If Left(LineOne, 4) = "NY00" Then
                             If Left(LineTwo, 4) = "NY09" Or Left(LineTwo, 4) = "NY21" Then
-                                FileFormat = BabelFiles.FileType.AvtaleGiro
+                                FileFormat = BabelFiles.FileType.OCR
                                 Return FileFormat
                             ElseIf Left(LineTwo, 4) = "NY04" Then
                                 FileFormat = BabelFiles.FileType.Telepay_OLD
@@ -353,7 +353,7 @@ Partial Module bb_utils
                                                         If Val(Mid$(LineOne, 10, 2)) - x > -3 And Val(Mid$(LineOne, 10, 2)) - x < 1 Then
                                                             ' OK, a Norwegian zeroitem
                                                             If Left(LineTwo, 1) = "2" Then
-                                                                FileFormat = BabelFiles.FileType.Telepay2
+                                                                FileFormat = BabelFiles.FileType.Leverantorsbetalningar
                                                                 Return FileFormat
                                                             End If
                                                         End If
@@ -367,7 +367,7 @@ Partial Module bb_utils
                                                         If Val(Mid$(LineOne, 10, 2)) - x > -3 And Val(Mid$(LineOne, 10, 2)) - x < 1 Then
                                                             ' OK, a Norwegian zeroitem
                                                             If Left(LineTwo, 1) = "2" Then
-                                                                FileFormat = BabelFiles.FileType.Telepay2
+                                                                FileFormat = BabelFiles.FileType.Leverantorsbetalningar
                                                                 Return FileFormat
                                                             End If
                                                         End If
@@ -380,7 +380,7 @@ Partial Module bb_utils
                                                 If Mid$(LineOne, 47, 1) = "4" Then
                                                     FileFormat = BabelFiles.FileType.Complete_Basware
                                                 Else
-                                                    FileFormat = BabelFiles.FileType.Telepay2
+                                                    FileFormat = BabelFiles.FileType.Leverantorsbetalningar
                                                 End If
 
                                             ElseIf Left(LineOne, 2) = "11" And Mid$(LineOne, 19, 8) = "BLANKETT" Then

@@ -132,7 +132,7 @@ Partial Public Class BabelFile
                 ' This format is still listed but no longer read. The exception carries text 10009
                 ' plus the format name, and the rejects flag at the end is never copied.
                 Throw New Exception(LRS(10009) & " Format: COACSU")
-            Case valdeNia.BabelFiles.FileType.Leverantorsbetalningar
+            Case valdeNia.BabelFiles.FileType.TelepayTBIO
                 ' Uses the same reader as Telepay, but without the empty-batch pruning that the
                 ' Telepay case applies.
                 ReadFile = ReadTelepayFile()
@@ -618,9 +618,9 @@ Partial Public Class BabelFile
                 sSpecial = "ELDATIX ZALDAVO"
                 ReadFile = ReadExcelFile()
             Case valdeNia.BabelFiles.FileType.CalnoTix
-                ReadFile = ReadCalnoTix()
+                ReadFile = ReadNCLFile()
             Case valdeNia.BabelFiles.FileType.ElraLor
-                ReadFile = ReadElraLor()
+                ReadFile = ReadRTVFile()
             Case valdeNia.BabelFiles.FileType.Elravia_Scotland
                 ReadFile = ReadElravia_Scotland()
             Case valdeNia.BabelFiles.FileType.Quatetro_Norge
@@ -710,7 +710,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.DnBNOR_US_Penta
                 ReadFile = ReadDnBNOR_US_Cynerio()
             Case valdeNia.BabelFiles.FileType.VellaRo
-                ReadFile = ReadVellaRo()
+                ReadFile = ReadRECSingapore()
             Case valdeNia.BabelFiles.FileType.MelveNix_UK_Sage
                 ReadFile = Read_MelveNix_UK_Sage()
             Case valdeNia.BabelFiles.FileType.Ralvador_Wages
@@ -737,7 +737,7 @@ Partial Public Class BabelFile
             Case valdeNia.BabelFiles.FileType.FenbeZa_UK
                 ReadFile = ReadFenbeZa_UK()
             Case valdeNia.BabelFiles.FileType.DrataLio
-                ReadFile = ReadDrataLio()
+                ReadFile = ReadMT942_Ralnebex()
             Case valdeNia.BabelFiles.FileType.MelveNix_UK_BACS
                 ReadFile = Read_MelveNix_UK_BACS()
             Case valdeNia.BabelFiles.FileType.Zaldenia_UK_BACS
@@ -880,22 +880,10 @@ Partial Public Class BabelFile
     Private Function ReadLanroVik_BACS() As String
         Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
     End Function
-    Private Function ReadCalnoTix() As String
-        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
-    End Function
-    Private Function ReadDrataLio() As String
-        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
-    End Function
-    Private Function ReadElraLor() As String
-        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
-    End Function
     Private Function ReadLanreNo() As String
         Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
     End Function
     Private Function ReadMELREMEX_SDVFile() As String
-        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
-    End Function
-    Private Function ReadVellaRo() As String
         Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), sFilenameIn))
     End Function
 End Class

@@ -492,8 +492,9 @@ ReIndexBatches_Err:
             ImportFormat = iImportFormat
         End Get
         Set(ByVal Value As BabelFiles.FileType)
-            ' These values are accepted with no side effect: 1 to 155, 902, 904, 988 to 1218 and
-            ' 1801 to 1850. 501 to 507 and 1049 are also accepted and mark the file as EDI.
+            ' These values are accepted with no side effect: 1 to 155, 902, 904, 988 to 1218,
+            ' 1801 to 1850 and 5001 to 5402, the formats added for names the code uses that the
+            ' enum lacked. 501 to 507 and 1049 are also accepted and mark the file as EDI.
             ' Anything else, including 0 and negatives, raises 10009 before the value is stored.
             If Value <= 0 Or Value > 155 Then
                 If Value <= 500 Or Value > 507 Then
@@ -504,7 +505,7 @@ ReIndexBatches_Err:
                     Else
                         If Not Value = 904 And Not Value = 902 Then
                             If Value < 988 Or Value > 1218 Then
-                                If Value < 1801 Or Value > 1850 Then
+                                If (Value < 1801 Or Value > 1850) And (Value < 5001 Or Value > 5402) Then
                                     Err.Raise(10009, , LRS(10009))
                                 End If
                             End If

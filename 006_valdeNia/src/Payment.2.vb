@@ -187,11 +187,9 @@ Partial Public Class Payment
                     sReturnString = ReadTelepay2File("+")
                 Case valdeNia.BabelFiles.FileType.AutoGiro
                     sReturnString = ReadAutogiroFile()
-                Case valdeNia.BabelFiles.FileType.Autogirotelepay
+                Case valdeNia.BabelFiles.FileType.AutogiroEngangs
                     sReturnString = ReadAutogiroEngangs()
-                Case valdeNia.BabelFiles.FileType.DirRem
-                    ' DirRem goes to the OCR reader, while DirekteRemittering has its own reader
-                    ' on the next Case. The two codes are not interchangeable here.
+                Case valdeNia.BabelFiles.FileType.OCR
                     sReturnString = ReadOCRFile
                 Case valdeNia.BabelFiles.FileType.DirekteRemittering
                     sReturnString = ReadDirremFile()
