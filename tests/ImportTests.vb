@@ -1,0 +1,47 @@
+Imports Xunit
+
+''' <summary>
+''' Import of a bank file as the program does it (Start.ImportBabel): a BabelFile of the format the
+''' file setup names, read by its file, batch and payment readers.
+''' </summary>
+Public Class ImportTests
+
+    ' An OCR giro file from the bank: one assignment to account 12345678903 with two KID payments,
+    ' 125,00 (KID 1001) and 300,50 (KID 20029) paid 20.05.2024.
+    Private Shared Function NewOcrFile() As String
+        Dim aLines As New List(Of String)
+        Dim Add = Sub(sRecord As String) aLines.Add(sRecord.PadRight(80, "0"c))
+        Add("NY000010" & "00008080" & "0000017" & "00012345")
+        Add("NY090020" & "000000001" & "0000001" & "12345678903")
+        Dim n As Integer = 1
+        For Each p In {({"12500", "1001"}), ({"30050", "20029"})}
+            Add("NY091030" & n.ToString("0000000") & "200524" & "0100100001" & "0" & p(0).PadLeft(17, "0"c) & p(1).PadLeft(25))
+            Add("NY091031" & n.ToString("0000000") & "0000000000" & "000000001" & "0000000" & "200524" & "99998888777")
+            n += 1
+        Next
+        Add("NY090088" & "00000002" & "00000006" & "00000000000042550" & "200524" & "200524" & "200524")
+        Add("NY000089" & "00000002" & "00000008" & "00000000000042550" & "200524")
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "ocr" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, aLines)
+        Return sFile
+    End Function
+
+    <Fact>
+    Public Sub OcrFileIsReadAsOcrDownToItsPayments()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.ImportFormat = valdeNia.BabelFiles.FileType.OCR
+        oFile.FilenameIn = NewOcrFile()
+        oFile.VB_FileSetupID = -1
+        oFile.VB_ProfileInUse = False
+        oFile.Import()
+
+        Dim oBatch As valdeNia.Batch = oFile.Batches(1)
+        Assert.Equal("12345678903", oBatch.Payments(1).I_Account)
+        Assert.Equal({12500.0, 30050.0}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.MON_InvoiceAmount))
+        Assert.Equal({"1001", "20029"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.Invoices(1).Unique_Id))
+        Assert.Equal(valdeNia.BabelFiles.FileType.OCR, oBatch.Payments(2).ImportFormat)
+    End Sub
+
+End Class
