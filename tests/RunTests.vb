@@ -2,15 +2,17 @@
 ' and Start.ImportBabel) on a database made from the program's schema. The licence stays in force
 ' and no key is made, so every export stops at it: the runs are followed up to that point.
 Imports Xunit
+Imports <xmlns:p="urn:iso:std:iso:20022:tech:xsd:pain.001.001.03">
 
 Public Class RunTests
 
     Private Shared sFolder As String
 
-    ' A database from Profile.sql with a send pair (Telepay from the accounting system to the
-    ' bank) and a return pair (Telepay from the bank to the accounting system), as the setup
-    ' screens number them; the input file of each is sInFile.
-    Private Shared Function NewProfile(ByVal sInFile As String, Optional ByVal sLogFile As String = "") As valdeNia.Profile
+    ' A database from Profile.sql with a send pair (Telepay from the accounting system, pain.001 to
+    ' DNB, a bank of the Bank table) and a return pair (OCR from the bank, a Maconomy journal to the
+    ' accounting system), as the setup screens number them; the client Nordlys holds the account
+    ' 12345678903 in each input setup.
+    Private Shared Function NewProfile(ByVal sSendFile As String, ByVal sReturnFile As String, Optional ByVal sLogFile As String = "") As valdeNia.Profile
         sFolder = IO.Path.Combine(IO.Path.GetTempPath(), "run" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(sFolder)
         Dim sDatabase As String = IO.Path.Combine(sFolder, "Profile.mdb")
@@ -19,7 +21,7 @@ Public Class RunTests
             c.Open()
             Using k As Data.Common.DbCommand = c.CreateCommand
                 k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
-                    "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1); INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');"
+                    "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1); INSERT INTO Bank (Bank_ID, Name, Country, Enum_ID) VALUES (1, 'DNB', 1, " & CInt(valdeNia.BabelFiles.Bank.DnBNOR_INPS) & "); INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');"
                 k.ExecuteNonQuery()
             End Using
         End Using
@@ -28,21 +30,43 @@ Public Class RunTests
         Dim oProfile As New valdeNia.Profile
         oProfile.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
         For Each sName As String In {"Utbetaling", "Retur"}
+            Dim bSend As Boolean = (sName = "Utbetaling")
             Dim oIn As valdeNia.FileSetup = oProfile.FileSetups.Add()
             oIn.FileSetup_ID = oProfile.FileSetups.Count
             oIn.FileSetupOut = oIn.FileSetup_ID + 1
             oIn.ShortName = sName
-            oIn.FromAccountingSystem = (sName = "Utbetaling")
-            oIn.Enum_ID = valdeNia.BabelFiles.FileType.Telepay
-            oIn.FileNameIn1 = sInFile
+            oIn.FromAccountingSystem = bSend
+            oIn.Enum_ID = If(bSend, valdeNia.BabelFiles.FileType.Telepay, valdeNia.BabelFiles.FileType.OCR)
+            oIn.FileNameIn1 = If(bSend, sSendFile, sReturnFile)
             oIn.Log = sLogFile <> ""
             oIn.LogFilename = sLogFile
             oIn.Status = valdeNia.Profile.CollectionStatus.NewCol
+            Dim oClient As valdeNia.Client = oIn.Clients.Add()
+            oClient.Client_ID = oIn.FileSetup_ID
+            oClient.ClientFormat_ID = oIn.FileSetup_ID
+            oClient.FormatIn = oIn.FileSetup_ID
+            oClient.FormatOut = oIn.FileSetupOut
+            oClient.ClientNo = "1001"
+            oClient.Name = "Nordlys"
+            oClient.CompNo = "987654321"
+            oClient.Division = "NORDLYS"
+            oClient.Status = valdeNia.Profile.CollectionStatus.NewCol
+            Dim oAccount As valdeNia.Account = oClient.Accounts.Add()
+            oAccount.Client_ID = oClient.Client_ID
+            oAccount.Account_ID = oIn.FileSetup_ID
+            oAccount.Account = "12345678903"
+            oAccount.SWIFTAddress = "DNBANOKK"
+            oAccount.CurrencyCode = "NOK"
+            oAccount.AccountCountryCode = "NO"
+            oAccount.GLAccount = "1920"
+            oAccount.Status = valdeNia.Profile.CollectionStatus.NewCol
             Dim oOut As valdeNia.FileSetup = oProfile.FileSetups.Add()
             oOut.FileSetup_ID = oProfile.FileSetups.Count
             oOut.FileSetupOut = oIn.FileSetup_ID
             oOut.ShortName = sName & " ut"
-            oOut.Enum_ID = valdeNia.BabelFiles.FileType.Telepay2
+            oOut.Enum_ID = If(bSend, valdeNia.BabelFiles.FileType.Pain001, valdeNia.BabelFiles.FileType.Maconomy)
+            oOut.Bank_ID = If(bSend, 1, 0)
+            oOut.SeqnoType = valdeNia.BabelFiles.SeqnoType.PerFilesetup
             oOut.FileNameOut1 = IO.Path.Combine(sFolder, sName & ".out")
             oOut.Status = valdeNia.Profile.CollectionStatus.NewCol
         Next
@@ -78,10 +102,39 @@ Public Class RunTests
         Return sFile
     End Function
 
+    ' An OCR giro file from the bank: one assignment to the account 12345678903 with two KID
+    ' payments paid 20.05.2024, 125,00 (KID 1004711000010010: customer 004711, invoice 00001001)
+    ' and 300,50 (KID 1000815000010028: customer 000815, invoice 00001002), from 99998888777.
+    Private Shared Function NewOcrFile() As String
+        Dim aLines As New List(Of String)
+        Dim Add = Sub(sRecord As String) aLines.Add(sRecord.PadRight(80, "0"c))
+        Add("NY000010" & "00008080" & "0000017" & "00012345")
+        Add("NY090020" & "000000001" & "0000001" & "12345678903")
+        Dim n As Integer = 1
+        For Each p In {({"12500", "1004711000010010"}), ({"30050", "1000815000010028"})}
+            Add("NY091030" & n.ToString("0000000") & "200524" & "0100100001" & "0" & p(0).PadLeft(17, "0"c) & p(1).PadLeft(25))
+            Add("NY091031" & n.ToString("0000000") & "0000000000" & "000000001" & "0000000" & "200524" & "99998888777")
+            n += 1
+        Next
+        Add("NY090088" & "00000002" & "00000006" & "00000000000042550" & "200524" & "200524" & "200524")
+        Add("NY000089" & "00000002" & "00000008" & "00000000000042550" & "200524")
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "ocr" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, aLines)
+        Return sFile
+    End Function
+
+    ' The files of a setup read as ImportExport reads them: the import array of UpdateImportArray,
+    ' then ImportBabel.
+    Private Shared Function ImportAsTheRunDoes(ByVal oProfile As valdeNia.Profile, ByVal oIn As valdeNia.FileSetup) As valdeNia.BabelFiles
+        Dim oOut As valdeNia.FileSetup = oProfile.FileSetups(oIn.FileSetupOut)
+        Dim aImport(,) As String = PelnoVik.Start.UpdateImportArray(True, oIn.Enum_ID, oIn.FileNameIn1, oIn.FileSetup_ID, valdeNia.BabelFiles.PrintType.NoPrint, valdeNia.BabelFiles.PrintType.NoPrint, 1, "", oIn.Version, oIn.TreatSpecial, oOut.AutoMatch, oOut.MatchOCR, oIn.EnumBank_ID, "", oIn.ValidateFormatAtImport)
+        Return PelnoVik.Start.ImportBabel(aImport, oProfile, True, False, Nothing, False)
+    End Function
+
     ' One column per file, as PickAFile fills it for Convert and View.
     Private Shared Function PickedFile(ByVal sFile As String) As String(,)
         Dim aFiles(12, 0) As String
-        aFiles(0, 0) = CStr(valdeNia.BabelFiles.FileType.Telepay)
+        aFiles(0, 0) = Trim(Str(PelnoVik.bb_utils.DetectFileFormat(sFile, True, "")))
         aFiles(1, 0) = sFile
         aFiles(2, 0) = ""
         aFiles(3, 0) = "0"
@@ -103,7 +156,8 @@ Public Class RunTests
     <Fact>
     Public Sub SendAndReturnProfilesReadTheirFilesAndStopAtTheLicenceBeforeWriting()
         Dim sIn As String = NewTelepayFile()
-        Dim oProfile As valdeNia.Profile = NewProfile(sIn)
+        Dim sOcr As String = NewOcrFile()
+        Dim oProfile As valdeNia.Profile = NewProfile(sIn, sOcr)
         Dim oLog As vbLog.vbLogging = NewLog()
 
         Assert.False(PelnoVik.Start.ImportExport({"Utbetaling", "Retur"}, oProfile, 2, True, True, oLog, False, False, False, Nothing, "", True, True, False))
@@ -111,14 +165,54 @@ Public Class RunTests
         ' For each profile the log names the file read, then the licence's refusal (10056: no
         ' licence file) when the export is prepared; nothing is written and the input stays.
         Dim sLog As String = IO.File.ReadAllText(oLog.LogPath)
-        Assert.Matches("Utbetaling(.|\n)*" & sIn & "(.|\n)*10056(.|\n)*Retur(.|\n)*" & sIn & "(.|\n)*10056", sLog)
+        Assert.Matches("Utbetaling(.|\n)*" & sIn & "(.|\n)*10056(.|\n)*Retur(.|\n)*" & sOcr & "(.|\n)*10056", sLog)
         Assert.False(IO.File.Exists(IO.Path.Combine(sFolder, "Utbetaling.out")))
         Assert.False(IO.File.Exists(IO.Path.Combine(sFolder, "Retur.out")))
         Assert.True(IO.File.Exists(sIn))
+        Assert.True(IO.File.Exists(sOcr))
+    End Sub
+
+    ' Behind the licence: the send profile's files read as the run reads them, then written by the
+    ' writer that BabelExport.Export picks for the output setup's format, called as Export calls it
+    ' with the values PrepareExport plans (the output setup's ID, file and bank, the client's number
+    ' and organisation number).
+    <Fact>
+    Public Sub SendProfileConvertsTheTelepayFileToPain001()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        Dim oOut As valdeNia.FileSetup = oProfile.FileSetups(2)
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(1))
+
+        Assert.True(valdeNia.WriteISO20022.WriteISO_20022(oFiles, False, oOut.FileNameOut1, oOut.FileSetup_ID, "", "", "987654321", "", "1001", "", oOut.EnumBank_ID, oOut.Enum_ID))
+
+        Dim oDoc As XDocument = XDocument.Load(oOut.FileNameOut1)
+        Assert.Equal("425.00", oDoc...<p:PmtInf>.<p:CtrlSum>.Value)
+        Assert.Equal("12345678903", oDoc...<p:DbtrAcct>...<p:Othr>.<p:Id>.Value)
+        Assert.Equal("DNBANOKK", oDoc...<p:DbtrAgt>.Value)
+        Assert.Equal({"R2|Ola Hansen|99991111111|NOK|125.00|Faktura 1001", "R4|Kari Berg|99992222222|NOK|300.00|Faktura 1002"},
+                     oDoc...<p:CdtTrfTxInf>.Select(Function(t) String.Join("|", t...<p:InstrId>.Value, t.<p:Cdtr>.<p:Nm>.Value, t.<p:CdtrAcct>...<p:Othr>.<p:Id>.Value, t...<p:InstdAmt>.@Ccy, t...<p:InstdAmt>.Value, t.<p:RmtInf>.Value)))
+    End Sub
+
+    ' Behind the licence: the return profile's OCR file, read as the run reads it, written by the
+    ' ERP writer Export picks for the output setup (a Maconomy general journal), as Export calls it.
+    <Fact>
+    Public Sub ReturnProfileWritesTheOcrPaymentsAsAJournalForTheAccountingSystem()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        Dim oOut As valdeNia.FileSetup = oProfile.FileSetups(4)
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(3))
+
+        Assert.True(valdeNia.WriteSpecificERP.WriteMaconomy(oFiles, False, oOut.FileNameOut1, oOut.FileSetup_ID, "", "1001", 1, "", valdeNia.BabelFiles.TypeofRecords.AllRecords))
+
+        ' After three heading lines, from the entry date on: the bank's line on the account's ledger
+        ' account with the batch's total, then a customer line a KID payment, its customer and invoice
+        ' read from the KID and its amount credited.
+        Assert.Equal({"20.05.2024||G|1920||NOK|425,5",
+                      "20.05.2024|Kunde: 004711 Faktura: 00001001 KID: 1004711000010010|R|4711||NOK|-125",
+                      "20.05.2024|Kunde: 000815 Faktura: 00001002 KID: 1000815000010028|R|815||NOK|-300,5"},
+                     IO.File.ReadAllLines(oOut.FileNameOut1).Skip(3).Select(Function(l) String.Join("|", l.Split(vbTab(0)).Skip(3).Take(7))))
     End Sub
 
     <Fact>
-    Public Sub ConvertAndViewReadTheFileThePickerChose()
+    Public Sub ConvertReadsThePickedFileAndStopsAtTheLicenceBeforeWriting()
         Dim oFiles As valdeNia.BabelFiles = PelnoVik.Start.ImportBabel(PickedFile(NewTelepayFile()), New valdeNia.Profile, True, False, Nothing, False)
 
         Dim oBatch As valdeNia.Batch = oFiles(1).Batches(1)
@@ -126,13 +220,53 @@ Public Class RunTests
         Assert.Equal("Ola Hansen", oBatch.Payments(1).E_Name)
         Assert.Equal(12500.0, oBatch.Payments(1).MON_InvoiceAmount)
         Assert.Equal("99992222222", oBatch.Payments(2).E_Account)
+
+        ' The export as Convert sets it up for the format chosen: the licence refuses (10056).
+        Dim sOut As String = IO.Path.Combine(IO.Path.GetTempPath(), "convert" & Guid.NewGuid.ToString("N") & ".xml")
+        Dim oExport As New valdeNia.BabelExport
+        oExport.BabelFiles = oFiles
+        oExport.VB_Format_ID = 0
+        oExport.ExportFormat = valdeNia.BabelFiles.FileType.Pain001
+        oExport.VB_MultiFiles = False
+        oExport.FILE_Name = sOut
+        Assert.Contains("10056", Assert.ThrowsAny(Of Exception)(Function() oExport.Export()).Message)
+        Assert.False(IO.File.Exists(sOut))
+    End Sub
+
+    <Fact>
+    Public Sub ViewShowsThePickedFileInTheViewer()
+        Dim sFile As String = NewTelepayFile()
+        Dim oViewer As New valdeNia.bbViewer
+        oViewer.BabelFiles = PelnoVik.Start.ImportBabel(PickedFile(sFile), New valdeNia.Profile, True, False, Nothing, False)
+        Dim aRows As New List(Of String)
+        Dim dEnd As Date = Now.AddSeconds(30)
+
+        ' The viewer's batch list is modal: a timer reads its rows and closes it.
+        Dim oTimer As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                                        If f.Name = "frmViewBatch" Then
+                                            For Each r As Windows.Forms.DataGridViewRow In CType(f.Controls.Find("gridBatch", True)(0), Windows.Forms.DataGridView).Rows
+                                                aRows.Add(String.Join("|", r.Cells.Cast(Of Windows.Forms.DataGridViewCell).Select(Function(c) CStr(c.FormattedValue))))
+                                            Next
+                                        End If
+                                        If f.Name = "frmViewBatch" Or Now > dEnd Then f.Close()
+                                    Next
+                                End Sub
+        oTimer.Start()
+        oViewer.Show()
+        oTimer.Stop()
+
+        ' One batch of the file: its 2 payments and their total.
+        Assert.Equal(1, aRows.Count)
+        Assert.Contains("|2|425.00|" & sFile & "|", aRows(0))
     End Sub
 
     <Fact>
     Public Sub RunByProfileNameIsSilentAndWritesTheSetupsOwnLog()
         Dim sIn As String = NewTelepayFile()
         Dim sLogFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "runlog" & Guid.NewGuid.ToString("N") & ".txt")
-        Dim oProfile As valdeNia.Profile = NewProfile(sIn, sLogFile)
+        Dim oProfile As valdeNia.Profile = NewProfile(sIn, NewOcrFile(), sLogFile)
 
         ' The name as the desktop shortcut gives it, no log handed in: the setup's own log is used.
         PelnoVik.Start.ImportExport({"utbetaling"}, oProfile, 1, True, True, Nothing, False, False, False, Nothing, "", True, True, False)
@@ -142,7 +276,7 @@ Public Class RunTests
 
     <Fact>
     Public Sub InputFileThatDoesNotExistIsReportedAndNothingRuns()
-        Dim oProfile As valdeNia.Profile = NewProfile(IO.Path.Combine(IO.Path.GetTempPath(), "missing" & Guid.NewGuid.ToString("N") & ".txt"))
+        Dim oProfile As valdeNia.Profile = NewProfile(IO.Path.Combine(IO.Path.GetTempPath(), "missing" & Guid.NewGuid.ToString("N") & ".txt"), NewOcrFile())
         Dim oLog As vbLog.vbLogging = NewLog()
 
         Assert.False(Run("Utbetaling", oProfile, oLog))
