@@ -220,9 +220,9 @@ Public Class arBBView
     End Sub
     Private Sub tbEnd()
 
-        ' This hides rather than closes, so the form and its document stay alive for the caller to
-        ' show again or dispose.
-        Me.Hide()
+        ' Closing a form shown modally keeps the form and its document alive for the caller to show
+        ' again or dispose.
+        Me.Close()
 
     End Sub
     Private Sub tbPDFExport()

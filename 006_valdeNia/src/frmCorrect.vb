@@ -46,7 +46,7 @@ Friend Class frmCorrect
         ' DefaultButton2 makes No the default, so pressing Enter does not cancel. On No the form
         ' stays open and iReturnValue is unchanged.
         If MsgBox(LRS(60119), MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) = MsgBoxResult.Yes Then
-            Me.Hide()
+            Me.Close()
             ' Return codes read by the caller: 1 next, 2 delete, 3 cancel all, 4 cancel this, 5
             ' print.
             iReturnValue = 3
@@ -56,14 +56,14 @@ Friend Class frmCorrect
 	
     Private Sub cmdCancelThis_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancelThis.Click
         If MsgBox(LRS(60119), MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2) = MsgBoxResult.Yes Then
-            Me.Hide()
+            Me.Close()
             iReturnValue = 4
         Else
         End If
     End Sub
 	
     Private Sub cmdDelete_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdDelete.Click
-        Me.Hide()
+        Me.Close()
         iReturnValue = 2
     End Sub
 	
@@ -97,7 +97,7 @@ Friend Class frmCorrect
     End Sub
 	
     Private Sub cmdNext_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdNext.Click
-        Me.Hide()
+        Me.Close()
         iReturnValue = 1
     End Sub
 	
@@ -109,7 +109,7 @@ Friend Class frmCorrect
     End Sub
 	
     Private Sub cmdPrint_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdPrint.Click
-        Me.Hide()
+        Me.Close()
         iReturnValue = 5
     End Sub
 	

@@ -10,9 +10,9 @@ Friend Class frmCorrectBank
         e.Graphics.DrawLine(System.Drawing.Pens.Orange, 9, 207, 702, 207)
     End Sub
     Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
-        ' Hide keeps the form and its field values alive after OK; the form has no control box, so
-        ' this is the only way to dismiss it.
-        Me.Hide()
+        ' Closing a form shown modally keeps it and its field values alive after OK; the form has no
+        ' control box, so this is the only way to dismiss it.
+        Me.Close()
     End Sub
     Private Sub frmCorrectBank_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         FormvbStyle(Me, "", 400, 110)

@@ -15,8 +15,8 @@ Friend Class frmCorrectNameAddress
 	End Sub
 	
 	Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
-		' Hides rather than closes, so the caller can still read the text boxes.
-		Me.Hide()
+		' Closing a form shown modally keeps it, so the caller can still read the text boxes.
+		Me.Close()
 	End Sub
 	
 	

@@ -10,8 +10,8 @@ Friend Class frmCorrectOther
 	
 	
 	Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
-        ' Hides rather than closes, so the form keeps its entered values.
-        Me.Hide()
+        ' Closing a form shown modally keeps it, and its entered values.
+        Me.Close()
 	End Sub
 	
 	

@@ -15,9 +15,9 @@ Public Class frmTextToReeiver
 	''' </summary>
 	Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
 		sReturnText = ""
-		' The form is hidden, not closed, so the caller can still read DialogResultInForm
+		' Closing a form shown modally keeps it, so the caller can still read DialogResultInForm
 		' afterwards.
-		Me.Hide()
+		Me.Close()
 	End Sub
 	
 	''' <summary>
@@ -31,7 +31,7 @@ Public Class frmTextToReeiver
 		Else
 			sReturnText = Trim(txtFreetext.Text)
 		End If
-		Me.Hide()
+		Me.Close()
 	End Sub
 	
 	''' <summary>

@@ -18,9 +18,9 @@ Friend Class frmViewerReportDialog
 	End Sub
 
 	Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
-		' Cancelling leaves the result as None, not Cancel, so callers must test for OK.
+		' Closing gives the result Cancel, so callers must test for OK.
 		Me.DialogResult = Windows.Forms.DialogResult.None
-		Me.Hide()
+		Me.Close()
 	End Sub
 	
 	Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
