@@ -1,0 +1,140 @@
+' The core's reports (BabelReport and the rp_* reports through the ActiveReports stand-in) on a
+' Telepay file of three payments imported by the core's own import: exported to text from the
+' program's database, previewed, and refused for a report number the program has no report for.
+Imports Xunit
+
+Friend Module ReportData
+
+    Friend ReadOnly Amounts() As Long = {125000, 30050, 9999}
+
+    ' A new program database from Profile.sql with the profile that the setup screens save (company
+    ' 1, a Telepay file setup, one client and its account), named as the program's start names it.
+    Friend Function NewProfile() As valdeNia.Profile
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & sFile
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
+                    "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1);" &
+                    "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');" &
+                    "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Format_ID, EnumID, Bank_ID, ShortName) VALUES (1, 1, 4, 4, 0, 'Telepay');" &
+                    "INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 1);" &
+                    "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Nordlys');" &
+                    "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn, FormatOut) VALUES (1, 1, 1, 1, 1);" &
+                    "INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account) VALUES (1, 1, 1, '15030012345');"
+                k.ExecuteNonQuery()
+            End Using
+        End Using
+        Environment.SetEnvironmentVariable("BabelBase", sFile)
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Return oProfile
+    End Function
+
+    ' A Telepay record: the 40-character header, the record type and the fields at their positions.
+    Private Function Record(ByVal sType As String, ByVal ParamArray aFields() As Object) As String
+        Dim c() As Char = ("AH200TBII0315000001        00000000000" & "04" & sType).PadRight(320).ToCharArray()
+        For i As Integer = 0 To aFields.Length - 1 Step 2
+            CStr(aFields(i + 1)).CopyTo(0, c, CInt(aFields(i)) - 1, CStr(aFields(i + 1)).Length)
+        Next
+        Return New String(c)
+    End Function
+
+    ' Imports a Telepay file of one payment (BETFOR21) and one invoice (BETFOR23) per amount, as the
+    ' program imports a file of its profile's file setup.
+    Friend Function ImportedFile(ByVal oProfile As valdeNia.Profile) As valdeNia.BabelFiles
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "telepay_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim aRecords As New List(Of String)
+        aRecords.Add(Record("BETFOR00", 49, "00987654321", 71, "0001", 81, "0315"))
+        For i As Integer = 0 To Amounts.Length - 1
+            aRecords.Add(Record("BETFOR21", 49, "00987654321", 60, "15030012345", 71, (i * 2 + 2).ToString("0000"), 75, (i + 1).ToString("000000"), 81, "240320", 87, "Own ref " & (i + 1), 118, "6001234567" & (i + 1), 129, "Receiver " & (i + 1), 159, "Street " & (i + 1), 219, "0150", 223, "Oslo", 264, "601"))
+            aRecords.Add(Record("BETFOR23", 49, "00987654321", 60, "15030012345", 71, (i * 2 + 3).ToString("0000"), 75, (i + 1).ToString("000000"), 81, "Invoice " & (i + 1), 228, "Inv own " & (i + 1), 258, Amounts(i).ToString("000000000000000"), 273, "D"))
+        Next
+        aRecords.Add(Record("BETFOR99", 49, "00987654321", 71, (Amounts.Length * 2 + 2).ToString("0000"), 81, "0315"))
+        IO.File.WriteAllLines(sFile, aRecords.SelectMany(Function(r) {r.Substring(0, 80), r.Substring(80, 80), r.Substring(160, 80), r.Substring(240, 80)}))
+
+        Dim oBabelFiles As New valdeNia.BabelFiles
+        oBabelFiles.VB_Profile = oProfile
+        Dim oBabelFile As valdeNia.BabelFile = oBabelFiles.Add("")
+        oBabelFile.VB_Profile = oProfile
+        oBabelFile.VB_FileSetupID = 1
+        oBabelFile.ImportFormat = valdeNia.BabelFiles.FileType.Telepay
+        oBabelFile.FilenameIn = sFile
+        Assert.Equal(1, CInt(oBabelFile.Import()))
+        Return oBabelFiles
+    End Function
+
+    ' A report as the program sets one up from its Reports table, exported to a text file.
+    Friend Function TextReport(ByVal oBabelFiles As valdeNia.BabelFiles, ByVal iReportNumber As Integer, ByVal bOnDatabase As Boolean) As String
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim oReport As New valdeNia.BabelReport
+        oReport.BabelFiles = oBabelFiles
+        oReport.ReportNumber = iReportNumber
+        oReport.ReportOnDatabase = bOnDatabase
+        oReport.SavebeforeReport = bOnDatabase
+        oReport.ExportType = "TXT"
+        ' The program's paths: it finds the folder before the last backslash.
+        oReport.ExportFilename = sFile.Replace("/", "\")
+        oReport.BBIsInSilentMode()
+        Assert.True(oReport.RunReport())
+        Return IO.File.ReadAllText(sFile)
+    End Function
+
+End Module
+
+Public Class ReportTests
+
+    ' Report 2 (payments) from the program's database: the imported payments are saved, read back
+    ' through the report's SQL, and the text export lists each one and their count and sum.
+    <Fact>
+    Public Sub PaymentReport_FromTheDatabase_ListsThePaymentsAndTheirTotal()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+
+        Dim aLines() As String = ReportData.TextReport(oBabelFiles, 2, True).Split({vbCrLf}, StringSplitOptions.None)
+
+        Assert.Contains(aLines, Function(s) s.StartsWith("Receiver 1") AndAlso s.EndsWith("NOK    1,250.00"))
+        Assert.Contains(aLines, Function(s) s.StartsWith("Receiver 2") AndAlso s.EndsWith("NOK      300.50"))
+        Assert.Contains(aLines, Function(s) s.StartsWith("Receiver 3") AndAlso s.EndsWith("NOK       99.99"))
+        Dim sTotal As String = aLines.Single(Function(s) s.EndsWith(" 1,650.49"))
+        Assert.Contains(" 3 ", sTotal)
+    End Sub
+
+    ' Preview: the report's first page in the viewer shows the clients' count and sum (report 990);
+    ' the viewer's End tool closes it and the run goes on.
+    <Fact>
+    Public Sub ClientReport_Preview_ShowsTheTotalsUntilEnd()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim sPage As String = Nothing
+        Dim oReport As New valdeNia.BabelReport
+        oReport.BabelFiles = oBabelFiles
+        oReport.ReportNumber = 990
+        oReport.Preview = True
+        oReport.ExportType = ""
+        oReport.ExportFilename = ""
+
+        Dim bRan As Boolean
+        Dim bDone As Boolean = UiScript.Run(Sub() bRan = oReport.RunReport(),
+            UiScript.On("arBBView", Sub(f)
+                sPage = UiScript.All(Of Windows.Forms.TextBox)(f).Single().Text
+                UiScript.Tool(f, 107)
+            End Sub))
+
+        Assert.True(bDone)
+        Assert.True(bRan)
+        Assert.Matches("\s3\s+1,650\.49", sPage)
+    End Sub
+
+    ' A report number with no report (a Reports row of another version) stops the run with 13012.
+    <Fact>
+    Public Sub UnknownReportNumber_IsRefused()
+        Dim oReport As New valdeNia.BabelReport
+        oReport.ReportNumber = 4711
+        oReport.BBIsInSilentMode()
+
+        Dim oError As Exception = Assert.ThrowsAny(Of Exception)(Function() oReport.RunReport())
+
+        Assert.StartsWith("13012", oError.Message)
+    End Sub
+
+End Class
