@@ -29,7 +29,7 @@ Friend Class frmCorrectOther
 
     End Sub
 	
-	Private Sub txtDate_Contract_Enter(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+	Private Sub txtDate_Contract_Enter(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtDate_Contract.Enter
 		
 		lblErrMessage.Text = Me.txtDate_Contract.Tag
 		PrepareErrorMessage()

@@ -32,7 +32,7 @@ Friend Class frmViewerReportDialog
 		
 	End Sub
 	
-	Private Sub cmdFileOpen_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+	Private Sub cmdFileOpen_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdFileOpen.Click
 		
 		Dim sString As String
 		Dim sExt As String
