@@ -1,7 +1,7 @@
 ' Stand-in for the Jet/ACE OLE DB engine (the program's own Access database): turns the Access
 ' SQL that the parts send into SQLite's dialect. Only what the parts' SQL uses: DELETE * FROM,
-' & and + joins of text, #date# literals, True/False, TOP n, ? parameters and the Jet functions
-' Len, Mid, Left, Right, UCase, LCase, Val, Str, Nz and CStr.
+' & and + joins of text, #date# literals, True/False, TOP n, ? parameters, ORDER BY in a UNION's
+' parts, and the Jet functions Len, Mid, Left, Right, UCase, LCase, Val, Str, Nz and CStr.
 Option Strict Off
 Option Explicit On
 
@@ -71,6 +71,7 @@ Namespace JetStandIn
 
             Functions(t)
             Top(t)
+            UnionOrder(t)
 
             Dim sb As New StringBuilder
             For Each x As Tok In t
@@ -143,6 +144,25 @@ Namespace JetStandIn
                     t.Add(New Tok(sLimit, "_"c))
                 Else
                     t.Insert(k, New Tok(sLimit, "_"c))
+                End If
+            Next
+        End Sub
+
+        ' In a UNION, Jet sorts the whole by the last part's ORDER BY; SQLite allows no other.
+        Private Sub UnionOrder(ByVal t As List(Of Tok))
+            Dim iDepth As Integer = 0
+            Dim iOrder As Integer = -1
+            For i As Integer = 0 To t.Count - 1
+                If t(i).Text = "(" Then iDepth += 1
+                If t(i).Text = ")" Then iDepth -= 1
+                If iDepth <> 0 Then Continue For
+                If IsWord(t(i), "ORDER") Then iOrder = i
+                If IsWord(t(i), "UNION") AndAlso iOrder >= 0 Then
+                    For k As Integer = iOrder To i - 1
+                        t(k).Text = "" : t(k).Kind = "_"c
+                    Next
+                    t(i).Text = " UNION"
+                    iOrder = -1
                 End If
             Next
         End Sub
