@@ -10,27 +10,31 @@ Friend Module ReportData
     ' A new program database from Profile.sql with the profile that the setup screens save (company
     ' 1, a Telepay file setup, one client and its account), named as the program's start names it.
     Friend Function NewProfile() As valdeNia.Profile
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
-        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
-            c.ConnectionString = "Data Source=" & sFile
-            c.Open()
-            Using k As Data.Common.DbCommand = c.CreateCommand
-                k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
+        Environment.SetEnvironmentVariable("BabelBase", IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb"))
+        Execute(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
                     "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1);" &
                     "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');" &
                     "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Format_ID, EnumID, Bank_ID, ShortName) VALUES (1, 1, 4, 4, 0, 'Telepay');" &
                     "INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 1);" &
                     "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Nordlys');" &
                     "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn, FormatOut) VALUES (1, 1, 1, 1, 1);" &
-                    "INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account) VALUES (1, 1, 1, '15030012345');"
-                k.ExecuteNonQuery()
-            End Using
-        End Using
-        Environment.SetEnvironmentVariable("BabelBase", sFile)
+                    "INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account) VALUES (1, 1, 1, '15030012345');")
         Dim oProfile As New valdeNia.Profile
         oProfile.Load(1)
         Return oProfile
     End Function
+
+    ' Runs SQL on the program's database, as the setup screens store their rows.
+    Friend Sub Execute(ByVal sSQL As String)
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = sSQL
+                k.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
 
     ' A Telepay record: the 40-character header, the record type and the fields at their positions.
     Private Function Record(ByVal sType As String, ByVal ParamArray aFields() As Object) As String
@@ -65,14 +69,12 @@ Friend Module ReportData
         Return oBabelFiles
     End Function
 
-    ' A report as the program sets one up from its Reports table, exported to a text file.
-    Friend Function TextReport(ByVal oBabelFiles As valdeNia.BabelFiles, ByVal iReportNumber As Integer, ByVal bOnDatabase As Boolean) As String
+    ' A report run from memory, as the viewer's report dialog runs one, exported to a text file.
+    Friend Function TextReport(ByVal oBabelFiles As valdeNia.BabelFiles, ByVal iReportNumber As Integer) As String
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
         Dim oReport As New valdeNia.BabelReport
         oReport.BabelFiles = oBabelFiles
         oReport.ReportNumber = iReportNumber
-        oReport.ReportOnDatabase = bOnDatabase
-        oReport.SavebeforeReport = bOnDatabase
         oReport.ExportType = "TXT"
         ' The program's paths: it finds the folder before the last backslash.
         oReport.ExportFilename = sFile.Replace("/", "\")
@@ -85,19 +87,28 @@ End Module
 
 Public Class ReportTests
 
-    ' Report 2 (payments) from the program's database: the imported payments are saved, read back
-    ' through the report's SQL, and the text export lists each one and their count and sum.
+    ' Report 2 (payments) as the program runs a file setup's reports after import, from its Reports
+    ' row: on the database, the imported payments are saved, read back through the report's SQL
+    ' and exported as text, each payment with its amount and under them their count and sum.
     <Fact>
-    Public Sub PaymentReport_FromTheDatabase_ListsThePaymentsAndTheirTotal()
+    Public Sub PaymentReport_FromItsReportsRow_ListsThePaymentsAndTheirTotal()
         Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
+        ReportData.Execute("INSERT INTO Reports (Company_ID, FileSetup_ID, Report_ID, ReportNO, ReportWhen, ExportType, ExportFilename, Heading, ReportOnDatabase, SaveBeforeReport) " &
+            "VALUES (1, 1, 1, 2, " & CInt(valdeNia.BabelFiles.ReportTime.After_Import) & ", 'TXT', '" & sFile.Replace("/", "\") & "', 'Betalinger', -1, -1)")
+        Dim oReport As New valdeNia.BabelReport
+        oReport.BabelFiles = oBabelFiles
+        oReport.VB_ReportTime = valdeNia.BabelFiles.ReportTime.After_Import
+        oReport.BBIsInSilentMode()
 
-        Dim aLines() As String = ReportData.TextReport(oBabelFiles, 2, True).Split({vbCrLf}, StringSplitOptions.None)
+        Assert.True(oReport.RunReports(1))
 
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Assert.Contains("Betalinger", aLines(0))
         Assert.Contains(aLines, Function(s) s.StartsWith("Receiver 1") AndAlso s.EndsWith("NOK    1,250.00"))
         Assert.Contains(aLines, Function(s) s.StartsWith("Receiver 2") AndAlso s.EndsWith("NOK      300.50"))
         Assert.Contains(aLines, Function(s) s.StartsWith("Receiver 3") AndAlso s.EndsWith("NOK       99.99"))
-        Dim sTotal As String = aLines.Single(Function(s) s.EndsWith(" 1,650.49"))
-        Assert.Contains(" 3 ", sTotal)
+        Assert.Contains(" 3 ", aLines.Single(Function(s) s.EndsWith(" 1,650.49")))
     End Sub
 
     ' Preview: the report's first page in the viewer shows the clients' count and sum (report 990);

@@ -173,7 +173,7 @@ Public Class CorrectionTests
         Dim oPayment As valdeNia.Payment = oBabelFiles(1).Batches(1).Payments(2)
         Assert.Equal("Receiver Two AS", oPayment.E_Name)
         Assert.Equal("DNBANOKK", oPayment.BANK_SWIFTCode)
-        Assert.Contains(vbCrLf & "Receiver Two AS   60012345672", ReportData.TextReport(oBabelFiles, 2, False))
+        Assert.Contains(vbCrLf & "Receiver Two AS   60012345672", ReportData.TextReport(oBabelFiles, 2))
     End Sub
 
 End Class
