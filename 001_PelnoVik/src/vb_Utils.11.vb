@@ -4,7 +4,6 @@ Imports VB = Microsoft.VisualBasic
 Imports System.IO
 Imports Microsoft.VisualBasic.Compatibility
 Partial Module vb_Utils
-    Public Const HELP_POPUPID As Integer = 260
 
     Private Function QualifyPath(ByRef sPath As String) As String
         If Len(sPath) > 0 Then
@@ -91,7 +90,7 @@ ERR_Transform:
 
 
     End Function
-    Public Function EmptyString(ByRef sString As String) As Boolean
+    Public Function EmptyString(ByVal sString As String) As Boolean
         If sString Is Nothing Then
             EmptyString = True
         Else
