@@ -238,24 +238,13 @@ Public Class RunTests
         Dim sFile As String = NewTelepayFile()
         Dim oViewer As New valdeNia.bbViewer
         oViewer.BabelFiles = PelnoVik.Start.ImportBabel(PickedFile(sFile), New valdeNia.Profile, True, False, Nothing, False)
-        Dim aRows As New List(Of String)
-        Dim dEnd As Date = Now.AddSeconds(30)
+        Dim aRows As List(Of String)
 
-        ' The viewer's batch list is modal: a timer reads its rows and closes it.
-        Dim oTimer As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler oTimer.Tick, Sub()
-                                    For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
-                                        If f.Name = "frmViewBatch" Then
-                                            For Each r As Windows.Forms.DataGridViewRow In CType(f.Controls.Find("gridBatch", True)(0), Windows.Forms.DataGridView).Rows
-                                                aRows.Add(String.Join("|", r.Cells.Cast(Of Windows.Forms.DataGridViewCell).Select(Function(c) CStr(c.FormattedValue))))
-                                            Next
-                                        End If
-                                        If f.Name = "frmViewBatch" Or Now > dEnd Then f.Close()
-                                    Next
-                                End Sub
-        oTimer.Start()
-        oViewer.Show()
-        oTimer.Stop()
+        ' The viewer's batch list (modal) read and closed, as a user looks and leaves.
+        Assert.True(UiScript.Run(AddressOf oViewer.Show, UiScript.On("frmViewBatch", Sub(f)
+                                                                                  aRows = UiScript.Rows(f, "gridBatch")
+                                                                                  UiScript.Click(f, "OK_Button")
+                                                                              End Sub)))
 
         ' One batch of the file: its 2 payments and their total.
         Assert.Equal(1, aRows.Count)
