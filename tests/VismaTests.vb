@@ -120,9 +120,12 @@ Public Class VismaTests
         NewSetup()
         Dim sAnswer As String = IO.Path.Combine(sServer, "in", "retur.txt")
         IO.File.WriteAllLines(sAnswer, BankAnswer())
+        ' A PelnoVik database of an older version is brought up to the program's (Visma_CheckVersion).
+        MatchingData.Execute(Database("PelnoVik_VBSYS"), "UPDATE bbSetup SET bbDBVersion = '0.9.0'")
 
         Dim sOutput As String = Start("/D")
 
+        Assert.Equal("1.0.0", Query(Database("PelnoVik_VBSYS"), "SELECT bbDBVersion FROM bbSetup"))
         Assert.Contains("Telepay retur: " & WindowsPath("in/retur.txt"), sOutput)
         Assert.DoesNotContain("MESSAGE:", sOutput)
         Assert.Equal("1|1|3|;2|1|7|13", Query(Database("F0001"), "SELECT BPmtNo, LnNo, LnSt, TxtCd FROM BPmtLn ORDER BY BPmtNo"))

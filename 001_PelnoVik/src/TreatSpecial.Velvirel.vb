@@ -18,6 +18,7 @@ Partial Module TreatSpecial
         Dim dlgOpen As New System.Windows.Forms.OpenFileDialog
         Dim aFields() As String
         Dim bFound As Boolean
+        Dim iClient_ID As Integer, iClientFormat_ID As Integer
 
         Try
             dlgOpen.Title = LRS(60255)
@@ -27,6 +28,13 @@ Partial Module TreatSpecial
             End If
             oProfile.Load(1)
             oFileSetup = oProfile.FileSetups(CInt(Val(sKlientFilePath)))
+            ' A new client takes the next client and client format numbers of the company.
+            For Each oSetup As valdeNia.FileSetup In oProfile.FileSetups
+                For Each oClient In oSetup.Clients
+                    iClient_ID = Math.Max(iClient_ID, oClient.Client_ID)
+                    iClientFormat_ID = Math.Max(iClientFormat_ID, oClient.ClientFormat_ID)
+                Next oClient
+            Next oSetup
             For Each sLine As String In System.IO.File.ReadAllLines(dlgOpen.FileName, System.Text.Encoding.Default)
                 aFields = Split(sLine, ";")
                 If UBound(aFields) >= 2 AndAlso Not EmptyString(aFields(0)) Then
@@ -35,7 +43,11 @@ Partial Module TreatSpecial
                         If oClient.ClientNo = Trim(aFields(0)) Then bFound = True
                     Next oClient
                     If Not bFound Then
-                        oClient = oFileSetup.Clients.Add()
+                        iClient_ID = iClient_ID + 1
+                        iClientFormat_ID = iClientFormat_ID + 1
+                        oClient = oFileSetup.Clients.Add(Str(iClient_ID))
+                        oClient.Client_ID = iClient_ID
+                        oClient.ClientFormat_ID = iClientFormat_ID
                         oClient.ClientNo = Trim(aFields(0))
                         oClient.Name = Trim(aFields(1))
                         oClient.FormatIn = CShort(Val(sKlientFilePath))
@@ -43,12 +55,17 @@ Partial Module TreatSpecial
                         oClient.NoMatchAccount = sObsAccount
                         oClient.MatchPattern = sPattern
                         oClient.Status = valdeNia.Profile.CollectionStatus.NewCol
-                        oAccount = oClient.Accounts.Add()
+                        oAccount = oClient.Accounts.Add(Str(1))
+                        oAccount.Client_ID = iClient_ID
+                        oAccount.Account_ID = 1
                         oAccount.Account = Trim(aFields(2))
                         oAccount.Status = valdeNia.Profile.CollectionStatus.NewCol
                     End If
                 End If
             Next sLine
+            ' ChangeUnder on the file setup and the profile marks the new clients below them for Save.
+            oFileSetup.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
+            oProfile.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
             oProfile.Save(1)
             Return True
         Catch ex As Exception
