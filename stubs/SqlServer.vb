@@ -2,10 +2,12 @@
 ' database is an SQLite file <name>.db in the folder that the connection string's Server names (a
 ' name without a folder lies beside the program). A connection opens all of them at once, each under
 ' its name, so that the code's <database>.dbo.<table> names reach them; CREATE DATABASE makes a new
-' file. The T-SQL that the code sends is turned into SQLite's: dbo and N'' dropped, True/False as
-' 1/0, SYSDATETIME()/GETDATE(), CONVERT(VARCHAR(n), date, 112/114), ISNULL, SubString,
-' master.sys.databases and <database>.sys.views; SET, constraints and the table options are
-' ignored, and IF EXISTS (...) ... ELSE ... runs the branch its test gives.
+' file, which the other connections open at their next statement. Rows are read through the Jet
+' stand-in's reader, typed by the columns' declared types. The T-SQL that the code sends is
+' turned into SQLite's: dbo and N'' dropped, True/False as 1/0, SYSDATETIME()/GETDATE(),
+' CONVERT(VARCHAR(n), date, 112/114), ISNULL, SubString, master.sys.databases and
+' <database>.sys.views; SET, constraints and the table options are ignored, and
+' IF EXISTS (...) ... ELSE ... runs the branch its test gives.
 Option Strict Off
 Option Explicit On
 

@@ -51,11 +51,14 @@ Public Class VismaTests
         Dim oStart As New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VismaStart.exe") & """ ""x;" & sJob & ";F0001;VBSYS;ADMIN;sa;;" & sServer & ";VB;16;;VismaBusiness""")
         oStart.UseShellExecute = False
         oStart.RedirectStandardOutput = True
+        oStart.RedirectStandardError = True
         oStart.EnvironmentVariables("VismaStart_Menu") = sMenu
         Using oProcess As Process = Process.Start(oStart)
-            Dim sOutput As String = oProcess.StandardOutput.ReadToEnd()
-            Assert.True(oProcess.WaitForExit(120000))
-            Return sOutput
+            Dim oOutput As Threading.Tasks.Task(Of String) = oProcess.StandardOutput.ReadToEndAsync()
+            oProcess.StandardError.ReadToEndAsync()
+            If Not oProcess.WaitForExit(120000) Then oProcess.Kill()
+            Assert.True(oProcess.HasExited AndAlso oProcess.ExitCode = 0, "VismaStart: " & oOutput.Result)
+            Return oOutput.Result
         End Using
     End Function
 
