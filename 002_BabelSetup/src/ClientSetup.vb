@@ -9,6 +9,10 @@ Option Explicit On
 
     Private oProfile As valdeNia.Profile
 
+    Public Sub New()
+        MonoDialogs.Watch()
+    End Sub
+
     Public Property Profile() As valdeNia.Profile
         Get
             Profile = oProfile

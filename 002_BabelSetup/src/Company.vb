@@ -28,6 +28,7 @@ Imports Microsoft.VisualBasic
     End Property
 
     Public Sub Class_Initialize_Renamed()
+        MonoDialogs.Watch()
 
         ' 22.02.2019 - This code will only be run inside the dll, not when running VB6-program
         If RunTime() Then

@@ -47,6 +47,7 @@ Imports Microsoft.VisualBasic
 		End Set
 	End Property
 	Sub Class_Initialize_Renamed()
+		MonoDialogs.Watch()
 
 		If vb_Utils.RunTime() Then
 		Else

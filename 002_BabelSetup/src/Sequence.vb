@@ -31,6 +31,7 @@ Imports Microsoft.VisualBasic.Compatibility
     End Property
 	
     Public Sub Class_Initialize_Renamed()
+        MonoDialogs.Watch()
         If (vb_Utils.RunTime()) Then
         Else
         End If

@@ -38,6 +38,7 @@ Public Class vbBabelSetup
     Public Sub Class_Initialize_Renamed()
         ' -1 is the value passed on when Filesetup_ID is never set.
         iFileSetup_ID = -1
+        MonoDialogs.Watch()
         If vb_Utils.RunTime() Then
         Else
         End If
