@@ -49,6 +49,8 @@ Module ClientOCRsplit
         bOCRSplitStatus = False
         frmClientOCRsplit = New frmClientOCRsplit
         frmClientOCRsplit.Text = LRS(60121)
+        frmClientOCRsplit.lblStart.Text = LRS(60115)
+        frmClientOCRsplit.lblLength.Text = LRS(60116)
         frmClientOCRsplit.lblValue.Text = LRS(60117)
         frmClientOCRsplit.cmdCancel.Text = LRS(55002)
         frmClientOCRsplit.cmdSave.Text = LRS(55011)
