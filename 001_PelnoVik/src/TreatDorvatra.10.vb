@@ -66,7 +66,7 @@ Partial Module TreatDorvatra
             aAccountArray = bb_utils.GetERPDBInfo(iCompanyNo, 5, -1)
 
             oDB = New valdeNia.DAL
-            oDB.TypeOfDB = DAL.DatabaseType.SQLServer
+            oDB.TypeOfDB = DAL.DatabaseType.ERPDB
             oDB.Company_ID = iCompanyNo
             oDB.DBProfile_ID = 1
             ' A failed connection throws with the DAL message instead of returning False.
@@ -108,7 +108,7 @@ Partial Module TreatDorvatra
                     sAllSQLCustomerNo = Replace(sSQL, "BB_InvoiceIdentifier", Replace(RemoveLeadingCharacters(Mid(sUnique_Id, 7, 7), "0"), "'", "''"), 1, -1, CompareMethod.Text)
                     ' The invoice number is characters 7 to 13 of the KID with leading zeros
                     ' removed, so "0012345" becomes "12345".
-                    sAllSQLCustomerNo = Replace$(sAllSQLCustomerNo, "BB_ClientNo", Replace(sClientNo, "'", "''"), , , vbText)
+                    sAllSQLCustomerNo = Replace$(sAllSQLCustomerNo, "BB_ClientNo", Replace(sClientNo, "'", "''"), , , CompareMethod.Text)
                     sLog = sLog & " - " & RemoveLeadingCharacters(Mid(sUnique_Id, 7, 7), "0")
 
                     ' sAllSQLCustomerNo holds the single-invoice lookup here, not the customer
@@ -386,7 +386,7 @@ Partial Module TreatDorvatra
                 sConnectionString = Replace(UCase(sConnectionString), "=PWD", "=" & sPWD) 'Password
 
                 oDB = New valdeNia.DAL
-                oDB.TypeOfDB = DAL.DatabaseType.SQLServer
+                oDB.TypeOfDB = DAL.DatabaseType.ERPDB
                 oDB.Company_ID = iCompany_ID
                 oDB.DBProfile_ID = 1
                 If Not oDB.ConnectToDB() Then
@@ -503,7 +503,7 @@ Partial Module TreatDorvatra
                 sConnectionString = Replace(UCase(sConnectionString), "=PWD", "=" & sPWD) 'Password
 
                 oDB = New valdeNia.DAL
-                oDB.TypeOfDB = DAL.DatabaseType.SQLServer
+                oDB.TypeOfDB = DAL.DatabaseType.ERPDB
                 oDB.Company_ID = iCompany_ID
                 oDB.DBProfile_ID = 1
                 If bDEBUG Then

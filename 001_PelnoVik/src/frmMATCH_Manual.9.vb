@@ -11,7 +11,6 @@ Partial Friend Class frmMATCH_Manual
     Private oGARTEVODal As valdeNia.DAL
 
     'Toolbar constants
-    Const EM_GETTHUMB As Integer = 190
 
     ''' <summary>
     ''' Loads client, posting accounts, KID texts, ERP connection and search names for the given
@@ -90,8 +89,8 @@ Partial Friend Class frmMATCH_Manual
 
                         ' Open connection to SQL
                         oERPDal = New valdeNia.DAL
-                        oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.MSSQL
-                        oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.CollectorMatching
+                        oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
+                        oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 
                         If Not EmptyString(sUser) Then
                             oERPDal.UserID = sUser
@@ -156,10 +155,10 @@ Partial Friend Class frmMATCH_Manual
 
                             ' Open connection to SQL
                             oERPDal = New valdeNia.DAL
-                            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.MSSQL
+                            oERPDal.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 
                             'USE or TEMPORARY IF
-                            oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.ManualmatchingTempCollector
+                            oERPDal.TypeOfMatching = valdeNia.DAL.MatchingType.Manual
 
 
                             If Not EmptyString(sUser) Then

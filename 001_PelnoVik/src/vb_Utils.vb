@@ -141,11 +141,9 @@ Partial Module vb_Utils
     Public Const HELP_COMMAND As Integer = &H102
     Public Const HELP_CONTENTS As Integer = &H3
     Public Const HELP_CONTEXT As Integer = &H1
-    Public Const HELP_CONTEXTMENU As Integer = &HA
     Public Const HELP_CONTEXTPOPUP As Integer = &H8
     Public Const HELP_CONTEXTNOFOCUS As Integer = &H108
     Public Const HELP_POPUPID As Integer = &H104
-    Public Const HELP_FINDER As Integer = &HB
     Public Const HELP_FORCEFILE As Integer = &H9
     Public Const HELP_HELPONHELP As Integer = &H4
     ''' <summary>
@@ -163,10 +161,8 @@ Partial Module vb_Utils
     ''' </summary>
     Public Const HELP_SETINDEX As Integer = &H5
     Public Const HELP_SETWINPOS As Integer = &H203
-    Public Const HELP_SETPOPUP_POS As Integer = &HD
     Public Const HELP_TCARD As Integer = &H8000
     Public Const HELP_TCARD_DATA As Integer = &H10
-    Public Const HELP_TCARD_OTHER_CALLER As Integer = &H11
     Public Const HELP_WM_HELP As Integer = &HC
     Public Const HELPMSGSTRING As String = "commdlg_help"
 
@@ -214,19 +210,28 @@ Partial Module vb_Utils
 
     End Sub
     Public Function ProfileGetItem(ByRef lpSectionName As String, ByRef lpKeyName As String, ByRef defaultValue As String, ByRef inifile As String) As String
-        Dim lRet As Integer
-        Dim t As String
-        Dim lSize As Integer
+        Dim sSection As String = ""
+        Dim sLine As String
 
-        t = Space$(2048)
-        lSize = Len(t)
-        ' Values longer than the 2048-character buffer come back cut short. A missing key yields
-        ' defaultValue.
-        lRet = GetPrivateProfileString(lpSectionName, lpKeyName, defaultValue, t, lSize, inifile)
-        ' When lRet is 0 the result is never assigned, so an empty or missing value with an empty
-        ' default returns Nothing rather than "".
-        If lRet Then
-            ProfileGetItem = Left$(t, lRet)
+        ' Read as Windows reads an INI file: [section] and key=value lines, names matched without
+        ' regard to case. A missing file, section or key yields defaultValue; an empty result
+        ' returns Nothing rather than "".
+        ProfileGetItem = defaultValue
+        If System.IO.File.Exists(inifile) Then
+            For Each sLine In System.IO.File.ReadAllLines(inifile, System.Text.Encoding.Default)
+                sLine = Trim(sLine)
+                If Left(sLine, 1) = "[" And Right(sLine, 1) = "]" Then
+                    sSection = Mid(sLine, 2, Len(sLine) - 2)
+                ElseIf InStr(sLine, "=") > 0 And StrComp(sSection, lpSectionName, CompareMethod.Text) = 0 Then
+                    If StrComp(Trim(Left(sLine, InStr(sLine, "=") - 1)), lpKeyName, CompareMethod.Text) = 0 Then
+                        ProfileGetItem = Trim(Mid(sLine, InStr(sLine, "=") + 1))
+                        Exit For
+                    End If
+                End If
+            Next
+        End If
+        If ProfileGetItem = "" Then
+            ProfileGetItem = Nothing
         End If
     End Function
     Public Sub ProfileDeleteItem(ByRef lpSectionName As String, ByRef lpKeyName As String, ByRef inifile As String)

@@ -2803,6 +2803,22 @@ ErrorRemoveEmptyCollections:
         SE_Bankaccount = 4602
         SE_PlusGiro = 4603
         NO_Nets = 4701
+        ' Names the customer treatments use for the kinds above, and the foreign transfer to a
+        ' Swedish giro number.
+        NotSpecified = NoAccountType
+        SE_None = NoAccountType
+        Bankgiro = SE_Bankgiro
+        BankgiroSE = SE_Bankgiro
+        SE_BG = SE_Bankgiro
+        BG = SE_Bankgiro
+        Plusgiro = SE_PlusGiro
+        PostgiroSE = SE_PlusGiro
+        SE_Postgiro = SE_PlusGiro
+        SE_PG = SE_PlusGiro
+        PG = SE_PlusGiro
+        SwedishClearingAccount = SE_Bankaccount
+        BBAN = SE_Bankaccount
+        SE_PGNumber_BGNumber = 4604
     End Enum
 
     Public Enum BackupType
@@ -2960,6 +2976,7 @@ ErrorRemoveEmptyCollections:
         noCheque = 0
         SendToPayer = 1
         SendToReceiver = 2
+        BuiltInCheque = 3
     End Enum
 
     Public Enum ControlLevel
@@ -3002,6 +3019,14 @@ ErrorRemoveEmptyCollections:
         ASCII = 1
         UTF_8WithoutBOM = 2
         UTF_8WithBOM = 3
+    End Enum
+
+    ''' <summary>
+    ''' Error numbers raised on the files' contents: an account that fits no pattern (its message is
+    ''' text 60152).
+    ''' </summary>
+    Public Enum FileErrors
+        InvalidAccount = 60152
     End Enum
 
     Public Enum FileType
@@ -3891,6 +3916,18 @@ ErrorRemoveEmptyCollections:
         ProposedMatched = 1
         PartlyMatched = 2
         Matched = 3
+        ' Names the matching rules use for the states above: the proposals and the part match.
+        Unmatched = NotMatched
+        Suggested = ProposedMatched
+        MatchedOnAmount = ProposedMatched
+        AddressMatched = ProposedMatched
+        ManyDistributed = ProposedMatched
+        Proposed = ProposedMatched
+        Part_Matched = PartlyMatched
+        ' Left to manual matching: counted with the partly matched items.
+        Manual = PartlyMatched
+        Manually = PartlyMatched
+        PartlyMatchedByUser = PartlyMatched
     End Enum
 
     Public Enum MatchType
@@ -3899,6 +3936,34 @@ ErrorRemoveEmptyCollections:
         MatchedOnCustomer = 1
         MatchedOnGL = 2
         MatchedOnSupplier = 3
+        ' Names the rules use for the kinds above (None is an open invoice, Matched the invoice
+        ' match, the account names the posting on the customer's account); the special rules'
+        ' own kinds have numbers of their own.
+        None = OpenInvoice
+        Matched = MatchedOnInvoice
+        MatchedOnInvoiceNo = MatchedOnInvoice
+        MatchedOnA_Account = MatchedOnCustomer
+        MatchedOnAccount = MatchedOnCustomer
+        MatchedOnGLAccount = MatchedOnGL
+        MatchedOnKID = 4
+        ExactOCR = 5
+        ByEmptySpecialMatch = 6
+        MatchedOnLevel2AndKID = 7
+        MatchedOnCredit = 8
+        Matched_on_Amount = 9
+        MatchedExact = 10
+        MatchedNotMatched = 11
+        MatchedOnClient = 12
+        MatchedOnCustomerAndInvoiceNo = 13
+        MatchedOnCustomerIDAndInvoiceNo = 14
+        MatchedOnOCR = 15
+        MatchedOnPelnoVikID = 16
+        MatchedOnProprietary = 17
+        MatchedOnUnique_Id = 18
+        MultiReference = 19
+        [Partial] = 20
+        PartlyMatchedOnClientAndInvoice = 21
+        ByVirtualInvoiceNo = 22
     End Enum
 
     Public Enum NotificationParty
@@ -3949,6 +4014,9 @@ ErrorRemoveEmptyCollections:
         CREMUL_NotarMatched = 1002
         StatKartSamlet = 1003
         RalnoFen_CREMUL = 1005
+        ' Names the customer treatments use for no report.
+        NoPrinting = NoPrint
+        No = NoPrint
     End Enum
 
     Public Enum ReportTime
@@ -3961,6 +4029,12 @@ ErrorRemoveEmptyCollections:
         After_Export = 4010
         Before_End = 5000
         Customer_Specific = 9999
+        ' Names the customer treatments use for the times above.
+        ReportAfterProcessing = After_SpecialRoutine
+        NoMerge = Inside_SpecialRoutines
+        ProfileSetup = Inside_SpecialRoutines
+        ExportTime = After_Export
+        Print_after_export = After_Export
     End Enum
 
     Public Enum SeqnoType
@@ -3978,6 +4052,10 @@ ErrorRemoveEmptyCollections:
         StructureTypeKID = 4
         StructureTypeWrongKID = 5
         StructureTypeWrongKIDValidatedByPelnoVik = 6
+        ' Structured references of the incoming payments: the creditor reference and a code
+        ' reference to lists.
+        SCORId = 7
+        CodeReferenceToLists = 8
     End Enum
 
     Public Enum TypeOfTransaction
@@ -3994,6 +4072,9 @@ ErrorRemoveEmptyCollections:
         OCRonly = 1
         NotOcr = 2
         BankTotals = 10
+        ' Names the export and the treatments use for the KID (OCR) records only.
+        JustKIDTransactions = OCRonly
+        Kid = OCRonly
     End Enum
 
 End Class
