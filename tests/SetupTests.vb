@@ -1,0 +1,254 @@
+Imports System.Windows.Forms
+Imports Xunit
+
+''' <summary>
+''' The setup jobs (002) as the main window starts them: the setup class gets the company's
+''' profile and shows its screens, which ScreenUser fills in and confirms.
+''' </summary>
+Public Class SetupTests
+
+    ' A new database from Profile.sql (the program's BabelBase) with the company, the bank a file
+    ' setup points at until one is chosen, a format from the accounting system and one to the bank,
+    ' and the SQL of sExtra.
+    Private Shared Sub NewDatabase(Optional ByVal sExtra As String = "")
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & sFile
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
+                    "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');" &
+                    "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1);" &
+                    "INSERT INTO Format (Name, EnumID, Format_ID, FromAccountingSystem, PaymentOut) VALUES ('Telepay', 4, 4, 1, 1);" &
+                    "INSERT INTO Format (Name, EnumID, Format_ID, FromAccountingSystem, PaymentOut, Type) VALUES ('PAYMUL', 502, 502, 0, 1, 'EDI');" & sExtra
+                k.ExecuteNonQuery()
+            End Using
+        End Using
+        Environment.SetEnvironmentVariable("BabelBase", sFile)
+    End Sub
+
+    Private Shared Function Scalar(ByVal sSQL As String) As Object
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = sSQL
+                Return k.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ' A send profile PAY (from the accounting system) whose return PAY2 goes to the bank, with a
+    ' client of it, as the setup screens leave them.
+    Private Shared Function NewProfile() As valdeNia.Profile
+        Dim oProfile As New valdeNia.Profile
+        Dim oSend As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oSend.FileSetup_ID = 1 : oSend.FileSetupOut = 2 : oSend.ShortName = "PAY"
+        oSend.FromAccountingSystem = True : oSend.Enum_ID = 4
+        Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oReturn.FileSetup_ID = 2 : oReturn.FileSetupOut = 1 : oReturn.ShortName = "PAY2"
+        oReturn.Enum_ID = 502 : oReturn.FileNameOut1 = "C:\out\bank.edi"
+        oReturn.SeqnoType = valdeNia.BabelFiles.SeqnoType.FromImportfile
+        Dim oClient As valdeNia.Client = oSend.Clients.Add()
+        oClient.ClientNo = "1001" : oClient.Name = "Acme" : oClient.KIDStart = -1
+        Return oProfile
+    End Function
+
+    <Fact>
+    Public Sub NewProfileWizard_KeepsEveryPageInTheProfile_AndReadsTheLicenceToFinish()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oSetup As New BabelSetup.vbBabelSetup
+        oSetup.Profile = oProfile
+        oSetup.Filesetup_ID = -1
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz2_WhichProfile", Sub(f) ScreenUser.Press(f, "CmdNext"))
+            oUser.At("frmWiz3_FormatFromAccount", Sub(f)
+                                                       ScreenUser.Find(Of ListBox)(f, "lstFormats").SelectedIndex = 0
+                                                       ScreenUser.Press(f, "CmdNext")
+                                                   End Sub)
+            oUser.At("frmWiz4_FilenameAccount", Sub(f)
+                                                     ScreenUser.Find(Of TextBox)(f, "txtFromInternal").Text = "C:\in\pay.txt"
+                                                     ScreenUser.Press(f, "CmdNext")
+                                                 End Sub)
+            oUser.At("frmWiz5_FormatToBank", Sub(f)
+                                                  ScreenUser.Find(Of ListBox)(f, "lstFormats").SetSelected(0, True)
+                                                  ScreenUser.Press(f, "CmdNext")
+                                              End Sub)
+            oUser.At("frmWiz6_FilenameToBank", Sub(f)
+                                                    ScreenUser.Find(Of TextBox)(f, "txtToBank").Text = "C:\out\bank.edi"
+                                                    ScreenUser.Find(Of ComboBox)(f, "cmbBankname").Text = "Testbank"
+                                                    ScreenUser.Press(f, "CmdNext")
+                                                End Sub)
+            oUser.At("frmWiz_Report", Sub(f) ScreenUser.Press(f, "CmdNext"))
+            oUser.At("frmWiz8_Name", Sub(f)
+                                          ScreenUser.Find(Of TextBox)(f, "txtProfilename").Text = "PAY"
+                                          ScreenUser.Press(f, "CmdNext")
+                                      End Sub)
+            oUser.At("frmWiz9_Continue", Sub(f) ScreenUser.Press(f, "CmdFinish"))
+
+            ' Finishing counts the profile's formats against the licence, which stays in force:
+            ' there is no licence file here.
+            Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() oSetup.Setup())
+            Assert.Contains("LicRead", ex.Message)
+            Assert.Equal(0, oUser.StepsLeft)
+            Assert.Empty(oUser.Errors)
+        End Using
+
+        Dim oSend As valdeNia.FileSetup = oProfile.FileSetups(1)
+        Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups(2)
+        Assert.Equal("PAY", oSend.ShortName)
+        Assert.Equal(4S, oSend.Format_ID)
+        Assert.Equal("C:\in\pay.txt", oSend.FileNameIn1)
+        Assert.Equal("PAY2", oReturn.ShortName)
+        Assert.Equal(502S, oReturn.Format_ID)
+        Assert.Equal("C:\out\bank.edi", oReturn.FileNameOut1)
+        ' A bank not known before is numbered from 1000 and stored at once.
+        Assert.Equal(1000, oReturn.Bank_ID)
+        Assert.Equal("Testbank", Scalar("SELECT Name FROM Bank WHERE Bank_ID = 1000"))
+        Assert.Equal(valdeNia.Profile.CollectionStatus.NewCol, oSend.Status)
+    End Sub
+
+    <Fact>
+    Public Sub WizardPageWithoutAFormat_ShowsItsOwnMessage_AndStays()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oSetup As New BabelSetup.vbBabelSetup
+        oSetup.Profile = oProfile
+        oSetup.Filesetup_ID = -1
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz2_WhichProfile", Sub(f) ScreenUser.Press(f, "CmdNext"))
+            oUser.At("frmWiz3_FormatFromAccount", Sub(f)
+                                                       ScreenUser.Find(Of ListBox)(f, "lstFormats").ClearSelected()
+                                                       ScreenUser.Press(f, "CmdNext")
+                                                   End Sub)
+            oUser.At("frmWiz3_FormatFromAccount", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            Assert.False(oSetup.Setup())
+            Assert.Equal({"Please select a format"}, oUser.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CompanyInfo_CustomTextsAndMailSetup_KeptInTheProfile()
+        Dim oProfile As New valdeNia.Profile
+        Dim oCompany As New BabelSetup.Company
+        oCompany.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz1_Company", Sub(f)
+                                             ScreenUser.Find(Of TextBox)(f, "txtCompany").Text = "Nordlys AS"
+                                             ScreenUser.Find(Of TextBox)(f, "txtCity").Text = "Tromsø"
+                                             ScreenUser.Press(f, "cmdCustom")
+                                         End Sub)
+            oUser.At("frmCustomized", Sub(f)
+                                           ScreenUser.Find(Of TextBox)(f, "txtCustom1").Text = "Project"
+                                           ScreenUser.Press(f, "cmdOK")
+                                       End Sub)
+            oUser.At("frmWiz1_Company", Sub(f) ScreenUser.Press(f, "cmdEMail"))
+            oUser.At("frmEmail", Sub(f)
+                                      ScreenUser.Find(Of TextBox)(f, "txtSender").Text = "post@nordlys.example"
+                                      ScreenUser.Press(f, "cmdOK")
+                                  End Sub)
+            oUser.At("frmWiz1_Company", Sub(f) ScreenUser.Press(f, "CmdNext"))
+            Assert.True(oCompany.Start())
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("Nordlys AS", oProfile.CompanyName)
+        Assert.Equal("Tromsø", oProfile.CompanyCity)
+        Assert.Equal("Project", oProfile.Custom1Text)
+        Assert.Equal("post@nordlys.example", oProfile.EmailSender)
+        Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oProfile.Status)
+    End Sub
+
+    <Fact>
+    Public Sub ClientSetup_AccountAndProfileForAClient_StoredInTheDatabase()
+        ' A client with an account, a profile and a difference account (a new install's first one
+        ' is where the Jet stand-in still differs from Jet, see README).
+        NewDatabase("INSERT INTO FileSetup (Company_ID, Filesetup_ID, Shortname, FromAccountingSys, FilenameIn1, FilesetupOut) VALUES (1, 1, 'PAY', 1, 'C:\in\pay.txt', 2);" &
+                    "INSERT INTO FileSetup (Company_ID, Filesetup_ID, Shortname, FromAccountingSys, FilenameIn1, FilesetupOut) VALUES (1, 3, 'OCR', 1, 'C:\in\ocr.txt', 4);" &
+                    "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');" &
+                    "INSERT INTO Account (Company_ID, Client_ID, Account_ID, Account) VALUES (1, 1, 1, '11111111111');" &
+                    "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn, FormatOut) VALUES (1, 1, 1, 1, 2);" &
+                    "INSERT INTO MATCH_DiffAccounts (Company_ID, Client_ID, DiffAccount_ID, Name) VALUES (1, 1, 1, 'Rounding');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.Answer = "Yes" ' save the client
+            oUser.At("frmClientSettings", Sub(f)
+                                               ScreenUser.Find(Of TextBox)(f, "txtAccountNo").Text = "12345678903"
+                                               ScreenUser.Press(f, "cmdAddEasyAccount")
+                                               ScreenUser.Press(f, "cmdSelectProfiles")
+                                           End Sub)
+            oUser.At("frmClientProfiles", Sub(f)
+                                               ScreenUser.Find(Of ListBox)(f, "lstPossible").SelectedIndex = 0
+                                               ScreenUser.Press(f, "cmdSelectOne")
+                                               ScreenUser.Press(f, "cmdOK")
+                                           End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "cmdOK"))
+            Assert.True(oSetup.StartNew())
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal(2L, Scalar("SELECT Account_ID FROM Account WHERE Client_ID = 1 AND Account = '12345678903'"))
+        Assert.Equal(3L, Scalar("SELECT FormatIn FROM ClientFormat WHERE Client_ID = 1 AND ClientFormat_ID = 2"))
+    End Sub
+
+    <Fact>
+    Public Sub ClientWithoutAProfile_ShowsItsOwnMessage_AndIsNotStored()
+        NewDatabase("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');" &
+                    "INSERT INTO Account (Company_ID, Client_ID, Account_ID, Account) VALUES (1, 1, 1, '11111111111');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.At("frmClientSettings", Sub(f)
+                                               ScreenUser.Find(Of TextBox)(f, "txtAccountNo").Text = "12345678903"
+                                               ScreenUser.Press(f, "cmdAddEasyAccount")
+                                               ScreenUser.Press(f, "cmdOK")
+                                           End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            Assert.False(oSetup.StartNew())
+            Assert.Equal({"Please select a profile for this client"}, oUser.Messages)
+        End Using
+        Assert.Equal(1L, Scalar("SELECT COUNT(*) FROM Account WHERE Client_ID = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub ClientSplit_KidStartLengthAndValue_KeptOnTheClient()
+        Dim oProfile As valdeNia.Profile = NewProfile()
+        Dim oSplit As New BabelSetup.ClientSplit
+        oSplit.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.At("frmClientOCRsplit", Sub(f)
+                                               Dim oGrid As DataGridView = ScreenUser.Find(Of DataGridView)(f, "gridClients")
+                                               oGrid.Rows(0).Cells(2).Value = "3"
+                                               oGrid.Rows(0).Cells(3).Value = "4"
+                                               oGrid.Rows(0).Cells(4).Value = "=1001"
+                                               ScreenUser.Press(f, "cmdSave")
+                                           End Sub)
+            Assert.True(oSplit.Start())
+        End Using
+        Dim oClient As valdeNia.Client = oProfile.FileSetups(1).Clients(1)
+        Assert.Equal(3S, oClient.KIDStart)
+        Assert.Equal(4S, oClient.KIDLength)
+        Assert.Equal("=1001", oClient.KIDValue)
+        Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oClient.Status)
+    End Sub
+
+    <Fact>
+    Public Sub SequenceNumber_KeptOnTheFileToTheBank()
+        Dim oProfile As valdeNia.Profile = NewProfile()
+        Dim oSequence As New BabelSetup.Sequence
+        oSequence.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.Answer = "Yes"
+            oUser.At("frmSequence", Sub(f)
+                                         ScreenUser.Find(Of RadioButton)(f, "optSequencePrFile").Checked = True
+                                         ScreenUser.Find(Of TextBox)(f, "txtSequenceNumber").Text = "42"
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            Assert.True(oSequence.Start())
+        End Using
+        ' The list names the profile by its send setup; the number belongs to the file to the bank.
+        Assert.Equal(42.0, oProfile.FileSetups(2).SeqNoTotal)
+        Assert.Equal(valdeNia.BabelFiles.SeqnoType.PerFilesetup, oProfile.FileSetups(2).SeqnoType)
+    End Sub
+
+End Class
