@@ -131,7 +131,10 @@ Public Class SetupTests
     End Sub
 
     <Fact>
-    Public Sub CompanyInfo_CustomTextsAndMailSetup_KeptInTheProfile()
+    Public Sub CompanyInfo_CustomTextsAndMailSetup_KeptInTheProfile_AndTheTestMailSent()
+        NewDatabase()
+        Dim oServer As New Servers.SmtpServer
+        oServer.Start()
         Dim oProfile As New valdeNia.Profile
         Dim oCompany As New BabelSetup.Company
         oCompany.Profile = oProfile
@@ -147,13 +150,20 @@ Public Class SetupTests
                                        End Sub)
             oUser.At("frmWiz1_Company", Sub(f) ScreenUser.Press(f, "cmdEMail"))
             oUser.At("frmEmail", Sub(f)
+                                      ScreenUser.Find(Of RadioButton)(f, "optSMTP").Checked = True
                                       ScreenUser.Find(Of TextBox)(f, "txtSender").Text = "post@nordlys.example"
+                                      ScreenUser.Find(Of TextBox)(f, "txtSupport").Text = "support@nordlys.example"
+                                      ScreenUser.Press(f, "cmdTest")
                                       ScreenUser.Press(f, "cmdOK")
                                   End Sub)
             oUser.At("frmWiz1_Company", Sub(f) ScreenUser.Press(f, "CmdNext"))
             Assert.True(oCompany.Start())
             Assert.Empty(oUser.Errors)
         End Using
+        oServer.Stop()
+        Dim oMail As Servers.SmtpServer.Message = oServer.Messages().Single()
+        Assert.Equal({"support@nordlys.example"}, oMail.Recipients)
+        Assert.Contains("Subject: PelnoVik Testmail", oMail.Data)
         Assert.Equal("Nordlys AS", oProfile.CompanyName)
         Assert.Equal("Tromsø", oProfile.CompanyCity)
         Assert.Equal("Project", oProfile.Custom1Text)
