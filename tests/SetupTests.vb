@@ -29,7 +29,7 @@ Public Class SetupTests
 
     Private Shared Function Scalar(ByVal sSQL As String) As Object
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
-            c.ConnectionString = "Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+            c.ConnectionString = "Data Source=" & Environment.GetEnvironmentVariable("BabelBase") & ";Journal Mode=WAL"
             c.Open()
             Using k As Data.Common.DbCommand = c.CreateCommand
                 k.CommandText = sSQL
@@ -259,6 +259,43 @@ Public Class SetupTests
         ' The list names the profile by its send setup; the number belongs to the file to the bank.
         Assert.Equal(42.0, oProfile.FileSetups(2).SeqNoTotal)
         Assert.Equal(valdeNia.BabelFiles.SeqnoType.PerFilesetup, oProfile.FileSetups(2).SeqnoType)
+    End Sub
+
+    <Fact>
+    Public Sub ErpQuerySetup_NewConnectionAndMatchingRule_StoredWithTheRuleSql()
+        ' The matching settings the setup reads first (a new Company row leaves this text column empty).
+        NewDatabase("UPDATE Company SET ExportOnlyMatchedPayments = 'False';")
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oQuery As New BabelSetup.Query
+        oQuery.Profile = oProfile
+        Const sSQL As String = "SELECT InvoiceNo FROM OpenItem WHERE InvoiceNo = 'BB_InvoiceIdentifier'"
+        Using oUser As New ScreenUser
+            oUser.At("frmDatabase", Sub(f)
+                                         ScreenUser.Press(f, "cmdNew")
+                                         ScreenUser.Find(Of TextBox)(f, "txtNewDatabase").Text = "ERP"
+                                         ScreenUser.Find(Of TextBox)(f, "txtConnectionString").Text = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmSQLStatements", Sub(f)
+                                              ScreenUser.Find(Of RadioButton)(f, "optManual").Checked = True
+                                              ScreenUser.Press(f, "cmdNewRule")
+                                              ScreenUser.Find(Of TextBox)(f, "txtRuleName").Text = "Invoice"
+                                              ScreenUser.Find(Of TextBox)(f, "txtRuleOrder").Text = "7"
+                                              ScreenUser.Find(Of RichTextBox)(f, "txtWriSQL").Text = sSQL
+                                              ScreenUser.Press(f, "cmdWriSave")
+                                              ScreenUser.Press(f, "cmdEnd")
+                                          End Sub)
+            Dim bStarted As Boolean = oQuery.Start()
+            Assert.Empty(oUser.Errors)
+            Assert.Empty(oUser.Messages)
+            Assert.True(bStarted)
+        End Using
+        ' The new connection gets six empty rules; the new one is the seventh, its SQL kept encrypted.
+        Assert.Equal("ERP", Scalar("SELECT Name FROM DB_Profile WHERE DBProfile_ID = 1"))
+        Assert.Equal(2L, Scalar("SELECT MatchType FROM ERPQuery WHERE ERPQuery_ID = 7 AND Name = 'Invoice'"))
+        Dim sLine As String = CStr(Scalar("SELECT QueryLine FROM ERPQueryLine WHERE ERPQuery_ID = 7"))
+        Assert.Equal(sSQL, valdeNia.vb_Utils.BBDecrypt(Replace(sLine, "@?@", "'"), 3))
     End Sub
 
 End Class

@@ -1075,6 +1075,9 @@ saveErr:
 		rtb.SelectionColor = rtb.ForeColor
 		rtb.SelectionBackColor = rtb.BackColor
 		rtb.SelectionFont = FontNonBold
+		' An empty box has nothing to colour: Replace gives Nothing for "", and setting Text to Nothing
+		' raises TextChanged again under Mono, which colours the box again without end.
+		If rtb.TextLength = 0 Then Exit Sub
 		' Make SQL uppercase
 		For Each sUpper As String In Searches
 			rtb.Text = Replace(rtb.Text, sUpper, sUpper.ToUpper, 1, , vbTextCompare)
