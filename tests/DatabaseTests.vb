@@ -16,8 +16,6 @@ Public Class DatabaseTests
             Using k As Data.Common.DbCommand = c.CreateCommand
                 k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql"))
                 k.ExecuteNonQuery()
-                k.CommandText = "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1)"
-                k.ExecuteNonQuery()
                 k.CommandText = "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys')"
                 k.ExecuteNonQuery()
             End Using

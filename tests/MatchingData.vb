@@ -31,8 +31,7 @@ Friend Module MatchingData
 
         ' The company, file setup, client and account as the setup stores them (a new company is
         ' saved through the licence, clients and accounts by the client setup's own SQL).
-        s = "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1);"
-        s = s & "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');"
+        s = "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');"
         s = s & "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Shortname, AutoMatch) VALUES (1, 1, 'Innbetalinger', 1); INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 1);"
         s = s & "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name, DBProfile_ID) VALUES (1, 1, '1001', 'Nordlys', 1);"
         s = s & "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn) VALUES (1, 1, 1, 1);"

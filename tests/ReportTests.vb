@@ -12,7 +12,6 @@ Friend Module ReportData
     Friend Function NewProfile() As valdeNia.Profile
         Environment.SetEnvironmentVariable("BabelBase", IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb"))
         Execute(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
-                    "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1);" &
                     "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');" &
                     "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Format_ID, EnumID, Bank_ID, ShortName) VALUES (1, 1, 4, 4, 0, 'Telepay');" &
                     "INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 1);" &

@@ -21,7 +21,7 @@ Public Class RunTests
             c.Open()
             Using k As Data.Common.DbCommand = c.CreateCommand
                 k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
-                    "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1); INSERT INTO Bank (Bank_ID, Name, Country, Enum_ID) VALUES (1, 'DNB', 1, " & CInt(valdeNia.BabelFiles.Bank.DnBNOR_INPS) & "); INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');"
+                    "INSERT INTO Bank (Bank_ID, Name, Country, Enum_ID) VALUES (1, 'DNB', 1, " & CInt(valdeNia.BabelFiles.Bank.DnBNOR_INPS) & "); INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');"
                 k.ExecuteNonQuery()
             End Using
         End Using

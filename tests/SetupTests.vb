@@ -7,9 +7,8 @@ Imports Xunit
 ''' </summary>
 Public Class SetupTests
 
-    ' A new database from Profile.sql (the program's BabelBase) with the company, the bank a file
-    ' setup points at until one is chosen, a format from the accounting system and one to the bank,
-    ' and the SQL of sExtra.
+    ' A new database from Profile.sql (the program's BabelBase, with its formats and the bank a file
+    ' setup points at until one is chosen) with the company and the SQL of sExtra.
     Private Shared Sub NewDatabase(Optional ByVal sExtra As String = "")
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
@@ -17,10 +16,7 @@ Public Class SetupTests
             c.Open()
             Using k As Data.Common.DbCommand = c.CreateCommand
                 k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
-                    "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');" &
-                    "INSERT INTO Bank (Bank_ID, Name, Country) VALUES (0, 'Bank', 1);" &
-                    "INSERT INTO Format (Name, EnumID, Format_ID, FromAccountingSystem, PaymentOut) VALUES ('Telepay', 4, 4, 1, 1);" &
-                    "INSERT INTO Format (Name, EnumID, Format_ID, FromAccountingSystem, PaymentOut, Type) VALUES ('PAYMUL', 502, 502, 0, 1, 'EDI');" & sExtra
+                    "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');" & sExtra
                 k.ExecuteNonQuery()
             End Using
         End Using
@@ -54,6 +50,14 @@ Public Class SetupTests
         Return oProfile
     End Function
 
+    ' Selects the format the list shows under that name.
+    Private Shared Sub SelectFormat(ByVal f As Form, ByVal sName As String)
+        Dim oList As ListBox = ScreenUser.Find(Of ListBox)(f, "lstFormats")
+        For i As Integer = 0 To oList.Items.Count - 1
+            If oList.GetItemText(oList.Items(i)).StartsWith(sName & " ") Then oList.SetSelected(i, True)
+        Next
+    End Sub
+
     <Fact>
     Public Sub NewProfileWizard_KeepsEveryPageInTheProfile_AndReadsTheLicenceToFinish()
         NewDatabase()
@@ -62,10 +66,11 @@ Public Class SetupTests
         Dim oSetup As New BabelSetup.vbBabelSetup
         oSetup.Profile = oProfile
         oSetup.Filesetup_ID = -1
+        Dim sSecurity As String = ""
         Using oUser As New ScreenUser
             oUser.At("frmWiz2_WhichProfile", Sub(f) ScreenUser.Press(f, "CmdNext"))
             oUser.At("frmWiz3_FormatFromAccount", Sub(f)
-                                                       ScreenUser.Find(Of ListBox)(f, "lstFormats").SelectedIndex = 0
+                                                       SelectFormat(f, "DTAUS")
                                                        ScreenUser.Press(f, "CmdNext")
                                                    End Sub)
             oUser.At("frmWiz4_FilenameAccount", Sub(f)
@@ -73,10 +78,11 @@ Public Class SetupTests
                                                      ScreenUser.Press(f, "CmdNext")
                                                  End Sub)
             oUser.At("frmWiz5_FormatToBank", Sub(f)
-                                                  ScreenUser.Find(Of ListBox)(f, "lstFormats").SetSelected(0, True)
+                                                  SelectFormat(f, "Pain.001 (ISO 20022)")
                                                   ScreenUser.Press(f, "CmdNext")
                                               End Sub)
             oUser.At("frmWiz6_FilenameToBank", Sub(f)
+                                                    sSecurity = ScreenUser.Find(Of Button)(f, "cmdSecurity").Text
                                                     ScreenUser.Find(Of TextBox)(f, "txtToBank").Text = "C:\out\bank.edi"
                                                     ScreenUser.Find(Of ComboBox)(f, "cmbBankname").Text = "Testbank"
                                                     ScreenUser.Press(f, "CmdNext")
@@ -99,10 +105,12 @@ Public Class SetupTests
         Dim oSend As valdeNia.FileSetup = oProfile.FileSetups(1)
         Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups(2)
         Assert.Equal("PAY", oSend.ShortName)
-        Assert.Equal(4S, oSend.Format_ID)
+        Assert.Equal(20S, oSend.Format_ID)
         Assert.Equal("C:\in\pay.txt", oSend.FileNameIn1)
+        ' The page's captions are the setup's own texts (55050).
+        Assert.Equal("Security", sSecurity)
         Assert.Equal("PAY2", oReturn.ShortName)
-        Assert.Equal(502S, oReturn.Format_ID)
+        Assert.Equal(88S, oReturn.Format_ID)
         Assert.Equal("C:\out\bank.edi", oReturn.FileNameOut1)
         ' A bank not known before is numbered from 1000 and stored at once.
         Assert.Equal(1000, oReturn.Bank_ID)
@@ -173,18 +181,20 @@ Public Class SetupTests
 
     <Fact>
     Public Sub ClientSetup_AccountAndProfileForAClient_StoredInTheDatabase()
-        ' A client with an account, a profile and a difference account (a new install's first one
-        ' is where the Jet stand-in still differs from Jet, see README).
+        ' A new install's first client, with an account, a profile and a difference account: each
+        ' numbered from the highest number stored, of which there is none yet.
         NewDatabase("INSERT INTO FileSetup (Company_ID, Filesetup_ID, Shortname, FromAccountingSys, FilenameIn1, FilesetupOut) VALUES (1, 1, 'PAY', 1, 'C:\in\pay.txt', 2);" &
-                    "INSERT INTO FileSetup (Company_ID, Filesetup_ID, Shortname, FromAccountingSys, FilenameIn1, FilesetupOut) VALUES (1, 3, 'OCR', 1, 'C:\in\ocr.txt', 4);" &
-                    "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');" &
-                    "INSERT INTO Account (Company_ID, Client_ID, Account_ID, Account) VALUES (1, 1, 1, '11111111111');" &
-                    "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn, FormatOut) VALUES (1, 1, 1, 1, 2);" &
-                    "INSERT INTO MATCH_DiffAccounts (Company_ID, Client_ID, DiffAccount_ID, Name) VALUES (1, 1, 1, 'Rounding');")
+                    "INSERT INTO FileSetup (Company_ID, Filesetup_ID, Shortname, FromAccountingSys, FilenameIn1, FilesetupOut) VALUES (1, 3, 'OCR', 1, 'C:\in\ocr.txt', 4);")
         Dim oSetup As New BabelSetup.ClientSetup
         Using oUser As New ScreenUser
             oUser.Answer = "Yes" ' save the client
             oUser.At("frmClientSettings", Sub(f)
+                                               ScreenUser.Find(Of TextBox)(f, "txtClientNo").Text = "1001"
+                                               ScreenUser.Find(Of TextBox)(f, "txtClientName").Text = "Acme"
+                                               ScreenUser.Press(f, "cmdAddEasyClient")
+                                               ScreenUser.Find(Of TextBox)(f, "txtDiffAccountName").Text = "Rounding"
+                                               ScreenUser.Find(Of TextBox)(f, "txtDiffPattern").Text = "8160"
+                                               ScreenUser.Press(f, "cmdAddEasyDiffAccount")
                                                ScreenUser.Find(Of TextBox)(f, "txtAccountNo").Text = "12345678903"
                                                ScreenUser.Press(f, "cmdAddEasyAccount")
                                                ScreenUser.Press(f, "cmdSelectProfiles")
@@ -198,8 +208,10 @@ Public Class SetupTests
             Assert.True(oSetup.StartNew())
             Assert.Empty(oUser.Errors)
         End Using
-        Assert.Equal(2L, Scalar("SELECT Account_ID FROM Account WHERE Client_ID = 1 AND Account = '12345678903'"))
-        Assert.Equal(3L, Scalar("SELECT FormatIn FROM ClientFormat WHERE Client_ID = 1 AND ClientFormat_ID = 2"))
+        Assert.Equal(1L, Scalar("SELECT Client_ID FROM Client WHERE ClientNo = '1001' AND Name = 'Acme'"))
+        Assert.Equal(1L, Scalar("SELECT Account_ID FROM Account WHERE Client_ID = 1 AND Account = '12345678903'"))
+        Assert.Equal(3L, Scalar("SELECT FormatIn FROM ClientFormat WHERE Client_ID = 1 AND ClientFormat_ID = 1"))
+        Assert.Equal(1L, Scalar("SELECT DiffAccount_ID FROM MATCH_DiffAccounts WHERE Client_ID = 1 AND Pattern = '8160'"))
     End Sub
 
     <Fact>
@@ -263,8 +275,7 @@ Public Class SetupTests
 
     <Fact>
     Public Sub ErpQuerySetup_NewConnectionAndMatchingRule_StoredWithTheRuleSql()
-        ' The matching settings the setup reads first (a new Company row leaves this text column empty).
-        NewDatabase("UPDATE Company SET ExportOnlyMatchedPayments = 'False';")
+        NewDatabase()
         Dim oProfile As New valdeNia.Profile
         oProfile.Load(1)
         Dim oQuery As New BabelSetup.Query

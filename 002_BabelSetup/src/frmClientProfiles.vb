@@ -95,7 +95,7 @@ Friend Class frmClientProfiles
     End Sub
     Private Sub frmClientProfiles_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         vb_Utils.FormvbStyle(Me, "", 0, 110)
-        vb_Utils.FormLRSCaptions(Me)
+        FormLRSCaptions(Me)
     End Sub
     Function AnythingChanged() As Boolean
         AnythingChanged = bAnythingChanged

@@ -39,7 +39,7 @@ Friend Class frmDiffAccountDetail
     Public Sub frmDiffAccountDetail_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Dim oControl As System.Windows.Forms.Control
         vb_Utils.FormvbStyle(Me, "dollar.jpg", 0, 110)
-        vb_Utils.FormLRSCaptions(Me)
+        FormLRSCaptions(Me)
         For Each oControl In Me.Controls
             If TypeName(oControl) = "PictureBox" Then
                 If oControl.Left = 0 And oControl.Top = 0 Then

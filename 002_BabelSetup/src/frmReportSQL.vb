@@ -9,7 +9,7 @@ Public Class frmReportSQL
 	Dim bActivateSpecialReport As Boolean
 	Private Sub frmReportSQL_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		vb_Utils.FormvbStyle((Me), "", 400, 110)
-		vb_Utils.FormLRSCaptions((Me))
+		FormLRSCaptions((Me))
 
         ' Whatever the caller put in the controls before the first load is what Cancel brings back
         ' until Save is pressed.

@@ -255,7 +255,7 @@ optValidation_Click_Error:
         'Used in SwapLRS
         sPWD = ""
         'Fill the LRS-array with captions and set some properties
-        vb_Utils.FormLRSCaptions(Me)
+        FormLRSCaptions(Me)
 
         Dummy = ""
         Call vb_Utils.FormvbStyle(Me, "dollar.jpg", 500, 110)

@@ -8,7 +8,7 @@ Public Class frmSeekReplace
 
     Private Sub frmSeekReplace_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         '-FORMLRS-
-        vb_Utils.FormLRSCaptions(Me)
+        FormLRSCaptions(Me)
 
     End Sub
   Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click

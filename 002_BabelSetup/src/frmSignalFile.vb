@@ -62,7 +62,7 @@ Friend Class frmSignalFile
 
         vb_Utils.FormvbStyle(Me, "", 0, 110)
 
-        vb_Utils.FormLRSCaptions(Me)
+        FormLRSCaptions(Me)
 
     End Sub
 	

@@ -50,7 +50,7 @@ Public Class frmSpecifyFileContent
 
 		' Sets the form's style and captions.
 		vb_Utils.FormvbStyle(Me, "dollar.jpg", 0, 110)
-		vb_Utils.FormLRSCaptions(Me)
+		FormLRSCaptions(Me)
 
 		' Each of the five combos receives the same six entries in the same order that
 		' FindSelectIndex expects.

@@ -224,7 +224,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 	Private Sub frmZenmeTro_TBIW_Accounts_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		vb_Utils.FormvbStyle(Me, "dollar.jpg", 400, 60)
 		
-		vb_Utils.FormLRSCaptions(Me)
+		FormLRSCaptions(Me)
 	End Sub
 	
 	Private Sub cmdShowAccounts_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdShowAccounts.Click

@@ -94,7 +94,7 @@ Partial Friend Class frmZenmeTro_TBIW_Advanced
 
 	Private Sub frmZenmeTro_TBIW_Advanced_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		vb_Utils.FormvbStyle((Me), "dollar.jpg", 400, 110)
-		vb_Utils.FormLRSCaptions((Me))
+		FormLRSCaptions((Me))
 
 	End Sub
 

@@ -231,7 +231,7 @@ Friend Class frmZenmeTro_TBIW_Send
 
         ' The title and heading are set after the captions are translated, so these are their
         ' final values.
-        vb_Utils.FormLRSCaptions(Me)
+        FormLRSCaptions(Me)
 
         Me.Text = "ZenmeTro Connect " & lrs_Setup.LRS(60049)
 

@@ -7,6 +7,7 @@ Option Explicit On
 Imports System.Data
 Imports System.Data.Common
 Imports System.Globalization
+Imports System.Text.RegularExpressions
 
 Namespace JetStandIn
 
@@ -213,6 +214,7 @@ Namespace JetStandIn
         ' computed column from its value.
         Public Overrides Function GetDataTypeName(ByVal ordinal As Integer) As String
             Dim sType As String = Inner.GetDataTypeName(ordinal)
+            If String.IsNullOrEmpty(sType) AndAlso Inner.IsDBNull(ordinal) Then sType = AggregateType(ordinal)
             sType = If(sType, "").ToUpperInvariant
             Select Case True
                 Case sType.StartsWith("BIT"), sType.StartsWith("BOOL") : Return "DBTYPE_BOOL"
@@ -229,6 +231,27 @@ Namespace JetStandIn
             If TypeOf o Is Boolean Then Return "DBTYPE_BOOL"
             If TypeOf o Is DateTime Then Return "DBTYPE_DATE"
             Return "DBTYPE_WVARCHAR"
+        End Function
+        ' The declared type of the column that a null MAX, MIN or SUM reads (MAX(Client_ID) over no
+        ' rows): Jet types the aggregate as its column, where SQLite gives a null no type.
+        Private Function AggregateType(ByVal ordinal As Integer) As String
+            Dim m As Match = Regex.Match(oCommand.CommandText, "^\s*SELECT\s+(.*?)\s+FROM\s+(.*?)(\s+(WHERE|GROUP|ORDER|HAVING)\b.*)?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            If Not m.Success Then Return ""
+            Dim aItems() As String = Regex.Split(m.Groups(1).Value, ",(?![^(]*\))")
+            If ordinal >= aItems.Length Then Return ""
+            Dim a As Match = Regex.Match(aItems(ordinal), "^\s*(MAX|MIN|SUM)\s*\(\s*(\w+\.)?\[?(\w+)\]?\s*\)", RegexOptions.IgnoreCase)
+            If Not a.Success Then Return ""
+            For Each sTable As String In m.Groups(2).Value.Split(","c)
+                Using k As DbCommand = oCommand.Connection.CreateCommand
+                    k.CommandText = "PRAGMA table_info(" & sTable.Trim.Split(" "c)(0) & ")"
+                    Using r As DbDataReader = k.ExecuteReader
+                        While r.Read
+                            If String.Equals(CStr(r("name")), a.Groups(3).Value, StringComparison.OrdinalIgnoreCase) Then Return CStr(r("type"))
+                        End While
+                    End Using
+                End Using
+            Next
+            Return ""
         End Function
         Public Overrides Function GetFieldType(ByVal ordinal As Integer) As Type
             Return Inner.GetFieldType(ordinal)

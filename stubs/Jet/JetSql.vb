@@ -74,8 +74,10 @@ Namespace JetStandIn
             UnionOrder(t)
 
             Dim sb As New StringBuilder
-            For Each x As Tok In t
-                sb.Append(x.Text)
+            For i = 0 To t.Count - 1
+                ' A number followed at once by a word (1And) is two tokens to Jet, not to SQLite.
+                If i > 0 AndAlso t(i).Kind = "w"c AndAlso t(i - 1).Kind = "n"c Then sb.Append(" ")
+                sb.Append(t(i).Text)
             Next
             Return sb.ToString
         End Function
