@@ -116,8 +116,7 @@ Module vbSecurity
             Dim certPassword As String = ""
             ' The same encoded setup password is used here to open the certificate file.
             certPassword = BBDecrypt(oFilesetup.secPassword, 8197, False)
-            oCertObj = New X509Certificate2()
-            oCertObj.Import(certFile, certPassword, X509KeyStorageFlags.Exportable)
+            oCertObj = New X509Certificate2(certFile, certPassword, X509KeyStorageFlags.Exportable)
             bMyCert = True
         Else
             Dim store As X509Store
@@ -247,7 +246,7 @@ Module vbSecurity
             sCurrentPosition = "Before adding elements to .wrapped filed"
             xmlElem = xmlDoc.CreateElement("ApplicationRequest")
 
-            sLibraryVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+            sLibraryVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
             xmlComment = xmlDoc.CreateComment("Created by PelnoVik from Northwind Systems, version " & sLibraryVersion)
 
             xmlNameSpace = "http://bxd.fi/xmldata/"
@@ -306,7 +305,7 @@ Module vbSecurity
 
             sCurrentPosition = "Adds SoftwareId"
             xmlElemInner = xmlDoc.CreateElement("SoftwareId")
-            xmlElemInner.InnerText = "PelnoVik, version " & Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+            xmlElemInner.InnerText = "PelnoVik, version " & Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
             xmlElem.AppendChild(xmlElemInner)
 
             sCurrentPosition = "Adds FileType"
