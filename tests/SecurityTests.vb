@@ -101,7 +101,6 @@ Public Class SecurityTests
             oSetup.FileSetupOut = 3 - i
             oSetup.BackupIn = (i = 1)
             oSetup.BackupOut = (i = 2)
-            oSetup.BackupPath = sBackup
         Next
         oProfile.FileSetups(1).FromAccountingSystem = True
         Dim aImport(13, 0) As String, aExport(19, 0) As String
@@ -109,6 +108,11 @@ Public Class SecurityTests
         aExport(0, 0) = " 2" : aExport(3, 0) = sFolder & "\bank.xml" : aExport(8, 0) = "1" : aExport(9, 0) = ""
         File.WriteAllText(aExport(3, 0), "to the bank")
 
+        ' With no backup folder in the setup or the profile nothing is kept, and the input stays.
+        Assert.False(PelnoVik.Start.Backup(aImport, aExport, oProfile, True, False, Nothing, True, True))
+        Assert.True(File.Exists(Path.Combine(sFolder, "pain001.xml")))
+
+        oProfile.FileSetups(2).BackupPath = sBackup
         Assert.True(PelnoVik.Start.Backup(aImport, aExport, oProfile, True, False, Nothing, True, True))
 
         Dim aNames() As String = Directory.GetFiles(sBackup).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f.Substring(14)).ToArray()
