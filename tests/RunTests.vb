@@ -211,25 +211,50 @@ Public Class RunTests
                      IO.File.ReadAllLines(oOut.FileNameOut1).Skip(3).Select(Function(l) String.Join("|", l.Split(vbTab(0)).Skip(3).Take(7))))
     End Sub
 
+    ' A step for a message box (Mono's own form): its text kept, and closed.
+    Private Shared Function MessageBox(ByVal aTexts As List(Of String)) As Func(Of Windows.Forms.Form, Boolean)
+        Return Function(f As Windows.Forms.Form) As Boolean
+                   If f.GetType.Name <> "MessageBoxForm" OrElse Not f.Enabled Then Return False
+                   aTexts.Add(CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(f)))
+                   f.BeginInvoke(New Action(AddressOf f.Close))
+                   Return True
+               End Function
+    End Function
+
+    ' Convert one file, as its menu item runs it on a new install's database: the file picked, the
+    ' output formats offered from the Format table, one chosen and the file read; the export stops
+    ' at the licence (10056) and nothing is written.
     <Fact>
-    Public Sub ConvertReadsThePickedFileAndStopsAtTheLicenceBeforeWriting()
-        Dim oFiles As valdeNia.BabelFiles = PelnoVik.Start.ImportBabel(PickedFile(NewTelepayFile()), New valdeNia.Profile, True, False, Nothing, False)
+    Public Sub ConvertOffersTheFormatsWrittenAndStopsAtTheLicenceBeforeWriting()
+        NewProfile(NewTelepayFile(), NewOcrFile())
+        Dim sIn As String = NewTelepayFile()
+        Dim sOut As String = IO.Path.Combine(sFolder, "convert.xml")
+        Dim aFormats As New List(Of String), aMessages As New List(Of String)
 
-        Dim oBatch As valdeNia.Batch = oFiles(1).Batches(1)
-        Assert.Equal(2, oBatch.Payments.Count)
-        Assert.Equal("Ola Hansen", oBatch.Payments(1).E_Name)
-        Assert.Equal(12500.0, oBatch.Payments(1).MON_InvoiceAmount)
-        Assert.Equal("99992222222", oBatch.Payments(2).E_Account)
+        Assert.True(UiScript.Run(Sub() PelnoVik.frmStart.Instance.Convert_Click(Nothing, Nothing),
+            Function(f As Windows.Forms.Form) As Boolean
+                ' The file dialog (Mono's own form): the file's name typed, and Open.
+                If f.GetType.Name <> "DialogForm" Then Return False
+                UiScript.All(Of Windows.Forms.ComboBox)(f).Single(Function(c) c.DropDownStyle = Windows.Forms.ComboBoxStyle.DropDown).Text = sIn
+                Dim oOpen As Windows.Forms.Button = UiScript.All(Of Windows.Forms.Button)(f).Single(Function(b) b.Text = "Open")
+                f.BeginInvoke(New Action(AddressOf oOpen.PerformClick))
+                Return True
+            End Function,
+            UiScript.On("frmExportInfo", Sub(f)
+                                             Dim oList As Windows.Forms.ListBox = UiScript.Ctl(f, "lstFormats")
+                                             aFormats = oList.Items.Cast(Of String).ToList
+                                             oList.SelectedItem = "Pain.001 (ISO 20022)"
+                                             UiScript.Ctl(f, "txtFilename").Text = sOut
+                                             UiScript.Click(f, "cmdOK")
+                                         End Sub),
+            MessageBox(aMessages), MessageBox(aMessages)))
 
-        ' The export as Convert sets it up for the format chosen: the licence refuses (10056).
-        Dim sOut As String = IO.Path.Combine(IO.Path.GetTempPath(), "convert" & Guid.NewGuid.ToString("N") & ".xml")
-        Dim oExport As New valdeNia.BabelExport
-        oExport.BabelFiles = oFiles
-        oExport.VB_Format_ID = 0
-        oExport.ExportFormat = valdeNia.BabelFiles.FileType.Pain001
-        oExport.VB_MultiFiles = False
-        oExport.FILE_Name = sOut
-        Assert.Contains("10056", Assert.ThrowsAny(Of Exception)(Function() oExport.Export()).Message)
+        ' The formats the core writes, and none it only reads; the licence's refusal, then the
+        ' offer of a support mail (declined).
+        Assert.Contains("Telepay", aFormats)
+        Assert.DoesNotContain("DTAUS", aFormats)
+        Assert.Contains("10056", aMessages(0))
+        Assert.Equal(2, aMessages.Count)
         Assert.False(IO.File.Exists(sOut))
     End Sub
 

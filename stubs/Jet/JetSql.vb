@@ -1,7 +1,8 @@
 ' Stand-in for the Jet/ACE OLE DB engine (the program's own Access database): turns the Access
 ' SQL that the parts send into SQLite's dialect. Only what the parts' SQL uses: DELETE * FROM,
 ' & and + joins of text, #date# literals, True/False, TOP n, ? parameters, ORDER BY in a UNION's
-' parts, and the Jet functions Len, Mid, Left, Right, UCase, LCase, Val, Str, Nz and CStr.
+' parts, the Jet functions Len, Mid, Left, Right, UCase, LCase, Val, Str, Nz and CStr, and a
+' number followed at once by a word (1And).
 Option Strict Off
 Option Explicit On
 
