@@ -26,6 +26,9 @@ Partial Friend Class frmMATCH_Manual
         Dim i As Integer
 
         ToolbarMatchManual.Items.Clear()
+        ' Buttons without their picture show their name, so the bar wraps onto more rows rather
+        ' than hide the invoice search in its overflow (where it can't take the focus).
+        ToolbarMatchManual.LayoutStyle = System.Windows.Forms.ToolStripLayoutStyle.Flow
         For i = 0 To UBound(aNames)
             Select Case aNames(i)
                 Case "-"
@@ -171,7 +174,7 @@ Partial Friend Class frmMATCH_Manual
                 End If
                 myCol.HeaderText = aHeaders(i)
                 myCol.SortMode = System.Windows.Forms.DataGridViewColumnSortMode.NotSortable
-                myCol.Visible = i > 0 And vb.Mid(sMatchedColumns, i, 1) = "1"
+                myCol.Visible = i > 0 AndAlso vb.Mid(sMatchedColumns, i, 1) = "1"
                 If i = lColMatchedAmountDebit Or i = lColMatchedAmountCredit Or i = lColMatchedDiscountAmount Or i = lColMatchedCurrencyAmount Then
                     myCol.DefaultCellStyle.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleRight
                 End If
