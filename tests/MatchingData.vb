@@ -7,7 +7,7 @@ Friend Module MatchingData
 
     Friend Sub Execute(ByVal sFile As String, ByVal sSQL As String)
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
-            c.ConnectionString = "Data Source=" & sFile
+            c.ConnectionString = "Data Source=" & sFile & ";Journal Mode=WAL"
             c.Open()
             Using k As Data.Common.DbCommand = c.CreateCommand
                 k.CommandText = sSQL

@@ -1007,6 +1007,20 @@ CREATE TABLE [Freetext] (
   [XIndex] INTEGER DEFAULT 0,
   PRIMARY KEY (Company_ID, BabelFile_ID, Batch_ID, Payment_ID, Invoice_ID, Freetext_ID)
 );
+-- Deleting a file, batch, payment or invoice deletes what lies under it, as the relationships of
+-- the Access file cascade (the code deletes the upper row alone and counts on it).
+CREATE TRIGGER [BabelFileCascade] AFTER DELETE ON [BabelFile] BEGIN
+  DELETE FROM [Batch] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID;
+END;
+CREATE TRIGGER [BatchCascade] AFTER DELETE ON [Batch] BEGIN
+  DELETE FROM [Payment] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID AND Batch_ID = OLD.Batch_ID;
+END;
+CREATE TRIGGER [PaymentCascade] AFTER DELETE ON [Payment] BEGIN
+  DELETE FROM [Invoice] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID AND Batch_ID = OLD.Batch_ID AND Payment_ID = OLD.Payment_ID;
+END;
+CREATE TRIGGER [InvoiceCascade] AFTER DELETE ON [Invoice] BEGIN
+  DELETE FROM [Freetext] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID AND Batch_ID = OLD.Batch_ID AND Payment_ID = OLD.Payment_ID AND Invoice_ID = OLD.Invoice_ID;
+END;
 
 CREATE TABLE [PatentDoubleCheck] (
   [E_Account] TEXT COLLATE NOCASE,
