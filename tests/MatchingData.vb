@@ -4,6 +4,9 @@
 Friend Module MatchingData
 
     Friend Const ClientAccount As String = "15030012345"
+    Friend ProgramDB As String
+    Friend Folder As String
+    Friend StepError As Exception
 
     Friend Sub Execute(ByVal sFile As String, ByVal sSQL As String)
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
@@ -16,7 +19,28 @@ Friend Module MatchingData
         End Using
     End Sub
 
-    Private Function NewFile(ByVal sName As String, ByVal sSchema As String) As String
+    ' The rows sSQL selects, a line each, their values joined by "|".
+    Friend Function Rows(ByVal sFile As String, ByVal sSQL As String) As String
+        Dim s As String = ""
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & sFile & ";Journal Mode=WAL"
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = sSQL
+                Using r As Data.Common.DbDataReader = k.ExecuteReader
+                    Do While r.Read
+                        For i As Integer = 0 To r.FieldCount - 1
+                            s = s & If(i > 0, "|", "") & r.GetValue(i).ToString
+                        Next
+                        s = s & vbLf
+                    Loop
+                End Using
+            End Using
+        End Using
+        Return s
+    End Function
+
+    Friend Function NewFile(ByVal sName As String, ByVal sSchema As String) As String
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), sName & Guid.NewGuid.ToString("N") & ".mdb")
         Execute(sFile, IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sSchema)))
         Return sFile
@@ -25,6 +49,7 @@ Friend Module MatchingData
     ' aRules holds type, name and SQL of each automatic query, in the order they are tried.
     Friend Function NewSetup(ByVal sERPRows As String, ByVal sProgramRows As String, ByVal ParamArray aRules() As String) As valdeNia.Profile
         Dim sProgram As String = NewFile("Profile", "Profile.sql")
+        ProgramDB = sProgram
         Dim sERP As String = NewFile("ERP", "ERP.sql")
         Dim i As Integer
         Dim s As String
@@ -42,8 +67,7 @@ Friend Module MatchingData
         s = s & "INSERT INTO Pattern (Company_ID, PatternGroup_ID, Description, Client_ID, Pattern_ID, DBProfile_ID, KID) VALUES (1, 1, '@#####@', 1, 1, 1, 'False');"
         s = s & "INSERT INTO Match_DiffAccounts (DiffAccount_ID, Company_ID, Client_ID, Name, Pattern, Type, Txt, [Function]) VALUES (9, '1', 1, 'Observasjon', '2999', '2', 'Observasjon', 'NOMATCH');"
         For i = 0 To UBound(aRules) Step 3
-            s = s & "INSERT INTO ERPQuery (Company_ID, DBProfile_ID, ERPQuery_ID, Name, MatchType, DescGroup, Qorder, Type, SpecialMatch, UseAdjustment, ProposeMatch, UseAdjustmentFinal, CustomerNoSearch, IncludeOCR, Roundings) VALUES (1, 1, " & (i \ 3 + 1) & ", '" & aRules(i + 1) & "', '1', '1', " & (i \ 3 + 1) & ", '" & aRules(i) & "', '', 'True', 'False', 'False', 'False', 'False', '0');"
-            s = s & "INSERT INTO ERPQueryLine (Company_ID, DBProfile_ID, ERPQuery_ID, ERPQueryLine_ID, QueryLine) VALUES (1, 1, " & (i \ 3 + 1) & ", 1, '" & valdeNia.vb_Utils.BBEncrypt(aRules(i + 2), 3).Replace("'", "''") & "');"
+            s = s & Query(i \ 3 + 1, "1", i \ 3 + 1, aRules(i), aRules(i + 1), aRules(i + 2))
         Next i
         Execute(sProgram, s & sProgramRows)
         Execute(sERP, sERPRows)
@@ -54,11 +78,94 @@ Friend Module MatchingData
         Return oProfile
     End Function
 
+    ' An ERP query of the ERP query setup: automatic ones (MatchType 1) are tried in Qorder, the
+    ' manual window's searches (MatchType 2) sit in the slot Qorder names.
+    Friend Function Query(ByVal iID As Integer, ByVal sMatchType As String, ByVal iQorder As Integer, ByVal sType As String, ByVal sName As String, ByVal sSQL As String) As String
+        Return "INSERT INTO ERPQuery (Company_ID, DBProfile_ID, ERPQuery_ID, Name, MatchType, DescGroup, Qorder, Type, SpecialMatch, UseAdjustment, ProposeMatch, UseAdjustmentFinal, CustomerNoSearch, IncludeOCR, Roundings) VALUES (1, 1, " & iID & ", '" & sName & "', '" & sMatchType & "', '1', " & iQorder & ", '" & sType & "', '', 'True', 'False', 'False', 'False', 'False', '0');" &
+            "INSERT INTO ERPQueryLine (Company_ID, DBProfile_ID, ERPQuery_ID, ERPQueryLine_ID, QueryLine) VALUES (1, 1, " & iID & ", 1, '" & valdeNia.vb_Utils.BBEncrypt(sSQL, 3).Replace("'", "''") & "');"
+    End Function
+
     Friend Function FinalInvoice(ByVal oPayment As valdeNia.Payment) As valdeNia.Invoice
         For Each oInvoice As valdeNia.Invoice In oPayment.Invoices
             If oInvoice.MATCH_Final And oInvoice.MATCH_Matched Then Return oInvoice
         Next
         Return Nothing
     End Function
+
+    ' A bank file in Telepay (BETFOR00, a BETFOR21 and BETFOR23 a payment, BETFOR99) to the client's
+    ' account, of the payments given as name, account, amount in hundredths and text.
+    Friend Function BankFile(ByVal ParamArray aPayments()() As String) As String
+        Dim aLines As New List(Of String)
+        Dim iSeq As Integer = 1
+        Dim sHead As String = "00987654321" & ClientAccount
+        Dim AddRecord = Sub(sBody As String)
+                            Dim sRecord As String = ("AH200TBII0515" & iSeq.ToString("000000") & Space(19) & "04" & sBody).PadRight(320)
+                            For i As Integer = 0 To 3
+                                aLines.Add(sRecord.Substring(i * 80, 80))
+                            Next
+                            iSeq += 1
+                        End Sub
+        AddRecord("BETFOR00" & "00987654321" & Space(11) & "0001" & Space(6) & "0515")
+        Dim n As Integer = 2
+        For Each p() As String In aPayments
+            AddRecord("BETFOR21" & sHead & n.ToString("0000") & Space(6) & "240520" & "R" & n.ToString().PadRight(29) & " " & p(1) & p(0).PadRight(30) & "Storgata 1".PadRight(60) & "0150" & "OSLO".PadRight(26) & New String("0"c, 15) & "602F " & p(2).PadLeft(15, "0"c))
+            AddRecord("BETFOR23" & sHead & (n + 1).ToString("0000") & Space(6) & p(3).PadRight(147) & Space(30) & p(2).PadLeft(15, "0"c) & "D")
+            n += 2
+        Next
+        AddRecord("BETFOR99" & "00987654321" & Space(11) & n.ToString("0000") & Space(6) & "0515" & Space(9) & aPayments.Length.ToString("00000"))
+        Dim sFile As String = IO.Path.Combine(Folder, "bank.txt")
+        IO.File.WriteAllLines(sFile, aLines)
+        Return sFile
+    End Function
+
+    ' The main window as Sub Main would show it once the licence is read: its Load (which reads
+    ' the licence first) is left out and the profile it would load is handed in.
+    Friend Function MainWindow(ByVal oProfile As valdeNia.Profile) As PelnoVik.frmStart
+        Dim frm As PelnoVik.frmStart = PelnoVik.frmStart.Instance
+        GetType(PelnoVik.frmStart).GetField("oProfile", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(frm, oProfile)
+        Return frm
+    End Function
+
+    ' A private field of the form, or calls its private method sName with aArgs.
+    Friend Function Member(ByVal o As Object, ByVal sName As String, ByVal ParamArray aArgs() As Object) As Object
+        Dim oMethod As Reflection.MethodInfo = o.GetType.GetMethod(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        If oMethod Is Nothing Then Return o.GetType.GetField(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(o)
+        Return oMethod.Invoke(o, aArgs)
+    End Function
+
+    ' Answers every message box, Yes where it asks.
+    Friend Sub AnswerMessages()
+        Dim oTimer As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler oTimer.Tick, Sub()
+                                    For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
+                                        If f.Modal And f.GetType.Name.Contains("MessageBox") Then f.DialogResult = Windows.Forms.DialogResult.Yes
+                                    Next
+                                End Sub
+        oTimer.Start()
+    End Sub
+
+    ' Does aSteps on the shown window of type sForm, one a tick, as a user would, while no message
+    ' box waits; the last step closes it.
+    Friend Sub WhenShown(ByVal sForm As String, ByVal ParamArray aSteps() As Action(Of Windows.Forms.Form))
+        Dim i As Integer = 0
+        Dim oTimer As New Windows.Forms.Timer With {.Interval = 300}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim aForms() As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
+                                    If aForms.Any(Function(f) f.GetType.Name.Contains("MessageBox")) Then Exit Sub
+                                    For Each f As Windows.Forms.Form In aForms
+                                        If f.GetType.Name = sForm And f.Visible Then
+                                            i = i + 1
+                                            If i = aSteps.Length Then oTimer.Stop()
+                                            Try
+                                                aSteps(i - 1)(f)
+                                            Catch ex As Exception
+                                                If StepError Is Nothing Then StepError = ex
+                                            End Try
+                                            Exit Sub
+                                        End If
+                                    Next
+                                End Sub
+        oTimer.Start()
+    End Sub
 
 End Module

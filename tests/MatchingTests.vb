@@ -1,5 +1,7 @@
-' Automatic matching against the stand-in ERP database (ERP.sql), through the program's own
-' matching module, on a new program database made from Profile.sql: the rules it rests on.
+' Matching against the stand-in ERP database (ERP.sql), on a new program database made from
+' Profile.sql: the jobs as the main window's menus run them (its Load, which reads the licence
+' first, left out), then the rules automatic matching rests on.
+Imports System.Windows.Forms
 Imports Xunit
 
 Public Class MatchingTests
@@ -50,25 +52,142 @@ Public Class MatchingTests
         Return oBabelFiles
     End Function
 
+    ' The manual window's searches: amount (BB_Amount in hundredths), customer, invoice and two free.
+    Private Const Manual As String = "SELECT O.ClientNo AS BBRET_ClientNo, O.CustomerNo AS BBRET_CustomerNo, O.InvoiceNo AS BBRET_InvoiceNo, O.Amount AS BBRET_Amount, O.Currency AS BBRET_Currency, O.MatchID AS BBRET_MatchID, C.Name AS BBRET_Name FROM OpenItem O, Customer C WHERE O.CustomerNo = C.CustomerNo AND "
+
+    ' Payments from a bank file to the client's account: on an invoice number, from customer 502's
+    ' account, and two the ERP can't tell (Per Olsen pays customer 503's 300,00).
+    Private Shared sArchive As String
+
+    Private Shared Function ImportAndMatch() As PelnoVik.frmStart
+        MatchingData.Folder = IO.Path.Combine(IO.Path.GetTempPath(), "match" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(MatchingData.Folder)
+        Dim sBank As String = MatchingData.BankFile({"Kari Nordmann", "12345678901", "125000", "Faktura 10001"}, {"Ola Hansen", "98765432103", "80000", "Husleie mars"},
+                                                    {"Per Olsen", "55556666777", "30000", "Gave"}, {"Lise Berg", "44445555666", "9900", "Diverse"})
+        sArchive = MatchingData.NewFile("Archive", "Profile.sql")
+        Dim s As String = "UPDATE Company SET ExportOnlyMatchedPayments = 'True', ArchiveUseArchive = 1, ArchiveConnString = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sArchive & "';"
+        s = s & "UPDATE FileSetup SET EnumID = 4, FileNameIn1 = '" & sBank & "', FileSetupOut = 2, AutoMatch = 0, Log = 1, LogFilename = '" & IO.Path.Combine(MatchingData.Folder, "run.log") & "';"
+        s = s & "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Shortname, EnumID, FileSetupOut, AutoMatch) VALUES (1, 2, 'Til regnskap', 5, 1, 1); INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 2); UPDATE ClientFormat SET FormatOut = 2;"
+        s = s & "INSERT INTO Match_Manual (Company_ID, JumpToNext, MatchedColumns, ColumnsToEnterData, DeductMatched) VALUES (1, 0, '011111111100100000000000000000000000', '011111111100100000000000000000000000', 1);"
+        s = s & MatchingData.Query(3, "2", 1, "1", "Amount", Manual & "O.Amount*100 = BB_Amount") & MatchingData.Query(4, "2", 2, "1", "Customer", Manual & "O.CustomerNo = 'BB_CustomerNo'") &
+            MatchingData.Query(5, "2", 3, "1", "Invoice", Manual & "O.InvoiceNo = 'BB_InvoiceNo'") & MatchingData.Query(6, "2", 4, "1", "Name", Manual & "C.Name = 'BB_Name'") & MatchingData.Query(7, "2", 5, "1", "Item", Manual & "O.MatchID = 'BB_MyText'")
+        Dim frm As PelnoVik.frmStart = MatchingData.MainWindow(MatchingData.NewSetup(ERPItems, s, "1", "On invoice", OnInvoice, "2", "On customer", OnCustomer))
+        MatchingData.AnswerMessages()
+        frm.mnuImportFiles_Click(Nothing, Nothing)
+        frm.AutomaticMatching_Click(Nothing, Nothing)
+        Return frm
+    End Function
+
+    Private Shared Function Payments() As String
+        Return MatchingData.Rows(MatchingData.ProgramDB, "SELECT P.E_Name, P.MATCH_Matched, I.MATCH_ID FROM Payment P LEFT JOIN Invoice I ON I.Payment_ID = P.Payment_ID AND I.MATCH_Final <> 0 ORDER BY P.Payment_ID")
+    End Function
+
     <Fact>
-    Public Sub AutoMatching_MatchesOnInvoiceNumberAndOnCustomerAndLeavesTheRestOpen()
-        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "", "1", "On invoice", OnInvoice, "2", "On customer", OnCustomer)
-        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
-        Dim oBatch As valdeNia.Batch = oBabelFiles(1).Batches(1)
-        Dim oOnInvoice As valdeNia.Payment = Payment(oBatch, "Kari Nordmann", "", 125000, "Faktura 10001")
-        Dim oOnCustomer As valdeNia.Payment = Payment(oBatch, "Ola Hansen", "98765432103", 80000, "Husleie mars")
-        Dim oOpen As valdeNia.Payment = Payment(oBatch, "Per Hansen", "55556666777", 33300, "Gave")
-        Dim sError As String = ""
+    Public Sub ImportedPaymentsAreMatchedAutomaticallyAndCopiedToTheArchive()
+        ImportAndMatch()
 
-        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+        Assert.Equal("Kari Nordmann|3|M10001" & vbLf & "Ola Hansen|3|M20002" & vbLf & "Per Olsen|0|" & vbLf & "Lise Berg|0|" & vbLf, Payments())
+        ' The archive copy, read back through the archive connection of the company.
+        Dim oArchive As New valdeNia.DAL
+        oArchive.TypeOfDB = valdeNia.DAL.DatabaseType.ArchiveDB
+        oArchive.Company_ID = 1
+        Assert.True(oArchive.ConnectToDB())
+        oArchive.SQL = "SELECT E_Name, MATCH_Matched FROM Payment ORDER BY Payment_ID"
+        Assert.True(oArchive.Reader_Execute())
+        Dim s As String = ""
+        Do While oArchive.Reader_ReadRecord
+            s = s & oArchive.Reader_GetString("E_Name") & " " & oArchive.Reader_GetString("MATCH_Matched") & ";"
+        Loop
+        oArchive.Close()
+        Assert.Equal("Kari Nordmann 3;Ola Hansen 3;Per Olsen 0;Lise Berg 0;", s)
+    End Sub
 
-        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oOnInvoice.MATCH_Matched)
-        Assert.Equal("M10001", MatchingData.FinalInvoice(oOnInvoice).MATCH_ID)
-        Assert.Equal("On invoice", oOnInvoice.MATCH_HowMatched)
-        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oOnCustomer.MATCH_Matched)
-        Assert.Equal("502", MatchingData.FinalInvoice(oOnCustomer).CustomerNo)
-        Assert.Equal("On customer", oOnCustomer.MATCH_HowMatched)
-        Assert.Equal(valdeNia.BabelFiles.MatchStatus.NotMatched, oOpen.MATCH_Matched)
+    <Fact>
+    Public Sub AnOpenPaymentIsMatchedByHand()
+        Dim frm As PelnoVik.frmStart = ImportAndMatch()
+        Dim sSeen As String = ""
+        Dim Shown = Function(w As Form) CType(MatchingData.Member(w, "oPayment"), valdeNia.Payment)
+        Dim Click = Sub(w As Form, sButton As String) MatchingData.Member(w, "ToolbarMatchManual_ItemClicked", Nothing, New ToolStripItemClickedEventArgs(DirectCast(w, PelnoVik.frmMATCH_Manual).ToolbarMatchManual.Items(sButton)))
+        Dim Take = Sub(w As Form)
+                       Click(w, "SeekAmount")
+                       MatchingData.Member(w, "gridERP_CellClick", Nothing, New DataGridViewCellEventArgs(0, 0))
+                   End Sub
+        MatchingData.StepError = Nothing
+        MatchingData.WhenShown("frmMATCH_Manual",
+            Sub(w) DirectCast(w, PelnoVik.frmMATCH_Manual).mnuNext.PerformClick(),
+            Sub(w)
+                sSeen = Shown(w).E_Name
+                DirectCast(w, PelnoVik.frmMATCH_Manual).mnuPrevious.PerformClick()
+                sSeen = sSeen & ", " & Shown(w).E_Name
+                Take(w)
+            End Sub,
+            Sub(w)
+                ' The ERP item is on the matched lines; its text is typed over.
+                Dim oGrid As DataGridView = DirectCast(w, PelnoVik.frmMATCH_Manual).gridMatched
+                oGrid.CurrentCell = oGrid.Rows(1).Cells(13)
+                oGrid.BeginEdit(True)
+                oGrid.EditingControl.Text = "Gave fra Per"
+                oGrid.EndEdit()
+                Click(w, "Match")
+            End Sub,
+            Sub(w)
+                Click(w, "GoToLastMatched")
+                sSeen = sSeen & ", " & Shown(w).E_Name & " " & Shown(w).MATCH_Matched
+                DirectCast(w, PelnoVik.frmMATCH_Manual).mnuNullifyMatching.PerformClick()
+                sSeen = sSeen & ", " & Shown(w).MATCH_Matched
+                Take(w)
+                Click(w, "Match")
+            End Sub,
+            Sub(w) Click(w, "Exit"))
+        frm.ManualMatching_Click(Nothing, Nothing)
+
+        Assert.Null(MatchingData.StepError)
+        Assert.Equal("Lise Berg, Per Olsen, Per Olsen 3, 0", sSeen)
+        Assert.Equal("Kari Nordmann|3|M10001" & vbLf & "Ola Hansen|3|M20002" & vbLf & "Per Olsen|3|M30003" & vbLf & "Lise Berg|0|" & vbLf, Payments())
+    End Sub
+
+    <Fact>
+    Public Sub MatchedPaymentsGoToTheExportWhichStopsAtTheLicence()
+        ImportAndMatch().ExportPayments_Click(Nothing, Nothing)
+
+        ' The export of the setup's payments is logged, and the licence refuses it (10056).
+        Assert.Matches("Innbetalinger(.|\n)*10056", IO.File.ReadAllText(IO.Path.Combine(MatchingData.Folder, "run.log")))
+    End Sub
+
+    <Fact>
+    Public Sub APaymentLockedInManualMatchingStopsAutomaticMatchingUntilUnlocked()
+        Dim frm As PelnoVik.frmStart = ImportAndMatch()
+        MatchingData.Execute(MatchingData.ProgramDB, "UPDATE Payment SET MATCH_Matched = 0; INSERT INTO LockedPayments (BBUserID, Company_ID, BabelFileIndex, BatchIndex, PaymentIndex, InDate, InTime) VALUES ('kari', 1, 1, 1, 4, '20240520', '101500')")
+        frm.AutomaticMatching_Click(Nothing, Nothing)
+        Assert.Equal("", MatchingData.Rows(MatchingData.ProgramDB, "SELECT E_Name FROM Payment WHERE MATCH_Matched = 3"))
+
+        Dim sListed As String = ""
+        MatchingData.WhenShown("frmUnlock",
+            Sub(w)
+                sListed = DirectCast(w, PelnoVik.frmUnlock).lstUsers.Items(0).ToString
+                DirectCast(w, PelnoVik.frmUnlock).cmdOK.PerformClick()
+            End Sub,
+            Sub(w) DirectCast(w, PelnoVik.frmUnlock).cmdCancel.PerformClick())
+        frm.MatchUnlock_Click(Nothing, Nothing)
+        frm.AutomaticMatching_Click(Nothing, Nothing)
+
+        Assert.Equal("kari 20240520-101500", sListed)
+        Assert.Equal("", MatchingData.Rows(MatchingData.ProgramDB, "SELECT * FROM LockedPayments"))
+        Assert.Equal("Kari Nordmann" & vbLf & "Ola Hansen" & vbLf, MatchingData.Rows(MatchingData.ProgramDB, "SELECT E_Name FROM Payment WHERE MATCH_Matched = 3"))
+    End Sub
+
+    <Fact>
+    Public Sub ResetMatchingDataEmptiesTheImportedPaymentsButNotTheArchive_NotWhileMatchingFromTheERP()
+        Dim frm As PelnoVik.frmStart = ImportAndMatch()
+        MatchingData.Execute(MatchingData.ProgramDB, "UPDATE Company SET ManMatchFromERP = 1")
+        frm.CleanUpDatabase_Click(Nothing, Nothing)
+        Assert.Equal("4" & vbLf, MatchingData.Rows(MatchingData.ProgramDB, "SELECT COUNT(*) FROM Payment"))
+
+        MatchingData.Execute(MatchingData.ProgramDB, "UPDATE Company SET ManMatchFromERP = 0")
+        frm.CleanUpDatabase_Click(Nothing, Nothing)
+
+        Assert.Equal("0|0|0|0" & vbLf, MatchingData.Rows(MatchingData.ProgramDB, "SELECT (SELECT COUNT(*) FROM Batch), (SELECT COUNT(*) FROM Payment), (SELECT COUNT(*) FROM Invoice), (SELECT COUNT(*) FROM Freetext)"))
+        Assert.Equal("4" & vbLf, MatchingData.Rows(sArchive, "SELECT COUNT(*) FROM Payment"))
     End Sub
 
     <Fact>
