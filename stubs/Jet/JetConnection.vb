@@ -98,9 +98,9 @@ Namespace JetStandIn
             If State = ConnectionState.Open Then Throw New InvalidOperationException("The connection is already open.")
             Inner = JetFactory.Sqlite.CreateConnection
             ' As Jet: a missing database file is an error, not a new database. As Jet lets one
-            ' connection commit while another reads, SQLite's write-ahead log, named in the
-            ' connection string (else each open asks for the rollback journal back, which fails
-            ' while another connection stands open).
+            ' connection commit while another reads, SQLite's write-ahead log; set in the string,
+            ' as the provider sets its own default journal mode (Delete) on each open, which
+            ' fails while another connection is open.
             Inner.ConnectionString = "Data Source=" & FileName() & ";Version=3;FailIfMissing=True;Journal Mode=WAL"
             Inner.Open()
         End Sub
