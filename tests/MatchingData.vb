@@ -7,6 +7,8 @@ Friend Module MatchingData
     Friend ProgramDB As String
     Friend Folder As String
     Friend StepError As Exception
+    ' The timers a test started; the test stops them when it ends, so they answer no other test's forms.
+    Friend Timers As New List(Of Windows.Forms.Timer)
 
     Friend Sub Execute(ByVal sFile As String, ByVal sSQL As String)
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
@@ -136,6 +138,7 @@ Friend Module MatchingData
     ' Answers every message box, Yes where it asks.
     Friend Sub AnswerMessages()
         Dim oTimer As New Windows.Forms.Timer With {.Interval = 200}
+        Timers.Add(oTimer)
         AddHandler oTimer.Tick, Sub()
                                     For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
                                         If f.Modal And f.GetType.Name.Contains("MessageBox") Then f.DialogResult = Windows.Forms.DialogResult.Yes
@@ -149,6 +152,7 @@ Friend Module MatchingData
     Friend Sub WhenShown(ByVal sForm As String, ByVal ParamArray aSteps() As Action(Of Windows.Forms.Form))
         Dim i As Integer = 0
         Dim oTimer As New Windows.Forms.Timer With {.Interval = 300}
+        Timers.Add(oTimer)
         AddHandler oTimer.Tick, Sub()
                                     Dim aForms() As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
                                     If aForms.Any(Function(f) f.GetType.Name.Contains("MessageBox")) Then Exit Sub

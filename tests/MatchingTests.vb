@@ -5,6 +5,12 @@ Imports System.Windows.Forms
 Imports Xunit
 
 Public Class MatchingTests
+    Implements IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        MatchingData.Timers.ForEach(Sub(t) t.Stop())
+        MatchingData.Timers.Clear()
+    End Sub
 
     ' ERP open items: invoice 10001 of customer 501 (1 250,00), invoice 20002 of customer 502, whose
     ' bank account is 98765432103 (800,00), and two items of customer 503 (300,00 and 450,00).
