@@ -22,6 +22,7 @@ Public Class ErpTests
         oServer.Start(ConfigurationManager.AppSettings("ERP_Server"))
         oServer.Add(New Servers.ErpRestServer.Entry With {.Name = "Fjordkraft AS", .CustomerNo = "C100", .DocumentNo = "10023",
             .Amount = 1250.5D, .CurrencyCode = "NOK", .Address = "Kaigata 3", .City = "Bergen", .PostCode = "5016",
+            .Reference = "0001002300", .BankAccount = "15030012345",
             .DueDate = New Date(2024, 3, 15), .PostingDate = New Date(2024, 2, 15)})
         oServer.Add(New Servers.ErpRestServer.Entry With {.Name = "Havbruk AS", .CustomerNo = "C200", .DocumentNo = "10024",
             .Amount = 300D, .CurrencyCode = "", .DueDate = New Date(2024, 3, 20), .PostingDate = New Date(2024, 2, 20)})
@@ -119,6 +120,44 @@ Public Class ErpTests
                 oDal.Reader_GetString("BBRET_MatchID") & " " & oDal.Reader_GetString("BBRET_Filter"))
         Loop
         Assert.Equal({"10024 30000  1", "10019 0 0001001900 0"}, aRows)
+    End Sub
+
+    ' The OData service of company SYVOZA_NO, at the SYVOZA_RESTAPI_URL_NO setting: the open entry of
+    ' the amount, with its customer's name and address from the customers' set.
+    <Fact>
+    Public Sub SyvozaLookup_FindsTheEntryOfTheAmountAndItsCustomer()
+        Dim oDal As valdeNia.DAL = NewERPDal("PWD=erp-secret;Company=SYVOZA_NO")
+        oDal.SQL = "ZenlaFen_Customer_Ledger_Entries,""Amount"",""125050"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Assert.True(oDal.Reader_ReadRecord())
+        Assert.Equal("10023 125050 NOK C100 Fjordkraft AS Kaigata 3 5016 Bergen", String.Join(" ",
+            From s In {"InvoiceNo", "Amount", "Currency", "CustomerNo", "Name", "Address", "Zip", "City"} Select oDal.Reader_GetString("BBRET_" & s)))
+        Assert.False(oDal.Reader_ReadRecord())
+    End Sub
+
+    ' The object service of company EvdeMex, at the Patent_Fase1URL setting: the item of the KID.
+    <Fact>
+    Public Sub EvdemexLookup_FindsTheItemOfTheKid()
+        Dim oDal As valdeNia.DAL = NewERPDal("PWD=erp-secret;Company=EvdeMex")
+        oDal.SQL = "evvipelnoviks,""kid"",""0001002300"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Assert.True(oDal.Reader_ReadRecord())
+        Assert.Equal("10023 125050 C100 Fjordkraft AS", String.Join(" ",
+            From s In {"InvoiceNo", "Amount", "CustomerNo", "Name"} Select oDal.Reader_GetString("BBRET_" & s)))
+        Assert.False(oDal.Reader_ReadRecord())
+    End Sub
+
+    ' The payer service of company GARRALIX, at the address its profile gives: the owner of a bank
+    ' account, with the address that a second search by customer number finds.
+    <Fact>
+    Public Sub GarralixLookup_FindsTheOwnerOfTheBankAccount()
+        Dim oDal As valdeNia.DAL = NewERPDal("Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/Rest/;PWD=erp-secret;Company=GARRALIX")
+        oDal.SQL = "CremulSokBankkonto,""BBRET_Bankkonto"",""15030012345"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Assert.True(oDal.Reader_ReadRecord())
+        Assert.Equal("C100 Fjordkraft AS Kaigata 3 5016 Bergen", String.Join(" ",
+            From s In {"CustomerNo", "Name", "Adr2", "Zip", "City"} Select oDal.Reader_GetString("BBRET_" & s)))
+        Assert.False(oDal.Reader_ReadRecord())
     End Sub
 
 End Class

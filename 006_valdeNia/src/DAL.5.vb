@@ -153,7 +153,7 @@ Partial Public Class DAL
 						objBC_NY_Filter(0) = objBC_NY_Filter1
 						objBC_NY_Filter(1) = objBC_NY_Filter2
 					End If
-					Dim BaseURL As String = "https://erp.example:7047/EU-BC-SOAP/WS/Company/Page/BB_GetInvoiceItems"
+					Dim BaseURL As String = ERPServiceURL("https://erp.example:7047/EU-BC-SOAP/WS/Company/Page/BB_GetInvoiceItems")
 
 					Dim objBC_NY_Service As EvriTorBC_Ny.BB_GetInvoiceItems_PortClient = GetNotificationsPortClient_EU(GetBindingTransportCredentialOnly(), BaseURL, sERPUID, sERPPWD)
 

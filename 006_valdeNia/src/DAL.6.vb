@@ -155,7 +155,7 @@ Partial Public Class DAL
                         aFilters = New EvriTorUS.BB_GetInvoiceItems_Filter() {oReqF, oFilter}
                     End If
 
-                    sURL = "https://bcsoap.example:7047/NA-BC-SOAP/WS/Company%20US/Page/BB_GetInvoiceItems"
+                    sURL = ERPServiceURL("https://bcsoap.example:7047/NA-BC-SOAP/WS/Company%20US/Page/BB_GetInvoiceItems")
 
                     PortClient = GetNotificationsPortClient_US(GetBindingTransportCredentialOnly(), sURL, sERPUID, sERPPWD)
 

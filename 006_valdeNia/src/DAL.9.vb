@@ -234,7 +234,7 @@ Partial Public Class DAL
         Dim oValues As Object = New Collections.Generic.Dictionary(Of String, String)
 
 
-        sUrl = "https://ws.service.example/Rest/CremulSokBetaler" & sVTF
+        sUrl = ERPServiceURL("https://ws.service.example/Rest/CremulSokBetaler") & sVTF
 
         ' MsgBox blocks until it is dismissed. It shows only when the class field bDebug is set.
         If bDebug Then MsgBox("url: " & sUrl)
@@ -264,7 +264,7 @@ Partial Public Class DAL
         Select Case sField
             Case "BBRET_Bankkonto"
         End Select
-        sUrl = "https://ws.service.example/Rest/CremulSokBetaler" & sVTF
+        sUrl = ERPServiceURL("https://ws.service.example/Rest/CremulSokBetaler") & sVTF
 
         If bDebug Then MsgBox("url: " & sUrl)
 
@@ -305,7 +305,7 @@ Partial Public Class DAL
             Case "BBRET_RestBelop"
         End Select
 
-        sUrl = "https://ws.service.example/Rest/CremulKidKonto"
+        sUrl = ERPServiceURL("https://ws.service.example/Rest/CremulKidKonto")
 
         If bDebug Then MsgBox("url: " & sUrl)
 
@@ -331,7 +331,7 @@ Partial Public Class DAL
         Dim aField() As String = Nothing
 
 
-        sUrl = "https://ws.service.example/Rest/CremulKidKonto"
+        sUrl = ERPServiceURL("https://ws.service.example/Rest/CremulKidKonto")
 
 
         If bDebug Then MsgBox("url: " & sUrl)

@@ -7,7 +7,14 @@
 '   OData filter picks ("field eq value", joined by spaces or "and", and "contains(field, 'text')");
 ' - POST .../accounting/invoices/search with one form pair "Key=value" (DAL.RunWCF_Naviga): the
 '   entries whose InvoiceID, CustomerID, ExternalRef or InvoiceBalanceValue is the value, or whose
-'   name (NameSearchString) or address (AddressSearchString) holds it.
+'   name (NameSearchString) or address (AddressSearchString) holds it;
+' - GET .../ZenlaFen_Customer_Ledger_Entries, ZenlaFen_Customers or ZenlaFen_Customer_Bank_Accounts
+'   ?$filter=... (DAL.RunWCF_Syvoza): OData sets of the open entries, their customers (one row
+'   each) and the customers' bank accounts;
+' - GET .../objects/<object>?filter=... (DAL.RunWCF_Evdemex): the entries as a JSON array;
+' - POST .../Rest/CremulSokBetaler, CremulSokBankkonto or CremulKidKonto with form pairs
+'   "BBRET_<field>=pattern", % a wildcard (DAL.RunWCF_GARRALIXTorsaVex): the customers whose
+'   fields all fit (one row each); the bank account search gives each account's owner.
 Option Strict Off
 Option Explicit On
 
@@ -35,12 +42,13 @@ Namespace Servers
             Public DueDate As Date
             Public PostingDate As Date
             Public Open As Boolean = True
+            Public BankAccount As String = ""
         End Class
 
         Private oListener As New HttpListener
         Private sUser As String
         Private sPassword As String
-        Private aEntries As New List(Of Entry)
+        Protected aEntries As New List(Of Entry)
 
         Public Sub New(ByVal sServiceUser As String, ByVal sServicePassword As String)
             sUser = sServiceUser
@@ -97,6 +105,18 @@ Namespace Servers
             End If
             If oRequest.HttpMethod = "POST" AndAlso oRequest.Url.AbsolutePath.EndsWith("/accounting/invoices/search") Then
                 Return Search(New IO.StreamReader(oRequest.InputStream).ReadToEnd())
+            End If
+            Dim oSet As Match = Regex.Match(oRequest.Url.AbsolutePath, "/(ZenlaFen_\w+|objects/\w+|Rest/Cremul\w+)$")
+            If oSet.Success Then
+                Dim sForm As String = New IO.StreamReader(oRequest.InputStream).ReadToEnd()
+                Dim sFilter As String = If(oRequest.QueryString("$filter"), oRequest.QueryString("filter"))
+                Dim aFound As New List(Of Entry)
+                SyncLock aEntries
+                    For Each oEntry As Entry In aEntries
+                        If If(oRequest.HttpMethod = "POST", FitsForm(sForm, oEntry), Picks(sFilter, oEntry)) Then aFound.Add(oEntry)
+                    Next
+                End SyncLock
+                Return Rows(oSet.Groups(1).Value, aFound)
             End If
             Dim oPath As Match = Regex.Match(oRequest.Url.AbsolutePath, "/companies\(([^)]*)\)/([^/]+)$")
             If Not oPath.Success OrElse oPath.Groups(2).Value <> "customers" Then
@@ -168,6 +188,72 @@ Namespace Servers
             Return oJson.Append("]}").ToString()
         End Function
 
+        ' The picked entries in the form of the set asked for; a set of customers (or of their bank
+        ' accounts) has one row for each.
+        Private Shared Function Rows(ByVal sSet As String, ByVal aPicked As List(Of Entry)) As String
+            Dim aRows As New List(Of String)
+            Dim aSeen As New HashSet(Of String)
+            For Each e As Entry In aPicked
+                Select Case sSet
+                    Case "ZenlaFen_Customer_Ledger_Entries"
+                        aRows.Add(Row(e, "Remaining_Amount", "Open", "Document_No", "Customer_No", "Currency_Code", "Due_Date"))
+                    Case "ZenlaFen_Customers"
+                        If aSeen.Add(e.CustomerNo) Then aRows.Add(Row(e, "Customer_No", "Name", "Search_Name", "Address", "Post_Code", "City"))
+                    Case "ZenlaFen_Customer_Bank_Accounts"
+                        If e.BankAccount <> "" AndAlso aSeen.Add(e.CustomerNo & " " & e.BankAccount) Then aRows.Add(Row(e, "Customer_No", "Bank_Account_No"))
+                    Case "Rest/CremulSokBankkonto"
+                        If aSeen.Add(e.CustomerNo) Then aRows.Add("{""BBRET_Type"":""Bankkonto""," & Row(e, "BBRET_Bankkonto", "BBRET_CustomerNo", "BBRET_Name").Substring(1))
+                    Case "Rest/CremulSokBetaler", "Rest/CremulKidKonto"
+                        If aSeen.Add(e.CustomerNo) Then aRows.Add("{""BBRET_MyField"":""""," & Row(e, "BBRET_CustomerNo", "BBRET_Name", "BBRET_Adr2", "BBRET_Zip", "BBRET_City").Substring(1))
+                    Case Else ' objects/<object>
+                        If Not sSet.StartsWith("objects/") Then Throw New ArgumentException("No such resource: " & sSet)
+                        ' (The fields it does not keep come empty.)
+                        aRows.Add(Row(e, "address", "aparId", "aparName", "amount", "bankAccount", "currency", "dueDate", "extInvRef", "kid", "place", "restAmount", "voucherNo").TrimEnd("}"c) &
+                            ",""arAccount"":"""",""orderId"":"""",""sequenceNo"":"""",""soknadsnr"":"""",""type"":""""}")
+                End Select
+            Next
+            If sSet.StartsWith("objects/") Then Return "[" & String.Join(",", aRows) & "]"
+            If sSet.StartsWith("Rest/") Then Return "{""Result"":[" & String.Join(",", aRows) & "]}"
+            Return "{""@odata.context"":""$metadata#" & sSet & """,""value"":[" & String.Join(",", aRows) & "]}"
+        End Function
+
+        ' One JSON object of the entry's fields under the names given; amounts are numbers.
+        Protected Shared Function Row(ByVal oEntry As Entry, ByVal ParamArray aNames() As String) As String
+            Dim aPairs As New List(Of String)
+            For Each sName As String In aNames
+                Dim sValue As String = Field(oEntry, sName)
+                If Not (sName.ToLowerInvariant().Contains("amount") OrElse sName = "Open") Then sValue = Quote(sValue)
+                aPairs.Add(Quote(sName) & ":" & sValue)
+            Next
+            Return "{" & String.Join(",", aPairs) & "}"
+        End Function
+
+        ' True when every field of the form ("BBRET_<field>=pattern&...") fits the entry, whatever
+        ' the case.
+        Private Shared Function FitsForm(ByVal sForm As String, ByVal oEntry As Entry) As Boolean
+            For Each sPair As String In sForm.Split("&"c)
+                Dim aPair() As String = sPair.Split("="c)
+                If Not Fits(Field(oEntry, Uri.UnescapeDataString(aPair(0))), "@" & Uri.UnescapeDataString(aPair(1).Replace("+", " "))) Then Return False
+            Next
+            Return True
+        End Function
+
+        ' True when the value fits the pattern: * and % stand for any text, @ before it ignores case
+        ' and | separates alternatives (as the ERPs' filters have it); numbers compare by value.
+        Protected Shared Function Fits(ByVal sValue As String, ByVal sPattern As String) As Boolean
+            For Each sAlternative As String In sPattern.Split("|"c)
+                Dim nValue, nPattern As Decimal
+                If Decimal.TryParse(sValue, NumberStyles.Number, CultureInfo.InvariantCulture, nValue) AndAlso
+                    Decimal.TryParse(sAlternative.Replace(",", "."), NumberStyles.Number, CultureInfo.InvariantCulture, nPattern) Then
+                    If nValue = nPattern Then Return True
+                ElseIf Regex.IsMatch(sValue, "^" & Regex.Escape(sAlternative.TrimStart("@"c)).Replace("\*", ".*").Replace("%", ".*") & "$",
+                    If(sAlternative.StartsWith("@"), RegexOptions.IgnoreCase, RegexOptions.None)) Then
+                    Return True
+                End If
+            Next
+            Return False
+        End Function
+
         ' True when every condition of the filter holds for the entry; an empty filter picks all.
         Private Shared Function Picks(ByVal sFilter As String, ByVal oEntry As Entry) As Boolean
             If String.IsNullOrEmpty(sFilter) Then Return True
@@ -192,21 +278,29 @@ Namespace Servers
             Return True
         End Function
 
-        Private Shared Function Field(ByVal oEntry As Entry, ByVal sName As String) As String
-            Select Case sName.ToLowerInvariant()
-                Case "name", "name2" : Return oEntry.Name
-                Case "customerno" : Return oEntry.CustomerNo
-                Case "documentno" : Return oEntry.DocumentNo
-                Case "amount" : Return oEntry.Amount.ToString(CultureInfo.InvariantCulture)
-                Case "currencycode" : Return oEntry.CurrencyCode
-                Case "address" : Return oEntry.Address
-                Case "city" : Return oEntry.City
-                Case "postcode" : Return oEntry.PostCode
+        ' The entry's field under any of the names the ERPs give it (case, underscores and a BBRET_
+        ' prefix aside).
+        Protected Shared Function Field(ByVal oEntry As Entry, ByVal sName As String) As String
+            Select Case sName.ToLowerInvariant().Replace("bbret_", "").Replace("_", "")
+                Case "name", "name2", "searchname", "aparname", "customername" : Return oEntry.Name
+                Case "customerno", "aparid" : Return oEntry.CustomerNo
+                Case "documentno", "invoiceno", "voucherno" : Return oEntry.DocumentNo
+                Case "amount", "grossamount", "belop" : Return oEntry.Amount.ToString("0.00", CultureInfo.InvariantCulture)
+                Case "remainingamount", "restamount", "restbelop" : Return If(oEntry.Open, oEntry.Amount, 0D).ToString("0.00", CultureInfo.InvariantCulture)
+                Case "currencycode", "currency" : Return oEntry.CurrencyCode
+                Case "address", "adr2" : Return oEntry.Address
+                Case "city", "place" : Return oEntry.City
+                Case "postcode", "zip" : Return oEntry.PostCode
+                Case "bankaccount", "bankaccountno", "bankkonto" : Return oEntry.BankAccount
+                Case "kid", "extinvref", "externalref", "externaldocumentno", "yourreference" : Return oEntry.Reference
+                Case "duedate" : Return oEntry.DueDate.ToString("yyyy-MM-dd")
+                Case "open" : Return If(oEntry.Open, "true", "false")
+                Case "trsourcecode" : Return "AR"
                 Case Else : Throw New ArgumentException("Unknown field: " & sName)
             End Select
         End Function
 
-        Private Shared Function Quote(ByVal s As String) As String
+        Protected Shared Function Quote(ByVal s As String) As String
             Return """" & s.Replace("\", "\\").Replace("""", "\""") & """"
         End Function
 
