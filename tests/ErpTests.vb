@@ -37,7 +37,7 @@ Public Class ErpTests
 
     ' The program's database with company 1's ERP profile 1: a web service for user pelnovik, with
     ' the connection string given (the service's company, password and address).
-    Private Shared Function NewERPDal(ByVal sConnection As String) As valdeNia.DAL
+    Friend Shared Function NewERPDal(ByVal sConnection As String) As valdeNia.DAL
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb")
         Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
             c.ConnectionString = "Data Source=" & sFile

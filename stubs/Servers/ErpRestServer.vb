@@ -46,8 +46,8 @@ Namespace Servers
         End Class
 
         Private oListener As New HttpListener
-        Private sUser As String
-        Private sPassword As String
+        Protected sUser As String
+        Protected sPassword As String
         Protected aEntries As New List(Of Entry)
 
         Public Sub New(ByVal sServiceUser As String, ByVal sServicePassword As String)
@@ -285,8 +285,8 @@ Namespace Servers
                 Case "name", "name2", "searchname", "aparname", "customername" : Return oEntry.Name
                 Case "customerno", "aparid" : Return oEntry.CustomerNo
                 Case "documentno", "invoiceno", "voucherno" : Return oEntry.DocumentNo
-                Case "amount", "grossamount", "belop" : Return oEntry.Amount.ToString("0.00", CultureInfo.InvariantCulture)
-                Case "remainingamount", "restamount", "restbelop" : Return If(oEntry.Open, oEntry.Amount, 0D).ToString("0.00", CultureInfo.InvariantCulture)
+                Case "amount", "belop" : Return oEntry.Amount.ToString("0.00", CultureInfo.InvariantCulture)
+                Case "remainingamount", "grossamount", "restamount", "restbelop" : Return If(oEntry.Open, oEntry.Amount, 0D).ToString("0.00", CultureInfo.InvariantCulture)
                 Case "currencycode", "currency" : Return oEntry.CurrencyCode
                 Case "address", "adr2" : Return oEntry.Address
                 Case "city", "place" : Return oEntry.City
