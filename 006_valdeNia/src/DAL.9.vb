@@ -223,8 +223,8 @@ Partial Public Class DAL
 
 #Region "GARRALIX - Webservices Torsavex"
     ''' <summary>
-    ''' The payer search posts to the CremulSokBetaler endpoint. sVTF stays empty, so the URL is
-    ''' fixed. The reply is parsed by GARRALIX_ParseManually into field/value strings.
+    ''' The payer search posts to the CremulSokBetaler endpoint. sVTF stays empty, so nothing is added
+    ''' to the URL. The reply is parsed by GARRALIX_ParseManually into field/value strings.
     ''' </summary>
     Friend Function GARRALIX_CremulSokBetaler(ByVal sField As String, ByVal sCriteria As String) As String()
         Dim sVTF As String = ""
