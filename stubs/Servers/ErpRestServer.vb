@@ -1,8 +1,8 @@
 ' Stand-in for the ERPs' REST services of open customer entries that the core's DAL asks for its
 ' matching lookups: an HTTP server on this machine (System.Net.HttpListener) at the address given
-' to Start, which the ERP profile's connection string (Url=) or the WEBSERVICE_URL setting names.
+' to Start, which the ERP profile's connection string (Url=) or the connectors' settings name.
 ' It keeps the entries it is given in memory, asks for the user and password it was given (Basic
-' authentication), and answers, as JSON with each entry's "name" first:
+' authentication), and answers as JSON, each reply in the form its connector reads:
 ' - GET .../companies(<id>)/customers?$filter=... (DAL.RunWCF_ZENRITEC): the entries that the
 '   OData filter picks ("field eq value", joined by spaces or "and", and "contains(field, 'text')");
 ' - POST .../accounting/invoices/search with one form pair "Key=value" (DAL.RunWCF_Naviga): the
