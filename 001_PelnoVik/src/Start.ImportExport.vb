@@ -11,7 +11,8 @@ Partial Module Start
     ''' runs the setup's customer treatment (TestForTreatSpecial) and the general ones, and exports
     ''' through PrepareExport and ExportBabel to the files of its output setup, adding PGP, secure
     ''' envelope and AUTACK as that setup asks. Then it checks that every payment was exported,
-    ''' takes the backups and renames the input files not backed up to .old, and logs what it did.
+    ''' takes the backups and renames the input files not backed up to .old. It logs the files read
+    ''' and planned, and runs the setup's reports after the import, the treatments and the export.
     ''' With bImport False nothing is read from files: the payments are oOwnerForm's export object
     ''' (frmStart.GetExportObject, retrieved from matching), and after the export the matched ones
     ''' leave the matching tables when bRemoveExported, and the statistics are updated. With
@@ -36,7 +37,6 @@ Partial Module Start
         Dim iRun As Short
         Dim bFirstTime As Boolean
         Dim bExitFor As Boolean
-        Dim bOK As Boolean
         Dim bSetupSilent As Boolean
         Dim bLog As Boolean
         Dim bExportStarted As Boolean
@@ -44,6 +44,17 @@ Partial Module Start
         Dim oForm As Object
         Dim sFolder As String
         Dim bReturnValue As Boolean = True
+
+        ' The bank's list of the accounts (TBIW) comes into the clients first, when the profile
+        ' names its folder.
+        If Not EmptyString(oProfile.AccountsFile) Then
+            Try
+                CheckDnBTBIW_AccountsFile(oProfile)
+            Catch ex As Exception
+                ErrorHandling(Err, ex.Message, "PelnoVik", bSilent, Not oBabelLog Is Nothing, oBabelLog, Nothing)
+                Return False
+            End Try
+        End If
 
         For iSetup = 0 To iNoOfSetups - 1
             sShortname = aSetups(iSetup)
@@ -62,7 +73,6 @@ Partial Module Start
             For Each oFilesetup In oProfile.FileSetups
                 If oFilesetup.ShortName = sShortname Then Exit For
             Next oFilesetup
-            oFilesetupOut = oProfile.FileSetups(oFilesetup.FileSetupOut)
             bSetupSilent = bSilent Or oFilesetup.Silent
 
             oLog = oBabelLog
@@ -80,6 +90,7 @@ Partial Module Start
             End If
 
             Try
+                oFilesetupOut = oProfile.FileSetups(oFilesetup.FileSetupOut)
                 If bShowProgress And Not bSetupSilent Then
                     ProgressStart(False)
                     ProgressText(LRS(60003))
@@ -116,11 +127,17 @@ Partial Module Start
                         Continue For
                     End If
                     oBabelFiles = ImportBabel(aImportInformation, oProfile, bSetupSilent, bLog, oLog, bMatchSave)
+                    If bLog Then
+                        For iRun = 0 To UBound(aImportInformation, 2)
+                            oLog.AddLogEvent(aImportInformation(1, iRun), 8)
+                        Next iRun
+                    End If
                 Else
                     oForm = oOwnerForm
                     oBabelFiles = oForm.GetExportObject()
                 End If
                 If bShowProgress And Not bSetupSilent Then ProgressPos(40)
+                RunReports(oBabelFiles, BabelFiles.ReportTime.After_Import, oFilesetup.FileSetup_ID, bLog, oLog)
 
                 ' The customer treatment first; unless it says so, the general ones follow.
                 bExitFor = False
@@ -139,6 +156,7 @@ Partial Module Start
                     bReturnValue = False
                     Continue For
                 End If
+                RunReports(oBabelFiles, BabelFiles.ReportTime.After_SpecialRoutine, oFilesetup.FileSetup_ID, bLog, oLog)
 
                 If bMatchSave Then
                     If Not oBabelFiles.MATCH_SaveData(False, False, bMatchAddToExisting, False, sSpecial, bMatchUseProfile) Then
@@ -162,7 +180,13 @@ Partial Module Start
                         bReturnValue = False
                         Continue For
                     End If
+                    If bLog Then
+                        For iRun = 0 To UBound(aExportInformation, 2)
+                            oLog.AddLogEvent(aExportInformation(3, iRun), 8)
+                        Next iRun
+                    End If
 
+                    RunReports(oBabelFiles, BabelFiles.ReportTime.Before_Export, oFilesetup.FileSetup_ID, bLog, oLog)
                     If Not ExportBabel(aExportInformation, oBabelFiles, False, sSpecial, bLog, oLog, False, False, bExportStarted, bSetupSilent) Then
                         If bExportStarted Then CleanupExportfiles(aExportInformation, oProfile)
                         bReturnValue = False
@@ -183,6 +207,7 @@ Partial Module Start
                         End If
                     Next iRun
                     ExportCheck(oBabelFiles, bSetupSilent, bLog, oLog)
+                    RunReports(oBabelFiles, BabelFiles.ReportTime.After_Export, oFilesetup.FileSetup_ID, bLog, oLog)
 
                     If Not bImport Then
                         Statistics_Update(oBabelFiles, False, False, bSetupSilent, bLog, oLog, sSpecial)
@@ -199,20 +224,8 @@ Partial Module Start
                 If bImport Then
                     BB_Rename(aImportInformation, oProfile)
                 End If
+                RunReports(oBabelFiles, BabelFiles.ReportTime.Before_End, oFilesetup.FileSetup_ID, bLog, oLog)
 
-                If bLog Then
-                    oLog.Heading = "PelnoVik info: "
-                    If Not Array_IsEmpty(aImportInformation) Then
-                        For iRun = 0 To UBound(aImportInformation, 2)
-                            oLog.AddLogEvent(aImportInformation(1, iRun), 8)
-                        Next iRun
-                    End If
-                    If Not Array_IsEmpty(aExportInformation) Then
-                        For iRun = 0 To UBound(aExportInformation, 2)
-                            oLog.AddLogEvent(aExportInformation(3, iRun), 8)
-                        Next iRun
-                    End If
-                End If
                 If bShowProgress And Not bSetupSilent Then
                     ProgressText(LRS(60056))
                     ProgressPos(100)
@@ -235,6 +248,20 @@ Partial Module Start
         Return bReturnValue
 
     End Function
+
+    ''' <summary>
+    ''' Runs the reports the setup asks for at eTime (the Reports table's ReportWhen).
+    ''' </summary>
+    Private Sub RunReports(ByVal oBabelFiles As BabelFiles, ByVal eTime As BabelFiles.ReportTime, ByVal iFileSetup_ID As Integer, ByVal bLog As Boolean, ByVal oLog As vbLog.vbLogging)
+        Dim oReport As New BabelReport
+
+        oReport.BabelFiles = oBabelFiles
+        oReport.VB_ReportTime = eTime
+        oReport.LoggingActivated = bLog
+        If bLog Then oReport.BabelLog = oLog
+        oReport.RunReports(iFileSetup_ID)
+
+    End Sub
 
     Private Sub ReportImportError(ByVal sMessage As String, ByVal bSilent As Boolean, ByVal bLog As Boolean, ByVal oLog As vbLog.vbLogging)
         If bLog Then

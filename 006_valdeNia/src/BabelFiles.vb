@@ -2819,6 +2819,7 @@ ErrorRemoveEmptyCollections:
         SwedishClearingAccount = SE_Bankaccount
         BBAN = SE_Bankaccount
         SE_PGNumber_BGNumber = 4604
+        IBAN = 4605
     End Enum
 
     Public Enum BackupType
@@ -3012,6 +3013,10 @@ ErrorRemoveEmptyCollections:
         Canada = 211
         USA = 212
         Australia = 301
+        ' Names the country lookups use for the countries above.
+        GreatBritain = Great_Britain
+        Luxembourg = Luxemburg
+        HongKong = Hong_Kong
     End Enum
 
     Public Enum Encoding
@@ -3724,11 +3729,11 @@ ErrorRemoveEmptyCollections:
         Pain008nb = 5232
         Pain_00200103 = 5233
         PaymentSolution = 5234
-        PelnoVik_BANSTA = 5235
-        PelnoVik_CREMUL = 5236
-        PelnoVik_DEBMUL = 5237
+        PelnoVik_BANSTA = BANSTA
+        PelnoVik_CREMUL = CREMUL
+        PelnoVik_DEBMUL = DEBMUL
         PelnoVik_MO_CSV = 5238
-        PelnoVik_PAYMUL = 5239
+        PelnoVik_PAYMUL = PAYMUL
         PelnoVikDatabase = 5240
         Peppol_Eformidling_Outgoing = 5241
         Pridelix = 5242
