@@ -162,7 +162,14 @@ Friend Class TestAuthority
     ''' which the client opens first, made where Mono has none.
     ''' </summary>
     Friend Sub AddClientCertificate()
-        Dim oClientKeys As AsymmetricCipherKeyPair = NewKeys()
+        ' Mono's TLS takes a client certificate's key only when each private number fills its place
+        ' (a shorter one reaches its TLS library with a leading zero, which that refuses).
+        Dim oClientKeys As AsymmetricCipherKeyPair
+        Dim oNumbers As RsaPrivateCrtKeyParameters
+        Do
+            oClientKeys = NewKeys()
+            oNumbers = CType(oClientKeys.Private, RsaPrivateCrtKeyParameters)
+        Loop Until oNumbers.Exponent.BitLength > 2040 AndAlso oNumbers.DP.BitLength > 1016 AndAlso oNumbers.DQ.BitLength > 1016 AndAlso oNumbers.QInv.BitLength > 1016
         Dim aCertificate() As Byte = Issue("CN=PelnoVik client", oClientKeys, KeyPurposeID.id_kp_ClientAuth).GetEncoded()
         Using oMachine As New X509Store(StoreLocation.LocalMachine)
             oMachine.Open(OpenFlags.ReadWrite)
@@ -173,7 +180,7 @@ Friend Class TestAuthority
             oStore.Add(oClient)
         End Using
         oClientKey = New RSACryptoServiceProvider(New CspParameters With {.KeyContainerName = BitConverter.ToString(MonoCertificate(aCertificate).Hash).Replace("-", "")})
-        oClientKey.ImportParameters(DotNetUtilities.ToRSAParameters(CType(oClientKeys.Private, RsaPrivateCrtKeyParameters)))
+        oClientKey.ImportParameters(DotNetUtilities.ToRSAParameters(oNumbers))
         oClientKey.PersistKeyInCsp = True
     End Sub
 
