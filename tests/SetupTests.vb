@@ -50,11 +50,11 @@ Public Class SetupTests
         Return oProfile
     End Function
 
-    ' Selects the format the list shows under that name.
+    ' Selects the format the list shows under that name (the page puts 100 spaces after it).
     Private Shared Sub SelectFormat(ByVal f As Form, ByVal sName As String)
         Dim oList As ListBox = ScreenUser.Find(Of ListBox)(f, "lstFormats")
         For i As Integer = 0 To oList.Items.Count - 1
-            If oList.GetItemText(oList.Items(i)).StartsWith(sName & " ") Then oList.SetSelected(i, True)
+            If oList.GetItemText(oList.Items(i)).StartsWith(sName & Space(100)) Then oList.SetSelected(i, True)
         Next
     End Sub
 
@@ -70,7 +70,7 @@ Public Class SetupTests
         Using oUser As New ScreenUser
             oUser.At("frmWiz2_WhichProfile", Sub(f) ScreenUser.Press(f, "CmdNext"))
             oUser.At("frmWiz3_FormatFromAccount", Sub(f)
-                                                       SelectFormat(f, "DTAUS")
+                                                       SelectFormat(f, "Telepay")
                                                        ScreenUser.Press(f, "CmdNext")
                                                    End Sub)
             oUser.At("frmWiz4_FilenameAccount", Sub(f)
@@ -105,12 +105,13 @@ Public Class SetupTests
         Dim oSend As valdeNia.FileSetup = oProfile.FileSetups(1)
         Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups(2)
         Assert.Equal("PAY", oSend.ShortName)
-        Assert.Equal(20S, oSend.Format_ID)
+        ' Telepay from the accounting system, pain.001 to the bank: the formats the run reads and writes.
+        Assert.Equal(33S, oSend.Enum_ID)
         Assert.Equal("C:\in\pay.txt", oSend.FileNameIn1)
         ' The page's captions are the setup's own texts (55050).
         Assert.Equal("Security", sSecurity)
         Assert.Equal("PAY2", oReturn.ShortName)
-        Assert.Equal(88S, oReturn.Format_ID)
+        Assert.Equal(88S, oReturn.Enum_ID)
         Assert.Equal("C:\out\bank.edi", oReturn.FileNameOut1)
         ' A bank not known before is numbered from 1000 and stored at once.
         Assert.Equal(1000, oReturn.Bank_ID)
