@@ -249,7 +249,7 @@ Public Class RunTests
                                          End Sub),
             MessageBox(aMessages), MessageBox(aMessages)))
 
-        ' The formats the core writes, and none it only reads; the licence's refusal, then the
+        ' The bank's formats of outgoing payments, none of the accounting system's; the licence's refusal, then the
         ' offer of a support mail (declined).
         Assert.Contains("Telepay", aFormats)
         Assert.DoesNotContain("DTAUS", aFormats)
