@@ -124,6 +124,8 @@ Friend Module MatchingData
     Friend Function MainWindow(ByVal oProfile As valdeNia.Profile) As PelnoVik.frmStart
         Dim frm As PelnoVik.frmStart = PelnoVik.frmStart.Instance
         GetType(PelnoVik.frmStart).GetField("oProfile", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(frm, oProfile)
+        ' As a new start: no files left by a job of an earlier test that stopped half way.
+        GetType(PelnoVik.frmStart).GetField("oBabelFiles", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(frm, Nothing)
         Return frm
     End Function
 
