@@ -4,150 +4,111 @@ Option Explicit On
 Partial Public Class Payment
 
     ''' <summary>
-    ''' sData is the line already read by the caller; it becomes the first line the format reader
-    ''' works on. Returns the next unread line. A FileSetup_ID of -1 marks the payment as not
-    ''' using the profile.
+    ''' A FileSetup_ID of -1 marks the payment as not using the profile; each import checks it first.
     ''' </summary>
-    Friend Function Import(ByRef sData As Object) As String
-        sImportLineBuffer = CStr(sData)
+    Private Sub CheckProfileInUse()
         If FileSetup_ID() = -1 Then
             bProfileInUse = False
         End If
+    End Sub
+    ''' <summary>
+    ''' sData is the line already read by the caller; it becomes the first line the format reader
+    ''' works on. Returns the next unread line.
+    ''' </summary>
+    Friend Function Import(ByRef sData As Object) As String
+        sImportLineBuffer = CStr(sData)
+        CheckProfileInUse()
         Return ReadFile()
     End Function
     ''' <summary>
     ''' The XML and EDI imports read from the nodes passed in and return the reader's Boolean.
     ''' </summary>
     Friend Function ImportEDI(ByRef oSEQ As MSXML2.IXMLDOMNode, ByRef oEDIMapping As MSXML2.IXMLDOMElement, ByRef bJustAddMoreInvoices As Boolean) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadEDIFile(oSEQ, oEDIMapping, bJustAddMoreInvoices)
     End Function
     Friend Function ImportINS2000(ByRef nodPayment As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadINS2000(nodPayment)
     End Function
     Friend Function ImportBambora_XML(ByRef nodePayment As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadBambora_XML(nodePayment)
     End Function
     Friend Function ImportKlarna_XML(ByRef nodePayment As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadKlarna_XML(nodePayment)
     End Function
     Friend Function ImportAdyen_XML(ByRef nodePayment As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadAdyen_XML(nodePayment)
     End Function
     Friend Function ImportPayex_XML(ByRef nodePayment As System.Xml.XmlNode, ByVal nsMgr As System.Xml.XmlNamespaceManager) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadPayex_XML(nodePayment, nsMgr)
     End Function
     Friend Function ImporteFaktura_e2b(ByRef nodePayment As System.Xml.XmlNode, ByVal nsMgr As System.Xml.XmlNamespaceManager) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadeFaktura_e2b(nodePayment, nsMgr)
     End Function
     Friend Function ImporteGlobal(ByVal nodPayment As MSXML2.IXMLDOMNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadeGlobal(nodPayment)
     End Function
     Friend Function ImportTellerXML(ByRef nodMerchant As MSXML2.IXMLDOMNode, ByRef nodPos_Detail As MSXML2.IXMLDOMNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadTellerXML(nodMerchant, nodPos_Detail)
     End Function
     Friend Function ImportTellerXMLNew(ByRef nodBatch As MSXML2.IXMLDOMNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadTellerXMLNew(nodBatch)
     End Function
     Friend Function ImportTellerXMLNew_2015(ByVal nodBatch As MSXML2.IXMLDOMNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadTellerXMLNew_2015(nodBatch)
     End Function
     Friend Function ImportTellerXMLNew_2015_DetailedImport(ByVal nodBatch As MSXML2.IXMLDOMNode, ByVal nodTransaction As MSXML2.IXMLDOMNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadTellerXMLNew_2015_DetailedImport(nodBatch, nodTransaction)
     End Function
     Friend Function ImportTellerCardXML(ByVal nodBatch As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadTellerCardXML(nodBatch)
     End Function
     Friend Function ImportCyveNia_XML_Nets(ByVal nodBatch As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadCyveNia_XML_Nets(nodBatch)
     End Function
     Friend Function ImportVippsXML(ByVal nodBatch As System.Xml.XmlNode, Optional ByVal nodTransactionFromBatch As System.Xml.XmlNode = Nothing) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadVippsXML(nodBatch, nodTransactionFromBatch)
     End Function
     Friend Function ImportSIXML(ByVal nodPayment As System.Xml.XmlNode, ByVal nsMgr As System.Xml.XmlNamespaceManager) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadSIXML(nodPayment, nsMgr)
     End Function
     Friend Function ImportValrobexJDE_Basware_XML(ByVal nodInvoice As MSXML2.IXMLDOMNode, ByVal nodRow As MSXML2.IXMLDOMNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadValrobexJDE_Basware_XML(nodInvoice, nodRow)
     End Function
     Friend Function ImportValrobexJDE_Basware_GL02_XML(ByVal nodInvoice As System.Xml.XmlNode, ByVal nodRow As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadValrobexJDE_Basware_GL02_XML(nodInvoice, nodRow)
     End Function
     Friend Function ImportValrobexJDE_Xledger_Accounts_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadValrobexJDE_XLedger_Accounts_XML(nodInvoice)
     End Function
     Friend Function ImportValrobexJDE_Xledger_Costcenters_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadValrobexJDE_XLedger_Costcenters_XML(nodInvoice)
     End Function
     Friend Function ImportValrobexJDE_Xledger_Underregnskap_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadValrobexJDE_XLedger_Underregnskap_XML(nodInvoice)
     End Function
     Friend Function ImportValrobexJDE_Xledger_Suppliers_XML(ByVal nodInvoice As System.Xml.XmlNode) As Boolean
-        If FileSetup_ID() = -1 Then
-            bProfileInUse = False
-        End If
+        CheckProfileInUse()
         Return ReadValrobexJDE_XLedger_Suppliers_XML(nodInvoice)
     End Function
     ''' <summary>
