@@ -103,14 +103,16 @@ Partial Module Start
 
         ' Rows: 0 company database, 1 company number, 2 business partner, 3 our payment account,
         ' 4 payment type, 5 format, 6 profile group, 7 export profile, 8 client.
+        ' The clients of each company in turn, picked by their FrmNo from all the clients' rows.
         n = -1
+        sSQL = "SELECT C.FrmNo, C.ClientId, C.BPartNo, C.AccountNo, C.ProfileGroupId, P.ProfileId, P.FormatId, F.TypeOfPayment FROM " & sBBDatabase & ".dbo.bbClient C, " & sBBDatabase & ".dbo.bbProfile P, " & sBBDatabase & ".dbo.bbFormat F WHERE P.ProfileGroupId = C.ProfileGroupId AND P.Export = 'True' AND F.FormatID = P.FormatId ORDER BY C.ClientId"
         For i = 0 To UBound(aCompanies, 2)
-            sSQL = "SELECT C.ClientId, C.BPartNo, C.AccountNo, C.ProfileGroupId, P.ProfileId, P.FormatId, F.TypeOfPayment FROM " & sBBDatabase & ".dbo.bbClient C, " & sBBDatabase & ".dbo.bbProfile P, " & sBBDatabase & ".dbo.bbFormat F WHERE C.FrmNo = " & Val(aCompanies(1, i)) & " AND P.ProfileGroupId = C.ProfileGroupId AND P.Export = 'True' AND F.FormatID = P.FormatId ORDER BY C.ClientId"
             oMyDal.SQL = sSQL
             If Not oMyDal.Reader_Execute() Then
                 Throw New Exception(LRSCommon(45002) & oMyDal.ErrorMessage & vbCrLf & "SQL: " & sSQL)
             End If
             Do While oMyDal.Reader_ReadRecord
+                If Val(oMyDal.Reader_GetString("FrmNo")) <> Val(aCompanies(1, i)) Then Continue Do
                 n = n + 1
                 ReDim Preserve aVismaProfileArray(8, n)
                 aVismaProfileArray(0, n) = aCompanies(0, i)
