@@ -387,7 +387,7 @@ Partial Friend Class frmMATCH_Manual
         End If
 
         If bRestAmount Then
-            nPostAmount = Math.Round(TotalDebit() - TotalCredit(), 2)
+            nPostAmount = Math.Round(RestAmount(), 2)
         ElseIf nAmount <> 0 Then
             nPostAmount = nAmount
         ElseIf IsNumeric(gridERP.Rows(lRow).Cells(lCol_Amount).Value) And lCol_Amount > 1 Then
@@ -444,7 +444,7 @@ Partial Friend Class frmMATCH_Manual
     ''' yet matched, in hundredths as BB_Amount.
     ''' </summary>
     Private Sub FindAmount()
-        SeekInERP(1, Trim(Str(Math.Round((TotalDebit() - TotalCredit()) * 100, 0))), True, False)
+        SeekInERP(1, Trim(Str(Math.Round(RestAmount() * 100, 0))), True, False)
     End Sub
 
     ''' <summary>
@@ -481,7 +481,7 @@ Partial Friend Class frmMATCH_Manual
                 oERPDal.NameOfSearch = aQueryArray(iCounter, 4, iSeek)
                 oERPDal.NameOfCompany = oBabelFile.VB_Profile.CompanyName
                 oERPDal.CodeOfCompany = oBabelFile.VB_Profile.Custom1Value
-                sSQL = Replace(sSQL, "BB_MyText", Replace(ToolbarMatchManual.Items(BtntxtFreeSeek).Text, "'", "''"), , , CompareMethod.Text)
+                sSQL = Replace(sSQL, "BB_MyText", QuoteSQLValue(ToolbarMatchManual.Items(BtntxtFreeSeek).Text), , , CompareMethod.Text)
                 sSQL = bb_utils.PrepareSQL(sSQL, oPayment, oClient.ClientNo, sAmount, "", oClient.Name)
                 oERPDal.SQL = sSQL
                 If Not oERPDal.Reader_Execute() Then
@@ -662,7 +662,7 @@ Partial Friend Class frmMATCH_Manual
         End With
         sprMatchedUpdateTotalLine()
         If bJumpToNextFromSetup And CStr(gridMatched.Rows(e.RowIndex).Cells(0).Value) = "REG" Then
-            If System.Math.Abs(TotalDebit() - TotalCredit()) < 0.001 Then
+            If System.Math.Abs(RestAmount()) < 0.001 Then
                 MatchItem(False)
             End If
         End If
