@@ -1036,13 +1036,13 @@ Partial Friend Class frmMATCH_Manual
                         ReDim Preserve aPaidArray(3, 0)
 
                     ElseIf bSaveOK And sSpecial = "NORDEAFINANCE_MELNOVEL" Then
-                        If Not ValidateMiderelFinance_MELNOVEL_Postings(oPayment, sErrorString, False, True, False) Then
+                        If Not ValidateMiderelFinance_APTIC_Postings(oPayment, sErrorString, False, True, False) Then
                             MsgBox(sErrorString)
                             bSaveOK = False
                         End If
 
                     ElseIf bSaveOK And sSpecial = "GARDAVEX_MELNOVEL" Then
-                        If Not ValidateGardavex_MELNOVEL_Postings(oPayment, sErrorString, False, True, False) Then
+                        If Not ValidateGardavex_APTIC_Postings(oPayment, sErrorString, False, True, False) Then
                             MsgBox(sErrorString)
                             bSaveOK = False
                         End If

@@ -705,34 +705,4 @@ Partial Friend Class frmMATCH_Manual
         End If
     End Sub
 
-    ''' <summary>
-    ''' NORDEAFINANCE_MELNOVEL: every matched line of the payment must be posted on a customer,
-    ''' supplier or ledger account. sErrorString names the first line that is not.
-    ''' </summary>
-    Private Function ValidateMiderelFinance_MELNOVEL_Postings(ByRef oPayment As valdeNia.Payment, ByRef sErrorString As String, ByVal bCalledFromAutoMatch As Boolean, ByVal bCalledFromManualMatch As Boolean, ByVal bCalledFromExport As Boolean) As Boolean
-        Return ValidateMELNOVELPostings(oPayment, sErrorString)
-    End Function
-
-    ''' <summary>
-    ''' GARDAVEX_MELNOVEL: the same posting check as NORDEAFINANCE_MELNOVEL.
-    ''' </summary>
-    Private Function ValidateGardavex_MELNOVEL_Postings(ByRef oPayment As valdeNia.Payment, ByRef sErrorString As String, ByVal bCalledFromAutoMatch As Boolean, ByVal bCalledFromManualMatch As Boolean, ByVal bCalledFromExport As Boolean) As Boolean
-        Return ValidateMELNOVELPostings(oPayment, sErrorString)
-    End Function
-
-    Private Function ValidateMELNOVELPostings(ByRef oPayment As valdeNia.Payment, ByRef sErrorString As String) As Boolean
-        Dim oInvoice As valdeNia.Invoice
-
-        sErrorString = ""
-        For Each oInvoice In oPayment.Invoices
-            If oInvoice.MATCH_Final And oInvoice.MATCH_Matched Then
-                If EmptyString(oInvoice.CustomerNo) And EmptyString(oInvoice.MATCH_ID) Then
-                    sErrorString = "Linjen er ikke postert på kunde, leverandør eller hovedbokskonto." & vbCrLf & vbCrLf & "Fakturanr.: " & oInvoice.InvoiceNo & "   Beløp: " & VB6.Format(oInvoice.MON_InvoiceAmount / 100, "##,##0.00")
-                    Return False
-                End If
-            End If
-        Next oInvoice
-        Return True
-    End Function
-
 End Class
