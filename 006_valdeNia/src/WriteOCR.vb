@@ -692,7 +692,7 @@ Module WriteOCR
                         bBatchWritten = False
                         nTransactionNo = 0
                         For Each oPayment In oBatch.Payments
-                            If OCRPaymentIsExported(oPayment, iFormat_ID, bMultiFiles, sClientNo, bFalseOCR, bOCRTransactions) Then
+                            If OCRPaymentIsToBeExported(oPayment, iFormat_ID, bMultiFiles, sClientNo, bFalseOCR, bOCRTransactions) Then
                                 If Not bBatchWritten Then
                                     If Not bFileStartWritten And Not bFileHeaderWritten Then
                                         oTsOut.WriteLine(Wr_OCRFileStart(oBabelFile, sAdditionalID, bFalseOCR, bOCRTransactions, sSpecial, sClientNo))
@@ -801,7 +801,7 @@ Module WriteOCR
     ''' The selection of WriteOCRFile: routed to iFormat_ID, not exported, of sClientNo with
     ''' bMultiFiles, and with bFalseOCR an OCR payment exactly when bOCRTransactions is set.
     ''' </summary>
-    Private Function OCRPaymentIsExported(ByVal oPayment As Payment, ByVal iFormat_ID As Short, ByVal bMultiFiles As Boolean, ByVal sClientNo As String, ByVal bFalseOCR As Boolean, ByVal bOCRTransactions As Boolean) As Boolean
+    Private Function OCRPaymentIsToBeExported(ByVal oPayment As Payment, ByVal iFormat_ID As Short, ByVal bMultiFiles As Boolean, ByVal sClientNo As String, ByVal bFalseOCR As Boolean, ByVal bOCRTransactions As Boolean) As Boolean
         If oPayment.VB_FilenameOut_ID <> iFormat_ID Or oPayment.Exported Then
             Return False
         End If
