@@ -1,24 +1,24 @@
 ' Stand-in for MSXML 4.0 (msxml4.dll, COM, used through its interop assembly "MSXML2"):
-' DOMDocument40 / DOMDocument and their nodes, node lists, attribute maps, parse errors and the
-' XMLSchemaCache40, written over System.Xml (XmlDocument, XPath, XmlSchemaSet).
+' DOMDocument40 and its nodes, node lists, attribute maps, parse errors and the XMLSchemaCache40,
+' written over System.Xml (XmlDocument, XPath, XmlSchemaSet).
 '
 ' The COM interfaces (IXMLDOMNode, IXMLDOMElement, ...) are classes here, one tree as in MSXML
 ' (IXMLDOMElement, IXMLDOMDocument, IXMLDOMText ... inherit IXMLDOMNode), so that casts, TypeOf and
 ' "Is" behave as with the COM objects: each System.Xml node has one wrapper.
 ' Rules kept from MSXML:
 ' - load / loadXML return False on a bad or missing file and fill parseError (errorCode, reason,
-'   line, linepos, srcText, url), leaving the document empty; with a schema cache in "schemas"
-'   and validateOnParse (the default) load also validates, and a schema violation shows the same
-'   way. async is accepted, loading is always synchronous.
+'   line, linepos, url), leaving the document empty; with a schema cache in "schemas" load also
+'   validates, and a schema violation shows the same way. async is accepted, loading is always
+'   synchronous.
 ' - selectNodes / selectSingleNode take XPath 1.0 (SelectionNamespaces set with setProperty give
 '   the prefixes); getAttribute gives Null (DBNull) for a missing attribute; nodeValue is Null for
 '   elements; text and nodeTypedValue are the text of the subtree, trimmed unless
 '   preserveWhiteSpace is set.
-' - xml and save write the nodes as MSXML does: no indentation, "<a/>" for an empty element,
-'   a CRLF after each top-level node, namespace declarations where a node's namespace is not in
-'   scope (so xmlns="" under a default namespace). save writes the encoding named in the xml
-'   declaration (UTF-8 without byte order mark when none is named; characters that encoding
-'   can't hold as character references); xml leaves the encoding out of the declaration.
+' - save writes the nodes as MSXML does: no indentation, "<a/>" for an empty element, a CRLF
+'   after each top-level node, namespace declarations where a node's namespace is not in scope
+'   (so xmlns="" under a default namespace), and the encoding named in the xml declaration
+'   (UTF-8 without byte order mark when none is named; characters that encoding can't hold as
+'   character references).
 Option Strict Off
 Option Explicit On
 
@@ -69,22 +69,14 @@ Namespace MSXML2
                         oWrapper = New IXMLDOMElement(oNode)
                     Case XmlNodeType.Attribute
                         oWrapper = New IXMLDOMAttribute(oNode)
-                    Case XmlNodeType.CDATA
-                        oWrapper = New IXMLDOMCDATASection(oNode)
-                    Case XmlNodeType.Text, XmlNodeType.Whitespace, XmlNodeType.SignificantWhitespace
+                    Case XmlNodeType.Text, XmlNodeType.Whitespace, XmlNodeType.SignificantWhitespace, XmlNodeType.CDATA
                         oWrapper = New IXMLDOMText(oNode)
-                    Case XmlNodeType.Comment
-                        oWrapper = New IXMLDOMComment(oNode)
                     Case XmlNodeType.ProcessingInstruction, XmlNodeType.XmlDeclaration
                         oWrapper = New IXMLDOMProcessingInstruction(oNode)
                     Case XmlNodeType.DocumentFragment
                         oWrapper = New IXMLDOMDocumentFragment(oNode)
                     Case XmlNodeType.Document
                         oWrapper = New DOMDocument40(DirectCast(oNode, XmlDocument))
-                    Case XmlNodeType.DocumentType
-                        oWrapper = New IXMLDOMDocumentType(oNode)
-                    Case XmlNodeType.EntityReference
-                        oWrapper = New IXMLDOMEntityReference(oNode)
                     Case Else
                         oWrapper = New IXMLDOMNode(oNode)
                 End Select
@@ -122,37 +114,18 @@ Namespace MSXML2
 
     End Module
 
-    ' Writes nodes as MSXML's xml property and save do.
+    ' Writes a document as MSXML's save does.
     Friend Class DomSerializer
 
         Private ReadOnly moOut As New StringBuilder()
-        Private ReadOnly mbForSave As Boolean
 
-        Private Sub New(ByVal bForSave As Boolean)
-            mbForSave = bForSave
-        End Sub
-
-        Friend Shared Function ToXml(ByVal oNode As XmlNode, ByVal bForSave As Boolean) As String
-            Dim w As New DomSerializer(bForSave)
+        Friend Shared Function ToXml(ByVal oDocument As XmlDocument) As String
+            Dim w As New DomSerializer()
             Dim oScope As New List(Of KeyValuePair(Of String, String))
-            ' Namespaces declared above a node written alone count as in scope.
-            Dim oParent As XmlNode = If(oNode.NodeType = XmlNodeType.Attribute, Nothing, oNode.ParentNode)
-            Dim oAncestors As New List(Of XmlNode)
-            Do While oParent IsNot Nothing AndAlso oParent.NodeType = XmlNodeType.Element
-                oAncestors.Insert(0, oParent)
-                oParent = oParent.ParentNode
-            Loop
-            For Each oAncestor As XmlNode In oAncestors
-                w.DeclareScope(oAncestor, oScope)
+            For Each oChild As XmlNode In oDocument.ChildNodes
+                w.WriteNode(oChild, oScope)
+                w.moOut.Append(ControlChars.CrLf)
             Next
-            If oNode.NodeType = XmlNodeType.Document Then
-                For Each oChild As XmlNode In oNode.ChildNodes
-                    w.WriteNode(oChild, oScope)
-                    w.moOut.Append(ControlChars.CrLf)
-                Next
-            Else
-                w.WriteNode(oNode, oScope)
-            End If
             Return w.moOut.ToString()
         End Function
 
@@ -195,10 +168,6 @@ Namespace MSXML2
             Return oNew
         End Function
 
-        Private Sub DeclareScope(ByVal oElement As XmlNode, ByVal oScope As List(Of KeyValuePair(Of String, String)))
-            oScope.AddRange(NeededDeclarations(oElement, oScope))
-        End Sub
-
         Private Sub WriteNode(ByVal oNode As XmlNode, ByVal oScope As List(Of KeyValuePair(Of String, String)))
             Select Case oNode.NodeType
                 Case XmlNodeType.Element
@@ -216,20 +185,9 @@ Namespace MSXML2
                 Case XmlNodeType.XmlDeclaration
                     Dim d As XmlDeclaration = DirectCast(oNode, XmlDeclaration)
                     moOut.Append("<?xml version=""").Append(If(String.IsNullOrEmpty(d.Version), "1.0", d.Version)).Append("""")
-                    If mbForSave AndAlso Not String.IsNullOrEmpty(d.Encoding) Then moOut.Append(" encoding=""").Append(d.Encoding).Append("""")
+                    If Not String.IsNullOrEmpty(d.Encoding) Then moOut.Append(" encoding=""").Append(d.Encoding).Append("""")
                     If Not String.IsNullOrEmpty(d.Standalone) Then moOut.Append(" standalone=""").Append(d.Standalone).Append("""")
                     moOut.Append("?>")
-                Case XmlNodeType.Attribute
-                    moOut.Append(oNode.Name).Append("=""").Append(EscapeAttribute(oNode.Value)).Append("""")
-                Case XmlNodeType.DocumentFragment
-                    For Each oChild As XmlNode In oNode.ChildNodes
-                        WriteNode(oChild, oScope)
-                    Next
-                Case XmlNodeType.Document
-                    For Each oChild As XmlNode In oNode.ChildNodes
-                        WriteNode(oChild, oScope)
-                        moOut.Append(ControlChars.CrLf)
-                    Next
                 Case XmlNodeType.EntityReference
                     moOut.Append("&").Append(oNode.Name).Append(";")
                 Case XmlNodeType.DocumentType
@@ -320,51 +278,11 @@ Namespace MSXML2
             Set(ByVal value As Object)
                 Select Case Node.NodeType
                     Case XmlNodeType.Element, XmlNodeType.Document, XmlNodeType.DocumentFragment, XmlNodeType.DocumentType, XmlNodeType.EntityReference
-                        Throw New InvalidOperationException("This operation can not be performed with a Node of type " & nodeTypeString & ".")
+                        Throw New InvalidOperationException("This operation can not be performed with a Node of type " & Node.NodeType.ToString().ToLowerInvariant() & ".")
                     Case Else
                         Node.Value = If(value Is Nothing OrElse TypeOf value Is DBNull, "", CStr(value))
                 End Select
             End Set
-        End Property
-
-        Public ReadOnly Property nodeType() As tagDOMNodeType
-            Get
-                Select Case Node.NodeType
-                    Case XmlNodeType.Element : Return tagDOMNodeType.NODE_ELEMENT
-                    Case XmlNodeType.Attribute : Return tagDOMNodeType.NODE_ATTRIBUTE
-                    Case XmlNodeType.Text, XmlNodeType.Whitespace, XmlNodeType.SignificantWhitespace : Return tagDOMNodeType.NODE_TEXT
-                    Case XmlNodeType.CDATA : Return tagDOMNodeType.NODE_CDATA_SECTION
-                    Case XmlNodeType.EntityReference : Return tagDOMNodeType.NODE_ENTITY_REFERENCE
-                    Case XmlNodeType.Entity : Return tagDOMNodeType.NODE_ENTITY
-                    Case XmlNodeType.ProcessingInstruction, XmlNodeType.XmlDeclaration : Return tagDOMNodeType.NODE_PROCESSING_INSTRUCTION
-                    Case XmlNodeType.Comment : Return tagDOMNodeType.NODE_COMMENT
-                    Case XmlNodeType.Document : Return tagDOMNodeType.NODE_DOCUMENT
-                    Case XmlNodeType.DocumentType : Return tagDOMNodeType.NODE_DOCUMENT_TYPE
-                    Case XmlNodeType.DocumentFragment : Return tagDOMNodeType.NODE_DOCUMENT_FRAGMENT
-                    Case XmlNodeType.Notation : Return tagDOMNodeType.NODE_NOTATION
-                    Case Else : Return tagDOMNodeType.NODE_INVALID
-                End Select
-            End Get
-        End Property
-
-        Public ReadOnly Property nodeTypeString() As String
-            Get
-                Select Case nodeType
-                    Case tagDOMNodeType.NODE_ELEMENT : Return "element"
-                    Case tagDOMNodeType.NODE_ATTRIBUTE : Return "attribute"
-                    Case tagDOMNodeType.NODE_TEXT : Return "text"
-                    Case tagDOMNodeType.NODE_CDATA_SECTION : Return "cdatasection"
-                    Case tagDOMNodeType.NODE_ENTITY_REFERENCE : Return "entityreference"
-                    Case tagDOMNodeType.NODE_ENTITY : Return "entity"
-                    Case tagDOMNodeType.NODE_PROCESSING_INSTRUCTION : Return "processinginstruction"
-                    Case tagDOMNodeType.NODE_COMMENT : Return "comment"
-                    Case tagDOMNodeType.NODE_DOCUMENT : Return "document"
-                    Case tagDOMNodeType.NODE_DOCUMENT_TYPE : Return "documenttype"
-                    Case tagDOMNodeType.NODE_DOCUMENT_FRAGMENT : Return "documentfragment"
-                    Case tagDOMNodeType.NODE_NOTATION : Return "notation"
-                    Case Else : Return ""
-                End Select
-            End Get
         End Property
 
         Public ReadOnly Property parentNode() As IXMLDOMNode
@@ -392,13 +310,6 @@ Namespace MSXML2
             End Get
         End Property
 
-        Public ReadOnly Property previousSibling() As IXMLDOMNode
-            Get
-                If Node.NodeType = XmlNodeType.Attribute Then Return Nothing
-                Return Wrap(Node.PreviousSibling)
-            End Get
-        End Property
-
         Public ReadOnly Property nextSibling() As IXMLDOMNode
             Get
                 If Node.NodeType = XmlNodeType.Attribute Then Return Nothing
@@ -413,47 +324,9 @@ Namespace MSXML2
             End Get
         End Property
 
-        Public ReadOnly Property ownerDocument() As IXMLDOMDocument
-            Get
-                If Node.NodeType = XmlNodeType.Document Then Return Nothing
-                Return DocumentWrapper
-            End Get
-        End Property
-
-        Public ReadOnly Property namespaceURI() As String
-            Get
-                Return Node.NamespaceURI
-            End Get
-        End Property
-
-        Public ReadOnly Property prefix() As String
-            Get
-                Return Node.Prefix
-            End Get
-        End Property
-
         Public ReadOnly Property baseName() As String
             Get
                 Return Node.LocalName
-            End Get
-        End Property
-
-        Public ReadOnly Property specified() As Boolean
-            Get
-                Dim a As XmlAttribute = TryCast(Node, XmlAttribute)
-                Return a Is Nothing OrElse a.Specified
-            End Get
-        End Property
-
-        Public ReadOnly Property parsed() As Boolean
-            Get
-                Return True
-            End Get
-        End Property
-
-        Public ReadOnly Property definition() As IXMLDOMNode
-            Get
-                Return Nothing
             End Get
         End Property
 
@@ -488,32 +361,12 @@ Namespace MSXML2
             End Set
         End Property
 
-        Public Property dataType() As Object
-            Get
-                Return DBNull.Value
-            End Get
-            Set(ByVal value As Object)
-                ' Typed values are not kept; the text stays as it is.
-            End Set
-        End Property
-
-        Public ReadOnly Property xml() As String
-            Get
-                Return DomSerializer.ToXml(Node, False)
-            End Get
-        End Property
-
         Public Function insertBefore(ByVal newChild As IXMLDOMNode, Optional ByVal refChild As Object = Nothing) As IXMLDOMNode
             Dim oNew As XmlNode = PrepareChild(newChild)
             Dim oRef As XmlNode = Nothing
             If refChild IsNot Nothing AndAlso Not TypeOf refChild Is DBNull Then oRef = Unwrap(refChild)
             Node.InsertBefore(oNew, oRef)
             Return newChild
-        End Function
-
-        Public Function replaceChild(ByVal newChild As IXMLDOMNode, ByVal oldChild As IXMLDOMNode) As IXMLDOMNode
-            Node.ReplaceChild(PrepareChild(newChild), oldChild.Node)
-            Return oldChild
         End Function
 
         Public Function removeChild(ByVal childNode As IXMLDOMNode) As IXMLDOMNode
@@ -553,10 +406,6 @@ Namespace MSXML2
             Return Node.HasChildNodes
         End Function
 
-        Public Function cloneNode(ByVal deep As Boolean) As IXMLDOMNode
-            Return Wrap(Node.CloneNode(deep))
-        End Function
-
         Private Function NamespaceManager() As XmlNamespaceManager
             Dim oDoc As IXMLDOMDocument = DocumentWrapper
             If oDoc Is Nothing Then Return Nothing
@@ -578,19 +427,6 @@ Namespace MSXML2
             Return Wrap(If(oManager Is Nothing, Node.SelectSingleNode(queryString), Node.SelectSingleNode(queryString, oManager)))
         End Function
 
-        Public Function transformNode(ByVal stylesheet As IXMLDOMNode) As String
-            Dim oXslt As New System.Xml.Xsl.XslCompiledTransform()
-            oXslt.Load(stylesheet.Node)
-            Using sw As New StringWriter()
-                Dim oSettings As XmlWriterSettings = oXslt.OutputSettings.Clone()
-                oSettings.OmitXmlDeclaration = True
-                Using xw As XmlWriter = XmlWriter.Create(sw, oSettings)
-                    oXslt.Transform(Node, xw)
-                End Using
-                Return sw.ToString()
-            End Using
-        End Function
-
     End Class
 
     Public Class IXMLDOMElement
@@ -603,12 +439,6 @@ Namespace MSXML2
         Private ReadOnly Property Element() As XmlElement
             Get
                 Return DirectCast(Node, XmlElement)
-            End Get
-        End Property
-
-        Public ReadOnly Property tagName() As String
-            Get
-                Return Node.Name
             End Get
         End Property
 
@@ -646,28 +476,6 @@ Namespace MSXML2
             Element.RemoveAttribute(name)
         End Sub
 
-        Public Function getAttributeNode(ByVal name As String) As IXMLDOMAttribute
-            Return DirectCast(Wrap(Element.GetAttributeNode(name)), IXMLDOMAttribute)
-        End Function
-
-        Public Function setAttributeNode(ByVal DOMAttribute As IXMLDOMAttribute) As IXMLDOMAttribute
-            Dim oOld As XmlAttribute = Element.SetAttributeNode(DirectCast(DOMAttribute.Node, XmlAttribute))
-            Return DirectCast(Wrap(oOld), IXMLDOMAttribute)
-        End Function
-
-        Public Function removeAttributeNode(ByVal DOMAttribute As IXMLDOMAttribute) As IXMLDOMAttribute
-            Element.RemoveAttributeNode(DirectCast(DOMAttribute.Node, XmlAttribute))
-            Return DOMAttribute
-        End Function
-
-        Public Function getElementsByTagName(ByVal tagName As String) As IXMLDOMNodeList
-            Return New IXMLDOMNodeList(Element.GetElementsByTagName(tagName))
-        End Function
-
-        Public Sub normalize()
-            Element.Normalize()
-        End Sub
-
     End Class
 
     Public Class IXMLDOMAttribute
@@ -677,91 +485,10 @@ Namespace MSXML2
             MyBase.New(oNode)
         End Sub
 
-        Public ReadOnly Property name() As String
-            Get
-                Return Node.Name
-            End Get
-        End Property
-
-        Public Property value() As Object
-            Get
-                Return Node.Value
-            End Get
-            Set(ByVal v As Object)
-                Node.Value = If(v Is Nothing OrElse TypeOf v Is DBNull, "", CStr(v))
-            End Set
-        End Property
-
-    End Class
-
-    Public Class IXMLDOMCharacterData
-        Inherits IXMLDOMNode
-
-        Friend Sub New(ByVal oNode As XmlNode)
-            MyBase.New(oNode)
-        End Sub
-
-        Public Property data() As String
-            Get
-                Return Node.Value
-            End Get
-            Set(ByVal v As String)
-                Node.Value = v
-            End Set
-        End Property
-
-        Public ReadOnly Property length() As Integer
-            Get
-                Return If(Node.Value, "").Length
-            End Get
-        End Property
-
-        Public Function substringData(ByVal offset As Integer, ByVal count As Integer) As String
-            Return DirectCast(Node, XmlCharacterData).Substring(offset, count)
-        End Function
-
-        Public Sub appendData(ByVal data As String)
-            DirectCast(Node, XmlCharacterData).AppendData(data)
-        End Sub
-
-        Public Sub insertData(ByVal offset As Integer, ByVal data As String)
-            DirectCast(Node, XmlCharacterData).InsertData(offset, data)
-        End Sub
-
-        Public Sub deleteData(ByVal offset As Integer, ByVal count As Integer)
-            DirectCast(Node, XmlCharacterData).DeleteData(offset, count)
-        End Sub
-
-        Public Sub replaceData(ByVal offset As Integer, ByVal count As Integer, ByVal data As String)
-            DirectCast(Node, XmlCharacterData).ReplaceData(offset, count, data)
-        End Sub
-
     End Class
 
     Public Class IXMLDOMText
-        Inherits IXMLDOMCharacterData
-
-        Friend Sub New(ByVal oNode As XmlNode)
-            MyBase.New(oNode)
-        End Sub
-
-        Public Function splitText(ByVal offset As Integer) As IXMLDOMText
-            Return DirectCast(Wrap(DirectCast(Node, XmlText).SplitText(offset)), IXMLDOMText)
-        End Function
-
-    End Class
-
-    Public Class IXMLDOMCDATASection
-        Inherits IXMLDOMText
-
-        Friend Sub New(ByVal oNode As XmlNode)
-            MyBase.New(oNode)
-        End Sub
-
-    End Class
-
-    Public Class IXMLDOMComment
-        Inherits IXMLDOMCharacterData
+        Inherits IXMLDOMNode
 
         Friend Sub New(ByVal oNode As XmlNode)
             MyBase.New(oNode)
@@ -776,21 +503,6 @@ Namespace MSXML2
             MyBase.New(oNode)
         End Sub
 
-        Public ReadOnly Property target() As String
-            Get
-                Return Node.Name
-            End Get
-        End Property
-
-        Public Property data() As String
-            Get
-                Return Node.Value
-            End Get
-            Set(ByVal v As String)
-                Node.Value = v
-            End Set
-        End Property
-
     End Class
 
     Public Class IXMLDOMDocumentFragment
@@ -802,37 +514,11 @@ Namespace MSXML2
 
     End Class
 
-    Public Class IXMLDOMDocumentType
-        Inherits IXMLDOMNode
-
-        Friend Sub New(ByVal oNode As XmlNode)
-            MyBase.New(oNode)
-        End Sub
-
-        Public ReadOnly Property name() As String
-            Get
-                Return Node.Name
-            End Get
-        End Property
-
-    End Class
-
-    Public Class IXMLDOMEntityReference
-        Inherits IXMLDOMNode
-
-        Friend Sub New(ByVal oNode As XmlNode)
-            MyBase.New(oNode)
-        End Sub
-
-    End Class
-
-    ' A list of nodes: childNodes (live) or the result of selectNodes / getElementsByTagName.
+    ' A list of nodes: childNodes (live) or the result of selectNodes.
     Public Class IXMLDOMNodeList
-        Implements IEnumerable
 
         Private ReadOnly moLive As XmlNodeList
         Private ReadOnly moFixed As List(Of XmlNode)
-        Private mnNext As Integer
 
         Friend Sub New(ByVal oLive As XmlNodeList)
             moLive = oLive
@@ -866,32 +552,12 @@ Namespace MSXML2
             End Get
         End Property
 
-        Public Function nextNode() As IXMLDOMNode
-            Dim n As IXMLDOMNode = item(mnNext)
-            If n IsNot Nothing Then mnNext += 1
-            Return n
-        End Function
-
-        Public Sub reset()
-            mnNext = 0
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim oList As New List(Of IXMLDOMNode)
-            For i As Integer = 0 To length - 1
-                oList.Add(item(i))
-            Next
-            Return oList.GetEnumerator()
-        End Function
-
     End Class
 
     ' The attributes of an element.
     Public Class IXMLDOMNamedNodeMap
-        Implements IEnumerable
 
         Private ReadOnly moAttributes As XmlAttributeCollection
-        Private mnNext As Integer
 
         Friend Sub New(ByVal oAttributes As XmlAttributeCollection)
             moAttributes = oAttributes
@@ -903,63 +569,18 @@ Namespace MSXML2
             End Get
         End Property
 
-        ' As in IXMLDOMNodeList: item and get_item are functions, itemAt the default property.
         Public Function item(ByVal index As Integer) As IXMLDOMNode
             If index < 0 OrElse index >= moAttributes.Count Then Return Nothing
             Return Wrap(moAttributes(index))
         End Function
 
-        Public Function get_item(ByVal index As Integer) As IXMLDOMNode
-            Return item(index)
-        End Function
-
-        Default Public ReadOnly Property itemAt(ByVal index As Integer) As IXMLDOMNode
-            Get
-                Return item(index)
-            End Get
-        End Property
-
         Public Function getNamedItem(ByVal name As String) As IXMLDOMNode
             Return Wrap(moAttributes.GetNamedItem(name))
         End Function
 
-        Public Function setNamedItem(ByVal newItem As IXMLDOMNode) As IXMLDOMNode
-            Return Wrap(moAttributes.SetNamedItem(newItem.Node))
-        End Function
-
-        Public Function removeNamedItem(ByVal name As String) As IXMLDOMNode
-            Return Wrap(moAttributes.RemoveNamedItem(name))
-        End Function
-
-        Public Function getQualifiedItem(ByVal baseName As String, ByVal namespaceURI As String) As IXMLDOMNode
-            Return Wrap(moAttributes.GetNamedItem(baseName, namespaceURI))
-        End Function
-
-        Public Function removeQualifiedItem(ByVal baseName As String, ByVal namespaceURI As String) As IXMLDOMNode
-            Return Wrap(moAttributes.RemoveNamedItem(baseName, namespaceURI))
-        End Function
-
-        Public Function nextNode() As IXMLDOMNode
-            Dim n As IXMLDOMNode = item(mnNext)
-            If n IsNot Nothing Then mnNext += 1
-            Return n
-        End Function
-
-        Public Sub reset()
-            mnNext = 0
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim oList As New List(Of IXMLDOMNode)
-            For i As Integer = 0 To length - 1
-                oList.Add(item(i))
-            Next
-            Return oList.GetEnumerator()
-        End Function
-
     End Class
 
-    ' The error of the last load, loadXML or validate (errorCode 0: none).
+    ' The error of the last load or loadXML (errorCode 0: none).
     Public Class IXMLDOMParseError
 
         ' Codes in MSXML's range: a file that can't be opened, XML that is not well-formed, a
@@ -971,25 +592,20 @@ Namespace MSXML2
         Private ReadOnly mnErrorCode As Integer
         Private ReadOnly msReason As String
         Private ReadOnly msUrl As String
-        Private ReadOnly msSrcText As String
         Private ReadOnly mnLine As Integer
         Private ReadOnly mnLinePos As Integer
-        Private ReadOnly mnFilePos As Integer
 
         Friend Sub New()
             msReason = ""
             msUrl = ""
-            msSrcText = ""
         End Sub
 
-        Friend Sub New(ByVal nErrorCode As Integer, ByVal sReason As String, ByVal sUrl As String, ByVal nLine As Integer, ByVal nLinePos As Integer, ByVal sSrcText As String, ByVal nFilePos As Integer)
+        Friend Sub New(ByVal nErrorCode As Integer, ByVal sReason As String, ByVal sUrl As String, ByVal nLine As Integer, ByVal nLinePos As Integer)
             mnErrorCode = nErrorCode
             msReason = If(sReason, "") & ControlChars.CrLf
             msUrl = If(sUrl, "")
             mnLine = nLine
             mnLinePos = nLinePos
-            msSrcText = If(sSrcText, "")
-            mnFilePos = nFilePos
         End Sub
 
         Public ReadOnly Property errorCode() As Integer
@@ -1010,12 +626,6 @@ Namespace MSXML2
             End Get
         End Property
 
-        Public ReadOnly Property srcText() As String
-            Get
-                Return msSrcText
-            End Get
-        End Property
-
         Public ReadOnly Property line() As Integer
             Get
                 Return mnLine
@@ -1028,12 +638,6 @@ Namespace MSXML2
             End Get
         End Property
 
-        Public ReadOnly Property filepos() As Integer
-            Get
-                Return mnFilePos
-            End Get
-        End Property
-
     End Class
 
     Public Class IXMLDOMDocument
@@ -1041,15 +645,10 @@ Namespace MSXML2
 
         Private moParseError As New IXMLDOMParseError()
         Private mbPreserveWhiteSpace As Boolean
-        Private mbValidateOnParse As Boolean = True
         Private mbResolveExternals As Boolean = True
         Private mbAsync As Boolean = True
         Private moSchemas As Object
-        Private msUrl As String = ""
-        Private msSelectionNamespaces As String = ""
-        Private msSelectionLanguage As String = "XPath"
         Private moNamespaceManager As XmlNamespaceManager
-        Private ReadOnly moProperties As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
 
         Friend Sub New(ByVal oDocument As XmlDocument)
             MyBase.New(oDocument)
@@ -1067,15 +666,6 @@ Namespace MSXML2
             End Get
             Set(ByVal value As Boolean)
                 mbAsync = value
-            End Set
-        End Property
-
-        Public Property validateOnParse() As Boolean
-            Get
-                Return mbValidateOnParse
-            End Get
-            Set(ByVal value As Boolean)
-                mbValidateOnParse = value
             End Set
         End Property
 
@@ -1098,7 +688,7 @@ Namespace MSXML2
             End Set
         End Property
 
-        ' A schema cache (XMLSchemaCache40) that load and validate check the document against.
+        ' A schema cache (XMLSchemaCache40) that load checks the document against.
         Public Property schemas() As Object
             Get
                 Return moSchemas
@@ -1111,18 +701,6 @@ Namespace MSXML2
         Public ReadOnly Property parseError() As IXMLDOMParseError
             Get
                 Return moParseError
-            End Get
-        End Property
-
-        Public ReadOnly Property url() As String
-            Get
-                Return msUrl
-            End Get
-        End Property
-
-        Public ReadOnly Property readyState() As Integer
-            Get
-                Return 4
             End Get
         End Property
 
@@ -1146,44 +724,16 @@ Namespace MSXML2
             Return oImported
         End Function
 
-        Public ReadOnly Property doctype() As IXMLDOMDocumentType
-            Get
-                Return DirectCast(Wrap(Document.DocumentType), IXMLDOMDocumentType)
-            End Get
-        End Property
-
-        Public ReadOnly Property implementation() As Object
-            Get
-                Return Document.Implementation
-            End Get
-        End Property
-
         Friend ReadOnly Property SelectionNamespaceManager() As XmlNamespaceManager
             Get
                 Return moNamespaceManager
             End Get
         End Property
 
+        ' Only SelectionNamespaces changes anything; XPath is the one selection language here.
         Public Sub setProperty(ByVal name As String, ByVal value As Object)
-            Select Case name.ToLowerInvariant()
-                Case "selectionlanguage"
-                    msSelectionLanguage = CStr(value)
-                Case "selectionnamespaces"
-                    msSelectionNamespaces = CStr(value)
-                    moNamespaceManager = ParseNamespaces(msSelectionNamespaces)
-            End Select
-            moProperties(name) = value
+            If name.ToLowerInvariant() = "selectionnamespaces" Then moNamespaceManager = ParseNamespaces(CStr(value))
         End Sub
-
-        Public Function getProperty(ByVal name As String) As Object
-            Select Case name.ToLowerInvariant()
-                Case "selectionlanguage" : Return msSelectionLanguage
-                Case "selectionnamespaces" : Return msSelectionNamespaces
-            End Select
-            Dim o As Object = Nothing
-            If moProperties.TryGetValue(name, o) Then Return o
-            Return Nothing
-        End Function
 
         ' "xmlns:a='uri1' xmlns:b='uri2'" -> prefixes for XPath.
         Private Function ParseNamespaces(ByVal sDeclarations As String) As XmlNamespaceManager
@@ -1198,32 +748,29 @@ Namespace MSXML2
 
         Private Function SchemaSet() As XmlSchemaSet
             Dim oCache As XMLSchemaCache40 = TryCast(moSchemas, XMLSchemaCache40)
-            If oCache Is Nothing OrElse oCache.length = 0 Then Return Nothing
+            If oCache Is Nothing OrElse Not oCache.HasSchemas Then Return Nothing
             Return oCache.SchemaSet
         End Function
 
-        Private Function ReaderSettings(ByVal bValidate As Boolean) As XmlReaderSettings
+        Private Function ReaderSettings() As XmlReaderSettings
             Dim oSettings As New XmlReaderSettings()
             oSettings.DtdProcessing = DtdProcessing.Parse
             oSettings.XmlResolver = If(mbResolveExternals, New XmlUrlResolver(), Nothing)
             oSettings.IgnoreWhitespace = False
             oSettings.CloseInput = True
-            If bValidate Then
-                Dim oSet As XmlSchemaSet = SchemaSet()
-                If oSet IsNot Nothing Then
-                    oSettings.Schemas = oSet
-                    oSettings.ValidationType = ValidationType.Schema
-                    oSettings.ValidationFlags = XmlSchemaValidationFlags.None
-                End If
+            Dim oSet As XmlSchemaSet = SchemaSet()
+            If oSet IsNot Nothing Then
+                oSettings.Schemas = oSet
+                oSettings.ValidationType = ValidationType.Schema
+                oSettings.ValidationFlags = XmlSchemaValidationFlags.None
             End If
             Return oSettings
         End Function
 
         ' Loads from a reader; on failure the document is left empty and parseError is filled.
-        Private Function LoadFrom(ByVal fnOpen As Func(Of XmlReaderSettings, XmlReader), ByVal sUrl As String, ByVal sSource As String) As Boolean
+        Private Function LoadFrom(ByVal fnOpen As Func(Of XmlReaderSettings, XmlReader), ByVal sUrl As String) As Boolean
             moParseError = New IXMLDOMParseError()
-            msUrl = sUrl
-            Dim oSettings As XmlReaderSettings = ReaderSettings(mbValidateOnParse)
+            Dim oSettings As XmlReaderSettings = ReaderSettings()
             Dim oFirstError As XmlSchemaException = Nothing
             If oSettings.ValidationType = ValidationType.Schema Then
                 AddHandler oSettings.ValidationEventHandler, Sub(sender As Object, e As ValidationEventArgs)
@@ -1237,76 +784,50 @@ Namespace MSXML2
                 End Using
             Catch ex As FileNotFoundException
                 Document.RemoveAll()
-                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0, "", 0)
+                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0)
                 Return False
             Catch ex As DirectoryNotFoundException
                 Document.RemoveAll()
-                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0, "", 0)
+                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0)
                 Return False
             Catch ex As ArgumentException
                 ' No path at all (an empty or unset name): nothing to load, as for a missing file.
                 Document.RemoveAll()
-                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0, "", 0)
+                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_FILE_NOT_FOUND, "The system cannot locate the object specified.", sUrl, 0, 0)
                 Return False
             Catch ex As XmlSchemaException
                 Document.RemoveAll()
-                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_INVALID, ex.Message, sUrl, ex.LineNumber, ex.LinePosition, SourceLine(sSource, ex.LineNumber), 0)
+                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_INVALID, ex.Message, sUrl, ex.LineNumber, ex.LinePosition)
                 Return False
             Catch ex As XmlException
                 Document.RemoveAll()
-                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_NOT_WELL_FORMED, ex.Message, sUrl, ex.LineNumber, ex.LinePosition, SourceLine(sSource, ex.LineNumber), 0)
+                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_NOT_WELL_FORMED, ex.Message, sUrl, ex.LineNumber, ex.LinePosition)
                 Return False
             End Try
             If oFirstError IsNot Nothing Then
                 Document.RemoveAll()
-                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_INVALID, oFirstError.Message, sUrl, oFirstError.LineNumber, oFirstError.LinePosition, SourceLine(sSource, oFirstError.LineNumber), 0)
+                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_INVALID, oFirstError.Message, sUrl, oFirstError.LineNumber, oFirstError.LinePosition)
                 Return False
             End If
             Return True
         End Function
 
-        ' The text of one line of the source (a file path or the XML itself), for srcText.
-        Private Function SourceLine(ByVal sSource As String, ByVal nLine As Integer) As String
-            Try
-                If nLine <= 0 OrElse sSource Is Nothing Then Return ""
-                Dim aLines() As String
-                If sSource.StartsWith("<") Then
-                    aLines = sSource.Split(New String() {vbCrLf, vbLf}, StringSplitOptions.None)
-                Else
-                    aLines = File.ReadAllLines(sSource)
-                End If
-                If nLine <= aLines.Length Then Return aLines(nLine - 1)
-            Catch
-            End Try
-            Return ""
-        End Function
-
-        ' Loads a file (path or file: URL) or another DOM document.
+        ' Loads a file (path or file: URL).
         Public Function load(ByVal xmlSource As Object) As Boolean
-            Dim oOther As IXMLDOMDocument = TryCast(xmlSource, IXMLDOMDocument)
-            If oOther IsNot Nothing Then
-                Dim sXml As String = oOther.xml
-                Return LoadFrom(Function(s) XmlReader.Create(New StringReader(sXml), s), "", sXml)
-            End If
             Dim sPath As String = CStr(xmlSource)
             Dim sLocal As String = ToLocalPath(sPath)
-            Return LoadFrom(Function(s) XmlReader.Create(New FileStream(sLocal, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), s, sLocal), sPath, sLocal)
+            Return LoadFrom(Function(s) XmlReader.Create(New FileStream(sLocal, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), s, sLocal), sPath)
         End Function
 
         Public Function loadXML(ByVal bstrXML As String) As Boolean
             Dim sXml As String = If(bstrXML, "")
-            Return LoadFrom(Function(s) XmlReader.Create(New StringReader(sXml), s), "", sXml)
+            Return LoadFrom(Function(s) XmlReader.Create(New StringReader(sXml), s), "")
         End Function
 
-        ' Saves to a file path (or into another DOM document).
+        ' Saves to a file path.
         Public Sub save(ByVal destination As Object)
-            Dim oOther As IXMLDOMDocument = TryCast(destination, IXMLDOMDocument)
-            If oOther IsNot Nothing Then
-                oOther.loadXML(xml)
-                Return
-            End If
             Dim sLocal As String = ToLocalPath(CStr(destination))
-            Dim sText As String = DomSerializer.ToXml(Document, True)
+            Dim sText As String = DomSerializer.ToXml(Document)
             Dim oEncoding As Encoding = SaveEncoding()
             Dim aBytes() As Byte = EncodeWithCharacterReferences(sText, oEncoding)
             Using fs As New FileStream(sLocal, FileMode.Create, FileAccess.Write, FileShare.Read)
@@ -1351,28 +872,6 @@ Namespace MSXML2
             Return oEncoding.GetBytes(sb.ToString())
         End Function
 
-        ' Checks the document as it is now against the schemas.
-        Public Function validate() As IXMLDOMParseError
-            Dim oSet As XmlSchemaSet = SchemaSet()
-            If oSet Is Nothing Then
-                moParseError = New IXMLDOMParseError()
-                Return moParseError
-            End If
-            Dim oFirstError As XmlSchemaException = Nothing
-            Dim oCopy As New XmlDocument()
-            oCopy.LoadXml(Document.OuterXml)
-            oCopy.Schemas = oSet
-            oCopy.Validate(Sub(sender As Object, e As ValidationEventArgs)
-                               If e.Severity = XmlSeverityType.Error AndAlso oFirstError Is Nothing Then oFirstError = e.Exception
-                           End Sub)
-            If oFirstError Is Nothing Then
-                moParseError = New IXMLDOMParseError()
-            Else
-                moParseError = New IXMLDOMParseError(IXMLDOMParseError.E_INVALID, oFirstError.Message, msUrl, oFirstError.LineNumber, oFirstError.LinePosition, "", 0)
-            End If
-            Return moParseError
-        End Function
-
         Public Function createElement(ByVal tagName As String) As IXMLDOMElement
             Return DirectCast(Wrap(CreateElementNode(tagName, "")), IXMLDOMElement)
         End Function
@@ -1394,18 +893,6 @@ Namespace MSXML2
             Return DirectCast(Wrap(Document.CreateDocumentFragment()), IXMLDOMDocumentFragment)
         End Function
 
-        Public Function createTextNode(ByVal data As String) As IXMLDOMText
-            Return DirectCast(Wrap(Document.CreateTextNode(If(data, ""))), IXMLDOMText)
-        End Function
-
-        Public Function createComment(ByVal data As String) As IXMLDOMComment
-            Return DirectCast(Wrap(Document.CreateComment(If(data, ""))), IXMLDOMComment)
-        End Function
-
-        Public Function createCDATASection(ByVal data As String) As IXMLDOMCDATASection
-            Return DirectCast(Wrap(Document.CreateCDataSection(If(data, ""))), IXMLDOMCDATASection)
-        End Function
-
         ' createProcessingInstruction("xml", "version='1.0' encoding='utf-8'") makes the xml
         ' declaration, as in MSXML.
         Public Function createProcessingInstruction(ByVal target As String, ByVal data As String) As IXMLDOMProcessingInstruction
@@ -1422,17 +909,6 @@ Namespace MSXML2
             Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(If(sData, ""), "\b" & sName & "\s*=\s*(['""])(.*?)\1")
             If m.Success Then Return m.Groups(2).Value
             Return Nothing
-        End Function
-
-        Public Function createAttribute(ByVal name As String) As IXMLDOMAttribute
-            If name = "xmlns" OrElse name.StartsWith("xmlns:", StringComparison.Ordinal) Then
-                Return DirectCast(Wrap(Document.CreateAttribute(name, "http://www.w3.org/2000/xmlns/")), IXMLDOMAttribute)
-            End If
-            Return DirectCast(Wrap(Document.CreateAttribute(name)), IXMLDOMAttribute)
-        End Function
-
-        Public Function createEntityReference(ByVal name As String) As IXMLDOMEntityReference
-            Return DirectCast(Wrap(Document.CreateEntityReference(name)), IXMLDOMEntityReference)
         End Function
 
         ' type: a tagDOMNodeType (or its number, or its name such as "element").
@@ -1477,17 +953,6 @@ Namespace MSXML2
             End Select
         End Function
 
-        Public Function getElementsByTagName(ByVal tagName As String) As IXMLDOMNodeList
-            Return New IXMLDOMNodeList(Document.GetElementsByTagName(tagName))
-        End Function
-
-        Public Function nodeFromID(ByVal idString As String) As IXMLDOMNode
-            Return Wrap(Document.GetElementById(idString))
-        End Function
-
-        Public Sub abort()
-        End Sub
-
     End Class
 
     Public Class IXMLDOMDocument2
@@ -1517,88 +982,28 @@ Namespace MSXML2
         Inherits DOMDocument40
     End Class
 
-    ' The version-independent document (MSXML 3.0's "DOMDocument").
-    Public Class DOMDocument
-        Inherits IXMLDOMDocument2
-
-        Public Sub New()
-            MyBase.New(New XmlDocument())
-        End Sub
-
-    End Class
-
-    Public Class DOMDocumentClass
-        Inherits DOMDocument
-    End Class
-
     ' A set of XSD schemas by target namespace, for DOMDocument40.schemas.
     Public Class XMLSchemaCache40
-        Implements IEnumerable
 
         Friend ReadOnly SchemaSet As New XmlSchemaSet()
-        Private ReadOnly moNamespaces As New List(Of String)
+        ' Set once a schema has been added; a cache without one does not validate.
+        Friend HasSchemas As Boolean
 
         Public Sub New()
             SchemaSet.XmlResolver = New XmlUrlResolver()
         End Sub
 
-        ' namespaceURI: the schema's target namespace; var: a file path (or a DOM document holding
-        ' the schema). A schema whose targetNamespace differs is refused, as MSXML does.
+        ' namespaceURI: the schema's target namespace; var: a file path. A schema whose
+        ' targetNamespace differs is refused, as MSXML does.
         Public Sub add(ByVal namespaceURI As String, ByVal var As Object)
             Dim sNamespace As String = If(namespaceURI, "")
-            Dim oDoc As IXMLDOMDocument = TryCast(var, IXMLDOMDocument)
-            If oDoc IsNot Nothing Then
-                Using r As XmlReader = XmlReader.Create(New StringReader(oDoc.xml))
-                    SchemaSet.Add(sNamespace, r)
-                End Using
-            ElseIf var Is Nothing OrElse TypeOf var Is DBNull Then
-                Dim oRemove As New List(Of XmlSchema)
-                For Each s As XmlSchema In SchemaSet.Schemas(sNamespace)
-                    oRemove.Add(s)
-                Next
-                For Each s As XmlSchema In oRemove
-                    SchemaSet.Remove(s)
-                Next
-                moNamespaces.Remove(sNamespace)
-                Return
-            Else
-                Dim sLocal As String = Path.GetFullPath(ToLocalPath(CStr(var)))
-                Using r As XmlReader = XmlReader.Create(sLocal)
-                    SchemaSet.Add(sNamespace, r)
-                End Using
-            End If
+            Dim sLocal As String = Path.GetFullPath(ToLocalPath(CStr(var)))
+            Using r As XmlReader = XmlReader.Create(sLocal)
+                SchemaSet.Add(sNamespace, r)
+            End Using
             SchemaSet.Compile()
-            If Not moNamespaces.Contains(sNamespace) Then moNamespaces.Add(sNamespace)
+            HasSchemas = True
         End Sub
-
-        Public Sub remove(ByVal namespaceURI As String)
-            add(namespaceURI, Nothing)
-        End Sub
-
-        Public ReadOnly Property length() As Integer
-            Get
-                Return moNamespaces.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property namespaceURI(ByVal index As Integer) As String
-            Get
-                Return moNamespaces(index)
-            End Get
-        End Property
-
-        Public Sub addCollection(ByVal otherCollection As Object)
-            Dim oOther As XMLSchemaCache40 = DirectCast(otherCollection, XMLSchemaCache40)
-            SchemaSet.Add(oOther.SchemaSet)
-            SchemaSet.Compile()
-            For Each s As String In oOther.moNamespaces
-                If Not moNamespaces.Contains(s) Then moNamespaces.Add(s)
-            Next
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return moNamespaces.GetEnumerator()
-        End Function
 
     End Class
 
