@@ -71,7 +71,6 @@ Namespace DataDynamics.ActiveReports.Viewer
 
     Public Enum DisplayUnits
         Inches
-        Metric
     End Enum
 
     Public Enum ViewType

@@ -7,18 +7,14 @@ Option Explicit On
 Namespace DDCssLib
 
     Public Class StyleSheetRule
-        Public Property RuleText As String
         Public Property Name As String
-        Public Property BaseName As String
 
         Public Sub New(ByVal sRuleText As String, ByVal sName As String)
             Me.New(sRuleText, sName, "")
         End Sub
 
         Public Sub New(ByVal sRuleText As String, ByVal sName As String, ByVal sBaseName As String)
-            RuleText = sRuleText
             Name = sName
-            BaseName = sBaseName
         End Sub
     End Class
 

@@ -3,7 +3,7 @@
 ' PanelArray that the upgraded designers create. A designer makes the array with
 ' New XxxArray(components), gives each control its index with SetIndex, and the form reads the
 ' controls back by index (array(i) or array.Item(i)). The common events of the controls are raised
-' by the array with the control as sender; GetIndex(sender) gives its index, as in VB6.
+' by the array with the control as sender.
 Option Strict Off
 Option Explicit On
 
@@ -58,12 +58,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             moIndexes(o) = Index
         End Sub
 
-        Public Function GetIndex(ByVal o As Control) As Short
-            Dim n As Short
-            If o IsNot Nothing AndAlso moIndexes.TryGetValue(o, n) Then Return n
-            Return -1
-        End Function
-
         Public Sub ResetIndex(ByVal o As Control)
             Dim n As Short
             If o IsNot Nothing AndAlso moIndexes.TryGetValue(o, n) Then
@@ -72,10 +66,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                 UnhookControlEvents(o)
             End If
         End Sub
-
-        Public Function ShouldSerializeIndex(ByVal o As Control) As Boolean
-            Return o IsNot Nothing AndAlso moIndexes.ContainsKey(o)
-        End Function
 
         Public ReadOnly Property Count() As Short
             Get
@@ -129,7 +119,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         Public Event TextChanged As EventHandler
         Public Event MouseDown As MouseEventHandler
         Public Event MouseUp As MouseEventHandler
-        Public Event MouseMove As MouseEventHandler
         Public Event KeyDown As KeyEventHandler
         Public Event KeyUp As KeyEventHandler
         Public Event KeyPress As KeyPressEventHandler
@@ -142,7 +131,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             AddHandler o.TextChanged, AddressOf OnControlTextChanged
             AddHandler o.MouseDown, AddressOf OnControlMouseDown
             AddHandler o.MouseUp, AddressOf OnControlMouseUp
-            AddHandler o.MouseMove, AddressOf OnControlMouseMove
             AddHandler o.KeyDown, AddressOf OnControlKeyDown
             AddHandler o.KeyUp, AddressOf OnControlKeyUp
             AddHandler o.KeyPress, AddressOf OnControlKeyPress
@@ -156,7 +144,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             RemoveHandler o.TextChanged, AddressOf OnControlTextChanged
             RemoveHandler o.MouseDown, AddressOf OnControlMouseDown
             RemoveHandler o.MouseUp, AddressOf OnControlMouseUp
-            RemoveHandler o.MouseMove, AddressOf OnControlMouseMove
             RemoveHandler o.KeyDown, AddressOf OnControlKeyDown
             RemoveHandler o.KeyUp, AddressOf OnControlKeyUp
             RemoveHandler o.KeyPress, AddressOf OnControlKeyPress
@@ -190,10 +177,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             RaiseEvent MouseUp(sender, e)
         End Sub
 
-        Private Sub OnControlMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
-            RaiseEvent MouseMove(sender, e)
-        End Sub
-
         Private Sub OnControlKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
             RaiseEvent KeyDown(sender, e)
         End Sub
@@ -208,10 +191,37 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
 
     End Class
 
-    <ProvideProperty("Index", GetType(PictureBox))>
-    Public Class PictureBoxArray
+    ' What PictureBoxArray, LabelArray and PanelArray share, for their control type T.
+    Public MustInherit Class ControlArray(Of T As Control)
         Inherits BaseControlArray
         Implements IExtenderProvider
+
+        Protected Sub New()
+        End Sub
+
+        Protected Sub New(ByVal Container As IContainer)
+            MyBase.New(Container)
+        End Sub
+
+        Public Function CanExtend(ByVal target As Object) As Boolean Implements IExtenderProvider.CanExtend
+            Return TypeOf target Is T
+        End Function
+
+        Protected Overrides Function GetControlInstanceType() As Type
+            Return GetType(T)
+        End Function
+
+        Default Public ReadOnly Property Item(ByVal Index As Short) As T
+            Get
+                Return CType(BaseGetItem(Index), T)
+            End Get
+        End Property
+
+    End Class
+
+    <ProvideProperty("Index", GetType(PictureBox))>
+    Public Class PictureBoxArray
+        Inherits ControlArray(Of PictureBox)
 
         Public Sub New()
         End Sub
@@ -219,27 +229,12 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         Public Sub New(ByVal Container As IContainer)
             MyBase.New(Container)
         End Sub
-
-        Public Function CanExtend(ByVal target As Object) As Boolean Implements IExtenderProvider.CanExtend
-            Return TypeOf target Is PictureBox
-        End Function
-
-        Protected Overrides Function GetControlInstanceType() As Type
-            Return GetType(PictureBox)
-        End Function
-
-        Default Public ReadOnly Property Item(ByVal Index As Short) As PictureBox
-            Get
-                Return CType(BaseGetItem(Index), PictureBox)
-            End Get
-        End Property
 
     End Class
 
     <ProvideProperty("Index", GetType(Label))>
     Public Class LabelArray
-        Inherits BaseControlArray
-        Implements IExtenderProvider
+        Inherits ControlArray(Of Label)
 
         Public Sub New()
         End Sub
@@ -247,27 +242,12 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         Public Sub New(ByVal Container As IContainer)
             MyBase.New(Container)
         End Sub
-
-        Public Function CanExtend(ByVal target As Object) As Boolean Implements IExtenderProvider.CanExtend
-            Return TypeOf target Is Label
-        End Function
-
-        Protected Overrides Function GetControlInstanceType() As Type
-            Return GetType(Label)
-        End Function
-
-        Default Public ReadOnly Property Item(ByVal Index As Short) As Label
-            Get
-                Return CType(BaseGetItem(Index), Label)
-            End Get
-        End Property
 
     End Class
 
     <ProvideProperty("Index", GetType(Panel))>
     Public Class PanelArray
-        Inherits BaseControlArray
-        Implements IExtenderProvider
+        Inherits ControlArray(Of Panel)
 
         Public Sub New()
         End Sub
@@ -275,20 +255,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         Public Sub New(ByVal Container As IContainer)
             MyBase.New(Container)
         End Sub
-
-        Public Function CanExtend(ByVal target As Object) As Boolean Implements IExtenderProvider.CanExtend
-            Return TypeOf target Is Panel
-        End Function
-
-        Protected Overrides Function GetControlInstanceType() As Type
-            Return GetType(Panel)
-        End Function
-
-        Default Public ReadOnly Property Item(ByVal Index As Short) As Panel
-            Get
-                Return CType(BaseGetItem(Index), Panel)
-            End Get
-        End Property
 
     End Class
 

@@ -91,12 +91,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             Return ItemTextOf(Control, ItemsOf(Control)(Index))
         End Function
 
-        Public Sub SetItemString(ByVal Control As Object, ByVal Index As Integer, ByVal Item As String)
-            Dim oItems As System.Collections.IList = ItemsOf(Control)
-            Dim oListItem As ListBoxItem = TryCast(oItems(Index), ListBoxItem)
-            oItems(Index) = New ListBoxItem(Item, If(oListItem Is Nothing, 0, oListItem.ItemData))
-        End Sub
-
         Private Function ItemsOf(ByVal Control As Object) As System.Collections.IList
             If TypeOf Control Is System.Windows.Forms.ListBox Then Return DirectCast(Control, System.Windows.Forms.ListBox).Items
             If TypeOf Control Is System.Windows.Forms.ComboBox Then Return DirectCast(Control, System.Windows.Forms.ComboBox).Items
@@ -144,22 +138,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             Return FontChangeStyle(CurrentFont, System.Drawing.FontStyle.Italic, Italic)
         End Function
 
-        Public Function FontChangeUnderline(ByVal CurrentFont As System.Drawing.Font, ByVal Underline As Boolean) As System.Drawing.Font
-            Return FontChangeStyle(CurrentFont, System.Drawing.FontStyle.Underline, Underline)
-        End Function
-
-        Public Function FontChangeStrikeout(ByVal CurrentFont As System.Drawing.Font, ByVal Strikeout As Boolean) As System.Drawing.Font
-            Return FontChangeStyle(CurrentFont, System.Drawing.FontStyle.Strikeout, Strikeout)
-        End Function
-
-        Public Function FontChangeSize(ByVal CurrentFont As System.Drawing.Font, ByVal Size As Single) As System.Drawing.Font
-            Return New System.Drawing.Font(CurrentFont.FontFamily, Size, CurrentFont.Style, CurrentFont.Unit)
-        End Function
-
-        Public Function FontChangeName(ByVal CurrentFont As System.Drawing.Font, ByVal Name As String) As System.Drawing.Font
-            Return New System.Drawing.Font(Name, CurrentFont.Size, CurrentFont.Style, CurrentFont.Unit)
-        End Function
-
         ' VB6's Default property of a command button: the form's AcceptButton.
         Public Sub SetDefault(ByVal Button As System.Windows.Forms.Button, ByVal [Default] As Boolean)
             Dim oForm As System.Windows.Forms.Form = Button.FindForm()
@@ -170,27 +148,6 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
                 oForm.AcceptButton = Nothing
             End If
         End Sub
-
-        Public Function GetDefault(ByVal Button As System.Windows.Forms.Button) As Boolean
-            Dim oForm As System.Windows.Forms.Form = Button.FindForm()
-            Return oForm IsNot Nothing AndAlso oForm.AcceptButton Is Button
-        End Function
-
-        ' VB6's Cancel property of a command button: the form's CancelButton.
-        Public Sub SetCancel(ByVal Button As System.Windows.Forms.Button, ByVal Cancel As Boolean)
-            Dim oForm As System.Windows.Forms.Form = Button.FindForm()
-            If oForm Is Nothing Then Return
-            If Cancel Then
-                oForm.CancelButton = Button
-            ElseIf oForm.CancelButton Is Button Then
-                oForm.CancelButton = Nothing
-            End If
-        End Sub
-
-        Public Function GetCancel(ByVal Button As System.Windows.Forms.Button) As Boolean
-            Dim oForm As System.Windows.Forms.Form = Button.FindForm()
-            Return oForm IsNot Nothing AndAlso oForm.CancelButton Is Button
-        End Function
 
     End Module
 

@@ -34,9 +34,6 @@ Namespace JetStandIn
         Public Overrides Function CreateParameter() As DbParameter
             Return Sqlite.CreateParameter
         End Function
-        Public Overrides Function CreateDataAdapter() As DbDataAdapter
-            Return New JetDataAdapter
-        End Function
 
         ' Mono's SQLite provider, registered in Mono's machine.config.
         Friend Shared ReadOnly Property Sqlite As DbProviderFactory
