@@ -32,9 +32,8 @@ Namespace JRO
         End Sub
 
         Private Shared Function DataSource(ByVal sConnection As String) As String
-            Dim oBuilder As New DbConnectionStringBuilder()
-            oBuilder.ConnectionString = sConnection
-            Return CStr(oBuilder("Data Source"))
+            ' As the Jet stand-in maps its Data Source: a Windows path, or a name beside the program.
+            Return New JetStandIn.JetConnection(sConnection).FileName()
         End Function
 
     End Class

@@ -160,6 +160,24 @@ Public Class MatchingTests
         Assert.Matches("Innbetalinger(.|\n)*10056", IO.File.ReadAllText(IO.Path.Combine(MatchingData.Folder, "run.log")))
     End Sub
 
+    ' Statistics (report 952) after automatic matching: the totals, and under the automatic ones
+    ' (rp_Sub_952_AutoMatch) a line by type and client of what the run stored once the export was
+    ' written (past the licence: the row as Statistics_StoreArray stores it, in the fixed period,
+    ' 1 January to 1 July 2010, that the report reads).
+    <Fact>
+    Public Sub StatisticsShowsTheAutomaticFiguresByTypeAndClient()
+        Dim frm As PelnoVik.frmStart = ImportAndMatch()
+        MatchingData.Execute(MatchingData.ProgramDB, "INSERT INTO [Statistics] (Date_Run, Type, InfoType, NoOfPayments, NoOfInvoices, Amount, Proposed, Finally, ClientNo) VALUES ('20100301', 'On invoice', 'Auto', 1, 1, 125000, '0', '1', '1001')")
+        Dim sPage As String = Nothing
+
+        Assert.True(UiScript.Run(Sub() frm.MatchStatistics_Click(Nothing, Nothing),
+            UiScript.On("arBBView", Sub(f)
+                                        sPage = UiScript.All(Of TextBox)(f).Single().Text
+                                        UiScript.Tool(f, 107)
+                                    End Sub)))
+        Assert.Contains("On invoice - 1001", sPage)
+    End Sub
+
     <Fact>
     Public Sub APaymentLockedInManualMatchingStopsAutomaticMatchingUntilUnlocked()
         Dim frm As PelnoVik.frmStart = ImportAndMatch()

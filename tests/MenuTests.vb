@@ -123,4 +123,41 @@ Public Class MenuTests
         End Try
     End Sub
 
+    ' Help, About: the program's version (the core's, valdeNia.dll, which the build leaves at
+    ' 0.0.0.0) and the database's.
+    <Fact>
+    Public Sub About_ShowsTheProgramsVersion()
+        MatchingData.MainWindow(MatchingData.NewSetup("SELECT 1", "INSERT INTO Version (VersionNo) VALUES ('1.0.0');")).HelpAbout_Click(Nothing, Nothing)
+        Dim oAbout As PelnoVik.frmAbout = PelnoVik.My.MyProject.Forms.frmAbout
+        Try
+            Assert.True(oAbout.Visible)
+            Assert.Equal("Programversion 0.0.0" & vbCrLf & "DatabaseVersion 1.0.0", oAbout.lblVersion.Text)
+        Finally
+            oAbout.Close()
+        End Try
+    End Sub
+
+    ' Help, support mail on a developer's machine (not RunTime): the form lists the profile's send
+    ' and return profiles.
+    <Fact>
+    Public Sub SupportMailForm_ListsTheSendAndReturnProfiles()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup("SELECT 1", "UPDATE FileSetup SET FromAccountingSys = 1, FileSetupOut = 2, FileNameIn1 = 'pay.txt';" &
+            "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Shortname, FileSetupOut, FileNameIn1) VALUES (1, 2, 'Retur', 1, 'ret.txt'); INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 2);")
+        Dim aLists As List(Of String) = Nothing
+        Dim oRunTime As Reflection.FieldInfo = GetType(PelnoVik.vb_Utils).GetField("bDebugRuntime", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        PelnoVik.vb_Utils.RunTime()
+        oRunTime.SetValue(Nothing, False)
+        Try
+            Assert.True(UiScript.Run(Sub() MatchingData.MainWindow(oProfile).HelpSupportmail_Click(Nothing, Nothing),
+                UiScript.On("frmSupportMail_New", Sub(f)
+                                                      aLists = {"lstSendProfiles", "lstReturnProfiles"}.Select(Function(s) String.Join(",", CType(UiScript.Ctl(f, s), ListBox).Items.Cast(Of Object))).ToList
+                                                      UiScript.Click(f, "cmdCancel")
+                                                  End Sub)))
+        Finally
+            oRunTime.SetValue(Nothing, True)
+        End Try
+
+        Assert.Equal({"Innbetalinger", "Retur"}, aLists)
+    End Sub
+
 End Class

@@ -17,9 +17,9 @@ Public Class StartTests
             Assert.EndsWith("\Profile.mdb", Environment.GetEnvironmentVariable("BabelBase"))
             Assert.EndsWith("\Babel.Lic", Environment.GetEnvironmentVariable("BabelLicense"))
 
-            ' Company 1, the Access-type database.
+            ' Company 1, the Access-type database, named without a folder: beside the program.
             Assert.Equal("Nordlys", PelnoVik.Start.BB_DatabasePathInitiate(False, 1))
-            Assert.Equal("Nordlys.mdb", Environment.GetEnvironmentVariable("BabelBase"))
+            Assert.Equal(PelnoVik.My.MyProject.Application.Info.DirectoryPath & "\Nordlys.mdb", Environment.GetEnvironmentVariable("BabelBase"))
             Assert.Equal("Nordlys.Lic", Environment.GetEnvironmentVariable("BabelLicense"))
             Assert.False(PelnoVik.bb_utils.BB_UseSQLServer())
 

@@ -928,7 +928,8 @@ CREATE TABLE [Statistics] (
   [InfoType] TEXT COLLATE NOCASE,
   [Proposed] TEXT COLLATE NOCASE,
   [Finally] TEXT COLLATE NOCASE,
-  [NoOfInvoices] INTEGER DEFAULT 0
+  [NoOfInvoices] INTEGER DEFAULT 0,
+  [ClientNo] TEXT COLLATE NOCASE
 );
 
 CREATE TABLE [Version] (

@@ -231,6 +231,8 @@ Partial Module Start
                         SetEnvironment("SQL_SERVER", "FALSE")
                         ' access found in ConfigFile
                         sDatabaseValue = System.Configuration.ConfigurationManager.AppSettings("BB_CONNECTIONSTRING" & lCompanyNo.ToString)
+                        ' A name without a folder lies beside the program: handed on with its folder.
+                        If Len(sDatabaseValue) > 0 And InStr(sDatabaseValue, "\") + InStr(sDatabaseValue, "/") = 0 Then sDatabaseValue = My.Application.Info.DirectoryPath & "\" & sDatabaseValue
                         If bDEBUG Then
                             MsgBox("In BB_DatabasepathInitiate, sDatabaseValue=" & sDatabaseValue, MsgBoxStyle.Information, "DEBUG")
                         End If

@@ -200,7 +200,7 @@ L7:
         sInfoString = sInfoString & FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\PelnoVik.exe").ToString & vbCrLf
 
 		'UPGRADE_WARNING: App property App.Path has a new behavior. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6BA9B8D2-2A32-4B6E-8D36-44949974A5B4"'
-        sInfoString = sInfoString & FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ToString & vbCrLf
+        sInfoString = sInfoString & FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ToString & vbCrLf
         sInfoString = sInfoString & FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\babelSetup.dll").ToString & vbCrLf
 		txtInfoString.Text = sInfoString
 		Exit Sub

@@ -649,7 +649,7 @@ ErrorFromFilename:
     End Sub
     Public Sub HelpAbout_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles HelpAbout.Click
 
-        frmAbout.lblVersion.Text = "Programversion " & Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".") & vbCrLf & "DatabaseVersion " & GetVersion(False)
+        frmAbout.lblVersion.Text = "Programversion " & Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".") & vbCrLf & "DatabaseVersion " & GetVersion(False)
         frmAbout.Text = LRS(60041) & " PelnoVik"
         frmAbout.lblAppPath.Text = "Program:       " & My.Application.Info.DirectoryPath
         frmAbout.lblDatabasePath.Text = "Database:"

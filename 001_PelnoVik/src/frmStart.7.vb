@@ -555,6 +555,8 @@ Load_Error:
 
             frmSendSupportMailNew.lblSendProfiles.Text = LRS(60001)
             frmSendSupportMailNew.lblPhone.Text = LRS(60002)
+            frmSendSupportMailNew.oProfile = oProfile
+            frmSendSupportMailNew.FillListboxes()
             frmSendSupportMailNew.ShowDialog()
         Else
             SendSupportMail(aFilesArray, sMsg, "")

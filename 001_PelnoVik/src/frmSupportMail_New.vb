@@ -1,6 +1,6 @@
 Friend Class frmSupportMail_New
     Inherits System.Windows.Forms.Form
-    Private oProfile As valdeNia.Profile
+    Friend oProfile As valdeNia.Profile
     Private oFileSetup As valdeNia.FileSetup
     Private aFilenameData() As String
 

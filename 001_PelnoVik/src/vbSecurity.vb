@@ -574,7 +574,7 @@ Module vbSecurity
                 sCurrentPosition = "Before adding elements to .wrapped filed"
                 xmlElem = xmlDoc.CreateElement("ApplicationRequest")
 
-                sLibraryVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+                sLibraryVersion = Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
                 xmlComment = xmlDoc.CreateComment("Created by PelnoVik from Northwind Systems, version " & sLibraryVersion)
 
                 xmlNameSpace = "http://bxd.fi/xmldata/"
@@ -628,7 +628,7 @@ Module vbSecurity
 
                 sCurrentPosition = "Adds SoftwareId"
                 xmlElemInner = xmlDoc.CreateElement("SoftwareId")
-                xmlElemInner.InnerText = "PelnoVik, version " & Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\vbbabel.dll").ProductVersion, ".0.", ".")
+                xmlElemInner.InnerText = "PelnoVik, version " & Replace(FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
                 xmlElem.AppendChild(xmlElemInner)
 
                 sCurrentPosition = "Adds FileType"
