@@ -120,6 +120,94 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub BankMadeInTheWizard_OfferedOnTheReturnPage_AndStoredOnce()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oSetup As New BabelSetup.vbBabelSetup
+        oSetup.Profile = oProfile
+        oSetup.Filesetup_ID = -1
+        Dim aOffered() As Object = Nothing
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz2_WhichProfile", Sub(f) ScreenUser.Press(f, "CmdNext"))
+            oUser.At("frmWiz3_FormatFromAccount", Sub(f)
+                                                       SelectFormat(f, "Telepay")
+                                                       ScreenUser.Press(f, "CmdNext")
+                                                   End Sub)
+            oUser.At("frmWiz4_FilenameAccount", Sub(f)
+                                                     ScreenUser.Find(Of TextBox)(f, "txtFromInternal").Text = "C:\in\pay.txt"
+                                                     ScreenUser.Press(f, "CmdNext")
+                                                 End Sub)
+            oUser.At("frmWiz5_FormatToBank", Sub(f)
+                                                  SelectFormat(f, "Pain.001 (ISO 20022)")
+                                                  ScreenUser.Press(f, "CmdNext")
+                                              End Sub)
+            oUser.At("frmWiz6_FilenameToBank", Sub(f)
+                                                    ScreenUser.Find(Of TextBox)(f, "txtToBank").Text = "C:\out\bank.edi"
+                                                    ScreenUser.Find(Of ComboBox)(f, "cmbBankname").Text = "Testbank"
+                                                    ScreenUser.Press(f, "CmdNext")
+                                                End Sub)
+            oUser.At("frmWiz_Report", Sub(f) ScreenUser.Press(f, "CmdNext"))
+            oUser.At("frmWiz8_Name", Sub(f)
+                                          ScreenUser.Find(Of TextBox)(f, "txtProfilename").Text = "PAY"
+                                          ScreenUser.Press(f, "CmdNext")
+                                      End Sub)
+            oUser.At("frmWiz9_Continue", Sub(f)
+                                              ScreenUser.Find(Of RadioButton)(f, "optContinueReturnProfile").Checked = True
+                                              ScreenUser.Press(f, "CmdNext")
+                                          End Sub)
+            oUser.At("frmWiz11_FilenameFromBank", Sub(f)
+                                                       Dim oBanks As ComboBox = ScreenUser.Find(Of ComboBox)(f, "cmbBankname")
+                                                       aOffered = oBanks.Items.Cast(Of Object).ToArray
+                                                       oBanks.Text = "Testbank"
+                                                       ScreenUser.Press(f, "CmdNext")
+                                                   End Sub)
+            oUser.At("frmWiz13_FilenameToAccount", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            Assert.False(oSetup.Setup())
+            Assert.Equal(0, oUser.StepsLeft)
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal({"Testbank"}, aOffered)
+        Assert.Equal(1L, Scalar("SELECT COUNT(*) FROM Bank WHERE Name = 'Testbank'"))
+        Assert.Equal(1000, oProfile.FileSetups(2).Bank_ID)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteProfile_FromTheMainWindow_ReachesTheLicence_AndLeavesTheDatabaseFree()
+        NewDatabase("INSERT INTO FileSetup (Company_ID, Filesetup_ID, Shortname, FromAccountingSys, FilenameIn1, FilesetupOut) VALUES (1, 1, 'PAY', 1, 'C:\in\pay.txt', 2);" &
+                    "INSERT INTO FileSetup (Company_ID, Filesetup_ID, Shortname, FromAccountingSys, FilenameIn1, FilesetupOut) VALUES (1, 2, 'PAY2', 0, 'C:\in\ret.txt', 1);" &
+                    "INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 1); INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 2);")
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim frm As PelnoVik.frmStart = MatchingData.MainWindow(oProfile)
+        frm.FillListboxes()
+        frm.lstSendProfiles.SelectedIndex = 0
+        MatchingData.AnswerMessages()
+        Dim ex As Exception = Record.Exception(Sub() MatchingData.Member(frm, "cmdDeleteProfile_Click", Nothing, Nothing))
+        MatchingData.Timers.ForEach(Sub(t) t.Stop())
+        ' Save asks the licence, which stays in force, once the company's setups are deleted.
+        Assert.Contains("LicRead", ex.InnerException.Message)
+        ' The refused save is rolled back and its transaction ended: the database takes a write.
+        MatchingData.Execute(Environment.GetEnvironmentVariable("BabelBase"), "UPDATE Company SET City = 'Tromsø'")
+        Assert.Equal("Nordlys|2" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT C.Name, COUNT(*) FROM Company C, FileSetup F GROUP BY C.Name"))
+    End Sub
+
+    <Fact>
+    Public Sub FISendProfile_ListsTheTBIFormats_AndReadsTheLicence()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oSetup As New BabelSetup.vbBabelSetup
+        oSetup.Profile = oProfile
+        oSetup.Filesetup_ID = -1
+        ' The dialog's options read the licence (IsThisDNBXMLIntegrator) once its format list is filled.
+        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() oSetup.Start_ZenmeTro_TBIW_SendProfile())
+        Assert.Contains("LicRead", ex.Message)
+        Dim frm As Form = CType(GetType(BabelSetup.vbBabelSetup).Assembly.GetType("BabelSetup.Setup").GetField("frmZenmeTro_TBIW_Send", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Form)
+        Assert.Contains(ScreenUser.Find(Of ComboBox)(frm, "cmbFormat").Items.Cast(Of String), Function(s) s.StartsWith("PelnoVik Mapping "))
+    End Sub
+
+    <Fact>
     Public Sub WizardPageWithoutAFormat_ShowsItsOwnMessage_AndStays()
         NewDatabase()
         Dim oProfile As New valdeNia.Profile
@@ -308,6 +396,40 @@ Public Class SetupTests
         Assert.Equal(2L, Scalar("SELECT MatchType FROM ERPQuery WHERE ERPQuery_ID = 7 AND Name = 'Invoice'"))
         Dim sLine As String = CStr(Scalar("SELECT QueryLine FROM ERPQueryLine WHERE ERPQuery_ID = 7"))
         Assert.Equal(sSQL, valdeNia.vb_Utils.BBDecrypt(Replace(sLine, "@?@", "'"), 3))
+    End Sub
+
+    <Fact>
+    Public Sub ErpRuleWithoutAName_ShowsItsOwnMessage_AndTheFormGoesOn()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oQuery As New BabelSetup.Query
+        oQuery.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.At("frmDatabase", Sub(f)
+                                         ScreenUser.Press(f, "cmdNew")
+                                         ScreenUser.Find(Of TextBox)(f, "txtNewDatabase").Text = "ERP"
+                                         ScreenUser.Find(Of TextBox)(f, "txtConnectionString").Text = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmSQLStatements", Sub(f)
+                                              ScreenUser.Find(Of RadioButton)(f, "optManual").Checked = True
+                                              ScreenUser.Press(f, "cmdNewRule")
+                                              ScreenUser.Find(Of TextBox)(f, "txtRuleOrder").Text = "7"
+                                              ScreenUser.Press(f, "cmdWriSave")
+                                          End Sub)
+            oUser.At("frmSQLStatements", Sub(f)
+                                              ScreenUser.Find(Of TextBox)(f, "txtRuleName").Text = "Invoice"
+                                              ' End, clicked while the rule is saved, closes the form from the save's DoEvents.
+                                              oUser.Answer = "No"
+                                              f.BeginInvoke(New MethodInvoker(Sub() ScreenUser.Press(f, "cmdEnd")))
+                                              ScreenUser.Press(f, "cmdWriSave")
+                                          End Sub)
+            Assert.True(oQuery.Start())
+            Assert.Empty(oUser.Errors)
+            Assert.Equal("The field 'Name' is mandatory.", oUser.Messages(0))
+        End Using
+        Assert.Equal(7L, Scalar("SELECT ERPQuery_ID FROM ERPQuery WHERE Name = 'Invoice'"))
     End Sub
 
 End Class

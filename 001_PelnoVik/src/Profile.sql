@@ -3,6 +3,8 @@
 -- Yes/No columns are BIT (True is stored as -1, as Access does), numbers default to 0 as in Access,
 -- and text compares without regard to case, as in Access.
 
+-- One row a company. Profile.Save inserts the company's row again whenever it saves a new or
+-- deleted profile, then updates its values: an existing row is kept as it is (ON CONFLICT IGNORE).
 CREATE TABLE [Company] (
   [Company_ID] INTEGER NOT NULL,
   [Name] TEXT COLLATE NOCASE,
@@ -81,7 +83,7 @@ CREATE TABLE [Company] (
   [ArchiveUID] TEXT COLLATE NOCASE,
   [ArchivePWD] TEXT COLLATE NOCASE,
   [ISOSequenceCounter] INTEGER DEFAULT 0,
-  PRIMARY KEY (Company_ID)
+  PRIMARY KEY (Company_ID) ON CONFLICT IGNORE
 );
 
 CREATE TABLE [Bank] (
@@ -322,6 +324,9 @@ INSERT INTO [Format] ([Name], [EnumID], [Format_ID], [Type], [FromAccountingSyst
   ('INS2000', 1124, 1124, NULL, -1, -1),
   ('Solrotix Canada', 1125, 1125, NULL, -1, -1),
   ('GARVETRA Philippines', 1185, 1185, NULL, -1, -1);
+-- DnBNORTBI: the files the TBI send profile (frmZenmeTro_TBIW_Send) reads from the accounting
+-- system: the TBIW formats, BACS for TBI, and PelnoVik Mapping (the dialog's mapping file).
+UPDATE [Format] SET [DnBNORTBI] = -1 WHERE [EnumID] IN (19, 24, 34, 66);
 
 CREATE TABLE [FileSetup] (
   [Company_ID] INTEGER NOT NULL,

@@ -44,7 +44,6 @@ Partial Module Setup
         frmWiz13_FilenameToAccount = New frmWiz13_FilenameToAccount
         frmAdvancedReturn = New frmAdvancedReturn
         frmWiz15_NameReturn = New frmWiz15_NameReturn
-        aBankArray = DatabaseUtils.FetchBanks()
 
         If iFileSetup_ID = -1 Then
             bNewProfile = True
@@ -316,11 +315,13 @@ Partial Module Setup
     End Sub
 
     ''' <summary>
-    ''' Lists the known banks and shows the bank of oFilesetup; WizardMove adds a new name.
+    ''' Lists the banks stored so far (read again for each page, so that a bank an earlier page stored
+    ''' is offered) and shows the bank of oFilesetup; WizardMove adds a new name.
     ''' </summary>
     Private Sub FillBanks(ByVal cmb As System.Windows.Forms.ComboBox)
         Dim iItem As Short
 
+        aBankArray = DatabaseUtils.FetchBanks()
         cmb.Items.Clear()
         cmb.Text = ""
         For iItem = 0 To UBound(aBankArray, 2)

@@ -359,10 +359,9 @@ ErrorCheck:
         sPWD = ""
         bConnected = False
 
-        ' set all objects to nothing
-        oQuery = Nothing
-        oQueryProfile = Nothing
-        ' oMyBBDal can be Nothing here, so Close is called only when it exists.
+        ' oQuery and oQueryProfile stay set: under Mono a modal form's Close raises FormClosed at
+        ' once, also when End is clicked while a save's DoEvents runs, and the save's handler reads
+        ' them after it. oMyBBDal can be Nothing here, so Close is called only when it exists.
         If Not oMyBBDal Is Nothing Then
             oMyBBDal.Close()
             oMyBBDal = Nothing
