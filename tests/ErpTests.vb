@@ -135,6 +135,36 @@ Public Class ErpTests
         Assert.False(oDal.Reader_ReadRecord())
     End Sub
 
+    ' The OData sets of company Pelbevia, at the address its profile gives, signed in with the
+    ' token that the sign-in stand-in gives for the profile's password (the client secret): the
+    ' open item of an invoice number and amount, the open items of a customer found by name, and
+    ' exchange rates (NOK is 1 without asking the service, which refuses a wrong password).
+    <Fact>
+    Public Sub PelbeviaLookup_FindsOpenItemsAndRates_AndAWrongPasswordIsRefused()
+        oServer.AddRate("EUR", 11.5D)
+        Dim oDal As valdeNia.DAL = NewERPDal("Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/;PWD=erp-secret;Company=Pelbevia")
+        Dim aRows As New List(Of String)
+        For Each sSQL As String In {"R025ApnePostRestbelopWeb,""BBRET_InvoiceNo+BBRET_Amount"",""10023"",""125050""",
+            "R025InnBetKundeNavnWeb,""Navn"",""Havbruk AS""", "CurrencyExchangeRatesWeb,""Currency_Code"",""EUR"""}
+            oDal.SQL = sSQL
+            Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+            Do While oDal.Reader_ReadRecord()
+                aRows.Add(String.Join(" ", From s In If(sSQL.StartsWith("Currency"), {"CurrencyCode", "CurrencyRate"},
+                    {"InvoiceNo", "Amount", "Currency", "CustomerNo", "Name", "MatchID"}) Select oDal.Reader_GetString("BBRET_" & s)))
+            Loop
+        Next
+        Assert.Equal({"10023 125050 NOK C100 Fjordkraft AS 10023", "10024 30000 NOK C200 Havbruk AS 10024", "EUR 11,5"}, aRows)
+
+        Dim oRefused As valdeNia.DAL = NewERPDal("Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/;PWD=wrong;Company=Pelbevia")
+        oRefused.SQL = "CurrencyExchangeRatesWeb,""Currency_Code"",""NOK"""
+        Assert.True(oRefused.Reader_Execute(-1), oRefused.ErrorMessage)
+        Assert.True(oRefused.Reader_ReadRecord())
+        Assert.Equal("1.00", oRefused.Reader_GetString("BBRET_CurrencyRate").Trim())
+        oRefused.SQL = "R025InnBetKundeNavnWeb,""Navn"",""Havbruk AS"""
+        Assert.False(oRefused.Reader_Execute(-1))
+        Assert.Contains("401", oRefused.ErrorMessage)
+    End Sub
+
     ' The object service of company EvdeMex, at the Patent_Fase1URL setting: the item of the KID.
     <Fact>
     Public Sub EvdemexLookup_FindsTheItemOfTheKid()

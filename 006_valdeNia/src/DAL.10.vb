@@ -75,7 +75,7 @@ Partial Public Class DAL
                             sResult2 = "Currency_Code eq '" & Pelbevia_ODataLiteral(sCriteriaThree) & "'"
                     End Select
 
-                    sURI = "https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/" & sWebFunctionname
+                    sURI = ERPServiceURL("https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/") & sWebFunctionname
                     sResult2 = "?$filter=" & sResult2
                     sURI = sURI & sResult2
 
@@ -145,7 +145,7 @@ Partial Public Class DAL
                     "R025InnBetKundeNavnWeb", _
                     "POST_R025InnBetKundeNavnWeb"
 
-                    sURI = "https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/" & Replace(sWebFunctionname, "POST_", "")
+                    sURI = ERPServiceURL("https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/") & Replace(sWebFunctionname, "POST_", "")
                     sResult = ""
 
                     readerWCF.LoadXMLDefintions(sWebFunctionname)
@@ -259,7 +259,7 @@ Partial Public Class DAL
                                     If sResultContacts Is Nothing Then
                                         '<I.E, Ikke funnet kundenr vha. innbetalingens kundenavnet.>
                                         Dim sPost As String = "{""KundeNr"":""" & sCriteriaTwo & """,""Navn"":""" & sCriteriaThree & """}"
-                                        sURI = "https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/R025InnBetKundeNavnWeb"
+                                        sURI = ERPServiceURL("https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/") & "R025InnBetKundeNavnWeb"
 
                                         'Read back the posted data:
                                         sResult = webclient.UploadString(New Uri(sURI), "POST", sPost)
@@ -279,7 +279,7 @@ Partial Public Class DAL
                                             sWebFunctionname = "R025ApnePostRestbelopWeb"
                                             sResult2 = "BBRET_CustomerNo eq '" & Pelbevia_ODataLiteral(sBBRET_CustomerNo) & "'"
                                             sResult2 = "?$filter=" & sResult2
-                                            sURI = "https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/" & sWebFunctionname
+                                            sURI = ERPServiceURL("https://api.businesscentral.dynamics.com/v2.0/YOUR_TENANT_ID/Production/ODataV4/Company('Pelbevia%20AS')/") & sWebFunctionname
                                             sURI = sURI & sResult2
                                             sResult = webclient.DownloadString(New Uri(sURI)) 'leverer resultat
                                             sResult = System.Text.RegularExpressions.Regex.Unescape(sResult) 'legger på escape-tegn

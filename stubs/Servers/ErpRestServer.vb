@@ -14,7 +14,12 @@
 ' - GET .../objects/<object>?filter=... (DAL.RunWCF_Evdemex): the entries as a JSON array;
 ' - POST .../Rest/CremulSokBetaler, CremulSokBankkonto or CremulKidKonto with form pairs
 '   "BBRET_<field>=pattern", % a wildcard (DAL.RunWCF_GARRALIXTorsaVex): the customers whose
-'   fields all fit (one row each); the bank account search gives each account's owner.
+'   fields all fit (one row each); the bank account search gives each account's owner;
+' - GET .../R025ApnePostRestbelopWeb, R025ApnePostRestbelopVendorWeb, R025InnBetKundeNavnWeb or
+'   CurrencyExchangeRatesWeb?$filter=... (DAL.RunWCF_Pelbevia, signed in with the token of
+'   stubs/MicrosoftIdentityClient.vb): OData sets of the open customer and vendor entries, the
+'   customers (one row each, with their number of open entries) and the exchange rates given;
+'   POST .../R025InnBetKundeNavnWeb of a new KundeNr and Navn adds that customer.
 Option Strict Off
 Option Explicit On
 
@@ -43,12 +48,15 @@ Namespace Servers
             Public PostingDate As Date
             Public Open As Boolean = True
             Public BankAccount As String = ""
+            Public Vendor As Boolean ' an entry of a vendor (Pelbevia's vendor set), not of a customer
         End Class
 
         Private oListener As New HttpListener
         Protected sUser As String
         Protected sPassword As String
         Protected aEntries As New List(Of Entry)
+        ' The exchange rates, each as an entry of its currency code and rate (Amount).
+        Private aRates As New List(Of Entry)
 
         Public Sub New(ByVal sServiceUser As String, ByVal sServicePassword As String)
             sUser = sServiceUser
@@ -70,6 +78,13 @@ Namespace Servers
         Public Sub Add(ByVal oEntry As Entry)
             SyncLock aEntries
                 aEntries.Add(oEntry)
+            End SyncLock
+        End Sub
+
+        ''' <summary>The exchange rate of a currency: the company's own currency for one unit of it.</summary>
+        Public Sub AddRate(ByVal sCurrencyCode As String, ByVal nRate As Decimal)
+            SyncLock aEntries
+                aRates.Add(New Entry With {.CurrencyCode = sCurrencyCode, .Amount = nRate})
             End SyncLock
         End Sub
 
@@ -99,20 +114,34 @@ Namespace Servers
 
         Private Function Answer(ByVal oRequest As HttpListenerRequest, ByRef iStatus As Integer) As String
             Dim sExpected As String = "Basic " & Convert.ToBase64String(Encoding.ASCII.GetBytes(sUser & ":" & sPassword))
-            If oRequest.Headers("Authorization") <> sExpected Then
+            Dim sGiven As String = If(oRequest.Headers("Authorization"), "")
+            If sGiven.StartsWith("Bearer ") Then
+                ' The sign-in stand-in's token: the client id and secret, the secret being the password.
+                Dim sToken As String = Encoding.UTF8.GetString(Convert.FromBase64String(sGiven.Substring(7)))
+                If sToken.Substring(sToken.IndexOf(":"c) + 1) = sPassword Then sGiven = sExpected
+            End If
+            If sGiven <> sExpected Then
                 iStatus = 401
                 Return "{""error"":{""message"":""Authentication failed""}}"
             End If
             If oRequest.HttpMethod = "POST" AndAlso oRequest.Url.AbsolutePath.EndsWith("/accounting/invoices/search") Then
                 Return Search(New IO.StreamReader(oRequest.InputStream).ReadToEnd())
             End If
-            Dim oSet As Match = Regex.Match(oRequest.Url.AbsolutePath, "/(ZenlaFen_\w+|objects/\w+|Rest/Cremul\w+)$")
+            Dim oSet As Match = Regex.Match(oRequest.Url.AbsolutePath, "/(ZenlaFen_\w+|R025\w+Web|CurrencyExchangeRatesWeb|objects/\w+|Rest/Cremul\w+)$")
+            If oRequest.HttpMethod = "POST" AndAlso oSet.Groups(1).Value = "R025InnBetKundeNavnWeb" Then
+                ' A new customer ({"KundeNr":"...","Navn":"..."}), answered as it is kept.
+                Dim sPosted As String = New IO.StreamReader(oRequest.InputStream).ReadToEnd()
+                Dim oCustomer As New Entry With {.Open = False, .CustomerNo = Posted(sPosted, "KundeNr"), .Name = Posted(sPosted, "Navn")}
+                Add(oCustomer)
+                iStatus = 201
+                Return CustomerRow(oCustomer, New List(Of Entry))
+            End If
             If oSet.Success Then
                 Dim sForm As String = New IO.StreamReader(oRequest.InputStream).ReadToEnd()
                 Dim sFilter As String = If(oRequest.QueryString("$filter"), oRequest.QueryString("filter"))
                 Dim aFound As New List(Of Entry)
                 SyncLock aEntries
-                    For Each oEntry As Entry In aEntries
+                    For Each oEntry As Entry In If(oSet.Groups(1).Value = "CurrencyExchangeRatesWeb", aRates, aEntries)
                         If If(oRequest.HttpMethod = "POST", FitsForm(sForm, oEntry), Picks(sFilter, oEntry)) Then aFound.Add(oEntry)
                     Next
                 End SyncLock
@@ -201,6 +230,13 @@ Namespace Servers
                         If aSeen.Add(e.CustomerNo) Then aRows.Add(Row(e, "Customer_No", "Name", "Search_Name", "Address", "Post_Code", "City"))
                     Case "ZenlaFen_Customer_Bank_Accounts"
                         If e.BankAccount <> "" AndAlso aSeen.Add(e.CustomerNo & " " & e.BankAccount) Then aRows.Add(Row(e, "Customer_No", "Bank_Account_No"))
+                    Case "R025ApnePostRestbelopWeb", "R025ApnePostRestbelopVendorWeb"
+                        If e.Open AndAlso e.Vendor = sSet.Contains("Vendor") Then aRows.Add(ODataEtag & Row(e, "BBRET_InvoiceNo", If(e.Vendor, "BBRET_VendorNo", "BBRET_CustomerNo"),
+                            "Name", "BBRET_Amount", "BBRET_Currency", "Forfallsdato", "Bilagsdato").Substring(1).TrimEnd("}"c) & ",""Avdeling"":""""}")
+                    Case "R025InnBetKundeNavnWeb"
+                        If Not e.Vendor AndAlso aSeen.Add(e.CustomerNo) Then aRows.Add(CustomerRow(e, aPicked))
+                    Case "CurrencyExchangeRatesWeb"
+                        aRows.Add(ODataEtag & Row(e, "Currency_Code", "Relational_Exch_Rate_Amount").Substring(1))
                     Case "Rest/CremulSokBankkonto"
                         If aSeen.Add(e.CustomerNo) Then aRows.Add("{""BBRET_Type"":""Bankkonto""," & Row(e, "BBRET_Bankkonto", "BBRET_CustomerNo", "BBRET_Name").Substring(1))
                     Case "Rest/CremulSokBetaler", "Rest/CremulKidKonto"
@@ -215,6 +251,22 @@ Namespace Servers
             If sSet.StartsWith("objects/") Then Return "[" & String.Join(",", aRows) & "]"
             If sSet.StartsWith("Rest/") Then Return "{""Result"":[" & String.Join(",", aRows) & "]}"
             Return "{""@odata.context"":""$metadata#" & sSet & """,""value"":[" & String.Join(",", aRows) & "]}"
+        End Function
+
+        ' The start of a row of Pelbevia's sets: its OData etag (the row's version) first, where the
+        ' connector's parsers look for it.
+        Private Const ODataEtag As String = "{""@odata.etag"":""W/\""1\"""","
+
+        ' A customer of Pelbevia's R025InnBetKundeNavnWeb, with the number of its open entries
+        ' among those given.
+        Private Shared Function CustomerRow(ByVal oCustomer As Entry, ByVal aPicked As List(Of Entry)) As String
+            Return ODataEtag & Row(oCustomer, "id", "KundeNr", "Navn").Substring(1).TrimEnd("}"c) &
+                ",""Antall"":" & aPicked.FindAll(Function(e) e.Open AndAlso e.CustomerNo = oCustomer.CustomerNo).Count & "}"
+        End Function
+
+        ' The value of a string field of a posted JSON object.
+        Private Shared Function Posted(ByVal sJson As String, ByVal sField As String) As String
+            Return Regex.Match(sJson, """" & sField & """\s*:\s*""([^""]*)""").Groups(1).Value
         End Function
 
         ' One JSON object of the entry's fields under the names given; amounts are numbers.
@@ -282,10 +334,10 @@ Namespace Servers
         ' prefix aside).
         Protected Shared Function Field(ByVal oEntry As Entry, ByVal sName As String) As String
             Select Case sName.ToLowerInvariant().Replace("bbret_", "").Replace("_", "")
-                Case "name", "name2", "searchname", "aparname", "customername" : Return oEntry.Name
-                Case "customerno", "aparid" : Return oEntry.CustomerNo
+                Case "name", "name2", "searchname", "aparname", "customername", "navn" : Return oEntry.Name
+                Case "customerno", "aparid", "vendorno", "kundenr", "id" : Return oEntry.CustomerNo
                 Case "documentno", "invoiceno", "voucherno" : Return oEntry.DocumentNo
-                Case "amount", "belop" : Return oEntry.Amount.ToString("0.00", CultureInfo.InvariantCulture)
+                Case "amount", "belop", "relationalexchrateamount" : Return oEntry.Amount.ToString("0.00", CultureInfo.InvariantCulture)
                 Case "remainingamount", "grossamount", "restamount", "restbelop" : Return If(oEntry.Open, oEntry.Amount, 0D).ToString("0.00", CultureInfo.InvariantCulture)
                 Case "currencycode", "currency" : Return oEntry.CurrencyCode
                 Case "address", "adr2" : Return oEntry.Address
@@ -293,7 +345,8 @@ Namespace Servers
                 Case "postcode", "zip" : Return oEntry.PostCode
                 Case "bankaccount", "bankaccountno", "bankkonto" : Return oEntry.BankAccount
                 Case "kid", "extinvref", "externalref", "externaldocumentno", "yourreference" : Return oEntry.Reference
-                Case "duedate" : Return oEntry.DueDate.ToString("yyyy-MM-dd")
+                Case "duedate", "forfallsdato" : Return oEntry.DueDate.ToString("yyyy-MM-dd")
+                Case "bilagsdato" : Return oEntry.PostingDate.ToString("yyyy-MM-dd")
                 Case "open" : Return If(oEntry.Open, "true", "false")
                 Case "trsourcecode" : Return "AR"
                 Case Else : Throw New ArgumentException("Unknown field: " & sName)
