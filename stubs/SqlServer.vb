@@ -1,13 +1,15 @@
-' Stand-in for SQL Server (the host of Visma Business, reached by the DAL over SqlClient): each
-' database is an SQLite file <name>.db in the folder that the connection string's Server names (a
-' name without a folder lies beside the program). A connection opens all of them at once, each under
-' its name, so that the code's <database>.dbo.<table> names reach them; CREATE DATABASE makes a new
-' file, which the other connections open at their next statement. Rows are read through the Jet
+' Stand-in for SQL Server (the host of Visma Business, reached by the DAL over SqlClient, and of a
+' program database that File, create SQL Server database makes over OLE DB, Provider=sqloledb):
+' each database is an SQLite file <name>.db in the folder that the connection string's Server (or
+' Data Source) names (a name without a folder lies beside the program). A connection opens all of
+' them at once, each under its name, so that the code's <database>.dbo.<table> names reach them;
+' CREATE DATABASE makes a new file, which the other connections open at their next statement. Rows are read through the Jet
 ' stand-in's reader, typed by the columns' declared types. The T-SQL that the code sends is
 ' turned into SQLite's: dbo and N'' dropped, True/False as 1/0, SYSDATETIME()/GETDATE(),
 ' CONVERT(VARCHAR(n), date, 112/114), ISNULL, SubString, master.sys.databases and
-' <database>.sys.views; SET, constraints and the table options are ignored, and
-' IF EXISTS (...) ... ELSE ... runs the branch its test gives.
+' <database>.sys.views, (max) sizes; SET, constraints and the table options are ignored, and
+' IF EXISTS (...) ... ELSE ... runs the branch its test gives. USE, or OLE DB's Initial Catalog,
+' names the database that a table made without its database's name goes into.
 Option Strict Off
 Option Explicit On
 
@@ -58,6 +60,9 @@ Namespace SqlServerStandIn
             b.ConnectionString = sConnectionString
             If b.ContainsKey("Server") Then sServer = CStr(b("Server"))
             If b.ContainsKey("DATABASE") Then sDatabase = CStr(b("DATABASE"))
+            ' OLE DB's names: Data Source is the server, Initial Catalog the database.
+            If b.ContainsKey("Data Source") Then sServer = CStr(b("Data Source"))
+            If b.ContainsKey("Initial Catalog") Then sDatabase = CStr(b("Initial Catalog"))
             If Path.DirectorySeparatorChar = "/"c Then sServer = sServer.Replace("\"c, "/"c)
             If Not Path.IsPathRooted(sServer) Then sServer = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sServer)
             Return sServer
@@ -179,6 +184,11 @@ Namespace SqlServerStandIn
                 oConnection.Attach(sFile)
                 Return Nothing
             End If
+            m = Regex.Match(sSQL, "^USE\s+\[?(\w+)\]?$", RegexOptions.IgnoreCase)
+            If m.Success Then
+                oConnection.ChangeDatabase(m.Groups(1).Value)
+                Return Nothing
+            End If
             m = Regex.Match(sSQL, "^IF\s+EXISTS\s*\((.*?)\)\s*(UPDATE\s.*?|INSERT\s.*?|DELETE\s.*?)\s+ELSE\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             If m.Success Then
                 Using c As DbCommand = Inner(Statement(m.Groups(1).Value))
@@ -202,8 +212,11 @@ Namespace SqlServerStandIn
             sSQL = Regex.Replace(sSQL, "\)\s*WITH\s*\([^)]*\)\s*ON\s*\[PRIMARY\]", ")", RegexOptions.IgnoreCase)
             sSQL = Regex.Replace(sSQL, "\s*ON\s*\[PRIMARY\]", "", RegexOptions.IgnoreCase)
             sSQL = Regex.Replace(sSQL, "\b(NON)?CLUSTERED\b", "", RegexOptions.IgnoreCase)
+            sSQL = Regex.Replace(sSQL, "\]\s*\(\s*max\s*\)", "]", RegexOptions.IgnoreCase)
             ' A key named after the last column, without a comma, is a table constraint.
             sSQL = Regex.Replace(sSQL, "\s+CONSTRAINT\s+\[?\w+\]?\s+PRIMARY\s+KEY\s*\(", ", PRIMARY KEY (", RegexOptions.IgnoreCase)
+            ' A table named without its database goes into the connection's database.
+            If oConnection.Database <> "" Then sSQL = Regex.Replace(sSQL, "^CREATE\s+TABLE\s+(\[?\w+\]?)\s*\(", "CREATE TABLE [" & oConnection.Database & "].$1 (", RegexOptions.IgnoreCase)
             Return sSQL
         End Function
 
@@ -227,7 +240,9 @@ Namespace SqlServerStandIn
             Dim sSQL As String = Statement(CommandText)
             If sSQL Is Nothing Then Return -1
             Using c As DbCommand = Inner(sSQL)
-                Return c.ExecuteNonQuery
+                ' SQL Server counts the rows of INSERT, UPDATE and DELETE; other statements give -1.
+                Dim iRows As Integer = c.ExecuteNonQuery
+                Return If(Regex.IsMatch(sSQL, "^(INSERT|UPDATE|DELETE)\s", RegexOptions.IgnoreCase), iRows, -1)
             End Using
         End Function
         Public Overrides Function ExecuteScalar() As Object

@@ -160,4 +160,34 @@ Public Class MenuTests
         Assert.Equal({"Innbetalinger", "Retur"}, aLists)
     End Sub
 
+    ' Create SQL Server database (File menu), as its handler calls it once its daily code is taken:
+    ' the database asked for is made in the server that the OLE DB connection string names (a folder
+    ' of the SQL Server stand-in), with the tables and columns of Profile.sql; the same name again
+    ' is refused.
+    <Fact>
+    Public Sub CreateSQLServerDatabase_MakesProfileSqlsTables_AndRefusesANameTaken()
+        Dim sServer As String = IO.Path.Combine(IO.Path.GetTempPath(), "sqlserver" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sServer)
+        Dim aTexts As New List(Of String)
+        Dim bMade, bAgain As Boolean
+        ' VB's input box (a plain form under Mono): the answer typed, and OK.
+        Dim Answer = Function(sText As String) Function(f As Form) As Boolean
+                                                   If f.GetType IsNot GetType(Form) Then Return False
+                                                   UiScript.All(Of TextBox)(f).Single().Text = sText
+                                                   f.BeginInvoke(New Action(AddressOf UiScript.All(Of Button)(f).Single(Function(b) b.Text = "OK").PerformClick))
+                                                   Return True
+                                               End Function
+        Dim sConnection As String = "Provider=sqloledb;Data Source=" & sServer & ";Integrated Security=SSPI"
+
+        Assert.True(UiScript.Run(Sub() bMade = PelnoVik.Start.CreateSQLServerDatabase(), Answer("PelnoVik2"), Answer(sConnection)))
+        Assert.True(UiScript.Run(Sub() bAgain = PelnoVik.Start.CreateSQLServerDatabase(), Answer("PelnoVik2"), Answer(sConnection), MessageBox(aTexts)))
+
+        Dim sColumns As String = "SELECT m.name || '.' || p.name FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table' ORDER BY m.name, p.cid"
+        Assert.True(bMade)
+        Assert.Equal(MatchingData.Rows(MatchingData.NewFile("Profile", "Profile.sql"), sColumns), MatchingData.Rows(IO.Path.Combine(sServer, "PelnoVik2.db"), sColumns))
+        Assert.False(bAgain)
+        Assert.Equal({"48028 languagestring is missing."}, aTexts)
+        Assert.Equal({"PelnoVik2.db"}, IO.Directory.GetFiles(sServer).Select(Function(s) IO.Path.GetFileName(s)))
+    End Sub
+
 End Class

@@ -1098,6 +1098,8 @@ Partial Public Class DAL
                 End Select
                 ' GetFactory throws when the named provider is not registered, for example
                 ' SqlServerCe 3.5 if it is not installed. That exception lands in the Catch below.
+                ' OLE DB to SQL Server (Provider=sqloledb) is served by the SQL Server stand-in.
+                If sProvider = "System.Data.OleDb" And sERPConnectionString Like "*Provider=sqloledb*" Then sProvider = "System.Data.SqlClient"
                 factory = If(sProvider = "System.Data.OleDb", System.Data.OleDb.OleDbFactory.Instance, If(sProvider = "System.Data.SqlClient", SqlServerStandIn.SqlServerFactory.Instance, System.Data.Common.DbProviderFactories.GetFactory(sProvider)))
 
 
