@@ -1257,19 +1257,3 @@ CREATE TABLE [SOLVETRO_KontiTilVisma] (
   [Valuta] TEXT COLLATE NOCASE,
   [Region] TEXT COLLATE NOCASE
 );
-
--- As the Access file's relationships do, deleting a file deletes its batches, a batch its payments,
--- a payment its invoices and an invoice its free texts: the code deletes BabelFile and Payment rows
--- alone and leaves the rest to these.
-CREATE TRIGGER [BabelFile_Delete] AFTER DELETE ON [BabelFile] BEGIN
-  DELETE FROM [Batch] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID;
-END;
-CREATE TRIGGER [Batch_Delete] AFTER DELETE ON [Batch] BEGIN
-  DELETE FROM [Payment] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID AND Batch_ID = OLD.Batch_ID;
-END;
-CREATE TRIGGER [Payment_Delete] AFTER DELETE ON [Payment] BEGIN
-  DELETE FROM [Invoice] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID AND Batch_ID = OLD.Batch_ID AND Payment_ID = OLD.Payment_ID;
-END;
-CREATE TRIGGER [Invoice_Delete] AFTER DELETE ON [Invoice] BEGIN
-  DELETE FROM [Freetext] WHERE Company_ID = OLD.Company_ID AND BabelFile_ID = OLD.BabelFile_ID AND Batch_ID = OLD.Batch_ID AND Payment_ID = OLD.Payment_ID AND Invoice_ID = OLD.Invoice_ID;
-END;
