@@ -137,15 +137,20 @@ Public Class ErpTests
 
     ' The OData sets of company Pelbevia, at the address its profile gives, signed in with the
     ' token that the sign-in stand-in gives for the profile's password (the client secret): the
-    ' open item of an invoice number and amount, the open items of a customer found by name, and
-    ' exchange rates (NOK is 1 without asking the service, which refuses a wrong password).
+    ' open item of an invoice number and amount, the open items of a customer (all of them) by its
+    ' number and found by name, and exchange rates, by code and by code and date (NOK is 1 without
+    ' asking the service, which refuses a wrong password).
     <Fact>
     Public Sub PelbeviaLookup_FindsOpenItemsAndRates_AndAWrongPasswordIsRefused()
-        oServer.AddRate("EUR", 11.5D)
+        oServer.Add(New Servers.ErpRestServer.Entry With {.Name = "Havbruk AS", .CustomerNo = "C200", .DocumentNo = "10031",
+            .Amount = 80D, .CurrencyCode = "EUR", .DueDate = New Date(2024, 3, 25), .PostingDate = New Date(2024, 2, 25)})
+        oServer.AddRate("EUR", 11.2D, New Date(2026, 11, 1))
+        oServer.AddRate("EUR", 11.5D, New Date(2026, 12, 1))
         Dim oDal As valdeNia.DAL = NewERPDal("Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/;PWD=erp-secret;Company=Pelbevia")
         Dim aRows As New List(Of String)
         For Each sSQL As String In {"R025ApnePostRestbelopWeb,""BBRET_InvoiceNo+BBRET_Amount"",""10023"",""125050""",
-            "R025InnBetKundeNavnWeb,""Navn"",""Havbruk AS""", "CurrencyExchangeRatesWeb,""Currency_Code"",""EUR"""}
+            "R025ApnePostRestbelopWeb,""BBRET_CustomerNo"",""C200""", "R025InnBetKundeNavnWeb,""Navn"",""Havbruk AS""",
+            "CurrencyExchangeRatesWeb,""Currency_Code+Starting_Date"",""EUR"",""2026-11-01""", "CurrencyExchangeRatesWeb,""Currency_Code"",""EUR"""}
             oDal.SQL = sSQL
             Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
             Do While oDal.Reader_ReadRecord()
@@ -153,7 +158,8 @@ Public Class ErpTests
                     {"InvoiceNo", "Amount", "Currency", "CustomerNo", "Name", "MatchID"}) Select oDal.Reader_GetString("BBRET_" & s)))
             Loop
         Next
-        Assert.Equal({"10023 125050 NOK C100 Fjordkraft AS 10023", "10024 30000 NOK C200 Havbruk AS 10024", "EUR 11,5"}, aRows)
+        Assert.Equal({"10023 125050 NOK C100 Fjordkraft AS 10023", "10024 30000 NOK C200 Havbruk AS 10024", "10031 8000 EUR C200 Havbruk AS 10031",
+            "10024 30000 NOK C200 Havbruk AS 10024", "10031 8000 EUR C200 Havbruk AS 10031", "EUR 11,2", "EUR 11,5"}, aRows)
 
         Dim oRefused As valdeNia.DAL = NewERPDal("Url=" & ConfigurationManager.AppSettings("ERP_Server") & "/;PWD=wrong;Company=Pelbevia")
         oRefused.SQL = "CurrencyExchangeRatesWeb,""Currency_Code"",""NOK"""

@@ -70,7 +70,7 @@ Partial Public Class DAL
                 Case "CurrencyExchangeRatesWeb" '02.01.2019
                     Select Case sCriteriaOne
                         Case "Currency_Code+Starting_Date"
-                            sResult2 = "Currency_Code eq '" & Pelbevia_ODataLiteral(sCriteriaThree) & "' Starting_Date eq '" & Pelbevia_ODataLiteral(sCriteriaTwo)
+                            sResult2 = "Currency_Code eq '" & Pelbevia_ODataLiteral(sCriteriaThree) & "' and Starting_Date eq '" & Pelbevia_ODataLiteral(sCriteriaTwo) & "'"
                         Case "Currency_Code"
                             sResult2 = "Currency_Code eq '" & Pelbevia_ODataLiteral(sCriteriaThree) & "'"
                     End Select

@@ -72,6 +72,7 @@ Partial Public Class DAL
                 ' a miss means this is the last record.
                 If sRetString.IndexOf("@odata.etag", 20) < 1 Then
                     sTempResult = sRetString  'Get remaining results from string
+                    sRetString = ""
                 Else
                     ' IndexOf is zero-based, so Left keeps the text before the next "{". The +1 in
                     ' Mid then starts the rest exactly at that "{".
@@ -89,7 +90,7 @@ Partial Public Class DAL
                 End If
                 aReturnValue(iCounter) = sTempResult 'Add string to array
 
-                If sRetString.IndexOf("@odata.etag", 20) < 1 Then
+                If sRetString = "" Then 'Finished when the last record is added
                     Exit Do
                 End If
             Loop

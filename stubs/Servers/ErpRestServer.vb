@@ -18,7 +18,8 @@
 ' - GET .../R025ApnePostRestbelopWeb, R025ApnePostRestbelopVendorWeb, R025InnBetKundeNavnWeb or
 '   CurrencyExchangeRatesWeb?$filter=... (DAL.RunWCF_Pelbevia, signed in with the token of
 '   stubs/MicrosoftIdentityClient.vb): OData sets of the open customer and vendor entries, the
-'   customers (one row each, with their number of open entries) and the exchange rates given;
+'   customers (one row each, with their number of open entries) and the exchange rates given
+'   (by code and starting date);
 '   POST .../R025InnBetKundeNavnWeb of a new KundeNr and Navn adds that customer.
 Option Strict Off
 Option Explicit On
@@ -55,7 +56,8 @@ Namespace Servers
         Protected sUser As String
         Protected sPassword As String
         Protected aEntries As New List(Of Entry)
-        ' The exchange rates, each as an entry of its currency code and rate (Amount).
+        ' The exchange rates, each as an entry of its currency code, rate (Amount) and starting date
+        ' (PostingDate).
         Private aRates As New List(Of Entry)
 
         Public Sub New(ByVal sServiceUser As String, ByVal sServicePassword As String)
@@ -81,10 +83,10 @@ Namespace Servers
             End SyncLock
         End Sub
 
-        ''' <summary>The exchange rate of a currency: the company's own currency for one unit of it.</summary>
-        Public Sub AddRate(ByVal sCurrencyCode As String, ByVal nRate As Decimal)
+        ''' <summary>The exchange rate of a currency from a date: the company's own currency for one unit of it.</summary>
+        Public Sub AddRate(ByVal sCurrencyCode As String, ByVal nRate As Decimal, ByVal dStartingDate As Date)
             SyncLock aEntries
-                aRates.Add(New Entry With {.CurrencyCode = sCurrencyCode, .Amount = nRate})
+                aRates.Add(New Entry With {.CurrencyCode = sCurrencyCode, .Amount = nRate, .PostingDate = dStartingDate})
             End SyncLock
         End Sub
 
@@ -346,7 +348,7 @@ Namespace Servers
                 Case "bankaccount", "bankaccountno", "bankkonto" : Return oEntry.BankAccount
                 Case "kid", "extinvref", "externalref", "externaldocumentno", "yourreference" : Return oEntry.Reference
                 Case "duedate", "forfallsdato" : Return oEntry.DueDate.ToString("yyyy-MM-dd")
-                Case "bilagsdato" : Return oEntry.PostingDate.ToString("yyyy-MM-dd")
+                Case "bilagsdato", "startingdate" : Return oEntry.PostingDate.ToString("yyyy-MM-dd")
                 Case "open" : Return If(oEntry.Open, "true", "false")
                 Case "trsourcecode" : Return "AR"
                 Case Else : Throw New ArgumentException("Unknown field: " & sName)
