@@ -12,7 +12,7 @@ namespace Orders.Contracts
         public short? PaidStateCode { get; set; }
         public decimal? TotalAmount { get; set; }
 
-        [Url]
+        [DataType(DataType.Url)]
         public Uri Url { get; set; }
 
         /// <summary>
