@@ -35,7 +35,7 @@ namespace Orders.Contracts
         public short? PaymentMethodCode { get; set; }
         public string PaymentMethodDescription { get; set; }
 
-        [Url]
+        [DataType(DataType.Url)]
         public Uri Url { get; set; }
 
         /// <summary>

@@ -10,7 +10,7 @@ namespace Orders.Contracts
     /// </summary>
     public class ReadOrder : Order
     {
-        [Url]
+        [DataType(DataType.Url)]
         public Uri Url { get; set; }
         /// <summary>
         /// Not nullable, so an order with no amount reads as 0 rather than as missing.

@@ -32,7 +32,7 @@ namespace Orders.Contracts
         public int? SubLevelStatusCode { get; set; }
         public string SubLevelStatusDesc { get; set; }
 
-        [Url]
+        [DataType(DataType.Url)]
         public Uri Url { get; set; }
 
         /// <summary>

@@ -11,7 +11,7 @@ namespace Orders.Contracts
     {
         [Required]
         public long Id { get; set; }
-        [Url]
+        [DataType(DataType.Url)]
         public Uri Url { get; set; }
         
         public ICollection<WorkListPayable> WorkListPayables { get; set; }

@@ -15,7 +15,7 @@ namespace Orders.Contracts
         /// </summary>
         [Required]
         public string UserFullName { get; set; }
-        [Url]
+        [DataType(DataType.Url)]
         public Uri Url { get; set; }
     }
 }
