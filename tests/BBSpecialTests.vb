@@ -1,3 +1,4 @@
+Imports System.ComponentModel.DataAnnotations
 Imports System.Configuration
 Imports Xunit
 
@@ -66,4 +67,11 @@ Public Class BBSpecialTests
         Assert.Contains("Ordremodul ERROR: ;Function: EvdemexUpdate.DoTheUpdate", IO.File.ReadAllText(oLog.LogPath))
     End Sub
 
+    ' Orders.Contracts (005): a payable update that carries its URL passes the contracts' own checks.
+    <Fact>
+    Public Sub OrderPayableToUpdate_WithAnUrl_PassesValidation()
+        Dim oUpdate As New Orders.Contracts.OrderPayableToUpdate With {.Id = 7001, .Url = New Uri("http://localhost/payables/7001"), .OrderPayableItemsToUpdate = New List(Of Orders.Contracts.OrderPayableItemToUpdate)}
+        Dim aResults As New List(Of ValidationResult)
+        Assert.True(Validator.TryValidateObject(oUpdate, New ValidationContext(oUpdate), aResults, True), String.Join("; ", aResults.Select(Function(o) o.ErrorMessage)))
+    End Sub
 End Class
