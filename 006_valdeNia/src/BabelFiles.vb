@@ -3983,7 +3983,7 @@ ErrorRemoveEmptyCollections:
     End Enum
 
     ''' <summary>
-    ''' Velriza's incoming pay codes, one member each (Payment.66.vb).
+    ''' Velriza's incoming pay codes, one member each (Payment.PAYMULAndVelrizaIncoming.vb).
     ''' </summary>
     Public Enum PayType
         bbIncomingPayTypeVelrizaGiro = 5001
