@@ -157,7 +157,7 @@ Partial Module WriteSpecial
                 sLine = sLine & sExchangeRate & ";;"
             End If
 
-            ' Issue 23068 - 200935 - Enhancement for Dorverel North AX export file
+            ' Enhancement for Dorverel North AX export file
             ' 1. -if use R kontering after observation account = Debet
             ' 2. Kredit column need to be connected to the Observationaccount. This can be done by adding
             '    the Observation account in the match_ID on all the invoice record. Then you will have debet
