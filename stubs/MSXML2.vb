@@ -720,8 +720,7 @@ Namespace MSXML2
 
         Private Function PrepareForDocument(ByVal oNode As IXMLDOMNode) As XmlNode
             If oNode.Node.OwnerDocument Is Document Then Return oNode.Node
-            Dim oImported As XmlNode = Document.ImportNode(oNode.Node, True)
-            Return oImported
+            Return Document.ImportNode(oNode.Node, True)
         End Function
 
         Friend ReadOnly Property SelectionNamespaceManager() As XmlNamespaceManager
