@@ -1,8 +1,8 @@
 ' Stand-in for the Jet/ACE OLE DB engine (the program's own Access database): a connection that
 ' opens the file named by the OLE DB connection string's Data Source as an SQLite database
-' (the file keeps its name, e.g. Profile.mdb) through Mono's SQLite provider. JetFactory is what
-' DbProviderFactories.GetFactory("System.Data.OleDb") hands out when the program's config maps
-' that name to it.
+' (the file keeps its name, e.g. Profile.mdb) through Mono's SQLite provider. JetFactory makes
+' its connections and commands; the parts reach it through OleDbFactory (OleDb.vb), as Mono's
+' DbProviderFactories.GetFactory("System.Data.OleDb") always gives Mono's own factory.
 Option Strict Off
 Option Explicit On
 
