@@ -392,7 +392,7 @@ Namespace Scripting
             End Get
         End Property
 
-        ' Moves the position over sText (already taken from the file), counting lines.
+        ' Moves the position nCount characters on in msText (already taken from the file), counting lines.
         Private Sub Advance(ByVal nCount As Integer)
             For i As Integer = mnPos To mnPos + nCount - 1
                 If msText(i) = ControlChars.Lf Then
