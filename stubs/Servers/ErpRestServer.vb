@@ -98,12 +98,12 @@ Namespace Servers
                 Catch ex As Exception
                     Exit Do
                 End Try
-                Dim iStatus As Integer = 200
+                Dim iStatus As Integer = HttpStatusCode.OK
                 Dim sBody As String
                 Try
                     sBody = Answer(oContext.Request, iStatus)
                 Catch ex As Exception
-                    iStatus = 400
+                    iStatus = HttpStatusCode.BadRequest
                     sBody = "{""error"":{""message"":" & Quote(ex.Message) & "}}"
                 End Try
                 Dim aBytes() As Byte = Encoding.UTF8.GetBytes(sBody)
@@ -123,7 +123,7 @@ Namespace Servers
                 If sToken.Substring(sToken.IndexOf(":"c) + 1) = sPassword Then sGiven = sExpected
             End If
             If sGiven <> sExpected Then
-                iStatus = 401
+                iStatus = HttpStatusCode.Unauthorized
                 Return "{""error"":{""message"":""Authentication failed""}}"
             End If
             If oRequest.HttpMethod = "POST" AndAlso oRequest.Url.AbsolutePath.EndsWith("/accounting/invoices/search") Then
@@ -135,7 +135,7 @@ Namespace Servers
                 Dim sPosted As String = New IO.StreamReader(oRequest.InputStream).ReadToEnd()
                 Dim oCustomer As New Entry With {.Open = False, .CustomerNo = Posted(sPosted, "KundeNr"), .Name = Posted(sPosted, "Navn")}
                 Add(oCustomer)
-                iStatus = 201
+                iStatus = HttpStatusCode.Created
                 Return CustomerRow(oCustomer, New List(Of Entry))
             End If
             If oSet.Success Then
@@ -151,7 +151,7 @@ Namespace Servers
             End If
             Dim oPath As Match = Regex.Match(oRequest.Url.AbsolutePath, "/companies\(([^)]*)\)/([^/]+)$")
             If Not oPath.Success OrElse oPath.Groups(2).Value <> "customers" Then
-                iStatus = 404
+                iStatus = HttpStatusCode.NotFound
                 Return "{""error"":{""message"":""No such resource""}}"
             End If
             Dim aPicked As New List(Of Entry)

@@ -95,19 +95,19 @@ Namespace Servers
                 If iCount = 0 Then Throw New IO.EndOfStreamException()
                 iRead += iCount
             Loop
-            Dim iStatus As Integer = 200
+            Dim iStatus As Integer = HttpStatusCode.OK
             Dim sBody As String
             Try
                 Dim sAuthorization As String = ""
                 aHeaders.TryGetValue("Authorization", sAuthorization)
                 sBody = Answer(Encoding.UTF8.GetString(aBody), sAuthorization, oTls.RemoteCertificate, iStatus)
             Catch ex As Exception
-                iStatus = 500
+                iStatus = HttpStatusCode.InternalServerError
                 sBody = "<s:Fault><faultcode>s:Client</faultcode><faultstring>" & SecurityElement.Escape(ex.Message) & "</faultstring></s:Fault>"
             End Try
             Dim aAnswer() As Byte = Encoding.UTF8.GetBytes("<s:Envelope xmlns:s=""http://schemas.xmlsoap.org/soap/envelope/""><s:Body>" & sBody & "</s:Body></s:Envelope>")
-            Send(oTls, "HTTP/1.1 " & iStatus & If(iStatus = 200, " OK", If(iStatus = 401, " Unauthorized", " Internal Server Error")) & vbCrLf &
-                If(iStatus = 401, "WWW-Authenticate: Basic realm=""NAV""" & vbCrLf, "") &
+            Send(oTls, "HTTP/1.1 " & iStatus & If(iStatus = HttpStatusCode.OK, " OK", If(iStatus = HttpStatusCode.Unauthorized, " Unauthorized", " Internal Server Error")) & vbCrLf &
+                If(iStatus = HttpStatusCode.Unauthorized, "WWW-Authenticate: Basic realm=""NAV""" & vbCrLf, "") &
                 "Content-Type: text/xml; charset=utf-8" & vbCrLf & "Content-Length: " & aAnswer.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
             oTls.Write(aAnswer, 0, aAnswer.Length)
             oTls.Flush()
@@ -164,7 +164,7 @@ Namespace Servers
                         SecurityElement.Escape(oResult.ToString()) & "</GetCustomerTransactionsDataResult></GetCustomerTransactionsDataResponse>"
                 Case "ReadMultiple"
                     If sAuthorization <> "Basic " & Convert.ToBase64String(Encoding.ASCII.GetBytes(sUser & ":" & sPassword)) Then
-                        iStatus = 401
+                        iStatus = HttpStatusCode.Unauthorized
                         Return ""
                     End If
                     Dim iSize As Integer = CInt(Argument(oCall, "setSize"))

@@ -91,10 +91,10 @@ Namespace Servers
                     oNames.AddNamespace("s", "http://schemas.xmlsoap.org/soap/envelope/")
                     Dim oCall As XmlElement = CType(oRequest.SelectSingleNode("/s:Envelope/s:Body/*", oNames), XmlElement)
                     sBody = "<" & oCall.LocalName & "Response xmlns=""" & sTempUri & """>" & Answer(oCall) & "</" & oCall.LocalName & "Response>"
-                    oContext.Response.StatusCode = 200
+                    oContext.Response.StatusCode = HttpStatusCode.OK
                 Catch ex As Exception
                     sBody = "<s:Fault><faultcode>s:Client</faultcode><faultstring>" & SecurityElement.Escape(ex.Message) & "</faultstring></s:Fault>"
-                    oContext.Response.StatusCode = 500
+                    oContext.Response.StatusCode = HttpStatusCode.InternalServerError
                 End Try
                 Dim aBytes() As Byte = Encoding.UTF8.GetBytes("<s:Envelope xmlns:s=""http://schemas.xmlsoap.org/soap/envelope/""><s:Body>" & sBody & "</s:Body></s:Envelope>")
                 oContext.Response.ContentType = "text/xml; charset=utf-8"
