@@ -107,7 +107,7 @@ Public Class vbLogging
     End Sub
 
     ''' <summary>Writes one event; events more detailed than LogDetail are left out.</summary>
-    Public Sub AddLogEvent(ByVal sText As String, Optional ByVal iEventType As Integer = 8)
+    Public Sub AddLogEvent(ByVal sText As String, Optional ByVal iEventType As Integer = TraceEventType.Information)
         If iEventType > iLogDetail Then Exit Sub
         Dim sLine As String = Now.ToString("yyyy-MM-dd HH:mm:ss") & ";" & iEventType.ToString() & ";" & sHeading & ";" & sText
         If sLogPath = "" Then
