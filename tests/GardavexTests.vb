@@ -35,7 +35,7 @@ Public Class GardavexTests
                 k.CommandText = IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql"))
                 k.ExecuteNonQuery()
                 k.CommandText = "INSERT INTO DB_Profile (Constring1, Constring2, UID, PWD, DBProfile_ID, Name, ProviderType, DatabaseType, Company_ID) " &
-                    "VALUES (@c, '', 'pelnovik', '', 1, 'REMIT', 5, 0, 1)"
+                    "VALUES (@c, '', 'pelnovik', '', 1, 'REMIT', " & CInt(valdeNia.DAL.ProviderType.WCF) & ", 0, 1)"
                 Dim p As Data.Common.DbParameter = k.CreateParameter()
                 p.ParameterName = "@c"
                 p.Value = ConfigurationManager.AppSettings("Gardavex_Server") & "/PelnoVikService.svc"
