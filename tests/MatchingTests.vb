@@ -72,8 +72,8 @@ Public Class MatchingTests
                                                     {"Per Olsen", "55556666777", "30000", "Gave"}, {"Lise Berg", "44445555666", "9900", "Diverse"})
         sArchive = MatchingData.NewFile("Archive", "Profile.sql")
         Dim s As String = "UPDATE Company SET ExportOnlyMatchedPayments = 'True', ArchiveUseArchive = 1, ArchiveConnString = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sArchive & "';"
-        s = s & "UPDATE FileSetup SET EnumID = 4, FileNameIn1 = '" & sBank & "', FileSetupOut = 2, AutoMatch = 0, Log = 1, LogFilename = '" & IO.Path.Combine(MatchingData.Folder, "run.log") & "';"
-        s = s & "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Shortname, EnumID, FileSetupOut, AutoMatch) VALUES (1, 2, 'Til regnskap', 5, 1, 1); INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 2); UPDATE ClientFormat SET FormatOut = 2;"
+        s = s & "UPDATE FileSetup SET EnumID = " & CInt(valdeNia.BabelFiles.FileType.Telepay) & ", FileNameIn1 = '" & sBank & "', FileSetupOut = 2, AutoMatch = 0, Log = 1, LogFilename = '" & IO.Path.Combine(MatchingData.Folder, "run.log") & "';"
+        s = s & "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Shortname, EnumID, FileSetupOut, AutoMatch) VALUES (1, 2, 'Til regnskap', " & CInt(valdeNia.BabelFiles.FileType.coda) & ", 1, 1); INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 2); UPDATE ClientFormat SET FormatOut = 2;"
         s = s & "INSERT INTO Match_Manual (Company_ID, JumpToNext, MatchedColumns, ColumnsToEnterData, DeductMatched) VALUES (1, 0, '011111111100100000000000000000000000', '011111111100100000000000000000000000', 1);"
         s = s & MatchingData.Query(3, "2", 1, "1", "Amount", Manual & "O.Amount*100 = BB_Amount") & MatchingData.Query(4, "2", 2, "1", "Customer", Manual & "O.CustomerNo = 'BB_CustomerNo'") &
             MatchingData.Query(5, "2", 3, "1", "Invoice", Manual & "O.InvoiceNo = 'BB_InvoiceNo'") & MatchingData.Query(6, "2", 4, "1", "Name", Manual & "C.Name = 'BB_Name'") & MatchingData.Query(7, "2", 5, "1", "Item", Manual & "O.MatchID = 'BB_MyText'")

@@ -40,10 +40,10 @@ Public Class SetupTests
         Dim oProfile As New valdeNia.Profile
         Dim oSend As valdeNia.FileSetup = oProfile.FileSetups.Add()
         oSend.FileSetup_ID = 1 : oSend.FileSetupOut = 2 : oSend.ShortName = "PAY"
-        oSend.FromAccountingSystem = True : oSend.Enum_ID = 4
+        oSend.FromAccountingSystem = True : oSend.Enum_ID = valdeNia.BabelFiles.FileType.Telepay
         Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups.Add()
         oReturn.FileSetup_ID = 2 : oReturn.FileSetupOut = 1 : oReturn.ShortName = "PAY2"
-        oReturn.Enum_ID = 502 : oReturn.FileNameOut1 = "C:\out\bank.edi"
+        oReturn.Enum_ID = valdeNia.BabelFiles.FileType.PAYMUL : oReturn.FileNameOut1 = "C:\out\bank.edi"
         oReturn.SeqnoType = valdeNia.BabelFiles.SeqnoType.FromImportfile
         Dim oClient As valdeNia.Client = oSend.Clients.Add()
         oClient.ClientNo = "1001" : oClient.Name = "Acme" : oClient.KIDStart = -1
@@ -106,12 +106,12 @@ Public Class SetupTests
         Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups(2)
         Assert.Equal("PAY", oSend.ShortName)
         ' Telepay from the accounting system, pain.001 to the bank: the formats the run reads and writes.
-        Assert.Equal(33S, oSend.Enum_ID)
+        Assert.Equal(CShort(valdeNia.BabelFiles.FileType.Telepay2), oSend.Enum_ID)
         Assert.Equal("C:\in\pay.txt", oSend.FileNameIn1)
         ' The page's captions are the setup's own texts (55050).
         Assert.Equal("Security", sSecurity)
         Assert.Equal("PAY2", oReturn.ShortName)
-        Assert.Equal(88S, oReturn.Enum_ID)
+        Assert.Equal(CShort(valdeNia.BabelFiles.FileType.Pain001), oReturn.Enum_ID)
         Assert.Equal("C:\out\bank.edi", oReturn.FileNameOut1)
         ' A bank not known before is numbered from 1000 and stored at once.
         Assert.Equal(1000, oReturn.Bank_ID)
