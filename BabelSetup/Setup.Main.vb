@@ -148,7 +148,7 @@ Partial Module Setup
                 With frmWiz4_FilenameAccount
                     iFormatIndex = FindFormatIndex(True)
                     If iFormatIndex > -1 Then
-                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(0, iFormatIndex)
+                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(cNAME, iFormatIndex)
                     End If
                     .txtFromInternal.Text = oFilesetup.FileNameIn1
                     .chkBackup.CheckState = bVal(oFilesetup.BackupIn)
@@ -172,8 +172,8 @@ Partial Module Setup
                 With frmWiz6_FilenameToBank
                     iFormatIndex = FindFormatIndex(False)
                     If iFormatIndex > -1 Then
-                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(0, iFormatIndex)
-                        .lblToBank.Text = LRS(CInt(Val(aFormatsAndProfiles(21, iFormatIndex))))
+                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(cNAME, iFormatIndex)
+                        .lblToBank.Text = LRS(CInt(Val(aFormatsAndProfiles(cLabelFileexp1, iFormatIndex))))
                     End If
                     .txtToBank.Text = oFilesetup.FileNameOut1
                     .chkBackup.CheckState = bVal(oFilesetup.BackupOut)
@@ -224,7 +224,7 @@ Partial Module Setup
                 With frmWiz11_FilenameFromBank
                     iFormatIndex = FindFormatIndex(False)
                     If iFormatIndex > -1 Then
-                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(0, iFormatIndex)
+                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(cNAME, iFormatIndex)
                     End If
                     .txtFilename1.Text = oFilesetup.FileNameIn1
                     .txtFilename2.Text = oFilesetup.FileNameIn2
@@ -250,10 +250,10 @@ Partial Module Setup
                 With frmWiz13_FilenameToAccount
                     iFormatIndex = FindFormatIndex(True)
                     If iFormatIndex > -1 Then
-                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(0, iFormatIndex)
-                        ShowFilenameField(.lblFilename1, .txtFilename1, .cmdFileOpen1, aFormatsAndProfiles(21, iFormatIndex))
-                        ShowFilenameField(.lblFilename2, .txtFilename2, .cmdFileOpen2, aFormatsAndProfiles(22, iFormatIndex))
-                        ShowFilenameField(.lblFilename3, .txtFilename3, .cmdFileOpen3, aFormatsAndProfiles(23, iFormatIndex))
+                        .lblDescr.Text = LRS(60002) & " " & aFormatsAndProfiles(cNAME, iFormatIndex)
+                        ShowFilenameField(.lblFilename1, .txtFilename1, .cmdFileOpen1, aFormatsAndProfiles(cLabelFileexp1, iFormatIndex))
+                        ShowFilenameField(.lblFilename2, .txtFilename2, .cmdFileOpen2, aFormatsAndProfiles(cLabelFileexp2, iFormatIndex))
+                        ShowFilenameField(.lblFilename3, .txtFilename3, .cmdFileOpen3, aFormatsAndProfiles(cLabelFileexp3, iFormatIndex))
                     End If
                     .txtFilename1.Text = oFilesetup.FileNameOut1
                     .txtFilename2.Text = oFilesetup.FileNameOut2
@@ -294,7 +294,7 @@ Partial Module Setup
 
         aFormatsAndProfiles = LoadFormatsAndProfiles(bFromAccountingSystem, True)
         For iFormatIndex = 0 To UBound(aFormatsAndProfiles, 2)
-            If aFormatsAndProfiles(11, iFormatIndex) = oFilesetup.Enum_ID Then
+            If aFormatsAndProfiles(cEnumID, iFormatIndex) = oFilesetup.Enum_ID Then
                 Return iFormatIndex
             End If
         Next iFormatIndex
