@@ -63,7 +63,7 @@ Partial Friend Class frmClientSettings
     Private Sub lstClients_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles lstClients.SelectedIndexChanged
         Dim i As Short
         Dim iDBProfile As Integer
-        Dim sShortName As String
+        Dim lTypeText As Long
 
         If Not ClientSelected() Then
             Exit Sub
@@ -123,13 +123,13 @@ Partial Friend Class frmClientSettings
         lstProfiles.Items.Clear()
         Do While oMyDal.Reader_ReadRecord
             If CBool(oMyDal.Reader_GetString("AutoMatch", True)) Then
-                sShortName = CStr(60341)
+                lTypeText = 60341
             ElseIf CBool(oMyDal.Reader_GetString("FromAccountingSys", True)) Then
-                sShortName = CStr(60003)
+                lTypeText = 60003
             Else
-                sShortName = CStr(60004)
+                lTypeText = 60004
             End If
-            lstProfiles.Items.Add(New _MyListBoxItem(oMyDal.Reader_GetString("ShortName", True) & " (" & LRS(CLng(sShortName)) & ")", CInt(oMyDal.Reader_GetString("Filesetup_ID", True))))
+            lstProfiles.Items.Add(New _MyListBoxItem(oMyDal.Reader_GetString("ShortName", True) & " (" & LRS(lTypeText) & ")", CInt(oMyDal.Reader_GetString("Filesetup_ID", True))))
         Loop
 
         DatabaseUtils.dbGetClientNotifications(oMyDal, iClient_ID, False)
