@@ -292,7 +292,6 @@ Partial Module AutoMatch
         Dim nSum As Double = 0
         Dim nDifference As Double
         Dim iAdjustment As Integer = -1
-        Dim sSQL As String
         Dim bReturnValue As Boolean = False
 
         oPayment.MATCH_Reset()
@@ -317,8 +316,7 @@ Partial Module AutoMatch
         lNoOfInvoices = oPayment.MATCH_PossibleNumberOfInvoices
         oPayment.MATCH_FirstInvoice()
         For i = 1 To lNoOfInvoices
-            sSQL = bb_utils.PrepareSQL(sMySQL, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)), "", oClient.Name)
-            oMyERPDal.SQL = sSQL
+            oMyERPDal.SQL = bb_utils.PrepareSQL(sMySQL, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)), "", oClient.Name)
             If Not oMyERPDal.Reader_Execute(iArrayIndex) Then
                 Throw New Exception(LRSCommon(45002) & oMyERPDal.ErrorMessage)
             End If
