@@ -86,7 +86,7 @@ Partial Module Start
             bLog = Not oLog Is Nothing
             If bLog Then
                 oLog.Heading = "PelnoVik info: "
-                oLog.AddLogEvent(sShortname, 8)
+                oLog.AddLogEvent(sShortname, TraceEventType.Information)
             End If
 
             Try
@@ -129,7 +129,7 @@ Partial Module Start
                     oBabelFiles = ImportBabel(aImportInformation, oProfile, bSetupSilent, bLog, oLog, bMatchSave)
                     If bLog Then
                         For iRun = 0 To UBound(aImportInformation, 2)
-                            oLog.AddLogEvent(aImportInformation(1, iRun), 8)
+                            oLog.AddLogEvent(aImportInformation(1, iRun), TraceEventType.Information)
                         Next iRun
                     End If
                 Else
@@ -182,7 +182,7 @@ Partial Module Start
                     End If
                     If bLog Then
                         For iRun = 0 To UBound(aExportInformation, 2)
-                            oLog.AddLogEvent(aExportInformation(3, iRun), 8)
+                            oLog.AddLogEvent(aExportInformation(3, iRun), TraceEventType.Information)
                         Next iRun
                     End If
 
@@ -266,7 +266,7 @@ Partial Module Start
     Private Sub ReportImportError(ByVal sMessage As String, ByVal bSilent As Boolean, ByVal bLog As Boolean, ByVal oLog As vbLog.vbLogging)
         If bLog Then
             oLog.Heading = "PelnoVik Warning: "
-            oLog.AddLogEvent(sMessage, 4)
+            oLog.AddLogEvent(sMessage, TraceEventType.Warning)
         End If
         If Not bSilent Then
             MsgBox(sMessage, MsgBoxStyle.Exclamation, "PelnoVik")

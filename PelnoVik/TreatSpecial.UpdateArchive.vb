@@ -48,7 +48,7 @@ Partial Module TreatSpecial
 
                     If bLog = True Then
                         oBabelLog.Heading = "PelnoVik info: "
-                        oBabelLog.AddLogEvent(LRS(60245) & " CopyDataToArchive: 1", 8)
+                        oBabelLog.AddLogEvent(LRS(60245) & " CopyDataToArchive: 1", TraceEventType.Information)
                     End If
 
                 End If
