@@ -171,7 +171,7 @@ Partial Module Start
                     aExportInformation = PrepareExport(oProfile, oBabelFiles, False, bSetupSilent, bLog, oLog)
                     If Array_IsEmpty(aExportInformation) And bImport Then
                         If oBabelFiles.Count > 0 Then
-                            If oBabelFiles.Item(1).ImportFormat = 149 Then
+                            If oBabelFiles.Item(1).ImportFormat = BabelFiles.FileType.MiderelSecureEnvelope Then
                                 aExportInformation = PrepareExportSecureEnvelope(oProfile, aImportInformation)
                             End If
                         End If
