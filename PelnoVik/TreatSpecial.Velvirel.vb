@@ -3,14 +3,14 @@ Option Explicit On
 
 Partial Module TreatSpecial
     ''' <summary>
-    ''' Velvirel: imports the clients of a client file into the setup of company 1. sKlientFilePath
-    ''' and sImportFilePath are the numbers of the input and output file setups (frmClientImport's
+    ''' Velvirel: imports the clients of a client file into the setup of company 1. sFormatIn
+    ''' and sFormatOut are the numbers of the input and output file setups (frmClientImport's
     ''' "Format in" and "Format out"). The file, picked by the user, holds one client a line:
     ''' client number;name;account. Each client not yet in the input setup is added with its account,
     ''' sObsAccount as the account for what is not matched and sPattern as the invoice number's
     ''' pattern. Returns False with the reason in sErrorString.
     ''' </summary>
-    Public Function ImportClientInfoFromVelvirel(ByVal sKlientFilePath As String, ByVal sImportFilePath As String, ByVal sObsAccount As String, ByVal sPattern As String, ByVal nAllowedDifference As Double, ByVal sReminderNo As String, ByRef sErrorString As String) As Boolean
+    Public Function ImportClientInfoFromVelvirel(ByVal sFormatIn As String, ByVal sFormatOut As String, ByVal sObsAccount As String, ByVal sPattern As String, ByVal nAllowedDifference As Double, ByVal sReminderNo As String, ByRef sErrorString As String) As Boolean
         Dim oProfile As New valdeNia.Profile
         Dim oFileSetup As valdeNia.FileSetup
         Dim oClient As valdeNia.Client
@@ -27,7 +27,7 @@ Partial Module TreatSpecial
                 Return False
             End If
             oProfile.Load(1)
-            oFileSetup = oProfile.FileSetups(CInt(Val(sKlientFilePath)))
+            oFileSetup = oProfile.FileSetups(CInt(Val(sFormatIn)))
             ' A new client takes the next client and client format numbers of the company.
             For Each oSetup As valdeNia.FileSetup In oProfile.FileSetups
                 For Each oClient In oSetup.Clients
@@ -50,8 +50,8 @@ Partial Module TreatSpecial
                         oClient.ClientFormat_ID = iClientFormat_ID
                         oClient.ClientNo = Trim(aFields(0))
                         oClient.Name = Trim(aFields(1))
-                        oClient.FormatIn = CShort(Val(sKlientFilePath))
-                        oClient.FormatOut = CShort(Val(sImportFilePath))
+                        oClient.FormatIn = CShort(Val(sFormatIn))
+                        oClient.FormatOut = CShort(Val(sFormatOut))
                         oClient.NoMatchAccount = sObsAccount
                         oClient.MatchPattern = sPattern
                         oClient.Status = valdeNia.Profile.CollectionStatus.NewCol
