@@ -778,7 +778,7 @@ Partial Public Class BabelExport
                 ' Mode 8 opens for appending, and True creates the file if it is missing, so
                 ' existing content is kept. The file is created even when no line matches the
                 ' qualifier.
-                oFile = oFs.OpenTextFile(sFilenameOut, 8, True)
+                oFile = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForAppending, True)
                 For Each oImportedLine In oImportedLines
                     If oImportedLine.Qualifier = iQualifier Then
                         oFile.WriteLine(oImportedLine.Text)
