@@ -181,7 +181,7 @@ Partial Module AutoMatch
                                 End If
                                 If nUpdated = 0 Then
                                     ' no updates done to RK_Bankkonto, try insert
-                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES(" & sInvoiceNo & ", '" & oPayment.E_Account & "', TO_DATE('" & oPayment.DATE_Value & "', 'YYYYMMDD'), 1)"
+                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES(" & sInvoiceNo & ", '" & BBEncrypt(oPayment.E_Account, 95) & "', TO_DATE('" & oPayment.DATE_Value & "', 'YYYYMMDD'), 1)"
                                     oMyERPDal.SQL = sTmp
                                     If oMyERPDal.ExecuteNonQuery Then
                                     Else
@@ -291,7 +291,7 @@ Partial Module AutoMatch
                                     lKCounter = lKCounter + 1 'Count and verifyCounter
                                     'Check if exist in Kundens_bankkonto
                                     sSQL = vbNullString
-                                    sSQL = "SELECT COUNT(*) FROM ""Kundens_bankkonto"" WHERE ""Kundens_bankkonto"".Bankkontonr_ = 'BB_AccountNo' AND ""Kundens_bankkonto"".Kundenr_ = 'BB_CustomerNo'"
+                                    sSQL = "SELECT COUNT(*) AS Occurance FROM ""Kundens_bankkonto"" WHERE ""Kundens_bankkonto"".Bankkontonr_ = 'BB_AccountNo' AND ""Kundens_bankkonto"".Kundenr_ = 'BB_CustomerNo'"
                                     sSQL = Replace(sSQL, "BB_CustomerNo", oInvoice.CustomerNo, , , vbTextCompare)
                                     sSQL = Replace(sSQL, "BB_ClientName", Trim(oClient.Name), , , vbTextCompare)
                                     sSQL = Replace(sSQL, "BB_AccountNo", Trim(oPayment.E_Account), , , vbTextCompare)
@@ -356,7 +356,7 @@ Partial Module AutoMatch
                                 oPayment.MON_LocalExchRate = Replace(sRate, ".", ",")
                             Case Else
                                 bMySQLOK = True
-                                Err.Raise(19714, "UpdateERP", LRS(19713, oPayment.MON_TransferCurrency))
+                                Err.Raise(19714, "UpdateERP", LRS(19714, oPayment.MON_TransferCurrency))
                         End Select
                     End If
                 Case "EUROSOFT"
@@ -655,7 +655,7 @@ Partial Module AutoMatch
                                 ' As we have special account numbers to this
                                 ' replace spesific chars for spesific file ! :-(
                                 ' --------------------------------------------
-                                sSQL = Replace(sMySQL, "BB_Amount", Trim(oInvoice.MON_InvoiceAmount), , , vbTextCompare)
+                                sSQL = Replace(sMySQL, "BB_Amount", Trim(Str(oInvoice.MON_InvoiceAmount)), , , vbTextCompare)
                                 sSQL = Replace(sSQL, "BB_ClientNo", oClient.ClientNo, , , vbTextCompare)
                                 sSQL = Replace(sSQL, "BB_Currency", Trim(oPayment.MON_InvoiceCurrency), , , vbTextCompare)
                                 sSQL = Replace(sSQL, "BB_InvoiceIdentifier", Trim(oInvoice.InvoiceNo), , , vbTextCompare)
@@ -687,7 +687,7 @@ Partial Module AutoMatch
                                             sSQL = Replace(sSQL, "BB_InvoiceNo", Trim(oInvoice.InvoiceNo), , , vbTextCompare)
                                             sSQL = Replace(sSQL, "BB_InvoiceIdentifier", Trim(oInvoice.InvoiceNo), , , vbTextCompare)
                                         End If
-                                        If Len(oInvoice.Unique_Id) >= iKIDStart + iKIDLength Then
+                                        If Len(oInvoice.Unique_Id) >= iKIDStart + iKIDLength - 1 Then
                                             sInvoiceNo = Mid(oInvoice.Unique_Id, iKIDStart, iKIDLength)
                                             sSQL = Replace(sSQL, "BB_CustomerNo", sInvoiceNo, , , vbTextCompare)
                                         Else
@@ -757,7 +757,7 @@ Partial Module AutoMatch
                                     ' As we have special account numbers to this
                                     ' replace spesific chars for spesific file ! :-(
                                     ' --------------------------------------------
-                                    sSQL = Replace(sMySQL, "BB_Amount", Trim(oInvoice.MON_InvoiceAmount), , , vbTextCompare)
+                                    sSQL = Replace(sMySQL, "BB_Amount", Trim(Str(oInvoice.MON_InvoiceAmount)), , , vbTextCompare)
                                     sSQL = Replace(sSQL, "BB_ClientNo", oClient.ClientNo, , , vbTextCompare)
                                     sSQL = Replace(sSQL, "BB_Currency", Trim(oPayment.MON_InvoiceCurrency), , , vbTextCompare)
                                     sSQL = Replace(sSQL, "BB_InvoiceIdentifier", Trim(oInvoice.InvoiceNo), , , vbTextCompare)
@@ -811,6 +811,7 @@ Partial Module AutoMatch
 
                     End If
             End Select
+            bReturnValue = True
 
         Catch ex As Exception
 
