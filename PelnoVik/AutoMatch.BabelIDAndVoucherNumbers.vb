@@ -179,13 +179,16 @@ Partial Module AutoMatch
                     ' literal.
                     sMySQL = "Update Client Set VoucherNo = '" & Replace(sREMATFStart & iCounter.ToString(), "'", "''") & "'"
                     sMySQL = sMySQL & " WHERE ClientNo = '" & Replace(oClient.ClientNo, "'", "''") & "'"
-                    sMySQL = sMySQL & " AND Company_Id = 1"
+                    sMySQL = sMySQL & " AND Company_Id = " & lCompanyNo.ToString()
                     'Execute the SQL
                     oMyBBDal.SQL = sMySQL
                     If oMyBBDal.ExecuteNonQuery Then
                         lRecordsAffected = oMyBBDal.RecordsAffected
                     Else
-                        Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oMyBBDal.ErrorMessage)
+                        Dim sDalError As String = oMyBBDal.ErrorMessage
+                        oMyBBDal.Close()
+                        oMyBBDal = Nothing
+                        Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & sDalError)
                     End If
 
                     oMyBBDal.Close()
