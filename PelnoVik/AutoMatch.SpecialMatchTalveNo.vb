@@ -242,7 +242,7 @@ Partial Module AutoMatch
             iMatchOnAmountArrayCounter = 0
             bAmountEqual = False
             bFoundAmountSplit = False
-            sTmpSQL = PrepareSQL(sTmpSQL, oPayment, sSQLSpecial, CStr(oPayment.MON_InvoiceAmount), "", "")
+            sTmpSQL = PrepareSQL(sTmpSQL, oPayment, sSQLSpecial, Trim$(Str(oPayment.MON_InvoiceAmount)), "", "")
 
             oMyERPDal.SQL = sTmpSQL
             ' Without a rule that set bReturnValue, no query is run and bMatchOK stays False.
@@ -269,6 +269,8 @@ Partial Module AutoMatch
                                     End If
                                 End If
 
+                            Else
+                                bDiscountOK = True
                             End If
 
                             If bDiscountOK Then
