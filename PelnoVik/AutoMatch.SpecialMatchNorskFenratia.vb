@@ -78,9 +78,9 @@ Partial Module AutoMatch
                         sPayerName = Trim(oPayment.E_Name)
                     End If
                     sSQL = Replace(sSQL, "BB_Name", Replace(sPayerName, "'", "''"), 1, -1, CompareMethod.Text)
-                    ' The amount is inserted with ToString, so its text form follows the current
-                    ' culture.
-                    sSQL = Replace(sSQL, "BB_Amount", oPayment.MON_InvoiceAmount.ToString, 1, -1, CompareMethod.Text)
+                    ' The amount is inserted with Str(), so its decimal separator is always a
+                    ' period.
+                    sSQL = Replace(sSQL, "BB_Amount", Trim$(Str(oPayment.MON_InvoiceAmount)), 1, -1, CompareMethod.Text)
 
                     ' First, check for EXACT match
                     lFoundIndex = -1
@@ -264,6 +264,7 @@ Partial Module AutoMatch
                         sSQL = Replace(sMySQL, "BB_AccountNo", Replace(oPayment.E_Account, "'", "''"), 1, -1, CompareMethod.Text)
                     Else
                         bMatchFound = False
+                        Exit Function
                     End If
 
                     oMyERPDal.SQL = sSQL
@@ -706,7 +707,7 @@ Partial Module AutoMatch
                                         End If
                                         If Val(aKIDDesc(7, i)) = 10 Then
                                             If Not IsModulus10(sInvoiceGiverNo) = True Then
-                                                bContinue = True
+                                                bContinue = False
                                             End If
                                         ElseIf Val(aKIDDesc(7, i)) = 11 Then
                                             If Not IsModulus11(sInvoiceGiverNo) = True Then
