@@ -197,8 +197,9 @@ Partial Module AutoMatch
                         Do While oMyERPDal.Reader_ReadERPRecord
                             bMatchFound = False
 
-                            ' Take invoice amount A, tolerance P and ERP amount E. An ERP record
-                            ' with E between A-P and A+P does not count as a hit here. For
+                            ' Take invoice amount A, tolerance P and ERP amount E. For
+                            ' GALRATOR_LANENUMMER, an ERP record with E between A-P and A+P does
+                            ' not count as a hit here; for other rules it does. For
                             ' GALRATOR_LANENUMMER, a record above A+P is a partial hit. For
                             ' example, A=1000, P=50 and E=1200 give 950<=1200 and 1050<1200, so
                             ' the record is flagged negative and partly matched.
@@ -215,7 +216,7 @@ Partial Module AutoMatch
                                 Else
                                     ' new 11.02.2015
                                     If oPayment.Invoices(lInvoiceIndex).MON_InvoiceAmount + nPostPaidAmounts >= oMyERPDal.Amount Then
-                                        bMatchFound = False
+                                        bMatchFound = True
                                     End If
                                 End If
                             End If
@@ -275,9 +276,9 @@ Partial Module AutoMatch
                                 iMatchCounter = iMatchCounter + 1
 
                             Else
-                                ' A record that fails the amount check clears bIsLast, so no
-                                ' invoice is created from this candidate, even on its last pass.
-                                bIsLast = False
+                                ' A record that fails the amount check clears bIsLast when no
+                                ' earlier candidate for this invoice hit, so no invoice is created.
+                                If iMatchCounter = 0 Then bIsLast = False
                             End If
                             ' Only the first ERP record is read for each candidate.
                             Exit Do
@@ -667,9 +668,9 @@ Partial Module AutoMatch
 
             lBBID = CLng(TreatDorvatra.getSakerForPelnovik(sSearchString, sAppserverConnectionString).ToString)
 
-            ' The implicit conversion of nAmount follows the current culture, unlike Str() in
-            ' SpecialMatch_Galrator, so its decimal separator can differ.
-            sMySQL = Replace(Replace(sSQL, "BB_MyText", lBBID, 1, -1, CompareMethod.Text), "BB_Amount", nAmount, 1, -1, CompareMethod.Text)
+            ' nAmount is written with Str(), as in SpecialMatch_Galrator, so the decimal
+            ' separator is always a period.
+            sMySQL = Replace(Replace(sSQL, "BB_MyText", lBBID, 1, -1, CompareMethod.Text), "BB_Amount", Trim$(Str(nAmount)), 1, -1, CompareMethod.Text)
 
             oMyLocalDal.SQL = sMySQL
             If iArrayIndex = -1 Then
