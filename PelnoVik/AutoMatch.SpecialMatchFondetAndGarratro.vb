@@ -30,6 +30,7 @@ Partial Module AutoMatch
                         oInvoice.InvoiceNo = Mid(oInvoice.Unique_Id, 5)
                         oInvoice.MyField = Left(oInvoice.Unique_Id, 4)
                     Next oInvoice
+                    bReturnValue = True
 
                 End If
 
@@ -203,11 +204,10 @@ Partial Module AutoMatch
                         sTmpArray = oInvoice.Unique_Id
                         oInvoice.MATCH_ID = Left(oInvoice.Unique_Id, Len(oInvoice.Unique_Id) - 1)
                     Next oInvoice
+                    bReturnValue = True
 
                 End If
             End If
-
-            bReturnValue = True
 
         Catch ex As Exception
 
