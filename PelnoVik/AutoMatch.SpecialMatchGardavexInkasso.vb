@@ -68,10 +68,16 @@ Partial Module AutoMatch
 
 						' Check every invoicenumber in the paymentline
 						oPayment.MATCH_FirstInvoice()
+						' Both flags cover every extracted number of the payment.
+						bMatchedBefore = False
+						bMatchOK = True
 						' MATCH_NextInvoice must be called once per pass to keep
 						' MATCH_InvoiceNumber in step with i.
 						For i = 1 To oPayment.MATCH_PossibleNumberOfInvoices
 
+							If Not oMyERPDal2 Is Nothing Then
+								oMyERPDal2.Close()
+							End If
 							oMyERPDal2 = New valdeNia.DAL
 							oMyERPDal2.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 							oMyERPDal2.Company_ID = lCompanyNo
@@ -91,22 +97,21 @@ Partial Module AutoMatch
 							' and BBRET_ names are found in any case. Quotes are doubled so the
 							' value stays inside its SQL string literal.
 							sSQL = Replace(UCase(sMySQL), "BB_INVOICEIDENTIFIER", Replace(Trim(oPayment.MATCH_InvoiceNumber), "'", "''"), 1, -1, CompareMethod.Text)
-							' Here the amount is inserted as MON_InvoiceAmount.ToString, unquoted
+							' Here the amount is inserted with Str(), unquoted
 							' and unscaled, unlike the SAK and KID rules below.
-							sSQL = Replace(sSQL, "BB_Amount", oPayment.MON_InvoiceAmount.ToString, 1, -1, CompareMethod.Text)
+							sSQL = Replace(sSQL, "BB_Amount", Trim$(Str(oPayment.MON_InvoiceAmount)), 1, -1, CompareMethod.Text)
 							sSQL = Replace(sSQL, "BB_AccountNo", Replace(oPayment.E_Account.Trim(), "'", "''"), 1, -1, CompareMethod.Text)
 
 							oMyERPDal2.SQL = sSQL
 
 							If oMyERPDal2.Reader_Execute() Then
 								If oMyERPDal2.Reader_HasRows Then
-									' Both flags are reset for each extracted number that returns
-									' back-office rows.
-									bMatchedBefore = False
-									bMatchOK = True
 
 									' Hit from BackOffice database, now
 									' Open up PelnoVik ERP database
+									If Not oMyERPDal3 Is Nothing Then
+										oMyERPDal3.Close()
+									End If
 									oMyERPDal3 = New valdeNia.DAL
 									oMyERPDal3.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
 									oMyERPDal3.Company_ID = lCompanyNo
@@ -270,7 +275,9 @@ Partial Module AutoMatch
 									If bMatchOnSaksNr Then
 										' We have found (and removed) the record we sent to Gardavex from the original
 										' invoicenumber
-										oPayment.MATCH_InvoiceNumber = Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, i2)), Val(aKIDDesc(6, i2)))
+										If Not (aKIDDesc(5, i2) = "-1" Or aKIDDesc(6, i2) = "-1") Then
+											oPayment.MATCH_InvoiceNumber = Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, i2)), Val(aKIDDesc(6, i2)))
+										End If
 
 										sSQL = Replace(UCase(sMySQL), "BB_INVOICEIDENTIFIER", Replace(Trim(oPayment.MATCH_InvoiceNumber), "'", "''"), 1, -1, CompareMethod.Text)
 										' Str always uses a period and puts a leading space on
@@ -385,6 +392,7 @@ Partial Module AutoMatch
 											If Not (aKIDDesc(5, i2) = "-1" Or aKIDDesc(6, i2) = "-1") Then
 												oPayment.MATCH_InvoiceNumber = RemoveLeadingCharacters(Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, i2)), Val(aKIDDesc(6, i2))), "0")
 											End If
+											Exit For
 
 										End If
 									End If
@@ -644,6 +652,7 @@ Partial Module AutoMatch
 											If Not (aKIDDesc(5, i2) = "-1" Or aKIDDesc(6, i2) = "-1") Then
 												oPayment.MATCH_InvoiceNumber = RemoveLeadingCharacters(Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, i2)), Val(aKIDDesc(6, i2))), "0")
 											End If
+											Exit For
 
 										End If
 									End If
