@@ -75,6 +75,7 @@ Partial Module AutoMatch
                         For Each oInvoice In oPayment.Invoices
 
                             bInvoiceMatched = False
+                            sTmpInvoiceNo = ""
 
                             If Not vb_Utils.EmptyString(oInvoice.Unique_Id) Then
                                 If Left(oInvoice.Unique_Id, 1) = "8" Then
@@ -95,6 +96,11 @@ Partial Module AutoMatch
                                     sTmpInvoiceNo = vb_Utils.RemoveLeadingCharacters(sTmpInvoiceNo, "0")
 
                                 End If
+                            End If
+
+                            If Not bInvoiceMatched AndAlso vb_Utils.EmptyString(sTmpInvoiceNo) Then
+                                bProposedMatch = False
+                                Continue For
                             End If
 
                             If Not bInvoiceMatched Then
@@ -192,7 +198,7 @@ Partial Module AutoMatch
 
 
                 ' Same flow as IXDEDOR_OCR but without the shortcut for ids that start with 8, so
-                ' every invoice goes through both queries.
+                ' every invoice with a Saksnr goes through both queries.
                 Case "CONFIDE_OCR"
                     'Could also be used for other customers
                     'MONO-match against OCR, then proposed match against Saksnr but with the same name
@@ -204,6 +210,7 @@ Partial Module AutoMatch
                         sSpecialSQL = bb_utils.GetSQLFromName(1, "CONFIDE_OCR", 1, 5)
 
                         For Each oInvoice In oPayment.Invoices
+                            sTmpInvoiceNo = ""
 
                             If Not vb_Utils.EmptyString(oInvoice.Unique_Id) Then
 
@@ -216,6 +223,11 @@ Partial Module AutoMatch
                                     sTmpInvoiceNo = vb_Utils.RemoveLeadingCharacters(sTmpInvoiceNo, "0")
 
                                 End If
+                            End If
+
+                            If vb_Utils.EmptyString(sTmpInvoiceNo) Then
+                                bProposedMatch = False
+                                Continue For
                             End If
 
                             'We have some kind of SaksNr.
@@ -340,7 +352,20 @@ Partial Module AutoMatch
                         End If
                         ' Runs one query per extracted candidate. The loop does not run when
                         ' nothing was extracted.
+                        ' bMatch is set by any row that finds a specification. bOKName
+                        ' stays True only while every row of every candidate has found one.
+                        bMatch = False
+                        bOKName = True
                         For lCounter = 1 To oPayment.MATCH_PossibleNumberOfInvoices
+
+                            If Not oDal1 Is Nothing Then
+                                oDal1.Close()
+                                oDal1 = Nothing
+                            End If
+                            If Not oDal2 Is Nothing Then
+                                oDal2.Close()
+                                oDal2 = Nothing
+                            End If
 
                             '- Create a new DAL object
                             oDal1 = New valdeNia.DAL
@@ -367,7 +392,7 @@ Partial Module AutoMatch
                             ' BB_InvoiceIdentifier
                             sSQL = Replace(UCase(sMySQL), "BB_INVOICEIDENTIFIER", DoubleSqlQuotes(Trim(oPayment.MATCH_InvoiceNumber)), 1, -1, CompareMethod.Text)
                             ' BB_Amount
-                            sSQL = Replace(sSQL, "BB_Amount", oPayment.MON_InvoiceAmount.ToString, 1, -1, CompareMethod.Text)
+                            sSQL = Replace(sSQL, "BB_Amount", Trim$(Str(oPayment.MON_InvoiceAmount)), 1, -1, CompareMethod.Text)
                             ' BB_AccountNo
                             sSQL = Replace(sSQL, "BB_AccountNo", DoubleSqlQuotes(oPayment.E_Account.Trim), 1, -1, CompareMethod.Text)
 
@@ -379,11 +404,6 @@ Partial Module AutoMatch
                             ' BBRET_FREETEXT below depends on that.
                             If oDal1.Reader_Execute(-1) Then
                                 If oDal1.Reader_HasRows Then
-
-                                    ' bMatch is set by any row that finds a specification. bOKName
-                                    ' stays True only while every row in the result has found one.
-                                    bMatch = False
-                                    bOKName = True
 
                                     'must create a new object to avoid flushing the first
                                     oDal2 = New valdeNia.DAL
@@ -474,6 +494,7 @@ Partial Module AutoMatch
                                 Else
                                 End If
                             End If
+                            oPayment.MATCH_NextInvoice()
                         Next lCounter
                     End If
                     If Not oDal1 Is Nothing Then
@@ -528,8 +549,9 @@ Partial Module AutoMatch
 
                         ' Each candidate is tested against every KID definition of the same
                         ' length. A definition that passes the length and check-digit tests
-                        ' replaces MATCH_InvoiceNumber with its slice, so later definitions in
-                        ' this loop see the shortened number.
+                        ' replaces MATCH_InvoiceNumber with its slice (a start or count of -1
+                        ' keeps the whole number), so later definitions in this loop see the
+                        ' shortened number.
                         For lCounter = 1 To oPayment.MATCH_PossibleNumberOfInvoices
                             ' loop through all lenght-definitions for OCR/KID
                             For lIndex = 0 To UBound(aKIDDesc, 2)
@@ -554,7 +576,9 @@ Partial Module AutoMatch
                                         ' We have a winner
                                         ' Must send actual sequence of KIDNumber to GetCustomNew
                                         ' mid(OCRNo;start;No of KIDNumbers)
-                                        oPayment.MATCH_InvoiceNumber = Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, lIndex)), Val(aKIDDesc(6, lIndex)))
+                                        If Not (aKIDDesc(5, lIndex) = "-1" Or aKIDDesc(6, lIndex) = "-1") Then
+                                            oPayment.MATCH_InvoiceNumber = Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, lIndex)), Val(aKIDDesc(6, lIndex)))
+                                        End If
 
                                         sSQL = Replace(UCase(sMySQL), "BB_INVOICEIDENTIFIER", DoubleSqlQuotes(Trim(oPayment.MATCH_InvoiceNumber)), 1, -1, CompareMethod.Text)
                                         sSQL = Replace(sSQL, "BB_Amount", "'" & Str(oPayment.MON_InvoiceAmount / 100) & "'", 1, -1, CompareMethod.Text)
@@ -656,10 +680,10 @@ Partial Module AutoMatch
                             ' Only then is the check digit validated and the number cut down; any
                             ' other reference is accepted as extracted.
                             If aInvDesc(iDescriptionType, 0) = "True" Or oPayment.MATCH_ThisPatternIsKID = "True" Then
+                                bCDVCorrect = False
                                 ' loop through all lenght-definitions for OCR/KID
                                 For lIndex = 0 To UBound(aKIDDesc, 2)
                                     ' only evaluate definitions equal to lenght of OCR
-                                    bCDVCorrect = False
                                     ' In aKIDDesc, column 0 holds the KID length, columns 5 and 6
                                     ' the start and count of the part to keep, and column 7 the
                                     ' check-digit modulus: 10, or modulus 11 for any other value.
@@ -686,6 +710,7 @@ Partial Module AutoMatch
                                                 ' number.
                                                 oPayment.MATCH_InvoiceNumber = vb_Utils.RemoveLeadingCharacters(Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, lIndex)), Val(aKIDDesc(6, lIndex))), "0")
                                             End If
+                                            Exit For
                                         End If
                                     End If
                                 Next lIndex
@@ -971,6 +996,7 @@ Partial Module AutoMatch
                                             If Not (aKIDDesc(5, lIndex) = "-1" Or aKIDDesc(6, lIndex) = "-1") Then
                                                 oPayment.MATCH_InvoiceNumber = vb_Utils.RemoveLeadingCharacters(Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, lIndex)), Val(aKIDDesc(6, lIndex))), "0")
                                             End If
+                                            Exit For
                                         End If
                                     End If
                                 Next lIndex
