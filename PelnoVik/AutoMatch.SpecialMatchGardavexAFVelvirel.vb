@@ -184,6 +184,7 @@ Partial Module AutoMatch
                                                 bAllMatchedOnCustomer = False
                                                 ' Leaves the For Each, so later invoices on the
                                                 ' payment are not looked up.
+                                                oMyERPDal.Reader_Close()
                                                 Exit For
                                             End If
                                         Loop
@@ -334,7 +335,7 @@ Partial Module AutoMatch
                                                     oNewInvoice.MATCH_ClientNo = oMyERPDal.ClientNo
                                                 End If
                                                 If InStr(1, sMySQLErp, "BBRET_Name", CompareMethod.Text) > 0 Then
-                                                    oInvoice.MATCH_ERPName = oMyERPDal.Name
+                                                    oNewInvoice.MATCH_ERPName = oMyERPDal.Name
                                                 End If
 
 
@@ -363,7 +364,7 @@ Partial Module AutoMatch
                                                     oNewInvoice.MATCH_ClientNo = oMyERPDal.ClientNo
                                                 End If
                                                 If InStr(1, sMySQLErp, "BBRET_Name", CompareMethod.Text) > 0 Then
-                                                    oInvoice.MATCH_ERPName = oMyERPDal.Name
+                                                    oNewInvoice.MATCH_ERPName = oMyERPDal.Name
                                                 End If
                                             End If
                                             ' Running sum of the added items, compared with the
@@ -544,11 +545,12 @@ Partial Module AutoMatch
                                     If Not IsModulus11(sKID) Then bOKERP = False
                                 End If
 
-                                ' The invoice number is the slice given by rows 5 and 6. Unlike
+                                ' The invoice number is the slice given by rows 5 and 6 (a start or
+                                ' count of -1 keeps the whole KID). Unlike
                                 ' SpecialMatch_Gardavex_AF, this rule does not fill in BB_ClientNo.
                                 If bOKERP Then
                                     ' sMySQLErp is used to search for OpenItem (in ERP-Table)
-                                    sMySQLErp = Replace(sMySQL, "BB_InvoiceIdentifier", Replace(RemoveLeadingCharacters(Mid$(sKID, CInt(Val(aKIDDesc(5, i))), CInt(Val(aKIDDesc(6, i)))), "0"), "'", "''"), 1, -1, CompareMethod.Text)
+                                    sMySQLErp = Replace(sMySQL, "BB_InvoiceIdentifier", Replace(RemoveLeadingCharacters(If(aKIDDesc(5, i) = "-1" Or aKIDDesc(6, i) = "-1", sKID, Mid$(sKID, CInt(Val(aKIDDesc(5, i))), CInt(Val(aKIDDesc(6, i))))), "0"), "'", "''"), 1, -1, CompareMethod.Text)
                                     ' The customer number is filled in only if the SQL uses
                                     ' BB_CustomerNo.
                                     If InStr(1, sMySQLErp, "BB_CustomerNo", CompareMethod.Text) > 0 Then
@@ -718,6 +720,7 @@ Partial Module AutoMatch
                                                         bResult = True
                                                         ' Leaves the format loop, so the first format that
                                                         ' matched wins.
+                                                        oMyERPDal.Reader_Close()
                                                         Exit For
                                                     End If
                                                 Else
@@ -732,6 +735,7 @@ Partial Module AutoMatch
                                     Else
                                         Throw New System.Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oMyERPDal.ErrorMessage)
                                     End If
+                                    oMyERPDal.Reader_Close()
                                 Else
                                     ' Invalid KID
                                 End If
