@@ -88,7 +88,7 @@ Partial Module AutoMatch
                     End If
                 Next
 
-                If bOCRTypeOK Then
+                If bOCRTypeOK And lCounter = 1 Then
                     oPayment.MATCH_Undo()
                     oPayment.MATCH_Reset()
 
@@ -270,6 +270,7 @@ Partial Module AutoMatch
 
         Catch ex As Exception
 
+            oPayment.MATCH_Undo()
             oPayment.MATCH_Reset()
             bReturnValue = False
 
@@ -302,6 +303,7 @@ Partial Module AutoMatch
                     If oPayment.E_Account = sAccountNo Then
                         ' Hit, set match, but only if paycode=629
                         If oPayment.PayCode = "629" Then
+                            bReturnValue = True
                             oPayment.MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched
                             For Each oInvoice In oPayment.Invoices
                                 oInvoice.MATCH_Matched = True
@@ -357,7 +359,9 @@ Partial Module AutoMatch
                 If IsOCR(oPayment.PayCode) Or IsAutogiro(oPayment.PayCode) Then
                     If oPayment.MON_InvoiceCurrency = "SEK" Then
                         bReturnValue = MatchOnCustomer(oPayment, oClient, sTmp, 0, False, bUseAdjustments, aAdjustments, Nothing, , , iArrayIndex)
-                        oPayment.MATCH_HowMatched = "Avstemt på VPS løpenr."
+                        If bReturnValue Then
+                            oPayment.MATCH_HowMatched = "Avstemt på VPS løpenr."
+                        End If
                     End If
                 End If
             ElseIf sNameOfRule = "RALNEBEX_SF_NAME" Then
@@ -513,7 +517,7 @@ Partial Module AutoMatch
                                         sTmp = Replace(sTmp, "AND D.LastDateReminder = convert(datetime,'BB_Quaverel_ReminderDate',104)", "", , , CompareMethod.Text)
 
 
-                                        sTmp = bb_utils.PrepareSQL(sTmp, oPayment, sFilter, oPayment.MON_InvoiceAmount, oPayment.MATCH_InvoiceNumber)
+                                        sTmp = bb_utils.PrepareSQL(sTmp, oPayment, sFilter, Trim$(Str(oPayment.MON_InvoiceAmount)), oPayment.MATCH_InvoiceNumber)
                                         oMyERPDal.SQL = sTmp
                                         If oMyERPDal.Reader_Execute(iArrayIndex) Then
 
@@ -529,6 +533,9 @@ Partial Module AutoMatch
                                                     Exit Do
                                                 End If
                                             Loop
+                                            If bReturnValue Then
+                                                Exit For
+                                            End If
                                         Else
                                             Throw New System.Exception(LRSCommon(45002) & oMyERPDal.ErrorMessage)
                                         End If
