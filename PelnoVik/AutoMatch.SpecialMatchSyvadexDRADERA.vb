@@ -107,18 +107,18 @@ Partial Module AutoMatch
                             ' Hent Beløpet
                             sTmpBeloep = ""
                             Dim iFromPos As Integer = 0
-                            Dim iToPos As Integer = 1
+                            Dim iToPos As Integer = iPos
 
                             ' Remove everything behind word Konto
-                            iFromPos = InStr(sTermData, "KONTO")
+                            iFromPos = InStr(1, sTermData, "KONTO", CompareMethod.Text)
                             If iFromPos = 0 Then
                                 iToPos = InStr(sTermData.ToUpper, "MOTVERDI")
                                 iFromPos = InStr(sTermData.ToUpper, "ZENMETRO MARKETS")   'EN AV DE NYE MÅ FINNES
                             End If
 
-                            ' When "KONTO" is present the scan starts at position 1, so every
-                            ' digit, dot and comma from the start of the text up to "KONTO" is
-                            ' joined into the amount. Without it the scan runs from "MOTVERDI" to
+                            ' When "KONTO" is present the scan starts at the amount after the
+                            ' currency code, so every digit, dot and comma from there up to
+                            ' "KONTO" is joined into the amount. Without it the scan runs from "MOTVERDI" to
                             ' "ZENMETRO MARKETS". If that phrase is missing too, the upper bound is 0,
                             ' the loop never runs and the payment is not matched.
                             For i = iToPos To iFromPos
@@ -363,6 +363,7 @@ Partial Module AutoMatch
                         oPayment.MATCH_HowMatched = "Terminhandel"
                         'Set PayCode
                         oPayment.PayCode = "670"
+                        bReturnValue = True
 
                     End If
 
@@ -624,7 +625,7 @@ Partial Module AutoMatch
                         If bAllInvoicesMatched Then
                             ' 04.04.2018 - Check for multiple openpostings
                             oMyERPDal.SQL = sMySQLTmp
-                            If oMyERPDal.Reader_ReadRecord = True Then
+                            If oMyERPDal.Reader_Execute(iArrayIndex) Then
                                 Do While oMyERPDal.Reader_ReadRecord
                                     oInvoice.MATCH_ID = oMyERPDal.MatchID
                                     oInvoice.MATCH_MatchType = BabelFiles.MatchType.ExactOCR
