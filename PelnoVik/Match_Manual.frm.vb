@@ -330,6 +330,7 @@ Partial Friend Class frmMATCH_Manual
                     bm.Save(sTmpFolder & "\" & Environ("Username") & "tmp.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
                 End If
                 HidetxtNotificationForPrint()
+                bm.Dispose()
                 frmMATCH_ManualeMail.SetProfile(oBabelFiles.VB_Profile)
                 frmMATCH_ManualeMail.setClientName(oClient.Name)
                 frmMATCH_ManualeMail.setAttachment(sTmpFolder & "\" & Environ("Username") & "tmp.jpg")
