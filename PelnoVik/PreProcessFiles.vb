@@ -31,6 +31,7 @@ Public Class PreProcessFiles
         frmPre = New frmPreProcess
         frmPre.FileName = sFileName
         frmPre.ShowDialog()
+        frmPre.Dispose()
 
     End Sub
 
