@@ -294,10 +294,9 @@ Partial Module Start
             ' XNET - 05.02.2014
             ' Have in mind that that there could be a "left" ("girokode 50" or "girokode 70") preceeding the "UNA";
             ' It is a ";" in the chars between $N and UNA
-            If Left(sFileString, 3) <> "UNA" Then
+            If Left(sFileString, 3) <> "UNA" And InStr(sFileString, "UNA") > 0 Then
                 ' A prefix before "UNA" is cut off here and written back unchanged at the start of
-                ' the new file. A file with no "UNA" gives a negative length here and raises an
-                ' error.
+                ' the new file. A file with no "UNA" is left as it is.
                 sLeft = Left(sFileString, InStr(sFileString, "UNA") - 1)
                 sFileString = Replace(sFileString, sLeft, "")
             End If
@@ -327,10 +326,9 @@ Partial Module Start
             ' Extract UNZ (footer), remove from bottom and create new
             sUNZ = Mid(sFileString, InStr(sFileString, "'UNZ+") + 1)
             sFileString = Replace(sFileString, sUNZ, "")
-            ' Only the character at position 5 is read and raised by one, so the message count
-            ' after "UNZ+" is taken as a single digit. Example: UNZ+1+REF' becomes UNZ+2+REF',
-            ' which counts the AUTACK message added below.
-            sUNZ = Left(sUNZ, 4) & Trim(Str(Val(Mid(sUNZ, 5, 1)) + 1)) & Mid(sUNZ, 6)
+            ' The message count between "UNZ+" and the next "+" is read and raised by one.
+            ' Example: UNZ+1+REF' becomes UNZ+2+REF', which counts the AUTACK message added below.
+            sUNZ = Left(sUNZ, 4) & Trim(Str(Val(Mid(sUNZ, 5, InStr(5, sUNZ, "+") - 5)) + 1)) & Mid(sUNZ, InStr(5, sUNZ, "+"))
 
             ' Create new AUTACK-record.
             sSign = "<PRIVATE_KEY_PASSPHRASE>"
