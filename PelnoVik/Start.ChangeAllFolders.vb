@@ -32,6 +32,7 @@ Partial Module Start
         Try
             ' Only company 1 is processed. Every SELECT and UPDATE below filters on this value.
             sCompanyNo = "1"
+            sFilepathFrom = Trim(sFilepathFrom)
 
             ' The reading connection must open before anything else happens. If it fails, the DAL
             ' error text is thrown and no table is touched.
