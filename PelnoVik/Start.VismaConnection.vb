@@ -40,9 +40,9 @@ Partial Module Start
             If Val(Left(sVersion, 2)) >= 16 Then
                 ' 04.04.2019 added next If
                 If System.Configuration.ConfigurationManager.AppSettings("VismaSQLWINAUTH") = "TRUE" Then
-                    sConString = "Provider=sqloledb;Server=myServerAddress;Integrated Security=SSPI;"
+                    sConString = "Server=myServerAddress;Integrated Security=SSPI;"
                 Else
-                    sConString = "Provider=sqloledb;Server=myServerAddress;UID=UID;PWD=PWD;"
+                    sConString = "Server=myServerAddress;UID=UID;PWD=PWD;"
                 End If
                 ' The UID, PWD and myServerAddress tokens are replaced only where they follow "=".
                 ' With Integrated Security the UID and PWD replacements find nothing and leave the
@@ -174,6 +174,7 @@ Partial Module Start
                 ' Cleared so errors raised while creating the database are not reported with the
                 ' lookup SQL.
                 sSQL = ""
+                omyDal.Reader_Close()
                 ' "New" database for PelnoVik, create all tables
                 If Visma_CreateBBDb(omyDal, sBBDatabase, sSystemDatabase, sUser) Then
 
@@ -199,6 +200,8 @@ Partial Module Start
         Else
             Throw New Exception(LRSCommon(45002) & omyDal.ErrorMessage)
         End If
+
+        omyDal.Reader_Close()
 
         Exit Function
 
@@ -231,6 +234,7 @@ Visma_ProfileGroupExists_Err:
             If oMYDal.Reader_HasRows Then
                 Do While oMYDal.Reader_ReadRecord
                     sCXDatabase = oMYDal.Reader_GetString("EftDbNm", True)
+                    oMYDal.Reader_Close()
 
                     sSQL = "SELECT name FROM master.sys.databases WHERE name = N'" & Replace(sCXDatabase, "'", "''") & "'"
                     oMYDal.SQL = sSQL
