@@ -142,6 +142,7 @@ Partial Module Start
                                             ' We may have bad luck here, since we may have processed a payment or record earlier in this batch.
                                             oMyDal2 = ConnectToVismaBusinessDB(False, sTmp, True, "")
                                             oMyDal2.SQL = "set transaction isolation level read uncommitted"
+                                            oMyDal2.ExecuteNonQuery()
 
 
                                             sSQL = "SELECT * FROM " & sTable & ".dbo.BPmtLn WHERE BPmtNo = " & Visma_ToSqlInteger(sBatchNo) & " AND LnNo = " & Visma_ToSqlInteger(sPaymentNo) & " AND LnSt IN (5, 6, 7)"
@@ -186,7 +187,10 @@ Partial Module Start
                                                     End If
                                                 End If
                                             Else
-                                                Throw New Exception(LRSCommon(45002) & oMyDal.ErrorMessage)
+                                                Dim sErrorMessage2 As String = oMyDal2.ErrorMessage
+                                                oMyDal2.Close()
+                                                oMyDal2 = Nothing
+                                                Throw New Exception(LRSCommon(45002) & sErrorMessage2)
                                             End If
 
                                             oMyDal2.Reader_Close()
