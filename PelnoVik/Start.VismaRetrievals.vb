@@ -223,6 +223,9 @@ Partial Module Start
                                     ' the last row read.
                                     If oMyDal.Reader_Count = 1 Then
                                         oMyDal.Reader_Close()
+                                        bOnlyActivePaymentFound = False
+                                        bOnlyActiveFirmFound = False
+                                        sOnlyActiveFirmDbname = ""
                                         sSQL = "SELECT OnlyActiveFirm, OnlyActivePayment, FrmNo FROM " & sSystemDatabase & ".dbo." & sUserRmAcc & " WHERE Usr = '" & Replace(sUser, "'", "''") & "' AND DatabaseName = '" & Replace(sActiveCompany, "'", "''") & "' AND Origin = '" & sOrigin & "'"
 
                                         oMyDal.SQL = sSQL
@@ -406,7 +409,7 @@ Partial Module Start
             oBabelReport.VISMA_ConnectionString = oMyDal.Connectionstring
             oBabelReport.VISMA_BBDB = sBBDatabase
             ' The date and time are added so that runs at different seconds write different files.
-            oBabelReport.ExportFilename = sReportPath & "\" & sHeading & "_" & Format(Now, "yyyyMMdd") & "_" & Format(Now, "hhmmss") & ".pdf"
+            oBabelReport.ExportFilename = sReportPath & "\" & sHeading & "_" & Format(Now, "yyyyMMdd") & "_" & Format(Now, "HHmmss") & ".pdf"
             oBabelReport.BreakLevel = 4
             oBabelReport.PrinterName = ""
             oBabelReport.UseLongDate = False
