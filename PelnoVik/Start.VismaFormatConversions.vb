@@ -139,7 +139,7 @@ Partial Module Start
 		' Err.Raise leaves the function, so the return below is only reached with a known type.
 		' The message tells the user the run ends.
 		If lReturnValue = -1 Then
-			Err.Raise(35278, "VISMA_DetectTypeOfImportFile", LRS(35278, Trim(Str(lReturnValue)), sFilename) & vbCrLf & vbCrLf & "Visma Payment (PelnoVik) terminates.")
+			Err.Raise(35278, "VISMA_DetectTypeOfImportFile", LRS(35278, Trim(sFileType), sFilename) & vbCrLf & vbCrLf & "Visma Payment (PelnoVik) terminates.")
 		End If
 
 		Return lReturnValue.ToString
