@@ -109,6 +109,7 @@ Partial Module Start
                     sFilenameIn = oBabelFile.FilenameIn
                     bOnlyChangeProfileOnceOnEachAccount = True
 
+                    If Not oBabelFile.Batches Is Nothing Then
                     For Each oBatch In oBabelFile.Batches ' Batch
                         bSGSaldo_6401 = False
                         If oBatch.Payments.Count > 0 Then
@@ -737,7 +738,7 @@ Partial Module Start
                                                                     End If
                                                                 End If
 
-                                                                If Left$(oBabelFiles.Item(1).Special, 5) = "SOLVETRO_" And Not oProfile.FileSetups(oPayment.VB_FilenameOut_ID).Enum_ID = 88 Then
+                                                                If Left$(oBabelFiles.Item(1).Special, 9) = "SOLVETRO_" And Not oProfile.FileSetups(oPayment.VB_FilenameOut_ID).Enum_ID = 88 Then
                                                                     If oPayment.DnBNORTBIPayType = "ACH" And oPayment.I_CountryCode = "US" Then
                                                                         iFilesetupOut = 57
                                                                     ElseIf oPayment.VoucherType = "OCB" And oPayment.I_CountryCode = "SG" Then
@@ -1056,6 +1057,8 @@ Partial Module Start
                                         sDivision = ""
                                         sContractNo = ""
                                         sIDENT_EDI = ""
+                                        sFilenameOut2 = ""
+                                        sFilenameOut3 = ""
                                         bClientFound = False
                                         bNewOutputFile = False
                                     End If
@@ -1066,6 +1069,7 @@ Partial Module Start
                             End If
                         End If
                     Next oBatch 'batch
+                    End If
                 Next oBabelFile 'file
 
                 ' Post-processing follows the first imported file's Special, compared in upper
