@@ -78,6 +78,14 @@ Partial Module Start
                         ' insert Others
                     Else
                         Visma_ConvertFromCXtoBB = False
+                        oMyDalExe.TEST_Rollback()
+                        bTransactionOpen = False
+                        oMyDalExe.Close()
+                        oMyDal.Close()
+                        oMyDalLRS.Close()
+                        If bShowProgress Then
+                            oFrmProgress.Close()
+                        End If
                         Exit Function
                     End If
                 End If
@@ -503,7 +511,7 @@ Partial Module Start
                         ' bExportAccountId is indexed by target ProfileId, which for exports
                         ' equals ExportID. Only parameters of exports that were actually inserted
                         ' are copied.
-                        If bExportAccountId(CInt(oMyCXDal.Reader_GetString("ExportID", True))) = 1 Then ' only if this account has an Exporter
+                        If CInt(oMyCXDal.Reader_GetString("ExportID", True)) <= UBound(bExportAccountId) AndAlso bExportAccountId(CInt(oMyCXDal.Reader_GetString("ExportID", True))) = 1 Then ' only if this account has an Exporter
 
                             sTmpString = oMyCXDal.Reader_GetString("StringId", True)
                             ' "DONOTUSE" marks source parameters with no entry in the target. Any
@@ -534,6 +542,7 @@ Partial Module Start
                                     ' and all of them must give the same division.
                                     sMySQL = sMySQL & "WHERE P.ExportParameterId = " & oMyCXDal.Reader_GetString("ExportParameterId", True) & " AND P.ExportId = E.ExportId And C.ProfileId = E.ProfileId"
 
+                                    sCurrentDiv = ""
                                     oMyDal.SQL = sMySQL
                                     If oMyDal.Reader_Execute(-1) Then
                                         If oMyDal.Reader_HasRows Then
@@ -724,6 +733,11 @@ Partial Module Start
                 oMyDalLRS = Nothing
             End If
             Visma_ConvertFromCXtoBB = False
+            Pause(1)
+            If bShowProgress Then
+                oFrmProgress.Close()
+                oFrmProgress = Nothing
+            End If
             ' The rethrown message includes the last SQL built, which may be the SELECT or the
             ' INSERT that was running. The "Bank:" line is added only while sMyClientName holds a
             ' name; it is cleared at stage boundaries.
@@ -739,11 +753,6 @@ Partial Module Start
                 Else
                     Throw New Exception("Visma_ConvertFromCXtoBB" & vbCrLf & ex.Message)
                 End If
-            End If
-            Pause(1)
-            If bShowProgress Then
-                oFrmProgress.Close()
-                oFrmProgress = Nothing
             End If
         End Try
 
