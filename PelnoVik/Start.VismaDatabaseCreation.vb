@@ -107,7 +107,7 @@ Partial Module Start
 
             sSQLFirstPart = "ALTER TABLE " & sBBDatabase & ".[dbo].[bbClient]  WITH CHECK ADD  "
             sSQLFirstPart = sSQLFirstPart & "CONSTRAINT [fk_bbProfileGroup_bbClient] FOREIGN KEY([ProfileGroupId]) "
-            sSQLFirstPart = sSQLFirstPart & "References [dbo].[bbProfileGroup]([ProfileGroupId])"
+            sSQLFirstPart = sSQLFirstPart & "References " & sBBDatabase & ".[dbo].[bbProfileGroup]([ProfileGroupId])"
 
             oMyDal.SQL = sSQLFirstPart
             If Not oMyDal.ExecuteNonQuery Then
@@ -526,10 +526,11 @@ Partial Module Start
                         sMySQL = sTmp(iCntr3)
 
                         oMyDal2.SQL = sMySQL
-                        ' The return value is not checked, so a batch that reports failure without
-                        ' throwing does not stop the remaining batches or the bbUpdatedViews
-                        ' update.
-                        oMyDal2.ExecuteNonQuery()
+                        ' A batch that reports failure raises an exception, so the remaining
+                        ' batches and the bbUpdatedViews update are skipped.
+                        If Not oMyDal2.ExecuteNonQuery Then
+                            Throw New Exception(oMyDal2.ErrorMessage)
+                        End If
 
                     Next iCntr3
 
@@ -577,6 +578,11 @@ Partial Module Start
                 Throw New Exception("ERR_Visma_CreateBBFrmViews" & vbCrLf & "1034: Error in the function: Visma_CreateBBFrmViews: " & vbCrLf & "Database: " & sDatabaseName & vbCrLf & ex.Message)
             Else
                 Throw New Exception("ERR_Visma_CreateBBFrmViews" & vbCrLf & "1034: Error in the function: Visma_CreateBBFrmViews: " & vbCrLf & ex.Message)
+            End If
+        Finally
+            If Not oMyDal2 Is Nothing Then
+                oMyDal2.Close()
+                oMyDal2 = Nothing
             End If
         End Try
         ' This is reached only when no exception was raised.
