@@ -115,7 +115,9 @@ Partial Module Start
                     For j = 0 To UBound(aSplittedSQL)
                         sMySQL = aSplittedSQL(j)
                         oVBDAL.SQL = sMySQL
-                        oVBDAL.ExecuteNonQuery()
+                        If Not oVBDAL.ExecuteNonQuery() Then
+                            Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oVBDAL.ErrorMessage)
+                        End If
                     Next j
 
                 Else
@@ -134,6 +136,10 @@ Partial Module Start
 
         Catch ex As Exception
             Visma_CreateBBSystemdatabaseViews = False
+            If Not oVBDAL Is Nothing Then
+                oVBDAL.Close()
+                oVBDAL = Nothing
+            End If
             If Not EmptyString(sMySQL) Then
                 Throw New Exception("ERR_Visma_CreateBBSystemdatabaseViews" & vbCrLf & "Error in the function: Visma_CreateBBSystemdatabaseViews: " & vbCrLf & ex.Message & vbCrLf & "sMySQL: " & Left(sMySQL, 200))
             Else
@@ -311,6 +317,10 @@ Partial Module Start
                                 ' go on
                             Else
                                 Visma_UpdateRejectedInvoice = False
+                                If Not oVBDAL Is Nothing Then
+                                    oVBDAL.Close()
+                                    oVBDAL = Nothing
+                                End If
                                 Exit Try
                             End If
                         End If
