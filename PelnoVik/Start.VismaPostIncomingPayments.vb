@@ -194,7 +194,7 @@ Partial Module Start
                             bAnyPosted = False
                             bPostFinalInvoices = False
 
-                            If IsOCR(oPayment.PayCode) Or IsAutogiro(oPayment.PayCode) Or oPayment.ImportFormat = 105 Or oPayment.ImportFormat = 74 Or 501 Or oPayment.ImportFormat = 110 Or (oPayment.ImportFormat = 96 And oPayment.MON_InvoiceAmount > 0) Then
+                            If IsOCR(oPayment.PayCode) Or IsAutogiro(oPayment.PayCode) Or oPayment.ImportFormat = 105 Or oPayment.ImportFormat = 74 Or oPayment.ImportFormat = 501 Or oPayment.ImportFormat = 110 Or (oPayment.ImportFormat = 96 And oPayment.MON_InvoiceAmount > 0) Then
                                 bOCRPayment = True
 
                                 ' sMem describes the current payment for the error message built
@@ -562,7 +562,7 @@ Partial Module Start
                                                 ' ConCur is greater than 0.
                                                 If iConCurrencyNo > 0 Then
                                                     bContraCurrency = True
-                                                    sSQL = "SELECT CurTp, ISO FROM " & sVismaDatabase & ".dbo.Cur WHERE CurNo = " & iLocalCurrencyNo
+                                                    sSQL = "SELECT CurTp, ISO FROM " & sVismaDatabase & ".dbo.Cur WHERE CurNo = " & iConCurrencyNo
                                                     oMyDal.SQL = sSQL
                                                     If oMyDal.Reader_Execute Then
                                                         If oMyDal.Reader_HasRows Then
@@ -708,6 +708,8 @@ Partial Module Start
                                                             ' the arrays from index 0 for this account.
                                                             iCounter = -1
                                                             iInvoiceRulesCount = -1
+                                                            Erase aInvoiceNoRules
+                                                            iLastInvoiceRuleIndex = -1
                                                             sBankAccountNo = oMyDal.Reader_GetString("BankAcc")
                                                         End If
                                                         bUseRecord = False
@@ -973,10 +975,11 @@ Partial Module Start
                                                         iVoucherType = CInt(oMyDal.Reader_GetString("VoTp"))
                                                     Loop
                                                 End If
-                                            Else
                                                 If oMyDal.Reader_Count <> 1 Then
                                                     Throw New Exception("Visma_UpdateStatusToPostedForIncomingPayments" & vbCrLf & "35209: " & LRS(35209, sSQL, oMyDal.Reader_Count.ToString))
                                                 End If
+                                            Else
+                                                Throw New Exception(LRSCommon(45002) & oMyDal.ErrorMessage)
                                             End If
                                             oMyDal.Reader_Close()
                                         End If
@@ -1397,13 +1400,13 @@ Partial Module Start
                                                 End If
                                                 If bContraCurrency Then
                                                     dConSalesRate = Visma_GetSalesRate(iConCurrencyNo, "NOT NECESSARY", oPayment.DATE_Payment, sVismaDatabase, oMyDal)
-                                                    If iCurrencyType = 2 Then
+                                                    If iConCurrencyType = 2 Then
                                                         If iLocalCurrencyType = 2 Then
                                                             dConExchangeRate = dConSalesRate
                                                         ElseIf iLocalCurrencyType = 3 Then
                                                             dConExchangeRate = dConSalesRate
                                                         End If
-                                                    ElseIf iCurrencyType = 3 Then
+                                                    ElseIf iConCurrencyType = 3 Then
                                                         If iLocalCurrencyType = 2 Then
                                                             dConExchangeRate = dConSalesRate / 100
                                                         ElseIf iLocalCurrencyType = 3 Then
@@ -1497,7 +1500,7 @@ Partial Module Start
                                                 ' A non-zero deviation gets its own line on the
                                                 ' deviation account of the matching definition.
                                                 If Not IsEqualAmount(0, dDeviation) Then
-                                                    If EmptyString(Str(aCIDDef(13, iCounter))) Then
+                                                    If aCIDDef(13, iCounter) = 0 Then
                                                         Throw New Exception("Visma_UpdateStatusToPostedForIncomingPayments" & vbCrLf & "35292: " & LRS(35292))
                                                     End If
                                                     lTransNo = lTransNo + 1
@@ -1622,11 +1625,12 @@ Partial Module Start
                                         sSQL = sSQL & "FROM " & sVismaDatabase & ".dbo.OpCustTr O, " & sVismaDatabase & ".dbo.Cur C WHERE InvoNo = 'BB_InvoiceIdentifier' AND O.Cur = C.CurNo"
                                         bPostFinalInvoices = False
                                         ' After a successful AutoMatch, the deviation account
-                                        ' comes from the definition at iLastInvoiceRuleIndex. A
-                                        ' failed attempt is undone so no partial match remains on
+                                        ' comes from the definition at iLastInvoiceRuleIndex, or
+                                        ' from the first one when the account has no invoice rule.
+                                        ' A failed attempt is undone so no partial match remains on
                                         ' the payment.
                                         If AutoMatch.MatchOnInvoiceID(oPayment, oClient, aSearchPatterns, aKIDRules, sSQL, 1, 0, True, aRoundings, "VISMA_BUSINESS", "", False, -1, False, Nothing, False, False, "", 0, "") Then
-                                            iCounter = iLastInvoiceRuleIndex
+                                            If iLastInvoiceRuleIndex > -1 Then iCounter = iLastInvoiceRuleIndex
                                             bMatchingOK = True
                                             bPostFinalInvoices = True
                                         Else
@@ -1646,7 +1650,7 @@ Partial Module Start
                                                     sSQL = sSQL & "FROM " & sBBDatabase & ".dbo.bbPayersAcc P, " & sVismaDatabase & ".dbo.OpCustTr O, " & sVismaDatabase & ".dbo.Cur C "
                                                     sSQL = sSQL & "WHERE P.FirmNo = '" & sVismaDatabase & "' AND P.AccountNo = '" & Trim(Replace(oPayment.E_Account, "'", "''")) & "' AND P.CustomerNo = CustNo AND ROUND(RAm*100,0) = BB_Amount AND O.Cur = C.CurNo AND ISO = 'BB_Currency'"
                                                     If AutoMatch.MatchOnCustomer(oPayment, oClient, sSQL, 0, False, False, aRoundings, "VISMA_BUSINESS", "", False, -1, False) Then
-                                                        iCounter = iLastInvoiceRuleIndex
+                                                        If iLastInvoiceRuleIndex > -1 Then iCounter = iLastInvoiceRuleIndex
                                                         bMatchingOK = True
                                                         bPostFinalInvoices = True
                                                     Else
