@@ -255,9 +255,9 @@ Partial Module Start
             Next oBatch
 
             ' bVismaBatch is reset for every batch, so here it reflects only the last batch in the
-            ' file. The header-based rebuild below runs only when that last batch was neither
-            ' matched by payment reference nor marked in its own REF_Own.
-            If Not bVismaBatch Then
+            ' file. The header-based rebuild below runs only when no payment in the file was
+            ' matched by its own reference and the last batch was not marked in its own REF_Own.
+            If Not bVismaBatch And Not bVismaFormat Then
                 If oBabelFile.File_id.Length > 9 Then
                     ' with a pure referance in the header (CTRLSUM in header!!), and the batches point to independent invoice payments.
                     If oBabelFile.File_id.Substring(0, 10) = "VISMABABEL" Then
@@ -285,6 +285,8 @@ Partial Module Start
                                 'No records to update
                                 Throw New System.Exception("PelnoVik can't find the message-ID, " & oBabelFile.File_id & " in the table bbISO20022MsgId.")
                             End If
+                        Else
+                            Throw New Exception(LRSCommon(45002) & oMyDal.ErrorMessage)
                         End If
 
                         ' Since each batch may belong to a different company (1 company per customer/supplier),
@@ -514,6 +516,7 @@ Partial Module Start
                         sBody = sBody & oMyDal2.Reader_GetString("Name") & vbCrLf
                         sBody = sBody & vbCrLf & vbCrLf & LRS(61002) & " " & pidSupportMail.txtName.Text
                         sBody = sBody & vbCrLf & LRS(61003) & " " & pidSupportMail.txtPhone.Text & vbCrLf & vbCrLf
+                        pidSupportMail.Dispose()
 
                         sBody = sBody & sMsg & vbCrLf
                     Else
@@ -579,6 +582,7 @@ Partial Module Start
                             oMail.AddCCReceivers(oMyDal2.Reader_GetString("EMailCCSupport"), oMyDal2.Reader_GetString("eMailAutoDisplayName"))
                         End If
                         oMail.eMailReplyTo = oMyDal2.Reader_GetString("eMailReplyAdress")
+                        sVersion = System.Windows.Forms.Application.ProductVersion
                         oMail.Subject = "Support PelnoVik " & sVersion
                         ' Add database-file
                         If Not BB_UseSQLServer() Then
