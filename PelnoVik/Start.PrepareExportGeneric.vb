@@ -494,6 +494,7 @@ Partial Module Start
                             sPreJCL = Replace(Trim(sPreJCL), "CRLF", Chr(13) & Chr(10))
 
                             ' PostJCL may contain "%NoOfLines%";
+                            sPostJCL = ""
                             If Len(oProfile.FileSetups(Val(aExportInformation(0, iArrayLineCounter))).PostJCL) > 0 Then
                                 sPostJCL = Trim(oProfile.FileSetups(aExportInformation(0, iArrayLineCounter)).PostJCL)
                                 'Fjern CRLF i SLUTTEN av PostJCL
