@@ -41,6 +41,8 @@ Partial Module Start
         '   So far only one customer does not have clientnos on filelevel
         Dim rsArray() As String
         Dim iNoExported As Integer
+        Dim sDeleteFile(UBound(aExportInformation, 2)) As String
+        Dim sCheckedFile As String
 
         ' If the total import comes from one file, then the
         '  complete array must have one dimension only !
@@ -54,19 +56,25 @@ Partial Module Start
                 If Trim$(aExportInformation(3, i_LastExportedFile)) <> "" Then
                     iClientPos = 0
                     ' The existence check uses the split file's name, with "1" added before the
-                    ' last dot, e.g. "pay.txt" is checked as "pay1.txt".
-                    If oBabelFiles.VB_Profile.FileSetups(Val(aExportInformation(0, i_LastExportedFile))).SplitAfter450 Then
+                    ' last dot, e.g. "pay.txt" is checked as "pay1.txt". A name without a dot is
+                    ' split into that same name, so it is checked as it is.
+                    If oBabelFiles.VB_Profile.FileSetups(Val(aExportInformation(0, i_LastExportedFile))).SplitAfter450 And InStr(aExportInformation(3, i_LastExportedFile), ".") > 0 Then
                         iDotPos = InStrRev(aExportInformation(3, i_LastExportedFile), ".")
-                        oBabelExport.FILE_Name = Left(aExportInformation(3, i_LastExportedFile), (iDotPos - 1)) & "1" & Mid(aExportInformation(3, i_LastExportedFile), iDotPos)
+                        sCheckedFile = Left(aExportInformation(3, i_LastExportedFile), (iDotPos - 1)) & "1" & Mid(aExportInformation(3, i_LastExportedFile), iDotPos)
                     Else
-                        oBabelExport.FILE_Name = aExportInformation(3, i_LastExportedFile)
+                        sCheckedFile = aExportInformation(3, i_LastExportedFile)
                     End If
+                    oBabelExport.FILE_Name = sCheckedFile
                     oBabelExport.FILE_OverWrite = aExportInformation(6, i_LastExportedFile)
                     oBabelExport.FILE_WarningIfExists = aExportInformation(7, i_LastExportedFile)
 
                     oBabelExport.VB_Version = GetVersion(False)
 
-                    If oBabelExport.FILE_Exists Then
+                    If Array.IndexOf(sDeleteFile, sCheckedFile) > -1 Then
+                        ' An earlier column overwrites this file already, so it is not asked for again.
+                        sDeleteFile(i_LastExportedFile) = sCheckedFile
+                        bOverWriteAllExports = False
+                    ElseIf oBabelExport.FILE_Exists Then
                         If oBabelExport.FILE_OverWrite Then
                             If oBabelExport.FILE_WarningIfExists Then
                                 frmFileExists.lblText.Text = oBabelExport.FILE_MessageIfExists & vbCrLf & _
@@ -82,6 +90,7 @@ Partial Module Start
                                 ' and 28.
                                 Select Case Val(Trim$(aExportInformation(1, i_LastExportedFile)))
                                     Case 1, 4, 6, 7, 28
+                                        frmFileExists.cmdAppend.Enabled = True
                                         ' APPEND not allowed for Visma Integrator files or CREMUL
                                     Case Else
                                         frmFileExists.cmdAppend.Enabled = False
@@ -98,9 +107,9 @@ Partial Module Start
                                     Case "APPEND"
                                         bOverWriteAllExports = False
                                     Case "OVERWRITE"
-                                        ' The file is deleted now, before any export runs, so the
+                                        ' The file is deleted just before this column is exported, so the
                                         ' export starts a new file.
-                                        oBabelExport.FILE_Delete()
+                                        sDeleteFile(i_LastExportedFile) = sCheckedFile
                                         bOverWriteAllExports = False
                                     Case "TERMINATE"
                                         bOverWriteAllExports = True
@@ -109,7 +118,7 @@ Partial Module Start
                             Else
                                 ' The file is overwritten without asking, because no warning is
                                 ' configured.
-                                oBabelExport.FILE_Delete()
+                                sDeleteFile(i_LastExportedFile) = sCheckedFile
                                 bOverWriteAllExports = False
                             End If
                         Else
@@ -219,6 +228,15 @@ Partial Module Start
                                 oBabelExport.BabelLog = oBabelLog
 
                                 oBabelExport.Silent = bSilent
+
+                                If sDeleteFile(i_LastExportedFile) <> "" Then
+                                    oBabelExport.FILE_Name = sDeleteFile(i_LastExportedFile)
+                                    oBabelExport.FILE_Delete()
+                                    oBabelExport.FILE_Name = aExportInformation(3, i_LastExportedFile)
+                                    For lCounter = i_LastExportedFile + 1 To UBound(sDeleteFile)
+                                        If sDeleteFile(lCounter) = sDeleteFile(i_LastExportedFile) Then sDeleteFile(lCounter) = ""
+                                    Next lCounter
+                                End If
 
                                 ' Import the stuff else if (as done in elseif, any import, but book against KontantAvstemming
                                 '-----------------------------------------------
