@@ -82,6 +82,7 @@ Partial Module Start
                             End If
                         Loop
                         FileClose(iFileNo)
+                        iFileNo = 0
 
                         ' Find highest Current Client Counter
                         For Each oFilesetup In oProfile.FileSetups
@@ -224,6 +225,7 @@ Partial Module Start
         Exit Function
 
 ErrorHandler:
+        If iFileNo <> 0 Then FileClose(iFileNo)
         Err.Raise(Err.Number, "CheckDnBTBIW_AccountsFile", Err.Description)
 
     End Function
@@ -256,11 +258,10 @@ ErrorHandler:
                         Do While bContinue
                             ' With SplitAfter450 the parts are numbered before the extension,
                             ' "out.txt" giving out1.txt, out2.txt and so on. Deleting stops at
-                            ' the first missing number, so parts after a gap stay.
-                            If oLocalprofile.FileSetups(Val(aExportInformation(0, i))).SplitAfter450 Then
+                            ' the first missing number, so parts after a gap stay. A name without
+                            ' a dot keeps its parts in that same name.
+                            If oLocalprofile.FileSetups(Val(aExportInformation(0, i))).SplitAfter450 And InStr(aExportInformation(3, i), ".") > 0 Then
                                 nCounter = nCounter + 1
-                                ' The name needs a dot. Without one, Left gets a negative
-                                ' length and the Catch ends cleanup for all remaining entries.
                                 nExtPos = CShort(InStrRev(aExportInformation(3, i), "."))
                                 sFilename = Left(aExportInformation(3, i), nExtPos - 1) & Trim(Str(nCounter)) & Mid(aExportInformation(3, i), nExtPos)
                             Else
