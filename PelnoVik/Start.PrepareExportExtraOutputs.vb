@@ -467,7 +467,7 @@ Partial Module Start
                     ' wrote.
                     ReDim Preserve aTmpArray(iArrayNumber, iConnected)
 
-                    For q = 0 To iArrayNumber - 1
+                    For q = 0 To iArrayNumber
                         ' Each matched entry is copied iBankCounter + 1 columns to the right. With
                         ' 2 clients, entry 0 lands in column 2, which leaves columns 0 and 1 for
                         ' the client entries.
@@ -491,7 +491,7 @@ Partial Module Start
                 sCustomvalue = vb_Utils.ReplaceDateTimeStamp(Trim(oProfile.Custom1Value))
                 For iMyCounter = 0 To iBankCounter
 
-                    For q = 0 To iArrayNumber - 1
+                    For q = 0 To iArrayNumber
                         ' Each client entry starts as a copy of the last column and is then given
                         ' its own format, active flag, file name and client number.
                         aTmpArray(q, iMyCounter) = aTmpArray(q, iConnected)
@@ -554,7 +554,7 @@ Partial Module Start
 
                     ReDim Preserve aTmpArray(iArrayNumber, iConnected)
 
-                    For q = 0 To iArrayNumber - 1
+                    For q = 0 To iArrayNumber
                         ' The copy is read from aFromPrepareExport. After the ReDim that array is
                         ' separate, so it still holds the unchanged source values.
                         aTmpArray(q, iConnected) = aFromPrepareExport(q, iMyCounter)
