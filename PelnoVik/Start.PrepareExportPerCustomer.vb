@@ -68,8 +68,8 @@ Partial Module Start
                                 If sClientArray(iClient) = oPayment.I_Account Then
                                     bFound = True
                                     ' When an account is seen again, iClientAccount is set to its
-                                    ' array index only, not to the index plus iClientBase.
-                                    iClientAccount = iClient
+                                    ' array index plus iClientBase.
+                                    iClientAccount = iClient + iClientBase
                                     Exit For
                                 End If
                             Next iClient
@@ -104,9 +104,9 @@ Partial Module Start
                     ElseIf i = 4 Then
                         aFromPrepareExport(i, x) = sClientArray(x)
                     ElseIf i = 9 Then
-                        ' Row 9 holds the plain column index, without iClientBase, e.g. "002" for
-                        ' column 2.
-                        aFromPrepareExport(i, x) = PadLeft(Trim$(Str(x)), 3, "0")
+                        ' Row 9 holds the column index plus iClientBase, e.g. "010" for
+                        ' column 2 with iClientBase 8.
+                        aFromPrepareExport(i, x) = PadLeft(Trim$(Str(x + iClientBase)), 3, "0")
                     Else
                         ' Column 0 is processed first and its other rows are left unchanged, so
                         ' every copy takes the same settings.
@@ -270,12 +270,12 @@ ErrPrepareExportGardavex_AF:
             For iColumn = 0 To UBound(aFromPrepareExport, 2)
                 If Val(aFromPrepareExport(1, iColumn)) = 60 Then
                     'We are at Replace fields
-                    sFilename = aFromPrepareExport(lCounter, iColumn)
+                    sFilename = aFromPrepareExport(3, iColumn)
                     'Add XXXYYYZZZ before .PAY and .M10
                     iPos1 = InStrRev(sFilename, "\", -1, CompareMethod.Text)
-                    iPos2 = InStrRev(Mid(sFilename, iPos1), ".", -1, CompareMethod.Text)
-                    If iPos2 > 1 Then
-                        sNewName = Left(sFilename, iPos1 + iPos2 - 2) & "XXXYYYZZZ" & Mid(sFilename, iPos1 + iPos2 - 1)
+                    iPos2 = InStrRev(Mid(sFilename, iPos1 + 1), ".", -1, CompareMethod.Text)
+                    If iPos2 > 0 Then
+                        sNewName = Left(sFilename, iPos1 + iPos2 - 1) & "XXXYYYZZZ" & Mid(sFilename, iPos1 + iPos2)
                     Else
                         sNewName = Left(sFilename, iPos1 - 1) & "XXXYYYZZZ" & Mid(sFilename, iPos1)
                     End If
@@ -401,6 +401,12 @@ ErrPrepareExportGardavex_AF:
                     ' Check if this full name is allready set up
                     If Array_IsEmpty(sCompanyNoArray) Then
                         bFound = False
+                        oPayment.Exported = True
+                        If sCompanyNo = "US" Then
+                            oPayment.VoucherType = "TBI"
+                        Else
+                            oPayment.VoucherType = "TP+"
+                        End If
                     Else
                         For iClient = 0 To UBound(sCompanyNoArray)
                             If sCompanyNo = "US" Then
@@ -449,7 +455,7 @@ ErrPrepareExportGardavex_AF:
             For x = 0 To UBound(aFromPrepareExport, 2)
                 For i = 0 To UBound(aFromPrepareExport, 1)
                     If i = 3 Then
-                        If sCompanyNoArray(x) = "TBI" Then
+                        If sCompanyNoArray(x) = "TBIGEN" Then
                             aFromPrepareExport(i, x) = Left(sOrgFilename, InStr(sOrgFilename, ".") - 1) & "GEN." & Mid(sOrgFilename, InStr(sOrgFilename, ".") + 1)
                         Else
                             ' The format name goes before the first dot, e.g. "pay.txt" with
