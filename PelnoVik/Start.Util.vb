@@ -254,10 +254,10 @@ Partial Module Start
                     sNewFilename = aImportInformation(1, iCounter)
 
                     'Let the suffix .Xxx be .old instead
-                    If InStr(sNewFilename, ".") > 0 Then
-                        ' The name is cut at the first dot anywhere in the full string and "old"
+                    If InStr(InStrRev(sNewFilename, "\") + 1, sNewFilename, ".") > 0 Then
+                        ' The name is cut at the first dot in the file name part and "old"
                         ' is appended. For example, "C:\in\pay.2.txt" becomes "C:\in\pay.old".
-                        sNewFilename = Left$(sNewFilename, InStr(sNewFilename, ".")) & "old"
+                        sNewFilename = Left$(sNewFilename, InStr(InStrRev(sNewFilename, "\") + 1, sNewFilename, ".")) & "old"
                     Else
                         sNewFilename = sNewFilename & ".old"
                     End If
@@ -341,6 +341,7 @@ Partial Module Start
 
                 End If
             Next oFileSetup
+            If Not bContinue Then Return Nothing
 
         Loop
 
@@ -442,7 +443,7 @@ Partial Module Start
         'Replace the number in the filename
         'Check the new profileno for length and number
         ' Added in 9.9. 02
-        If Len(sClientNo) = iLenOfProfilesNo Or (Left$(sClientNo, 2) = "F\" Or Left$(sClientNo, 2) = "K\" And Len(sClientNo) = 13) Then
+        If Len(sClientNo) = iLenOfProfilesNo Or ((Left$(sClientNo, 2) = "F\" Or Left$(sClientNo, 2) = "K\") And Len(sClientNo) = 13) Then
             'OK
             sNewFilename = Left$(sFilenameMal, iStartPos - 1)
             sNewFilename = sNewFilename & sClientNo
@@ -476,6 +477,7 @@ Partial Module Start
         iNunberOfNotExported = 0
 
         For Each oBabelFile In oBabelFiles
+            If Not oBabelFile.Batches Is Nothing Then
             For Each oBatch In oBabelFile.Batches
                 For Each oPayment In oBatch.Payments
                     If Not oPayment.Exported Then
@@ -492,6 +494,7 @@ Partial Module Start
                     End If
                 Next oPayment
             Next oBatch
+            End If
         Next oBabelFile
 
         If iNunberOfNotExported > 0 Then
