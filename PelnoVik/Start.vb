@@ -106,9 +106,9 @@ Partial Module Start
             ' If so add the file(s) to the list
             If RetrieveControlSumDatabase(dImportStartDate, sCompanyID) = nControlSum Then
 
-                ' Date and time are tested as two separate conditions.
-                sSQL = "SELECT BabelFile_ID FROM Babelfile WHERE Company_ID = " & sCompanyID & " AND ImportDate >= '"
-                sSQL = sSQL & DateToString(dImportStartDate) & "' AND ImportTime >= '" & Format(dImportStartDate, "HHmmss") & "'"
+                ' Later dates are taken whole; on the start date only times from the start time on.
+                sSQL = "SELECT BabelFile_ID FROM Babelfile WHERE Company_ID = " & sCompanyID & " AND (ImportDate > '"
+                sSQL = sSQL & DateToString(dImportStartDate) & "' OR (ImportDate = '" & DateToString(dImportStartDate) & "' AND ImportTime >= '" & Format(dImportStartDate, "HHmmss") & "'))"
 
                 oDb.SQL = sSQL
 
@@ -421,7 +421,7 @@ Partial Module Start
             outpath = sPath & "/" & Left(sFilename, 3) & "_*.Dat"
 
             sErrorString = "Before removing old splitted files"
-            Dim aOldFiles As String() = Directory.GetFiles(sPath, sOrigFilename)
+            Dim aOldFiles As String() = Directory.GetFiles(sPath, Left(sOrigFilename, 3) & "_*.Dat")
             For Each sTmp In aOldFiles
 
                 ' Earlier parts are recognised by an underscore followed by a digit from 1 to 9
@@ -452,7 +452,7 @@ Partial Module Start
                 tsIn.Close()
                 tsIn = Nothing
                 'If we cant find the <?xml tag, there is only one file to deliver.
-                If stotdata.Substring(10).IndexOf("<?xml version=") = -1 Then
+                If Len(stotdata) <= 10 OrElse stotdata.Substring(10).IndexOf("<?xml version=") = -1 Then
                     sErrorString = "One file only discovered"
                     Return True
                 Else
@@ -603,7 +603,9 @@ Partial Module Start
                 Loop
             End If
         Else
-            Throw New Exception(LRSCommon(45002) & oDb.ErrorMessage)
+            sSQL = LRSCommon(45002) & oDb.ErrorMessage
+            oDb.Close()
+            Throw New Exception(sSQL)
         End If
 
         If bReturnValue Then
@@ -626,7 +628,9 @@ Partial Module Start
                     bReturnValue = False
                 End If
             Else
-                Throw New Exception(LRSCommon(45002) & oDb.ErrorMessage)
+                sSQL = LRSCommon(45002) & oDb.ErrorMessage
+                oDb.Close()
+                Throw New Exception(sSQL)
             End If
             ' If no record has a FileType, nothing is filtered.
             If i = -1 Then bReturnValue = False
@@ -670,10 +674,14 @@ Partial Module Start
                                 ' the "<" before "/FileType>". For example,
                                 ' "<FileType>XYZ</FileType>" gives start 10, stop 14 and length 3,
                                 ' so the value is "XYZ". If the closing tag lies beyond the first
-                                ' 2000 characters, iPosStop is -1 and Substring throws.
+                                ' 2000 characters, iPosStop is -1 and the file is kept.
                                 iPosStart = sDataToParse.IndexOf("FileType") + 9
                                 iPosStop = sDataToParse.IndexOf("/FileType>")
-                                sFiletype = sDataToParse.Substring(iPosStart, iPosStop - iPosStart - 1)
+                                If iPosStop > iPosStart Then
+                                    sFiletype = sDataToParse.Substring(iPosStart, iPosStop - iPosStart - 1)
+                                Else
+                                    bOKToRemove = False
+                                End If
                             Else
                                 bOKToRemove = False
                             End If
