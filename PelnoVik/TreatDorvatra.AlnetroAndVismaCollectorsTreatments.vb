@@ -408,6 +408,8 @@ Partial Module TreatDorvatra
             End If
         End Try
 
+        Return True
+
     End Function
     Public Function TreatVismaCollectors_Inkasso(ByRef oBabelFiles As valdeNia.BabelFiles, ByRef iERPArrayIndex As Integer, ByRef sSpecial As String) As Boolean
 
@@ -720,7 +722,7 @@ Partial Module TreatDorvatra
 
     End Function
     Friend Function getSakerForPelnovik(ByVal sSearchString As String, ByVal sAppserverConnectionString As String) As Integer
-        Dim iSaknr As Int16 = 0
+        Dim iSaknr As Integer = 0
 
         ' The stage code is put in front of the message to show which step failed: "0" means the
         ' connection could not be opened, and "300" means the procedure call failed. There is no
@@ -750,7 +752,7 @@ Partial Module TreatDorvatra
 
                     sErrorstring = "400"
                     ' Get outputparameter
-                    iSaknr = System.Convert.ToInt16(oparamArray.GetOutputParameter(1))
+                    iSaknr = System.Convert.ToInt32(oparamArray.GetOutputParameter(1))
                     sErrorstring = "500"
 
                 End Using
