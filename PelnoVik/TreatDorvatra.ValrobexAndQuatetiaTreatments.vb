@@ -129,11 +129,12 @@ Partial Module TreatDorvatra
                         oBatch.REF_Own = sAvtaleID
                     Else
                         'xnoerror
-                        Throw New Exception("35023: Ingen avtale-ID oppgitt for konto: oBatch.Payments.Item(1).I_Account." & vbCrLf & "Kan ikke lage korrekt OCR-fil." & vbLf & "Oppgi dette under valget klienter i PelnoVik.")
+                        Throw New Exception("35023: Ingen avtale-ID oppgitt for konto: " & oBatch.Payments.Item(1).I_Account & "." & vbCrLf & "Kan ikke lage korrekt OCR-fil." & vbLf & "Oppgi dette under valget klienter i PelnoVik.")
                     End If
 
                     For Each oPayment In oBatch.Payments
                         bOK = False
+                        sMyString = ""
                         ' Freetext is gathered only when the payment has exactly one invoice.
                         If oPayment.Invoices.Count = 1 Then
                             For Each oInvoice In oPayment.Invoices
