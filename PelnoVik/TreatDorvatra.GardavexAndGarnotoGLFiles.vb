@@ -465,6 +465,9 @@ Partial Module TreatDorvatra
                 End If
             End If
 
+            a.Close()
+            a = Nothing
+
             ' created BackupFile
             If bFilesExported Then
 
@@ -493,6 +496,10 @@ Partial Module TreatDorvatra
 
         Finally
 
+            If Not a Is Nothing Then
+                a.Close()
+                a = Nothing
+            End If
 
             If Not oaccount Is Nothing Then
                 oaccount = Nothing
