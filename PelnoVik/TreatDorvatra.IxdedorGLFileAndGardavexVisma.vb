@@ -37,6 +37,8 @@ Partial Module TreatDorvatra
         Dim sDim1 As String
         Dim bCorrectString As Boolean
         Dim sTmp As String
+        Dim bFileExisted As Boolean = False
+        Dim aUsedClients As New System.Collections.Generic.Dictionary(Of valdeNia.Client, String)
 
         Try
             ' Variables used to sum up GLBank vouchers
@@ -50,9 +52,11 @@ Partial Module TreatDorvatra
                 sFilenameOut = vb_Utils.ReplaceDateTimeStamp(sFilenameOut, False)
                 ' The file is opened for appending and created if missing, so a run that resolves
                 ' to an existing name adds lines to it rather than replacing it.
+                bFileExisted = oFileSystemObject.FileExists(sFilenameOut)
                 oFs = oFileSystemObject.OpenTextFile(sFilenameOut, IOMode.ForAppending, True, Tristate.TristateFalse)
             Else
                 sFilenameOut = vb_Utils.ReplaceDateTimeStamp(sFilenameOut, False)
+                bFileExisted = oFileSystemObject.FileExists(sFilenameOut)
                 oFs = oFileSystemObject.OpenTextFile(sFilenameOut, IOMode.ForAppending, True, Tristate.TristateFalse)
             End If
 
@@ -90,6 +94,7 @@ Partial Module TreatDorvatra
                                             nVoucherNo = CDbl(oClient.VoucherNo2) + 1
                                             sNextVoucherNo = nVoucherNo.ToString
                                             sVoucherNo = oClient.VoucherType2
+                                            aUsedClients(oClient) = sNextVoucherNo
                                             Exit For
                                         End If
                                     Next oAccount
@@ -179,6 +184,7 @@ Partial Module TreatDorvatra
                                                 nVoucherNo = CDbl(oClient.VoucherNo2) + 1
                                                 sNextVoucherNo = nVoucherNo.ToString
                                                 sVoucherNo = oClient.VoucherType2
+                                                aUsedClients(oClient) = sNextVoucherNo
                                                 Exit For
                                             End If
                                         Next oAccount
@@ -316,9 +322,14 @@ Partial Module TreatDorvatra
                 End If
             End If
 
-            ' If no line was written, the file is closed and deleted. No backup is made and no
-            ' voucher number is stored.
+            ' If no line was written, the file is closed and, if this run created it, deleted. No
+            ' backup is made and no voucher number is stored.
             If bLinesAdded Then
+                ' The stream must be closed before the file can be copied.
+                If Not oFs Is Nothing Then
+                    oFs.Close()
+                    oFs = Nothing
+                End If
                 If bAddClient Then
                     ' Add historyinformation (do not delete the file)
                     BabelFileHandling = New valdeNia.BabelFileHandling
@@ -337,10 +348,12 @@ Partial Module TreatDorvatra
                 End If
 
                 ' mark accounts used, with new voucherno
-                oClient.VoucherNo2 = sNextVoucherNo
-                ' Marking the client as changed and its parents as ChangeUnder lets Save(1)
-                ' persist the new voucher number, so the next run continues from it.
-                oClient.Status = valdeNia.Profile.CollectionStatus.Changed
+                For Each kvpClient As System.Collections.Generic.KeyValuePair(Of valdeNia.Client, String) In aUsedClients
+                    kvpClient.Key.VoucherNo2 = kvpClient.Value
+                    ' Marking each client as changed and its parents as ChangeUnder lets Save(1)
+                    ' persist the new voucher numbers, so the next run continues from them.
+                    kvpClient.Key.Status = valdeNia.Profile.CollectionStatus.Changed
+                Next kvpClient
                 oFilesetup.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
                 oBabelFiles.VB_Profile.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
                 oBabelFiles.VB_Profile.Save(1)
@@ -352,9 +365,9 @@ Partial Module TreatDorvatra
                     oFs = Nothing
                 End If
                 If bGLBank Then
-                    oFileSystemObject.DeleteFile(sFilenameOut, True)
+                    If Not bFileExisted Then oFileSystemObject.DeleteFile(sFilenameOut, True)
                 Else
-                    oFileSystemObject.DeleteFile(sFilenameOut, True)
+                    If Not bFileExisted Then oFileSystemObject.DeleteFile(sFilenameOut, True)
                 End If
 
             End If
@@ -418,6 +431,10 @@ Partial Module TreatDorvatra
                 End If
             Next i
 
+            If i > UBound(aERPInfoArray, 1) Then
+                Throw New Exception("Fant ikke ERP-oppsett for VISMA_BUSINESS.")
+            End If
+
             sUID = aERPInfoArray(i, 1, 0)
             sPWD = aERPInfoArray(i, 2, 0)
             ' The placeholders "=UID" and "=PWD" are matched case-insensitively. "User ID=UID"
@@ -468,6 +485,10 @@ Partial Module TreatDorvatra
 
             Next i
 
+            If EmptyString(sSQL) Then
+                Throw New Exception("Fant ikke SQL-en med navn GARDAVEX_GETNEXTINVOICENO")
+            End If
+
             oVismaDal.SQL = sSQL
             If oVismaDal.Reader_Execute(-1) Then
                 If oVismaDal.Reader_HasRows = True Then
@@ -481,6 +502,8 @@ Partial Module TreatDorvatra
                     ' it.
                     Throw New Exception("PelnoVik klarer ikke å utlede sist brukte bilagsnummer fra Visma Business.")
                 End If
+            Else
+                Throw New Exception(oVismaDal.ErrorMessage)
             End If
 
         Catch ex As Exception
@@ -562,7 +585,7 @@ Partial Module TreatDorvatra
                                             ' Nothing.
                                             sNewSQL = Replace(sSQL, "BB_MyText", (oInvoice.Unique_Id & "").Replace("'", "''"), , , vbTextCompare)
                                             sNewSQL = Replace(sNewSQL, "BB_ClientNo", "MIBEDEX", , , vbTextCompare)
-                                            sNewSQL = Replace(sNewSQL, "BB_Amount", oInvoice.MON_InvoiceAmount.ToString, , , vbTextCompare)
+                                            sNewSQL = Replace(sNewSQL, "BB_Amount", Trim$(Str(oInvoice.MON_InvoiceAmount)), , , vbTextCompare)
                                             oVismaDal.SQL = sNewSQL
                                             If oVismaDal.Reader_Execute(-1) Then
                                                 ' Any returned row counts as confirmation. The query
