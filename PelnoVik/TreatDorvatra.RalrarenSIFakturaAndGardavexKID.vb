@@ -338,6 +338,13 @@ Partial Module TreatDorvatra
                 Throw New valdeNia.Payment.PaymentException(ex.Message, ex)
             End If
 
+        Finally
+            ' The connection is closed on both success and failure.
+            If Not oERPDB Is Nothing Then
+                oERPDB.Close()
+                oERPDB = Nothing
+            End If
+
         End Try
 
         Return True
@@ -488,7 +495,7 @@ Partial Module TreatDorvatra
                 For Each oBatch In oBabelFile.Batches
                     For Each oPayment In oBatch.Payments
                         oPayment.PayType = "D"
-                        oPayment.PayType = "150"
+                        oPayment.PayCode = "150"
                         For Each oInvoice In oPayment.Invoices
                             ' A new freetext line is added for each invoice on every call, so
                             ' calling this twice gives each invoice two copies of REF_Own.
