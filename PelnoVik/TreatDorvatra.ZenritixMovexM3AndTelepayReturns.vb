@@ -42,11 +42,11 @@ Partial Module TreatDorvatra
                             ' Only MATCH_Final invoices are considered in every loop. Other
                             ' invoices are never checked, filled or totalled.
                             If oInvoice.MATCH_Final Then
-                                ' Unmatched final invoices are set to "MO" here, yet they raise
-                                ' bM3, which is what the fill-in below reads.
+                                ' Unmatched final invoices are set to "MO" here and raise bM2,
+                                ' which is what the fill-in below reads.
                                 If Not oInvoice.MATCH_Matched Then
                                     'Movex
-                                    bM3 = True
+                                    bM2 = True
                                     oInvoice.MyField = "MO"
                                 Else
                                     If oInvoice.MyField = "M3" Then
