@@ -107,6 +107,10 @@ Partial Module TreatDorvatra
                 Throw New Payment.PaymentException(ex.Message, ex)
             End If
 
+        Finally
+            If Not oTStream Is Nothing Then
+                oTStream.Close()
+            End If
         End Try
 
         Return True
