@@ -191,6 +191,7 @@ Partial Module TreatDorvatra
         oTStream.Close()
         oTStream = Nothing
         ofs = Nothing
+        TreatQuaneRiaTemp = bReturnValue
 
     End Function
     Public Function Treat_QuaneRiaPrepareKID(ByVal oBabelFiles As valdeNia.BabelFiles) As Boolean
