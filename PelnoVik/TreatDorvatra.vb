@@ -254,12 +254,12 @@ Partial Module TreatDorvatra
                             For Each oInvoice In oPayment.Invoices
                                 If oInvoice.MATCH_Final Then
 
-                                    sREF = oInvoice.Unique_Id
+                                    sREF = Trim(oInvoice.Unique_Id)
                                     If Not Len(Trim(sREF)) = 25 Then
                                         ' not a Ralvinex KID
                                         bRalvinex = False
                                     Else
-                                        ' Positions 15 to 24 are taken from the untrimmed value
+                                        ' Positions 15 to 24 are taken from the trimmed value
                                         ' and read with Val, which returns a Double, so ten digits
                                         ' cannot overflow. For example, "12345678901234" &
                                         ' "2000012345" & "7" gives 2000012345, which is below the
