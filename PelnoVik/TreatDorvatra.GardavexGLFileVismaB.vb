@@ -30,6 +30,7 @@ Partial Module TreatDorvatra
         Dim sOldBackupPath As String
         Dim sCurrency As String
         Dim oClient As valdeNia.Client
+        Dim oVoucherClient As valdeNia.Client = Nothing
         Dim bFound As Boolean
         Dim oFileBackup As valdeNia.BabelFileHandling
         Dim bFinalExport As Boolean = False
@@ -101,6 +102,7 @@ Partial Module TreatDorvatra
                                             sVoucherNo = (CDbl(oClient.VoucherNo2) + 1).ToString
                                             sVoucherType = oClient.VoucherType
                                             sCurrency = oAccount.CurrencyCode
+                                            oVoucherClient = oClient
                                             Exit For
                                         End If
                                     Next oAccount
@@ -140,7 +142,7 @@ Partial Module TreatDorvatra
                             sText = sText & """""" & sDelimiter
                             ' DbTxCd and CrTxCd are always "0".
                             sText = sText & """0""" & sDelimiter & """0""" & sDelimiter
-                            sText = sText & """" & sCurrency
+                            sText = sText & """" & sCurrency & """"
                             oFile.WriteLine(sText)
                             'Write credit payment record
                             sText = "" 'Nothing on first row
@@ -155,7 +157,7 @@ Partial Module TreatDorvatra
                             sText = sText & """""" & sDelimiter
                             sText = sText & """""" & sDelimiter
                             sText = sText & """0""" & sDelimiter & """0""" & sDelimiter
-                            sText = sText & """" & sCurrency
+                            sText = sText & """" & sCurrency & """"
                             oFile.WriteLine(sText)
                         End If
                     Next 'batch
@@ -187,6 +189,7 @@ Partial Module TreatDorvatra
                                                 sVoucherNo = (CDbl(oClient.VoucherNo2) + 1).ToString
                                                 sVoucherType = oClient.VoucherType
                                                 sCurrency = oAccount.CurrencyCode
+                                                oVoucherClient = oClient
                                                 Exit For
                                             End If
                                         Next oAccount
@@ -237,9 +240,9 @@ Partial Module TreatDorvatra
                                             ' The text field is limited to 50 characters, so a
                                             ' long free text can cut off the " - Ref:" part.
                                             If Len(sFreetext) > 50 Then
-                                                sText = sText & """" & Left(sFreetext, 50) & ""","
+                                                sText = sText & """" & Left(sFreetext, 50) & """" & sDelimiter
                                             Else
-                                                sText = sText & """" & sFreetext & ""","
+                                                sText = sText & """" & sFreetext & """" & sDelimiter
                                             End If
                                             ' The amount is written as an absolute value, so the
                                             ' sign is carried by the column. A negative amount
@@ -257,7 +260,7 @@ Partial Module TreatDorvatra
                                             sText = sText & """""" & sDelimiter
                                             sText = sText & """""" & sDelimiter
                                             sText = sText & """0""" & sDelimiter & """0""" & sDelimiter
-                                            sText = sText & """" & sCurrency
+                                            sText = sText & """" & sCurrency & """"
                                             oFile.WriteLine(sText)
 
 
@@ -290,7 +293,7 @@ Partial Module TreatDorvatra
                                             sText = sText & """""" & sDelimiter
                                             sText = sText & """""" & sDelimiter
                                             sText = sText & """0""" & sDelimiter & """0""" & sDelimiter
-                                            sText = sText & """" & sCurrency
+                                            sText = sText & """" & sCurrency & """"
                                             oFile.WriteLine(sText)
                                             ' This is a signed sum over all exported invoices
                                             ' across every account. sTmpI_Account holds only the
@@ -310,6 +313,8 @@ Partial Module TreatDorvatra
                     Next 'batch
                 Next oBabelFile
             End If 'If bGLBank Then
+            oFile.Close()
+            oFile = Nothing
 
             If Not bGLBank Then
                 ' Update dayTotals
@@ -337,10 +342,12 @@ Partial Module TreatDorvatra
                     bFinalExport = oFileBackup.CreateBackup()
                     oFileBackup = Nothing
                 End If
-                ' This writes the voucher number back to oClient, which is the client last matched
+                ' This writes the voucher number back to oVoucherClient, which is the client last matched
                 ' in the lookup loops. It runs only if at least one line was written.
-                oClient.VoucherNo2 = sVoucherNo
-                oClient.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
+                If Not oVoucherClient Is Nothing Then
+                    oVoucherClient.VoucherNo2 = sVoucherNo
+                    oVoucherClient.Status = valdeNia.Profile.CollectionStatus.ChangeUnder
+                End If
                 oFilesetup.Status = valdeNia.Profile.CollectionStatus.Changed
                 oBabelFiles.VB_Profile.Status = valdeNia.Profile.CollectionStatus.Changed
                 oBabelFiles.VB_Profile.Save(1)
@@ -372,6 +379,10 @@ Partial Module TreatDorvatra
             End If
 
         Finally
+            If Not oFile Is Nothing Then
+                oFile.Close()
+                oFile = Nothing
+            End If
             If Not oAccount Is Nothing Then
                 oAccount = Nothing
             End If
