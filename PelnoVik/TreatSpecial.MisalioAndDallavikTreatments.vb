@@ -158,14 +158,12 @@ Partial Module TreatSpecial
 
                                                 'counts number of records found in the database and takes
                                                 'only the first record, corresponding to the first line on balance report
-                                                iCounter = iCounter + 1
-                                                ' With two or more rows iCounter ends at 2, so the
-                                                ' address branch below runs only when exactly one
-                                                ' row came back; several rows fall through to the
-                                                ' placeholder address.
-                                                If iCounter > 1 Then
+                                                ' With two or more rows iCounter stays at 1, so the
+                                                ' address branch below uses the first row.
+                                                If iCounter >= 1 Then
                                                     Exit While
                                                 End If
+                                                iCounter = iCounter + 1
                                                 sRAW_Address1 = cnMisalio.Reader_GetString("adresse_1", True)
                                                 sRAW_Address2 = cnMisalio.Reader_GetString("adresse_2", True)
                                                 sRAW_Postalcode = cnMisalio.Reader_GetString("postnr", True)
