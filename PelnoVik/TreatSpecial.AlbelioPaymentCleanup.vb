@@ -111,10 +111,10 @@ Partial Module TreatSpecial
         For Each oBabelFile In oBabelFiles
             For Each oBatch In oBabelFile.Batches
                 For Each oPayment In oBatch.Payments
-                    ' Descriptions are looked up only when the receiving account changes, so
+                    ' Descriptions are looked up for the first payment and when the receiving account changes, so
                     ' following payments on the same account reuse aDescArray. sOldInAccount is
                     ' set only when the account is found in the profile.
-                    If oPayment.I_Account <> sOldInAccount Then
+                    If oPayment.I_Account <> sOldInAccount Or aDescArray Is Nothing Then
                         If oPayment.VB_ProfileInUse Then
                             sAccount = oPayment.I_Account
                             bAccountOK = False
