@@ -201,7 +201,7 @@ Partial Module TreatSpecial
                                             ' character before its last ':', padded to 30.
                                             ' Position 12 is never written. With the last colon at
                                             ' position 25 this is 12 characters.
-                                            sTmp = sTmp & PadRight(Mid(oTmpFreeText.Text, 13, nPos - 13), 30, " ") '10.06.2014 changed 13 from 15
+                                            sTmp = sTmp & PadRight(Mid(oTmpFreeText.Text, 13, Math.Max(nPos - 13, 0)), 30, " ") '10.06.2014 changed 13 from 15
                                         End If
                                         ' Only the first freetext of each invoice is used.
                                         Exit For
