@@ -105,7 +105,7 @@ Partial Module TreatSpecial
                                                                 ' "remove" The imported RTV file
                                                                 ' set flag for handling original file
                                                                 oBackup.BackupPath = oRTVProfile.BackupPath
-                                                                oBackup.SourceFile = sFoundFilenames(t, 0)
+                                                                oBackup.SourceFile = sFoundFilenames(0, t)
                                                                 oBackup.DeleteOriginalFile = True
                                                                 oBackup.FilesetupID = 8
                                                                 oBackup.InOut = "I"
