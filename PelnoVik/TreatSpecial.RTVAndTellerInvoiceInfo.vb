@@ -282,6 +282,7 @@ errChangeInvoiceInfoTelepay:
         Dim nBMAmount As Double
         Dim iPaymentNo, iProfileInUse As Integer
         Dim i, j As Integer
+        Dim bMatchedOnTransferred As Boolean = False
 
         On Error GoTo errSwapPaymentInfoTeller
 
@@ -310,6 +311,7 @@ errChangeInvoiceInfoTelepay:
             ElseIf iFileImportFormat = 1 And oOrigPayment.MON_InvoiceAmount = oBabelFile.MON_TransferredAmount And oBabelFile.Batches.Count = 1 Then
                 ' try TransferedAmount instead
                 bMatchingFile = False
+                bMatchedOnTransferred = True
                 Exit For
 
             Else
@@ -341,6 +343,9 @@ errChangeInvoiceInfoTelepay:
                     'Set filename
                     oPayment.VB_FilenameOut_ID = oOrigPayment.VB_FilenameOut_ID
                     oPayment.MON_InvoiceAmount = oPayment.MON_InvoiceAmount
+                    If bMatchedOnTransferred Then
+                        oPayment.MON_InvoiceAmount = oPayment.MON_TransferredAmount
+                    End If
                     oPayment.MON_TransferredAmount = oPayment.MON_TransferredAmount
                     ' The originally paid amount is taken from the invoice amount, and all three
                     ' currencies are forced to NOK.
