@@ -50,6 +50,7 @@ Partial Module TreatSpecial
         Dim sDate As String
         Dim dOrginalDate As Date
         Dim sNewFilename As String
+        Dim sDefaultFifthAccount As String
 
 
         On Error GoTo Err_Renamed
@@ -85,6 +86,7 @@ Partial Module TreatSpecial
             bOK = False
             sValueDate = ""
         End If
+        sDefaultFifthAccount = sFifthAccount
 
         For Each oFilesetup In oBabelFiles.VB_Profile.FileSetups
             If Val(oFilesetup.FileSetup_ID) = iFilesetup_ID Then
@@ -157,10 +159,11 @@ Partial Module TreatSpecial
 
                                             sAccountingKey = Trim(oBatch.Payments(1).I_Account)
                                             ' A client's Division replaces the default fifth
-                                            ' account, and the replacement stays in effect for the
-                                            ' batches that follow.
+                                            ' account; a client without one gets the default.
                                             If Not vb_Utils.EmptyString(oClient.Division) Then
                                                 sFifthAccount = Trim(oClient.Division)
+                                            Else
+                                                sFifthAccount = sDefaultFifthAccount
                                             End If
 
                                             bFirstRecord = True
@@ -267,8 +270,8 @@ Partial Module TreatSpecial
                             Else
                                 'Credit, reverse signes
                                 sLine = sLine & "-1" 'Set SIGN for first amount
-                                sLine = sLine & vb_Utils.PadLeft("-" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
-                                sLine = sLine & vb_Utils.PadLeft("-" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
+                                sLine = sLine & vb_Utils.PadLeft("-" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
+                                sLine = sLine & vb_Utils.PadLeft("-" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
                             End If
                             sLine = sLine & Space(71)
 
@@ -332,8 +335,8 @@ Partial Module TreatSpecial
                                 sLine = sLine & vb_Utils.PadLeft("-" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
                             Else
                                 sLine = sLine & " 1"
-                                sLine = sLine & vb_Utils.PadLeft("+" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
-                                sLine = sLine & vb_Utils.PadLeft("+" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
+                                sLine = sLine & vb_Utils.PadLeft("+" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
+                                sLine = sLine & vb_Utils.PadLeft("+" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
                             End If
                             sLine = sLine & Space(71)
 
@@ -372,12 +375,12 @@ Partial Module TreatSpecial
                     End If
                 End If
 
-                ' The voucher number is put in front of the first "." anywhere in the path. For
+                ' The voucher number is put in front of the file name's extension, if any. For
                 ' example, GL.dat with voucher 124 becomes GL_124.dat. Because it is the last
                 ' voucher assigned, a file covering several clients carries only the last one.
                 If bOK Then
                     ' add invoice number to the filename
-                    sNewFilename = Left(sFilename, InStr(sFilename, ".", CompareMethod.Binary) - 1) & "_" & sVoucherNo & Mid(sFilename, InStr(sFilename, ".", CompareMethod.Binary))
+                    sNewFilename = Left(sFilename, Len(sFilename) - Len(System.IO.Path.GetExtension(sFilename))) & "_" & sVoucherNo & System.IO.Path.GetExtension(sFilename)
                     ' If the filename contains a § or a $, then insert the client number;
                     sNewFilename = Replace(sNewFilename, "$", oClient.ClientNo)
                     ' oClient is the module-level loop variable as it stands after the batch loop.
@@ -422,7 +425,13 @@ Partial Module TreatSpecial
 Err_Renamed:
 
         ' The error is rethrown with this function's name as its source.
-        Err.Raise(Err.Number, "TreatTorsatiaGLFile", Err.Description)
+        Dim iErrNumber As Integer = Err.Number
+        Dim sErrDescription As String = Err.Description
+        If Not t Is Nothing Then
+            t.Close()
+            t = Nothing
+        End If
+        Err.Raise(iErrNumber, "TreatTorsatiaGLFile", sErrDescription)
 
 
     End Function
