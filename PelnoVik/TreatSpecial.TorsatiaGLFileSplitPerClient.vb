@@ -99,6 +99,7 @@ Partial Module TreatSpecial
         Dim bTorsatiafound As Boolean
         Dim sTempBudget As String
         Dim dDate As Date
+        Dim sDefaultDivision As String
 
         On Error GoTo ERR_TreatTorsatiaGLFileperClient
 
@@ -124,6 +125,7 @@ Partial Module TreatSpecial
             bTorsatiafound = False
             sTempBudget = ""
         End If
+        sDefaultDivision = sDivision
 
         ' Only the file setup whose ID matches iFilesetup_ID is processed. Val allows the stored
         ' ID to be text.
@@ -189,11 +191,13 @@ Partial Module TreatSpecial
 
 
                                 ' The account lookup runs only when the batch account differs from
-                                ' the last matched one. Consecutive batches on the same account
+                                ' the last matched one; after a failed lookup it runs again.
+                                ' Consecutive batches on the same matched account
                                 ' reuse the GL numbers, dimensions and bFileReturn from the
                                 ' previous lookup.
                                 If sOldAccount <> oBatch.Payments.Item(1).I_Account Then
                                     bFileReturn = False
+                                    sOldAccount = vbNullString
                                     For Each oaccount In oClient.Accounts
                                         If oBatch.Payments.Item(1).I_Account = oaccount.Account Or oBatch.Payments.Item(1).I_Account = oaccount.ConvertedAccount Then
                                             ' copy relevant info from Account-object
@@ -215,6 +219,8 @@ Partial Module TreatSpecial
                                             If EmptyString(oClient.Division) = False Then
                                                 sDivision = Trim(oClient.Division)
 
+                                            Else
+                                                sDivision = sDefaultDivision
                                             End If
                                             bFileReturn = True
 
@@ -318,8 +324,8 @@ Partial Module TreatSpecial
                                         sCurrLine = sCurrLine & PadLeft("+" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
                                     Else
                                         sCurrLine = sCurrLine & "-" & "1" '-
-                                        sCurrLine = sCurrLine & PadLeft("-" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
-                                        sCurrLine = sCurrLine & PadLeft("-" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
+                                        sCurrLine = sCurrLine & PadLeft("-" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
+                                        sCurrLine = sCurrLine & PadLeft("-" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
                                     End If
                                     sCurrLine = sCurrLine & Space(71)
                                     ' sFreeText is set only on this branch. The credit line below
@@ -380,8 +386,8 @@ Partial Module TreatSpecial
                                         sCurrLine = sCurrLine & PadLeft("-" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
                                     Else
                                         sCurrLine = sCurrLine & " " & "1" '+
-                                        sCurrLine = sCurrLine & PadLeft("+" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
-                                        sCurrLine = sCurrLine & PadLeft("+" & Trim(Str(oBatch.MON_InvoiceAmount)), 20, " ")
+                                        sCurrLine = sCurrLine & PadLeft("+" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
+                                        sCurrLine = sCurrLine & PadLeft("+" & Trim(Str(-oBatch.MON_InvoiceAmount)), 20, " ")
                                     End If
                                     sCurrLine = sCurrLine & Space(71)
                                     If sSpecial = "TORSATIA" And oBabelFile.ImportFormat = BabelFiles.FileType.Backup_Andre Then
@@ -421,11 +427,10 @@ Partial Module TreatSpecial
                         End If
                     End If
 
-                    ' "_" and the voucher number go before the first "." in the whole path. For
+                    ' "_" and the voucher number go before the file name's extension, if any. For
                     ' example, "C:\out\GL_0123.txt" with voucher 1042 becomes
-                    ' "C:\out\GL_0123_1042.txt". A path with no "." makes Left get length -1 and
-                    ' raise an error.
-                    sDestinationfile = Left$(sNewGLFilename, InStr(sNewGLFilename, ".") - 1) & "_" & sNewVoucherNo & Mid(sNewGLFilename, InStr(sNewGLFilename, "."))
+                    ' "C:\out\GL_0123_1042.txt".
+                    sDestinationfile = Left$(sNewGLFilename, Len(sNewGLFilename) - Len(System.IO.Path.GetExtension(sNewGLFilename))) & "_" & sNewVoucherNo & System.IO.Path.GetExtension(sNewGLFilename)
                     sDestinationfile = Replace(sDestinationfile, "$", oClient.ClientNo, 1, -1)
                     sDestinationfile = Replace(sDestinationfile, "§", oClient.ClientNo, 1, -1)
 
@@ -474,6 +479,10 @@ Partial Module TreatSpecial
 ERR_TreatTorsatiaGLFileperClient:
 
         ' Errors are raised again with this function as the source.
+        If Not ftF Is Nothing Then
+            ftF.Close()
+            ftF = Nothing
+        End If
         Err.Raise(Err.Number, "TreatTorsatiaGLFileSplitPerClient", Err.Description)
 
     End Function
