@@ -453,6 +453,7 @@ ERR_TreatVALMELOR:
             ' visited again in this loop.
             nLast = oBabelFile.Batches.Count
             For nBatch = 1 To nLast
+                oBatch = oBabelFile.Batches(nBatch)
                 nBatchNo = oBatch.Index
                 ' set company account number to be used for each CAD payment as extra3
                 For Each oPayment In oBatch.Payments
