@@ -106,66 +106,66 @@ Partial Module TreatSpecial
                         If InStr(UCase(sAdr2), "$") > 0 Then
                             sAdr2 = Replace(sAdr2, "$", "Å")
                         End If
-                        ' The form is matched in upper case. Replace then removes every occurrence
-                        ' of it, not only the leading or trailing one, and leaves the whole name
-                        ' in upper case. The name is recased later because s is now set. The
+                        ' The form is matched in upper case. Only the leading or trailing form is
+                        ' then removed, and the whole name is left in upper case. The name is
+                        ' recased later because s is now set. The
                         ' removed form is kept in s so it can be written after the name.
                         If Left(UCase(sName), 3) = "AS " Then
                             s = "AS"
-                            sName = Replace(UCase(sName), "AS ", "")
+                            sName = Mid(UCase(sName), 4)
                         ElseIf Left(UCase(sName), 3) = "AL " Then
                             s = "AL"
-                            sName = Replace(UCase(sName), "AL ", "")
+                            sName = Mid(UCase(sName), 4)
                         ElseIf Left(UCase(sName), 4) = "ASA " Then
                             s = "ASA"
-                            sName = Replace(UCase(sName), "ASA ", "")
+                            sName = Mid(UCase(sName), 5)
                         ElseIf UCase(Left(UCase(sName), 4)) = "ANS " Then
                             s = "ANS"
-                            sName = Replace(UCase(sName), "ANS ", "")
+                            sName = Mid(UCase(sName), 5)
                         ElseIf Left(UCase(sName), 4) = "A.S " Then
                             s = "A.S"
-                            sName = Replace(UCase(sName), "A.S ", "")
+                            sName = Mid(UCase(sName), 5)
                         ElseIf Left(UCase(sName), 4) = "A.L " Then
                             s = "A.L"
-                            sName = Replace(UCase(sName), "A.L ", "")
+                            sName = Mid(UCase(sName), 5)
                         ElseIf Left(UCase(sName), 4) = "A/S " Then
                             s = "A/S"
-                            sName = Replace(UCase(sName), "A/S ", "")
+                            sName = Mid(UCase(sName), 5)
                         ElseIf Left(UCase(sName), 4) = "A/L " Then
                             s = "A/L"
-                            sName = Replace(UCase(sName), "A/L ", "")
+                            sName = Mid(UCase(sName), 5)
 
                         ElseIf Right(UCase(sName), 3) = " AS" Then
                             s = "AS"
-                            sName = Replace(UCase(sName), " AS", "")
+                            sName = Left(UCase(sName), Len(sName) - 3)
                         ElseIf Right(UCase(sName), 3) = " AL" Then
                             s = "AL"
-                            sName = Replace(UCase(sName), " AL", "")
+                            sName = Left(UCase(sName), Len(sName) - 3)
                         ElseIf Right(UCase(sName), 4) = " ASA" Then
                             s = "ASA"
-                            sName = Replace(UCase(sName), " ASA", "")
+                            sName = Left(UCase(sName), Len(sName) - 4)
                         ElseIf UCase(Right(UCase(sName), 4)) = " ANS" Then
                             s = "ANS"
-                            sName = Replace(UCase(sName), " ANS", "")
+                            sName = Left(UCase(sName), Len(sName) - 4)
                         ElseIf Right(UCase(sName), 4) = " A.S" Then
                             s = "A.S"
-                            sName = Replace(UCase(sName), " A.S", "")
+                            sName = Left(UCase(sName), Len(sName) - 4)
                         ElseIf Right(UCase(sName), 4) = " A/S" Then
                             s = "A/S"
-                            sName = Replace(UCase(sName), " A/S", "")
+                            sName = Left(UCase(sName), Len(sName) - 4)
                         ElseIf Right(UCase(sName), 4) = " A.L" Then
                             s = "A.L"
-                            sName = Replace(UCase(sName), " A.L", "")
+                            sName = Left(UCase(sName), Len(sName) - 4)
                         ElseIf Right(UCase(sName), 4) = " A/L" Then
                             s = "A/L"
-                            sName = Replace(UCase(sName), " A/L", "")
+                            sName = Left(UCase(sName), Len(sName) - 4)
                         ElseIf Right(UCase(sName), 3) = " IL" Then
                             s = "IL"
-                            sName = Replace(UCase(sName), " IL", vbNullString)
+                            sName = Left(UCase(sName), Len(sName) - 3)
                             bx = True
                         ElseIf Right(UCase(sName), 3) = " IF" Then
                             s = "IF"
-                            sName = Replace(UCase(sName), " IF", vbNullString)
+                            sName = Left(UCase(sName), Len(sName) - 3)
                             bx = True
                         Else
                             s = ""
@@ -414,7 +414,7 @@ Partial Module TreatSpecial
                                 ' A comma in the name is taken as the start of an address copied
                                 ' into the name field. When the postcode occurs anywhere in the
                                 ' name, everything from the first comma on is dropped.
-                                If InStr(sName, sZip) > 0 Then
+                                If Len(sZip) > 0 AndAlso InStr(sName, sZip) > 0 Then
                                     sName = Left(sName, InStr(sName, ",") - 1)
                                 ElseIf InStr(UCase(sAdr1), UCase(Trim(Mid(sName, InStr(sName, ",") + 1)))) > 0 Or InStr(UCase(sAdr2), UCase(Trim(Mid(sName, InStr(sName, ",") + 1)))) > 0 Then
                                     sName = Left(sName, InStr(sName, ",") - 1)
