@@ -97,29 +97,29 @@ Partial Module TreatSpecial
                     ' If firmname at the beginning of name
                     If Left(UCase(sName), 3) = "AS " Then
                         sAs = "AS"
-                        sName = Replace(UCase(sName), "AS ", vbNullString)
+                        sName = Replace(UCase(sName), "AS ", vbNullString, 1, 1)
                     ElseIf Left(UCase(sName), 3) = "AL " Then
                         sAs = "AL"
-                        sName = Replace(UCase(sName), "AL ", vbNullString)
+                        sName = Replace(UCase(sName), "AL ", vbNullString, 1, 1)
                     ElseIf Left(UCase(sName), 4) = "ASA " Then
                         sAs = "ASA"
-                        sName = Replace(UCase(sName), "ASA ", vbNullString)
+                        sName = Replace(UCase(sName), "ASA ", vbNullString, 1, 1)
                     ElseIf UCase(Left(UCase(sName), 4)) = "ANS " Then
                         sAs = "ANS"
-                        sName = Replace(UCase(sName), "ANS ", vbNullString)
+                        sName = Replace(UCase(sName), "ANS ", vbNullString, 1, 1)
 
                     ElseIf Left(UCase(sName), 4) = "A.S " Then
                         sAs = "A.S"
-                        sName = Replace(UCase(sName), "A.S ", vbNullString)
+                        sName = Replace(UCase(sName), "A.S ", vbNullString, 1, 1)
                     ElseIf Left(UCase(sName), 4) = "A.L " Then
                         sAs = "A.L"
-                        sName = Replace(UCase(sName), "A.L ", vbNullString)
+                        sName = Replace(UCase(sName), "A.L ", vbNullString, 1, 1)
                     ElseIf Left(UCase(sName), 4) = "A/S " Then
                         sAs = "A/S"
-                        sName = Replace(UCase(sName), "A/S ", vbNullString)
+                        sName = Replace(UCase(sName), "A/S ", vbNullString, 1, 1)
                     ElseIf Left(UCase(sName), 4) = "A/L " Then
                         sAs = "A/L"
-                        sName = Replace(UCase(sName), "A/L ", vbNullString)
+                        sName = Replace(UCase(sName), "A/L ", vbNullString, 1, 1)
                     Else
                         sAs = vbNullString
                     End If
@@ -224,7 +224,7 @@ Partial Module TreatSpecial
                             ' the lastname followed by the same lastname,
                             'or the first name followed by a new lastname
                             ' Try to remove what we believe is lastname number 2
-                            If InStr(sName, sZip) > 0 Then
+                            If Len(sZip) > 0 AndAlso InStr(sName, sZip) > 0 Then
                                 'Accordingly to this xls-file, lastname is now followed by ZIP
                                 sName = Left$(sName, InStr(sName, ",") - 1)
                             ElseIf InStr(UCase(sAdr1), UCase(Trim$(Mid$(sName, InStr(sName, ",") + 1)))) > 0 _
