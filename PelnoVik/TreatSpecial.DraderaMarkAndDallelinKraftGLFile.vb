@@ -52,8 +52,8 @@ TreatSpecialError:
 
     End Function
     ''' <summary>
-    ''' For each final invoice matched on a GL account, builds a credit line and a debit line and
-    ''' flags its payment as exported. Any error is raised again to the caller.
+    ''' For each final invoice matched on a GL account, appends a credit line and a debit line to the
+    ''' GL file and flags its payment as exported. Any error is raised again to the caller.
     ''' </summary>
     Public Function TreatDallelinKraftGLFile(ByRef oBabelFiles As BabelFiles, ByRef sGLFileFixed As String, ByRef bGLBank As Boolean) As Boolean
         On Error GoTo TreatQuariviaError
@@ -212,6 +212,10 @@ TreatSpecialError:
                                         sLine = sLine & sVoucherNo
                                         ' Fixed filler that pads the record to its full width.
                                         sLine = sLine & Space(271)
+                                        If fsT Is Nothing Then
+                                            fsT = fs.OpenTextFile(sGLFilename, Scripting.IOMode.ForAppending, True, Scripting.Tristate.TristateFalse)
+                                        End If
+                                        fsT.WriteLine(sLine)
                                         ' ------ End credit line ------
 
                                         ' Then for debitline;
@@ -254,6 +258,7 @@ TreatSpecialError:
                                         sLine = sLine & PadRight(Trim$(Str(nLinenumber)), 8, " ")
                                         sLine = sLine & sVoucherNo
                                         sLine = sLine & Space(271)
+                                        fsT.WriteLine(sLine)
 
                                         ' Set once any final invoice of the payment produced
                                         ' lines. Payments without such invoices keep their flag.
