@@ -320,7 +320,7 @@ errCode:
         Dim sIndividualSQL As String = ""
         Dim sDocumentnumber As String
         Dim sPattern, sVoucherNo, sText As String
-        Dim bReturnValue As Boolean
+        Dim bReturnValue As Boolean = True
         Dim sSpecial As String = ""
         Dim iArrayIndex As Integer
         Dim bMatchLast As Boolean
@@ -513,7 +513,7 @@ errCode:
 
 
                 ' The filter runs on the files after they have been exported.
-                bReturnValue = Start.TreatFilter(oBabelFiles, 2, True, Nothing, Nothing, Nothing)
+                Start.TreatFilter(oBabelFiles, 2, True, Nothing, Nothing, Nothing)
 
                 ' All levels are set to "02" only after the export and filter, replacing the "00"
                 ' set while reading.
@@ -550,7 +550,7 @@ errCode:
             oDAL = Nothing
         End If
 
-        Return True
+        Return bReturnValue
 
     End Function
 	
