@@ -48,7 +48,9 @@ Partial Module TreatSpecial
 										If IsModulus10(sFreeText) Or vb_Utils.IsModulus11(sFreeText) Then
 											oInvoice.Unique_Id = sFreeText
 											' Slett freetext
-											oInvoice.Freetexts.Remove(1)
+											Do While oInvoice.Freetexts.Count > 0
+												oInvoice.Freetexts.Remove(1)
+											Loop
 										End If
 									End If
 								End If
@@ -134,8 +136,8 @@ err_TreatKiwi:
 			For Each oBabelFile In oBabelFiles
 				oOrgBatch = oBabelFile.Batches.Item(1)
 				oNewBatch = New valdeNia.Batch
-				' The split works only on Batches.Item(1): its copy is added to the collection and
-				' then addressed as Item(2). Item(1) keeps only NOK payments and Item(2) only
+				' The split works only on Batches.Item(1): its copy is added last to the collection and
+				' then addressed by the last index. Item(1) keeps only NOK payments and the copy only
 				' non-NOK payments.
 				CopyBatchObject(oOrgBatch, oNewBatch)
 				oNewBatch = oBabelFile.Batches.VB_AddWithObject(oNewBatch)
@@ -151,12 +153,12 @@ err_TreatKiwi:
 						oBabelFile.Batches.Item(1).Payments.Remove(lCounter)
 					End If
 				Next lCounter
-				lPaymentsCount = oBabelFile.Batches.Item(2).Payments.Count
+				lPaymentsCount = oBabelFile.Batches.Item(oBabelFile.Batches.Count).Payments.Count
 				For lCounter = lPaymentsCount To 1 Step -1
 					' Not NOK to 2, only foreign payments
-					oPayment = oBabelFile.Batches.Item(2).Payments.Item(lCounter)
+					oPayment = oBabelFile.Batches.Item(oBabelFile.Batches.Count).Payments.Item(lCounter)
 					If oPayment.MON_InvoiceCurrency = "NOK" Then
-						oBabelFile.Batches.Item(2).Payments.Remove(lCounter)
+						oBabelFile.Batches.Item(oBabelFile.Batches.Count).Payments.Remove(lCounter)
 					End If
 				Next lCounter
 
