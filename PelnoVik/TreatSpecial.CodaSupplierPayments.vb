@@ -28,6 +28,8 @@ Partial Module TreatSpecial
         Dim sAccRef As String
         Dim sCodaSeqNo As String
         Dim sChargeCode As String
+        Dim aSeqNo As New System.Collections.Generic.List(Of String)
+        Dim aChargeCode As New System.Collections.Generic.List(Of String)
         Dim iPosition As Short
         Dim sSQL As String = ""
         Dim sElmcodeTemp As String = "xyzdummy"
@@ -183,6 +185,11 @@ Partial Module TreatSpecial
                     If oClientDatabase.Reader_Execute() Then
                         If oClientDatabase.Reader_HasRows Then
 
+                            Do While oClientDatabase.Reader_ReadRecord
+                                aSeqNo.Add(oClientDatabase.Reader_GetString("seqno"))
+                                aChargeCode.Add(oClientDatabase.Reader_GetString("ccode"))
+                            Loop
+
                             For Each oBabelFile In oBabelFiles
 
                                 ' A fresh Batches collection replaces whatever the file held, so
@@ -194,11 +201,15 @@ Partial Module TreatSpecial
                                 oBatch.VB_Profile = oBabelFile.VB_Profile
                                 ' one batch in each Coda-file
                                 dTotalAmountBatch = 0
+                                dTotalAmount = 0
+                                sElmcodeTemp = "xyzdummy"
+                                sElmNameTemp = "xyzdummy"
+                                sAcnumTemp = "xyzdummy"
 
-                                Do While oClientDatabase.Reader_ReadRecord
+                                For iSeq As Integer = 0 To aSeqNo.Count - 1
 
-                                    sCodaSeqNo = oClientDatabase.Reader_GetString("seqno")
-                                    sChargeCode = oClientDatabase.Reader_GetString("ccode")
+                                    sCodaSeqNo = aSeqNo(iSeq)
+                                    sChargeCode = aChargeCode(iSeq)
                                     If bLog Then
                                         oBabelLog.AddLogEvent("Resultat andre SQL ", 8)
                                         oBabelLog.AddLogEvent("rs!seqno, rs!ccode " & sCodaSeqNo & ", " & sChargeCode, 8)
@@ -292,6 +303,7 @@ Partial Module TreatSpecial
                                                 ' domestic
                                                 oPayment.E_Zip = oClientDatabase.Reader_GetString("postcode")
                                                 oPayment.E_City = oClientDatabase.Reader_GetString("add5")
+                                                sBankCountryCode = oClientDatabase.Reader_GetString("bankccode")
 
                                             Else
                                                 ' foreign
@@ -483,7 +495,7 @@ Partial Module TreatSpecial
                                     Else
                                         Throw New Exception(LRSCommon(45002) & oClientDatabase.ErrorMessage)
                                     End If
-                                Loop
+                                Next
                                 ' Adds the last supplier's total, which the new-supplier branch
                                 ' never got to book.
                                 dTotalAmountBatch = dTotalAmountBatch + dTotalAmount
@@ -499,6 +511,8 @@ Partial Module TreatSpecial
                     Else
                         Throw New Exception(LRSCommon(45002) & oClientDatabase.ErrorMessage)
                     End If
+                Else
+                    bFnished = False
                 End If
 
                 TreatCoda = bFnished
@@ -513,6 +527,10 @@ Partial Module TreatSpecial
                 oClientDatabase.Close()
                 oClientDatabase = Nothing
             End If
+            If Not oClientDatabaseSource Is Nothing Then
+                oClientDatabaseSource.Close()
+                oClientDatabaseSource = Nothing
+            End If
             Throw New System.Exception("Function: TreatCoda" & vbCrLf & ex.Message)
         End Try
 
@@ -520,6 +538,10 @@ Partial Module TreatSpecial
         If Not oClientDatabase Is Nothing Then
             oClientDatabase.Close()
             oClientDatabase = Nothing
+        End If
+        If Not oClientDatabaseSource Is Nothing Then
+            oClientDatabaseSource.Close()
+            oClientDatabaseSource = Nothing
         End If
 
     End Function
