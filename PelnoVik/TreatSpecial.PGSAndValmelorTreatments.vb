@@ -74,10 +74,10 @@ Partial Module TreatSpecial
 
         'Check UK local payments.
         For Each oBabelFile In oBabelFiles
-            lBatchCounter = oBatch.Index
             lCounter = oBabelFile.Batches.Count
             For i = 1 To lCounter
                 oBatch = oBabelFile.Batches.Item(i)
+                lBatchCounter = i
                 For Each oPayment In oBatch.Payments
                     If oPayment.StatusCode = 0 Then
                         If oPayment.BANK_CountryCode = "UK" Then
@@ -484,7 +484,7 @@ errCreateFile:
         ' lAmount is in hundredths. For example, 1200 gives "12.00" and 123456 gives "1234.56".
         ' The Replace turns a comma decimal separator from the current culture into a dot.
         If (lAmount / 100) = Int(lAmount / 100) Then
-            sAmount = Str(Math.Abs(lAmount) / 100) & ".00"
+            sAmount = Trim(Str(Math.Abs(lAmount) / 100)) & ".00"
         Else
             sAmount = Replace(Math.Abs(lAmount) / 100, ",", ".")
         End If
