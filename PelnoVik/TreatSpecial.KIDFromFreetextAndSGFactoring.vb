@@ -134,7 +134,7 @@ Partial Module TreatSpecial
                                 bFoundKID = True
                             End If
                         End If
-                        If bFoundKID Then
+                        If bFoundKID And bDescriptionOK Then
                             ' Each KID rule is one column, counted from 0. Row 0 is the length,
                             ' rows 1/2 the client-number start and length, rows 3/4 the customer
                             ' number, rows 5/6 the invoice number, row 7 the check type and row 8
@@ -212,7 +212,7 @@ Partial Module TreatSpecial
                         End If
 
                         ' This runs for every payment, whether or not a KID was found.
-                        If Not IsOCR(oPayment.PayCode) Then oPayment.Exported = True
+                        If bRemoveNonKID And Not IsOCR(oPayment.PayCode) Then oPayment.Exported = True
 
                     Next oPayment
                 End If
@@ -479,6 +479,7 @@ ERR_TreatExtractKIDFromFreetext:
                             If oDal.Reader_Execute(-1) Then
                                 iAccountsFound = 0
                                 ReDim aValidCurrencies(1, 0)
+                                bOnlyNOK = True
                                 Do While oDal.Reader_ReadRecord
                                     ' Preserve can only grow the last dimension, so agreements run
                                     ' along dimension 2. Row 0 holds the agreement number and row
@@ -511,6 +512,8 @@ ERR_TreatExtractKIDFromFreetext:
 
                             End If
 
+                        Else
+                            iAgreementAccounting = 0
                         End If 'If vbIsNumeric(oPayment.VB_ClientNo) Then
                     End If
 
