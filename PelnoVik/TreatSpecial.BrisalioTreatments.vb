@@ -129,6 +129,9 @@ errBrisalio:
         Dim sSearchString As String
         Dim iEmptyLines As Long
         Dim sTrace As String
+        Dim oXLapp As Microsoft.Office.Interop.Excel.Application
+        Dim oWB As Microsoft.Office.Interop.Excel.Workbook
+        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
 
         On Error GoTo errBrisalio
 
@@ -138,9 +141,6 @@ errBrisalio:
             Exit Function
         Else
             ' Wonderful file exists, do a lot of readings from ExcelSheet
-            Dim oXLapp As Microsoft.Office.Interop.Excel.Application
-            Dim oWB As Microsoft.Office.Interop.Excel.Workbook
-            Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
             sTrace = "Klar for å åpne Excel divisjonsfil"
             oXLapp = New Microsoft.Office.Interop.Excel.Application
             'Excel variable XLApp is the Excel.application
@@ -208,7 +208,7 @@ errBrisalio:
                     ' The first matching row wins. If nothing matches, the enterprise number,
                     ' branch and client numbers stay unchanged.
                     For iArrayPosition = 0 To UBound(sMappingDiv, 2)
-                        If sMappingDiv(0, iArrayPosition) = sSearchString Then
+                        If sMappingDiv(0, iArrayPosition) IsNot Nothing AndAlso sMappingDiv(0, iArrayPosition) = sSearchString Then
                             'Found the wanted line in array
                             oBatch.I_EnterpriseNo = sMappingDiv(2, iArrayPosition)
                             oBatch.I_Branch = sMappingDiv(1, iArrayPosition)
@@ -223,7 +223,7 @@ errBrisalio:
                     ' only when a match is found.
                     sSearchString = Trim$(oBatch.I_Branch)
                     For iArrayPosition = 0 To UBound(sMappingDiv, 2)
-                        If sMappingDiv(1, iArrayPosition) = sSearchString Then
+                        If sMappingDiv(0, iArrayPosition) IsNot Nothing AndAlso sMappingDiv(1, iArrayPosition) = sSearchString Then
                             'Found the wanted line in array
                             oBatch.I_EnterpriseNo = sMappingDiv(0, iArrayPosition)
                             oBatch.I_Branch = ""
@@ -256,6 +256,12 @@ errBrisalio:
         Return True
 
 errBrisalio:
+
+        oSheet = Nothing
+        If oWB IsNot Nothing Then oWB.Close(False)
+        oWB = Nothing
+        If oXLapp IsNot Nothing Then oXLapp.Quit()
+        oXLapp = Nothing
 
         Return False
 
