@@ -220,7 +220,7 @@ Partial Module TreatSpecial
                 Dim nCount As Integer = 0
                 Do While rs2.Reader_ReadRecord
                     nCount = nCount + 1
-                    If CInt(rs2.Reader_GetString("ClientNo", True)) > 0 And Not EmptyString(rs2.Reader_GetString("Account", True)) Then
+                    If (Not vbIsNumeric(rs2.Reader_GetString("ClientNo", True), "0123456789") OrElse Val(rs2.Reader_GetString("ClientNo", True)) > 0) And Not EmptyString(rs2.Reader_GetString("Account", True)) Then
                         sMySQL = "SELECT * FROM Client WHERE ClientNo = '" & Replace(rs2.Reader_GetString("ClientNo", True), "'", "''") & "'" & " AND Company_ID = " & nCompany_ID
                         rs.SQL = sMySQL
                         If rs.Reader_Execute(-1) Then
@@ -322,7 +322,7 @@ Partial Module TreatSpecial
                                                                 bIsOK = True
 
                                                                 sMySQL = "INSERT INTO MATCH_Diff(Company_ID, MatchDiff_ID, Amount, [Currency], Exact, MATCH_DiffAccountID, AdjustPerInvoice) "
-                                                                sMySQL = sMySQL & "VALUES(" & nCompany_ID & ", " & nMatchDiff_ID.ToString & ", " & nAllowedDifference.ToString & ", 'NOK'"
+                                                                sMySQL = sMySQL & "VALUES(" & nCompany_ID & ", " & nMatchDiff_ID.ToString & ", " & nAllowedDifference.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", 'NOK'"
                                                                 sMySQL = sMySQL & ", False, " & nDiffAccount_ID.ToString & ", True"
                                                                 sMySQL &= ")"
                                                                 rs.SQL = sMySQL
@@ -643,6 +643,8 @@ Partial Module TreatSpecial
         If Not oFs Is Nothing Then
             oFs = Nothing
         End If
+
+        Return True
 
 
     End Function
