@@ -177,6 +177,7 @@ ERR_RSP:
         Dim sClientNoList() As String
         Dim iAntClientsInList As Integer
         Dim iNumberofClients As Integer
+        Dim bExportFailed As Boolean
 
         oBabel = New valdeNia.BabelExport
         oBabel.BabelFiles = oBabelFiles
@@ -218,7 +219,7 @@ ERR_RSP:
                                 ' other formats the user can only overwrite or stop.
                                 Select Case Val(Trim$(aExportInformation(1, i)))
                                     Case 1, 4, 6, 7, 28
-
+                                        frmFileExists.cmdAppend.Enabled = True
                                     Case Else
                                         frmFileExists.cmdAppend.Enabled = False
                                 End Select
@@ -279,6 +280,7 @@ ERR_RSP:
             For Each oVBFile In oBabelFiles
 
                 iFileCounter = iFileCounter + 1
+                iAntClientsInList = 0
 
                 If Not oVBFile2 Is Nothing Then
                     oVBFile2 = Nothing
@@ -366,14 +368,15 @@ ERR_RSP:
                                 End If
 
 
-                                ' The return value follows the last Export call and stays False if
-                                ' no row is exported. Exit For ends only the setup loop for the
-                                ' current input file.
+                                ' The return value is False once any Export call fails and stays
+                                ' False if no row is exported. Exit For ends only the setup loop for
+                                ' the current input file.
                                 If Not oBabel.Export() Then
+                                    bExportFailed = True
                                     TempExportVitalSkade = False
                                     Exit For
                                 Else
-                                    TempExportVitalSkade = True
+                                    TempExportVitalSkade = Not bExportFailed
                                 End If
                             End If
                         End If
