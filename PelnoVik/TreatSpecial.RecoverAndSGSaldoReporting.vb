@@ -211,10 +211,9 @@ ERR_Renamed:
 				' New customer!
 				If Not EmptyString(sClientNo) Then
 					'Send mail
-                    Send_SaldoAndFakturaHistorikk_eMail_From_QuaneRia(oBabelFiles, aExportFilesArray, aFormatsArray, "", oProfile, sClientNo, sFunction)
-                    ' The log entry does not depend on the send result. It is written even when no
-                    ' recipient was found.
-                    If bLog Then
+                    ' The log entry is written only when the mail was sent, so no entry is made
+                    ' when no recipient was found.
+                    If Send_SaldoAndFakturaHistorikk_eMail_From_QuaneRia(oBabelFiles, aExportFilesArray, aFormatsArray, "", oProfile, sClientNo, sFunction) AndAlso bLog Then
                         oBabelLog.Heading = "PelnoVik kunde eMail: "
                         oBabelLog.AddLogEvent("eMail med " & IIf(sFunction = "SALDO", "saldofiler", "fakturaoversikt") & " sendt til kunde " & sClientNo, 8)
                     End If
@@ -241,8 +240,7 @@ ERR_Renamed:
 			aFormatsArray(UBound(aFormatsArray)) = sMsgText
 		Next i
 		'Send the last mail
-        Send_SaldoAndFakturaHistorikk_eMail_From_QuaneRia(oBabelFiles, aExportFilesArray, aFormatsArray, "", oProfile, sClientNo, sFunction)
-        If bLog Then
+        If Send_SaldoAndFakturaHistorikk_eMail_From_QuaneRia(oBabelFiles, aExportFilesArray, aFormatsArray, "", oProfile, sClientNo, sFunction) AndAlso bLog Then
             oBabelLog.Heading = "PelnoVik kunde eMail: "
             oBabelLog.AddLogEvent("eMail med " & IIf(sFunction = "SALDO", "saldofiler", "fakturaoversikt") & " sendt til kunde " & sClientNo, 8)
         End If
