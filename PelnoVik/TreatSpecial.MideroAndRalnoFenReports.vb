@@ -163,6 +163,17 @@ TreatMideroRapport_Exit:
                 ' they are restored.
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
+                oReport.ReportNumber = (503)
+                oReport.VB_ReportTime = valdeNia.BabelFiles.ReportTime.ProfileSetup
+                oReport.Preview = oFilesetup.Reports.Item(nCounter).Preview
+                oReport.PrinterName = oFilesetup.Reports.Item(nCounter).PrinterName
+                oReport.BreakLevel = oFilesetup.Reports.Item(nCounter).BreakLevel
+                oReport.ToPrint = oFilesetup.Reports.Item(nCounter).Printer
+                oReport.ExportType = oFilesetup.Reports.Item(nCounter).ExportType
+                oReport.Heading = oFilesetup.Reports.Item(nCounter).Heading
+                oReport.ExportFilename = ReplaceDateTimeStamp(oFilesetup.Reports.Item(nCounter).ExportFilename, False)
+                oReport.RunReport()
+
                 oFilesetup.Reports.Item(nCounter).ExportFilename = sExportFilename
                 oFilesetup.Reports.Item(nCounter).Heading = vOrgHeading
 
