@@ -99,6 +99,8 @@ Partial Module TreatSpecial
 
 				oBook.Close()
 				oBook = Nothing
+				oApp.Quit()
+				oApp = Nothing
 
 			Else
 				MsgBox("Finner ikke filen med svenske personnr - " & vbCrLf & oBabelFiles.VB_Profile.Custom3Value)
@@ -220,10 +222,10 @@ Partial Module TreatSpecial
 										'Set currency
 										oPayment.MON_AccountCurrency = "SEK"
 
-										' Characters 3-4 of REF_Bank1 are the two-digit year
+										' Characters 1-4 of REF_Bank1 are the four-digit year
 										' written above. Both branches truncate the amount the
 										' same way and differ only in the fee text.
-										If (Year(Now) - Val(Mid$(oPayment.REF_Bank1, 3, 2))) >= 27 Then
+										If (Year(Now) - Val(Mid$(oPayment.REF_Bank1, 1, 4))) >= 27 Then
 											oPayment.MON_TransferredAmount = Int(oPayment.MON_AccountAmount)
 											'Adding the fee separetelly
 											oPayment.REF_Bank2 = "0,2393"
@@ -270,6 +272,7 @@ Partial Module TreatSpecial
 								Dim lFileIndex As Integer = CInt(oBabelFile.Index)
 								Dim lBatchIndex As Integer = CInt(oBatch.Index)
 								Dim lPaymentIndex As Integer = CInt(oPayment.Index)
+								Dim bWasCancelled As Boolean = oPayment.Cancel
 								sTmp = oPayment.REF_Own
 								' The helper loops over the same module-level oBabelFile, oBatch
 								' and oPayment. Afterwards they point at its last item, so the
@@ -281,9 +284,10 @@ Partial Module TreatSpecial
 								oPayment = oBatch.Payments.Item(lPaymentIndex)
 								oPayment.MON_TransferredAmount = decAmount
 								' The helper cancelled every payment with this REF_Own, including
-								' this one. Clearing Cancel keeps this payment as the carrier of
-								' the merged total, and the rest are removed below.
-								oPayment.Cancel = False
+								' this one. Restoring its earlier Cancel state keeps this payment as
+								' the carrier of the merged total unless it was already cancelled,
+								' and the rest are removed below.
+								oPayment.Cancel = bWasCancelled
 								oPayment.OmitExport = False
 							End If
 						Next oPayment
@@ -330,6 +334,7 @@ Partial Module TreatSpecial
 			oBook = Nothing
 		End If
 		If Not oApp Is Nothing Then
+			oApp.Quit()
 			oApp = Nothing
 		End If
 		TreatzenmeTorArbeidsgiver = bResult
@@ -340,9 +345,11 @@ err_Renamed:
 			oSheet = Nothing
 		End If
 		If Not oBook Is Nothing Then
+			oBook.Close(False)
 			oBook = Nothing
 		End If
 		If Not oApp Is Nothing Then
+			oApp.Quit()
 			oApp = Nothing
 		End If
 		TreatzenmeTorArbeidsgiver = False
