@@ -168,9 +168,9 @@ Partial Module TreatSpecial
 
         For Each oBabelFile In oBabelFiles
             For Each oBatch In oBabelFile.Batches
-                ' Assumes every batch has at least one payment. The first payment's output setup
-                ' decides for the whole batch.
-                If oBabelFiles.VB_Profile.FileSetups(oBatch.Payments.Item(1).VB_FilenameOut_ID).Enum_ID = 12 Then
+                ' Batches without payments are skipped. The first payment's output setup decides
+                ' for the whole batch.
+                If oBatch.Payments.Count > 0 AndAlso oBabelFiles.VB_Profile.FileSetups(oBatch.Payments.Item(1).VB_FilenameOut_ID).Enum_ID = 12 Then
                     ' Last 9 digits
                     oBatch.REF_Own = Right(oBatch.Payments.Item(1).I_Account, 9)
                 End If
@@ -301,8 +301,8 @@ Partial Module TreatSpecial
                                 bNewSekv = True
                                 ' The account is converted to a number, so leading zeros are
                                 ' dropped and "0123" groups with "123". An empty or non-numeric
-                                ' I_Account raises an exception here.
-                                dAmount = CDbl(oPayment.I_Account)
+                                ' I_Account is read by Val and counts as its leading digits, or 0.
+                                dAmount = Val(oPayment.I_Account)
                                 dKidLen = Len(oInvoice.Unique_Id)
 
                                 If Not bFirstRecord Then
@@ -491,6 +491,7 @@ Partial Module TreatSpecial
                 tsInputFile = Nothing
                 fs.MoveFile(aImportInformation(1, i), sPath & "BB" & sName)
             Else
+                tsInputFile.Close()
                 tsInputFile = Nothing
             End If
         Next i
