@@ -160,16 +160,22 @@ err_Renamed:
         For Each oBabelFile In oBabelFiles
             For Each oBatch In oBabelFile.Batches
                 For Each oPayment In oBatch.Payments
-                    ' Clearing visits only matched payments and only invoices with the prefix.
-                    ' Marks on unmatched payments, or on sibling invoices marked above, stay set
-                    ' after return.
-                    If oPayment.MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched Then
+                    ' Clearing visits matched payments and payments on the client's first account.
+                    ' When an invoice has the prefix, all invoices of the payment are cleared.
+                    bPostIt = False
+                    If oPayment.MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched Or oPayment.I_Account = oClient.Accounts.Item(1).Account Then
                         For Each oInvoice In oPayment.Invoices
                             If Left$(oInvoice.MATCH_ID, Len(sStartOfKID)) = sStartOfKID Then
                                 oPayment.ToSpecialReport = False
                                 oInvoice.ToSpecialReport = False
+                                bPostIt = True
                             End If
                         Next oInvoice
+                        If bPostIt Then
+                            For Each oInvoice In oPayment.Invoices
+                                oInvoice.ToSpecialReport = False
+                            Next oInvoice
+                        End If
                     End If
 
                 Next oPayment
