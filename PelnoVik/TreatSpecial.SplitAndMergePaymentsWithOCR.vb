@@ -110,6 +110,8 @@ Partial Module TreatSpecial
                     ' sums invoice amounts.
                     oTmpPayment.MON_InvoiceAmount = oInvoice.MON_InvoiceAmount
                     oTmpPayment.MON_TransferredAmount = oInvoice.MON_TransferredAmount
+                    oTmpPayment.MON_AccountAmount = oInvoice.MON_AccountAmount
+                    oTmpPayment.MON_LocalAmount = oInvoice.MON_LocalAmount
                 End If
             Next oTmpPayment
             oTmpPayment = Nothing
@@ -125,9 +127,9 @@ Partial Module TreatSpecial
                     dSplitInvoicesAmount = dSplitInvoicesAmount + oTmpPayment.MON_InvoiceAmount
                 End If
             Next oTmpPayment
-            ' This is an exact Double comparison, not IsEqualAmount. Any difference between the
+            ' IsEqualAmount lets a rounding difference pass. Any larger difference between the
             ' split sum and the original amount raises error 62098.
-            If dSplitInvoicesAmount <> dOrgInvoicesAmount Then
+            If vb_Utils.IsEqualAmount(dSplitInvoicesAmount, dOrgInvoicesAmount) = False Then
                 Err.Raise(62098, , LRS(62098, dOrgInvoicesAmount.ToString))
             End If
             bProcessIt = False
@@ -290,16 +292,12 @@ Partial Module TreatSpecial
                     bProcessIt = True
                     If oPayment.Exported Then
                         bProcessIt = False
-                        oBatch.Payments.Remove(i)
                     End If
                     If oPayment.MATCH_MyField3 = "KIDorig" Then
                         bProcessIt = False
-                        oBatch.Payments.Remove(i)
                     End If
                     If bProcessIt Then
                         dTotalAmount = dTotalAmount + oPayment.MON_InvoiceAmount
-                        oPayment.MATCH_MyField3 = ""
-                        oPayment.Exported = False
                         dSplitInvoicesAmount = 0
                         For Each oInvoice In oPayment.Invoices
                             dSplitInvoicesAmount = dSplitInvoicesAmount + oInvoice.MON_InvoiceAmount
@@ -313,6 +311,18 @@ Partial Module TreatSpecial
                 ' The kept payments together must equal the batch total, or the reset below runs.
                 If vb_Utils.IsEqualAmount(dTotalAmount, oBatch.MON_InvoiceAmount) = False Then
                     bContinue = False
+                End If
+
+                If bContinue Then
+                    For i = lCounter To 1 Step -1
+                        oPayment = oBatch.Payments.Item(i)
+                        If oPayment.Exported Or oPayment.MATCH_MyField3 = "KIDorig" Then
+                            oBatch.Payments.Remove(i)
+                        Else
+                            oPayment.MATCH_MyField3 = ""
+                            oPayment.Exported = False
+                        End If
+                    Next i
                 End If
 
                 oBatch.ReIndexPayments()
@@ -331,8 +341,7 @@ Partial Module TreatSpecial
                     If oPayment.Exported Then
                         oBatch.Payments.Remove(i)
                         bProcessIt = False
-                    End If
-                    If oPayment.MATCH_MyField3 = "KIDsplit" Then
+                    ElseIf oPayment.MATCH_MyField3 = "KIDsplit" Then
                         oBatch.Payments.Remove(i)
                         bProcessIt = False
                     End If
@@ -360,5 +369,6 @@ Partial Module TreatSpecial
 
         oTmpPayment = Nothing
         oPayment = Nothing
+        SplitAndMergePaymentsWithOCR = bContinue
     End Function
 End Module
