@@ -241,6 +241,9 @@ Partial Module TreatSpecial
                                                             Exit For
                                                         End If
                                                     Next oaccount
+                                                    If bAccountFound Then
+                                                        Exit For
+                                                    End If
                                                 Next oClient
                                                 If bAccountFound Then
                                                     Exit For
@@ -561,7 +564,7 @@ Partial Module TreatSpecial
             If dr.HasRows Then
                 'Return paymentinfo for selected payments
                 For Each oBatchLocal In oBabelFile.Batches
-                    For Each oPayment In oBatch.Payments
+                    For Each oPayment In oBatchLocal.Payments
                         For Each oInvoice In oPayment.Invoices
                             For Each oFreetext In oInvoice.Freetexts
                                 sText = sText & oFreetext.Text
@@ -613,9 +616,7 @@ Partial Module TreatSpecial
                         oPayment.StatusCode = sStatusCode
                     End If
 
-                    oPayment = SEBISO20022_RetrievePaymentInfo(bSQLServer, oPayment, oBatch, iCompanyNo, mySEB_AccessConnection, dr.GetString(0).Trim, True)  '-#134-Errorhandling - XOKNET 11.02.2012 - add parameter bSilent = True
-
-                    oBatchLocal.I_EnterpriseNo = oBatch.I_EnterpriseNo
+                    oPayment = SEBISO20022_RetrievePaymentInfo(bSQLServer, oPayment, oBatchLocal, iCompanyNo, mySEB_AccessConnection, dr.GetString(0).Trim, True)  '-#134-Errorhandling - XOKNET 11.02.2012 - add parameter bSilent = True
 
                     ' Assign correct filenameout_id;
                     oPayment.VB_FilenameOut_ID = iVB_FilenameOut_ID
