@@ -419,8 +419,10 @@ Partial Module TreatSpecial
                 oPayment.Payment_ID = oPayment.REF_Bank1
                 oPayment.DATE_Payment = sStatus02_DatePayment
                 oPayment.DATE_Value = sStatus02_DateValue
-                oPayment.MON_LocalExchRate = dExportRecorded_LocalExchRate
-                oPayment.MON_AccountExchRate = dExportRecorded_AccountExchRate
+                If Not bCalledFromBatchOrBabel Then
+                    oPayment.MON_LocalExchRate = dExportRecorded_LocalExchRate
+                    oPayment.MON_AccountExchRate = dExportRecorded_AccountExchRate
+                End If
             End If
 
             oBatch.I_EnterpriseNo = sTBIO_I_EnterpriseNo
@@ -605,6 +607,14 @@ Partial Module TreatSpecial
             Return bContinue
 
         Catch ex As Exception
+            If Not myOLEDBReader Is Nothing Then
+                If Not myOLEDBReader.IsClosed Then myOLEDBReader.Close()
+                myOLEDBReader = Nothing
+            End If
+            If Not myOLEDBCommand Is Nothing Then
+                myOLEDBCommand.Dispose()
+                myOLEDBCommand = Nothing
+            End If
             Throw New Exception(sErrorString & " " & ex.Message)
 
         End Try
