@@ -56,6 +56,7 @@ Partial Module TreatSpecial
                 End If
             Loop
         Else
+            oAccPayREADER.Close()
             oAccPayCommand = my_AccessConnection.CreateCommand
             oAccPayCommand.CommandType = CommandType.Text
             oAccPayCommand.Connection = my_AccessConnection
@@ -97,7 +98,7 @@ Partial Module TreatSpecial
 
         ' Invoice and transferred totals are summed over the invoices of every matched payment,
         ' not just one payment.
-        For nCounter = 0 To aPayIDArray.GetUpperBound(1)
+        For nCounter = 0 To nPayCounter - 1
             sSQL = "SELECT Invoice_ID, StatusCode, Cancel, MON_DiscountAmount, MON_InvoiceAmount, MON_TransferredAmount, MON_AccountAmount, MON_LocalAmount, "
             sSQL = sSQL & "AmountSetTransferred, AmountSetInvoice, REF_Own, REF_Bank, InvoiceNo, CustomerNo, Unique_Id, STATEBANK_Code, "
             sSQL = sSQL & "STATEBANK_Text, STATEBANK_DATE, Extra1, MATCH_Original, MATCH_Final, MATCH_Matched, MyField, MATCH_Type, "
@@ -324,6 +325,7 @@ Partial Module TreatSpecial
                 ' Should check also against REF_Own instead og REF_Own_PelnoVikGenerated
                 ' may have reimport of unmatched, and then use related REF_own
                 ' It will be correct that we use REF_Own for a reimport, and REF_Own_PelnoVikGenerated for a full import
+                oPayREADER.Close()
 
                 oPayCommand = my_AccessConnection.CreateCommand
                 oPayCommand.CommandType = CommandType.Text
@@ -565,8 +567,8 @@ Partial Module TreatSpecial
                 oInvoice.StatusCode = oPayment.StatusCode
             Next oInvoice
 
-            ' Status "02" payments get back their amounts, currencies, dates and exchange rates
-            ' from before the reload.
+            ' Status "02" payments get back their amounts, currencies and dates from before the
+            ' reload, and their exchange rates when not called from batch or Babel.
             If oPayment.StatusCode = "02" Then
                 oPayment.MON_TransferredAmount = sOldTransferred
                 oPayment.MON_TransferCurrency = sOldTransferredCurrency
@@ -575,8 +577,10 @@ Partial Module TreatSpecial
                 oPayment.Payment_ID = oPayment.REF_Bank1 'Will be REF_In
                 oPayment.DATE_Payment = sOldDateSettlement
                 oPayment.DATE_Value = sOldDateValue
-                oPayment.MON_LocalExchRate = nOldLocalExchRate
-                oPayment.MON_AccountExchRate = nOldAccountExchRate
+                If Not bCalledFromBatchOrBabel Then
+                    oPayment.MON_LocalExchRate = nOldLocalExchRate
+                    oPayment.MON_AccountExchRate = nOldAccountExchRate
+                End If
                 ' For SYVOVEL the transferred amount equals the invoice amount, and the first
                 ' invoice, at index 1, gets both. At least one invoice must exist here.
                 If oBabelFile.Special = "SYVOVEL" Then
