@@ -73,6 +73,7 @@ Partial Module TreatSpecial
 
             Else
                 If Not vb_Utils.EmptyString(sSQLSelectNext) Then
+                    oDataReader.Close()
                     oCommand = my_AccessConnection.CreateCommand
                     oCommand.CommandType = CommandType.Text
                     oCommand.Connection = my_AccessConnection
@@ -86,14 +87,14 @@ Partial Module TreatSpecial
                         lBatch_ID = oDataReader.GetInt32(1)
                         lPayment_ID = oDataReader.GetInt32(2)
                         oPayment.REF_Own = oDataReader.GetString(3).Trim
-                        If vb_Utils.EmptyString(oPayment.VB_ClientNo) Then
-                            oPayment.VB_ClientNo = oDataReader.GetString(4).Trim
+                        If vb_Utils.EmptyString(sOldPaymentVB_ClientNo) Then
+                            sOldPaymentVB_ClientNo = oDataReader.GetString(4).Trim
                         End If
                         If vb_Utils.EmptyString(oPayment.MON_TransferCurrency) Then
                             oPayment.MON_TransferCurrency = oDataReader.GetString(5).Trim
                         End If
-                        If vb_Utils.EmptyString(oPayment.MON_InvoiceCurrency) Then
-                            oPayment.MON_InvoiceCurrency = oDataReader.GetString(6).Trim
+                        If vb_Utils.EmptyString(sOldPaymentMON_InvoiceCurrency) Then
+                            sOldPaymentMON_InvoiceCurrency = oDataReader.GetString(6).Trim
                         End If
                     Else
                         ' Thrown when neither reference matches. Code 1001 separates this case
@@ -213,8 +214,9 @@ Partial Module TreatSpecial
                 oInvoice.StatusCode = oPayment.StatusCode
             Next
 
-            ' Only for status "02" are the amounts, currencies, dates and rates from the reply
-            ' kept. Payment_ID also takes the bank reference.
+            ' Only for status "02" are the amounts, currencies and dates from the reply kept,
+            ' and the rates when not called from batch or Babel. Payment_ID also takes the bank
+            ' reference.
             If oPayment.StatusCode = "02" Then
                 oPayment.MON_TransferredAmount = nOldPaymentMON_TransferrefAmount
                 oPayment.MON_TransferCurrency = sOldPaymentMON_TransferCurrency
@@ -223,8 +225,10 @@ Partial Module TreatSpecial
                 oPayment.Payment_ID = oPayment.REF_Bank1
                 oPayment.DATE_Payment = sOldPaymentDATE_Payment
                 oPayment.DATE_Value = sOldPaymentDATE_Value
-                oPayment.MON_LocalExchRate = nOldPaymentMon_ExchangeRate
-                oPayment.MON_AccountExchRate = nOldPaymentMon_AccountRate
+                If Not bCalledFromBatchOrBabel Then
+                    oPayment.MON_LocalExchRate = nOldPaymentMon_ExchangeRate
+                    oPayment.MON_AccountExchRate = nOldPaymentMon_AccountRate
+                End If
                 If oBabelFile.Special = "SYVOVEL" Then
                     ' Invoice 1 receives the transferred amount, so a single-invoice payment is
                     ' assumed.
@@ -336,6 +340,7 @@ ERR_TreatVALMELORTreasuryFinancial:
             Next
         Next
         MsgBox("Totalt antall betalinger " & PayCount.ToString() & vbCrLf & "Antall med landkode " & HasCountryCode.ToString())
+        TreatSGLandkode = True
 
     End Function
 
@@ -375,10 +380,10 @@ ERR_TreatVALMELORTreasuryFinancial:
 
                 sSendData = "username=" & sUserName
                 sErrorTextParams = sErrorTextParams & sSendData & "&password=XXXXXX"
-                sSendData = sSendData & "&password=" & sPassword
+                sSendData = sSendData & "&password=" & System.Uri.EscapeDataString(sPassword)
                 sSendData = sSendData & "&client_id=" & sClientID
                 sErrorTextParams = sErrorTextParams & "&client_id=" & sClientID
-                sSendData = sSendData & "&client_secret=" & sClientSecret
+                sSendData = sSendData & "&client_secret=" & System.Uri.EscapeDataString(sClientSecret)
                 sErrorTextParams = sErrorTextParams & "&client_secret=XXXXXX"
                 sSendData = sSendData & "&grant_type=password"
                 sErrorTextParams = sErrorTextParams & "&grant_type=password"
