@@ -243,10 +243,6 @@ Partial Module TreatSpecial
 
                                         sStringToSend = sStringToSend & "}"
 
-                                        ' Invoice and payment flags are cleared as each item
-                                        ' is sent, so the fallback file written after a
-                                        ' failure only holds the items that are still flagged.
-                                        oInvoice.ToSpecialReport = False
                                     End If
                                 Next oInvoice
 
@@ -257,6 +253,13 @@ Partial Module TreatSpecial
 
                                 sTmpReturn = oWebClientPayment.UploadString(sUrlBatch, "POST", sStringToSend)
                                 bBatchPart = False
+
+                                ' Invoice and payment flags are cleared once the payment has
+                                ' been sent, so the fallback file written after a
+                                ' failure only holds the items that are still flagged.
+                                For Each oInvoice In oPayment.Invoices
+                                    oInvoice.ToSpecialReport = False
+                                Next oInvoice
 
                                 'Don't send more than one payment
                                 oPayment.ToSpecialReport = False
