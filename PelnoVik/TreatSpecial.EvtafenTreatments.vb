@@ -240,7 +240,8 @@ Public Function TreatEvtafen(ByRef oBabelFiles As valdeNia.BabelFiles, Optional 
                         ' the other branches loop with the module field.
                         Dim oInvoice As valdeNia.Invoice
                         For Each oInvoice In oPayment.Invoices
-                            sInvoiceText = Trim(oInvoice.Freetexts.Item(1).Text)
+                            sInvoiceText = ""
+                            If oInvoice.Freetexts.Count > 0 Then sInvoiceText = Trim(oInvoice.Freetexts.Item(1).Text)
                             ' Each invoice must have exactly one free text, 2–25 characters after
                             ' trimming, all numeric and passing modulus 10, to count as an OCR
                             ' reference.
