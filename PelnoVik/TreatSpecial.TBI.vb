@@ -156,6 +156,7 @@ Partial Module TreatSpecial
         If Trim(oProfile.FileSetups(iFilesetup_ID).PaymentType) <> vbNullString Then
             sPaymentTypeTBI = Trim(oProfile.FileSetups(iFilesetup_ID).PaymentType)
         End If
+        bAllPaymentsACH = (sPaymentTypeTBI = vbNullString)
         sOldI_AccountNo = ""
 
         For Each oBabelFile In oBabelFiles
@@ -1133,15 +1134,15 @@ Partial Module TreatSpecial
                         If oPayment.PayType = "D" Then
                             iPtr = InStr(oPayment.E_Adr2, "//")
                             If iPtr > 0 Then
-                                Select Case sISOCountryCode
+                                Select Case oPayment.I_CountryCode
                                     Case "GB"
                                         oPayment.MON_InvoiceCurrency = "GBP"
                                         oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.SortCode
                                         ' check that 6 digits follow
                                         If Not Len(oPayment.E_Adr2) < iPtr + 1 + 6 Then
                                             If IsNumeric(Mid(oPayment.E_Adr2, iPtr + 2, 6)) Then
-                                                oPayment.BANK_SWIFTCode = Mid(oPayment.E_Adr2, iPtr + 2, 6)
-                                                oPayment.BANK_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 8), vbNullString)
+                                                oPayment.BANK_BranchNo = Mid(oPayment.E_Adr2, iPtr + 2, 6)
+                                                oPayment.E_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 8), vbNullString)
                                             End If
                                         End If
                                     Case "US"
@@ -1150,8 +1151,8 @@ Partial Module TreatSpecial
                                         ' check that 9 digits follow
                                         If Not Len(oPayment.E_Adr2) < iPtr + 1 + 9 Then
                                             If IsNumeric(Mid(oPayment.E_Adr2, iPtr + 2, 9)) Then
-                                                oPayment.BANK_SWIFTCode = Mid(oPayment.E_Adr2, iPtr + 2, 9)
-                                                oPayment.BANK_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 11), vbNullString)
+                                                oPayment.BANK_BranchNo = Mid(oPayment.E_Adr2, iPtr + 2, 9)
+                                                oPayment.E_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 11), vbNullString)
                                             End If
                                         End If
                                     Case "SG"
@@ -1159,8 +1160,8 @@ Partial Module TreatSpecial
                                         ' check that 7 digits follow
                                         If Not Len(oPayment.E_Adr2) < iPtr + 1 + 7 Then
                                             If IsNumeric(Mid(oPayment.E_Adr2, iPtr + 2, 7)) Then
-                                                oPayment.BANK_SWIFTCode = Mid(oPayment.E_Adr2, iPtr + 2, 7)
-                                                oPayment.BANK_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 9), vbNullString)
+                                                oPayment.BANK_BranchNo = Mid(oPayment.E_Adr2, iPtr + 2, 7)
+                                                oPayment.E_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 9), vbNullString)
                                             End If
                                         End If
                                     Case "DE"
@@ -1168,8 +1169,8 @@ Partial Module TreatSpecial
                                         oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.BankLeitzahl
                                         ' check that 8 characters follow
                                         If Not Len(oPayment.E_Adr2) < iPtr + 1 + 8 Then
-                                            oPayment.BANK_SWIFTCode = Mid(oPayment.E_Adr2, iPtr + 2, 8)
-                                            oPayment.BANK_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 10), vbNullString)
+                                            oPayment.BANK_BranchNo = Mid(oPayment.E_Adr2, iPtr + 2, 8)
+                                            oPayment.E_Adr2 = Replace(oPayment.E_Adr2, Mid(oPayment.E_Adr2, iPtr, 10), vbNullString)
                                         End If
                                     Case "SE"
                                         oPayment.MON_InvoiceCurrency = "SEK"
