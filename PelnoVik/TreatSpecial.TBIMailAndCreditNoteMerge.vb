@@ -27,6 +27,7 @@ Partial Module TreatSpecial
         ' Str always writes "." as the decimal separator and puts a leading space before
         ' non-negative values.
         sMailText = sMailText & Str(oPayment.MON_InvoiceAmount) & vbCrLf
+        TBIComposeMail = sMailText
 
     End Function
     ''' <summary>
@@ -206,9 +207,9 @@ Partial Module TreatSpecial
                             ' remove Ref from freetext 1
                             For Each oInvoice In oPayment.Invoices
                                 For Each oFreetext In oInvoice.Freetexts
-                                    ' Uses the same cut length as the Danish branch, including
-                                    ' Len(E_Account), although this branch never sets E_Account.
-                                    oFreetext.Text = LTrim$(Mid$(oFreetext.Text, Len(oInvoice.Unique_Id) + Len(oPayment.E_Account) + 3))
+                                    ' Cuts the leading "*", the reference and one separator; no
+                                    ' account is part of the freetext in this branch.
+                                    oFreetext.Text = LTrim$(Mid$(oFreetext.Text, Len(oInvoice.Unique_Id) + 3))
                                     Exit For
                                 Next
                             Next
@@ -334,7 +335,7 @@ Partial Module TreatSpecial
                         oPayment.DnBNORTBIPayType = "CHECK"
                         oPayment.PayCode = "160"
                         oPayment.PayType = "D"
-                        oPayment.DnBNORTBIPayType = "GEN"
+                        DetectTBIPaymentType = "GEN"
                         ' 07.11.2018
                         ' In case of A CHEQUE. Send E_Account = A CHEQUE, not only ACHEQUE
                         If InStr(UCase(oPayment.E_Account), "ACHEQUE") > 0 Or InStr(UCase(oPayment.E_Account), "A CHEQUE") > 0 Then
@@ -505,11 +506,11 @@ CreateMailMAPI_Error:
                     For Each oFreetext In oInvoice.Freetexts
                         sFreetext = sFreetext & oFreetext.Text
                     Next
-                    ' New invoices are made only when the text beyond the first 35 characters is
-                    ' itself longer than 35. An 80-character text gives new invoices of 35 and 10
+                    ' New invoices are made whenever there is text beyond the first 35
+                    ' characters. An 80-character text gives new invoices of 35 and 10
                     ' characters.
                     sRemainingString = Mid$(sFreetext, sMaxLength + 1)
-                    If Len(sRemainingString) > sMaxLength Then
+                    If Len(sRemainingString) > 0 Then
                         ' Add a new line with X chars from long freetext
                         Do
                             If Len(sRemainingString) = 0 Then
