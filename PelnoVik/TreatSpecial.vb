@@ -104,6 +104,7 @@ Partial Module TreatSpecial
                     For lCounter = 0 To aAuth001CSVFiles.GetUpperBound(1) 'Check all cvs-files
                         sFilenameFromCSVStatement = aAuth001CSVFiles(0, lCounter)
                         objReader = New StreamReader(sFilenameFromCSVStatement)
+                        Try
 
                         sStatementLine1 = objReader.ReadLine() '1st line
                         bOK = False
@@ -120,9 +121,9 @@ Partial Module TreatSpecial
                         sString = ""
 
                         ' An empty MATCH_InvoiceMatchID is found at index 0 of any line, so every
-                        ' CSV file would pass this check. An empty CSV file makes ReadLine return
-                        ' Nothing, and IndexOf then throws.
-                        If sStatementLine1.IndexOf(oBatch.Payments.Item(1).MATCH_InvoiceMatchID) > -1 Then
+                        ' non-empty CSV file would pass this check. An empty CSV file makes ReadLine
+                        ' return Nothing, and such a file does not match.
+                        If sStatementLine1 IsNot Nothing AndAlso sStatementLine1.IndexOf(oBatch.Payments.Item(1).MATCH_InvoiceMatchID) > -1 Then
                             bMatchOK = True
                             bOK = True
                         Else
@@ -167,10 +168,11 @@ Partial Module TreatSpecial
 
                             If Not objReader.EndOfStream Then
                                 sStatementLine2 = objReader.ReadLine() '2st line
+                                sStatementLine = sStatementLine2
                             End If
 
                             ' Only the last line is kept, as the end of the period. With exactly
-                            ' two lines it stays "", and the Data OUT check below fails.
+                            ' two lines the second line is also the last one.
                             Do While Not objReader.EndOfStream
                                 sStatementLine = objReader.ReadLine() '3nd line
                             Loop
@@ -217,10 +219,12 @@ Partial Module TreatSpecial
                         End If
                         ' The reader is closed before the Exit For below, so each CSV file is
                         ' released before the next one is opened.
+                        Finally
                         If Not objReader Is Nothing Then
                             objReader.Close()
                             objReader = Nothing
                         End If
+                        End Try
 
                         ' The first CSV file that passes every check wins. Exit For stops later
                         ' CSV files from being compared with this Auth001 file.
@@ -234,8 +238,10 @@ Partial Module TreatSpecial
                             ' all treatment before matchin in PelnoVik
                             oBatch.Payments.Item(1).MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched
 
-                            ' Here the first payment must already have an invoice; nothing adds
-                            ' one on this path.
+                            ' An invoice is added to the first payment here when it has none.
+                            If oBatch.Payments.Item(1).Invoices.Count = 0 Then
+                                oBatch.Payments.Item(1).Invoices.Add()
+                            End If
                             oFreeText = oBatch.Payments.Item(1).Invoices.Item(1).Freetexts.Add()
                             oFreeText.Qualifier = 2
                             oFreeText.Text = "Auth001-fil: " & System.IO.Path.GetFileName(oBabelFile.FilenameIn)
@@ -324,9 +330,11 @@ Partial Module TreatSpecial
 
 
             End If
-            ' oBatch is the first batch of this file, set above, or the previous file's batch when
-            ' this file has none.
-            If oBabelFile.StatusCode = "01" And oBatch.Payments.Item(1).MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched Then
+            ' oBatch is the first batch of this file, set above. A file with no batches skips this
+            ' step.
+            If oBabelFile.Batches.Count = 0 Then
+                ' nothing to match
+            ElseIf oBabelFile.StatusCode = "01" And oBatch.Payments.Item(1).MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched Then
 
                 If bLog Then
                     oBabelLog.Heading = "PelnoVik info: "
