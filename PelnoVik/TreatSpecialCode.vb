@@ -243,6 +243,7 @@ Partial Module TreatSpecial
             End If
         Next oBabelFile
 
+        TreatLorletia = True
         Exit Function
 
 errTreatLorletia:
