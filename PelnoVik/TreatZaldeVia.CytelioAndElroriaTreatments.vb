@@ -256,10 +256,10 @@ Partial Module TreatZaldeVia
                         dTotalAmount = 0 'Reset totalAmount when we start a new payment
 
                         For Each oInvoice In oPayment.Invoices
-                            ' Unlike the send status update, there is no empty check here. An
-                            ' empty reference makes Substring(0, 1) throw, which ends the whole
-                            ' run through the catch.
+                            ' As in the send status update, invoices with a blank own reference
+                            ' are skipped, not reported.
                             sInvoiceID = oInvoice.REF_Own.Trim
+                            If Len(sInvoiceID) = 0 Then Continue For
                             'Added 28.01.2013
                             'The problem is that an invoice may use different vouchernumbers
                             'for multiple paymentlines.
