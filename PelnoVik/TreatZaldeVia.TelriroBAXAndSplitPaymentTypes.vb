@@ -94,9 +94,14 @@ Partial Module TreatZaldeVia
                 ' Lines are consumed one at a time, each with its trailing CR LF kept. Once 50
                 ' characters or fewer remain, that remainder is not copied into the new text.
                 Do While sOldGenericText.Length > 50
-                    sOldGenericText1 = Left$(sOldGenericText, InStr(sOldGenericText, vbCrLf) + 1)
-                    ' cut processed line from import stream
-                    sOldGenericText = Mid$(sOldGenericText, InStr(sOldGenericText, vbCrLf) + 2)
+                    If InStr(sOldGenericText, vbCrLf) > 0 Then
+                        sOldGenericText1 = Left$(sOldGenericText, InStr(sOldGenericText, vbCrLf) + 1)
+                        ' cut processed line from import stream
+                        sOldGenericText = Mid$(sOldGenericText, InStr(sOldGenericText, vbCrLf) + 2)
+                    Else
+                        sOldGenericText1 = sOldGenericText
+                        sOldGenericText = ""
+                    End If
 
                     sPayersNo = ""
                     ' Substring is zero-based, so this takes characters 20-22 of the line as the
@@ -136,6 +141,15 @@ Partial Module TreatZaldeVia
             Else
                 Throw New valdeNia.Payment.PaymentException(ex.Message, ex)
 
+            End If
+        Finally
+            If Not oWorkbook Is Nothing Then
+                oWorkbook.Close(False)
+                oWorkbook = Nothing
+            End If
+            If Not oExcel Is Nothing Then
+                oExcel.Quit()
+                oExcel = Nothing
             End If
         End Try
 
