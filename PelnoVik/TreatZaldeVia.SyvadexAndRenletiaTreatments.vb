@@ -189,7 +189,9 @@ Partial Module TreatZaldeVia
                 sFilenameOut = Trim$(ReplaceDateTimeStamp(oProfile.Custom2Value, False))
 
                 ' New 30.09.2008 replace . with XX if exists, unique filename
-                sFilenameOut = Replace(sFilenameOut, ".", "_" & Trim$(oClient.Name) & ".", 1, , vbBinaryCompare)
+                If Path.GetExtension(sFilenameOut) <> "" Then
+                    sFilenameOut = Path.Combine(Path.GetDirectoryName(sFilenameOut), Path.GetFileNameWithoutExtension(sFilenameOut) & "_" & Trim$(oClient.Name) & Path.GetExtension(sFilenameOut))
+                End If
 
                 ' Create is True, so a missing file is created and an existing one is overwritten.
                 ' TristateFalse writes the file as ASCII.
@@ -290,6 +292,11 @@ Partial Module TreatZaldeVia
             End If
 
         Catch ex As Exception
+
+            If Not oFile Is Nothing Then
+                oFile.Close()
+                oFile = Nothing
+            End If
 
             If Not oBabelFile Is Nothing Then
                 Throw New valdeNia.Payment.PaymentException(ex.Message, ex, oPayment, "", oBabelFile.FilenameIn)
