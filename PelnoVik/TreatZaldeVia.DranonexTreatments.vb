@@ -309,10 +309,10 @@ Partial Module TreatZaldeVia
                 For Each oBatch In oBabelFile.Batches
                     For Each oPayment In oBatch.Payments
 
-                        ' sBBI_IAccount is set only when a match is found. A matched account is
-                        ' looked up once, but an unmatched one is searched again for every
-                        ' payment.
+                        ' sBBI_IAccount holds the last account looked up, matched or not. A run of
+                        ' payments with the same account is looked up once.
                         If oPayment.I_Account <> sBBI_IAccount Then
+                            sBBI_IAccount = oPayment.I_Account
                             ' new I_Account, used when receiving payments. If changed from last client, reset;
                             sI_IAccount = oPayment.I_Account
                             ' This keeps the account as received. Unit4 payments get it back
