@@ -262,6 +262,7 @@ Partial Module TreatZaldeVia
                         ' Reset per payment so a match from an earlier payment does not end this
                         ' payment's search.
                         bADSFound = False
+                        sADSSwift = ""
                         ' US-payments; add 281 if we can find bank with "DNBAUS"
                         If oPayment.BANK_CountryCode = "US" And oPayment.MON_TransferCurrency = "USD" Then
                             For Each oFilesetup In oBabelFile.VB_Profile.FileSetups
