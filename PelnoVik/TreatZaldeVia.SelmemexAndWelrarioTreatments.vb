@@ -72,7 +72,7 @@ Partial Module TreatZaldeVia
     End Sub
     Public Function Treat_SelmemexNattsafe(ByVal oBabelFiles As valdeNia.BabelFiles) As Boolean
         Dim sREF_Bank2 As String = ""
-        ' Any exception is caught and ignored, so this function always returns True.
+        ' Any exception is rethrown as a PaymentException; otherwise the function returns True.
         Try
 
             For Each oBabelFile In oBabelFiles
@@ -98,7 +98,13 @@ Partial Module TreatZaldeVia
                     Next 'payment
                 Next 'batch
             Next 'file
-        Catch
+        Catch ex As Exception
+
+            If Not oBabelFile Is Nothing Then
+                Throw New valdeNia.Payment.PaymentException(ex.Message, ex, oPayment, "", oBabelFile.FilenameIn)
+            Else
+                Throw New valdeNia.Payment.PaymentException(ex.Message, ex)
+            End If
 
         End Try
 
@@ -247,18 +253,19 @@ Partial Module TreatZaldeVia
                                 If Not EmptyString(oFreeText.Text) Then
                                     sText = oFreeText.Text
                                     sText2 = ""
-                                    ' Substring is zero-based. Running from 1 to Length - 2 keeps
+                                    ' Substring is zero-based. Running from Length - 2 down to 1 keeps
                                     ' both neighbours (index - 1 and + 1) inside the text, so
                                     ' texts shorter than 3 characters are never changed. Example:
                                     ' "12 34" becomes "1234", and "- 5" becomes "-5".
-                                    For iBabelCounter = 1 To sText.Length - 2
+                                    For iBabelCounter = sText.Length - 2 To 1 Step -1
                                         If sText.Substring(iBabelCounter, 1) = " " Then
                                             ' found a space
                                             If IsNumeric(sText.Substring(iBabelCounter - 1, 1)) Or sText.Substring(iBabelCounter - 1, 1) = "-" Then
                                                 ' the previous character is a number or a negative sign
                                                 If IsNumeric(sText.Substring(iBabelCounter + 1, 1)) Or sText.Substring(iBabelCounter + 1, 1) = "-" Then
                                                     ' the next character is a number or a negative sign
-                                                    sText2 = oFreeText.Text.Remove(iBabelCounter, 1)
+                                                    sText2 = sText.Remove(iBabelCounter, 1)
+                                                    sText = sText2
                                                 End If
                                             End If
                                         End If
@@ -345,14 +352,15 @@ Partial Module TreatZaldeVia
                                     sText2 = ""
                                     ' Same space removal as in Treat_RemoveLBXACH_FromMT940, for
                                     ' the same range reasons. Example: "100 -50" becomes "100-50".
-                                    For iBabelCounter = 1 To sText.Length - 2
+                                    For iBabelCounter = sText.Length - 2 To 1 Step -1
                                         If sText.Substring(iBabelCounter, 1) = " " Then
                                             ' found a space
                                             If IsNumeric(sText.Substring(iBabelCounter - 1, 1)) Or sText.Substring(iBabelCounter - 1, 1) = "-" Then
                                                 ' the previous character is a number or a negative sign
                                                 If IsNumeric(sText.Substring(iBabelCounter + 1, 1)) Or sText.Substring(iBabelCounter + 1, 1) = "-" Then
                                                     ' the next character is a number or a negative sign
-                                                    sText2 = oFreeText.Text.Remove(iBabelCounter, 1)
+                                                    sText2 = sText.Remove(iBabelCounter, 1)
+                                                    sText = sText2
                                                 End If
                                             End If
                                         End If
@@ -433,11 +441,12 @@ Partial Module TreatZaldeVia
                         For Each oInvoice In oPayment.Invoices
                             ' Leading zeros are stripped before the ID is copied to InvoiceNo.
                             ' Example: "000123" gives "123" for both.
+                            sUnique_ID = oInvoice.Unique_Id
                             oInvoice.Unique_Id = RemoveLeadingCharacters(oInvoice.Unique_Id, "0")
 
                             oInvoice.InvoiceNo = oInvoice.Unique_Id
-                            If oInvoice.Unique_Id.Length >= 8 Then
-                                If oInvoice.Unique_Id.Substring(0, 8) = "00000000" Then
+                            If sUnique_ID.Length >= 8 Then
+                                If sUnique_ID.Substring(0, 8) = "00000000" Then
                                     oInvoice.Unique_Id = Right(oInvoice.Unique_Id, 8)
                                     oPayment.PayCode = "515"
                                 End If
