@@ -372,6 +372,8 @@ Partial Module TreatZaldeVia
                 Next oFilesetup
             Next oBabelFile
 
+            If aAccount Is Nothing Then Return bMatchOK
+
             ' 2.Find all items with this account, and mark them as OCR
             For x = 0 To aAccount.GetUpperBound(0)
 
