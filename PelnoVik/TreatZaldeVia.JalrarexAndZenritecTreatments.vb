@@ -138,15 +138,17 @@ Partial Module TreatZaldeVia
                             ' Move content from Freetext 1 to invoiceno;
                             ' invoice without ref-number - no E-Ref;
                             ' *-number is Unique-ID
-                            If Left$(oInvoice.Freetexts(1).Text, 1) = "*" Then
-                                ' Mid from position 2 drops the star, so "*12345 " gives Unique_Id
-                                ' "12345".
-                                oInvoice.Unique_Id = Trim$(Mid$(oInvoice.Freetexts(1).Text, 2))
-                            Else
-                                oInvoice.InvoiceNo = Trim$(oInvoice.Freetexts(1).Text)
+                            If oInvoice.Freetexts.Count > 0 Then
+                                If Left$(oInvoice.Freetexts(1).Text, 1) = "*" Then
+                                    ' Mid from position 2 drops the star, so "*12345 " gives Unique_Id
+                                    ' "12345".
+                                    oInvoice.Unique_Id = Trim$(Mid$(oInvoice.Freetexts(1).Text, 2))
+                                Else
+                                    oInvoice.InvoiceNo = Trim$(oInvoice.Freetexts(1).Text)
+                                End If
+                                'Clear out the Freetext
+                                oInvoice.Freetexts(1).Text = ""
                             End If
-                            'Clear out the Freetext
-                            oInvoice.Freetexts(1).Text = ""
                         Next oInvoice
 
                     Next oPayment
@@ -263,14 +265,16 @@ Partial Module TreatZaldeVia
                             ' Move content from Freetext 1 to invoiceno;
                             ' invoice without ref-number - no E-Ref;
                             ' *-number is Unique-ID
-                            If Left$(oInvoice.Freetexts(1).Text, 1) = "*" Then
-                                oInvoice.Unique_Id = Trim$(Mid$(oInvoice.Freetexts(1).Text, 2))
-                            Else
-                                oInvoice.InvoiceNo = Trim$(oInvoice.Freetexts(1).Text)
-                            End If
+                            If oInvoice.Freetexts.Count > 0 Then
+                                If Left$(oInvoice.Freetexts(1).Text, 1) = "*" Then
+                                    oInvoice.Unique_Id = Trim$(Mid$(oInvoice.Freetexts(1).Text, 2))
+                                Else
+                                    oInvoice.InvoiceNo = Trim$(oInvoice.Freetexts(1).Text)
+                                End If
 
-                            'Clear out the Freetext
-                            oInvoice.Freetexts(1).Text = ""
+                                'Clear out the Freetext
+                                oInvoice.Freetexts(1).Text = ""
+                            End If
                         Next oInvoice
 
                     Next oPayment
