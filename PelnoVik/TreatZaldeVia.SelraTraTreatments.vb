@@ -179,7 +179,7 @@ ByVal iFileSetup_ID As Integer) As Boolean
                         End If
 
                         ' Betalningsdatamåste vara max 60 dag efter föreliggande fildatum
-                        If DateDiff("d", StringToDate(oPayment.DATE_Payment), Today) > 60 Then
+                        If DateDiff("d", Today, StringToDate(oPayment.DATE_Payment)) > 60 Then
                             bContinue = True
                             oPayment.ToSpecialReport = True
                             oPayment.Invoices.Item(1).ToSpecialReport = True
@@ -205,6 +205,7 @@ ByVal iFileSetup_ID As Integer) As Boolean
                                         oFreeText = oInvoice.Freetexts.Add
                                         oFreeText.Text = "Felaktig KID"
                                     End If
+                                End If
                                     Dim sFIString As String = ""
                                     Dim sFIMod10 As String = ""
                                     Dim sFIMod11 As String = ""
@@ -233,7 +234,6 @@ ByVal iFileSetup_ID As Integer) As Boolean
                                             oFreeText.Text = sTmp
                                         End If
                                     End If
-                                End If
 
                             End If
                         Next oInvoice
