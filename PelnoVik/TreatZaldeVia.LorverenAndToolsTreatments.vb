@@ -24,8 +24,9 @@ Partial Module TreatZaldeVia
                         sFreetext = ""
                         For Each oInvoice In oPayment.Invoices
                             For Each oFreeText In oInvoice.Freetexts
-                                ' The texts are joined with no separator, so a word that ends one
-                                ' freetext runs into the first word of the next.
+                                ' The texts are joined with a single space, so a word that ends one
+                                ' freetext stays apart from the first word of the next.
+                                If sFreetext <> "" Then sFreetext = sFreetext & " "
                                 sFreetext = sFreetext & Trim$(oFreeText.Text)
                             Next oFreeText
                         Next oInvoice
@@ -190,11 +191,11 @@ Partial Module TreatZaldeVia
                             If Len(Trim$(oInvoice.Unique_Id)) = 9 Then
                                 ' Collect total for Visma
                                 oPayment.VB_ClientNo = "VIS"
-                                iManBatchCounter = iManBatchCounter + oPayment.MON_TransferredAmount
+                                iManBatchCounter = iManBatchCounter + oInvoice.MON_TransferredAmount
                             Else
                                 ' Collect total for SAP
                                 oPayment.VB_ClientNo = "SAP"
-                                iBatchCounter = iBatchCounter + oPayment.MON_TransferredAmount
+                                iBatchCounter = iBatchCounter + oInvoice.MON_TransferredAmount
                             End If
                         Next
                     Next
@@ -347,7 +348,7 @@ Partial Module TreatZaldeVia
                             If IsPaymentDomestic(oPayment, "", True, True, False, "") Then
                                 oPayment.PayType = "D"
                                 '18.06.2018 Added new check for PG
-                                If Mid$(oPayment.E_Account, Len(oPayment.E_Account) - 1) = "-" Then
+                                If Right$(oPayment.E_Account, 1) = "-" Then
                                     oPayment.E_AccountType = AccountType.PG
                                 End If
                                 ' Leading zeros and dashes are removed before the length test.
