@@ -67,6 +67,7 @@ Partial Module TreatZaldeVia
                 xlWorkSheet = Nothing
                 xlWorkBook.Close()
                 xlWorkBook = Nothing
+                xlApp.Quit()
                 xlApp = Nothing
 
                 ' Now read array
@@ -76,6 +77,7 @@ Partial Module TreatZaldeVia
                         For Each oBatch In oBabelFile.Batches
                             For Each oPayment In oBatch.Payments
                                 If InStr(oPayment.E_Name.ToUpper, "CYVERIO") > 0 Then
+                                    sStr = Nothing
                                     For lCounter = 0 To aAccArray.GetUpperBound(1)
                                         ' The payee name is compared with column 2 of the sheet,
                                         ' and on a match the value from column 1 is taken.
@@ -108,7 +110,12 @@ Partial Module TreatZaldeVia
             End If
 
         Finally
-
+            If Not xlWorkBook Is Nothing Then
+                xlWorkBook.Close(False)
+            End If
+            If Not xlApp Is Nothing Then
+                xlApp.Quit()
+            End If
         End Try
 
         Return True
@@ -165,6 +172,11 @@ Partial Module TreatZaldeVia
                 End If
                 lCounter = lCounter - 1
             Loop
+            lCounter = 0
+            For Each oBatch In oBabelFile.Batches
+                lCounter = lCounter + 1
+                oBatch.Index = lCounter  ' must reIndex batches
+            Next oBatch
         Next oBabelfile
 
         Return True
@@ -361,6 +373,11 @@ Partial Module TreatZaldeVia
                 End If
                 lCounter = lCounter - 1
             Loop
+            lCounter = 0
+            For Each oBatch In oBabelFile.Batches
+                lCounter = lCounter + 1
+                oBatch.Index = lCounter  ' must reIndex batches
+            Next oBatch
         Next oBabelfile
 
         ' Reset amounts in batch and file objects
