@@ -400,7 +400,7 @@ Partial Module TreatZaldeVia
                                     If InStr(sTextline, " ") > 0 Then
                                         ' Cuts at the first space so that only the leading word is
                                         ' used as the invoice number.
-                                        sTextline = Left$(sTextline, InStr(sTextline, " "))
+                                        sTextline = Left$(sTextline, InStr(sTextline, " ") - 1)
                                     End If
                                     bFoundInvoice = True
 
