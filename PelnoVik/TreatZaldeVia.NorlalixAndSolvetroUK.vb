@@ -277,7 +277,7 @@ Partial Module TreatZaldeVia
                 ReDim Preserve aArray(5, lCounter)
                 aArray(1, lCounter) = "&S"
                 If sSpecial = "MIDERO ENERGI" Then
-                    aArray(1, lCounter) = "Totalt Midero Fiber " & Format(nTotalSum / 100, "##,##0.00")
+                    aArray(0, lCounter) = "Totalt Midero Fiber " & Format(nTotalSum / 100, "##,##0.00")
                 Else
                     aArray(0, lCounter) = "Totalt Torsatia    " & Format(nTotalSum / 100, "##,##0.00")
 
