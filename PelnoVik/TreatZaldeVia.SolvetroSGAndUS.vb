@@ -173,12 +173,16 @@ Partial Module TreatZaldeVia
                                 End If
 
                                 sTmp = ""
-                                ' There is no early exit here, so digits and hyphens anywhere in
-                                ' the city are collected in order. For example, "Springfield
+                                ' The first contiguous run of digits and hyphens that holds a
+                                ' digit is collected. For example, "Springfield
                                 ' 12345" gives zip "12345" and city "Springfield ".
                                 For iCounter = 1 To Len(oPayment.E_City)
                                     If IsNumeric(Mid(oPayment.E_City, iCounter, 1)) Or Mid(oPayment.E_City, iCounter, 1) = "-" Then
                                         sTmp = sTmp & Mid(oPayment.E_City, iCounter, 1)
+                                    ElseIf Not sTmp Like "*#*" Then
+                                        sTmp = ""
+                                    Else
+                                        Exit For
                                     End If
                                 Next
                                 oPayment.E_City = Replace(oPayment.E_City, sTmp, "")
@@ -194,10 +198,10 @@ Partial Module TreatZaldeVia
                                 '23.08.2018 - OK to change to ACH when line was missing
                                 oPayment.DnBNORTBIPayType = "ACH"
                                 For Each oInvoice In oPayment.Invoices
-                                    ' Each invoice needs a first freetext. An invoice without one
-                                    ' raises an error, which the catch block reports against this
-                                    ' payment.
-                                    oInvoice.InvoiceNo = Trim$(oInvoice.Freetexts.Item(1).Text)
+                                    ' An invoice without a first freetext keeps its InvoiceNo.
+                                    If oInvoice.Freetexts.Count > 0 Then
+                                        oInvoice.InvoiceNo = Trim$(oInvoice.Freetexts.Item(1).Text)
+                                    End If
                                 Next oInvoice
                             End If
                         End If
