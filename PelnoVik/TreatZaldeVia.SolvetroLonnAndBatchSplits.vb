@@ -468,12 +468,12 @@ Partial Module TreatZaldeVia
                         Else
                             oPayment.E_Name = oPayment.DnBNORTBIPayType & "-" & oPayment.E_Name
                         End If
-                    Next lNumeric
 
-                    ' Remove empty payments
-                    If oPayment.Exported And lNumeric > 0 Then
-                        oBatch.Payments.Remove(lNumeric)
-                    End If
+                        ' Remove empty payments
+                        If oPayment.Exported And lNumeric > 0 Then
+                            oBatch.Payments.Remove(lNumeric)
+                        End If
+                    Next lNumeric
 
                 Next oBatch
             Next
