@@ -17,11 +17,11 @@ Partial Module TreatZaldeVia
             For Each oBabelFile In oBabelFiles
                 ' The file timestamp suffix makes each run's message number differ. Repeated runs
                 ' of this function append another suffix each time.
-                oBabelFile.EDI_MessageNo = oBabelFile.EDI_MessageNo & "_" & Format(Now, "MMddhhmmmm")
+                oBabelFile.EDI_MessageNo = oBabelFile.EDI_MessageNo & "_" & Format(Now, "MMddHHmmmm")
                 For Each oBatch In oBabelFile.Batches
                     ' The batch reference is extended before its payments are visited, so every
                     ' payment reference below carries the suffixed batch reference.
-                    oBatch.REF_Own = oBatch.REF_Own & "_" & Format(Now, "MMddhhmm")
+                    oBatch.REF_Own = oBatch.REF_Own & "_" & Format(Now, "MMddHHmm")
                     For Each oPayment In oBatch.Payments
                         ' Need to make sure whole strught is unique for the bank (or scheme)
                         ' Add Batch, Payment and Invoice ID
@@ -339,9 +339,11 @@ Partial Module TreatZaldeVia
                 oOrgLvlEl = oXml.SelectSingleNode("//ISO:Document/ISO:CstmrCdtTrfInitn/ISO:GrpHdr/ISO:InitgPty/ISO:Id/ISO:OrgId/ISO:Othr", oXmlNsMgr)
                 oIdentificationTypeEl = oXml.SelectSingleNode("//ISO:Document/ISO:CstmrCdtTrfInitn/ISO:GrpHdr/ISO:InitgPty/ISO:Id/ISO:OrgId/ISO:Othr/ISO:Issr", oXmlNsMgr)
 
-                ' If Othr or Issr is missing, SelectSingleNode returns Nothing and this line
-                ' throws. The Catch then makes the function return False.
-                oOrgLvlEl.RemoveChild(oIdentificationTypeEl)
+                ' If Othr or Issr is missing, SelectSingleNode returns Nothing and the removal
+                ' is skipped.
+                If Not oOrgLvlEl Is Nothing AndAlso Not oIdentificationTypeEl Is Nothing Then
+                    oOrgLvlEl.RemoveChild(oIdentificationTypeEl)
+                End If
 
                 ' and also get the Debtor account no 
                 oAccountEl = oXml.SelectSingleNode("//ISO:Document/ISO:CstmrCdtTrfInitn/ISO:PmtInf/ISO:DbtrAcct/ISO:Id/ISO:IBAN", oXmlNsMgr)
