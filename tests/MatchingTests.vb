@@ -265,4 +265,21 @@ Public Class MatchingTests
         Assert.Equal(valdeNia.BabelFiles.MatchStatus.NotMatched, oPayment.MATCH_Matched)
     End Sub
 
+    ' A KID layout without an invoice part (LengthInvoice 0, kept as -1) leaves the whole KID as the
+    ' number that the collection rule GARDAVEX_KID looks up.
+    <Fact>
+    Public Sub GardavexKID_LooksUpTheWholeKIDWhenItsLayoutHasNoInvoicePart()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems & "; INSERT INTO OpenItem VALUES ('1001', '501', '10009', 50, 'NOK', '2024-03-01', 'M10009')",
+            "UPDATE ERPQuery SET SpecialMatch = 'GARDAVEX_KID' WHERE ERPQuery_ID = 1; INSERT INTO KIDDescription (Company_ID, Client_ID, Account_ID, KIDDescription_ID, KIDLength, StartPosInvoice, LengthInvoice, CDVControl) VALUES (1, 1, 1, 1, 5, 0, 0, 10)",
+            "3", "Gardavex KID", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 5000, "KID 10009")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Assert.Equal("M10009", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
 End Class
