@@ -282,4 +282,26 @@ Public Class MatchingTests
         Assert.Equal("M10009", MatchingData.FinalInvoice(oPayment).MATCH_ID)
     End Sub
 
+    ' The invoice-issuer rule OBTAFEN_FAKTURAUTSTEDER looks up each number of the payment's text,
+    ' and adds the specification (the OBTAFEN_SPECIFICATION query) of each back-office row found.
+    <Fact>
+    Public Sub InvoiceIssuerRule_AddsTheSpecificationOfEachNumberInTheText()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems,
+            "UPDATE ERPQuery SET SpecialMatch = 'OBTAFEN_FAKTURAUTSTEDER' WHERE ERPQuery_ID = 1;" &
+            MatchingData.Query(2, "5", 1, "1", "OBTAFEN_SPECIFICATION", "SELECT O.Amount*100 AS BBRET_Amount, O.CustomerNo AS BBRET_CustomerNo, O.InvoiceNo AS BBRET_InvoiceNo, O.MatchID AS BBRET_MatchID FROM OpenItem O WHERE O.MatchID = 'BB_ID'"),
+            "3", "Fakturautsteder", "SELECT O.InvoiceNo AS Saksnr, O.MatchID AS Id, O.Amount*100 AS BBRET_Amount, O.CustomerNo AS BBRET_MyField FROM OpenItem O WHERE O.InvoiceNo = 'BB_InvoiceIdentifier'")
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 205000, "Faktura 10001 og 20002")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Dim sIDs As String = ""
+        For Each oInvoice As valdeNia.Invoice In oPayment.Invoices
+            If oInvoice.MATCH_Final Then sIDs = sIDs & oInvoice.MATCH_ID & " "
+        Next
+        Assert.Equal("M10001 M20002 ", sIDs)
+    End Sub
+
 End Class
