@@ -304,4 +304,24 @@ Public Class MatchingTests
         Assert.Equal("M10001 M20002 ", sIDs)
     End Sub
 
+    ' A forward contract (SYVADEX_TERMIN) to a EUR account of the client: the amount after the
+    ' currency code in the text, at the ERP's rate, is booked on the account's G/L account.
+    <Fact>
+    Public Sub ForwardContractRule_BooksTheAmountAfterTheCurrencyCodeAtTheERPRate()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems,
+            "UPDATE ERPQuery SET SpecialMatch = 'SYVADEX_TERMIN' WHERE ERPQuery_ID = 1; INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account, GLAccount, CurrencyCode) VALUES (1, 2, 1, '70581234567', '1570', 'EUR');",
+            "3", "Terminhandel", "SELECT 10 AS BBRET_CurrencyRate")
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Zenmetro Markets", "70581234567", 100000, "Avtale 77 Motverdi: EUR 100 VALUTATERMINKONTRAKT KONTO 70581234567")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Dim oCurrency As valdeNia.Invoice = MatchingData.FinalInvoice(oPayment)
+        Assert.Equal("1570", oCurrency.MATCH_ID)
+        Assert.Equal(10000.0, CDbl(oCurrency.MON_CurrencyAmount))
+        Assert.Equal(100000.0, oCurrency.MON_InvoiceAmount)
+    End Sub
+
 End Class
