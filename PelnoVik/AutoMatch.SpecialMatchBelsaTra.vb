@@ -415,7 +415,7 @@ Partial Module AutoMatch
                                 If Val(aKIDDesc(3, lCounter2)) > -1 Then
                                     sCustomerID = RemoveLeadingCharacters(Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(3, lCounter2)), Val(aKIDDesc(4, lCounter2))), "0")
                                 End If
-                                If bIsInvoiceNo Then
+                                If bIsInvoiceNo And Not (aKIDDesc(5, lCounter2) = "-1" Or aKIDDesc(6, lCounter2) = "-1") Then
                                     'KID (with correct modulus) is OK
                                     'Get invoiceno out of KID
                                     oPayment.MATCH_InvoiceNumber = RemoveLeadingCharacters(Mid(oPayment.MATCH_InvoiceNumber, Val(aKIDDesc(5, lCounter2)), Val(aKIDDesc(6, lCounter2))), "0")
