@@ -160,6 +160,18 @@ Public Class MenuTests
         Assert.Equal({"Innbetalinger", "Retur"}, aLists)
     End Sub
 
+    ' Change stored folder paths, as frmChangeFilePaths runs it with the paths typed: a from-path
+    ' typed with a blank after it still moves the stored folders under it to the new one.
+    <Fact>
+    Public Sub ChangeFolders_MovesTheStoredPaths_WhenTheFromPathIsTypedWithABlankAfterIt()
+        MatchingData.NewSetup("SELECT 1", "UPDATE Company SET BackUpPath = 'C:\Old\Backup' WHERE Company_ID = 1; UPDATE FileSetup SET FileNameIn1 = 'C:\Old\In\bank.txt' WHERE Filesetup_ID = 1;")
+
+        PelnoVik.Start.ChangeAllFoldersInPelnoVik("C:\Old ", "D:\New", False)
+
+        Assert.Equal("D:\New\Backup" & vbLf, MatchingData.Rows(MatchingData.ProgramDB, "SELECT BackUpPath FROM Company"))
+        Assert.Equal("D:\New\In\bank.txt" & vbLf, MatchingData.Rows(MatchingData.ProgramDB, "SELECT FileNameIn1 FROM FileSetup"))
+    End Sub
+
     ' Create SQL Server database (File menu), as its handler calls it once its daily code is taken:
     ' the database asked for is made in the server that the OLE DB connection string names (a folder
     ' of the SQL Server stand-in), with the tables and columns of Profile.sql; the same name again
