@@ -157,6 +157,32 @@ Public Class VismaTests
         Assert.Matches("LOG: " & Text.RegularExpressions.Regex.Escape(WindowsPath("Log.txt")) & "\s+21.05.2024 10:00;second run\s+20.05.2024 10:00;first run", sOutput)
     End Sub
 
+    ' The companies the user pays from (Visma_RetrieveCompaniesAndPayments, behind the licence, on
+    ' a connection to the server as the start makes it): the user has two access rows for F0001,
+    ' the user's own (Origin UsrAcc, full access) and the firm's (FrmAcc, only the active payment),
+    ' and Visma takes the user's own (BB_ETFInf.OnlyUserRmAcc 1): full access, the companies listed.
+    <Fact>
+    Public Sub CompaniesAndPayments_TakeTheAccessRowOfTheOriginVismaNames()
+        NewServer()
+        MatchingData.Execute(Database("VBSYS"), "UPDATE BB_UsrRmAcc SET Origin = 'UsrAcc';" &
+            "INSERT INTO BB_UsrRmAcc (Usr, DatabaseName, FrmNo, OnlyActivePayment, Origin) VALUES ('ADMIN', 'F0001', 1, 1, 'FrmAcc');" &
+            "INSERT INTO BB_ETFInf (OnlyUserRmAcc) VALUES (1);")
+        Dim oDal As New valdeNia.DAL
+        oDal.Provider = valdeNia.DAL.ProviderType.SqlClient
+        oDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
+        oDal.Connectionstring = "Server=" & sServer
+        Assert.True(oDal.ConnectToDB())
+        Dim bOnlyActivePayment As Boolean
+
+        Dim aCompanies(,) As String = PelnoVik.Start.Visma_RetrieveCompaniesAndPayments("F0001", bOnlyActivePayment, "ADMIN", oDal, "VBSYS")
+        oDal.Close()
+
+        Assert.False(bOnlyActivePayment)
+        Assert.NotNull(aCompanies)
+        Assert.Equal("F0001", aCompanies(0, 0))
+        Assert.Equal("1", aCompanies(1, 0))
+    End Sub
+
     ' A Telepay return file (TBRI): BETFOR00, a BETFOR21 and BETFOR23 for each payment, BETFOR99;
     ' the return code of each record in its header.
     Private Shared Function BankAnswer() As List(Of String)
