@@ -21,4 +21,28 @@ Public Class ExportTests
         Assert.False(IO.File.Exists(sFile))
     End Sub
 
+    ' A column that the run leaves out (field 19 "False", as PrepareExport marks a copy that is not
+    ' to be written) whose file is there, set to be overwritten without a warning: nothing is
+    ' written to that file, so it stays as it was.
+    <Fact>
+    Public Sub ExportBabel_ColumnLeftOut_KeepsTheFileItWouldOverwrite()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "export_" & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllText(sFile, "yesterday's payments")
+        Dim oProfile As New valdeNia.Profile
+        oProfile.FileSetups.Add()
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = oProfile
+        Dim aExport(19, 0) As String
+        aExport(0, 0) = Str(1)
+        aExport(1, 0) = Str(valdeNia.BabelFiles.FileType.Telepay)
+        aExport(3, 0) = sFile
+        aExport(6, 0) = "True"
+        aExport(7, 0) = "False"
+        aExport(19, 0) = "False"
+
+        Assert.False(PelnoVik.Start.ExportBabel(aExport, oFiles, False, ""))
+
+        Assert.Equal("yesterday's payments", IO.File.ReadAllText(sFile))
+    End Sub
+
 End Class
