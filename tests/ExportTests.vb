@@ -45,4 +45,23 @@ Public Class ExportTests
         Assert.Equal("yesterday's payments", IO.File.ReadAllText(sFile))
     End Sub
 
+    ' ZENNETRAUS: payments to US accounts go out as TBI, all others as Telepay Plus; the export picks
+    ' each format's payments by the voucher type set here, the first payment's too.
+    <Fact>
+    Public Sub ZenneTraUS_GivesTheFirstPaymentItsVoucherTypeToo()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each sCountry As String In {"NO", "US", "NO"}
+            oBatch.Payments.Add().BANK_AccountCountryCode = sCountry
+        Next
+        Dim aExport(19, 0) As String
+        aExport(3, 0) = "pay.txt"
+
+        PelnoVik.Start.PrepareExportZenneTraUS(Nothing, oFiles, aExport)
+
+        Assert.Equal({"TP+", "TBI", "TP+"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.VoucherType))
+    End Sub
+
 End Class
