@@ -64,4 +64,26 @@ Public Class ExportTests
         Assert.Equal({"TP+", "TBI", "TP+"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.VoucherType))
     End Sub
 
+    ' The header and trailer text of each output setup (PreJCL, PostJCL) around its file: a setup
+    ' with a header but no trailer gets no trailer, also after a file whose setup has one.
+    <Fact>
+    Public Sub CheckJCL_FileWithHeaderOnly_GetsNoTrailerOfTheFileBefore()
+        Dim oProfile As New valdeNia.Profile
+        Dim aExport(19, 1) As String
+        For i As Integer = 0 To 1
+            Dim oSetup As valdeNia.FileSetup = oProfile.FileSetups.Add()
+            oSetup.PreJCL = "HEAD" & (i + 1)
+            oSetup.PostJCL = If(i = 0, "TAIL", "")
+            aExport(0, i) = Str(i + 1)
+            aExport(1, i) = Str(valdeNia.BabelFiles.FileType.Telepay)
+            aExport(3, i) = IO.Path.Combine(IO.Path.GetTempPath(), "jcl_" & Guid.NewGuid().ToString("N") & ".txt")
+            IO.File.WriteAllText(aExport(3, i), "PAYMENT" & vbCrLf)
+        Next
+
+        PelnoVik.Start.CheckJCL(oProfile, aExport)
+
+        Assert.Equal("HEAD1" & vbCrLf & "PAYMENT" & vbCrLf & "TAIL", IO.File.ReadAllText(aExport(3, 0)))
+        Assert.Equal("HEAD2" & vbCrLf & "PAYMENT" & vbCrLf, IO.File.ReadAllText(aExport(3, 1)))
+    End Sub
+
 End Class
