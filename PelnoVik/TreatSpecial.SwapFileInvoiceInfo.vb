@@ -424,13 +424,13 @@ Partial Module TreatSpecial
                                     ' Only the first free text per invoice is used (Exit For). The
                                     ' customer number is taken from position 13 up to the last
                                     ' colon. Example: a colon at position 20 gives the characters
-                                    ' at positions 13 to 19. A colon before position 13 gives Mid
-                                    ' a negative length, and it throws.
+                                    ' at positions 13 to 19. A colon before position 13 gives an
+                                    ' empty customer number.
                                     oNewFreetext = oOrigPayment.Invoices.Item(1).Freetexts.Add()
                                     oNewFreetext.Text = oFreetext2.Text
                                     iPos = InStrRev(oNewFreetext.Text, ":")
                                     If iPos > 0 Then
-                                        oNewInvoice.CustomerNo = Trim(Mid(oNewFreetext.Text, 13, iPos - 13))
+                                        oNewInvoice.CustomerNo = Trim(Mid(oNewFreetext.Text, 13, Math.Max(iPos - 13, 0)))
                                     End If
                                     Exit For
                                 Case = valdeNia.BabelFiles.FileType.DTAZV
@@ -591,7 +591,7 @@ Partial Module TreatSpecial
                     If iPos > 0 Then
                         ' Same rule as above: the customer number runs from position 13 up to the
                         ' last colon, and only the first free text of each invoice is used.
-                        oInvoice.CustomerNo = Trim(Mid(oFreeText.Text, 13, iPos - 13))
+                        oInvoice.CustomerNo = Trim(Mid(oFreeText.Text, 13, Math.Max(iPos - 13, 0)))
                     End If
                     Exit For
                 Next oFreetext2
