@@ -118,12 +118,11 @@ Partial Friend Class frmStart
                                 If oPayment.ImportFormat = 902 Then
                                     sLine = sLine & Space(30)
                                 Else
-                                    ' Takes character 13 up to just before the last colon, so a
-                                    ' colon at position 13 or later is required; otherwise Mid
-                                    ' gets a negative length and throws. With "12345678901 ABC
-                                    ' Name:xyz", the last colon is at 21 and the length 8 gives
-                                    ' "ABC Name".
-                                    sLine = sLine & PadRight(Mid(oFreeText.Text, 13, iPos - 13), 30, " ") ' Up to the last colon, pos 31 - 58
+                                    ' Takes character 13 up to just before the last colon; with no
+                                    ' colon at position 13 or later the field is blank. With
+                                    ' "12345678901 ABC Name:xyz", the last colon is at 21 and the
+                                    ' length 8 gives "ABC Name".
+                                    sLine = sLine & PadRight(Mid(oFreeText.Text, 13, Math.Max(iPos - 13, 0)), 30, " ") ' Up to the last colon, pos 31 - 58
                                 End If
                                 ' Only the first free text of an invoice is used.
                                 Exit For
