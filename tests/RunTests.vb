@@ -211,6 +211,22 @@ Public Class RunTests
                      IO.File.ReadAllLines(oOut.FileNameOut1).Skip(3).Select(Function(l) String.Join("|", l.Split(vbTab(0)).Skip(3).Take(7))))
     End Sub
 
+    ' Behind the licence: the send profile's file, read as the run reads it, through the customer
+    ' treatment PGSCANADA as the run calls it, the first payment being to a Canadian bank in CAD. It
+    ' stays in the file's batch as domestic; the other leaves it for a new batch of international
+    ' payments.
+    <Fact>
+    Public Sub CanadaSalaryTreatmentMovesThePaymentsThatAreNotDomesticToANewBatch()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(1))
+        oFiles(1).Batches(1).Payments(1).BANK_CountryCode = "CA"
+        oFiles(1).Batches(1).Payments(1).MON_InvoiceCurrency = "CAD"
+
+        Assert.True(PelnoVik.TreatSpecial.TreatVALMELOR_CanadaSalary(oFiles))
+
+        Assert.Equal({"Ola Hansen|D", "Kari Berg|I"}, oFiles(1).Batches.Cast(Of valdeNia.Batch).Select(Function(b) String.Join(",", b.Payments.Cast(Of valdeNia.Payment).Select(Function(o) o.E_Name & "|" & o.PayType))))
+    End Sub
+
     ' A step for a message box (Mono's own form): its text kept, and closed.
     Private Shared Function MessageBox(ByVal aTexts As List(Of String)) As Func(Of Windows.Forms.Form, Boolean)
         Return Function(f As Windows.Forms.Form) As Boolean
