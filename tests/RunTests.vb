@@ -227,6 +227,27 @@ Public Class RunTests
         Assert.Equal({"Ola Hansen|D", "Kari Berg|I"}, oFiles(1).Batches.Cast(Of valdeNia.Batch).Select(Function(b) String.Join(",", b.Payments.Cast(Of valdeNia.Payment).Select(Function(o) o.E_Name & "|" & o.PayType))))
     End Sub
 
+    ' Behind the licence: the treatment VALROBEX_GAUDA as the run calls it, on the send profile's
+    ' file read as the run reads it, with the account's contract ID set. The first payment's only
+    ' invoice holds our reference, which becomes its KID; the second payment has two invoices, so
+    ' no KID is built for it and it is held back.
+    <Fact>
+    Public Sub ValrobexGaudaBuildsTheKidOnlyFromThePaymentsOwnReference()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        oProfile.FileSetups(1).Clients(1).Accounts(1).ContractNo = "7001"
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(1))
+        Dim oFirst As valdeNia.Payment = oFiles(1).Batches(1).Payments(1)
+        Dim oSecond As valdeNia.Payment = oFiles(1).Batches(1).Payments(2)
+        oFirst.Invoices(1).Freetexts(1).Text = "VÅR REF: KUNDE 4711 FAKTURA 000000001001"
+        oSecond.Invoices.Add().MON_InvoiceAmount = 10000
+
+        Assert.True(PelnoVik.TreatDorvatra.Treat_ValrobexGauda(oFiles, oProfile))
+
+        Assert.Equal("510|000000000010017", oFirst.PayCode & "|" & oFirst.Invoices(1).Unique_Id)
+        Assert.Equal("601|True", oSecond.PayCode & "|" & oSecond.Exported)
+        Assert.NotEqual(oFirst.Invoices(1).Unique_Id, oSecond.Invoices(1).Unique_Id)
+    End Sub
+
     ' A step for a message box (Mono's own form): its text kept, and closed.
     Private Shared Function MessageBox(ByVal aTexts As List(Of String)) As Func(Of Windows.Forms.Form, Boolean)
         Return Function(f As Windows.Forms.Form) As Boolean
