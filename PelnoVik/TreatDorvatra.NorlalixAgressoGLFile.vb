@@ -129,6 +129,8 @@ Partial Module TreatDorvatra
 
                                                 If Not EmptyString(oClient.Division) Then
                                                     sDivision = Trim$(oClient.Division)
+                                                Else
+                                                    sDivision = ""
                                                 End If
 
                                                 sDebetGLAccount = Trim$(oaccount.GLAccount)
@@ -288,6 +290,8 @@ Partial Module TreatDorvatra
 
                                                     If Not EmptyString(oClient.Division) Then
                                                         sDivision = Trim$(oClient.Division)
+                                                    Else
+                                                        sDivision = ""
                                                     End If
 
                                                     sDebetGLAccount = Trim$(oaccount.GLAccount)
