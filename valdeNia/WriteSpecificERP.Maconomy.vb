@@ -507,7 +507,9 @@ Partial Module WriteSpecificERP
 
             'Prepare interim file for writing
             '--------------------------------
-            sFilenameOut = Replace(sFilenameOut, ".", "_CustomerBankAccounts.")
+            If Path.GetExtension(sFilenameOut) <> "" Then
+                sFilenameOut = Path.Combine(Path.GetDirectoryName(sFilenameOut), Path.GetFileNameWithoutExtension(sFilenameOut) & "_CustomerBankAccounts" & Path.GetExtension(sFilenameOut))
+            End If
             oFs = New Scripting.FileSystemObject
             oFile = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForAppending, True, 0)
 
