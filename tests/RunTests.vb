@@ -334,6 +334,21 @@ Public Class RunTests
         Assert.Contains("15707", IO.File.ReadAllText(oLog.LogPath))
     End Sub
 
+    ' A customer treatment of the send profile (TBI): a payment from a US debit account whose
+    ' account is the cheque keyword is a cheque (PayCode 160), sent under category GEN, even
+    ' with a nine-digit routing number that would make it ACH.
+    <Fact>
+    Public Sub TBIPaymentTypeSendsACheckAsGenNotAsAch()
+        Dim oPayment As New valdeNia.Payment
+        oPayment.PayType = "D"
+        oPayment.E_Account = "CHEQUE"
+        oPayment.BANK_BranchNo = "021000021"
+        oPayment.BANK_CountryCode = "US"
+
+        Assert.Equal("GEN", PelnoVik.TreatSpecial.DetectTBIPaymentType("DNBAUS33XXX", oPayment, New valdeNia.Profile, ""))
+        Assert.Equal("160", oPayment.PayCode)
+    End Sub
+
     <Fact>
     Public Sub PeriodFilterRemovesPaymentsBookedAfterTheDateAndWhatIsLeftEmpty()
         ' Both payments of the file are to be paid 20.05.2024.
