@@ -349,6 +349,30 @@ Public Class RunTests
         Assert.Equal("160", oPayment.PayCode)
     End Sub
 
+    ' A customer treatment of the send profile (Telriro BAX): the payer number that the setup's
+    ' spreadsheet gives for characters 20-22 of a line goes into positions 151-156 of that line,
+    ' the file's last line too, which has no line break after it.
+    <Fact>
+    Public Sub TelriroBAXWritesThePayerNumberIntoEveryLineUpToTheLast()
+        Dim sSheet As String = IO.Path.Combine(IO.Path.GetTempPath(), "bax" & Guid.NewGuid.ToString("N") & ".xls")
+        Dim oExcel As New Microsoft.Office.Interop.Excel.Application
+        Dim oBook As Microsoft.Office.Interop.Excel.Workbook = oExcel.Workbooks.Add()
+        oBook.Worksheets(1).Cells(2, 1).Value = "4711"
+        oBook.Worksheets(1).Cells(2, 2).Value = "ABC"
+        oBook.SaveAs(sSheet)
+        oExcel.Quit()
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = New valdeNia.Profile
+        oFiles.VB_Profile.Custom1Value = sSheet
+        Dim sLine As String = New String("1"c, 19) & "ABC" & New String("2"c, 178)
+        oFiles.Add().GenericText = sLine & vbCrLf & sLine
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatTelriroBAX(oFiles))
+
+        Dim sPaid As String = sLine.Substring(0, 150) & "4711  " & sLine.Substring(156)
+        Assert.Equal(sPaid & vbCrLf & sPaid, oFiles(1).GenericText)
+    End Sub
+
     <Fact>
     Public Sub PeriodFilterRemovesPaymentsBookedAfterTheDateAndWhatIsLeftEmpty()
         ' Both payments of the file are to be paid 20.05.2024.
