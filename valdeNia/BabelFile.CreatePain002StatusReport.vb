@@ -43,7 +43,7 @@ Partial Public Class BabelFile
                 writer.WriteStartElement("GrpHdr")
 
                 'MessageID: Filname
-                sIB = "BB" & Now.ToString("yyyyMMddhhmmssff") & "-" & nIndex.ToString
+                sIB = "BB" & Now.ToString("yyyyMMddHHmmssff") & "-" & nIndex.ToString
                 ' MsgId allows at most 35 characters. Right keeps the tail, so the index survives.
                 ' "BB" plus 16 digits plus "-" is 19 characters, which leaves 16 for the index.
                 sTxtCDV = Right(sIB, 35)
