@@ -496,7 +496,7 @@ Partial Module WriteISO20022
                                                         ' uniqueness comes from the timestamp plus the
                                                         ' BabelFile, batch and payment indexes. Right keeps
                                                         ' the indexes when the result is longer than 35.
-                                                        sTmp = Right(Format(Now, "yyMMddhhmmss") & "-" & ValidateISO20022Characters(oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString), 35)
+                                                        sTmp = Right(Format(Now, "yyMMddHHmmss") & "-" & ValidateISO20022Characters(oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString), 35)
                                                     Else
                                                         sTmp = Right(ValidateISO20022Characters(Trim(oBatch.REF_Own) & "-" & oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString), 35)
                                                     End If
