@@ -491,7 +491,7 @@ Partial Module WriteISO20022
                                                 If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
                                                     If EmptyString(oBatch.REF_Own) Then
                                                         ' Create from date,BB-profile index,BB-batch index,BB-payment index
-                                                        sTmp = Right(Format(Now, "yyMMddhhmmss") & "-" & ValidateISO20022Characters(oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString, ""), 35)
+                                                        sTmp = Right(Format(Now, "yyMMddHHmmss") & "-" & ValidateISO20022Characters(oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString, ""), 35)
                                                     Else
                                                         'Use batch.ref_own
                                                         sTmp = Right(ValidateISO20022Characters(Trim(oBatch.REF_Own) & "-" & oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString, ""), 35)
