@@ -161,7 +161,7 @@ Partial Module WriteSpecificERP
             oImportDataNode.setAttribute("CreatedBy", "PelnoVik")
             If EmptyString(sEdi_Message) Then
                 ' With no EDI message number, a timestamp of the run is used as the ImportId.
-                oImportDataNode.setAttribute("ImportId", Format(Now, "yyyy-MM-dd") & "T" & Format(Now, "hh:mm:ss"))
+                oImportDataNode.setAttribute("ImportId", Format(Now, "yyyy-MM-dd") & "T" & Format(Now, "HH:mm:ss"))
             Else
                 oImportDataNode.setAttribute("ImportId", sEdi_Message)
             End If
