@@ -2154,7 +2154,7 @@ Module WriteTelepayPlus
         sLine = sLine & VB.Right(oPayment.DATE_Payment, 6)
 
         'Reference, timestamp (30)
-        sLine = sLine & VB.Left(Format(Now, "yyyyMMdd_hhmmss") & VB.Space(30), 30)
+        sLine = sLine & VB.Left(Format(Now, "yyyyMMdd_HHmmss") & VB.Space(30), 30)
 
         'Not used (1)
         sLine = sLine & VB.Space(1)
@@ -2277,7 +2277,7 @@ Module WriteTelepayPlus
         sLine = sLine & VB.Space(9)
 
         'Reference, timestamp (35)
-        sLine = sLine & PadRight(Format(Now, "yyyyMMdd_hhmmss"), 35, " ")
+        sLine = sLine & PadRight(Format(Now, "yyyyMMdd_HHmmss"), 35, " ")
 
         'Country code (2)
         sLine = sLine & PadRight(oPayment.E_CountryCode, 2, " ")
@@ -2289,14 +2289,14 @@ Module WriteTelepayPlus
         If Not EmptyString(oPayment.REF_EndToEnd) Then
             sLine = sLine & PadRight(oPayment.REF_EndToEnd, 35, " ")
         Else
-            sLine = sLine & PadRight(Format(Now, "yyyyMMdd_hhmmss"), 35, " ")
+            sLine = sLine & PadRight(Format(Now, "yyyyMMdd_HHmmss"), 35, " ")
         End If
 
         '(2)
         sLine = sLine & "IN"
 
         'Reference, timestamp (35)
-        sLine = sLine & PadRight(Format(Now, "yyyyMMdd_hhmmss"), 35, " ")
+        sLine = sLine & PadRight(Format(Now, "yyyyMMdd_HHmmss"), 35, " ")
 
         'National bank code (15)
         Select Case oPayment.BANK_BranchType
