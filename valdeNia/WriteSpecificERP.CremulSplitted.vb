@@ -492,7 +492,7 @@ Partial Module WriteSpecificERP
                                         ' overwrites, so a second copy in the same second replaces
                                         ' the first. Backups are made only when the backup folder
                                         ' already exists.
-                                        sBackupFile = sBackupPath & "\" & Microsoft.VisualBasic.Compatibility.VB6.Support.Format(Today, "YYYYMMDD") & "_" & Format(Now, "hhmmss") & "_" & aClientInfo(0, lClientObjectFound) & "_" & oFs.GetFileName(sOutFilename)
+                                        sBackupFile = sBackupPath & "\" & Microsoft.VisualBasic.Compatibility.VB6.Support.Format(Today, "YYYYMMDD") & "_" & Format(Now, "HHmmss") & "_" & aClientInfo(0, lClientObjectFound) & "_" & oFs.GetFileName(sOutFilename)
                                         oFs.CopyFile(sOutFilename, sBackupFile, True)
                                     End If
                                 End If
