@@ -478,7 +478,7 @@ Module WriteBGMax
         sReturnString = sReturnString & PadRight(sDate, 8, " ")
         ' The last digit of the month plus day and hour makes 5 characters. Month 11 contributes
         ' 1.
-        sReturnString = sReturnString & Right(Format(Now, "MM"), 1) & Format(Now, "ddhh")
+        sReturnString = sReturnString & Right(Format(Now, "MM"), 1) & Format(Now, "ddHH")
         sReturnString = sReturnString & PadLeft(Str(Math.Abs(nBatchSumAmount)), 18, "0")
         sReturnString = sReturnString & PadRight(sCurrency, 3, " ")
         sReturnString = sReturnString & PadLeft(Str(Math.Abs(nBatchNoRecords)), 8, "0")
