@@ -297,7 +297,7 @@ Module WriteHSBC
         sLine = sLine & sCompanyNo & ","
         sLine = sLine & sBranch & ","
         ' Date and time joined without a separator, giving the 14-character stamp.
-        sLine = sLine & Format(Today, "yyyyMMdd") & Format(TimeOfDay, "hhmmss") & ","
+        sLine = sLine & Format(Today, "yyyyMMdd") & Format(TimeOfDay, "HHmmss") & ","
         ' The same date again as year/month/day, with month and day padded to two digits. Month 3
         ' becomes "03".
         sLine = sLine & CStr(Year(Now)) _
@@ -373,7 +373,7 @@ Module WriteHSBC
             ' REF_Own is cut to 24 characters. Without it, a date-time stamp is used instead.
             sLine = sLine & Left(oBatch.REF_Own, 24) & ","
         Else
-            sLine = sLine & Format(Today, "yyyyMMdd") & Format(TimeOfDay, "hhmmss") & ","
+            sLine = sLine & Format(Today, "yyyyMMdd") & Format(TimeOfDay, "HHmmss") & ","
         End If
         sLine = sLine & ","
 
