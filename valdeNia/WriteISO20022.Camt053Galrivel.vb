@@ -613,11 +613,9 @@ Partial Module WriteISO20022
                                                     xWriter.WriteStartElement("ElctrncSeqNb")
                                                     sTmp = KeepNumericsOnly(System.DateTime.Now.ToString)
                                                     ' This format yields 17 digits: day, month, year, a
-                                                    ' 12-hour hour, minutes, seconds and milliseconds.
-                                                    ' AM/PM adds no digits, so a morning time and an
-                                                    ' afternoon time with the same clock reading give
-                                                    ' the same number.
-                                                    sTmp = KeepNumericsOnly(System.DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss.fff tt"))
+                                                    ' 24-hour hour, minutes, seconds and milliseconds.
+                                                    ' AM/PM adds no digits.
+                                                    sTmp = KeepNumericsOnly(System.DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss.fff tt"))
                                                     xWriter.WriteString(sTmp)
                                                     xWriter.WriteEndElement() '' ElctrncSeqNb
 
