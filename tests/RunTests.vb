@@ -373,6 +373,38 @@ Public Class RunTests
         Assert.Equal(sPaid & vbCrLf & sPaid, oFiles(1).GenericText)
     End Sub
 
+    ' One file with one batch, for a customer treatment of a run to work on.
+    Private Shared Function NewFiles(ByVal oProfile As valdeNia.Profile) As valdeNia.BabelFiles
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = oProfile
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = oProfile
+        oFile.VB_FileSetupID = 1
+        oFile.CreateBatches()
+        oFile.Batches.Add().VB_Profile = oProfile
+        Return oFiles
+    End Function
+
+    ' The return profile's treatment for Dranonex: a payment to the client's account gets the
+    ' account's converted account; one to an account not in the setup keeps its own, and the next
+    ' payment to the client's account is converted again.
+    <Fact>
+    Public Sub DranonexReturnConvertsEveryPaymentToTheClientsAccount()
+        Dim oProfile As New valdeNia.Profile
+        Dim oAccount As valdeNia.Account = oProfile.FileSetups.Add().Clients.Add().Accounts.Add()
+        oAccount.Account = "12345678903"
+        oAccount.ConvertedAccount = "1920"
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oBatch As valdeNia.Batch = oFiles(1).Batches(1)
+        For Each sAccount As String In {"12345678903", "99998888777", "12345678903"}
+            oBatch.Payments.Add().I_Account = sAccount
+        Next
+
+        Assert.True(PelnoVik.TreatZaldeVia.Treat_Dranonex_Return(oFiles, 1))
+
+        Assert.Equal({"1920", "99998888777", "1920"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.I_Account))
+    End Sub
+
     <Fact>
     Public Sub PeriodFilterRemovesPaymentsBookedAfterTheDateAndWhatIsLeftEmpty()
         ' Both payments of the file are to be paid 20.05.2024.
