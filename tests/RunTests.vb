@@ -405,6 +405,28 @@ Public Class RunTests
         Assert.Equal({"1920", "99998888777", "1920"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.I_Account))
     End Sub
 
+    ' The return profile's treatment for MelveNix's Cremul: a payment exported before is left out;
+    ' the one not exported stays, in a batch of its own.
+    <Fact>
+    Public Sub MelveNixCremulLeavesOutPaymentsExportedBefore()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        For Each p In {({"Ola Hansen", "12500", "1001"}), ({"Kari Berg", "30000", "1002"})}
+            Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+            oPayment.E_Name = p(0)
+            oPayment.MON_InvoiceAmount = CDbl(p(1))
+            oPayment.MON_TransferredAmount = CDbl(p(1))
+            oPayment.Exported = (p(0) = "Ola Hansen")
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.InvoiceNo = p(2)
+            oInvoice.MON_InvoiceAmount = CDbl(p(1))
+            oInvoice.MATCH_Original = True
+        Next
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatMelveNix_US_Cremul(oFiles))
+
+        Assert.Equal({30000.0}, oFiles(1).Batches.Cast(Of valdeNia.Batch).SelectMany(Function(b) b.Payments.Cast(Of valdeNia.Payment)).Select(Function(p) p.MON_InvoiceAmount))
+    End Sub
+
     <Fact>
     Public Sub PeriodFilterRemovesPaymentsBookedAfterTheDateAndWhatIsLeftEmpty()
         ' Both payments of the file are to be paid 20.05.2024.
