@@ -427,6 +427,23 @@ Public Class RunTests
         Assert.Equal({30000.0}, oFiles(1).Batches.Cast(Of valdeNia.Batch).SelectMany(Function(b) b.Payments.Cast(Of valdeNia.Payment)).Select(Function(p) p.MON_InvoiceAmount))
     End Sub
 
+    ' The send profile's treatment for Jalrarex: the first freetext of an invoice becomes its KID
+    ' ("*" first) or invoice number; an invoice with no freetext is left as it is, and the others
+    ' are still treated.
+    <Fact>
+    Public Sub JalrarexTakesReferencesFromFreetextsAndPassesInvoicesWithout()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.MON_InvoiceCurrency = "NOK"
+        oPayment.Invoices.Add()
+        oPayment.Invoices.Add().Freetexts.Add().Text = "*1004711000010010 "
+
+        Assert.True(PelnoVik.TreatZaldeVia.Treat_Jalrarex(oFiles, oFiles.VB_Profile))
+
+        Assert.Equal("1004711000010010", oPayment.Invoices(2).Unique_Id)
+        Assert.Equal("", oPayment.Invoices(2).Freetexts(1).Text)
+    End Sub
+
     <Fact>
     Public Sub PeriodFilterRemovesPaymentsBookedAfterTheDateAndWhatIsLeftEmpty()
         ' Both payments of the file are to be paid 20.05.2024.
