@@ -125,7 +125,7 @@ Partial Module TreatZaldeVia
                             ' Hopefully all paymenst are domestic to Sweden.
                             If bb_utils.IsPaymentDomestic(oPayment, "", True, True, False, "") Then
                                 ' Set accounttypes for Sweden
-                                If Mid$(oPayment.E_Account, Len(oPayment.E_Account) - 1) = "-" Then
+                                If Right$(oPayment.E_Account, 1) = "-" Then
                                     oPayment.E_AccountType = valdeNia.BabelFiles.AccountType.SE_PG
                                 End If
                                 ' Leading zeros and hyphens are dropped before the length
