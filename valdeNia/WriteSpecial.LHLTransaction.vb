@@ -95,55 +95,54 @@ Partial Module WriteSpecial
             ' Find if name contains company type as "AS"
             If Left(UCase(sName), 3) = "AS " Then
                 sAsInName = "AS"
-                ' Replace removes every occurrence of the marker, not just the leading one, and
-                ' leaves the name in upper case. The word-by-word capitalisation further down
-                ' restores mixed case.
-                sName = Replace(UCase(sName), "AS ", vbNullString)
+                ' Only the leading marker is removed, and the name is left in upper case. The
+                ' word-by-word capitalisation further down restores mixed case.
+                sName = Mid(UCase(sName), 4)
             ElseIf Left(UCase(sName), 3) = "AL " Then
                 sAsInName = "AL"
-                sName = Replace(UCase(sName), "AL ", vbNullString)
+                sName = Mid(UCase(sName), 4)
             ElseIf Left(UCase(sName), 4) = "ASA " Then
                 sAsInName = "ASA"
-                sName = Replace(UCase(sName), "ASA ", vbNullString)
+                sName = Mid(UCase(sName), 5)
             ElseIf UCase(Left(UCase(sName), 4)) = "ANS " Then
                 sAsInName = "ANS"
-                sName = Replace(UCase(sName), "ANS ", vbNullString)
+                sName = Mid(UCase(sName), 5)
             ElseIf Left(UCase(sName), 4) = "A.S " Then
                 sAsInName = "A.S"
-                sName = Replace(UCase(sName), "A.S ", vbNullString)
+                sName = Mid(UCase(sName), 5)
             ElseIf Left(UCase(sName), 4) = "A.L " Then
                 sAsInName = "A.L"
-                sName = Replace(UCase(sName), "A.L ", vbNullString)
+                sName = Mid(UCase(sName), 5)
             ElseIf Left(UCase(sName), 4) = "A/S " Then
                 sAsInName = "A/S"
-                sName = Replace(UCase(sName), "A/S ", vbNullString)
+                sName = Mid(UCase(sName), 5)
             ElseIf Left(UCase(sName), 4) = "A/L " Then
                 sAsInName = "A/L"
-                sName = Replace(UCase(sName), "A/L ", vbNullString)
+                sName = Mid(UCase(sName), 5)
             ElseIf Right(UCase(sName), 3) = " AS" Then
                 sAsInName = "AS"
-                sName = Replace(UCase(sName), " AS", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 3)
             ElseIf Right(UCase(sName), 3) = " AL" Then
                 sAsInName = "AL"
-                sName = Replace(UCase(sName), " AL", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 3)
             ElseIf Right(UCase(sName), 4) = " ASA" Then
                 sAsInName = "ASA"
-                sName = Replace(UCase(sName), " ASA", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             ElseIf UCase(Right(UCase(sName), 4)) = " ANS" Then
                 sAsInName = "ANS"
-                sName = Replace(UCase(sName), " ANS", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             ElseIf Right(UCase(sName), 4) = " A.S" Then
                 sAsInName = "A.S"
-                sName = Replace(UCase(sName), " A.S", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             ElseIf Right(UCase(sName), 4) = " A/S" Then
                 sAsInName = "A/S"
-                sName = Replace(UCase(sName), " A/S", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             ElseIf Right(UCase(sName), 4) = " A.L" Then
                 sAsInName = "A.L"
-                sName = Replace(UCase(sName), " A.L", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             ElseIf Right(UCase(sName), 4) = " A/L" Then
                 sAsInName = "A/L"
-                sName = Replace(UCase(sName), " A/L", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             Else
                 sAsInName = Nothing
             End If
@@ -460,7 +459,7 @@ Partial Module WriteSpecial
                     ' Make sure that sName do not contain zip. If so, remove from comma
                     ' and forward;
                     ' Or if part of sName is already in sAdr1 or sAdr2, remove from comma
-                    If InStr(sName, sZip) > 0 Then
+                    If Len(sZip) > 0 AndAlso InStr(sName, sZip) > 0 Then
                         sName = Left(sName, InStr(sName, ",") - 1)
                     ElseIf InStr(UCase(sAdr1), UCase(Trim(Mid(sName, InStr(sName, ",") + 1)))) > 0 _
                         Or InStr(UCase(sAdr2), UCase(Trim(Mid(sName, InStr(sName, ",") + 1)))) > 0 Then
