@@ -54,6 +54,7 @@ Partial Module TreatZaldeVia
 
             oWorkBook.Close()
             oWorkBook = Nothing
+            oExcel.Quit()
             'Next empty aDueDates
             ReDim Preserve aTmplDueDates(iRow + 1)
 
