@@ -176,6 +176,7 @@ Partial Module TreatZaldeVia
                     ' array is used.
                     oXLWbook.Close()
                     oXLWbook = Nothing
+                    oXLApp.Quit()
                     sErrorString = "Etter lukking av Excel avtalefil"
 
                     For Each oBabelFile In oBabelFiles
