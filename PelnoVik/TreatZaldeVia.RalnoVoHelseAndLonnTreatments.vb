@@ -366,6 +366,7 @@ Partial Module TreatZaldeVia
 
                 oXLWorkBook.Close()
                 oXLWorkBook = Nothing
+                oXLApplication.Quit()
 
             End If
 
