@@ -63,6 +63,7 @@ Partial Public Class Payment
                 oExcelWS = Nothing
                 oExcelWB.Close()
                 oExcelWB = Nothing
+                oExcel.Quit()
                 oExcel = Nothing
 
             End If
