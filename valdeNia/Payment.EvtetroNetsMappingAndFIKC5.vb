@@ -61,6 +61,7 @@ Partial Public Class Payment
                 xlSheet = Nothing
                 xlBook.Close()
                 xlBook = Nothing
+                xlApp.Quit()
                 xlApp = Nothing
             End If
         End If
