@@ -80,6 +80,7 @@ Partial Public Class Payment
                 oSheet = Nothing
                 oBk2.Close()
                 oBk2 = Nothing
+                noMappingFileExcel.Quit()
                 noMappingFileExcel = Nothing
             End If
         End If
