@@ -70,6 +70,7 @@ Partial Public Class Payment
                 xWrkB = Nothing
 
                 'Destroy Excel object
+                xLAnAr.Quit()
                 xLAnAr = Nothing
 
                 oCargo.StatusCode = oCargo.ImportedLines.Count.ToString
@@ -168,6 +169,7 @@ Partial Public Class Payment
                 xWrkB = Nothing
 
                 'Destroy Excel object
+                xLAnAr.Quit()
                 xLAnAr = Nothing
 
             End If 'If EmptyString(sFilename) Then
@@ -247,6 +249,7 @@ Partial Public Class Payment
                 xWrkB = Nothing
 
                 'Destroy Excel object
+                xLAnAr.Quit()
                 xLAnAr = Nothing
 
             End If ' If Not EmptyString(sFilename) Then
