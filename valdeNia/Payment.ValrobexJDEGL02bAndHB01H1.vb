@@ -383,6 +383,7 @@ Partial Public Class Payment
                 xlWs = Nothing
                 xlWb.Close()
                 xlWb = Nothing
+                xlApp.Quit()
                 xlApp = Nothing
             End If
         End If
