@@ -456,4 +456,48 @@ Public Class RunTests
         Assert.Equal(0, oFiles.Count)
     End Sub
 
+    ' A file of two batches as read, each with one payment of every given currency to an IBAN of its
+    ' country, on a client account whose bank is DNBANOKK (Norway). Payee names tell batch and
+    ' currency, as "1 NOK".
+    Private Shared Function NewBatchesFile(ParamArray aPayments()() As String) As valdeNia.BabelFiles
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = New valdeNia.Profile
+        Dim oAccount As valdeNia.Account = oFiles.VB_Profile.FileSetups.Add().Clients.Add().Accounts.Add()
+        oFiles.VB_Profile.FileSetups(1).FileSetup_ID = 1
+        oAccount.Account = "12345678903"
+        oAccount.SWIFTAddress = "DNBANOKK"
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = oFiles.VB_Profile
+        oFile.CreateBatches()
+        For iBatch As Integer = 1 To 2
+            Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+            For Each p In aPayments
+                Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+                oPayment.StatusCode = "00"
+                oPayment.VB_FilenameOut_ID = 1
+                oPayment.I_Account = "12345678903"
+                oPayment.E_Name = iBatch & " " & p(1)
+                oPayment.E_Account = p(0)
+                oPayment.MON_InvoiceCurrency = p(1)
+                oPayment.Invoices.Add()
+            Next
+        Next
+        Return oFiles
+    End Function
+
+    ' The payee names of each batch of the file, a batch's names joined by ",".
+    Private Shared Function BatchesOf(ByVal oFiles As valdeNia.BabelFiles) As String()
+        Return oFiles(1).Batches.Cast(Of valdeNia.Batch).Select(Function(b) String.Join(",", b.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Name))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub UKSalaryTreatmentSplitsEveryBatchInUKSalariesAndPaymentsAbroad()
+        Dim oFiles As valdeNia.BabelFiles = NewBatchesFile({"GB29NWBK60161331926819", "GBP"}, {"DE89370400440532013000", "EUR"})
+
+        Assert.True(PelnoVik.TreatSpecial.TreatPGSNO_UK_Salary(oFiles))
+
+        ' The batches as read keep their UK salaries, and a copy of each takes its payment abroad.
+        Assert.Equal({"1 GBP", "2 GBP", "1 EUR", "2 EUR"}, BatchesOf(oFiles))
+    End Sub
+
 End Class
