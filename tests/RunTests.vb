@@ -500,4 +500,16 @@ Public Class RunTests
         Assert.Equal({"1 GBP", "2 GBP", "1 EUR", "2 EUR"}, BatchesOf(oFiles))
     End Sub
 
+    <Fact>
+    Public Sub SwedishToNorwegianTreatmentKeepsEveryPaymentOfAFileOfTwoBatchesOnce()
+        Dim oFiles As valdeNia.BabelFiles = NewBatchesFile({"NO9386011117947", "NOK"}, {"SE4550000000058398257466", "SEK"})
+
+        Assert.True(PelnoVik.TreatSpecial.TreatValdalor_SE_NO(oFiles, oFiles.VB_Profile))
+
+        ' The first batch is split in its NOK payment and a copy of it with its SEK payment; no
+        ' payment is lost or doubled.
+        Assert.Equal({"1 NOK", "1 SEK", "2 NOK", "2 SEK"}, String.Join(",", BatchesOf(oFiles)).Split(","c).OrderBy(Function(n) n).ToArray())
+        Assert.Equal("1 SEK", BatchesOf(oFiles).Last())
+    End Sub
+
 End Class
