@@ -291,6 +291,7 @@ Partial Friend Class frmMATCH_Manual
         Dim b As New Bitmap(Width, Height, Imaging.PixelFormat.Format32bppArgb)
         DrawToBitmap(b, New Rectangle(Point.Empty, b.Size))
         b.Save(Application.StartupPath & "\tmp.jpg", Imaging.ImageFormat.Jpeg)
+        b.Dispose()
 
         With frmMATCH_ManualeMail
             .SetProfile(DirectCast(oBabelFiles.VB_Profile, valdeNia.Profile))
