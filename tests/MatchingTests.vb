@@ -252,6 +252,21 @@ Public Class MatchingTests
         Assert.Equal("M30003 M30004 ", sIDs)
     End Sub
 
+    ' A special rule that does not apply to the payment (GARDAVEXKID takes OCR payments only)
+    ' leaves it to the next rule.
+    <Fact>
+    Public Sub RunSpecialMatch_ARuleThatDoesNotApplyLeavesThePaymentToTheNextRule()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE ERPQuery SET SpecialMatch = 'GARDAVEXKID' WHERE ERPQuery_ID = 1", "3", "Gardavex KID", OnInvoice, "1", "On invoice", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 125000, "Faktura 10001")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Assert.Equal("M10001", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
     <Fact>
     Public Sub AutoMatching_ReturnsTheERPConnectionsErrorWhenTheERPDatabaseIsMissing()
         Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE DB_Profile SET Constring1 = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no such folder", "ERP.mdb") & "'", "1", "On invoice", OnInvoice)
