@@ -267,6 +267,21 @@ Public Class MatchingTests
         Assert.Equal("M10001", MatchingData.FinalInvoice(oPayment).MATCH_ID)
     End Sub
 
+    ' Galrator's rules other than the loan number one post an invoice whose ERP amount is the
+    ' payment's.
+    <Fact>
+    Public Sub SpecialMatch_Galrator_PostsTheInvoiceWithThePaymentsAmount()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE ERPQuery SET SpecialMatch = 'GALRATOR_KIDSAK' WHERE ERPQuery_ID = 1; INSERT INTO Match_DiffAccounts (DiffAccount_ID, Company_ID, Client_ID, Name, Pattern, Type, Txt) VALUES (1, '1', 1, 'Øreavrunding', '8160', '2', 'Avrunding'); INSERT INTO Match_Diff (Company_ID, MatchDiff_ID, Amount, Currency, Exact, MATCH_DiffAccountID) VALUES (1, 1, '500', 'NOK', 0, 1)", "3", "Galrator", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Ola Hansen", "", 80000, "Faktura 20002")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Assert.Equal("M20002", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
     <Fact>
     Public Sub AutoMatching_ReturnsTheERPConnectionsErrorWhenTheERPDatabaseIsMissing()
         Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE DB_Profile SET Constring1 = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no such folder", "ERP.mdb") & "'", "1", "On invoice", OnInvoice)
