@@ -282,6 +282,21 @@ Public Class MatchingTests
         Assert.Equal("M20002", MatchingData.FinalInvoice(oPayment).MATCH_ID)
     End Sub
 
+    ' The giver rule of TalveNo proposes the one open item of the invoice number in the text whose
+    ' amount is the payment's.
+    <Fact>
+    Public Sub SpecialMatch_TalveNo_TheGiverRuleProposesOnInvoiceNumberAndAmount()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE ERPQuery SET SpecialMatch = 'KN_GIVER' WHERE ERPQuery_ID = 1", "3", "Giver", Manual & "O.InvoiceNo = 'BB_InvoiceIdentifier'")
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 125000, "Faktura 10001")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.ProposedMatched, oPayment.MATCH_Matched)
+        Assert.Equal("M10001", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
     <Fact>
     Public Sub AutoMatching_ReturnsTheERPConnectionsErrorWhenTheERPDatabaseIsMissing()
         Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE DB_Profile SET Constring1 = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no such folder", "ERP.mdb") & "'", "1", "On invoice", OnInvoice)
