@@ -186,7 +186,7 @@ Partial Friend Class frmMATCH_Manual
                                     sMatchString = Trim(Me.txtSGCustomerNo.Text)
                                 End If
 
-                                sSearchString = PrepareSQL(sSearchString, oPayment, oClient.ClientNo, oPayment.MON_InvoiceAmount, sMatchString, oClient.Name)
+                                sSearchString = PrepareSQL(sSearchString, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)), sMatchString, oClient.Name)
                                 oERPDal.SQL = sSearchString
                                 If Not oERPDal.Reader_Execute() Then
                                     Throw New Exception(oERPDal.ErrorMessage)
@@ -194,7 +194,7 @@ Partial Friend Class frmMATCH_Manual
 
                             Else
 
-                                sSearchString = PrepareSQL(sSearchString, oPayment, oClient.ClientNo, oPayment.MON_InvoiceAmount, "", oClient.Name)
+                                sSearchString = PrepareSQL(sSearchString, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)), "", oClient.Name)
                                 oERPDal.SQL = sSearchString
                                 If Not oERPDal.Reader_Execute() Then
                                     Throw New Exception(oERPDal.ErrorMessage)
