@@ -259,7 +259,7 @@ Partial Friend Class frmMATCH_Manual
                             sTmpName = Split(Trim(oPayment.E_Name), " ")
                             sSQLFreeSeek = Replace(sSQL, "BB_Name", Replace(sTmpName(UBound(sTmpName)), "'", "''"), , , CompareMethod.Text)
 
-                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, CStr(oPayment.MON_InvoiceAmount), , oClient.Name)
+                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)), , oClient.Name)
 
                             oERPDal.SQL = sSQLFreeSeek
                             If Not oERPDal.Reader_Execute() Then
@@ -455,7 +455,7 @@ Partial Friend Class frmMATCH_Manual
                             End If
                             sSQLFreeSeek = Replace(sSQLFreeSeek, "BB_MyText", Replace(sSeekString, "'", "''"), , , CompareMethod.Text)
 
-                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, CStr(oPayment.MON_InvoiceAmount))
+                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)))
                             oERPDal.SQL = sSQLFreeSeek
                             If Not oERPDal.Reader_Execute() Then
                                 Throw New Exception(oERPDal.ErrorMessage)
@@ -497,7 +497,7 @@ Partial Friend Class frmMATCH_Manual
 
                                 sSQLFreeSeek = Replace(sSQLFreeSeek, "BB_Zip", Replace(oPayment.E_Zip, "'", "''"), , , CompareMethod.Text)
                             End If
-                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, CStr(oPayment.MON_InvoiceAmount))
+                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)))
                             oERPDal.SQL = sSQLFreeSeek
                             If Not oERPDal.Reader_Execute() Then
                                 Throw New Exception(oERPDal.ErrorMessage)
@@ -534,7 +534,7 @@ Partial Friend Class frmMATCH_Manual
                             Next y
 
                             ' v 2.0.11 and 2.1
-                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, CStr(oPayment.MON_InvoiceAmount))
+                            sSQLFreeSeek = bb_utils.PrepareSQL(sSQLFreeSeek, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)))
 
                             oERPDal.SQL = sSQLFreeSeek
                             If Not oERPDal.Reader_Execute() Then
