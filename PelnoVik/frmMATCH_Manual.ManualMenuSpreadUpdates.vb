@@ -226,7 +226,7 @@ Partial Friend Class frmMATCH_Manual
 
                     ' PrepareSQL fills the remaining tokens from the payment, the client and the
                     ' customer number taken above.
-                    sMATCH_SQL = bb_utils.PrepareSQL(sMATCH_SQL, oPayment, oClient.ClientNo, CStr(oPayment.MON_InvoiceAmount), sThisMatchCustomerNo, oClient.Name)
+                    sMATCH_SQL = bb_utils.PrepareSQL(sMATCH_SQL, oPayment, oClient.ClientNo, Trim(Str(oPayment.MON_InvoiceAmount)), sThisMatchCustomerNo, oClient.Name)
 
                     'RUN THE STATEMENT, and act according to the number of records found
                     'XNET 20.01.2014
