@@ -21,4 +21,69 @@ Public Class ExportTests
         Assert.False(IO.File.Exists(sFile))
     End Sub
 
+    ' A column that the run leaves out (field 19 "False", as PrepareExport marks a copy that is not
+    ' to be written) whose file is there, set to be overwritten without a warning: nothing is
+    ' written to that file, so it stays as it was.
+    <Fact>
+    Public Sub ExportBabel_ColumnLeftOut_KeepsTheFileItWouldOverwrite()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "export_" & Guid.NewGuid().ToString("N") & ".txt")
+        IO.File.WriteAllText(sFile, "yesterday's payments")
+        Dim oProfile As New valdeNia.Profile
+        oProfile.FileSetups.Add()
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = oProfile
+        Dim aExport(19, 0) As String
+        aExport(0, 0) = Str(1)
+        aExport(1, 0) = Str(valdeNia.BabelFiles.FileType.Telepay)
+        aExport(3, 0) = sFile
+        aExport(6, 0) = "True"
+        aExport(7, 0) = "False"
+        aExport(19, 0) = "False"
+
+        Assert.False(PelnoVik.Start.ExportBabel(aExport, oFiles, False, ""))
+
+        Assert.Equal("yesterday's payments", IO.File.ReadAllText(sFile))
+    End Sub
+
+    ' ZENNETRAUS: payments to US accounts go out as TBI, all others as Telepay Plus; the export picks
+    ' each format's payments by the voucher type set here, the first payment's too.
+    <Fact>
+    Public Sub ZenneTraUS_GivesTheFirstPaymentItsVoucherTypeToo()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each sCountry As String In {"NO", "US", "NO"}
+            oBatch.Payments.Add().BANK_AccountCountryCode = sCountry
+        Next
+        Dim aExport(19, 0) As String
+        aExport(3, 0) = "pay.txt"
+
+        PelnoVik.Start.PrepareExportZenneTraUS(Nothing, oFiles, aExport)
+
+        Assert.Equal({"TP+", "TBI", "TP+"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.VoucherType))
+    End Sub
+
+    ' The header and trailer text of each output setup (PreJCL, PostJCL) around its file: a setup
+    ' with a header but no trailer gets no trailer, also after a file whose setup has one.
+    <Fact>
+    Public Sub CheckJCL_FileWithHeaderOnly_GetsNoTrailerOfTheFileBefore()
+        Dim oProfile As New valdeNia.Profile
+        Dim aExport(19, 1) As String
+        For i As Integer = 0 To 1
+            Dim oSetup As valdeNia.FileSetup = oProfile.FileSetups.Add()
+            oSetup.PreJCL = "HEAD" & (i + 1)
+            oSetup.PostJCL = If(i = 0, "TAIL", "")
+            aExport(0, i) = Str(i + 1)
+            aExport(1, i) = Str(valdeNia.BabelFiles.FileType.Telepay)
+            aExport(3, i) = IO.Path.Combine(IO.Path.GetTempPath(), "jcl_" & Guid.NewGuid().ToString("N") & ".txt")
+            IO.File.WriteAllText(aExport(3, i), "PAYMENT" & vbCrLf)
+        Next
+
+        PelnoVik.Start.CheckJCL(oProfile, aExport)
+
+        Assert.Equal("HEAD1" & vbCrLf & "PAYMENT" & vbCrLf & "TAIL", IO.File.ReadAllText(aExport(3, 0)))
+        Assert.Equal("HEAD2" & vbCrLf & "PAYMENT" & vbCrLf, IO.File.ReadAllText(aExport(3, 1)))
+    End Sub
+
 End Class

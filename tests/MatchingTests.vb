@@ -252,6 +252,51 @@ Public Class MatchingTests
         Assert.Equal("M30003 M30004 ", sIDs)
     End Sub
 
+    ' A special rule that does not apply to the payment (GARDAVEXKID takes OCR payments only)
+    ' leaves it to the next rule.
+    <Fact>
+    Public Sub RunSpecialMatch_ARuleThatDoesNotApplyLeavesThePaymentToTheNextRule()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE ERPQuery SET SpecialMatch = 'GARDAVEXKID' WHERE ERPQuery_ID = 1", "3", "Gardavex KID", OnInvoice, "1", "On invoice", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 125000, "Faktura 10001")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Assert.Equal("M10001", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
+    ' Galrator's rules other than the loan number one post an invoice whose ERP amount is the
+    ' payment's.
+    <Fact>
+    Public Sub SpecialMatch_Galrator_PostsTheInvoiceWithThePaymentsAmount()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE ERPQuery SET SpecialMatch = 'GALRATOR_KIDSAK' WHERE ERPQuery_ID = 1; INSERT INTO Match_DiffAccounts (DiffAccount_ID, Company_ID, Client_ID, Name, Pattern, Type, Txt) VALUES (1, '1', 1, 'Øreavrunding', '8160', '2', 'Avrunding'); INSERT INTO Match_Diff (Company_ID, MatchDiff_ID, Amount, Currency, Exact, MATCH_DiffAccountID) VALUES (1, 1, '500', 'NOK', 0, 1)", "3", "Galrator", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Ola Hansen", "", 80000, "Faktura 20002")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Assert.Equal("M20002", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
+    ' The giver rule of TalveNo proposes the one open item of the invoice number in the text whose
+    ' amount is the payment's.
+    <Fact>
+    Public Sub SpecialMatch_TalveNo_TheGiverRuleProposesOnInvoiceNumberAndAmount()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE ERPQuery SET SpecialMatch = 'KN_GIVER' WHERE ERPQuery_ID = 1", "3", "Giver", Manual & "O.InvoiceNo = 'BB_InvoiceIdentifier'")
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 125000, "Faktura 10001")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.ProposedMatched, oPayment.MATCH_Matched)
+        Assert.Equal("M10001", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
     <Fact>
     Public Sub AutoMatching_ReturnsTheERPConnectionsErrorWhenTheERPDatabaseIsMissing()
         Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE DB_Profile SET Constring1 = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no such folder", "ERP.mdb") & "'", "1", "On invoice", OnInvoice)
@@ -263,6 +308,65 @@ Public Class MatchingTests
 
         Assert.Contains("ERP.mdb", sError)
         Assert.Equal(valdeNia.BabelFiles.MatchStatus.NotMatched, oPayment.MATCH_Matched)
+    End Sub
+
+    ' A KID layout without an invoice part (LengthInvoice 0, kept as -1) leaves the whole KID as the
+    ' number that the collection rule GARDAVEX_KID looks up.
+    <Fact>
+    Public Sub GardavexKID_LooksUpTheWholeKIDWhenItsLayoutHasNoInvoicePart()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems & "; INSERT INTO OpenItem VALUES ('1001', '501', '10009', 50, 'NOK', '2024-03-01', 'M10009')",
+            "UPDATE ERPQuery SET SpecialMatch = 'GARDAVEX_KID' WHERE ERPQuery_ID = 1; INSERT INTO KIDDescription (Company_ID, Client_ID, Account_ID, KIDDescription_ID, KIDLength, StartPosInvoice, LengthInvoice, CDVControl) VALUES (1, 1, 1, 1, 5, 0, 0, 10)",
+            "3", "Gardavex KID", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 5000, "KID 10009")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Assert.Equal("M10009", MatchingData.FinalInvoice(oPayment).MATCH_ID)
+    End Sub
+
+    ' The invoice-issuer rule OBTAFEN_FAKTURAUTSTEDER looks up each number of the payment's text,
+    ' and adds the specification (the OBTAFEN_SPECIFICATION query) of each back-office row found.
+    <Fact>
+    Public Sub InvoiceIssuerRule_AddsTheSpecificationOfEachNumberInTheText()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems,
+            "UPDATE ERPQuery SET SpecialMatch = 'OBTAFEN_FAKTURAUTSTEDER' WHERE ERPQuery_ID = 1;" &
+            MatchingData.Query(2, "5", 1, "1", "OBTAFEN_SPECIFICATION", "SELECT O.Amount*100 AS BBRET_Amount, O.CustomerNo AS BBRET_CustomerNo, O.InvoiceNo AS BBRET_InvoiceNo, O.MatchID AS BBRET_MatchID FROM OpenItem O WHERE O.MatchID = 'BB_ID'"),
+            "3", "Fakturautsteder", "SELECT O.InvoiceNo AS Saksnr, O.MatchID AS Id, O.Amount*100 AS BBRET_Amount, O.CustomerNo AS BBRET_MyField FROM OpenItem O WHERE O.InvoiceNo = 'BB_InvoiceIdentifier'")
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 205000, "Faktura 10001 og 20002")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Dim sIDs As String = ""
+        For Each oInvoice As valdeNia.Invoice In oPayment.Invoices
+            If oInvoice.MATCH_Final Then sIDs = sIDs & oInvoice.MATCH_ID & " "
+        Next
+        Assert.Equal("M10001 M20002 ", sIDs)
+    End Sub
+
+    ' A forward contract (SYVADEX_TERMIN) to a EUR account of the client: the amount after the
+    ' currency code in the text, at the ERP's rate, is booked on the account's G/L account.
+    <Fact>
+    Public Sub ForwardContractRule_BooksTheAmountAfterTheCurrencyCodeAtTheERPRate()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems,
+            "UPDATE ERPQuery SET SpecialMatch = 'SYVADEX_TERMIN' WHERE ERPQuery_ID = 1; INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account, GLAccount, CurrencyCode) VALUES (1, 2, 1, '70581234567', '1570', 'EUR');",
+            "3", "Terminhandel", "SELECT 10 AS BBRET_CurrencyRate")
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Zenmetro Markets", "70581234567", 100000, "Avtale 77 Motverdi: EUR 100 VALUTATERMINKONTRAKT KONTO 70581234567")
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
+        Dim oCurrency As valdeNia.Invoice = MatchingData.FinalInvoice(oPayment)
+        Assert.Equal("1570", oCurrency.MATCH_ID)
+        Assert.Equal(10000.0, CDbl(oCurrency.MON_CurrencyAmount))
+        Assert.Equal(100000.0, oCurrency.MON_InvoiceAmount)
     End Sub
 
 End Class

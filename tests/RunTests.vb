@@ -211,6 +211,43 @@ Public Class RunTests
                      IO.File.ReadAllLines(oOut.FileNameOut1).Skip(3).Select(Function(l) String.Join("|", l.Split(vbTab(0)).Skip(3).Take(7))))
     End Sub
 
+    ' Behind the licence: the send profile's file, read as the run reads it, through the customer
+    ' treatment PGSCANADA as the run calls it, the first payment being to a Canadian bank in CAD. It
+    ' stays in the file's batch as domestic; the other leaves it for a new batch of international
+    ' payments.
+    <Fact>
+    Public Sub CanadaSalaryTreatmentMovesThePaymentsThatAreNotDomesticToANewBatch()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(1))
+        oFiles(1).Batches(1).Payments(1).BANK_CountryCode = "CA"
+        oFiles(1).Batches(1).Payments(1).MON_InvoiceCurrency = "CAD"
+
+        Assert.True(PelnoVik.TreatSpecial.TreatVALMELOR_CanadaSalary(oFiles))
+
+        Assert.Equal({"Ola Hansen|D", "Kari Berg|I"}, oFiles(1).Batches.Cast(Of valdeNia.Batch).Select(Function(b) String.Join(",", b.Payments.Cast(Of valdeNia.Payment).Select(Function(o) o.E_Name & "|" & o.PayType))))
+    End Sub
+
+    ' Behind the licence: the treatment VALROBEX_GAUDA as the run calls it, on the send profile's
+    ' file read as the run reads it, with the account's contract ID set. The first payment's only
+    ' invoice holds our reference, which becomes its KID; the second payment has two invoices, so
+    ' no KID is built for it and it is held back.
+    <Fact>
+    Public Sub ValrobexGaudaBuildsTheKidOnlyFromThePaymentsOwnReference()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        oProfile.FileSetups(1).Clients(1).Accounts(1).ContractNo = "7001"
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(1))
+        Dim oFirst As valdeNia.Payment = oFiles(1).Batches(1).Payments(1)
+        Dim oSecond As valdeNia.Payment = oFiles(1).Batches(1).Payments(2)
+        oFirst.Invoices(1).Freetexts(1).Text = "VÅR REF: KUNDE 4711 FAKTURA 000000001001"
+        oSecond.Invoices.Add().MON_InvoiceAmount = 10000
+
+        Assert.True(PelnoVik.TreatDorvatra.Treat_ValrobexGauda(oFiles, oProfile))
+
+        Assert.Equal("510|000000000010017", oFirst.PayCode & "|" & oFirst.Invoices(1).Unique_Id)
+        Assert.Equal("601|True", oSecond.PayCode & "|" & oSecond.Exported)
+        Assert.NotEqual(oFirst.Invoices(1).Unique_Id, oSecond.Invoices(1).Unique_Id)
+    End Sub
+
     ' A step for a message box (Mono's own form): its text kept, and closed.
     Private Shared Function MessageBox(ByVal aTexts As List(Of String)) As Func(Of Windows.Forms.Form, Boolean)
         Return Function(f As Windows.Forms.Form) As Boolean
@@ -297,6 +334,116 @@ Public Class RunTests
         Assert.Contains("15707", IO.File.ReadAllText(oLog.LogPath))
     End Sub
 
+    ' A customer treatment of the send profile (TBI): a payment from a US debit account whose
+    ' account is the cheque keyword is a cheque (PayCode 160), sent under category GEN, even
+    ' with a nine-digit routing number that would make it ACH.
+    <Fact>
+    Public Sub TBIPaymentTypeSendsACheckAsGenNotAsAch()
+        Dim oPayment As New valdeNia.Payment
+        oPayment.PayType = "D"
+        oPayment.E_Account = "CHEQUE"
+        oPayment.BANK_BranchNo = "021000021"
+        oPayment.BANK_CountryCode = "US"
+
+        Assert.Equal("GEN", PelnoVik.TreatSpecial.DetectTBIPaymentType("DNBAUS33XXX", oPayment, New valdeNia.Profile, ""))
+        Assert.Equal("160", oPayment.PayCode)
+    End Sub
+
+    ' A customer treatment of the send profile (Telriro BAX): the payer number that the setup's
+    ' spreadsheet gives for characters 20-22 of a line goes into positions 151-156 of that line,
+    ' the file's last line too, which has no line break after it.
+    <Fact>
+    Public Sub TelriroBAXWritesThePayerNumberIntoEveryLineUpToTheLast()
+        Dim sSheet As String = IO.Path.Combine(IO.Path.GetTempPath(), "bax" & Guid.NewGuid.ToString("N") & ".xls")
+        Dim oExcel As New Microsoft.Office.Interop.Excel.Application
+        Dim oBook As Microsoft.Office.Interop.Excel.Workbook = oExcel.Workbooks.Add()
+        oBook.Worksheets(1).Cells(2, 1).Value = "4711"
+        oBook.Worksheets(1).Cells(2, 2).Value = "ABC"
+        oBook.SaveAs(sSheet)
+        oExcel.Quit()
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = New valdeNia.Profile
+        oFiles.VB_Profile.Custom1Value = sSheet
+        Dim sLine As String = New String("1"c, 19) & "ABC" & New String("2"c, 178)
+        oFiles.Add().GenericText = sLine & vbCrLf & sLine
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatTelriroBAX(oFiles))
+
+        Dim sPaid As String = sLine.Substring(0, 150) & "4711  " & sLine.Substring(156)
+        Assert.Equal(sPaid & vbCrLf & sPaid, oFiles(1).GenericText)
+    End Sub
+
+    ' One file with one batch, for a customer treatment of a run to work on.
+    Private Shared Function NewFiles(ByVal oProfile As valdeNia.Profile) As valdeNia.BabelFiles
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = oProfile
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = oProfile
+        oFile.VB_FileSetupID = 1
+        oFile.CreateBatches()
+        oFile.Batches.Add().VB_Profile = oProfile
+        Return oFiles
+    End Function
+
+    ' The return profile's treatment for Dranonex: a payment to the client's account gets the
+    ' account's converted account; one to an account not in the setup keeps its own, and the next
+    ' payment to the client's account is converted again.
+    <Fact>
+    Public Sub DranonexReturnConvertsEveryPaymentToTheClientsAccount()
+        Dim oProfile As New valdeNia.Profile
+        Dim oAccount As valdeNia.Account = oProfile.FileSetups.Add().Clients.Add().Accounts.Add()
+        oAccount.Account = "12345678903"
+        oAccount.ConvertedAccount = "1920"
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oBatch As valdeNia.Batch = oFiles(1).Batches(1)
+        For Each sAccount As String In {"12345678903", "99998888777", "12345678903"}
+            oBatch.Payments.Add().I_Account = sAccount
+        Next
+
+        Assert.True(PelnoVik.TreatZaldeVia.Treat_Dranonex_Return(oFiles, 1))
+
+        Assert.Equal({"1920", "99998888777", "1920"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.I_Account))
+    End Sub
+
+    ' The return profile's treatment for MelveNix's Cremul: a payment exported before is left out;
+    ' the one not exported stays, in a batch of its own.
+    <Fact>
+    Public Sub MelveNixCremulLeavesOutPaymentsExportedBefore()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        For Each p In {({"Ola Hansen", "12500", "1001"}), ({"Kari Berg", "30000", "1002"})}
+            Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+            oPayment.E_Name = p(0)
+            oPayment.MON_InvoiceAmount = CDbl(p(1))
+            oPayment.MON_TransferredAmount = CDbl(p(1))
+            oPayment.Exported = (p(0) = "Ola Hansen")
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.InvoiceNo = p(2)
+            oInvoice.MON_InvoiceAmount = CDbl(p(1))
+            oInvoice.MATCH_Original = True
+        Next
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatMelveNix_US_Cremul(oFiles))
+
+        Assert.Equal({30000.0}, oFiles(1).Batches.Cast(Of valdeNia.Batch).SelectMany(Function(b) b.Payments.Cast(Of valdeNia.Payment)).Select(Function(p) p.MON_InvoiceAmount))
+    End Sub
+
+    ' The send profile's treatment for Jalrarex: the first freetext of an invoice becomes its KID
+    ' ("*" first) or invoice number; an invoice with no freetext is left as it is, and the others
+    ' are still treated.
+    <Fact>
+    Public Sub JalrarexTakesReferencesFromFreetextsAndPassesInvoicesWithout()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.MON_InvoiceCurrency = "NOK"
+        oPayment.Invoices.Add()
+        oPayment.Invoices.Add().Freetexts.Add().Text = "*1004711000010010 "
+
+        Assert.True(PelnoVik.TreatZaldeVia.Treat_Jalrarex(oFiles, oFiles.VB_Profile))
+
+        Assert.Equal("1004711000010010", oPayment.Invoices(2).Unique_Id)
+        Assert.Equal("", oPayment.Invoices(2).Freetexts(1).Text)
+    End Sub
+
     <Fact>
     Public Sub PeriodFilterRemovesPaymentsBookedAfterTheDateAndWhatIsLeftEmpty()
         ' Both payments of the file are to be paid 20.05.2024.
@@ -307,6 +454,62 @@ Public Class RunTests
 
         Assert.True(PelnoVik.Start.TreatFilter(oFiles, 1, False, "DATE_BOOK>", "20240519", Nothing))
         Assert.Equal(0, oFiles.Count)
+    End Sub
+
+    ' A file of two batches as read, each with one payment of every given currency to an IBAN of its
+    ' country, on a client account whose bank is DNBANOKK (Norway). Payee names tell batch and
+    ' currency, as "1 NOK".
+    Private Shared Function NewBatchesFile(ParamArray aPayments()() As String) As valdeNia.BabelFiles
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = New valdeNia.Profile
+        Dim oAccount As valdeNia.Account = oFiles.VB_Profile.FileSetups.Add().Clients.Add().Accounts.Add()
+        oFiles.VB_Profile.FileSetups(1).FileSetup_ID = 1
+        oAccount.Account = "12345678903"
+        oAccount.SWIFTAddress = "DNBANOKK"
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = oFiles.VB_Profile
+        oFile.CreateBatches()
+        For iBatch As Integer = 1 To 2
+            Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+            For Each p In aPayments
+                Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+                oPayment.StatusCode = "00"
+                oPayment.VB_FilenameOut_ID = 1
+                oPayment.I_Account = "12345678903"
+                oPayment.E_Name = iBatch & " " & p(1)
+                oPayment.E_Account = p(0)
+                oPayment.MON_InvoiceCurrency = p(1)
+                oPayment.Invoices.Add()
+            Next
+        Next
+        Return oFiles
+    End Function
+
+    ' The payee names of each batch of the file, a batch's names joined by ",".
+    Private Shared Function BatchesOf(ByVal oFiles As valdeNia.BabelFiles) As String()
+        Return oFiles(1).Batches.Cast(Of valdeNia.Batch).Select(Function(b) String.Join(",", b.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Name))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub UKSalaryTreatmentSplitsEveryBatchInUKSalariesAndPaymentsAbroad()
+        Dim oFiles As valdeNia.BabelFiles = NewBatchesFile({"GB29NWBK60161331926819", "GBP"}, {"DE89370400440532013000", "EUR"})
+
+        Assert.True(PelnoVik.TreatSpecial.TreatPGSNO_UK_Salary(oFiles))
+
+        ' The batches as read keep their UK salaries, and a copy of each takes its payment abroad.
+        Assert.Equal({"1 GBP", "2 GBP", "1 EUR", "2 EUR"}, BatchesOf(oFiles))
+    End Sub
+
+    <Fact>
+    Public Sub SwedishToNorwegianTreatmentKeepsEveryPaymentOfAFileOfTwoBatchesOnce()
+        Dim oFiles As valdeNia.BabelFiles = NewBatchesFile({"NO9386011117947", "NOK"}, {"SE4550000000058398257466", "SEK"})
+
+        Assert.True(PelnoVik.TreatSpecial.TreatValdalor_SE_NO(oFiles, oFiles.VB_Profile))
+
+        ' The first batch is split in its NOK payment and a copy of it with its SEK payment; no
+        ' payment is lost or doubled.
+        Assert.Equal({"1 NOK", "1 SEK", "2 NOK", "2 SEK"}, String.Join(",", BatchesOf(oFiles)).Split(","c).OrderBy(Function(n) n).ToArray())
+        Assert.Equal("1 SEK", BatchesOf(oFiles).Last())
     End Sub
 
 End Class
