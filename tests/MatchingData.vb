@@ -86,6 +86,18 @@ Friend Module MatchingData
             "INSERT INTO ERPQueryLine (Company_ID, DBProfile_ID, ERPQuery_ID, ERPQueryLine_ID, QueryLine) VALUES (1, 1, " & iID & ", 1, '" & valdeNia.vb_Utils.BBEncrypt(sSQL, 3).Replace("'", "''") & "');"
     End Function
 
+    ' One file with one batch of the profile, as a run reads it, for matching and customer treatments.
+    Friend Function NewFiles(ByVal oProfile As valdeNia.Profile) As valdeNia.BabelFiles
+        Dim oBabelFiles As New valdeNia.BabelFiles
+        oBabelFiles.VB_Profile = oProfile
+        Dim oBabelFile As valdeNia.BabelFile = oBabelFiles.Add()
+        oBabelFile.VB_Profile = oProfile
+        oBabelFile.VB_FileSetupID = 1
+        oBabelFile.CreateBatches()
+        oBabelFile.Batches.Add().VB_Profile = oProfile
+        Return oBabelFiles
+    End Function
+
     Friend Function FinalInvoice(ByVal oPayment As valdeNia.Payment) As valdeNia.Invoice
         For Each oInvoice As valdeNia.Invoice In oPayment.Invoices
             If oInvoice.MATCH_Final And oInvoice.MATCH_Matched Then Return oInvoice

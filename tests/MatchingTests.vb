@@ -47,17 +47,6 @@ Public Class MatchingTests
         Return oPayment
     End Function
 
-    Private Shared Function NewFiles(ByVal oProfile As valdeNia.Profile) As valdeNia.BabelFiles
-        Dim oBabelFiles As New valdeNia.BabelFiles
-        oBabelFiles.VB_Profile = oProfile
-        Dim oBabelFile As valdeNia.BabelFile = oBabelFiles.Add()
-        oBabelFile.VB_Profile = oProfile
-        oBabelFile.VB_FileSetupID = 1
-        oBabelFile.CreateBatches()
-        oBabelFile.Batches.Add().VB_Profile = oProfile
-        Return oBabelFiles
-    End Function
-
     ' The manual window's searches: amount (BB_Amount in hundredths), customer, invoice and two free.
     Private Const Manual As String = "SELECT O.ClientNo AS BBRET_ClientNo, O.CustomerNo AS BBRET_CustomerNo, O.InvoiceNo AS BBRET_InvoiceNo, O.Amount AS BBRET_Amount, O.Currency AS BBRET_Currency, O.MatchID AS BBRET_MatchID, C.Name AS BBRET_Name FROM OpenItem O, Customer C WHERE O.CustomerNo = C.CustomerNo AND "
 

@@ -373,18 +373,6 @@ Public Class RunTests
         Assert.Equal(sPaid & vbCrLf & sPaid, oFiles(1).GenericText)
     End Sub
 
-    ' One file with one batch, for a customer treatment of a run to work on.
-    Private Shared Function NewFiles(ByVal oProfile As valdeNia.Profile) As valdeNia.BabelFiles
-        Dim oFiles As New valdeNia.BabelFiles
-        oFiles.VB_Profile = oProfile
-        Dim oFile As valdeNia.BabelFile = oFiles.Add()
-        oFile.VB_Profile = oProfile
-        oFile.VB_FileSetupID = 1
-        oFile.CreateBatches()
-        oFile.Batches.Add().VB_Profile = oProfile
-        Return oFiles
-    End Function
-
     ' The return profile's treatment for Dranonex: a payment to the client's account gets the
     ' account's converted account; one to an account not in the setup keeps its own, and the next
     ' payment to the client's account is converted again.
