@@ -81,6 +81,8 @@ Partial Module TreatZaldeVia
                                         For Each oInvoice In oPayment.Invoices
                                             sSwi02RemAdrNO = vb_Utils.xDelim(oInvoice.REF_Own, "/", 1, "", "", "") & "/" & vb_Utils.xDelim(oInvoice.REF_Own, "/", 2, "", "", "") & "/" & vb_Utils.xDelim(oInvoice.REF_Own, "/", 3, "", "", "")
                                             sSwift02Rest = sSwift02Block
+                                            ' The last record of the file has no line break; give it one so every record is 82 characters.
+                                            If Len(sSwift02Rest) Mod 82 = 80 Then sSwift02Rest = sSwift02Rest & vbCrLf
                                             Do
                                                 sTmp1 = sSwift02Rest.Substring(0, 82)
                                                 sSwift02Rest = sSwift02Rest.Substring(82)
@@ -134,15 +136,13 @@ Partial Module TreatZaldeVia
                                                 End If
                                             Loop Until Len(sSwift02Rest) < 82
                                         Next
+                                        Exit For
                                     End If
                                 Next
-                                ' The batch search stops only while the reference is still unused.
-                                ' Once a 940SWI07 record has consumed it, later batches and files
-                                ' are searched too, and every payment in this batch is always
-                                ' checked.
-                                If sSwi02RemAdrNO <> "" Then Exit For
+                                ' The search stops at the first matching payment.
+                                If bFoundMatch Then Exit For
                             Next
-                            If sSwi02RemAdrNO <> "" Then Exit For
+                            If bFoundMatch Then Exit For
                         Next
 
                         ' When no payment matches, the block is copied unchanged.
@@ -166,8 +166,8 @@ Partial Module TreatZaldeVia
                     oFsT = Nothing
                 End If
 
-                sTmp = Replace(sTmp, ".", ".Anonym")
-                sTmp = Left(sTmp, InStr(sTmp, ".")) & "Anonym"
+                sTmp = Left(sTmp, InStrRev(sTmp, "\")) & Replace(Mid(sTmp, InStrRev(sTmp, "\") + 1), ".", ".Anonym")
+                sTmp = Left(sTmp, InStr(InStrRev(sTmp, "\") + 1, sTmp, ".")) & "Anonym"
 
                 ' Any earlier anonymised copy is replaced.
                 If oFs.FileExists(sTmp) Then
@@ -367,6 +367,7 @@ Partial Module TreatZaldeVia
                 oXLWorkBook.Close()
                 oXLWorkBook = Nothing
                 oXLApplication.Quit()
+                oXLApplication = Nothing
 
             End If
 
@@ -438,6 +439,14 @@ Partial Module TreatZaldeVia
             End If
 
         Finally
+            If Not oXLWorkBook Is Nothing Then
+                oXLWorkBook.Close()
+                oXLWorkBook = Nothing
+            End If
+            If Not oXLApplication Is Nothing Then
+                oXLApplication.Quit()
+                oXLApplication = Nothing
+            End If
 
         End Try
 
