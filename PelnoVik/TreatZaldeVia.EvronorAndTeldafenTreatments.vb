@@ -177,6 +177,7 @@ Partial Module TreatZaldeVia
                     oXLWbook.Close()
                     oXLWbook = Nothing
                     oXLApp.Quit()
+                    oXLApp = Nothing
                     sErrorString = "Etter lukking av Excel avtalefil"
 
                     For Each oBabelFile In oBabelFiles
@@ -215,6 +216,15 @@ Partial Module TreatZaldeVia
         Catch ex As Exception
             TreatTeldafenCollection = False
 
+        Finally
+            If Not oXLWbook Is Nothing Then
+                oXLWbook.Close()
+                oXLWbook = Nothing
+            End If
+            If Not oXLApp Is Nothing Then
+                oXLApp.Quit()
+                oXLApp = Nothing
+            End If
         End Try
 
     End Function
@@ -239,6 +249,7 @@ Partial Module TreatZaldeVia
                     ' triggers the client lookup.
                     Dim sOwnAccount As String = "zzzzzzzzzzzzzzzzzzzz"
                     Dim bClientFound As Boolean = False
+                    Dim sBankCountryCode As String = ""
                     For Each oPayment In oBatch.Payments
 
 
@@ -247,6 +258,8 @@ Partial Module TreatZaldeVia
                         If oPayment.I_Account <> sOwnAccount Then
                             ' New account on this batch
                             sOwnAccount = oPayment.I_Account
+                            bClientFound = False
+                            sBankCountryCode = ""
                             For Each oFilesetup In oProfile.FileSetups
                                 For Each oClient In oFilesetup.Clients
                                     For Each oaccount In oClient.Accounts
@@ -260,7 +273,7 @@ Partial Module TreatZaldeVia
                                                 sCountryCode = Mid(oaccount.SWIFTAddress, 5, 2)
                                             Else
                                                 sCountryCode = oaccount.DebitAccountCountryCode
-                                                oPayment.BANK_AccountCountryCode = sCountryCode
+                                                sBankCountryCode = sCountryCode
                                             End If
                                             Exit For
                                         End If
@@ -281,6 +294,9 @@ Partial Module TreatZaldeVia
                                 Err.Raise(10001, "TreatF&H", "Finner ikke konto " & oPayment.I_Account & " i klientoppsettet." & vbCrLf & vbCrLf & "Kontakt ZenlaFen!")
                                 Treat_MiroRex = False
                             End If
+                        End If
+                        If Not EmptyString(sBankCountryCode) Then
+                            oPayment.BANK_AccountCountryCode = sBankCountryCode
                         End If
 
                         sInvoiceText = "" ' Could bypass compiler warnings
@@ -310,6 +326,7 @@ Partial Module TreatZaldeVia
                                     End If
                                 End If
                                 ' Merge all freetexts to one freetext
+                                sInvoiceText = ""
                                 For Each oFreeText In oInvoice.Freetexts
                                     sInvoiceText = sInvoiceText & " " & oFreeText.Text
                                     oFreeText.Text = ""
