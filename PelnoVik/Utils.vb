@@ -243,7 +243,7 @@ Public Const FILE_ATTRIBUTE_COMPRESSED As Integer = &H800      '  0x00000800
             While sFullPath <> ""
                 If sFullPath <> "." Then
                     If sFullPath <> ".." Then
-                        If (GetAttr(sUpperPathAndFirstPartOfFilename & "\" & sFullPath) And FileAttribute.Directory) <> 0 Then
+                        If (GetAttr(sUpperPathAndFirstPartOfFilename & "\" & sFullPath) And FileAttribute.Directory) <> 0 AndAlso UCase(VB.Left(sFullPath, iLengthOfSpesificDirName)) = sSpesificDirName AndAlso UCase(VB.Right(sFullPath, iLengthOfLegalFixedChars)) = sLegalFixedChars Then
                             ReDim Preserve aDirArray(k)
                             aDirArray(k) = sUpperPathAndFirstPartOfFilename & sFullPath
                             k = CShort(k + 1)
@@ -262,9 +262,9 @@ Public Const FILE_ATTRIBUTE_COMPRESSED As Integer = &H800      '  0x00000800
                     Do While sFullPath <> ""
                         sFilesInDir = aDirArray(j) & "\" & sFullPath
 
-                        ' Dir keeps a single enumeration, so every subfolder was collected into
-                        ' aDirArray before this inner Dir call starts a new one; calling Dir
-                        ' inside the folder loop would end that loop early.
+                        ' Dir keeps a single enumeration, so every matching subfolder was
+                        ' collected into aDirArray before this inner Dir call starts a new one;
+                        ' calling Dir inside the folder loop would end that loop early.
                         If Not (GetAttr(sFilesInDir) And FileAttribute.Directory) Then
                             ReDim Preserve aFilesPath(1, k)
                             aFilesPath(0, k) = sFilesInDir
@@ -283,8 +283,8 @@ Public Const FILE_ATTRIBUTE_COMPRESSED As Integer = &H800      '  0x00000800
 
                 'Return full paths with filenames.
                 iPos = InStr(sFileInDir, "£") 'The position of the first £ in sNewFileName (because sFilenames only contains £'s)
-                ' This is the pattern's full length less one.
-                iLastChar = CShort(Len(sParentPath) + Len(sFileInDir) - 1)
+                ' This is the pattern's full length less its £ signs.
+                iLastChar = CShort(Len(sParentPath) + Len(Replace(sFileInDir, "£", "")))
                 sFileInDir = Replace(sFileInDir, "£", "*")
                 aFilesPath = ListFiles(sParentPath, sFileInDir, iLastChar, True)
                 If Not vb_Utils.Array_IsEmpty(aFilesPath) Then
@@ -411,7 +411,7 @@ Public Const FILE_ATTRIBUTE_COMPRESSED As Integer = &H800      '  0x00000800
                                                     ' that it can take that folder's entries after
                                                     ' position iCount. iCount keeps counting across
                                                     ' folders.
-                                                    ReDim Preserve aFilesPath(1, UBound(aFilesSubPath, 2) + 1 + iCount + 1)
+                                                    ReDim Preserve aFilesPath(1, UBound(aFilesSubPath, 2) + 1 + iCount)
                                                     For i = 0 To UBound(aFilesSubPath, 2) Step 1 ' For each directory found, redim the array and populate it
                                                         iCount = CShort(iCount + 1)
                                                         aFilesPath(0, iCount) = aFilesSubPath(0, i)
