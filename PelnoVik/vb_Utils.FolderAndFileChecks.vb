@@ -231,7 +231,7 @@ Partial Module vb_Utils
                                     End If
                                     ' The walk stops at the parent folder, so the last component,
                                     ' the file name, is never created as a folder.
-                                    If sMaybeExistentPath = sMaybeExistentFolder Then
+                                    If bContinue And sMaybeExistentPath = sMaybeExistentFolder Then
                                         lRetValue = 1
                                         bContinue = False
                                     End If
