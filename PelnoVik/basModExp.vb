@@ -1318,10 +1318,11 @@ Module basModExp
             ' string built here.
             strPrivateKey = New String(" "c, lLen)
             lLen = RSA_FromXMLString(strPrivateKey, Len(strPrivateKey), strXmlPrivate, PKI_DEFAULT)
-            ' Get number of bits in key
-            nKeyBits = RSA_KeyBits(strPrivateKey)
         End If
+        ' Get number of bits in key
+        nKeyBits = RSA_KeyBits(strPrivateKey)
         ' Hash the data to be signed
+        abData = System.Text.Encoding.Default.GetBytes(strData)
         nDLen = UBound(abData) + 1
         ' This makes 20 elements, indexes 0 to 19, which is exactly one SHA-1 digest.
         ReDim abDigest(PKI_SHA1_BYTES - 1)
@@ -1346,6 +1347,8 @@ Module basModExp
             If nEncLen <> 0 Then
             Else
                 ' Succeeded,
+                strHexSig = New String(" "c, nPrivKeyBytes * 2)
+                CNV_HexStrFromBytes(strHexSig, Len(strHexSig), abEncoded(0), nPrivKeyBytes)
                 Create_Autack_Signature = strHexSig
                 ' Wipe sensitive data
                 wipeBytes(abData)
