@@ -431,6 +431,7 @@ Partial Module bb_utils
             oClient.Notification2 = iNotification2
             oClient.Notification3 = iNotification3
         Else
+            iClient_ID = oClient.Client_ID
             oClient.ClientNo = sClientNo
             oClient.Name = sClientName
 
