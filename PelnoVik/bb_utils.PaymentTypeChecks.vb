@@ -335,8 +335,8 @@ BarsEkstraher:
                     End If
 
                 ' From here on, each clearing type needs both the listed debit country and the
-                ' listed currency; anything else leaves the result False. MEPS accepts only AUD,
-                ' even for SG.
+                ' listed currency; anything else leaves the result False. MEPS accepts any
+                ' currency except USD.
                 Case valdeNia.BabelFiles.BankBranchType.EQUENS_Germany
                     If sDebitCountryCode = "DE" Then
                         If oPayment.MON_TransferCurrency = "EUR" Then bReturnValue = True
@@ -377,7 +377,7 @@ BarsEkstraher:
                     ' Let's add this control;
                     If sDebitCountryCode = "SG" Or sDebitCountryCode = "AU" Then
                         ' but not if the payments are in USD
-                        If oPayment.MON_TransferCurrency = "AUD" Then
+                        If oPayment.MON_TransferCurrency <> "USD" Then
                             bReturnValue = True
                         End If
                     End If
