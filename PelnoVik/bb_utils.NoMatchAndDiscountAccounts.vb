@@ -608,6 +608,8 @@ Partial Module bb_utils
                             End If
                         End If
 
+                    Else
+                        bIsOpen = False
                     End If
                     bOnErrorReturnFalse = False
 
