@@ -150,7 +150,7 @@ Partial Module bb_utils
                         End Select
 
                         sSQLUpd = sSQLUpd & ", AccountNo, Client_ID, Imported, Matched_BB, Ocr, Matched_GL"
-                        sSQLUpd = sSQLUpd & ") VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString & ", '" & Replace(sAccount_To_Read, "'", "''") & "', " & iClient_ID.ToString & ", 0, 0, 0, 0)"
+                        sSQLUpd = sSQLUpd & ") VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & Replace(sAccount_To_Read, "'", "''") & "', " & iClient_ID.ToString & ", 0, 0, 0, 0)"
 
                         oDbb.SQL = sSQLUpd
                         If oDbb.ExecuteNonQuery Then
@@ -203,8 +203,6 @@ Partial Module bb_utils
                             'Do nothing, get all accounts
                         Else
                             'Tkle med alle innbetalinger til denne kontoen
-                            sSQL = sSQL & "A.Account = '" & Replace(Trim$(sAccount), "'", "''") & "' AND "
-
                             'Added 01.07.2011, takles med to kontonumre fra konvertering
                             sSQL = sSQL & "(A.Account = '" & Replace(Trim$(sAccount), "'", "''") & "' OR A.ConvertedAccount = '" & Replace(Trim$(sAccount), "'", "''") & "') AND "
                         End If
@@ -252,7 +250,7 @@ Partial Module bb_utils
 
                                 'Update with Unmatched_BB
                                 sSQLBB = sSQLBB & "UnMatched_BB = "
-                                sSQLBB = sSQLBB & dAmount.ToString
+                                sSQLBB = sSQLBB & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                                 sSQLBB = sSQLBB & " WHERE Company_ID = " & sCompanyID & " AND "
                                 sSQLBB = sSQLBB & "AccountNo = '" & Replace(Trim$(sAccount_To_Read), "'", "''") & "'"
@@ -287,7 +285,7 @@ Partial Module bb_utils
                 End Select
 
                 'Always add Total (except for UNMATCHED_BB)
-                sSQLUpd = sSQLUpd & dAmount.ToString
+                sSQLUpd = sSQLUpd & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 ' This statement filters only on company and the trimmed sAccount, not on
                 ' ProdDate. It changes every DayTotals row for that account, and sAccount must be
@@ -339,6 +337,8 @@ Partial Module bb_utils
             oDbb.Close()
             oDbb = Nothing
         End If
+
+        dbUpDayTotals = True
 
     End Function
 
