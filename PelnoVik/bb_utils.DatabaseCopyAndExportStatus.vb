@@ -93,7 +93,7 @@ Partial Module bb_utils
                     ' stops at the next ";", e.g. "...;INITIAL CATALOG = BBDB;..." gives "BBDB".
                     iPos = sConnString.IndexOf("INITIAL CATALOG")
                     sSQLServerDB = ""
-                    If iPos > 0 Then
+                    If iPos >= 0 Then
                         sMySQL = sConnString.Substring(iPos + "INITIAL CATALOG".Length)
                         iPos = 0
                         While iPos < sMySQL.Length
@@ -115,7 +115,7 @@ Partial Module bb_utils
                     ' found. It is parsed the same way.
                     If EmptyString(sSQLServerDB) Then
                         iPos = sConnString.IndexOf("DATABASE")
-                        If iPos > 0 Then
+                        If iPos >= 0 Then
                             sMySQL = sConnString.Substring(iPos + "DATABASE".Length)
                             iPos = 0
                             While iPos < sMySQL.Length
