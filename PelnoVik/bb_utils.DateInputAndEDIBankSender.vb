@@ -96,6 +96,12 @@ Partial Module bb_utils
 
 
             If bDate = True Then
+                If Day(DateSerial(CInt(sYear), CInt(sMonth), CInt(sDay))) <> CInt(sDay) Then
+                    MsgBox(LRSCommon(20034) & LRSCommon(20031), MsgBoxStyle.Information)
+                    bDate = False
+                End If
+            End If
+            If bDate = True Then
                 AskForDate = DateSerial(CInt(sYear), CInt(sMonth), CInt(sDay))
                 bValidDateStated_ReturnValue = True
             End If
@@ -200,10 +206,10 @@ ERR_AskForDate:
         End If
 
         ' The bounds are inclusive; with the defaults, 1 Jan 2000 to 31 Dec 2099 pass.
-        If StringToDate(sYear & sMonth & sDay) < dFirstValidDate Then
+        If StringToDate(sYear & PadLeft(sMonth, 2, "0") & PadLeft(sDay, 2, "0")) < dFirstValidDate Then
             sMessage = LRSCommon(20037)
         End If
-        If StringToDate(sYear & sMonth & sDay) > dLastValidDate Then
+        If StringToDate(sYear & PadLeft(sMonth, 2, "0") & PadLeft(sDay, 2, "0")) > dLastValidDate Then
             sMessage = LRSCommon(20037)
         End If
 
@@ -482,7 +488,7 @@ ERR_AskForDate:
 
         nCount = 1
         If iLenMask > 0 Then
-            Do While nCount < iLenToValidate
+            Do While nCount <= iLenToValidate
                 sTestChar = Mid(sMask, nCount, 1)
                 If InStr("$#", sTestChar) = 0 Then
                     ' Do we find numerical separators like "-" inside the string ?
@@ -496,7 +502,8 @@ ERR_AskForDate:
         End If
 
         nCount = 1
-        ' Positions marked $ are never tested, so any character is accepted there.
+        ' Positions marked $ are never tested, so any character is accepted there. Nor is the
+        ' last position, the check digit: the modulus check tests it, and modulus 11 gives "-".
         Do While nCount < iLenToValidate
             If Mid(sMask, nCount, 1) = "#" Then
                 If Not IsNumeric(Mid(sStringToValidate, nCount, 1)) Then
