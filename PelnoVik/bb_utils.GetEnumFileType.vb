@@ -374,9 +374,7 @@ Partial Module bb_utils
             Case 1082 '06.04.26
                 GetEnumFileType = "VALMELOR_Sweden"
             Case 1083 '03.05.26
-                ' The text is returned exactly as written. Whatever is inside the quotes is what
-                ' the user sees, including any characters after the name.
-                GetEnumFileType = "Zenrevel_Retur = 1083"
+                GetEnumFileType = "Zenrevel_Retur"
             Case 1084 '03.05.26
                 GetEnumFileType = "Silver_XML"
             Case 1085 '03.05.26
