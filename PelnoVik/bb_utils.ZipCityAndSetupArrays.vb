@@ -39,9 +39,9 @@ Partial Module bb_utils
                 End If
             End If
             ' When the two characters at the end of E_Adr3 differ from the stored code, they
-            ' replace it only for SE, CH and DE. They are taken as they stand, and E_Adr3 is not
-            ' cleared on this path.
-            If sCountryCode <> oPayment.E_CountryCode Then
+            ' replace it only for SE, CH and DE. They are taken only when they form the last word
+            ' of E_Adr3 on their own, and E_Adr3 is not cleared on this path.
+            If sCountryCode <> oPayment.E_CountryCode And Regex.IsMatch(Trim(oPayment.E_Adr3), "(^|\s)[A-Z]{2}$") Then
                 ' Changed 16.02.2010
                 If oPayment.E_CountryCode = "SE" Or oPayment.E_CountryCode = "CH" Or oPayment.E_CountryCode = "DE" Then
                     oPayment.E_CountryCode = sCountryCode
@@ -476,7 +476,7 @@ RetrieveZipAndCityFromTheAddress_Err:
 
             ' Then check the maximum number of existing lines in each manualmenuitem
             sMySQL = "SELECT MAX(Antall) AS Occurance FROM (SELECT Count(*) AS Antall, ManualMenuItemID, PostingLine FROM ManualMenuItemPostingLine " & _
-                "WHERE Company_ID = 1 GROUP BY ManualMenuItemID, PostingLine) AS OK"
+                "WHERE Company_ID = " & CLng(Val(sCompanyID)).ToString & " GROUP BY ManualMenuItemID, PostingLine) AS OK"
             dt.SQL = sMySQL
             If dt.Reader_Execute() Then
                 If dt.Reader_HasRows = True Then
@@ -484,7 +484,7 @@ RetrieveZipAndCityFromTheAddress_Err:
                         ' This sets the second dimension: the largest number of field rows in any
                         ' one posting line, less one. With at most 5 rows it is 4, giving indexes
                         ' 0 to 4.
-                        iMaxNoOfLines = CInt(dt.Reader_GetString("Occurance")) - 1 ' Zero based
+                        iMaxNoOfLines = CInt(Val(dt.Reader_GetString("Occurance"))) - 1 ' Zero based
                     Loop
                 Else
                     bEmptyArray = True
