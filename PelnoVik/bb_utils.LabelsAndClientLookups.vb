@@ -153,11 +153,11 @@ Partial Module bb_utils
             ' afterwards. A DAL passed in is left open.
             If oMyDal Is Nothing Then
                 oMyDal = New DAL
+                bWeCreatedTheDatabaseObject = True
                 oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
                 If Not oMyDal.ConnectToDB() Then
                     Throw New System.Exception(oMyDal.ErrorMessage)
                 End If
-                bWeCreatedTheDatabaseObject = True
             End If
 
             sSQL = "SELECT Label_LRSId, Label FROM Labels WHERE Company_ID = " & sCompany_ID
@@ -243,6 +243,11 @@ Partial Module bb_utils
         Catch ex As Exception
 
             bReturnValue = False
+
+            If bWeCreatedTheDatabaseObject AndAlso Not oMyDal Is Nothing Then
+                oMyDal.Close()
+                oMyDal = Nothing
+            End If
 
             Throw New Exception(ex.Message)
 
@@ -468,7 +473,7 @@ ERR_FindDebitAccountInSetup:
                                 End If
                             End If
 
-                            sMySQL = "SELECT A.ACCOUNT AS KONTO FROM Account A, Client C WHERE C.ClientGroup = 'USEACCOUNTNUMBER' AND C.Company_ID = A.Company_ID AND C.Client_ID = A.Client_ID"
+                            sMySQL = "SELECT A.ACCOUNT AS KONTO FROM Account A, Client C WHERE C.ClientGroup = 'USEACCOUNTNUMBER' AND C.Company_ID = 1 AND C.Company_ID = A.Company_ID AND C.Client_ID = A.Client_ID"
 
                             oMyDal2.SQL = sMySQL
 
@@ -517,6 +522,11 @@ ERR_FindDebitAccountInSetup:
                 oMyDal = Nothing
             End If
 
+            If Not oMyDal2 Is Nothing Then
+                oMyDal2.Close()
+                oMyDal2 = Nothing
+            End If
+
             Throw New Exception("Function: FindClientGroupName" & vbCrLf & ex.Message)
 
         End Try
@@ -524,6 +534,11 @@ ERR_FindDebitAccountInSetup:
         If Not oMyDal Is Nothing Then
             oMyDal.Close()
             oMyDal = Nothing
+        End If
+
+        If Not oMyDal2 Is Nothing Then
+            oMyDal2.Close()
+            oMyDal2 = Nothing
         End If
 
         Return sClientGroupNameArray
