@@ -582,15 +582,17 @@ Partial Module bb_utils
                     ' Every selected column that is not an aggregate must be in GROUP BY. That
                     ' includes the UNMATCHEDAmount expression, repeated below in the same syntax
                     ' as in the select list.
-                    sSQL = sSQL & "GROUP BY I.Company_ID, I.BabelFile_ID, I.Batch_ID, I.Payment_ID, BA.DATE_Production, P.I_Account, P.E_Name, P.REF_Bank1, P.MON_InvoiceAmount, P.VB_ClientNo, "
+                    sSQL = sSQL & sWhere2 & "GROUP BY I.Company_ID, I.BabelFile_ID, I.Batch_ID, I.Payment_ID, BA.DATE_Production, P.I_Account, P.E_Name, P.REF_Bank1, P.MON_InvoiceAmount, P.VB_ClientNo, "
                     If bSQLServer Then
                         sSQL = sSQL & "CASE WHEN P.Match_Matched < 3 THEN P.MON_InvoiceAmount/100 ELSE 0 END"
                     Else
                         sSQL = sSQL & "IIF(P.Match_Matched < 3 ,P.MON_InvoiceAmount/100, 0)"
                     End If
-                    ' WHERE and GROUP BY are already inside sSQL. The AND condition on the file ID
-                    ' could not follow GROUP BY, so it is cleared here.
+                    ' WHERE, the client and OCR conditions and GROUP BY are already inside sSQL.
+                    ' The AND condition on the file ID could not follow GROUP BY, so it is cleared
+                    ' here.
                     sWhere = ""
+                    sWhere2 = ""
                     sOrderByExtra = ""
                 Case "506" 'MENU Settlement Report SETTLEMENT - key ordx to scroll down.
                     If bSQLServer Then Throw New Exception("The SQL-Server version of PelnoVik is not adopted to create a report based on the database for reportno. " & sReportNo)
@@ -963,8 +965,8 @@ Partial Module bb_utils
                     sSQL = "SELECT VB_ClientNo AS ClientNo, C.Name AS ClientName, SUM(P.MON_InvoiceAmount)/100 As TotalAmount, Count(*) AS NoOfRecords From Payment P, Client C "
                     sWhere = "WHERE P.VB_ClientNo = C.ClientNo "
                     ' Kept apart so it is appended after the WHERE parts. Any ORDER BY for break
-                    ' level 5 comes before it in the joined text.
-                    sGroupBy = "GROUP BY P.VB_ClientNo, C.Name"
+                    ' level 5 comes after it in the joined text.
+                    sGroupBy = "GROUP BY P.VB_ClientNo, C.Name "
                     ' Clears the client and OCR conditions and the file-ID condition, so all
                     ' clients are summed.
                     sWhere2 = String.Empty
@@ -991,11 +993,11 @@ Partial Module bb_utils
             sWHEREPart = sWhere & sWhere2
             sORDERBYPart = sOrderby
             sGROUPBYPart = sGroupBy
-            ' The parts are joined in a fixed order: select, WHERE, extra AND conditions, ORDER
-            ' BY, then GROUP BY. Each part must start with a space or end with one, because
+            ' The parts are joined in a fixed order: select, WHERE, extra AND conditions, GROUP
+            ' BY, then ORDER BY. Each part must start with a space or end with one, because
             ' nothing is put between them. Only report 990 fills sGroupBy, and it is appended
-            ' after any ORDER BY.
-            RetrieveSQLForReports = sSQL & sWhere & sWhere2 & sOrderby & sGROUPBYPart
+            ' before any ORDER BY.
+            RetrieveSQLForReports = sSQL & sWhere & sWhere2 & sGROUPBYPart & sOrderby
 
         Catch ex As Exception
 
