@@ -51,6 +51,9 @@ Partial Module bb_utils
                     Exit For
                 End If
             Next oClient
+            If bFound Then
+                Exit For
+            End If
 
         Next oFilesetup
 
