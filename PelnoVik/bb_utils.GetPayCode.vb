@@ -468,7 +468,7 @@ Partial Module bb_utils
                     Case Else
                         ' DTAUS has no default. Any unlisted prefix raises error 10025 instead of
                         ' returning a code, so callers must be ready to catch it.
-                        Err.Raise(10025, "vbBabel", LRS(10025), Left(sInCode, 2))
+                        Err.Raise(10025, "vbBabel", LRS(10025, sInCode))
                 End Select
 
             Case "ShipNet"
