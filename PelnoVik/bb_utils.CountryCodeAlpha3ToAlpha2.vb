@@ -24,6 +24,7 @@ Partial Module bb_utils
             ' Entries whose two-letter form differs must stay, or the fallback gives a different
             ' answer.
             Case "AFG" : Return "AF" ' Afghanistan
+            Case "ALA" : Return "AX" ' Åland Islands
             Case "ALB" : Return "AL" ' Albania
             Case "DZA" : Return "DZ" ' Algeria
             Case "AND" : Return "AD" ' Andorra
@@ -238,6 +239,7 @@ Partial Module bb_utils
             Case "SUR" : Return "SR" ' Suriname
             Case "SJM" : Return "SJ" ' Svalbard And Jan Mayen Islands
             Case "SWE" : Return "SE" ' Sweden
+            Case "SWZ" : Return "SZ" ' Eswatini
             Case "CHE" : Return "CH" ' Switzerland
             Case "SYR" : Return "SY" ' Syrian Arab Republic
             Case "TWN" : Return "TW" ' Taiwan
