@@ -54,9 +54,8 @@ Partial Module bb_utils
                                 ' Values of 3 to 44 characters are masked up to the ";", e.g.
                                 ' "a;PWD=secret;b" becomes "a;PWD=XXXXX;b".
                                 If iTemp > 2 And iTemp < 45 Then
-                                    ' Replace swaps every occurrence of the value text in the
-                                    ' whole string, not only the one at iFirst.
-                                    sReturnString = sReturnString.Replace(sReturnString.Substring(iFirst, iTemp), "XXXXX")
+                                    ' Only the value at iFirst is replaced.
+                                    sReturnString = sReturnString.Remove(iFirst, iTemp).Insert(iFirst, "XXXXX")
                                     ' Resumes after the five-character placeholder so the search
                                     ' moves past it.
                                     iStartSearch = iFirst + 5
@@ -64,15 +63,16 @@ Partial Module bb_utils
                                     ' Not found, or too long ( > 45 characters)
                                     ' try to anonymize first 20 characters
                                     If (sReturnString.Length - iFirst) > 20 Then
-                                        ' With no usable ";", masks a fixed 20 characters when
-                                        ' more than 20 remain.
-                                        sReturnString = sReturnString.Replace(sReturnString.Substring(iFirst, 20), "XXXXX")
+                                        ' A short value is masked up to its ";", otherwise a fixed
+                                        ' 20 characters are masked when more than 20 remain.
+                                        sReturnString = sReturnString.Remove(iFirst, If(iTemp > -1 AndAlso iTemp < 3, iTemp, 20)).Insert(iFirst, "XXXXX")
                                         iStartSearch = iFirst + 5
                                     Else
-                                        ' string is shorter then 20 character. Will anonymize the first
-                                        ' (one character)
-                                        sReturnString = sReturnString(iFirst) + "XXXXX"
-                                        Exit Do
+                                        ' string is shorter then 20 character. Will anonymize the value
+                                        ' (up to ";" or the end)
+                                        sReturnString = sReturnString.Remove(iFirst, If(iTemp > -1, iTemp, sReturnString.Length - iFirst)).Insert(iFirst, "XXXXX")
+                                        If iTemp = -1 Then Exit Do
+                                        iStartSearch = iFirst + 5
                                     End If
                                 End If
                             Else
@@ -84,8 +84,8 @@ Partial Module bb_utils
                 Next
             End If
         Catch ex As System.Exception
-            ' Any exception returns the input text unchanged.
-            sReturnString = CStr(sOriginalString)
+            ' Any exception returns only the mask text.
+            sReturnString = "XXXXX"
         End Try
 
         Return sReturnString
