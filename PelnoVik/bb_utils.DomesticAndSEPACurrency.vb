@@ -213,7 +213,7 @@ Partial Module bb_utils
         If sCurrencyCode = "EUR" Or sCurrencyCode = "NOK" Or sCurrencyCode = "CHF" Or sCurrencyCode = "CZK" Or sCurrencyCode = "DKK" _
             Or sCurrencyCode = "EEK" Or sCurrencyCode = "GBP" Or sCurrencyCode = "HUF" Or sCurrencyCode = "ISK" Or sCurrencyCode = "LVL" _
             Or sCurrencyCode = "LTL" Or sCurrencyCode = "PLN" Or sCurrencyCode = "RON" Or sCurrencyCode = "SEK" Or sCurrencyCode = "GIP" _
-            Or sCurrencyCode = "BGL" Then
+            Or sCurrencyCode = "BGL" Or sCurrencyCode = "BGN" Then
             Return True
         Else
             Return False
