@@ -33,6 +33,8 @@ Partial Module bb_utils
         bNumeric = vbIsNumeric(sFIString, "0123456789")
         If Not bNumeric Then
             sErrorString = LRSCommon(20006) & LRSCommon(20007) & sFIString
+            ' The 27-position form keeps its separators and is split by position below.
+            If Len(sFIString) <> 27 Then bReturnValue = False
         End If
 
         lLengde_FI_String = Len(sFIString)
@@ -47,7 +49,7 @@ Partial Module bb_utils
             Else
                 sKortartKode = Left(sFIString, 1)
                 sBetalerIdent = Mid(sFIString, 4, 16)
-                sKreditorNo = Mid(sFIString, 17)
+                sKreditorNo = Mid(sFIString, 20)
             End If
         Else
             Select Case Left(sFIString, 2)
