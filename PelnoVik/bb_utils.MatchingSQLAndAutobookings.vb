@@ -356,10 +356,15 @@ Partial Module bb_utils
                 End If
             Else
                 MsgBox(LRS(48013) & vbCrLf & oMyDal.ErrorMessage, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, LRS(48016))
+                bReturnValue = False
             End If
 
         Catch ex As Exception
 
+            If Not oMyDal Is Nothing Then
+                oMyDal.Close()
+                oMyDal = Nothing
+            End If
             Throw New System.Exception("Function: SaveArchiveInfo" & vbCrLf & ex.Message)
 
         End Try
