@@ -52,6 +52,7 @@ Friend Class frmArchiveSetup
             If Not EmptyString(cmbDatabaseType.Text) Then
                 UpdateArchiveInfo()
                 bActivateArchiving = CBool(chkActivate.CheckState)
+                Me.Hide()
             Else
                 ' 'You must select a databasetype.'
                 MsgBox(LRS(48017), MsgBoxStyle.Information + MsgBoxStyle.OkOnly, LRS(48016))
@@ -60,9 +61,6 @@ Friend Class frmArchiveSetup
             ' 'You must enter a connection string.'
             MsgBox(LRS(48018), MsgBoxStyle.Information + MsgBoxStyle.OkOnly, LRS(48016))
         End If
-        ' Runs after either message as well, so a failed check closes the dialog with nothing
-        ' saved.
-        Me.Hide()
 
 	End Sub
 	''' <summary>
