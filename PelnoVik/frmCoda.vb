@@ -49,8 +49,13 @@ Friend Class frmCoda
                     ' The list is cleared only after the query succeeds, so a failed query leaves
                     ' the old entries in place.
                     cmbCompany.Items.Clear()
-                    ' Only the company list is refilled here; the type and dataset lists and their
-                    ' stored codes keep their earlier values.
+                    ' The company list is refilled here; the type and dataset lists and their
+                    ' stored codes are cleared along with the company code.
+                    cmbType.Items.Clear()
+                    cmbDataset.Items.Clear()
+                    scmpCode = Nothing
+                    spcmCode = Nothing
+                    sprlcode = Nothing
                     Do While oCodaDAL.Reader_ReadRecord
                         cmbCompany.Items.Add((oCodaDAL.Reader_GetString("cmpcode")))
                     Loop
