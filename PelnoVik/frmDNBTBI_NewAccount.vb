@@ -4,13 +4,13 @@ Public Class frmDNBTBI_NewAccount
     Public iDialogResult As Integer
 #End Region
 
-    Private Sub cmdCancel_Click()
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         Me.Hide()
         Me.iDialogResult = -1
     End Sub
 
 
-    Private Sub Form_Load()
+    Private Sub Form_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         FormvbStyle(Me, "", 600, 110)
         FormLRSCaptions(Me)
@@ -21,7 +21,7 @@ Public Class frmDNBTBI_NewAccount
         Me.Hide()
         Me.iDialogResult = Me.lstClients.SelectedIndex
     End Sub
-    Private Sub cmdOK_Click()
+    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Me.Hide()
         ' With no client selected this is -1, the same value cancel gives.
         Me.iDialogResult = Me.lstClients.SelectedIndex
