@@ -36,7 +36,8 @@ Friend Class frmDebug
         Picture1.Visible = False
 
         ' Each check has its own handler that shows a message, may append a note and uses Resume
-        ' Next, so one failing check never stops the later ones.
+        ' Next, so one failing check never stops the later ones; a failed database open skips only
+        ' the read test.
         On Error GoTo L0
 		If RunTime() Then
 			'Check if an INI-file is used
@@ -115,7 +116,6 @@ Friend Class frmDebug
         oDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
         If Not oDB.ConnectToDB() Then
             Err.Raise(1000, , oDB.ErrorMessage)
-            Throw New Exception(oDB.ErrorMessage)
         End If
         On Error GoTo 0
 
@@ -134,6 +134,8 @@ Friend Class frmDebug
 
         ' If no row was read, sVersion is still Nothing and the version prints as empty.
         sInfoString = sInfoString & "Databaseversjon: " & sVersion & vbCrLf
+L8:
+        On Error GoTo L7
         txtInfoString.Text = sInfoString
 
 		
@@ -182,7 +184,7 @@ L6:
         Picture1.Visible = True
         MsgBox("Error opening database" & vbCrLf & Err.Description, MsgBoxStyle.Critical, "Debug info")
         sInfoString = sInfoString & vbCrLf & "NB! Error opening database " & BB_DatabasePath(False, True, False)
-        Resume Next
+        Resume L8
 
 L7:
         Picture1.Visible = True
@@ -226,7 +228,7 @@ L0:
 
         sInfoString = sInfoString & "Windows build: " & Environment.OSVersion.Version.Build.ToString & vbCrLf
 
-        sInfoString = sInfoString & "Windows servicepack " & Environment.OSVersion.Version.Revision.ToString & vbCrLf
+        sInfoString = sInfoString & "Windows servicepack " & Environment.OSVersion.ServicePack & vbCrLf
 
         sInfoString = sInfoString & "Windows platform ID " & My.Computer.Info.OSPlatform & vbCrLf
 
