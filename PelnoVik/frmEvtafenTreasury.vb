@@ -92,7 +92,7 @@ Friend Class frmEvtafenTreasury
 			' Only the payment's first invoice holds the message.
 			l = oBabelFiles.Item(nBabelFileIndex).Batches.Item(nbatchindex).Payments.Item(nPaymentIndex).Invoices.Item(1).Freetexts.Count
 			For j = 1 To l
-				oBabelFiles.Item(nBabelFileIndex).Batches.Item(nbatchindex).Payments.Item(nPaymentIndex).Invoices.Item(1).Freetexts.Remove((j))
+				oBabelFiles.Item(nBabelFileIndex).Batches.Item(nbatchindex).Payments.Item(nPaymentIndex).Invoices.Item(1).Freetexts.Remove((1))
 			Next j
             oBabelFiles.Item(nBabelFileIndex).Batches.Item(nbatchindex).Payments.Item(nPaymentIndex).Invoices.Item(1).Freetexts.Add()
             ' The text is cut into 35-character lines. For example, 80 characters give lines of
