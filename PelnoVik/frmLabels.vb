@@ -56,8 +56,10 @@ Friend Class frmLabels
         ' -------------------------------------------------
         gridLables_Fill()
 
-        ' Needs at least one row from the fill, because Rows(0) throws on an empty grid.
-        gridLabel.CurrentCell = gridLabel.Rows(0).Cells(1)
+        ' Only set when the fill added at least one row, because Rows(0) throws on an empty grid.
+        If gridLabel.RowCount > 0 Then
+            gridLabel.CurrentCell = gridLabel.Rows(0).Cells(1)
+        End If
 
         ' Adding and filling rows raises CellValueChanged, so the flag is reset only after the
         ' fill.
@@ -280,9 +282,9 @@ Friend Class frmLabels
         If MsgBox(LRS(60424, Nothing, Nothing, Nothing), MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
             ' The fill appends rows, so the old rows must be cleared first.
             gridLabel.Rows.Clear()
-            oDal.SQL = "DELETE FROM Labels WHERE Company_ID = 1"
+            oDal.SQL = "DELETE FROM Labels WHERE Company_ID = " & sCompany_ID
             oDal.ExecuteNonQuery()
-            UpdateLabels(oDal, "1")
+            UpdateLabels(oDal, sCompany_ID)
             gridLables_Fill()
             ' Reset after the refill for the same reason as in Load.
             bChangesDone = False
@@ -313,6 +315,13 @@ Friend Class frmLabels
             Me.Close()
         End If
 
+    End Sub
+    Private Sub frmLabels_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        'Close the database
+        If Not oDal Is Nothing Then
+            oDal.Close()
+            oDal = Nothing
+        End If
     End Sub
 
 End Class
