@@ -104,8 +104,8 @@ Friend Class frmMATCH_DiffNew
         lLineSpacing = 195
 
         ' Change window height based on the number of items in the listboxes
-        If lNrOfQuickPostings < 0 Then
-            If lNrOfCustomers < 0 Then
+        If lNrOfQuickPostings = 0 Then
+            If lNrOfCustomers = 0 Then
                 ' Do nothing
             Else
                 If lNrOfCustomers > 12 Then
@@ -119,7 +119,7 @@ Friend Class frmMATCH_DiffNew
                 lstToAccount.Height = VB6.TwipsToPixelsY(CDbl((lMaxNrOfLines * lLineSpacing) + 60))
             End If
         ElseIf lNrOfQuickPostings > 12 Then
-            If lNrOfCustomers < 0 Then
+            If lNrOfCustomers = 0 Then
                 ' List of quick postings will must be larger than 12 rows
                 If lNrOfQuickPostings > 23 Then
                     ' List of quick postings needs more than 23 rows
@@ -155,7 +155,7 @@ Friend Class frmMATCH_DiffNew
                 lstToAccount.Height = VB6.TwipsToPixelsY(CDbl((lNrOfCustomers * lLineSpacing) + 60))
             End If
         Else
-            If lNrOfCustomers < 0 Then
+            If lNrOfCustomers = 0 Then
                 Me.Height = VB6.TwipsToPixelsY(VB6.PixelsToTwipsY(Me.Height) + ((lNrOfQuickPostings - 1) * lLineSpacing))
                 lstQuickPostings.Height = VB6.TwipsToPixelsY(CDbl((lNrOfQuickPostings * lLineSpacing) + 60))
                 lblToAccount.Top = VB6.TwipsToPixelsY(VB6.PixelsToTwipsY(lblToAccount.Top) + ((lNrOfQuickPostings - 1) * lLineSpacing))
