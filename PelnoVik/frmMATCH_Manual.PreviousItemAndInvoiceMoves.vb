@@ -45,7 +45,7 @@ Partial Friend Class frmMATCH_Manual
 		End If
 
 		MnuMatch.Enabled = True
-		bResponse = True
+		bResponse = bwithoutPayment
 		If bwithoutPayment Then
 			' Only Mode 1 steps between payments. The other modes step between the invoices of the
 			' current payment.
@@ -253,8 +253,8 @@ Partial Friend Class frmMATCH_Manual
 				lDisplayInvoiceCounter = 1
 				If oBabelFiles.MATCH_PreviousPayment(True, False) Then
 					iNoOfInvoices = NoOfInvoices()
-					LastInvoice()
 					lRealInvoiceCounter = 1
+					LastInvoice()
 					PreviousInvoice = True
 					ShowData(True)
 				Else
