@@ -26,11 +26,11 @@ Partial Friend Class frmMATCH_Manual
         Dim sAmount As String
         Dim sCheckString As String
 
-        ' Header text ends 11 characters before "Internett". If that word is missing, i is
-        ' negative and Left throws.
-        i = InStr(sText, "Internett") - 11
         sText = sText.Replace(Chr(13), "")
         sText = sText.Replace(Chr(10), "")
+        ' Header text ends 11 characters before "Internett". If that word is missing, the
+        ' header is empty.
+        i = Math.Max(InStr(sText, "Internett") - 11, 0)
 
         sCheckString = sText
 
