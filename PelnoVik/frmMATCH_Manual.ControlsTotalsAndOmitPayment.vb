@@ -559,12 +559,12 @@ Partial Friend Class frmMATCH_Manual
         If lNoAmongPayments = 1 Then
             ToolbarMatchManual.Items(0).Enabled = False
             ToolbarMatchManual.Items(1).Enabled = False
-            ToolbarMatchManual.Items(2).Enabled = True
-            ToolbarMatchManual.Items(3).Enabled = True
+            ToolbarMatchManual.Items(2).Enabled = (lTotalNumberOfPayments > 1)
+            ToolbarMatchManual.Items(3).Enabled = (lTotalNumberOfPayments > 1)
             mnuFirst.Enabled = False
             mnuPrevious.Enabled = False
-            mnuNext.Enabled = True
-            mnuLast.Enabled = True
+            mnuNext.Enabled = (lTotalNumberOfPayments > 1)
+            mnuLast.Enabled = (lTotalNumberOfPayments > 1)
         ElseIf lNoAmongPayments = lTotalNumberOfPayments Then
             ToolbarMatchManual.Items(0).Enabled = True
             ToolbarMatchManual.Items(1).Enabled = True
