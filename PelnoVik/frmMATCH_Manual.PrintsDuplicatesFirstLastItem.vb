@@ -122,7 +122,7 @@ Partial Friend Class frmMATCH_Manual
                 For Each oBabelFile In oBabelFiles
                     For Each oBatch In oBabelFile.Batches
                         For Each oPayment In oBatch.Payments
-                            If oPayment.I_Account.Substring(0, 2) = "FI" Then
+                            If VB.Left(oPayment.I_Account, 2) = "FI" Then
                                 oPayment.ToSpecialReport = True
                                 bFinnish = True
                                 ' also set ToSpecialReport on invoices:
