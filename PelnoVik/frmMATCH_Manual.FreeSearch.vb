@@ -75,7 +75,7 @@ Partial Friend Class frmMATCH_Manual
             End If
 
             If Not oERPDal Is Nothing Then
-                oERPDal.NameOfSearch = aQueryArray(iERPArrayIndex, 4, 3)
+                oERPDal.NameOfSearch = aQueryArray(lCounter, 4, 3)
                 oERPDal.NameOfCompany = oBabelFile.VB_Profile.CompanyName
                 oERPDal.CodeOfCompany = oBabelFile.VB_Profile.Custom1Value
             End If
