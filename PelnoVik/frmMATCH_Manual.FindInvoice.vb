@@ -15,7 +15,7 @@ Partial Friend Class frmMATCH_Manual
         Dim iCounter As Integer
         Dim i As Integer
         Dim sTmp, sMatchString, sMyText, sInvoiceNo As String
-        Dim bFoundInvoice, bFirstRound, bExactMatch, bTelnoFen As Boolean
+        Dim bFoundInvoice, bFirstRound, bExactMatch, bTelnoFen, bQueryRun As Boolean
         Dim lRow As Integer
         Dim iHistoryDays As Integer
 
@@ -88,7 +88,7 @@ Partial Friend Class frmMATCH_Manual
             End If
 
             If Not oERPDal Is Nothing Then
-                oERPDal.NameOfSearch = aQueryArray(iERPArrayIndex, 4, 3)
+                oERPDal.NameOfSearch = aQueryArray(iCounter, 4, 3)
                 oERPDal.NameOfCompany = oBabelFile.VB_Profile.CompanyName
                 oERPDal.CodeOfCompany = oBabelFile.VB_Profile.Custom1Value
             End If
@@ -99,7 +99,9 @@ Partial Friend Class frmMATCH_Manual
                 If sTmp = "" Then
                     If Not sSearchString.ToUpper.Contains("NOT IN USE") And Not sSearchString.ToUpper.Contains("IKKE I BRUK") Then
 
+                        bQueryRun = False
                         If Len(oPayment.Invoices(lRealInvoiceCounter).InvoiceNo) > 0 Or Len(ToolbarMatchManual.Items.Item(BtntxtFreeSeek).Text) > 0 Or Len(txtNotification.SelectedText) > 0 Or Len(ToolbarMatchManual.Items.Item(BtntxtInvoiceSeek).Text) > 0 Or Len(sClipBoardInvoiceNo) > 0 Or Len(sPassedInvoice) > 0 Or sSpecial = "GARRALIX" Then
+                            bQueryRun = True
 
                             sSearchString = aQueryArray(iCounter, 0, 3)
                             If InStr(1, sSearchString, "BBRET_Filter", CompareMethod.Text) > 0 Then
@@ -203,7 +205,7 @@ Partial Friend Class frmMATCH_Manual
                             End If
                         End If
 
-                        If oERPDal.Reader_HasRows Then
+                        If bQueryRun AndAlso oERPDal.Reader_HasRows Then
                             ' 06.08.2012 added next line. 06.08.2012 sInvoiceNo
                             If sSpecial = "GARNOTO_K90" Or sSpecial = "GARNOTO_K90NY" Then
                                 sprERP_Fill(False, False, "")
