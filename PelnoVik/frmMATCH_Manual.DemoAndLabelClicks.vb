@@ -280,12 +280,12 @@ Partial Friend Class frmMATCH_Manual
         ' 790.
         txtDemoText.Top = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Height - 50 - txtDemoText.Height
         ' With a working area 1920 wide, Left = 1920 - 25 - 450 = 1445.
-        txtDemoText.Left = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width - BtnSeekFree2 - txtDemoText.Width
+        txtDemoText.Left = System.Windows.Forms.Screen.PrimaryScreen.WorkingArea.Width - 25 - txtDemoText.Width
 
         PictureDemoExit.Top = txtDemoText.Top + 2
         ' The exit picture sits 19 pixels in from the text box's right edge and 2 pixels below its
         ' top. BringToFront keeps it drawn over the box.
-        PictureDemoExit.Left = txtDemoText.Left + txtDemoText.Width - btnLockId
+        PictureDemoExit.Left = txtDemoText.Left + txtDemoText.Width - 19
         PictureDemoExit.BringToFront()
     End Sub
 
