@@ -55,7 +55,7 @@ Partial Friend Class frmMATCH_Manual
 			End If
 			' Check amount;
 			nCharges = vb_Utils.ConvertToAmount(Trim(frmChangeReceivedAmount.txtCharges.Text), " .", ".,", True, False)
-			If Not vb_Utils.vbIsNumeric(nAmount, "") Then
+			If Not vb_Utils.vbIsNumeric(nCharges, "") Then
 				bFilledOkay = False
 				MsgBox(LRS(19729, vb_Utils.ConvertFromAmountToString(nCharges, "", "")) & vbNewLine & LRS(19730), MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, LRS(19731)) '"Charges kunne ikke tolkes !"
 			End If
