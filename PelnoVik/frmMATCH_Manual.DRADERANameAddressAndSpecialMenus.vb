@@ -79,10 +79,10 @@ Partial Friend Class frmMATCH_Manual
 								If Strings.Left(oPayment.ExtraD1, 1) = "A" Then
 									j = Len(oPayment.ExtraD2)
 									For i = 0 To (.cmbCompanyType.Items.Count - 1)
-										' Only the item's first character is compared with
+										' Only the item's leading type number is compared with
 										' ExtraD2. If no item matches, SelectedIndex stays as it
 										' was.
-										If Strings.Left(VB6.GetItemString(.cmbCompanyType, i), 1) = oPayment.ExtraD2 Then
+										If Strings.Left(VB6.GetItemString(.cmbCompanyType, i), j + 1) = oPayment.ExtraD2 & " " Then
 											.cmbCompanyType.SelectedIndex = i
 											Exit For
 										End If
@@ -117,7 +117,7 @@ Partial Friend Class frmMATCH_Manual
 							End If
 							.lblCity.Text = "Landkode:"
 							.txtCity.Width = 400
-							.txtCity.Text = ""
+							.txtCity.Text = Trim(oPayment.E_CountryCode)
 							.txtGender.Top = 2760
 							' Tells the dialog which mode it is in.
 							.sSpecial = "NORSK_FENRATIA"
