@@ -580,7 +580,7 @@ Partial Friend Class frmMATCH_Manual
             If lColMatchedARName > 0 And Not EmptyString(sName) Then gridMatched.Rows(iMatchedRow).Cells(lColMatchedARName).Value = sName
             If lColMatchedMatchID > 0 And Not EmptyString(sMatchID) And Not bPostOnAccount Then gridMatched.Rows(iMatchedRow).Cells(lColMatchedMatchID).Value = sMatchID
             If lColMatchedAKontoID > 0 And Not EmptyString(saKontoID) Then gridMatched.Rows(iMatchedRow).Cells(lColMatchedAKontoID).Value = saKontoID
-            If bPostOnAccount And lColMatchedAKontoID = 0 Then
+            If bPostOnAccount And lColMatchedAKontoID > 0 Then
                 gridMatched.Rows(iMatchedRow).Cells(lColMatchedAKontoID).Value = sCustomerNo
                 If lColMatchedExternalClientNo > 0 Then
                     gridMatched.Rows(iMatchedRow).Cells(lColMatchedExternalClientNo).Value = sExternalClientNo
