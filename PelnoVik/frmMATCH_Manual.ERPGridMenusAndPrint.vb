@@ -22,9 +22,9 @@ Partial Friend Class frmMATCH_Manual
             Case "AMOUNTCREDIT"
                 'Check if it is a number
                 If vbIsNumeric(sInputValue, "") Then
-                    ' A numeric input no greater than ColumnCount is used as a column index into
+                    ' A numeric input less than ColumnCount is used as a column index into
                     ' the current row. Any other input falls back to the amount column.
-                    If Not CInt(sInputValue) > gridERP.ColumnCount Then 'Use column value
+                    If Not CInt(sInputValue) >= gridERP.ColumnCount Then 'Use column value
                         sReturnValue = gridERP.Rows(gridERP_row).Cells(CInt(sInputValue)).Value
                     Else
                         sReturnValue = gridERP.Rows(gridERP_row).Cells(lCol_Amount).Value
@@ -134,7 +134,6 @@ Partial Friend Class frmMATCH_Manual
                 Else
                     GetValueFromPayment = oPayment.E_Name
                 End If
-                GetValueFromPayment = oPayment.E_Name
             Case Else
                 GetValueFromPayment = String.Empty
 
@@ -248,6 +247,7 @@ Partial Friend Class frmMATCH_Manual
         ShowtxtNotificationForPrint()
 
         ' The bitmap has the form's full outer size, so title bar and borders are captured too.
+        If frmBitMap IsNot Nothing Then frmBitMap.Dispose()
         frmBitMap = New Bitmap(Width, Height)
         'Making a DeepCopy of Form to BitMap
         Me.DrawToBitmap(frmBitMap, New Rectangle(0, 0, Width, Height))
@@ -263,6 +263,7 @@ Partial Friend Class frmMATCH_Manual
         Exit Sub
 
 errPrint:
+        HidetxtNotificationForPrint()
         MsgBox(LRS(19715, "Print form", Nothing, Nothing), MsgBoxStyle.Exclamation)
         Cursor.Current = Cursors.Default
 
