@@ -50,6 +50,9 @@ Partial Friend Class frmMATCH_Manual
             oAllBabelFiles.VB_Profile = oBabelFiles.VB_Profile
 
             bReturnValueFromGetPayments = oAllBabelFiles.MATCH_RetrieveData(False, 1, False, False, False, 0, 0, 0)
+            If Not bReturnValueFromGetPayments Then
+                Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oAllBabelFiles.MATCH_ErrorText)
+            End If
             ' iInvalidPayments holds the last used index, not a count, so it starts at -1. After
             ' three misses it is 2, and it becomes 3 at the "one more" step below.
             iInvalidPayments = -1
@@ -85,6 +88,8 @@ Partial Friend Class frmMATCH_Manual
                                 Else
                                     bReturnValueFromGetPayments = False
                                 End If
+                            Else
+                                Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oERPDal.ErrorMessage)
                             End If
                         Else
                             bReturnValueFromGetPayments = bb_utils.CheckIfPaymentIsOpenInERP(oPayment, oClient, sCheckERPSQL, bCheckIfPaymentIsOpenInERP, True, Nothing, 0)
@@ -196,7 +201,7 @@ Partial Friend Class frmMATCH_Manual
                     Loop
                 End If
             Else
-                Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oDal.ErrorMessage)
+                Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oERPDal.ErrorMessage)
             End If
 
 
@@ -540,7 +545,7 @@ Partial Friend Class frmMATCH_Manual
                 lStartPos = txtNotification.SelectionStart
                 ' Near the end of the text, the length is cut so that Substring stays inside the
                 ' text.
-                If txtNotification.Text.Length - lStartPos < 50 Then
+                If txtNotification.Text.Length - lStartPos <= 50 Then
                     iLengde = txtNotification.Text.Length - lStartPos - 1
                 Else
                     iLengde = 50
