@@ -34,7 +34,7 @@ Partial Friend Class frmMATCH_Manual
         End If
 
         MnuMatch.Enabled = True
-        bReturnValue = True
+        bReturnValue = bGoOn
         If bGoOn Then
             If Mode = 1 Then
                 ' Steps back until it reaches a payment that is unlocked and, when an ERP check
@@ -235,7 +235,9 @@ Partial Friend Class frmMATCH_Manual
         If txtNote.SelectionStart < 2 And Not bInitialPresentation Then
             ' 19.03.2019 - Observed that when we used F-function to go to previous or next payment we looped here
             ' when copying the name of the user and the dates into the new note.
+            bInitialPresentation = True
             txtNote.Text = Environ("Username") & " " & VB6.Format(Date.Now, "yyyy.mm.dd") & "-" & VB6.Format(Date.Now, "hh:mm:ss") & vbCrLf & txtNote.Text
+            bInitialPresentation = False
             ' The timestamp "yyyy.mm.dd-hh:mm:ss" is always 19 characters, so the header is
             ' Len(user name) + 22 characters long. That counts the space and the CrLf. The caret
             ' is placed right after it.
@@ -273,7 +275,7 @@ Partial Friend Class frmMATCH_Manual
             sSplitArr = Split(lblPayersAdr1.Text, " ")
 
             For iCounter = 0 To sSplitArr.GetUpperBound(0) - 1
-                sString = sString & sSplitArr(iCounter)
+                sString = sString & IIf(iCounter > 0, " ", "") & sSplitArr(iCounter)
             Next iCounter
 
             If Not EmptyString(sString) Then
@@ -348,7 +350,7 @@ Partial Friend Class frmMATCH_Manual
 
         Dim sTmp As String = ""
 
-        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+        If e.Button = System.Windows.Forms.MouseButtons.Right AndAlso e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then
             If Not EmptyString(My.Computer.Clipboard.GetText()) Then
                 With gridMatched
                     sTmp = My.Computer.Clipboard.GetText
@@ -384,9 +386,11 @@ Partial Friend Class frmMATCH_Manual
                     End If
                 Next lCounter2
 
-                For lCounter2 = 0 To aInvoices.GetUpperBound(0)
-                    gridERP_CellClick(gridERP, New System.Windows.Forms.DataGridViewCellEventArgs(0, aInvoices(lCounter2)))
-                Next lCounter2
+                If Not aInvoices Is Nothing Then
+                    For lCounter2 = 0 To aInvoices.GetUpperBound(0)
+                        gridERP_CellClick(gridERP, New System.Windows.Forms.DataGridViewCellEventArgs(0, aInvoices(lCounter2)))
+                    Next lCounter2
+                End If
 
                 ReDim aInvoices(0)
 
@@ -466,9 +470,9 @@ Partial Friend Class frmMATCH_Manual
         Try
             ' Earlier matching is undone first, so that only this extraction's results are
             ' counted.
-            oPayment.MATCH_Undo()
             bFoundInvoiceNumber = False
             If Not oPayment Is Nothing Then
+                oPayment.MATCH_Undo()
 
                 'Try to find match with format 1#######
                 oPayment.MATCH_NoOfLeadingZeros = 0
@@ -510,7 +514,7 @@ Partial Friend Class frmMATCH_Manual
                 End If
             End If
             ' MATCH_Reset runs whether or not a number was found. Its result is ignored.
-            If oPayment.MATCH_Reset() Then
+            If Not oPayment Is Nothing AndAlso oPayment.MATCH_Reset() Then
             End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation)
@@ -567,7 +571,7 @@ Partial Friend Class frmMATCH_Manual
         If sInvoiceDate > sPaymentDate Then
             ' MON_InvoiceAmount is divided by 100 for display, so 12345 is shown as 123.45.
             ' Answering Yes returns True, meaning go on with the match.
-            If MsgBox("The chosen invoice is posted later than the payment has been made." & vbCrLf & "Name: " & oPayment.E_Name & vbCrLf & "Amount: " & (oPayment.MON_InvoiceAmount / 100).ToString() & vbCrLf & "Payment date: " & StringToDate(sPaymentDate) & vbCrLf & "Invoice posting date: " & StringToDate(sInvoiceDate) & vbCrLf & vbCrLf & "Are you sure you want to continue?", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then
+            If MsgBox("The chosen invoice is posted later than the payment has been made." & vbCrLf & "Name: " & oPayment.E_Name & vbCrLf & "Amount: " & (oPayment.MON_InvoiceAmount / 100).ToString() & vbCrLf & "Payment date: " & StringToDate(sPaymentDate) & vbCrLf & "Invoice posting date: " & StringToDate(sInvoiceDate) & vbCrLf & vbCrLf & "Are you sure you want to continue?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then
                 Return True
             Else
                 Return False
