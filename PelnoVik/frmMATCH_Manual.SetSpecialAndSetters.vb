@@ -187,9 +187,9 @@ Partial Friend Class frmMATCH_Manual
                 '6 numbers ==> ClientNo
                 '8 numbers ==> CustomerNo
                 iBBRET_LedgerAccountWidth = 8
-                ' A width of 8 covers the longer of the two allowed lengths, and the fixed-width
-                ' flag keeps the length test in force.
-                bLedgerAccountHasFixedWidth = True
+                ' A width of 8 covers the longer of the two allowed lengths, and without a fixed
+                ' width the 6-digit accounts also pass the length test.
+                bLedgerAccountHasFixedWidth = False
             Case "BKK_AGRESSO"
                 ToolbarMatchManual.Items(BtnContinue).Enabled = False
                 'Made mandatory to use Combomatch due to validating theirs inputfiles
