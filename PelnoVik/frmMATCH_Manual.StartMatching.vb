@@ -199,6 +199,7 @@ Partial Friend Class frmMATCH_Manual
                     Else
                         ' Declining returns True before any query, counter or lock has been
                         ' prepared.
+                        dbData.Close()
                         Startmatching = True
                         Exit Function
                     End If
@@ -209,10 +210,12 @@ Partial Friend Class frmMATCH_Manual
                     vbAnswer = MsgBox("Det ser ut til at database er ødelagt." & vbCrLf & "Det anbefales at du kontakter Nordlys Systemer." & vbCrLf & vbCrLf & "Ønsker du å fortsette?", MsgBoxStyle.YesNo + MsgBoxStyle.Critical, "INDEX ØDELAGT!")
                     If vbAnswer = MsgBoxResult.Yes Then
                     Else
+                        dbData.Close()
                         Startmatching = True
                         Exit Function
                     End If
                 End If
+                dbData.Close()
             End If
 
             Call setMatchedColumns()
