@@ -95,7 +95,7 @@ Partial Friend Class frmMATCH_Manual
                     End If
                 Else
                     '09.09.2010 - added if possible BabelFile/Batch/Payment is locked - Will be unlocked
-                    If Not (oBabelFile Is Nothing) Then
+                    If Not (oBabelFiles Is Nothing) Then
                         If oBabelFiles.Count > 0 Then
                             If oBabelFiles.Item(1).Batches.Count > 0 Then
                                 If oBabelFiles.Item(1).Batches(1).Payments.Count > 0 Then
@@ -115,7 +115,7 @@ Partial Friend Class frmMATCH_Manual
                     bGetOutOfHere = True
                 End If
             Else
-                If Not (oBabelFile Is Nothing) Then
+                If Not (oBabelFiles Is Nothing) Then
                     If oBabelFiles.Count > 0 Then
                         If oBabelFiles.Item(1).Batches.Count > 0 Then
                             If oBabelFiles.Item(1).Batches(1).Payments.Count > 0 Then
