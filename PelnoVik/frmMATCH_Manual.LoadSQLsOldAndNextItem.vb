@@ -286,7 +286,7 @@ Partial Friend Class frmMATCH_Manual
                             '         (7)  = Seek Invoiceamount
                             '         (8)  = Mark Old Payment as Matched
 
-                            If Len(aQueryArray(iERPArrayIndex, 0, 1)) >= 0 Then
+                            If Len(aQueryArray(iERPArrayIndex, 0, 1)) > 0 Then
                                 ToolbarMatchManual.Items.Item(BtnFindAmount).Enabled = True
                                 mnuFindAmount.Enabled = True
                             Else
@@ -295,7 +295,7 @@ Partial Friend Class frmMATCH_Manual
                                 mnuFindAmount.Visible = False
                             End If
 
-                            If Len(aQueryArray(iERPArrayIndex, 0, 2)) >= 0 Then
+                            If Len(aQueryArray(iERPArrayIndex, 0, 2)) > 0 Then
                                 ToolbarMatchManual.Items.Item(BtnFindAccount).Enabled = True
                                 mnuFindCustomer.Enabled = True
                             Else
@@ -304,7 +304,7 @@ Partial Friend Class frmMATCH_Manual
                                 mnuFindCustomer.Visible = False
                             End If
 
-                            If Len(aQueryArray(iERPArrayIndex, 0, 3)) >= 0 Then
+                            If Len(aQueryArray(iERPArrayIndex, 0, 3)) > 0 Then
                                 ToolbarMatchManual.Items.Item(BtnFindInvoice).Enabled = True
                                 mnuFindInvoice.Enabled = True
                             Else
