@@ -127,6 +127,8 @@ Public Class frmPreProcess
             ' First reset all grids and counters:
             iMaxNoOfErrors = 5000
             listError.Items.Clear()
+            listFileContent.Items.Clear()
+            aLines = Nothing
             ' Resets to a single empty column. addToErrorArray relies on element (0, 0) being
             ' Nothing to reuse it.
             aErrArray = New String(2, 0) {}
@@ -278,7 +280,7 @@ Public Class frmPreProcess
                 ' No CRLF at all !
                 sErrString = "Check for CR"
                 iAscii = InStr(sTmp, vbCr) 'Legger feil nr
-                If iAscii <> nLineLenExpected And iAscii > 0 Then
+                If iAscii <> nLineLenExpected + 1 And iAscii > 0 Then
                     ' no closing crlf found
                     addToErrorArray(LRS(60311, Nothing, Nothing, Nothing) & nLineLenExpected.ToString & ". " & LRS(60312, Nothing, Nothing, Nothing) & iAscii.ToString, sTmp.Substring(0, iAscii))
                 ElseIf iAscii > 0 Then
@@ -288,7 +290,7 @@ Public Class frmPreProcess
                 ' When the text has no LF, iAscii is 0. The first branch then runs with an empty
                 ' sample text.
                 iAscii = InStr(sTmp, vbLf) 'Might give error message...
-                If iAscii <> nLineLenExpected Then
+                If iAscii <> nLineLenExpected + 1 Then
                     ' no closing crlf found
                     addToErrorArray(LRS(60314, Nothing, Nothing, Nothing) & nLineLenExpected.ToString & ". " & LRS(60312, Nothing, Nothing, Nothing) & iAscii.ToString, sTmp.Substring(0, iAscii))
                 ElseIf iAscii > 0 Then
@@ -312,11 +314,10 @@ Public Class frmPreProcess
                 End If
 
                 ' Under Option Strict Off a non-zero InStr result counts as True, so this means
-                ' "CR present but no LF". Substring(0, 320) needs at least 320 characters in sTmp,
-                ' and shorter text throws into the Catch.
+                ' "CR present but no LF". The sample is at most the first 320 characters of sTmp.
                 If InStr(sTmp, vbLf) = 0 And InStr(sTmp, vbCr) Then
                     ' Inverterte == ...
-                    addToErrorArray(LRS(60316, Nothing, Nothing, Nothing), sTmp.Substring(0, 320))
+                    addToErrorArray(LRS(60316, Nothing, Nothing, Nothing), sTmp.Substring(0, Math.Min(320, sTmp.Length)))
                     bContinue = True ' Get out of loop
 
                 End If
@@ -444,9 +445,8 @@ Public Class frmPreProcess
                             sErrString = "Analysing Telepay"
                             Call AnalyzeTelepay()
                         Case Else
-                            ' Substring(0, 2) needs a first stored line of at least 2 characters,
-                            ' otherwise it throws into the Catch.
-                            If aLines(0).Substring(0, 2) = "AH" Then
+                            ' A first stored line shorter than 2 characters does not match.
+                            If aLines(0).StartsWith("AH", StringComparison.Ordinal) Then
                                 'First two positions correpond to Norwegian Telepay
                                 sErrString = "Analysing Telepay"
                                 Call AnalyzeTelepay()
@@ -466,7 +466,7 @@ Public Class frmPreProcess
             End If
             bErrorCheckingComplete = True
             If Not aLines Is Nothing Then
-                For iAscii = 0 To aLines.GetUpperBound(0) - 1
+                For iAscii = 0 To aLines.GetUpperBound(0)
                     ' Format with "####" writes the number without leading zeros, so 7 gives "7".
                     ' The numbering is 1-based to match the "Line: n" entries in listError.
                     listFileContent.Items.Add(Format(iAscii + 1, "####") & ":" & aLines(iAscii))
@@ -519,6 +519,7 @@ Public Class frmPreProcess
         nNoOfLinesSoFar = 0
         sErrString = "File.OpenText"
         oStream = New System.IO.StreamReader(sFileName, System.Text.Encoding.GetEncoding(1252))
+        Try
         lblFunction.Text = LRS(60341, Nothing, Nothing, Nothing) 'Analysing Telepay
         Call Pause(0.2)
         ProgressBar1.Value = 50
@@ -558,8 +559,8 @@ Public Class frmPreProcess
 
             If sTotalReadLine.Length > 7 Then
                 ' The record type sits at 0-based 40 to 47, which needs at least 48 characters.
-                ' The length test only guarantees 8.
-                sBETFOR = sTotalReadLine.Substring(40, 8)
+                ' Mid returns what is there, so a shorter record gives a short or empty type.
+                sBETFOR = VB.Mid(sTotalReadLine, 41, 8)
                 If Not TelepayValidBetfor(sBETFOR) Then
                     If EmptyString(sBETFOR) Then
                         addToErrorArray(LRS(60323, Nothing, Nothing, Nothing), sTotalReadLine, CStr(nNoOfLinesSoFar))
@@ -575,7 +576,7 @@ Public Class frmPreProcess
                 Exit Do
             End If
 
-            If sAH200.Length > 8 Then
+            If sTotalReadLine.Length > 8 Then
 
                 sAH200 = sTotalReadLine.Substring(0, 9)
                 If sPrevBETFOR.Length > 0 Then
@@ -639,6 +640,9 @@ Public Class frmPreProcess
                 Else
                     lRecIDNo = 0
                 End If
+                If sBETFOR = "BETFOR00" And sPrevBatchID <> sTotalReadLine.Substring(60, 11) Then
+                    lPrevRecIDNo = 0
+                End If
                 If lPrevRecIDNo > 0 And Not lRecIDNo - lPrevRecIDNo = 1 Then
                     ' Check on new BatchID here, and reset lPrevRecIDNo
                     ' positions 70 - 73 must be in sequence ! BETFOR is 00..99
@@ -647,7 +651,7 @@ Public Class frmPreProcess
             End If
 
             If sTotalReadLine.Length > 7 Then
-                If sTotalReadLine.Substring(40, 8) = "BETFOR00" Then
+                If VB.Mid(sTotalReadLine, 41, 8) = "BETFOR00" Then
                     If sPrevBatchID <> sTotalReadLine.Substring(60, 11) Then
                         lPrevRecIDNo = 0
                         sPrevBatchID = sTotalReadLine.Substring(60, 11)
@@ -679,8 +683,10 @@ Public Class frmPreProcess
             bCanView = False 'Is also set in Analyze, not tested
             cmdView.Enabled = False
         End If
+        Finally
         oStream.Close()
         oStream = Nothing
+        End Try
     End Sub
 	
 	Public Sub ReportError()
@@ -844,10 +850,12 @@ Public Class frmPreProcess
             sTmp = ""
             Dim i As Integer
             txtAscii.Text = ""
-            For i = 0 To Len(aLines(LineNumberToView)) - 1
-                ' Builds dash-separated character codes, so "AH" gives "-65-72".
-                sTmp = sTmp & "-" & Asc(aLines(LineNumberToView).Substring(i, 1)).ToString
-            Next i
+            If Not aLines Is Nothing AndAlso LineNumberToView <= aLines.GetUpperBound(0) Then
+                For i = 0 To Len(aLines(LineNumberToView)) - 1
+                    ' Builds dash-separated character codes, so "AH" gives "-65-72".
+                    sTmp = sTmp & "-" & Asc(aLines(LineNumberToView).Substring(i, 1)).ToString
+                Next i
+            End If
             txtAscii.Text = sTmp
         End If
     End Sub
