@@ -56,13 +56,6 @@ Partial Friend Class frmStart
                     ' Camt.053 tags and Telepay2 uses the Camt.054 tags.
                     iFormat_ID = bb_utils.DetectFileFormat(sAllNames(i), True, "")
 
-                    oIso20022Xml = New System.Xml.XmlDocument()
-                    oIso20022Xml.Load(sAllNames(i))
-                    oNsMngr = New System.Xml.XmlNamespaceManager(oIso20022Xml.NameTable)
-                    ' Binds the prefix ISO to the file's default namespace, so mapping XPaths must
-                    ' use ISO: on every element; unprefixed names would match nothing.
-                    oNsMngr.AddNamespace("ISO", oIso20022Xml.DocumentElement.NamespaceURI)
-
                     Select Case iFormat_ID
                         Case valdeNia.BabelFiles.FileType.Camt053, valdeNia.BabelFiles.FileType.Finland_Sepa, valdeNia.BabelFiles.FileType.Camt053_Incoming
 
@@ -81,7 +74,18 @@ Partial Friend Class frmStart
                             oMapPostXNodes = Nothing
                             oMapPostXNodes = oMapPostXDoc.SelectNodes("/Document/Pain.001/Tag[@Active='True']" _
                                                 )
+                        Case Else
+                            ' No mapping section for this format; the file is not read or saved
+                            oMapPostXNodes = Nothing
+                            Continue For
                     End Select
+
+                    oIso20022Xml = New System.Xml.XmlDocument()
+                    oIso20022Xml.Load(sAllNames(i))
+                    oNsMngr = New System.Xml.XmlNamespaceManager(oIso20022Xml.NameTable)
+                    ' Binds the prefix ISO to the file's default namespace, so mapping XPaths must
+                    ' use ISO: on every element; unprefixed names would match nothing.
+                    oNsMngr.AddNamespace("ISO", oIso20022Xml.DocumentElement.NamespaceURI)
 
                     For Each oTagNode In oMapPostXNodes
 
@@ -136,7 +140,7 @@ Partial Friend Class frmStart
                     Next oTagNode
 
                     ' Save anonymized xml-file
-                    If InStr(sAllNames(i), ".") > 0 Then
+                    If InStrRev(sAllNames(i), ".") > InStrRev(sAllNames(i), "\") Then
                         ' The suffix goes before the last dot, e.g. C:\In\stmt.xml becomes
                         ' C:\In\stmt_Anonymized.xml.
                         sNewFilename = Mid(sAllNames(i), 1, InStrRev(sAllNames(i), ".") - 1) & "_Anonymized" & Mid(sAllNames(i), InStrRev(sAllNames(i), "."))
@@ -165,7 +169,7 @@ Partial Friend Class frmStart
             End If
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         Finally
             If Not oIso20022Xml Is Nothing Then
                 oIso20022Xml = Nothing
