@@ -10,6 +10,8 @@ Partial Friend Class frmStart
     Public Sub CompressDB_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CompressDB.Click
 
         Dim oFs As Scripting.FileSystemObject
+        Dim aDBpath As String = ""
+        Dim sFileSrc As String = ""
 
         On Error GoTo Err_CompressDB_Click
 
@@ -19,8 +21,7 @@ Partial Friend Class frmStart
             MsgBox(LRS(60431), MsgBoxStyle.Information + MsgBoxStyle.OkOnly, LRS(50101))
         Else
 
-            Dim aDBpath As String
-            Dim oEngine As JRO.JetEngine, sFileSrc As String, sFileDst As String, FileLenFrom As Integer, FileLenTo As Integer
+            Dim oEngine As JRO.JetEngine, sFileDst As String, FileLenFrom As Integer, FileLenTo As Integer
             Dim iAnswer As Short
 
 
@@ -61,8 +62,8 @@ Partial Friend Class frmStart
                     Else
                         Me.Cursor = Windows.Forms.Cursors.WaitCursor
                         ' From this move until the move back, the live database exists only under
-                        ' the _repairing name, so an error in between leaves it there and the
-                        ' original path empty.
+                        ' the _repairing name, so on an error in between the handler moves it
+                        ' back to the original path.
                         oFs.MoveFile(aDBpath, sFileSrc)
                         FileLenFrom = FileLen(sFileSrc)
                         oEngine = New JRO.JetEngine
@@ -136,6 +137,11 @@ Partial Friend Class frmStart
         Exit Sub
 
 Err_CompressDB_Click:
+        If aDBpath <> "" AndAlso sFileSrc <> "" Then
+            If Not System.IO.File.Exists(aDBpath) AndAlso System.IO.File.Exists(sFileSrc) Then
+                Rename(sFileSrc, aDBpath)
+            End If
+        End If
         If Not oFs Is Nothing Then
             oFs = Nothing
         End If
@@ -233,7 +239,7 @@ Err_CompressDB_Click:
                 Next oFs
             Next oFilesetup
 
-            ImportExport(aExportFilesetups, oProfile, UBound(aExportFilesetups) + 1, True, True, Nothing, True, True, True, Me, "", False, True, True)
+            ImportExport(aExportFilesetups, oProfile, If(Array_IsEmpty(aExportFilesetups), 0, UBound(aExportFilesetups) + 1), True, True, Nothing, True, True, True, Me, "", False, True, True)
         Else
             MsgBox(LRS(16008), MsgBoxStyle.Critical, LRS(16001))
         End If
@@ -364,17 +370,21 @@ Err_CompressDB_Click:
                                                 Exit For
                                             End If
                                         Next oFilesetup
+                                        If Not bAccountNumberFound Then
+                                            oClient = Nothing
+                                            sClientAccount = ""
+                                        End If
                                     End If
                                     ' iClient_Id starts at 0. The ERP check SQL is fetched again
                                     ' only when the client changes.
-                                    If Not oClient.Client_ID = iClient_Id Then
+                                    If Not oClient Is Nothing AndAlso Not oClient.Client_ID = iClient_Id Then
                                         iClient_Id = oClient.Client_ID
                                         ainvClientNo = GetCheckAgainstERPSQL(oProfile.Company_ID, oClient.DBProfile_ID)
                                     End If
 
                                     ' An empty SQL string means no ERP check is configured, and
                                     ' the payment is kept unchecked.
-                                    If Not EmptyString(ainvClientNo) Then
+                                    If Not oClient Is Nothing AndAlso Not EmptyString(ainvClientNo) Then
                                         If oPayment.Unique_ERPID = "" Then
                                             ' A payment that is no longer open in the ERP system
                                             ' is marked for the special report and removed from
