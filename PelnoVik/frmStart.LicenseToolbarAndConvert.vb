@@ -158,7 +158,7 @@ ERR_Renamed:
                 'Alle betalinger til og med måneden før inneværende måned
                 dNextBookDate = DateSerial(VB.DateAndTime.Year(Now()), VB.DateAndTime.Month(Now()), 0)
 
-                sAvtBokforesDato = InputBox("Legg inn siste bokføringsdato som skal eksporteres (dd.mm.yyyy)", "Bokføringsdato:", vb_Utils.PadLeft(Trim(Str(VB.DateAndTime.Day(Now()))), 2, "0") & "." & vb_Utils.PadLeft(Trim(Str(VB.DateAndTime.Month(Now()))), 2, "0") & "." & Trim(Str(VB.DateAndTime.Year(Now()))))
+                sAvtBokforesDato = InputBox("Legg inn siste bokføringsdato som skal eksporteres (dd.mm.yyyy)", "Bokføringsdato:", vb_Utils.PadLeft(Trim(Str(VB.DateAndTime.Day(dNextBookDate))), 2, "0") & "." & vb_Utils.PadLeft(Trim(Str(VB.DateAndTime.Month(dNextBookDate))), 2, "0") & "." & Trim(Str(VB.DateAndTime.Year(dNextBookDate))))
                 If sAvtBokforesDato = "" Then
                     bContinue = False
                     Exit Do
