@@ -415,6 +415,7 @@ Partial Friend Class frmStart
             fs = Nothing
         End If
 
+        WriteCollections = True
         Exit Function
 
 ' The stream is closed before re-raising so the file is not left open. The new error keeps only
