@@ -49,20 +49,26 @@ Partial Friend Class frmStart
                         ' 9 is the length of "<Content>", so the text starts right after the
                         ' opening tag.
                         sEncrypted = Mid(sEncrypted, InStr(sEncrypted, "<Content>", CompareMethod.Text) + 9)
-                        ' If "</Content>" is absent, InStr returns 0 and Mid gets a negative
-                        ' length, which throws ArgumentException.
-                        sEncrypted = Mid(sEncrypted, 1, InStr(sEncrypted, "</Content>", CompareMethod.Text) - 1)
+                        Try
+                            ' If "</Content>" is absent, InStr returns 0 and Mid gets a negative
+                            ' length, which throws ArgumentException.
+                            sEncrypted = Mid(sEncrypted, 1, InStr(sEncrypted, "</Content>", CompareMethod.Text) - 1)
 
-                        ' FormatException on bad Base64 is not caught here. It leaves the handler,
-                        ' and any later files in the selection are not processed.
-                        b = System.Convert.FromBase64String(sEncrypted)
+                            ' FormatException on bad Base64 is caught here. The file is reported
+                            ' and any later files in the selection are still processed.
+                            b = System.Convert.FromBase64String(sEncrypted)
+                        Catch ex As Exception
+                            MsgBox(LRS(62101, aFiles(i), Nothing, Nothing), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
+                            bShowResults = False
+                            Continue For
+                        End Try
 
                         ' Handle compress (Gzip) aspect
                         ' Standard Content Encoding
                         iCustomGZIP = InStr(sSecureMessage, "GZIP", CompareMethod.Text)
                         ' Matches "GZIP" anywhere in the whole envelope text, case-insensitively,
-                        ' not only in a content-encoding element.
-                        If iCustomGZIP > 0 Then
+                        ' so the data must also start with the gzip header bytes.
+                        If iCustomGZIP > 0 AndAlso b.Length > 1 AndAlso b(0) = &H1F AndAlso b(1) = &H8B Then
                             bCustomGZIP = True
 
                             If bCustomGZIP Then
@@ -78,7 +84,7 @@ Partial Friend Class frmStart
                             sEncrypted = Mid(sEncrypted, InStr(sEncrypted, "<", CompareMethod.Binary))
                         End If
 
-                        If InStr(aFiles(i), ".", CompareMethod.Binary) > 0 Then
+                        If InStr(System.IO.Path.GetFileName(aFiles(i)), ".", CompareMethod.Binary) > 0 Then
                             ' Inserts the suffix before the last dot, e.g. "pay.xml" becomes
                             ' "pay_Unpacked.xml". An existing file with that name is overwritten.
                             sFiles = Mid(aFiles(i), 1, InStrRev(aFiles(i), ".", , CompareMethod.Binary) - 1) & "_Unpacked" & Mid(aFiles(i), InStrRev(aFiles(i), ".", , CompareMethod.Binary))
@@ -391,10 +397,11 @@ Partial Friend Class frmStart
                     sCustomer = xDelim(sLine, ";", 1, """", "", "") 'Kundenr
                     sCustomerName = xDelim(sLine, ";", 2, """", "", "") 'KundeNavn
                     sKID = xDelim(sLine, ";", 4, """", "", "") 'KID
+                    sDueDate = ""
                     If Len(xDelim(sLine, ";", 18, """", "", "").Trim) > 8 Then
                         sDueDate = xDelim(sLine, ";", 18, """", "", "")
                         ' Turns "dd.mm.yyyy" into "yyyymmdd" before conversion. When the field is
-                        ' 8 characters or shorter, sDueDate keeps the value from the previous row.
+                        ' 8 characters or shorter, sDueDate stays empty.
                         sDueDate = StringToDate(Mid(sDueDate, 7, 4) & Mid(sDueDate, 4, 2) & Mid(sDueDate, 1, 2))
                     End If
                     sISO = xDelim(sLine, ";", 21, """", "", "") 'ISO
@@ -408,7 +415,7 @@ Partial Friend Class frmStart
                         ' Rows are inserted only when both customer number and KID are longer than
                         ' 4 characters. Quotes are doubled so the values stay inside the SQL
                         ' literals.
-                        sMySQL = "INSERT INTO ApnePoster ( ClientNo, CustomerNo, CustomerName, InvoiceNo, DueDate, ISO, Amount ) VALUES ( 1, '" & Replace(sCustomer, "'", "''") & "', '" & Replace(sCustomerName, "'", "''") & "', '" & Replace(sKID, "'", "''") & "', '" & Replace(sDueDate, "'", "''") & "','" & Replace(sISO, "'", "''") & "'," & nAmount & ")"
+                        sMySQL = "INSERT INTO ApnePoster ( ClientNo, CustomerNo, CustomerName, InvoiceNo, DueDate, ISO, Amount ) VALUES ( 1, '" & Replace(sCustomer, "'", "''") & "', '" & Replace(sCustomerName, "'", "''") & "', '" & Replace(sKID, "'", "''") & "', '" & Replace(sDueDate, "'", "''") & "','" & Replace(sISO, "'", "''") & "'," & nAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
 
                         oMyDal.SQL = sMySQL
 
@@ -542,6 +549,8 @@ Partial Friend Class frmStart
                     End If
                 Loop
 
+                MsgBox("Accounts list imported successfully", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
+
             Else
                 MsgBox("File " & sFilenameAccounts & " not found!", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
             End If
@@ -550,8 +559,6 @@ Partial Friend Class frmStart
             Throw New valdeNia.Payment.PaymentException(ex.Message, ex)
         Finally
             If System.IO.File.Exists(sFilenameAccounts) Then
-                MsgBox("Accounts list imported successfully", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
-
                 ' The file and connection are opened only when the file exists, so cleanup sits
                 ' under the same test.
                 If Not oFile Is Nothing Then
