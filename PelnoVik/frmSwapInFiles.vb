@@ -41,6 +41,9 @@ Friend Class frmSwapInFiles
                 Throw New Exception("cmdDelete_Click - " & LRSCommon(45002) & vbCrLf & oDb.ErrorMessage)
             End If
 
+            oDb.Close()
+            oDb = Nothing
+
             ' Reloads the list and selects the first remaining rule, or disables the fields when
             ' none are left.
             RestoreSwapSetup()
@@ -54,6 +57,11 @@ ERR_Renamed:
 
         ' With On Error GoTo, the exceptions thrown above also end up here.
         Start.ErrorHandling(Err, Nothing, "PelnoVik - SwapFiles", False, False, Nothing, Nothing)
+
+        If Not oDb Is Nothing Then
+            oDb.Close()
+            oDb = Nothing
+        End If
 
     End Sub
 
