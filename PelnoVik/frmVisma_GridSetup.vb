@@ -233,8 +233,10 @@ errorSprExportImportCreate:
 
 errorSprExportImportfill:
 
-        dbProfile.Close()
-        dbProfile = Nothing
+        If Not dbProfile Is Nothing Then
+            dbProfile.Close()
+            dbProfile = Nothing
+        End If
 
         If Not Err() Is Nothing Then
             Err().Raise(30005, "sprExportImportfill", sMyString & vbCrLf & Trim$(Str(Err().Number)) & ": " & Err().Description)
@@ -264,6 +266,8 @@ errorSprExportImportfill:
         ' Reloaded so the new row's combo lists the same formats that SaveProfile uses to look up
         ' the FormatID.
         aFormats = Start.Visma_Formats(sType, dbProfile, sBBDatabase)
+        dbProfile.Close()
+        dbProfile = Nothing
 
         With gridImpExp
             rGritRow = New DataGridViewRow()
@@ -321,8 +325,8 @@ errorSprExportImportfill:
                         If .Rows(iRowToSelect).Visible Then
                             .CurrentCell = .Rows(iRowToSelect).Cells(0)
                         End If
+                        bChanged = True
                     End If
-                    bChanged = True
 
                 End If
 
@@ -537,9 +541,11 @@ errorgridImpExpDelRow_Click:
 
 errorSaveProfile:
 
-        dbProfile.TEST_Rollback()
-        dbProfile.Close()
-        dbProfile = Nothing
+        If Not dbProfile Is Nothing Then
+            dbProfile.TEST_Rollback()
+            dbProfile.Close()
+            dbProfile = Nothing
+        End If
 
         If Not Err() Is Nothing Then
             Err().Raise(30010, "SaveProfile", sMyString & vbCrLf & Trim$(Str(Err().Number)) & ": " & Err().Description)
@@ -592,9 +598,14 @@ errorSaveProfile:
 
         sMyString = "ConnectToVismaBusinessDB"
         dbProfile = Start.ConnectToVismaBusinessDB(False, sMyString, True, "")
+        dbProfile.Close()
+        dbProfile = Nothing
 
         bMatch = True
 
+        If gridImpExp.CurrentRow Is Nothing Then
+            Exit Sub
+        End If
         iLastRow = gridImpExp.CurrentRow.Index
 
         If bChanged = True Then
