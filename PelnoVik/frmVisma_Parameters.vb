@@ -200,6 +200,8 @@ Friend Class frmVisma_Parameters
                     bAlertMessage = True 'No records at all
 
                 End If
+            Else
+                Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oDal.ErrorMessage)
             End If
             If .RowCount > 0 Then
                 ' A hidden cell cannot become the current cell, so the first row is selected only
@@ -216,8 +218,10 @@ Friend Class frmVisma_Parameters
 
 ' The error is raised again as 30008, carrying the name of the step that was running.
 sprParametersFill_Error:
-        oDal.Close()
-        oDal = Nothing
+        If Not oDal Is Nothing Then
+            oDal.Close()
+            oDal = Nothing
+        End If
         Err.Raise(30008, "sprParametersFill", sErrString)
 
     End Sub
@@ -458,6 +462,8 @@ ERR_Renamed:
                     Exit Do
                 Loop
             End If
+        Else
+            Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oDal.ErrorMessage)
         End If
 
         oDal.Close()
@@ -561,9 +567,11 @@ ERR_Renamed:
 ' sErrString is last set before the transaction, so any failure inside the loop is raised as
 ' "ConnectToVismaBusinessDB_2".
 saveError:
-        oDal.TEST_Rollback()
-        oDal.Close()
-        oDal = Nothing
+        If Not oDal Is Nothing Then
+            oDal.TEST_Rollback()
+            oDal.Close()
+            oDal = Nothing
+        End If
         Err.Raise(30007, "cmdSave_Click", sErrString)
 
     End Sub
