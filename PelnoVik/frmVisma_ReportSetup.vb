@@ -106,11 +106,17 @@ Friend Class frmVisma_ReportSetup
             End If
 
         End If
+        If Not oDAL Is Nothing Then
+            oDAL.Close()
+            oDAL = Nothing
+        End If
         Exit Sub
 
 CatchError:
-        oDAL.Close()
-        oDAL = Nothing
+        If Not oDAL Is Nothing Then
+            oDAL.Close()
+            oDAL = Nothing
+        End If
 
         Err.Raise(30008, "frmVisma_ReportSetup.RestoreReportPathFromDatabase", sErrorString)
 
@@ -179,18 +185,22 @@ CatchError:
                 frmVisma_SelectProfile = Nothing
                 oDAL.Close()
                 oDAL = Nothing
+            Else
+                Err.Raise(35006, "frmVisma_ReportSetup, cmdOK_Click", "Error in updating reportpath")
             End If
 
         End If
 
-        Me.Hide()
+        If bOK Then Me.Hide()
 
         Exit Sub
 
 CatchError:
-        oDAL.TEST_Rollback()
-        oDAL.Close()
-        oDAL = Nothing
+        If Not oDAL Is Nothing Then
+            oDAL.TEST_Rollback()
+            oDAL.Close()
+            oDAL = Nothing
+        End If
         If Not vb_Utils.EmptyString(sMySQL) Then
             Err.Raise(Err.Number, "frmVisma_ReportSetup, cmdOK_Click", Err.Description & vbNewLine & "SQL: " & sMySQL)
         Else
