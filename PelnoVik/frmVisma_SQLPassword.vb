@@ -133,8 +133,8 @@ Public Class frmVisma_SQLPassword
                 ' The stored value is the result of Forward.Match with sKey1 and sKey2, not the
                 ' typed text.
                 objConfig.AppSettings.Settings.Add("VismaSQLPW", Forward.Match(txtPassword.Text, sKey1, sKey2, RegexOptions.Singleline))
-                ConfigurationManager.RefreshSection("appSettings")
                 objConfig.Save(ConfigurationSaveMode.Modified)
+                ConfigurationManager.RefreshSection("appSettings")
                 MsgBox(LRS(61022), vbInformation)
 
 
