@@ -58,6 +58,11 @@ Friend Class frmVisma_SelectAccountFirm
 
         ' The current row wins over any number stored by gridFirms_CellClick.
         With gridFirms
+            If .CurrentRow Is Nothing Then
+                sFirmNo = "-1"
+                Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
+                Exit Sub
+            End If
             ' Cell 0 holds the name and cell 1 the number, in the column order set by
             ' SpreadHeaders.
             sFirmName = .Rows(.CurrentRow.Index).Cells(0).Value
@@ -139,7 +144,8 @@ Friend Class frmVisma_SelectAccountFirm
             oMyDal.TEST_BeginTrans()
             oMyDal.SQL = sSQL
             oMyDal.ExecuteNonQuery()
-            If oMyDal.RecordsAffected <> 1 Then
+            i = oMyDal.RecordsAffected
+            If i <> 1 Then
                 Err.Raise(35006, "Visma_SetAccountFirm, SaveClient", "There should be exactly one record affected when running this SQL: " & vbCrLf & sSQL & vbCrLf & vbCrLf & "Visma Payment (PelnoVik) found " & Trim$(Str(i)) & " records.")
             End If
             oMyDal.TEST_CommitTrans()
