@@ -185,7 +185,9 @@ Friend Class frmVisma_SelectImportProfiles
         Exit Sub
 
 ErrorHandler:
-        oDal.Close()
+        If Not oDal Is Nothing Then
+            oDal.Close()
+        End If
         oDal = Nothing
         If Not Err() Is Nothing Then
             ' Errors are re-raised as 30018, combining the step text with the original number and
