@@ -8,7 +8,7 @@ Friend Class frmVisma_SelectProfile
 		FormLRSCaptions(Me)
 		FormVismaStyle(Me, "", 650)
 		' Value returned if the form is closed without either button.
-		iSelected = 1
+		iSelected = -1
 	End Sub
 	Public Sub SetClientNumber(ByRef sCN As String)
 		Dim oClientNumber As Object = sCN
