@@ -299,7 +299,7 @@ errLog:
             ' Ny 01.01.09
             ' This operation could actually be done thru Visma Payment (PelnoVik), but we have chosen to keep this design for now
             sMySQL = "CreateNNFrmViews"
-            bReturnValue = Start.Visma_CheckIfBBViewsExists(oDB, oDBSystemDB, sSystemDatabase, sBBDatabase, sUID, sPWD, sBBDatabase, True, Me, Nothing)
+            bReturnValue = Start.Visma_CheckIfBBViewsExists(oDB, oDBSystemDB, sSystemDatabase, sBBDatabase, sUID, sPWD, sInstance, True, Me, Nothing)
 
             sMySQL = "CreateBBSystemdatabaseViews"
             bReturnValue = Start.Visma_CreateBBSystemdatabaseViews(sUID, sPWD, sSystemDatabase)
@@ -311,6 +311,8 @@ errLog:
 
             oDB.Close()
             oDB = Nothing
+            oDBSystemDB.Close()
+            oDBSystemDB = Nothing
 
             prgActionProgress.Visible = False
 
@@ -323,6 +325,10 @@ errUpdateViews:
 		If Not oDB Is Nothing Then
 			oDB.Close()
 			oDB = Nothing
+		End If
+		If Not oDBSystemDB Is Nothing Then
+			oDBSystemDB.Close()
+			oDBSystemDB = Nothing
 		End If
 		If Not Err Is Nothing Then
 			Err.Raise(30009, "mnuUpdateViews_Click", sMySQL & vbNewLine & Trim(Str(Err.Number)) & ": " & Err.Description)
