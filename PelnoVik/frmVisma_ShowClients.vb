@@ -56,6 +56,8 @@ Friend Class frmVisma_ShowClients
 		With gridClients
 			If Not .CurrentRow Is Nothing Then
 				sReference = .Rows(.CurrentRow.Index).Cells(0).Value 'TEXT - Reference 
+				' Cell 2 (profile group) and cell 3 (account) go under the question's labels 35017
+				' and 35215, in that order.
 				sAccountNo = .Rows(.CurrentRow.Index).Cells(2).Value
 				sName = .Rows(.CurrentRow.Index).Cells(3).Value
 
@@ -157,6 +159,8 @@ errCmdDelete_Click:
 errCmdSave_Click:
 
 		oBB_DB.TEST_Rollback()
+		oBB_DB.Close()
+		oBB_DB = Nothing
 
 		Err.Raise(30001, "frmVismaShowClients.cmdOK_Click", sErrorString)
 
@@ -277,11 +281,16 @@ errCmdSave_Click:
 		oBabelDB = Nothing
 
 		Exit Sub
-' Errors while loading are swallowed. The grid keeps any rows added before the failure.
+' Errors while loading are passed on to the caller. The grid keeps any rows added before the failure.
 errSpreadFill:
 
-		oBabelDB.Close()
+		sErrorString = Err.Description
+		If Not oBabelDB Is Nothing Then
+			oBabelDB.Close()
+		End If
 		oBabelDB = Nothing
+
+		Err.Raise(30001, "frmVismaShowClients.SpreadFill", sErrorString)
 
 	End Sub
 End Class
