@@ -99,7 +99,7 @@ Friend Class frmVisma_ShowProfileGroups
                             .Rows(.CurrentRow.Index).Visible = False
                             bChanged = True
 
-                            If iMovetoRow > -1 And .Rows(iMovetoRow).Visible Then
+                            If iMovetoRow > -1 AndAlso .Rows(iMovetoRow).Visible Then
                                 .CurrentCell = .Rows(iMovetoRow).Cells(0)
                                 .Rows(iMovetoRow).Selected = True
                             Else
@@ -114,7 +114,7 @@ Friend Class frmVisma_ShowProfileGroups
                 .Rows(.CurrentRow.Index).Visible = False
                 bChanged = True
 
-                If iMovetoRow > -1 And .Rows(iMovetoRow).Visible Then
+                If iMovetoRow > -1 AndAlso .Rows(iMovetoRow).Visible Then
                     .CurrentCell = .Rows(iMovetoRow).Cells(0)
                     .Rows(iMovetoRow).Selected = True
                 Else
@@ -130,9 +130,10 @@ Friend Class frmVisma_ShowProfileGroups
         Exit Sub
 
 ERR_Renamed:
-        Err.Raise(30001, "frmVismaShowProfielGroups.cmdDelete_Click", sStatus & vbCrLf & Err.Description)
+        sStatus = sStatus & vbCrLf & Err.Description
         oDb.Close()
         oDb = Nothing
+        Err.Raise(30001, "frmVismaShowProfielGroups.cmdDelete_Click", sStatus)
 
     End Sub
 
@@ -179,7 +180,7 @@ ERR_Renamed:
                     ' Rows added and removed again before saving have no ProfileGroupID and nothing to delete
                     If Not EmptyString(CStr(.Rows(i).Cells(1).Value)) Then
                         iProfileGroupID = CShort(.Rows(i).Cells(1).Value)
-                        ' Delete all profiles linked to this profilegroup - just to clear it.
+                        ' Delete the clients linked to this profilegroup, whose foreign key points to it.
                         sMySQL = "DELETE FROM " & sBBDatabase & ".dbo.bbClient WHERE ProfileGroupID = " & iProfileGroupID.ToString
                         oDB.SQL = sMySQL
                         oDB.ExecuteNonQuery()
@@ -219,7 +220,10 @@ ERR_Renamed:
         Exit Sub
 
 ERR_Renamed:
-        oDB.TEST_Rollback()
+        If Not oDB Is Nothing Then
+            oDB.TEST_Rollback()
+            oDB.Close()
+        End If
 
         Err.Raise(30001, "frmVismaShowProfileGroups.cmdOK_Click", sStatus)
 
