@@ -77,7 +77,7 @@ Friend Class frmVisma_Start
         Dim oMyDal As vbbabel.DAL = New vbbabel.DAL
         Dim oVismaCommandLine As New VismaCommandLine
 
-        ' The label below holds no code, so any error ends the click without a message.
+        ' The label below closes the connection and shows the error message.
         On Error GoTo errReportTotal
 
         bReportOK = False
@@ -193,6 +193,8 @@ Friend Class frmVisma_Start
             MsgBox(LRS(35207, Nothing, Nothing, Nothing), MsgBoxStyle.Exclamation, "Visma Payment (PelnoVik)")
         End If
 
+        oMyDal.Close()
+        oMyDal = Nothing
         If Not oVismaCommandLine Is Nothing Then
             oVismaCommandLine = Nothing
         End If
@@ -200,6 +202,11 @@ Friend Class frmVisma_Start
         Exit Sub
 
 errReportTotal:
+        MsgBox(Err.Description, MsgBoxStyle.Exclamation, "Visma Payment (PelnoVik)")
+        If Not oMyDal Is Nothing Then
+            oMyDal.Close()
+            oMyDal = Nothing
+        End If
 
     End Sub
     Private Sub mnuStart_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuStart.Click
@@ -335,6 +342,7 @@ errReportTotal:
         Exit Sub
 
 errCmdReportOverview:
+        MsgBox(Err.Description, MsgBoxStyle.Exclamation, "Visma Payment (PelnoVik)")
         If Not oMyDal Is Nothing Then
             oMyDal.Close()
             oMyDal = Nothing
@@ -375,9 +383,12 @@ errCmdReportOverview:
 
         iRC = CheckFolder(sLogFilename, ErrorMessageType.Use_ERR_Raise, True, "Logfile", True, True)
 
-        ' A CheckFolder result above 10 ends the handler at once, with no report and no message.
+        ' A CheckFolder result above 10 ends the handler at once, with no report, only a message naming the log file.
         If iRC > 10 Then
             bLoggingActivated = False
+            oMyDal.Close()
+            oMyDal = Nothing
+            MsgBox("Logfile: " & sLogFilename, MsgBoxStyle.Exclamation, "Visma Payment (PelnoVik)")
             Exit Sub
         Else
             bLoggingActivated = True
@@ -502,6 +513,7 @@ errCmdReportOverview:
         Exit Sub
 
 errCmdReportDetail:
+        MsgBox(Err.Description, MsgBoxStyle.Exclamation, "Visma Payment (PelnoVik)")
         If Not oMyDal Is Nothing Then
             oMyDal.Close()
             oMyDal = Nothing
@@ -594,12 +606,12 @@ errCmdReportDetail:
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
             ' Create a dummy file with the errorobjects from all files, batches, payments
-            ' Changed 06.01.2006 - New object - oReport ==> New report object
+            ' Changed 06.01.2006 - The report object configured above is used
 
-            oReport = New vbbabel.BabelReport
             oReport.BabelFiles = oBabelFiles
             oReport.OwnerForm = frmStart
             oReport.Special = "ErrorReport"
+            oReport.RunReport()
 
             ' Set all to false, no matter if they were exported
             For Each oBabelFile In oBabelFiles
@@ -631,5 +643,9 @@ errCmdReportDetail:
 
 errCmdReportError:
         oReport = Nothing
+        If Not oMyDal Is Nothing Then
+            oMyDal.Close()
+            oMyDal = Nothing
+        End If
     End Sub
 End Class
