@@ -161,14 +161,14 @@ ErrorExtractAccountFromIBAN:
                 ' Set accounttype to Plusgiro or Bankgiro for SE-payments (aut.gyros in Denmark not supported)
                 ' Bankgiro numbers are always 4 digits, plusgiro numbers has length from 2 to 8 digits
 
-                oPayment.E_Account = Trim(oPayment.E_Account)
+                oPayment.E_Account = Trim(sAccount)
 
                 ' Uses E_Account, not sAccount, and trims it first so these fixed positions line
                 ' up.
                 Select Case Mid(oPayment.E_Account, 5, 4)
                     Case "6000" 'Bankgiro
                         oPayment.E_Account = Mid(oPayment.E_Account, 5, 4) & RemoveLeadingCharacters(Mid(oPayment.E_Account, 9), "0") 'Trim away when <> 7 digits (Bankgiro)
-                        oPayment.E_AccountType = BabelFiles.AccountType.SE_Plusgiro
+                        oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
 
                     Case "8000" 'Plusgiro
                         oPayment.E_Account = RemoveLeadingCharacters(Mid(oPayment.E_Account, 9), "0")  'Trim away when = 7 digits (Plusgiro)
@@ -234,6 +234,7 @@ ErrorExtractInfoFromIBAN:
             End If
 
             ' Free resources.
+            fDialog.Dispose()
             fDialog = Nothing
         Else
             Dim fDialog As OpenFileDialog
@@ -271,6 +272,7 @@ ErrorExtractInfoFromIBAN:
             Else
                 BrowseForFilesOrFolders = ""
             End If
+            fDialog.Dispose()
         End If
 
 
