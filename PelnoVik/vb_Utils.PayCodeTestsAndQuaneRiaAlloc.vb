@@ -51,6 +51,8 @@ Partial Module vb_Utils
                 lReturn = GetLongPathName(CmdLineIn & vbNullChar, sBuffer, Len(sBuffer))
             End If
             sBuffer = Trim(Left$(sBuffer, lReturn))
+        Else
+            sBuffer = CmdLineIn
         End If
         getlongpath = sBuffer
     End Function
@@ -337,8 +339,8 @@ ERR_Transform:
                     'Check if client is stored before
                     bAddNewClient = True
                     ' After Exit For, i still points at the matching column, and the Else branch
-                    ' below adds into that column. When nothing matches, i ends past the last
-                    ' column, but then bAddNewClient is True and i is not read.
+                    ' below adds into that column. When nothing matches, a new column is added
+                    ' and i is set to it, so the checks below flag that column.
                     For i = 0 To UBound(sClientArray, 2) Step 1
                         If oInvoice.CustomerNo = sClientArray(2, i) Then
                             If oInvoice.MATCH_ClientNo = sClientArray(0, i) Then
@@ -358,6 +360,7 @@ ERR_Transform:
                         sClientArray(1, iClient) = xDelim(oInvoice.MyField, "-", 1)
                         sClientArray(2, iClient) = oInvoice.CustomerNo
                         sClientArray(8, iClient) = sAgreement
+                        i = iClient
                         If oInvoice.MATCH_MatchType = valdeNia.BabelFiles.MatchType.MatchedOnKID Or oInvoice.MATCH_MatchType = valdeNia.BabelFiles.MatchType.MatchedOnAccount Then
                             'If KID = Blank (Bankgirot asks for payments without structureinformation), or KID is given, but not stated as a structured No
                             If EmptyString(xDelim(oInvoice.MyField, "-", 1)) Or Left(Trim(xDelim(oInvoice.MyField, "-", 1)), 1) <> "0" Then
@@ -406,12 +409,12 @@ ERR_Transform:
                                 sErrorMessage = sErrorMessage & "Negativ A-konto - Klient: " & oInvoice.MATCH_ClientNo & "   Engasjement: " & oInvoice.CustomerNo & "   Beløp: " & VB6.Format(oInvoice.MON_InvoiceAmount / 100, "##,##0.00") & vbNewLine
                                 bErrorExists = True
                                 iErrorType = 1
-                                sClientArray(5, iClient) = "1"
+                                sClientArray(5, i) = "1"
                             Else
                                 sErrorMessage = sErrorMessage & "Negativ A-konto - Klient: " & oInvoice.MATCH_ClientNo & "   Engasjement: " & oInvoice.CustomerNo & "   Beløp: " & VB6.Format(oInvoice.MON_InvoiceAmount / 100, "##,##0.00") & vbNewLine
                                 bErrorExists = True
                                 iErrorType = 1
-                                sClientArray(5, iClient) = "1"
+                                sClientArray(5, i) = "1"
                             End If
                         End If
                     End If
