@@ -224,6 +224,7 @@ Partial Module vb_Utils
                 Err.Raise(Err.Number, "ValidateCyverioPartlyMatched", Err.Description)
             Else
                 sErrorMessage = "En uventet feil oppstod i rutinen ValidateCyverioPartlyMatched: " & vbNewLine & ex.Message
+                bReturnValue = False
             End If
 
         End Try
