@@ -73,7 +73,7 @@ Partial Module vb_Utils
                 sInvoiceNo = ""
             Else
                 If InStr(sLine, "*") > 1 Then
-                    sInvoiceNo = Trim$(Left$(sLine, InStr(4, sLine, "*") - 1))
+                    sInvoiceNo = Trim$(Left$(sLine, InStr(sLine, "*") - 1))
                 Else
                     sInvoiceNo = Trim$(sLine)
                 End If
