@@ -268,7 +268,8 @@ errACH_Interpret_DTM:
             sREFTest = Left(sREFTest, InStr(sREFTest, "*") - 1)
             sAmount = sREFTest
         Else
-            sAmount = sREFTest
+            sREFTest = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*") + 4)
+            sAmount = Left(sREFTest, InStr(sREFTest, "*") - 1)
         End If
 
         'Get Text
@@ -456,7 +457,7 @@ errACH_Interpret_ADX:
     ''' every GL posting. Several require every GL posting to carry an InvoiceNo already. Any
     ''' runtime error returns False.
     ''' </summary>
-    Public Function TreatVelvirelGLPostings(ByVal oPayment As valdeNia.Payment, ByVal bCalledFromManualmatching As Boolean, ByVal sErrorText As String) As Boolean
+    Public Function TreatVelvirelGLPostings(ByVal oPayment As valdeNia.Payment, ByVal bCalledFromManualmatching As Boolean, ByRef sErrorText As String) As Boolean
         Dim oInvoice As valdeNia.Invoice
         Dim iGLItems As Integer, iMatchedItems As Integer
         Dim sHBArray As String
