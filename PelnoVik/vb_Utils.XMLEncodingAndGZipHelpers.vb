@@ -19,12 +19,12 @@ Partial Module vb_Utils
 
         If bAddBeforeExtension = True Then
 
-            ' With no backslash i is 0, Mid raises an error and L0 returns the name unchanged.
+            ' With no backslash i is 0 and the whole name is searched as the file part.
             i = InStrRev(sOriginalFilename, "\", , CompareMethod.Text)
             Dim lCount As Integer
             ' Searching only from the last backslash ignores dots in folder names. lCount is 0
             ' when the file part has no dot, and the text then goes at the end.
-            lCount = InStrRev(Mid(sOriginalFilename, i), ".", , CompareMethod.Text)
+            lCount = InStrRev(Mid("\" & sOriginalFilename, i + 1), ".", , CompareMethod.Text)
             If lCount > 1 Then
                 ' Example: "C:\dir\file.txt" with "_x" gives i = 7 and lCount = 6, so Left keeps
                 ' 11 characters and the result is "C:\dir\file_x.txt".
@@ -188,7 +188,6 @@ L0:
     Public Function ReplaceUTF8Characters(ByVal s As String) As String
 
 
-        s = s.Replace("©", "ö")
         s = s.Replace(Chr("142").ToString, "Ö")
         s = s.Replace("Â", "Æ")
         ' Each pair starting with Chr(195) is the two-byte UTF-8 form of the letter it is replaced
@@ -207,6 +206,7 @@ L0:
         s = s.Replace((Chr("195") & Chr("150")).ToString, "Ö")
         s = s.Replace((Chr("195") & Chr("169")).ToString, "é")
         s = s.Replace((Chr("195") & Chr("137")).ToString, "É")
+        s = s.Replace("©", "ö")
 
         s = s.Replace(Chr("128").ToString, "ä")
         s = s.Replace(Chr("190").ToString, "ö")
@@ -231,8 +231,11 @@ L0:
         ' error. TristateFalse opens the file as ASCII.
         tsInput = fso.OpenTextFile(My.Application.Info.DirectoryPath & "\language.txt", Scripting.IOMode.ForReading, False, Scripting.Tristate.TristateFalse)
 
-        sTxt = tsInput.ReadLine
-        tsInput.Close()
+        Try
+            sTxt = tsInput.ReadLine
+        Finally
+            tsInput.Close()
+        End Try
         fso = Nothing
 
         Return sTxt
@@ -404,9 +407,9 @@ L0:
                     oObject.BackColor = System.Drawing.Color.LightGray
                 Case "TextBox"
                     oObject.BackColor = System.Drawing.Color.LightGray
-                Case "OptionButton"
+                Case "OptionButton", "RadioButton"
                     oObject.BackColor = System.Drawing.Color.LightGray
-                Case "CommandButton"
+                Case "CommandButton", "Button"
                     oObject.BackColor = System.Drawing.Color.LightGray
                 Case "Menu"
                     oObject.BackColor = System.Drawing.Color.LightGray
@@ -414,7 +417,7 @@ L0:
                     oObject.BackColor = System.Drawing.Color.LightGray
                 Case "ListView"
                     oObject.BackColor = System.Drawing.Color.LightGray
-                Case "Frame"
+                Case "Frame", "GroupBox"
 
                     If oObject.Name = "frameLabels" Then
                         oObject.BackColor = System.Drawing.Color.LightGray
@@ -441,12 +444,12 @@ L0:
             Using fileStream = System.IO.File.Open(sFilename, IO.FileMode.Open, System.IO.FileAccess.ReadWrite)
                 ' The search walks back from the end one byte at a time until it finds the last
                 ' CRLF. A file with none is left as it is.
-                Do While i < fileStream.Length
+                Do While i + fileByte.Length <= fileStream.Length
                     fileStream.Seek(-(fileByte.Length + i), IO.SeekOrigin.End)
                     fileStream.Read(CRLFByte, 0, fileByte.Length)
                     CRLF = System.Text.Encoding.ASCII.GetString(CRLFByte)
                     If CRLF = sCRLF Then
-                        fileStream.SetLength((fileStream.Length - ((fileByte.Length * i) + 1)))
+                        fileStream.SetLength((fileStream.Length - (fileByte.Length + i)))
                         Exit Do
                     End If
                     i += 1
@@ -476,9 +479,11 @@ L0:
         Using memoryStream As New IO.MemoryStream(compressed)
             Using gzipStream As New IO.Compression.GZipStream(memoryStream, IO.Compression.CompressionMode.Decompress, False)
                 Dim length As Integer = (BitConverter.ToInt32(compressed, 0)) - 3
-                gzipStream.Read(decompressed, 0, CType(memoryStream.Length, Integer))
+                Using output As New IO.MemoryStream()
+                    CopyStreamToStream(gzipStream, output)
+                    decompressed = output.ToArray()
+                End Using
             End Using
-            decompressed = memoryStream.ToArray()
         End Using
         Return decompressed
     End Function
