@@ -69,7 +69,9 @@ Partial Module vb_Utils
                 ' the four codes. A trailing line break, a space or any other text matches none of
                 ' them and leaves the setting or culture in force. If the file gives back an empty
                 ' string, the cache stays "" and the file is opened again on every call.
-                sLanguageString = oFile.ReadAll
+                If Not oFile.AtEndOfStream Then
+                    sLanguageString = oFile.ReadAll
+                End If
                 ' The stream is closed right after the read, so the file is not held open between
                 ' calls.
                 oFile.Close()
