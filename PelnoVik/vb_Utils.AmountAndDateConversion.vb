@@ -749,11 +749,11 @@ Partial Module vb_Utils
             bOK = False
         Else
 
-            If Val(Right(sString, 2)) < 4 And Val(Right(sString, 2)) > 90 Then
+            If Val(Right(sString, 2)) < 4 Or Val(Right(sString, 2)) > 90 Then
                 bOK = False
             Else
                 ' The layout is DDMMYY. Only the upper limits, 31 for the day and 12 for the
-                ' month, are tested, so "000000" returns True.
+                ' month, are tested, so "000004" returns True.
                 If Val(Left(sString, 2)) > 31 Then
                     bOK = False
                 Else
