@@ -124,7 +124,7 @@ Partial Module vb_Utils
 						Next
                         Call ControlsLRSCaptions(tempCtrl)
 
-					Case "Toolbar"
+					Case "ToolBar"
 						tBar = DirectCast(tempCtrl, System.Windows.Forms.ToolBar)
                         For Each tabCtl In tBar.Buttons
                             If vbIsNumeric(Left(tabCtl.ToolTipText, 5), "") Then
@@ -168,7 +168,7 @@ Partial Module vb_Utils
                         Ctrl.Text = CStr(LRS(CInt(Left(Ctrl.Text, 5))))
                     End If
 
-                Case "GroupBox", "Panel", "Frame", "Menu", "MenuStrip", "ToolStripMenuItem", "Toolstrip", "AxTabStrip", "TabStrip"
+                Case "GroupBox", "Panel", "Frame", "Menu", "MenuStrip", "ToolStripMenuItem", "ToolStrip", "AxTabStrip", "TabStrip"
                     If vbIsNumeric(Left$(Ctrl.Text, 5), "") And ((Mid(Ctrl.Text, 6, 3) = " - ") Or (Mid(Ctrl.Text, 6, 1) = "-") Or (Mid(Ctrl.Text, 6, 1) = "-")) Then
                         Ctrl.Text = CStr(LRS(CInt(Left(Ctrl.Text, 5))))
                     End If
