@@ -359,9 +359,9 @@ Partial Module vb_Utils
                             bReturnValue = True
                         ElseIf Month(dDate) = 5 And Day(dDate) = 1 Then  ' May 1
                             bReturnValue = True
-                        ElseIf Month(dDate) = 5 And Day(dDate) = 13 Then
+                        ElseIf iDaysDifference = 39 Then  ' Ascension Day
                             bReturnValue = True
-                        ElseIf Month(dDate) = 5 And Day(dDate) = 24 Then
+                        ElseIf iDaysDifference = 50 Then  ' Whit Monday
                             bReturnValue = True
                         ElseIf Month(dDate) = 10 And Day(dDate) = 3 Then  ' German Unity Day
                             bReturnValue = True
@@ -431,23 +431,23 @@ Partial Module vb_Utils
                             bReturnValue = True
                         ElseIf Month(dDate) = 1 And Day(dDate) = 1 Then
                             bReturnValue = True
-                        ElseIf Month(dDate) = 1 And Day(dDate) = 2 And iWeekDay = 2 Then
+                        ElseIf Month(dDate) = 1 And Day(dDate) = 2 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
                         ElseIf Month(dDate) = 5 And Day(dDate) = 1 Then
                             bReturnValue = True
-                        ElseIf Month(dDate) = 5 And Day(dDate) = 2 And iWeekDay = 2 Then
+                        ElseIf Month(dDate) = 5 And Day(dDate) = 2 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
                             ' National day
                         ElseIf Month(dDate) = 8 And Day(dDate) = 9 Then
                             bReturnValue = True
-                        ElseIf Month(dDate) = 8 And Day(dDate) = 10 And iWeekDay = 2 Then
+                        ElseIf Month(dDate) = 8 And Day(dDate) = 10 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
                             'Christmas Day
                         ElseIf Month(dDate) = 12 And Day(dDate) = 25 Then
                             bReturnValue = True
-                        ElseIf Month(dDate) = 12 And Day(dDate) = 26 And iWeekDay = 2 Then
+                        ElseIf Month(dDate) = 12 And Day(dDate) = 26 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
-                        ElseIf Month(dDate) = 12 And Day(dDate) = 27 And iWeekDay = 2 Then
+                        ElseIf Month(dDate) = 12 And Day(dDate) = 27 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
                         End If
                 End Select
