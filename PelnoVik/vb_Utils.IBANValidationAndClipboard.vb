@@ -48,8 +48,9 @@ Partial Module vb_Utils
                 ' order. Example: "D,2" gives the day two days ahead.
                 iDayAdjust = Val(Mid(sIndex, iCommaPos + 1))
                 sIndex = Microsoft.VisualBasic.Left(sIndex, iCommaPos - 1)
+                dDateToUse = Now
                 If iDayAdjust <> 0 Then
-                    If bDontUseBankdays Then
+                    If Not bDontUseBankdays Then
                         dDateToUse = GetBankday(Now, "NO", iDayAdjust)
                     Else
                         ' Adding whole days to the OLE Automation date keeps the time of day.
@@ -113,7 +114,7 @@ Partial Module vb_Utils
             ' "FIL%DMhm%.TXT" gives iStartPos 5, iEndPos 8, sIndex "DMhm" and the result "FIL" &
             ' stamp & ".TXT".
             sFilenamePathOut = Microsoft.VisualBasic.Left(sFilenamePathOut, iStartPos - 2) & sIndex & Mid(sFilenamePathOut, iEndPos + 2)
-            iStartPos = iEndPos + 1
+            iStartPos = iStartPos - 1 + Len(sIndex)
         Loop
 
         ReplaceDateTimeStamp = sFilenamePathOut
@@ -137,7 +138,7 @@ Partial Module vb_Utils
 
         ' Get the handle of the Clipboard data
         hClipMemory = GetClipboardData(1)
-        If IsDBNull(hClipMemory) Then
+        If hClipMemory = 0 Then
             sErrorString = "Could not allocate memory"
             GoTo CloseClipboardForError
         End If
@@ -147,7 +148,7 @@ Partial Module vb_Utils
         If Not IsDBNull(lpGlobalMemory) Then
 
             ' Get the string data from memory
-            sReturnString = Space(BIF_BROWSEFORCOMPUTER)
+            sReturnString = Space(Len(System.Runtime.InteropServices.Marshal.PtrToStringAnsi(New IntPtr(lpGlobalMemory))) + 1)
             x = lstrcpy(sReturnString, lpGlobalMemory)   ' First parameter is receiving buffer, second is data from clipboard
 
             ' Unlock the memory. 
