@@ -25,7 +25,7 @@ Partial Module vb_Utils
     ''' Windows path length limit, used to size path buffers.
     ''' </summary>
     Public Const MAX_PATH As Short = 260
-    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByRef ByValnBufferLength As Integer) As Integer
+    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByVal ByValnBufferLength As Integer) As Integer
     '--- Selects a directory
     ' For the BrowseForFolder function:
     Public Const WM_USER As Integer = 1024
@@ -256,6 +256,9 @@ Partial Module vb_Utils
             ' DoEvents lets queued UI messages, including other event handlers, run during the
             ' wait. The loop busy-waits, so it uses CPU the whole time.
             System.Windows.Forms.Application.DoEvents()
+            If Microsoft.VisualBasic.DateAndTime.Timer() < sngStartTime Then
+                sngStartTime = sngStartTime - 86400
+            End If
         Loop
     End Sub
     ''' <summary>
@@ -277,8 +280,14 @@ Partial Module vb_Utils
             iCurrPos = 0
             If iFieldNo = 1 Then
                 'First subitem
-                If InStr(1, sInString, sDelimiter, CompareMethod.Binary) > 0 Then
-                    sTmp = Left(sInString, InStr(1, sInString, sDelimiter, CompareMethod.Binary) - 1)
+                iStart = 1
+                If Len(sSurround) > 0 Then
+                    If Left(sInString, Len(sSurround)) = sSurround Then
+                        iStart = InStr(Len(sSurround) + 1, sInString, sSurround, CompareMethod.Binary) + 1
+                    End If
+                End If
+                If InStr(iStart, sInString, sDelimiter, CompareMethod.Binary) > 0 Then
+                    sTmp = Left(sInString, InStr(iStart, sInString, sDelimiter, CompareMethod.Binary) - 1)
                 Else
                     sTmp = sInString
                 End If
@@ -459,7 +468,7 @@ ErrXdelim:
         Dim stopLoc, i As Short
         Dim workStrg As String
         i = 1
-        ' startStrg must contain parser, because the scan only ends on a match. Example: "abc;def"
+        ' When parser is missing, the whole of startStrg is returned and startStrg is left empty. Example: "abc;def"
         ' with ";" returns "abc" and leaves startStrg as "def".
         Do
             If Mid(startStrg, i, 1) = parser Then
@@ -470,6 +479,11 @@ ErrXdelim:
                 Exit Do
             End If
             i = i + 1
+            If i > Len(startStrg) Then
+                StripItem = startStrg
+                startStrg = ""
+                Exit Do
+            End If
         Loop
 
     End Function
