@@ -128,10 +128,9 @@ Imports Microsoft.VisualBasic
         Next iCounter
         ' Added after the loop, so "0" is the last entry instead of the first.
         frmWiz1_Company.cmbNoOfBackups.Items.Add("0")
-        ' Items 1 to 10 sit at indexes 0 to 9 and "0" at index 10, so a stored 3 selects index 2,
-        ' "3". A stored 0 gives index -1, which leaves no entry selected, and "0" is shown only
-        ' for a stored 11.
-        frmWiz1_Company.cmbNoOfBackups.SelectedIndex = oProfile.ExportBackupGenerations - 1
+        ' Items 1 to 10 sit at indexes 0 to 9 and "0" at index 10; the entry whose text matches
+        ' the stored value is selected, so a stored 3 selects "3" and a stored 0 selects "0".
+        frmWiz1_Company.cmbNoOfBackups.SelectedIndex = frmWiz1_Company.cmbNoOfBackups.Items.IndexOf(Trim(Str(oProfile.ExportBackupGenerations)))
 
         ' The whole text is selected in each database field, so typing replaces the stored value
         ' instead of appending to it.
@@ -161,6 +160,7 @@ Imports Microsoft.VisualBasic
 
         ' frmWiz1_Company is Shared across all Company instances, so it is cleared here and the
         ' next Start builds a new form.
+        Call DisposeForms()
         frmWiz1_Company = Nothing
         frmCustomized = Nothing
         frmDatabase = Nothing
@@ -171,7 +171,19 @@ Imports Microsoft.VisualBasic
 ' Start is never assigned on this path, so any error shows the message box and returns False.
 ErrorHandler:
         MsgBox("Err")
+        Call DisposeForms()
+        frmWiz1_Company = Nothing
+        frmCustomized = Nothing
+        frmDatabase = Nothing
+        frmEmail = Nothing
 
     End Function
+
+    Private Sub DisposeForms()
+        If Not frmWiz1_Company Is Nothing Then frmWiz1_Company.Dispose()
+        If Not frmCustomized Is Nothing Then frmCustomized.Dispose()
+        If Not frmDatabase Is Nothing Then frmDatabase.Dispose()
+        If Not frmEmail Is Nothing Then frmEmail.Dispose()
+    End Sub
 
 End Class

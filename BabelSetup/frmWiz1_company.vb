@@ -212,10 +212,9 @@ Friend Class frmWiz1_Company
 		oProfile.BckBeforeExport = chkBeforeExport.CheckState
 		oProfile.BckAfterExport = chkAfterExport.CheckState
 		oProfile.ExportBackuppath = txtPathForBackup.Text
-		' Combo index 0 means one generation, so index 2 stores 3. With nothing selected the index
-		' is -1, which stores 0. Str puts a leading space before positive numbers, and Trim
-		' removes it before CShort.
-		oProfile.ExportBackupGenerations = CShort(Trim(Str(cmbNoOfBackups.SelectedIndex + 1)))
+		' The number shown is stored, so "3" stores 3 and "0" stores 0. With nothing shown, 0 is
+		' stored.
+		oProfile.ExportBackupGenerations = CShort(Val(cmbNoOfBackups.Text))
 		
 		' This is set last, so the profile is flagged only after every field above has been
 		' assigned.
