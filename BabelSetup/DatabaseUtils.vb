@@ -159,7 +159,9 @@ Module DatabaseUtils
             If oMyDal.Reader_Execute Then
                 Do While oMyDal.Reader_ReadRecord()
                     ' MaxID is read as text and goes through CDbl before CShort.
-                    iNotification_ID = CShort(CDbl(oMyDal.Reader_GetString("MaxID")))
+                    If Not String.IsNullOrEmpty(oMyDal.Reader_GetString("MaxID")) Then
+                        iNotification_ID = CShort(CDbl(oMyDal.Reader_GetString("MaxID")))
+                    End If
                 Loop
             Else
                 Throw New System.Exception(LRSCommon(45002) & oMyDal.ErrorMessage)
@@ -386,7 +388,9 @@ Module DatabaseUtils
         oMyDal.SQL = sMySQL
         If oMyDal.Reader_Execute Then
             Do While oMyDal.Reader_ReadRecord()
-                iNext_ID = CShort(oMyDal.Reader_GetString("MaxID"))
+                If Not String.IsNullOrEmpty(oMyDal.Reader_GetString("MaxID")) Then
+                    iNext_ID = CShort(oMyDal.Reader_GetString("MaxID"))
+                End If
             Loop
         Else
             Throw New System.Exception(LRSCommon(45002) & oMyDal.ErrorMessage)
