@@ -110,6 +110,7 @@ Imports Microsoft.VisualBasic
         frmSQLStatements.optAutomatic.Checked = True
         frmSQLStatements.ShowDialog()
 
+        frmSQLStatements.Dispose()
         frmSQLStatements = Nothing
 
         Start = True
@@ -575,7 +576,7 @@ saveErr:
             oMyDal.SQL = sMySQL
             If oMyDal.Reader_Execute() Then
                 Do While oMyDal.Reader_ReadRecord
-                    iMaxQorder = CShort(oMyDal.Reader_GetString("MaxID")) + 1
+                    iMaxQorder = CShort(Val(oMyDal.Reader_GetString("MaxID"))) + 1
                 Loop
             Else
                 Throw New Exception(LRSCommon(45002) & oMyDal.ErrorMessage)
