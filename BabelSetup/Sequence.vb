@@ -193,6 +193,7 @@ Imports Microsoft.VisualBasic.Compatibility
             ' Read the result before Close, since it reflects the user's confirmation.
             SequenceChange = frmSeq.Status
             frmSeq.Close()
+            frmSeq.Dispose()
         Else
             SequenceChange = False
         End If
