@@ -132,6 +132,8 @@ Partial Module Setup
                             End If
                             If aFormatsAndProfiles(25, iFormatIndex) = "EDI" Then
                                 oFilesetup.EDIFormat = True
+                            Else
+                                oFilesetup.EDIFormat = False
                             End If
                         End If
 
@@ -143,7 +145,7 @@ Partial Module Setup
             Case 4
 
                 If iJump > 0 Then
-                    If IsNothing(frmWiz4_FilenameAccount.txtFromInternal.Text) Then
+                    If frmWiz4_FilenameAccount.txtFromInternal.Text = "" Then
                         MsgBox(LRS(60007), 48) 'Du må fylle inn filnavn.
                         bOK = False
                     End If
@@ -252,6 +254,8 @@ Partial Module Setup
                                         oFilesetup.Version = aFormatsAndProfiles(24, iItem)
                                         If aFormatsAndProfiles(25, iItem) = "EDI" Then
                                             oFilesetup.EDIFormat = True
+                                        Else
+                                            oFilesetup.EDIFormat = False
                                         End If
                                         ' With more than one format selected, the link is set to
                                         ' -1 on each setup handled here and, after the loop, on
@@ -304,7 +308,7 @@ Partial Module Setup
                         sName = Trim(Mid(sName, InStrRev(sName, "\") + 1)) 'Just filename
                         If InStr(sName, ".") > 0 Then
                             sName = frmWiz6_FilenameToBank.txtAccountsPath.Text
-                            sName = Left(sName, InStrRev(sName, "\") - 1) 'without filename
+                            sName = Left(sName, Math.Max(InStrRev(sName, "\") - 1, 0)) 'without filename
                         Else
                             sName = frmWiz6_FilenameToBank.txtAccountsPath.Text
                         End If
@@ -531,6 +535,8 @@ Partial Module Setup
                             oFilesetup.Version = aFormatsAndProfiles(24, iFormatIndex)
                             If aFormatsAndProfiles(25, iFormatIndex) = "EDI" Then
                                 oFilesetup.EDIFormat = True
+                            Else
+                                oFilesetup.EDIFormat = False
                             End If
                         End If
                     End If
@@ -594,6 +600,9 @@ Partial Module Setup
                             End If
                             iFormatIndex = CShort(iFormatIndex + 1)
                         Loop
+                        frmWiz11_FilenameFromBank.txtFilename1.Text = oFilesetup.FileNameIn1
+                        frmWiz11_FilenameFromBank.txtFilename2.Text = oFilesetup.FileNameIn2
+                        frmWiz11_FilenameFromBank.txtFilename3.Text = oFilesetup.FileNameIn3
                         If oFilesetup.FileNameIn1 = "" And InStr(oFilesetup.FileNameOut1, "...") = 0 Then
                             frmWiz11_FilenameFromBank.txtFilename1.Text = Left(oFilesetup.FileNameOut1, InStrRev(oFilesetup.FileNameOut1, "\"))
                         End If
@@ -658,6 +667,8 @@ Partial Module Setup
                                     oFilesetup.Version = aFormatsAndProfiles(24, iItem)
                                     If aFormatsAndProfiles(25, iItem) = "EDI" Then
                                         oFilesetup.EDIFormat = True
+                                    Else
+                                        oFilesetup.EDIFormat = False
                                     End If
 
                                     If frmWiz12_FormatToAccount.lstFormats.SelectedItems.Count > 1 Then
@@ -682,9 +693,8 @@ Partial Module Setup
                 If bReturnProfileOnly Then
                     If iJump <> -1 And iJump <> -99 Then
                         Do While True
-                            ' Each pass stores the form into the init send setup, whichever send
-                            ' setup was shown.
-                            oFilesetup = oProfile.FileSetups.Item(oProfile.FileSetups.Setup_GotoInitSend())
+                            ' Each pass stores the form into the send setup that was shown,
+                            ' oFilesetup, starting with the init send setup.
                             oFilesetup.FileNameOut1 = frmWiz13_FilenameToAccount.txtFilename1.Text
                             oFilesetup.FileNameOut2 = frmWiz13_FilenameToAccount.txtFilename2.Text
                             oFilesetup.FileNameOut3 = frmWiz13_FilenameToAccount.txtFilename3.Text
@@ -698,9 +708,10 @@ Partial Module Setup
 
                             ' Bank '
                             '--------
+                            iSendProfile = oFilesetup.FileSetup_ID
                             oFilesetup = oProfile.FileSetups.Item(oProfile.FileSetups.Setup_GotoInitReturn())
                             b1 = oFilesetup.Bank_ID
-                            oFilesetup = oProfile.FileSetups.Item(oProfile.FileSetups.Setup_GotoInitSend())
+                            oFilesetup = oProfile.FileSetups.Item(iSendProfile)
                             oFilesetup.Bank_ID = b1
                             ' KeepBatch is forced on unless Enum_ID is 33, in which case the setup
                             ' keeps its earlier value.
@@ -751,7 +762,7 @@ Partial Module Setup
 
                                     ' Columns 21–23 hold the label resource numbers of the three
                                     ' file fields. A 0 hides that field together with its label
-                                    ' and browse button, and nothing here makes them visible
+                                    ' and browse button, and any other value shows them
                                     ' again.
                                     i = CInt(Val(aFormatsAndProfiles(21, iFormatIndex)))   ' 21-23
                                     If i = 0 Then
@@ -759,6 +770,9 @@ Partial Module Setup
                                         frmWiz13_FilenameToAccount.txtFilename1.Visible = False
                                         frmWiz13_FilenameToAccount.cmdFileOpen1.Visible = False
                                     Else
+                                        frmWiz13_FilenameToAccount.lblFilename1.Visible = True
+                                        frmWiz13_FilenameToAccount.txtFilename1.Visible = True
+                                        frmWiz13_FilenameToAccount.cmdFileOpen1.Visible = True
                                         frmWiz13_FilenameToAccount.lblFilename1.Text = LRS(i)
                                     End If
                                     i = CInt(Val(aFormatsAndProfiles(22, iFormatIndex)))   ' 21-23
@@ -767,6 +781,9 @@ Partial Module Setup
                                         frmWiz13_FilenameToAccount.txtFilename2.Visible = False
                                         frmWiz13_FilenameToAccount.cmdFileOpen2.Visible = False
                                     Else
+                                        frmWiz13_FilenameToAccount.lblFilename2.Visible = True
+                                        frmWiz13_FilenameToAccount.txtFilename2.Visible = True
+                                        frmWiz13_FilenameToAccount.cmdFileOpen2.Visible = True
                                         frmWiz13_FilenameToAccount.lblFilename2.Text = LRS(i)
                                     End If
                                     i = CInt(Val(aFormatsAndProfiles(23, iFormatIndex)))   ' 21-23
@@ -775,6 +792,9 @@ Partial Module Setup
                                         frmWiz13_FilenameToAccount.txtFilename3.Visible = False
                                         frmWiz13_FilenameToAccount.cmdFileOpen3.Visible = False
                                     Else
+                                        frmWiz13_FilenameToAccount.lblFilename3.Visible = True
+                                        frmWiz13_FilenameToAccount.txtFilename3.Visible = True
+                                        frmWiz13_FilenameToAccount.cmdFileOpen3.Visible = True
                                         frmWiz13_FilenameToAccount.lblFilename3.Text = LRS(i)
                                     End If
 
