@@ -415,8 +415,9 @@ Partial Module Setup
                 If oClient.Status <> valdeNia.Profile.CollectionStatus.Deleted Then
 
                     ' Check om FileSetupOut er med i FilesetupsToOpen fra før
-                    If lSetupCounter > 0 Then
-                        For iSetupToProcess_ID = 0 To UBound(aFileSetupsToProcessOld, 1) - 1
+                    bAlreadyFound = False
+                    If lSetupCounter >= 0 Then
+                        For iSetupToProcess_ID = 0 To UBound(aFileSetupsToProcessOld, 2)
                             If iSetupOut = aFileSetupsToProcessOld(1, iSetupToProcess_ID) Then
                                 bAlreadyFound = True
                                 Exit For
@@ -445,7 +446,7 @@ Partial Module Setup
                             ' larger Format_ID onward shifts one slot right, and the displaced
                             ' pair is carried forward in the temps. Example: (3,a),(7,b) plus the
                             ' new empty slot and a new (5,c) gives (3,a),(5,c),(7,b).
-                            For iSetupToProcess_ID = 0 To UBound(aFileSetupsToProcessOld, 2)
+                            For iSetupToProcess_ID = 0 To UBound(aFileSetupsToProcessOld, 2) - 1
                                 If aFileSetupsToProcessOld(0, iSetupToProcess_ID) > iSetupOut_ID Then
                                     Exit For
                                 End If
@@ -509,9 +510,9 @@ Partial Module Setup
                     If bSendInFile Then
                         iFilesetupIn = oClient.FormatOut
                         oProfile.FileSetups(iFilesetupIn).Setup_Return = True
-                        oProfile.FileSetups(oFilesetup.FileSetupOut).Status = valdeNia.Profile.CollectionStatus.Changed
+                        oProfile.FileSetups(iFilesetupIn).Status = valdeNia.Profile.CollectionStatus.Changed
 
-                        If iFilesetupIn < iLastSetupReturn Then
+                        If iLastSetupReturn = -1 Or iFilesetupIn < iLastSetupReturn Then
                             ' Initializer on lowest level
                             oProfile.FileSetups(iFilesetupIn).Setup_InitReturn = True
                             iLastSetupReturn = iFilesetupIn
@@ -520,8 +521,8 @@ Partial Module Setup
                     Else
                         iFilesetupIn = oClient.FormatIn
                         oProfile.FileSetups(iFilesetupIn).Setup_Send = True
-                        oProfile.FileSetups(oFilesetup.FileSetupOut).Status = valdeNia.Profile.CollectionStatus.Changed
-                        If iFilesetupIn < iLastSetupReturn Then
+                        oProfile.FileSetups(iFilesetupIn).Status = valdeNia.Profile.CollectionStatus.Changed
+                        If iLastSetupReturn = -1 Or iFilesetupIn < iLastSetupReturn Then
                             ' Initializer on lowest level
                             oProfile.FileSetups(iFilesetupIn).Setup_InitSend = True
                             iLastSetupReturn = iFilesetupIn
