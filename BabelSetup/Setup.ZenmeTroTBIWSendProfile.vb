@@ -507,7 +507,7 @@ Partial Module Setup
                 If InStr(sOwnAccountCheck, ".") > 0 Then
                     sOwnAccountCheck = frmZenmeTro_TBIW_Send.txtAccountsPath.Text
                     ' XNET 04.02.2013
-                    sOwnAccountCheck = Left(sOwnAccountCheck, InStrRev(sOwnAccountCheck, "\") - 1)
+                    sOwnAccountCheck = Left(sOwnAccountCheck, Math.Max(0, InStrRev(sOwnAccountCheck, "\") - 1))
                 Else
                     ' XNET 10.09.2013
                     sOwnAccountCheck = frmZenmeTro_TBIW_Send.txtAccountsPath.Text
