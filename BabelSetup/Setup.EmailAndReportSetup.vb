@@ -106,6 +106,7 @@ Partial Friend Module Setup
         ' number (Str(5) gives " 5"); inside the SQL text that space does no harm.
         myDal.SQL = sMySQL
 
+        Try
         If myDal.Reader_Execute Then
             With frmZenmeTro_TBIW_Accounts
                 .lstAccounts.Items.Clear()
@@ -150,10 +151,12 @@ Partial Friend Module Setup
             Throw New Exception(LRSCommon(45002) & myDal.ErrorMessage)
         End If
 
+        Finally
         If Not (myDal Is Nothing) Then
             myDal.Close()
             myDal = Nothing
         End If
+        End Try
 
     End Sub
 
