@@ -112,11 +112,11 @@ Friend Class frmAccountOCRSettings
                     sMySQL = sMySQL & "VALUES ( " & sCompany_ID & ", " & iClient_ID.ToString & ", " & iAccount_ID.ToString
                     sMySQL = sMySQL & ", " & iOCRSettings_ID.ToString & ", '" & Replace(txtName.Text, "'", "''") & "', '" & Replace(txtCDV.Text, "'", "''")
                     ' The position and length fields are placed in the statement without quotes,
-                    ' so they must hold integer text. Only the name, CDV and mask are quoted, with
+                    ' so they are converted to integers first. Only the name, CDV and mask are quoted, with
                     ' single quotes doubled.
-                    sMySQL = sMySQL & "', " & Trim(txtClientStart.Text) & ", " & Trim(txtClientLen.Text) & ", " & Trim(txtCustomerStart.Text)
-                    sMySQL = sMySQL & ", " & Trim(txtCustomerLen.Text) & ", " & Trim(txtInvoiceStart.Text) & ", " & Trim(txtInvoiceLen.Text)
-                    sMySQL = sMySQL & ", " & Trim(txtKIDLen.Text) & ", '" & Replace(txtMask.Text, "'", "''") & "', "
+                    sMySQL = sMySQL & "', " & Str(CInt(Trim(txtClientStart.Text))) & ", " & Str(CInt(Trim(txtClientLen.Text))) & ", " & Str(CInt(Trim(txtCustomerStart.Text)))
+                    sMySQL = sMySQL & ", " & Str(CInt(Trim(txtCustomerLen.Text))) & ", " & Str(CInt(Trim(txtInvoiceStart.Text))) & ", " & Str(CInt(Trim(txtInvoiceLen.Text)))
+                    sMySQL = sMySQL & ", " & Str(CInt(Trim(txtKIDLen.Text))) & ", '" & Replace(txtMask.Text, "'", "''") & "', "
                     ' CheckState 1 is Checked. Indeterminate also saves as False.
                     If chkNegativeAmounts.CheckState = 1 Then
                         sMySQL = sMySQL & "True"
@@ -126,10 +126,10 @@ Friend Class frmAccountOCRSettings
                     sMySQL = sMySQL & ")"
                 Else
                     sMySQL = "UPDATE KIDDescription SET KIDName = '" & Replace(txtName.Text, "'", "''")
-                    sMySQL = sMySQL & "', CDVControl = '" & Replace(txtCDV.Text, "'", "''") & "', StartPosClient = " & txtClientStart.Text
-                    sMySQL = sMySQL & ", LengthClient = " & txtClientLen.Text & ", StartPosCustomer = " & txtCustomerStart.Text
-                    sMySQL = sMySQL & ", LengthCustomer = " & txtCustomerLen.Text & ", StartPosInvoice = " & txtInvoiceStart.Text
-                    sMySQL = sMySQL & ", LengthInvoice = " & txtInvoiceLen.Text & ", KIDLength = " & txtKIDLen.Text
+                    sMySQL = sMySQL & "', CDVControl = '" & Replace(txtCDV.Text, "'", "''") & "', StartPosClient = " & Str(CInt(Trim(txtClientStart.Text)))
+                    sMySQL = sMySQL & ", LengthClient = " & Str(CInt(Trim(txtClientLen.Text))) & ", StartPosCustomer = " & Str(CInt(Trim(txtCustomerStart.Text)))
+                    sMySQL = sMySQL & ", LengthCustomer = " & Str(CInt(Trim(txtCustomerLen.Text))) & ", StartPosInvoice = " & Str(CInt(Trim(txtInvoiceStart.Text)))
+                    sMySQL = sMySQL & ", LengthInvoice = " & Str(CInt(Trim(txtInvoiceLen.Text))) & ", KIDLength = " & Str(CInt(Trim(txtKIDLen.Text)))
                     sMySQL = sMySQL & ", KIDMask = '" & Replace(txtMask.Text, "'", "''")
                     If chkNegativeAmounts.CheckState = 1 Then
                         sMySQL = sMySQL & "', AllowNegative = True "
@@ -252,12 +252,22 @@ Friend Class frmAccountOCRSettings
         bAnythingChanged = False
     End Sub
 
+    Private Sub frmAccountOCRSettings_FormClosed(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        If Not oMyDal Is Nothing Then
+            oMyDal.Close()
+            oMyDal = Nothing
+        End If
+    End Sub
+
 
 	Private Sub optKID1_CheckedChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles optKID1.CheckedChanged
+		Dim bOK As Boolean
+
 		If eventSender.Checked Then
+			' As in optKID2 and optKID3, unsaved edits to the layout shown before are offered
+			' for saving before this load.
+			bOK = SaveCurrentOCRSettings()
 			EnableTextBoxes()
-			' Unlike optKID2 and optKID3, no save is attempted here, so unsaved edits to the
-			' layout shown before are replaced by this load.
 			iOCRSettings_ID = 1
 
             'Read and display the correct settings for the id
@@ -307,6 +317,7 @@ Friend Class frmAccountOCRSettings
                     txtName.Text = ""
                     txtMask.Text = ""
                     chkNegativeAmounts.CheckState = 0
+                    bAnythingChanged = False
 
                     ' No row is stored for layout 1, so a fixed layout is prefilled when any file
                     ' setup has TreatSpecial "SGCLIENTREPORTING".
@@ -494,11 +505,11 @@ Friend Class frmAccountOCRSettings
 	End Sub
 	
 	''' <summary>
-	''' Every change, including ones made by code, marks the layout as edited. This is why loads and
+	''' Every change once a layout is chosen, including ones made by code, marks the layout as edited. This is why loads and
 	''' defaults reset the flag afterwards.
 	''' </summary>
 	Private Sub chkNegativeAmounts_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkNegativeAmounts.CheckStateChanged
-		bAnythingChanged = True
+		If iOCRSettings_ID <> 0 Then bAnythingChanged = True
 	End Sub
 
 	Private Sub txtCDV_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtCDV.TextChanged
