@@ -72,25 +72,13 @@ Friend Class frmClientAutoBook
         ' The name must have non-blank text after trimming. ToAccount only needs any character,
         ' spaces included.
         If Len(Trim(txtAutoName.Text)) > 0 And Len(txtAutoToAccount.Text) > 0 Then
-            ' The counter is raised before the INSERT. If the INSERT throws, the number stays used
-            ' and the list entry already added stays in the list.
-            iNextAutoBook_ID = iNextAutoBook_ID + 1
-            listitem = New _MyListBoxItem("", 0)
-
-            ' "->" marks an active rule in the list, as in "->Rent", and inactive rules get a
-            ' leading space. CheckState 1 is Checked.
-            listitem.ItemString = IIf(chkActive.CheckState = 1, "->", " ") & txtAutoName.Text
-            listitem.ItemData = iNextAutoBook_ID
-            lstAutoBooks.Items.Add(listitem)
-
-            txtAutoName.Focus()
-            cmdRemoveAutoBook.Enabled = True
-
+            ' The counter is raised and the list entry added only after the INSERT has stored the
+            ' row.
             sSQL = "INSERT INTO Autobook (Company_ID, Client_ID, AutoBook_ID, Name, ToAccount, BookText, Type, Active, ProposeMatch, VATCode) VALUES("
 
             sSQL = sSQL & "1, "
             sSQL = sSQL & iClient_ID.ToString & ", "
-            sSQL = sSQL & iNextAutoBook_ID.ToString & ", '"
+            sSQL = sSQL & (iNextAutoBook_ID + 1).ToString & ", '"
             ' Doubling single quotes keeps the value inside the Access string literal: O'Neil
             ' becomes O''Neil.
             sSQL = sSQL & Replace(txtAutoName.Text, "'", "''") & "', '"
@@ -123,6 +111,18 @@ Friend Class frmClientAutoBook
             Else
                 Throw New System.Exception(LRSCommon(45002) & vbCrLf & oMyDal.ErrorMessage)
             End If
+
+            iNextAutoBook_ID = iNextAutoBook_ID + 1
+            listitem = New _MyListBoxItem("", 0)
+
+            ' "->" marks an active rule in the list, as in "->Rent", and inactive rules get a
+            ' leading space. CheckState 1 is Checked.
+            listitem.ItemString = IIf(chkActive.CheckState = 1, "->", " ") & txtAutoName.Text
+            listitem.ItemData = iNextAutoBook_ID
+            lstAutoBooks.Items.Add(listitem)
+
+            txtAutoName.Focus()
+            cmdRemoveAutoBook.Enabled = True
 
             ' Selecting the new rule fires SelectedIndexChanged, which runs
             ' cmdShowAutoBooks_Click. That reloads the rule from the database and sets
@@ -157,7 +157,7 @@ Friend Class frmClientAutoBook
 
         sCompany_ID = "1"
 
-        If Len(txtAutoValue.Text) > 0 Then
+        If Len(txtAutoValue.Text) > 0 And cmbAutoSelectField.SelectedIndex > -1 Then
             iNextAutoBookDetail_ID = iNextAutoBookDetail_ID + 1
             sName = ""
             sSQL = "INSERT INTO AutoBookDetail (Company_ID, Client_ID, AutoBook_ID, AutoBookDetail_ID, SelectOnField, ValueInField) VALUES("
@@ -281,6 +281,7 @@ Friend Class frmClientAutoBook
                                     cmbAutoSelectField.SelectedIndex = 6
                             End Select
                             txtAutoValue.Text = oMyDal.Reader_GetString("ValueInField")
+                            iAutoBookDetail_ID = CShort(oMyDal.Reader_GetString("AutoBookDetail_ID"))
                         Loop
                     Else
                         iAutoBookDetail_ID = 0
@@ -302,6 +303,7 @@ Friend Class frmClientAutoBook
         Dim sSQL As String = ""
 
         sCompany_ID = "1"
+        If lstAutoBooks.SelectedIndex = -1 Then Exit Sub
         bAnythingChanged = True
 
         Select Case cmbAutoSelectField.SelectedIndex
@@ -355,14 +357,13 @@ Friend Class frmClientAutoBook
 
         sName = sName & " = " & txtAutoValue.Text
 
-        ' sName is built above, before any selection change, because selecting a criterion here
-        ' runs cmdShowAutoBookDetails_Click, which reloads cmbAutoSelectField and txtAutoValue
-        ' from the database.
-        If lstAutoBookDetails.Items.Count > 0 Then
-            If lstAutoBookDetails.SelectedIndex = -1 Then
-                lstAutoBookDetails.SelectedIndex = 0
-            End If
-            lstAutoBookDetails.Items.Item(lstAutoBookDetails.SelectedIndex).itemstring = sName
+        ' Only the list entry of the criterion just updated gets the new text.
+        If lstAutoBookDetails.Items.Count > 0 And txtAutoValue.Text <> "" And sSelect <> "" Then
+            For iItem As Integer = 0 To lstAutoBookDetails.Items.Count - 1
+                If lstAutoBookDetails.Items.Item(iItem).itemdata = iAutoBookDetail_ID Then
+                    lstAutoBookDetails.Items.Item(iItem).itemstring = sName
+                End If
+            Next
         End If
         sSQL = "UPDATE AutoBook SET Name = '" & Replace(txtAutoName.Text, "'", "''")
         sSQL = sSQL & "', ToAccount = '" & Replace(txtAutoToAccount.Text, "'", "''")
@@ -510,7 +511,7 @@ Friend Class frmClientAutoBook
             iAutoBook_ID = lstAutoBooks.Items.Item(lstAutoBooks.SelectedIndex).itemdata
             If MsgBox(LRS(60381) & " " & Trim(Microsoft.VisualBasic.Left(lstAutoBooks.Items.Item(lstAutoBooks.SelectedIndex).itemstring, 100)) & "?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "PelnoVik") = MsgBoxResult.Yes Then
 
-                sSQL = "DELETE FROM AutoBook Where Company_ID = " & sCompany_ID & " AND AutoBook_ID = " & iAutoBook_ID.ToString
+                sSQL = "DELETE FROM AutoBook Where Company_ID = " & sCompany_ID & " AND Client_ID = " & iClient_ID.ToString & " AND AutoBook_ID = " & iAutoBook_ID.ToString
                 oMyDal.SQL = sSQL
                 If oMyDal.ExecuteNonQuery Then
                     ' Exactly one deleted row is expected.
@@ -800,6 +801,7 @@ Friend Class frmClientAutoBook
         objFrmDimensions.SetClient_ID(iClient_ID)
         objFrmDimensions.ShowDialog()
         objFrmDimensions.Close()
+        objFrmDimensions.Dispose()
         objFrmDimensions = Nothing
 
     End Sub
