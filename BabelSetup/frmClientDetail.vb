@@ -249,9 +249,9 @@ Friend Class frmClientDetail
             Me.frmClientDetailISO20022.chkAdjustOverdueDates.Checked = bISOAdjustOverdueDates
 
         End If
-        ' The advanced dialog's own flag replaces this form's flag rather than being combined with
-        ' it, so the cancel prompt follows what that dialog reports.
-        bAnythingChanged = frmClientDetailISO20022.AnythingChanged
+        ' The advanced dialog's own flag is combined with this form's flag, so the cancel prompt
+        ' covers edits made in either form.
+        bAnythingChanged = bAnythingChanged Or frmClientDetailISO20022.AnythingChanged
 
     End Sub
     Private Sub lblCompanyNo_Click(sender As Object, e As EventArgs) Handles lblCompanyNo.Click
