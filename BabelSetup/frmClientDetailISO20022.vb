@@ -19,6 +19,7 @@ Public Class frmClientDetailISO20022
                 Me.Hide()
             Else
                 bAnythingChanged = True
+                DialogResult = System.Windows.Forms.DialogResult.None
             End If
         Else
             bAnythingChanged = False
