@@ -100,10 +100,10 @@ Friend Class frmClientNotifications
                     sSQL = sSQL & "(Company_ID, Notification_ID, "
                     sSQL = sSQL & "Name, EMail_Adress) VALUES("
                     sSQL = sSQL & sCompany_ID & ", "
-                    sSQL = sSQL & iLastNotification_ID.ToString & ",' "
+                    sSQL = sSQL & iLastNotification_ID.ToString & ",'"
                     ' Single quotes are doubled so a name such as O'Neil stays inside the SQL
                     ' string literal.
-                    sSQL = sSQL & Replace(sSelectedName, "'", "''") & "',' "
+                    sSQL = sSQL & Replace(sSelectedName, "'", "''") & "','"
                     sSQL = sSQL & Replace(sSelectedAddress, "'", "''") & "')"
 
                     .SQL = sSQL
@@ -143,8 +143,8 @@ Friend Class frmClientNotifications
                     sSQL = sSQL & "(Company_ID, Notification_ID, "
                     sSQL = sSQL & "Name, EMail_Adress) VALUES("
                     sSQL = sSQL & sCompany_ID & ", "
-                    sSQL = sSQL & iLastNotification_ID.ToString & ",' "
-                    sSQL = sSQL & Replace(sSelectedName, "'", "''") & "',' "
+                    sSQL = sSQL & iLastNotification_ID.ToString & ",'"
+                    sSQL = sSQL & Replace(sSelectedName, "'", "''") & "','"
                     sSQL = sSQL & Replace(sSelectedAddress, "'", "''") & "')"
 
                     .SQL = sSQL
