@@ -51,9 +51,10 @@ Friend Class frmClientProfiles
         If iIndex > -1 Then
             ' Read the text before RemoveAt, which shifts later items down into iIndex.
             sString = lstPossible.Items.Item(iIndex).itemstring
-            lstPossible.Items.RemoveAt(iIndex)
             listitem = New _MyListBoxItem("", 0)
             listitem.ItemString = sString
+            listitem.ItemData = lstPossible.Items.Item(iIndex).itemdata
+            lstPossible.Items.RemoveAt(iIndex)
             lstSelected.Items.Add(listitem)
 
         End If
