@@ -39,7 +39,7 @@ Partial Friend Class frmClientSettings
         ' All patterngroups
         DatabaseUtils.dbGetPatternGroups(oMyDal, iDBProfile_ID)
 
-        i = 1
+        i = 0
         If oMyDal.Reader_HasRows = True Then
 
             lstPatternGroup.Items.Clear()
@@ -56,7 +56,7 @@ Partial Friend Class frmClientSettings
             If i = 1 Then
                 ' One and only one PatternGroup
                 lstPatternGroup.SelectedIndex = 0
-                iPatternGroup_ID = CShort(oMyDal.Reader_GetString("PatternGroup_ID", True))
+                iPatternGroup_ID = CShort(lstPatternGroup.Items(0).itemdata)
             Else
                 lstPatternGroup.SelectedIndex = -1
                 cmdRemovePatternGroup.Enabled = False
