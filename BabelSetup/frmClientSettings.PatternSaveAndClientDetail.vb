@@ -54,7 +54,7 @@ Partial Friend Class frmClientSettings
                         ' Item text starts with the account padded to 100 characters, as built in
                         ' cmdAddEasyAccount_Click, so the trimmed first 100 characters give the
                         ' account.
-                        If Trim(Microsoft.VisualBasic.Left(lstAccounts.Items(i).itemstring, 100)) = sAccountNo Then
+                        If Trim(Microsoft.VisualBasic.Left(lstAccounts.Items(i).itemstring, 100)) = Replace(Replace(sAccountNo, ".", ""), " ", "") Then
                             bReturnValue = False
                             ' A match in the list belongs to the client being edited, so the
                             ' form's own number and name are shown.
