@@ -78,11 +78,12 @@ Partial Friend Class frmClientSettings
                 txtClientName.Text = ""
                 bAnythingChanged = False
                 'Delete from list
-                lstClients.Items.RemoveAt(lstClients.SelectedIndex)
-                If lstClients.SelectedIndex < lstClients.Items.Count - 1 Then
-                    lstClients.SelectedIndex = lstClients.SelectedIndex + 1
-                ElseIf lstClients.SelectedIndex > 1 Then
-                    lstClients.SelectedIndex = lstClients.SelectedIndex - 1
+                nReturnValue = lstClients.SelectedIndex
+                lstClients.Items.RemoveAt(nReturnValue)
+                If nReturnValue < lstClients.Items.Count Then
+                    lstClients.SelectedIndex = nReturnValue
+                ElseIf nReturnValue > 0 Then
+                    lstClients.SelectedIndex = nReturnValue - 1
 
                 End If
 
@@ -131,7 +132,7 @@ Partial Friend Class frmClientSettings
                     sAccount_ID = lstAccounts.Items.Item(lstAccounts.SelectedIndex).itemdata
                     ' Dots and spaces are removed from the account number, and it is padded to 100
                     ' characters so the first field has a fixed width in the list.
-                    lstAccounts.Items.Item(lstAccounts.SelectedIndex).itemstring = PadRight(Replace(Replace(.txtAccountNo.Text, ".", ""), " ", ""), 100, " ") & vbTab & .txtBankGL.Text & vbTab & .txtResultGL.Text & vbTab & .txtConverted.Text & vbTab & .txtContractNo.Text & vbTab & .txtAvtalegiro.Text & vbTab & Trim(.txtSWIFTAdr.Text) & vbTab & Trim(.txtAccountCountryCode.Text) & vbTab & Trim(.txtCurrencyCode.Text) & vbTab & Trim(.txtDebitAccountCountryCode.Text) & vbTab & Trim(xDelim(lstAccounts.Items.Item(lstAccounts.SelectedIndex).itemstring, vbTab, 10, "", "", ""))
+                    lstAccounts.Items.Item(lstAccounts.SelectedIndex).itemstring = PadRight(Replace(Replace(.txtAccountNo.Text, ".", ""), " ", ""), 100, " ") & vbTab & .txtBankGL.Text & vbTab & .txtResultGL.Text & vbTab & .txtConverted.Text & vbTab & .txtContractNo.Text & vbTab & .txtAvtalegiro.Text & vbTab & Trim(.txtSWIFTAdr.Text) & vbTab & Trim(.txtAccountCountryCode.Text) & vbTab & Trim(.txtCurrencyCode.Text) & vbTab & Trim(.txtDebitAccountCountryCode.Text) & vbTab & Trim(xDelim(lstAccounts.Items.Item(lstAccounts.SelectedIndex).itemstring, vbTab, 11, "", "", ""))
                     lstAccounts.Items.Item(lstAccounts.SelectedIndex).itemdata = sAccount_ID
 
                 End With
