@@ -140,6 +140,11 @@ Public Class frmDimensions
             End If
         End If
 
+        If Not oMyDal Is Nothing Then
+            oMyDal.Close()
+            oMyDal = Nothing
+        End If
+
         Me.Close()
 
     End Sub
@@ -253,6 +258,8 @@ Public Class frmDimensions
                 Else
                     Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oMyDal.ErrorMessage)
                 End If
+            Else
+                Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oMyDal.ErrorMessage)
             End If
 
         Catch ex As Exception
