@@ -70,24 +70,14 @@ Friend Partial Class frmFilter
         Dim sMySQL As String = ""
 
         If cmbFilterSelectField.SelectedIndex > -1 And Len(txtFilterValue.Text) > 0 Then
-            ' Kept in memory only, starting from the MAX read at load and raised before each
-            ' insert. For example, with MAX 4 the first added filter gets Filter_ID 5 and the next
+            ' Kept in memory only, starting from the MAX read at load and raised after each
+            ' stored insert. For example, with MAX 4 the first added filter gets Filter_ID 5 and the next
             ' one gets 6.
-            iNextFilter_ID = iNextFilter_ID + 1
-            listitem = New _MyListBoxItem("", 0)
-            listitem.ItemString = txtFilterValue.Text
-            listitem.ItemData = iNextFilter_ID
-            lstFilter.Items.Add(listitem)
-            txtFilterValue.Focus()
-            cmdRemoveFilter.Enabled = True
-
-            'Find the filter-values, save
-            lstFilter.SelectedIndex = 0
 
             ' Company_ID is always 1 here, as in the UPDATE, DELETE and MAX queries. Single quotes
             ' in the value are doubled so they stay inside the SQL literal.
             sMySQL = "INSERT INTO Filter(Company_ID, Filter_ID, FilterType, FilterValue, Filesetup_ID, IncludeOCR) VALUES("
-            sMySQL = sMySQL & "1, " & iNextFilter_ID.ToString
+            sMySQL = sMySQL & "1, " & (iNextFilter_ID + 1).ToString
             ' The combo index becomes the stored type through GetFilterType, so the combo item
             ' order in frmFilter_Load must match it.
             sFilterType = GetFilterType(cmbFilterSelectField.SelectedIndex)
@@ -109,6 +99,17 @@ Friend Partial Class frmFilter
             Else
                 Throw New System.Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oMyDal.ErrorMessage)
             End If
+
+            iNextFilter_ID = iNextFilter_ID + 1
+            listitem = New _MyListBoxItem("", 0)
+            listitem.ItemString = txtFilterValue.Text
+            listitem.ItemData = iNextFilter_ID
+            lstFilter.Items.Add(listitem)
+            txtFilterValue.Focus()
+            cmdRemoveFilter.Enabled = True
+
+            'Find the filter-values, save
+            lstFilter.SelectedIndex = 0
 
             txtFilterValue.Text = ""
             lstFilter.SelectedIndex = lstFilter.Items.Count - 1
@@ -139,6 +140,10 @@ Friend Partial Class frmFilter
         sMySQL = ""
         sFilterValueNew = ""
         sFilterTypeNew = ""
+
+        If lstFilter.SelectedIndex < 0 Then
+            Exit Sub
+        End If
 
         bAnythingChanged = True
         ' New code for Filter with SP 2004
