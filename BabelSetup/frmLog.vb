@@ -18,14 +18,14 @@ Friend Class frmLog
 			OptFileLog.Enabled = True
 			optMailLog.Enabled = True
 			
-			lblFilename.Enabled = True
-			lblMaxLines.Enabled = True
+			lblFilename.Enabled = OptFileLog.Checked
+			lblMaxLines.Enabled = OptFileLog.Checked
 			
-			txtFilename.Enabled = True
-			txtMaxLines.Enabled = True
-			chkOverwrite.Enabled = True
+			txtFilename.Enabled = OptFileLog.Checked
+			txtMaxLines.Enabled = OptFileLog.Checked
+			chkOverwrite.Enabled = OptFileLog.Checked
 			chkShowStartStop.Enabled = True
-			cmdFileOpen.Enabled = True
+			cmdFileOpen.Enabled = OptFileLog.Checked
 		Else
 			optWinLog.Enabled = False
 			OptFileLog.Enabled = False
@@ -131,7 +131,7 @@ Friend Class frmLog
 				' Picking the root "D:\" gives "D:\\run.txt", and the Replace turns it into
 				' "D:\run.txt". A result with a dot is taken as a full file name and used as it
 				' is.
-				txtFilename.Text = Replace(sReturn & sFilename, "\\", "\")
+				txtFilename.Text = Microsoft.VisualBasic.Left(sReturn, 2) & Replace(Mid(sReturn & sFilename, 3), "\\", "\")
 			Else
 				txtFilename.Text = sReturn
 			End If
