@@ -138,9 +138,11 @@ Partial Friend Class frmSQLStatements
         Exit Sub
 
 ErrorCheck:
-        ' Only error 481 is reported; any other error leaves the sub without a message.
+        ' Error 481 gets its own message; any other error shows its description.
         If Err.Number = 481 Then
             MsgBox(LRS(60643, sFilename, Nothing, Nothing), MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "PelnoVik")
+        Else
+            MsgBox(Err.Description, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "PelnoVik")
         End If
         oFso = Nothing
 
@@ -379,7 +381,8 @@ ErrorCheck:
             iNewIndex = iOldIndex + 1
             oQuery.UpdateQorder(False, iOldIndex + 1)
         Else
-            ' On the last row no reorder is sent, and iOldIndex keeps its default of 0.
+            ' On the last row no reorder is sent, and iOldIndex keeps the current row selected.
+            iOldIndex = lstMatchingRules.SelectedIndex
             iNewIndex = lstMatchingRules.Items.Count - 1
         End If
         If optAutomatic.Checked Then
@@ -387,7 +390,9 @@ ErrorCheck:
             optAutomatic_CheckedChanged(optAutomatic, New System.EventArgs())
         ElseIf optManual.Checked Then
             iOldOptionClicked = 1
-            IconRename(iOldIndex, iNewIndex)
+            If iNewIndex = iOldIndex + 1 Then
+                IconRename(iOldIndex, iNewIndex)
+            End If
             optManual_CheckedChanged(optManual, New System.EventArgs())
         ElseIf optAfter.Checked Then
             iOldOptionClicked = 1
@@ -461,7 +466,9 @@ ErrorCheck:
             optAutomatic_CheckedChanged(optAutomatic, New System.EventArgs())
         ElseIf optManual.Checked Then
             iOldOptionClicked = 1
-            IconRename(iFormerIndex + 2, iFormerIndex + 1)
+            If lstMatchingRules.SelectedIndex > 0 Then
+                IconRename(iFormerIndex + 2, iFormerIndex + 1)
+            End If
             optManual_CheckedChanged(optManual, New System.EventArgs())
         ElseIf optAfter.Checked Then
             iOldOptionClicked = 1
