@@ -580,6 +580,7 @@ Partial Friend Class frmSQLStatements
             ' The bytes are copied into a MemoryStream first, so the bitmap file is not kept open
             ' by the image the way Image.FromFile would keep it.
             imgIcon.Image = System.Drawing.Image.FromStream(New MemoryStream(System.IO.File.ReadAllBytes(sFilename)))
+            imgIcon.Visible = True
 		Else
 			imgIcon.Visible = False
 		End If
