@@ -76,9 +76,9 @@ Partial Friend Class frmSQLStatements
                 Next iSaveIndex
 
                 txtRuleName.Text = aQueryArray(iDBProfileID - 1, 4, i)
-                ' After the For loop, iSaveIndex holds UBound + 1, not i. With 3 rules the loop
-                ' leaves it at 4, so the order box shows 4.
-                txtRuleOrder.Text = CStr(iSaveIndex)
+                ' The order box shows i, the row being displayed, not the loop counter, which ends
+                ' at UBound + 1.
+                txtRuleOrder.Text = CStr(i)
                 txtRuleSpecial.Text = aQueryArray(iDBProfileID - 1, 2, i)
                 txtRuleERPIndex.Text = aQueryArray(iDBProfileID - 1, 5, i)
                 lblWriSQLName.Text = aQueryArray(iDBProfileID - 1, 4, i)
@@ -180,7 +180,7 @@ optOther_Click_Error:
                 Next iSaveIndex
 
                 txtRuleName.Text = aQueryArray(iDBProfileID - 1, 4, i)
-                txtRuleOrder.Text = CStr(iSaveIndex)
+                txtRuleOrder.Text = CStr(i)
                 txtRuleSpecial.Text = aQueryArray(iDBProfileID - 1, 2, i)
                 txtRuleERPIndex.Text = aQueryArray(iDBProfileID - 1, 5, i)
                 lblWriSQLName.Text = aQueryArray(iDBProfileID - 1, 4, i)
@@ -493,8 +493,8 @@ SetProfile_Err:
 
     Private Sub txtWriSQL_Enter(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtWriSQL.Enter
 
-        txtParaAmount.SelectionStart = 0
-        txtParaAmount.SelectionLength = Len(txtWriSQL.Text)
+        txtWriSQL.SelectionStart = 0
+        txtWriSQL.SelectionLength = Len(txtWriSQL.Text)
 
     End Sub
 
@@ -835,7 +835,7 @@ CheckIfRuleIsChanged_Err:
             ' The match test uses CompareMethod.Text, so it is case-insensitive, and it looks only
             ' in txtWriSQL. If nothing is found there, neither box changes.
             If InStr(txtWriSQL.Text, sSeekFor, CompareMethod.Text) > 0 Then
-                txtWriSQL.Text = Replace(txtWriSQL.Text, sSeekFor.Trim(), sReplaceWith, , , CompareMethod.Text)
+                txtWriSQL.Text = Replace(txtWriSQL.Text, sSeekFor, sReplaceWith, , , CompareMethod.Text)
                 ' The replacement is applied to the interpreted text as well, so both views stay
                 ' in step without re-interpreting.
                 txtIntSQL.Text = Replace(txtIntSQL.Text, sSeekFor, sReplaceWith, , , CompareMethod.Text)
