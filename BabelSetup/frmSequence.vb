@@ -348,7 +348,7 @@ Friend Class frmSequence
                 oFileSetup.SeqnoType = 0
             ElseIf optSequencePrFile.Checked = True Then
                 oFileSetup.SeqnoType = 1
-                oFileSetup.SeqNoTotal = CDbl(txtSequenceNumber.Text)
+                oFileSetup.SeqNoTotal = Val(txtSequenceNumber.Text)
             Else
                 oFileSetup.SeqnoType = 2
                 ' Grid rows are 0-based and Clients is 1-based, so row i-1 maps to client i. This
@@ -366,6 +366,7 @@ Friend Class frmSequence
        ByVal e As System.Windows.Forms.DataGridViewEditingControlShowingEventArgs) Handles gridClients.EditingControlShowing
 
         ' Allow only digits in the Sum-field
+        If TypeOf e.Control Is TextBox Then RemoveHandler DirectCast(e.Control, TextBox).KeyPress, AddressOf TextBox_KeyPress
         If Me.gridClients.CurrentCell.ColumnIndex = 1 And Not e.Control Is Nothing Then
             Dim txt As TextBox = CType(e.Control, TextBox)
             AddHandler txt.KeyPress, AddressOf TextBox_KeyPress
