@@ -14,6 +14,7 @@ Public Class frmSpecifyFileContent
     Dim bSIF_ID3Exists As Boolean
     Dim bSIF_ID4Exists As Boolean
 	Dim bSIF_ID5Exists As Boolean
+	Dim aSIF_IDRows As New List(Of Integer)
 
 	'UPGRADE_WARNING: Event cmdCancel.Click may fire when form is initialized. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="88B12AE1-6DE0-48A0-86F1-60C0686C026A"'
 	Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
@@ -31,12 +32,14 @@ Public Class frmSpecifyFileContent
 	Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
 
 		' Saving must run before the DAL is closed below, because SaveSetup uses oMyDAL.
-		SaveSetup()
-
-        If Not oMyDAL Is Nothing Then
-            oMyDAL.Close()
-            oMyDAL = Nothing
-        End If
+		Try
+			SaveSetup()
+		Finally
+			If Not oMyDAL Is Nothing Then
+				oMyDAL.Close()
+				oMyDAL = Nothing
+			End If
+		End Try
 
 
 		Me.Hide()
@@ -113,6 +116,7 @@ Public Class frmSpecifyFileContent
 		bSIF_ID3Exists = False
 		bSIF_ID4Exists = False
 		bSIF_ID5Exists = False
+		aSIF_IDRows.Clear()
 
 		' A failed connection throws with the DAL's message, before any query runs.
 		oMyDAL = New valdeNia.DAL
@@ -123,7 +127,7 @@ Public Class frmSpecifyFileContent
 
 		bCreateEntries = False
 		' Counts this setup's rows. Any count other than 5 makes Load call CreateEntries, which
-		' inserts rows for SIF_ID 1 to 5.
+		' inserts the rows missing among SIF_ID 1 to 5.
 		sMySQL = "SELECT Count(*) AS Occurance FROM SpecifyImportFiles WHERE Company_ID = " & iCompany_ID.ToString & " AND FileSetup_ID = " & iFileSetup_ID.ToString
 
 		oMyDAL.SQL = sMySQL
@@ -144,10 +148,6 @@ Public Class frmSpecifyFileContent
 			Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oMyDAL.ErrorMessage)
 		End If
 
-		If bCreateEntries Then
-			CreateEntries()
-		End If
-
 		sMySQL = "SELECT SIF_ID, FileType, ServiceID FROM SpecifyImportFiles WHERE Company_ID = " & iCompany_ID.ToString & " AND FileSetup_ID = " & iFileSetup_ID.ToString & " ORDER BY SIF_Id"
 
 		oMyDAL.SQL = sMySQL
@@ -155,6 +155,7 @@ Public Class frmSpecifyFileContent
 		If oMyDAL.Reader_Execute(-1) Then
 			If oMyDAL.Reader_HasRows = True Then
 				Do While oMyDAL.Reader_ReadRecord
+                    aSIF_IDRows.Add(CInt(oMyDAL.Reader_GetString("SIF_ID", True)))
                     ' Rows with an empty ServiceID count as unused, and their controls stay blank.
                     If Not EmptyString(oMyDAL.Reader_GetString("ServiceID", True)) Then
                         ' SIF_ID selects which of the five slots the row fills.
@@ -191,6 +192,17 @@ Public Class frmSpecifyFileContent
 			Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & oMyDAL.ErrorMessage)
 		End If
 
+		' After the read, so that CreateEntries knows the slots that have a row.
+		If bCreateEntries Then
+			CreateEntries()
+		End If
+
+	End Sub
+	Private Sub frmSpecifyFileContent_Disposed(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Disposed
+		If Not oMyDAL Is Nothing Then
+			oMyDAL.Close()
+			oMyDAL = Nothing
+		End If
 	End Sub
 	''' <summary>
 	''' Maps a stored file type code to its combo position. The order must match the Items.Add order
@@ -285,14 +297,15 @@ Public Class frmSpecifyFileContent
 
 	End Function
 	''' <summary>
-	''' Inserts one row per slot with only the keys set, so FileType and ServiceID start empty. A
-	''' row count other than 1 raises error 34222.
+	''' Inserts a row for each slot that has none (aSIF_IDRows), with only the keys set, so FileType
+	''' and ServiceID start empty. A row count other than 1 raises error 34222.
 	''' </summary>
 	Public Sub CreateEntries()
 		Dim iCounter As Integer
 
 
 		For iCounter = 1 To 5
+			If aSIF_IDRows.Contains(iCounter) Then Continue For
 			sMySQL = "INSERT INTO SpecifyImportFiles(Company_ID, FileSetup_ID, SIF_ID) "
 			sMySQL = sMySQL & "VALUES(" & iCompany_ID.ToString & ", " & iFileSetup_ID.ToString & ", "
 			sMySQL = sMySQL & iCounter.ToString & ")"
