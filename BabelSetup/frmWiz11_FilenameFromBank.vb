@@ -111,10 +111,11 @@ Friend Class frmWiz11_FilenameFromBank
 
         ' An empty result leaves the text box unchanged.
         If Len(sName) > 0 Then
-            ' A result with no dot is taken as a folder, so the saved file name is appended. The
-            ' doubled separator is collapsed, so "C:\in\" & "\bank.txt" becomes "C:\in\bank.txt".
-            If InStr(sName, ".") = 0 Then
-                txtFilename1.Text = Replace(sName & sFilter, "\\", "\")
+            ' A result with no dot, or an existing folder, is taken as a folder, so the saved
+            ' file name is appended. The doubled separator is collapsed, so "C:\in\" &
+            ' "\bank.txt" becomes "C:\in\bank.txt".
+            If InStr(sName, ".") = 0 OrElse System.IO.Directory.Exists(sName) Then
+                txtFilename1.Text = Microsoft.VisualBasic.Left(sName, 1) & Replace(Mid(sName & sFilter, 2), "\\", "\")
             Else
                 txtFilename1.Text = sName
             End If
@@ -140,8 +141,8 @@ Friend Class frmWiz11_FilenameFromBank
         sName = vb_Utils.BrowseForFilesOrFolders(txtFilename2.Text, Me, LRS(60010), True)
 
         If Len(sName) > 0 Then
-            If InStr(sName, ".") = 0 Then
-                txtFilename2.Text = Replace(sName & sFilter, "\\", "\")
+            If InStr(sName, ".") = 0 OrElse System.IO.Directory.Exists(sName) Then
+                txtFilename2.Text = Microsoft.VisualBasic.Left(sName, 1) & Replace(Mid(sName & sFilter, 2), "\\", "\")
             Else
                 txtFilename2.Text = sName
             End If
@@ -166,8 +167,8 @@ Friend Class frmWiz11_FilenameFromBank
         sName = vb_Utils.BrowseForFilesOrFolders(txtFilename3.Text, Me, LRS(60010), True)
 
         If Len(sName) > 0 Then
-            If InStr(sName, ".") = 0 Then
-                txtFilename3.Text = Replace(sName & sFilter, "\\", "\")
+            If InStr(sName, ".") = 0 OrElse System.IO.Directory.Exists(sName) Then
+                txtFilename3.Text = Microsoft.VisualBasic.Left(sName, 1) & Replace(Mid(sName & sFilter, 2), "\\", "\")
             Else
                 txtFilename3.Text = sName
             End If
