@@ -32,7 +32,7 @@ Friend Class frmWiz12_FormatToAccount
 
         txtFlere.Visible = True
         If InStr(lstFormats.Text, "*") > 0 Then
-            sText = Mid(lstFormats.Text, InStr(lstFormats.Text, "*"), 2)
+            sText = RTrim(VB.Left(lstFormats.Text, InStr(lstFormats.Text, "*") - 1))
             lstFormats.Text = sText
         Else
             sText = lstFormats.Text & " *" & Trim(txtFlere.Text)
@@ -59,7 +59,10 @@ Friend Class frmWiz12_FormatToAccount
 
 
     Private Sub txtFlere_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtFlere.TextChanged
-        lstFormats.Text = lstFormats.Text & " *" & Trim(txtFlere.Text)
+        Dim sBase As String
+        sBase = lstFormats.Text
+        If InStr(sBase, " *") > 0 Then sBase = VB.Left(sBase, InStr(sBase, " *") - 1)
+        lstFormats.Text = sBase & " *" & Trim(txtFlere.Text)
     End Sub
     Private Sub CmdBack_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdBack.Click
 
