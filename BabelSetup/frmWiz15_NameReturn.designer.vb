@@ -212,7 +212,7 @@
 		Me.lblLine1.Size = New System.Drawing.Size(595, 1)
 		Me.lblLine1.TabIndex = 80
 		Me.lblLine1.Text = "Label1"
-		Me.AcceptButton = Me.cmdLog
+		Me.AcceptButton = Me.CmdFinish
 		Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
 		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
 		Me.BackColor = System.Drawing.SystemColors.Control
