@@ -76,11 +76,11 @@ Friend Class frmWiz4_FilenameAccount
 		
 		sPath = vb_Utils.BrowseForFilesOrFolders(Me.txtFromInternal.Text, Me, LRS(60054), True)
 		If Len(sPath) > 0 Then
-			' Any dot in the returned path makes it count as a file, so a folder whose name has a
-			' dot is used as it stands.
-			If InStr(sPath, ".") = 0 Then
+			' A path without a dot, or an existing folder, counts as a folder and is given the old
+			' file name.
+			If InStr(sPath, ".") = 0 OrElse System.IO.Directory.Exists(sPath) Then
 				'This is a folder
-				Me.txtFromInternal.Text = Replace(sPath & sOldString, "\\", "\")
+				Me.txtFromInternal.Text = VB.Left(sPath, 1) & Replace(Mid(sPath & sOldString, 2), "\\", "\")
 			Else
 				Me.txtFromInternal.Text = sPath
 			End If
