@@ -9,7 +9,7 @@ Friend Class frmWiz5_FormatToBank
 		Dim Slutten As String
 		txtFlere.Visible = True
 		If InStr(lstFormats.Text, "*") > 0 Then
-			Slutten = Mid(lstFormats.Text, InStr(lstFormats.Text, "*"), 2)
+			Slutten = RTrim(Microsoft.VisualBasic.Left(lstFormats.Text, InStr(lstFormats.Text, "*") - 1))
 			lstFormats.Text = Slutten
 		Else
 			Slutten = lstFormats.Text & " *" & Trim(txtFlere.Text)
@@ -54,7 +54,11 @@ Friend Class frmWiz5_FormatToBank
 	End Sub
 	
 	Private Sub txtFlere_TextChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtFlere.TextChanged
-		lstFormats.Text = lstFormats.Text & " *" & Trim(txtFlere.Text)
+		If InStr(lstFormats.Text, "*") > 0 Then
+			lstFormats.Text = RTrim(Microsoft.VisualBasic.Left(lstFormats.Text, InStr(lstFormats.Text, "*") - 1)) & " *" & Trim(txtFlere.Text)
+		Else
+			lstFormats.Text = lstFormats.Text & " *" & Trim(txtFlere.Text)
+		End If
 	End Sub
 	
 	Private Sub CmdBack_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdBack.Click
