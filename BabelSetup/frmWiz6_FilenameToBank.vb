@@ -60,11 +60,15 @@ Friend Class frmWiz6_FilenameToBank
         ' 04.01.06
         sFilename = BrowseForFilesOrFolders(txtToBank.Text, Me, LRS(60010), True)
         If Len(sFilename) > 0 Then
-            ' A result without "." is taken as a folder only. "D:\" plus "\pay.txt" becomes
-            ' "D:\\pay.txt", which Replace collapses to "D:\pay.txt".
-            If InStr(sFilename, ".") = 0 Then
+            ' A result without ".", or an existing folder, is taken as a folder only. "D:\" plus
+            ' "\pay.txt" gives "D:\pay.txt", as the doubled backslash at the join is dropped.
+            If InStr(sFilename, ".") = 0 OrElse System.IO.Directory.Exists(sFilename) Then
                 ' only a path, no file
-                txtToBank.Text = Replace(sFilename & sPath, "\\", "\")
+                If Microsoft.VisualBasic.Right(sFilename, 1) = "\" Then
+                    txtToBank.Text = sFilename & Mid(sPath, 2)
+                Else
+                    txtToBank.Text = sFilename & sPath
+                End If
             Else
                 txtToBank.Text = sFilename
             End If
