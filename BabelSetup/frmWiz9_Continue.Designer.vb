@@ -53,7 +53,6 @@ Partial Class frmWiz9_Continue
 		CType(Me.Image1, System.ComponentModel.ISupportInitialize).BeginInit()
 		Me.SuspendLayout()
 		Me.optEnd.BackColor = System.Drawing.SystemColors.Window
-		Me.optEnd.Checked = True
 		Me.optEnd.Cursor = System.Windows.Forms.Cursors.Default
 		Me.optEnd.ForeColor = System.Drawing.SystemColors.ControlText
 		Me.optEnd.Location = New System.Drawing.Point(200, 136)
@@ -130,6 +129,7 @@ Partial Class frmWiz9_Continue
 		Me.CmdFinish.Text = "F&ullfør"
 		Me.CmdFinish.UseVisualStyleBackColor = False
 		Me.CmdFinish.Visible = False
+		Me.optEnd.Checked = True
 		Me.CmdHelp.BackColor = System.Drawing.SystemColors.Control
 		Me.CmdHelp.Cursor = System.Windows.Forms.Cursors.Default
 		Me.CmdHelp.ForeColor = System.Drawing.SystemColors.ControlText
