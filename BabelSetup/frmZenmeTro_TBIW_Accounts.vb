@@ -28,6 +28,8 @@ Friend Class frmZenmeTro_TBIW_Accounts
 		' The company is always 1. It is put into the SQL unquoted, as a number.
 		iCompany_ID = "1"
 
+		Try
+
 		sMySQL = "SELECT * From Filesetup"
 		oMyDal = New valdeNia.DAL
 		oMyDal.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
@@ -141,10 +143,10 @@ Friend Class frmZenmeTro_TBIW_Accounts
 												If oMySQLDal.RecordsAffected = 1 Then
 													'OK
 												Else
-													Throw New Exception("Error when Inserting into ClientFormat!" & vbCrLf & oMyDal.ErrorMessage)
+													Throw New Exception("Error when Inserting into ClientFormat!" & vbCrLf & oMySQLDal.ErrorMessage)
 												End If
 											Else
-												Throw New Exception(LRSCommon(45002) & vbCrLf & oMyDal.ErrorMessage)
+												Throw New Exception(LRSCommon(45002) & vbCrLf & oMySQLDal.ErrorMessage)
 											End If
 
 										End If
@@ -170,10 +172,10 @@ Friend Class frmZenmeTro_TBIW_Accounts
 							.lblContractNo.Visible = False
 							.txtContractNo.Visible = False
 							.cmdOCRSettings.Visible = False
-							.lblAccountCountryCode.Left = 2865
-							.lblAccountCountryCode.Top = 3135
-							.txtAccountCountryCode.Left = 5265
-							.txtAccountCountryCode.Top = 3090
+							.lblAccountCountryCode.Left = VB6.TwipsToPixelsX(2865)
+							.lblAccountCountryCode.Top = VB6.TwipsToPixelsY(3135)
+							.txtAccountCountryCode.Left = VB6.TwipsToPixelsX(5265)
+							.txtAccountCountryCode.Top = VB6.TwipsToPixelsY(3090)
 							.lblAccountCountryCode.Visible = True
 							.txtAccountCountryCode.Visible = True
 
@@ -185,13 +187,10 @@ Friend Class frmZenmeTro_TBIW_Accounts
 							.txtSWIFTAdr.Text = vbNullString
 
 						End With
-						Me.frmAccountDetail.Show()
-						' 04.01.2021 - Added test below:
-						' If not inputed values in frmaccountDetail, write the new account
-						' to database already here:
-						If Not Me.frmAccountDetail.AnythingChanged Then
-							SaveAccountInfo(False)
-						End If
+						Me.frmAccountDetail.ShowDialog()
+						' The new account is written with the values input in frmaccountDetail, or
+						' empty when none were input.
+						SaveAccountInfo(True)
 
 					End If
 				End If
@@ -200,6 +199,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 			Throw New Exception("Unable to add client! - Error in oMyDal.Reader_Execute()" & vbCrLf & oMyDal.ErrorMessage)
 		End If
 
+		Finally
 		If Not oMyDal Is Nothing Then
 			oMyDal.Close()
 			oMyDal = Nothing
@@ -208,6 +208,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 			oMySQLDal.Close()
 			oMySQLDal = Nothing
 		End If
+		End Try
 	End Sub
 
 	Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
@@ -307,6 +308,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 			Throw New Exception(oMyDal.ErrorMessage)
 		End If
 
+		Try
 		With Me.frmAccountDetail
 			If Not bNewAccount Then
 				sSQL = "UPDATE Account SET "
@@ -392,6 +394,8 @@ Friend Class frmZenmeTro_TBIW_Accounts
 
 					If oMyDal.Reader_HasRows Then
 						While oMyDal.Reader_ReadRecord
+							' Account_ID is numbered per client; only client 1's row is the new one.
+							If oMyDal.Reader_GetString("Client_ID") <> "1" Then Continue While
 							listitem = New _MyListBoxItem("", 0)
 							listitem.ItemString = vb_Utils.PadRight(oMyDal.Reader_GetString("Account"), 100, " ") & vbTab & oMyDal.Reader_GetString("GLAccount") & vbTab & oMyDal.Reader_GetString("GLResultsAccount") & vbTab & oMyDal.Reader_GetString("ConvertedAccount") & vbTab & oMyDal.Reader_GetString("ContractNo") & vbTab & oMyDal.Reader_GetString("AvtaleGiroID") & vbTab & oMyDal.Reader_GetString("SWIFTAddr") & vbTab & oMyDal.Reader_GetString("AccountCountryCode") & vbTab & oMyDal.Reader_GetString("CurrencyCode") & vbTab & oMyDal.Reader_GetString("DebitAccountCountryCode") & vbTab & oMyDal.Reader_GetString("Client_ID")
 							listitem.ItemData = CInt(oMyDal.Reader_GetString("Account_ID"))
@@ -403,11 +407,13 @@ Friend Class frmZenmeTro_TBIW_Accounts
 			End If
 
 		End With
+		Finally
 
 		If oMyDal IsNot Nothing Then
 			oMyDal.Close()
 			oMyDal = Nothing
 		End If
+		End Try
 
 
 	End Sub
