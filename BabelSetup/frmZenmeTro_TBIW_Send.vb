@@ -84,12 +84,12 @@ Friend Class frmZenmeTro_TBIW_Send
         fil = vb_Utils.BrowseForFilesOrFolders(Me.txtAccountsPath.Text, Me, lrs_Setup.LRS(60010), False) 'Legger inn ledetekst
 
         If Len(fil) > 0 Then
-            ' A result with no dot is taken as a folder. Picking "D:\New" with the earlier
-            ' "\*.txt" gives "D:\New\*.txt", and the Replace collapses the doubled backslash when
-            ' the folder already ends in one.
-            If InStr(fil, ".") = 0 Then
+            ' A result with no dot, or an existing folder, is taken as a folder. Picking "D:\New"
+            ' with the earlier "\*.txt" gives "D:\New\*.txt", and the Replace collapses the doubled
+            ' backslash when the folder already ends in one.
+            If InStr(fil, ".") = 0 OrElse System.IO.Directory.Exists(fil) Then
                 'User has only chosen a folder, make new textbox using the fil "\*.*" added to the chosen folder
-                Me.txtAccountsPath.Text = Replace(fil & directory, "\\", "\")
+                Me.txtAccountsPath.Text = VB.Left(fil, 1) & Replace(Mid(fil & directory, 2), "\\", "\")
             Else
                 Me.txtAccountsPath.Text = fil
             End If
@@ -111,9 +111,9 @@ Friend Class frmZenmeTro_TBIW_Send
         fil = vb_Utils.BrowseForFilesOrFolders(Me.txtFromInternal.Text, Me, lrs_Setup.LRS(60010), True) 'Legger inn ledetekst
 
         If Len(fil) > 0 Then
-            If InStr(fil, ".") = 0 Then
+            If InStr(fil, ".") = 0 OrElse System.IO.Directory.Exists(fil) Then
                 'User has only chosen a folder, make new textbox using the fil "\*.*" added to the chosen folder
-                Me.txtFromInternal.Text = Replace(fil & directory, "\\", "\")
+                Me.txtFromInternal.Text = VB.Left(fil, 1) & Replace(Mid(fil & directory, 2), "\\", "\")
             Else
                 Me.txtFromInternal.Text = fil
             End If
@@ -135,9 +135,9 @@ Friend Class frmZenmeTro_TBIW_Send
         fil = vb_Utils.BrowseForFilesOrFolders(Me.txtToBank.Text, Me, lrs_Setup.LRS(60010), True) 'Legger inn ledetekst
 
         If Len(fil) > 0 Then
-            If InStr(fil, ".") = 0 Then
+            If InStr(fil, ".") = 0 OrElse System.IO.Directory.Exists(fil) Then
                 'User has only chosen a folder, make new textbox using the fil "\*.*" added to the chosen folder
-                Me.txtToBank.Text = Replace(fil & directory, "\\", "\")
+                Me.txtToBank.Text = VB.Left(fil, 1) & Replace(Mid(fil & directory, 2), "\\", "\")
             Else
                 Me.txtToBank.Text = fil
             End If
@@ -182,7 +182,7 @@ Friend Class frmZenmeTro_TBIW_Send
             MsgBox(lrs_Setup.LRS(60308), MsgBoxStyle.Exclamation, "PelnoVik")
         ElseIf InStr(Me.txtAccountsPath.Text, "\\") = 0 And InStr(Me.txtAccountsPath.Text, ":\") = 0 Then
             MsgBox(lrs_Setup.LRS(60309), MsgBoxStyle.Exclamation, "PelnoVik")
-        ElseIf InStr(Me.txtBackupPath.Text, "\\") = 0 And InStr(Me.txtBackupPath.Text, ":\") = 0 Then
+        ElseIf chkBackup.CheckState = 1 And InStr(Me.txtBackupPath.Text, "\\") = 0 And InStr(Me.txtBackupPath.Text, ":\") = 0 Then
             MsgBox(lrs_Setup.LRS(60310), MsgBoxStyle.Exclamation, "PelnoVik")
         ElseIf InStr(Me.txtFromInternal.Text, "\*.*") > 0 Then
             MsgBox(lrs_Setup.LRS(60421), MsgBoxStyle.Exclamation, "PelnoVik")
