@@ -66,7 +66,9 @@ Module lrs_Setup
                 ' compare that whole string, so a file holding '406' followed by a line break
                 ' matches none of the codes. The file is then ignored for language choice, yet its
                 ' content stays cached and is not read again.
-                sLanguageName = oFile.ReadAll
+                If Not oFile.AtEndOfStream Then
+                    sLanguageName = oFile.ReadAll
+                End If
                 oFile.Close()
                 oFile = Nothing
                 oFS = Nothing
@@ -3955,7 +3957,7 @@ Module lrs_Setup
             Case Is = 60643
                 sNorwegian = "Filen %1 er ikke en billedfil. Filen skal være en 16 bit .bmp eller .ico-fil. Vennligst bruk en annen fil."
                 sEnglish = "The file %1 is not a graphicsfile. The file needs to be a 16 bit .mpg or .ico file. Please use another file."
-                sSwedish = "Filen% 1 är inte en bildfil. Filen ska vara en 16 bit .bmp eller .ico-fil. Vänligen använd en annan fil."
+                sSwedish = "Filen %1 är inte en bildfil. Filen ska vara en 16 bit .bmp eller .ico-fil. Vänligen använd en annan fil."
                 sDanish = "Filen %1 er ikke en billedfil. Filen skal være en 16 bit .bmp eller .ico-fil. Anvend venligst en anden fil."
 
             Case Is = 60644
