@@ -131,7 +131,7 @@ Public Class EvdemexUpdate
     End Property
     ''' <summary>
     ''' Assigning a logger turns logging on, and nothing turns it off again. Logging also decides
-    ''' whether RequestToken rethrows its errors.
+    ''' which error text RequestToken rethrows.
     ''' </summary>
     Public WriteOnly Property BabelLog() As vbLog.vbLogging
         Set(ByVal Value As vbLog.vbLogging)
@@ -296,14 +296,14 @@ Public Class EvdemexUpdate
                     If bLog Then
                         oBabelLog.Heading = "Ordremodul ERROR: "
                         oBabelLog.AddLogEvent("Function: EvdemexUpdate.DoTheUpdate " & vbCrLf &
-                                              "Feil ved kjøring mot endepunkt: " & sEndPoint & vbCrLf &
+                                              "Feil ved kjøring, steg: " & sExportStatus & vbCrLf &
                                               "Exception: " & vbCrLf & ex.Message & vbCrLf &
                                               "Inner Exception: " & vbCrLf & sInner,
                                               vbLog.vbLogging.enumLogLevel.Normal)
                     End If
                 End If
                 Throw New Exception("Function: EvdemexUpdate.DoTheUpdate " & vbCrLf &
-                                    "Feil ved kjøring mot endepunkt: " & sEndPoint & vbCrLf &
+                                    "Feil ved kjøring, steg: " & sExportStatus & vbCrLf &
                                     "Exception: " & vbCrLf & ex.Message & vbCrLf &
                                     "Inner Exception: " & vbCrLf & sInner)
             Else
@@ -393,8 +393,8 @@ Public Class EvdemexUpdate
         Dim sScope As String = System.Configuration.ConfigurationSettings.AppSettings.Item("Patent_Scope")
 
 
-        ' Without logging, an exception in this block is not rethrown, and the method returns
-        ' whatever response holds, which may be Nothing. The caller then sees Token as Nothing.
+        ' An exception in this block is always rethrown. Without logging it carries the original
+        ' exception as its inner exception.
         Try
 
             Dim oRequestClient As New OAuth2Client(New Uri(TokenEndpoint),
@@ -406,13 +406,13 @@ Public Class EvdemexUpdate
                 MsgBox("Dannet oRequestClient")
             End If
 
-            ' If either the user or the password is empty, the fixed fallback account below is
-            ' used instead of LoginUser and LoginPassWord.
+            ' If either the user or the password is empty, no token is requested and an
+            ' exception is thrown.
             If sLoginUser = "" Or sLoginPassWord = "" Then
                 If bShowMessage Then
-                    MsgBox("Skal benytte standard testpålogging.")
+                    MsgBox("Mangler brukernavn eller passord.")
                 End If
-                response = oRequestClient.RequestResourceOwnerPasswordAsync("test.user@mail.example", "PLACEHOLDER_PASSWORD", sScope).Result
+                Throw New Exception("Function: EvdemexUpdate.RequestToken. " & vbCrLf & "LoginUser og LoginPassWord må ha verdi.")
             Else
                 If bShowMessage Then
                     MsgBox("Skal logge på med bruker: " & sLoginUser & "  Passord: " & sLoginPassWord)
@@ -431,6 +431,9 @@ Public Class EvdemexUpdate
 
             If bShowMessage Then
                 MsgBox("Skal lage nyclient.")
+            End If
+            If oClient IsNot Nothing Then
+                oClient.Dispose()
             End If
             oClient = New HttpClient
             If bShowMessage Then
@@ -499,6 +502,8 @@ Public Class EvdemexUpdate
                     Throw New Exception("Function: EvdemexUpdate.RequestToken. " & vbCrLf &
                                     "Feil ved kjøring av RequestResourceOwnerPasswordAsync, se logg for mer detaljer.")
                 End If
+            Else
+                Throw New Exception("Function: EvdemexUpdate.RequestToken. " & vbCrLf & ex.Message, ex)
             End If
         End Try
 
