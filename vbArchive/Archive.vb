@@ -186,6 +186,21 @@ Public Class Archive
 								Throw New Exception(LRSCommon(45002) & oMyArchiveSelectDAL.ErrorMessage)
 							End If
 						End If
+						If Not bPaymentExists And Not bBatchExists Then
+							sMySQL = "SELECT Batch_ID FROM " & sOwner & "Batch WHERE Company_ID = " & sCompanyID
+							sMySQL = sMySQL & " AND Babelfile_ID = " & oBabelFile.Index.ToString
+							sMySQL = sMySQL & " AND Batch_ID = " & oBatch.Index.ToString
+							oMyArchiveSelectDAL.SQL = sMySQL
+							If oMyArchiveSelectDAL.Reader_Execute Then
+								If oMyArchiveSelectDAL.Reader_HasRows Then
+									bBatchExists = True
+								End If
+								Do While oMyArchiveSelectDAL.Reader_ReadRecord
+								Loop
+							Else
+								Throw New Exception(LRSCommon(45002) & oMyArchiveSelectDAL.ErrorMessage)
+							End If
+						End If
 					End If
 
 					If bInsertOK Then
@@ -656,7 +671,7 @@ CreateArchiveDBError:
 		If oMyArchiveSelectDAL.Reader_Execute Then
 			If oMyArchiveSelectDAL.Reader_HasRows Then
 				Do While oMyArchiveSelectDAL.Reader_ReadRecord
-					RetrievelastUsedBabelFile_ID = CLng(oMyArchiveSelectDAL.Reader_GetString("BabelFile_ID", True))
+					RetrievelastUsedBabelFile_ID = CLng(Val(oMyArchiveSelectDAL.Reader_GetString("BabelFile_ID", True)))
 				Loop
 			Else
 				RetrievelastUsedBabelFile_ID = 0
@@ -874,7 +889,7 @@ UpdateBalancesForMiderel_Error:
 		If oMyArchiveSelectDAL.Reader_Execute Then
 			If oMyArchiveSelectDAL.Reader_HasRows Then
 				Do While oMyArchiveSelectDAL.Reader_ReadRecord
-					sOldEndDate = oMyArchiveSelectDAL.Reader_GetString("EndDate", True)
+					sOldEndDate = oMyArchiveSelectDAL.Reader_GetString("Date", True)
 					dTemp = StringToDate(oMyArchiveSelectDAL.Reader_GetString("Date", True))
 					' New startdate is the day after the balance date
 					dStartDate = System.DateTime.FromOADate(dTemp.ToOADate + 1)
