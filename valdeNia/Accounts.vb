@@ -15,6 +15,9 @@ Public Class Accounts
 		
 		'set the properties passed into the method
 		sKey = Str((mCol.Count + 1))
+		Do While mCol.Contains(sKey)
+			sKey = Str(CDbl(sKey) + 1)
+		Loop
 		' sKey is ByRef and overwritten above, so any key passed in is ignored and the caller's
 		' variable receives the generated one. Str puts a leading space before positive numbers:
 		' the third member gets key " 3", which string lookups must match, while CDbl still reads
@@ -22,8 +25,8 @@ Public Class Accounts
 		If Len(sKey) = 0 Then
 			mCol.Add(objNewMember)
 		Else
-			' After a Remove, Count + 1 can equal a key still held, and Collection.Add then
-			' throws.
+			' After a Remove, Count + 1 can equal a key still held, so the loop above moves
+			' on to the next free number.
 			mCol.Add(objNewMember, sKey)
             objNewMember.Index = CDbl(sKey)
         End If
