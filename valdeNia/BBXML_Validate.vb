@@ -120,10 +120,13 @@ Public Class BBXML_Validate
 
         aValidationError.Clear()
         ' Add the following line at the point in the code that initiates the process:
-        While reader.Read()
-        End While
-        reader.Close()
-        reader = Nothing
+        Try
+            While reader.Read()
+            End While
+        Finally
+            reader.Close()
+            reader = Nothing
+        End Try
 
     End Sub
     Private Sub BB_XMLReaderSettingsValidationEventHandler(ByVal sender As Object, _
