@@ -54,7 +54,7 @@ Module BabelError
 
         ' -2147221504 is vbObjectError. The id is added to it, so id 8001 raises number
         ' -2147213503. The line number is only added when iLineNo > 0.
-        Err.Raise(-2147221504 + lId, , sId & ": " & LRS(64001, Nothing, Nothing, Nothing) & vbCrLf & sErrText & vbCr & LRS(64002, Nothing, Nothing, Nothing) & vbCrLf & sFormat & vbCr & LRS(64003, Nothing, Nothing, Nothing) & vbCrLf & sFilename & vbCr & IIf(iLineNo > 0, LRS(64004, Nothing, Nothing, Nothing) & vbTab & Str(iLineNo) & vbCr, "") & LRS(64004, Nothing, Nothing, Nothing) & vbCr & sRecord)
+        Err.Raise(-2147221504 + lId, , sId & ": " & LRS(64001, Nothing, Nothing, Nothing) & vbCrLf & sErrText & vbCr & LRS(64002, Nothing, Nothing, Nothing) & vbCrLf & sFormat & vbCr & LRS(64003, Nothing, Nothing, Nothing) & vbCrLf & sFilename & vbCr & IIf(iLineNo > 0, LRS(64005, Nothing, Nothing, Nothing) & vbTab & Str(iLineNo) & vbCr, "") & LRS(64004, Nothing, Nothing, Nothing) & vbCr & sRecord)
 
     End Sub
     ''' <summary>
