@@ -90,7 +90,7 @@ Partial Public Class BabelExport
             If fs.FileExists(sFILE_Name) Then
                 retValue = vb_Utils.CheckFile(sFILE_Name, vb_Utils.ErrorMessageType.Dont_Show, "FILE_Delete")
                 ' CheckFile codes above 50 are errors. Any of them ends with False and no delete,
-                ' even when the read-only attribute was cleared.
+                ' unless the read-only attribute was cleared.
                 If retValue > 50 Then
                     If retValue = 52 Then
                         '52	File is Read-only
@@ -116,7 +116,12 @@ Partial Public Class BabelExport
                         Err.Raise(30023, "FILE_Delete", "CreateBackup:" & vbCrLf & "30023 " & LRSCommon(30023, sFILE_Name))
                     End If
 
-                    FILE_Delete = False
+                    If retValue <= 50 Then
+                        fs.DeleteFile(sFILE_Name, False)
+                        FILE_Delete = True
+                    Else
+                        FILE_Delete = False
+                    End If
                 Else
                     fs.DeleteFile(sFILE_Name, False)
                     FILE_Delete = True
@@ -265,9 +270,9 @@ Partial Public Class BabelExport
             fsTempFile = fs.OpenTextFile(sTempFilename, 1, False)
             fsFileOut = fs.CreateTextFile(sFilenameOut, True, False)
 
-            ' Copies up to and including line lngetLines - iNoofLinesInEndRecord of the old file.
+            ' Copies the lines before line lngetLines - iNoofLinesInEndRecord of the old file.
             ' TextStream.Line is 1-based and counts the next line to be read.
-            While fsTempFile.Line <= lngetLines - iNoofLinesInEndRecord
+            While fsTempFile.Line < lngetLines - iNoofLinesInEndRecord
                 sLine = fsTempFile.ReadLine
                 fsFileOut.WriteLine(sLine)
             End While
@@ -622,7 +627,7 @@ errUSPrepare:
                             End If
                         Next oInvoice
                         ' The Doubles are compared exactly, so a difference of any size adds the
-                        ' adjustment invoices. For example, a payment of 10502 against invoice
+                        ' adjustment invoice. For example, a payment of 10502 against invoice
                         ' totals of 10500 posts 2.
                         If oPayment.MON_InvoiceAmount <> nInvoiceTotal Then
                             ' Øredifferanse
@@ -630,7 +635,6 @@ errUSPrepare:
                             oInvoice = oPayment.Invoices.Add("")
                             oInvoice.MON_InvoiceAmount = oPayment.MON_InvoiceAmount - nInvoiceTotal
 
-                            oInvoice = oPayment.Invoices.Add("")
                             oInvoice.MATCH_Final = True
                             oInvoice.MATCH_Matched = True
                             oInvoice.MATCH_Original = False
@@ -642,8 +646,8 @@ errUSPrepare:
                             oToFreeText = oInvoice.Freetexts.Add("")
                             oToFreeText.Qualifier = 3
                             oToFreeText.Text = "Øredifferanse"
+                            oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnGL
                         End If
-                        oInvoice.MATCH_MatchType = BabelFiles.MatchType.MatchedOnGL
 
                     End If
                 Next oPayment
