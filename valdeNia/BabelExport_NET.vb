@@ -137,7 +137,7 @@ Partial Public Class BabelExport
                                     oPayment.Invoices(i).Exported = False
                                 End If
                             Next i
-                            oPayment.Exported = False
+                            If oPayment.Invoices.Count > 0 Then oPayment.Exported = False
                             ' Set even if this payment held no invoice with Extra1
                             ' TILPREDATOR. From here on every flagged invoice in later
                             ' payments of this file is removed, so none of them keeps the
@@ -172,6 +172,9 @@ Partial Public Class BabelExport
             For Each oBatch In oBabelFile.Batches
                 oBatch.I_Branch = "FENVIREX"
                 oBatch.StatusCode = "00"
+                For Each oPayment In oBatch.Payments
+                    oPayment.Exported = True
+                Next oPayment
                 For Each oPayment In oBatch.Payments
                     oPayment.StatusCode = "00"
                     If oPayment.ExtraD1 = "TILPREDATORTELEPAY" Then
@@ -218,7 +221,7 @@ Partial Public Class BabelExport
                         bContinue = True
                         ' Only the first matching payment per batch is prepared. This loop
                         ' never reaches later payments in the batch, so they keep their
-                        ' previous StatusCode and Exported values.
+                        ' previous StatusCode and stay marked exported from the pass above.
                         Exit For
                     Else
                         ' Every payment before the transfer payment in the batch is kept out
@@ -438,10 +441,12 @@ Partial Public Class BabelExport
                 Else
                     sExtension = ".Dat"
                 End If
-                For Each oClientOUT In oFileSetupOUT.Clients
-                    For Each oAccountOUT In oClientOUT.Accounts
+                If Not oFileSetupOUT Is Nothing Then
+                    For Each oClientOUT In oFileSetupOUT.Clients
+                        For Each oAccountOUT In oClientOUT.Accounts
+                        Next
                     Next
-                Next
+                End If
                 'End: Begin to creata return payment file
 
                 If NoBackPayments = True Then
