@@ -146,8 +146,7 @@ Partial Public Class BabelFile
                 GC.Collect()
                 If bXMLIsCompressed = False Then
                     ' Encoding.ASCII turns every byte above 127 into '?', so the content is
-                    ' expected to be plain ASCII. The same applies when the document is loaded
-                    ' below.
+                    ' expected to be plain ASCII. The document loaded below is read as UTF-8.
                     sTmp = System.Text.Encoding.ASCII.GetString(baXMLContent)
                 End If
                 'Special extraction of signed XML
@@ -187,7 +186,7 @@ Partial Public Class BabelFile
                     If bXMLIsCompressed Then
                         oXMLDocument.LoadXml(sTmp)
                     Else
-                        oXMLDocument.LoadXml(System.Text.Encoding.ASCII.GetString(baXMLContent))
+                        oXMLDocument.LoadXml(System.Text.Encoding.UTF8.GetString(baXMLContent))
                     End If
                 Else
                     oXMLDocument.Load(sFilenameIn)
@@ -584,6 +583,9 @@ Partial Public Class BabelFile
                                             Exit For
                                         End If
                                     Next oClient
+                                    If Not bFoundClient Then
+                                        oClient = Nothing
+                                    End If
                                 End If
                             End If
 
@@ -607,10 +609,10 @@ Partial Public Class BabelFile
                                     sMySQL = "Select P.Description, P.KID FROM PatternGroup PG, Pattern P WHERE PG.Company_ID = 1 AND PG.Company_ID = P.Company_ID "
                                     sMySQL = sMySQL & "AND PG.DBProfile_ID = P.DBProfile_ID AND PG.PatternGroup_ID = P.PatternGroup_ID "
                                     ' iClient_ID is an Integer, so only its digits go into the SQL
-                                    ' text. If no client was found, it still holds the last found
-                                    ' ID, or -1.
+                                    ' text. It is the ID of the client found for this account.
                                     sMySQL = sMySQL & " AND P.Client_ID = " & iClient_ID.ToString & " AND PG.Name = 'STRUKTURERING'"
                                     iNoOfStructureAccounts = -1
+                                    Erase sKeysAndValues
                                     oDAL.SQL = sMySQL
                                     ' If no rows are returned, iNoOfStructureAccounts stays -1 and
                                     ' structuring is skipped for this client.
