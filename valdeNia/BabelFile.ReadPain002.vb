@@ -104,7 +104,7 @@ Partial Public Class BabelFile
                             ' collection is used, and Item(0) throws if the file holds none.
                             impexpcertificatecollection.Import(sPrivateKey, sPWD, Security.Cryptography.X509Certificates.X509KeyStorageFlags.DefaultKeySet)
                             impexpcertificate = impexpcertificatecollection.Item(0)
-                            If VerifySignedXML(sFilenameIn, impexpcertificate) Then
+                            If Not VerifySignedXML(sFilenameIn, impexpcertificate) Then
                                 Throw New valdeNia.Payment.PaymentException(LRS(60226) & " (Pain.002)", Nothing, Nothing, Nothing, sFilenameIn)
                             End If
                         End If
@@ -149,9 +149,8 @@ Partial Public Class BabelFile
                     End If
                 End If
 
-                ' ASCII decoding turns every byte above 127 into "?", so the decoded XML is
-                ' expected to be plain ASCII.
-                oXmlDoc.LoadXml(System.Text.Encoding.ASCII.GetString(aBinaryContents))
+                ' The decoded payload is read as UTF-8 text.
+                oXmlDoc.LoadXml(System.Text.Encoding.UTF8.GetString(aBinaryContents))
 
             Else
                 oXmlDoc.Load(sFilenameIn)
@@ -188,6 +187,8 @@ Partial Public Class BabelFile
                 sMyString = ""
                 ' read up to 10000 characters
                 sMyString = oFile.Read(10000)
+                oFile.Close()
+                oFile = Nothing
 
                 lPosition = InStr(sMyString, "</Id><SchmeNm><Cd>BANK", CompareMethod.Text)
                 ' The opening tags are searched only in the text before the BANK scheme, so they
@@ -520,7 +521,7 @@ Partial Public Class BabelFile
                                         End If
                                         If sStatusTxLevel = "ACSP" Or sStatusTxLevel = "7" Then
                                             oPayment.StatusCode = "01"
-                                        ElseIf sStatusTxLevel = "ACCP" Then
+                                        ElseIf sStatusTxLevel = "ACCP" Or sStatusTxLevel = "01" Then
                                             oPayment.StatusCode = "01"
                                         Else
                                             sMyString = String.Empty
@@ -937,11 +938,9 @@ Partial Public Class BabelFile
                                                 oBatch.StatusCode = "99"
                                                 oPayment.StatusCode = "99"
                                             Else
-                                                oBatch.StatusCode = "99"
-                                                oPayment.StatusCode = "99"
+                                                oBatch.StatusCode = oNodeDbtr.InnerText
+                                                oPayment.StatusCode = oNodeDbtr.InnerText
                                             End If
-                                            oBatch.StatusCode = oNodeDbtr.InnerText
-                                            oPayment.StatusCode = oNodeDbtr.InnerText
 
                                             ' 21.06.2016 - added next, due to problems with assigning correct statuscode in Sparebank 1
                                             If oCargo.Bank = Bank.Sparebank1 Then
@@ -1124,10 +1123,13 @@ Partial Public Class BabelFile
                                         End If
 
                                     Else 'bx = False and bSeparateEachPayment = False
-                                        ' Only ACTC, ACCP and PDNG are accepted here; any other
-                                        ' TxSts raises 11041 and the whole import fails through
-                                        ' the Catch.
-                                        If oNodeDbtr.InnerText = "ACTC" Or oNodeDbtr.InnerText = "ACCP" Then
+                                        ' Without TxSts the batch takes the file's status. Only
+                                        ' ACTC, ACCP and PDNG are accepted here; any other TxSts
+                                        ' raises 11041 and the whole import fails through the
+                                        ' Catch.
+                                        If oNodeDbtr Is Nothing Then
+                                            oBatch.StatusCode = sStatusCode
+                                        ElseIf oNodeDbtr.InnerText = "ACTC" Or oNodeDbtr.InnerText = "ACCP" Then
                                             oBatch.ImportFormat = 90 ' From test of ING-Pain.002  21.04.2012
                                             oBatch.StatusCode = "01"
                                         ElseIf oNodeDbtr.InnerText = "PDNG" Then
