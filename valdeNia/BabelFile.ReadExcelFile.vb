@@ -273,6 +273,7 @@ Partial Public Class BabelFile
                 oTSin = oFSobject.OpenTextFile(sFileNameFreeText, Scripting.IOMode.ForReading, False, Scripting.Tristate.TristateFalse)
                 'We will save the text before we delete all lines, still saving what we allready have in oCargo.FreeText
                 oCargo.FreeText = oTSin.ReadAll
+                oTSin.Close()
             Else
                 MsgBox("Finner ikke filen " & sFileNameFreeText)
                 ' A missing file ends the function with Nothing after the message, before any
@@ -293,6 +294,7 @@ Partial Public Class BabelFile
                 ' The whole Ansvar file is kept as a single imported line on the cargo.
                 oImportedLine_Ansvar = Me.oCargo.ImportedLines.Add("")
                 oImportedLine_Ansvar.Text = oTSin.ReadAll()
+                oTSin.Close()
             Else
                 MsgBox("Finner ikke filen " & sAnsvarFile)
                 Exit Function
@@ -312,6 +314,7 @@ Partial Public Class BabelFile
                 oTSin = oFSobject.OpenTextFile(sFileNameFreeText, Scripting.IOMode.ForReading, False, Scripting.Tristate.TristateFalse)
                 'We will save the AP file
                 oCargo.FreeText = oTSin.ReadAll()
+                oTSin.Close()
             Else
                 MsgBox("Finner ikke filen " & sFileNameFreeText)
                 Exit Function
@@ -470,7 +473,7 @@ Partial Public Class BabelFile
                     Else
                         Throw New Exception("Fel vid beräkning av saldo! " & vbCrLf &
                         "Öppningsbalans " & Me.Batches.Item(1).MON_BalanceIN.ToString & vbCrLf &
-                        "Utgående balans: " & Me.Batches.Item(1).MON_BalanceOUT.ToString & vbCrLf &
+                        "Utgående balans: " & nCloseBalanceOUT.ToString & vbCrLf &
                         "Total sum transaktioner: " & nMON_InvoiceAmount.ToString)
                     End If
                 End If
