@@ -242,12 +242,16 @@ Partial Public Class BabelFile
                 If bContinue Then
                     MsgBox("No 'uttrekksnummer' was selected." & vbCrLf & vbCrLf & "PelnoVik avbrytes!", MsgBoxStyle.OkOnly, "PelnoVik avbrytes!")
                     ReadDatabase = "NORECORDS"
+                    If DB IsNot Nothing Then
+                        DB.Close()
+                        DB = Nothing
+                    End If
                     GoTo ExitTheFunction
                 End If
 
             End If
 
-            If Left(UCase(sSpecial), 19) = "MIDEREL LIV HENTDATA" Then
+            If Left(UCase(sSpecial), 20) = "MIDEREL LIV HENTDATA" Then
 
                 ' get latest date from table Parametere
                 ' 06.10.2016 - added filter for company_ID
@@ -284,13 +288,17 @@ Partial Public Class BabelFile
                     frmS.ShowDialog()
                     If frmS.bAbandon Then
                         ReadDatabase = "NORECORDS"
+                        If DB IsNot Nothing Then
+                            DB.Close()
+                            DB = Nothing
+                        End If
                         GoTo ExitTheFunction
                     End If
                     bHasExported = True
-                    sDate = Right(frmS.Text1.Text, 4) & Mid(frmS.Text1.Text, InStr(frmS.Text1.Text, ".") + 1, 2) & Left(frmS.Text1.Text, InStr(frmS.Text1.Text, ".") - 1)
+                    sDate = Right(frmS.Text1.Text, 4) & PadLeft(Split(frmS.Text1.Text, ".")(1), 2, "0") & PadLeft(Split(frmS.Text1.Text, ".")(0), 2, "0")
                     sDate = Regex.Replace(sDate, "[^0-9]", "")
 
-                    sDate2 = Right(frmS.Text2.Text, 4) & Mid(frmS.Text2.Text, InStr(frmS.Text2.Text, ".") + 1, 2) & Left(frmS.Text2.Text, InStr(frmS.Text2.Text, ".") - 1)
+                    sDate2 = Right(frmS.Text2.Text, 4) & PadLeft(Split(frmS.Text2.Text, ".")(1), 2, "0") & PadLeft(Split(frmS.Text2.Text, ".")(0), 2, "0")
                     sDate2 = Regex.Replace(sDate2, "[^0-9]", "")
 
 
@@ -333,7 +341,7 @@ Partial Public Class BabelFile
                     Exit For
                 End If
             Next
-            If Left(UCase(sSpecial), 19) = "MIDEREL LIV HENTDATA" Then
+            If Left(UCase(sSpecial), 20) = "MIDEREL LIV HENTDATA" Then
                 If InStr(1, sSQL, "BB_FromDate", CompareMethod.Text) > 0 Then
                     sSQL = Replace(sSQL, "BB_FromDate", sDate)
                 End If
@@ -419,7 +427,8 @@ Partial Public Class BabelFile
                 Dim bExistsExported As Boolean = False
                 Dim bContinue2 As Boolean = False
                 Dim sDateNewLastExportDate As String = "19900101"
-                ' The scan stops after the first batch that contains an exported payment.
+                Dim bMerge As Boolean = InStr(1, sSQL, "BBRET_MERGE", CompareMethod.Text) > 0
+                ' The scan covers every batch; the first exported payment found is kept for the message.
                 For Each oBatch In Batches
                     For Each oPayment In oBatch.Payments
                         ' This is a string comparison, so DATE_Payment must be in yyyyMMdd form to
@@ -429,16 +438,13 @@ Partial Public Class BabelFile
                         If oPayment.DATE_Payment > sDateNewLastExportDate Then
                             sDateNewLastExportDate = oPayment.DATE_Payment
                         End If
-                        If oPayment.Exported = True Then
+                        If oPayment.Exported = True And Not bExistsExported Then
                             sExportedName = oPayment.E_Name
                             sExportedDate = oPayment.DATE_Payment
                             sExportedAmount = ConvertFromAmountToString(oPayment.MON_InvoiceAmount, ".", ",")
                             bExistsExported = True
                         End If
                     Next oPayment
-                    If bExistsExported = True Then
-                        Exit For
-                    End If
                 Next
                 ' Only the first previously exported payment found is shown. Answering No discards
                 ' all imported batches and returns "NORECORDS".
@@ -493,7 +499,8 @@ Partial Public Class BabelFile
                     ReadDatabase = "NORECORDS"
                 End If 'bContinue2
 
-                If InStr(1, sSQL, "BBRET_MERGE", CompareMethod.Text) > 0 Then
+                ' The merge runs only on batches that were kept.
+                If bMerge And Not ReadDatabase = "NORECORDS" Then
                     Visma_Merge(True)
                     Visma_MergeCreditNotes()
                 End If
