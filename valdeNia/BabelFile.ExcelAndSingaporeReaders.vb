@@ -142,7 +142,7 @@ Partial Public Class BabelFile
         Loop
         ' This loop is tested at the top, so no batch is added when the header scan ran to the end
         ' of the file and left "ERROR" in the buffer.
-        Do While Not oFile.AtEndOfStream
+        Do While Not oFile.AtEndOfStream Or (sImportLineBuffer <> "ERROR" And Not EmptyString(sImportLineBuffer))
             bIsEmptyRow = False
 
             bFileFromBank = False
@@ -187,7 +187,7 @@ Partial Public Class BabelFile
             End If
         Loop
 
-        Do While Not oFile.AtEndOfStream
+        Do While Not oFile.AtEndOfStream Or (sImportLineBuffer <> "ERROR" And Not EmptyString(sImportLineBuffer))
             bIsEmptyRow = False
 
             bFileFromBank = False
