@@ -329,7 +329,7 @@ Partial Public Class BabelFile
                     bReadNextLine = False
 
                 Case "29" 'Control Batch
-                    bReadNextLine = False
+                    bReadNextLine = True
 
                 Case Else
                     Select Case Left$(sImportLineBuffer, 1)
