@@ -31,7 +31,7 @@ Partial Public Class BabelFile
         ' minutes.
         sFile_ID = "1" & VB6.Format(Now(), "DD") & VB6.Format(Now(), "HHMM")
         'Remove leading characters from TEXTFILE
-        Do While Left(sImportLineBuffer, 10) <> "03.04.2017" '"Start Textfile"
+        Do While Left(sImportLineBuffer, 10) <> "03.04.2017" And Not oFile.AtEndOfStream '"Start Textfile"
             sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
         Loop
         Do While True
@@ -56,6 +56,8 @@ Partial Public Class BabelFile
 
         'New 30.09.2015 - Add a sum to the BabelFile object
         AddInvoiceAmountOnBabelFile()
+
+        ReadOneTimeFormat = True
 
     End Function
     ''' <summary>
@@ -94,6 +96,8 @@ Partial Public Class BabelFile
 
         'New 30.09.2015 - Add a sum to the BabelFile object
         AddInvoiceAmountOnBabelFile()
+
+        norlelinReadOneTimeFormat = True
 
     End Function
     ''' <summary>
