@@ -113,7 +113,9 @@ Partial Class BabelFile
                     End If
                 End If
 
-                retString = Me.ReadFile()
+                Try
+                    retString = Me.ReadFile()
+                Finally
 
                 ' The workbook is closed before Excel quits. The culture is restored only when an
                 ' Excel instance existed.
@@ -135,6 +137,7 @@ Partial Class BabelFile
                         System.Threading.Thread.CurrentThread.CurrentCulture = OldCulture
                     End If
                 End If
+                End Try
 
             End If
 
