@@ -225,7 +225,10 @@ Partial Public Class BabelFile
             ' False keeps external DTDs and entities from being fetched.
             oMyDom.async = False
             oMyDom.resolveExternals = False
-            oMyDom.load(sFilenameIn)
+            loadSuccess = oMyDom.load(sFilenameIn)
+            If Not loadSuccess Then
+                Throw New Exception(oMyDom.parseError.reason)
+            End If
             ' name() matches the qualified element name, so the root is found whatever namespace
             ' URI it carries.
             oNode = oMyDom.selectSingleNode("child:: *[name()='INV']")
