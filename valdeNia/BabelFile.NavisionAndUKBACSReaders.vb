@@ -228,7 +228,7 @@ Partial Public Class BabelFile
         sImportLineBuffer = Trim$(ReadRecords.ReadGenericRecord(oFile, False))
 
         'Check the lenght of the line. Should have 6 commas, but there will be
-        If (Len(sImportLineBuffer) - Len(Replace(sImportLineBuffer, ",", ""))) < 6 Then
+        If (Len(sImportLineBuffer) - Len(Replace(sImportLineBuffer, ",", ""))) < 5 Then
             'NO match, create an error message and quit
             ' Ask the users to send a sample of the file
             Call BabelError.BabelImportError(iImportFormat, FilenameIn, sImportLineBuffer, "10010-001")
