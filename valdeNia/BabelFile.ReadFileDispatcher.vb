@@ -115,7 +115,6 @@ Partial Public Class BabelFile
                         oBatches.Remove(i)
                     Else
                         iCount = iCount + oBatches(i).Payments.Count
-                        Exit For
                     End If
                 Next i
                 If iCount = 0 Then ReadFile = "NORECORDS"
