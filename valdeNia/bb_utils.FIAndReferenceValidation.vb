@@ -119,6 +119,8 @@ Partial Module bb_utils
 
         If Not vbIsNumeric(sFIString, "0123456789") Then
             sErrorString = LRSCommon(20006) & LRSCommon(20007) & sFIString
+            ' The 27-position form keeps its separators and is split by position below.
+            If Len(sFIString) <> 27 Then bReturnValue = False
         End If
 
         If Len(sFIString) = 27 Then
@@ -132,7 +134,7 @@ Partial Module bb_utils
 
                 sKortartKode = Left(sFIString, 1)
                 sBetalerIdent = Mid(sFIString, 4, 16)
-                sKreditorNo = Mid(sFIString, 17)
+                sKreditorNo = Mid(sFIString, 20)
 
             End If
 
