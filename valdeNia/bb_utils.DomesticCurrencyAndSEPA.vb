@@ -231,7 +231,8 @@ Partial Module bb_utils
             sCurrencyCode = "RON" Or _
             sCurrencyCode = "SEK" Or _
             sCurrencyCode = "GIP" Or _
-            sCurrencyCode = "BGL" Then
+            sCurrencyCode = "BGL" Or _
+            sCurrencyCode = "BGN" Then
             ' GBP is accepted here even though GB, GG, JE and IM are False in both country
             ' functions, so a currency check and a country check can disagree.
             IsSEPACurrency = True
