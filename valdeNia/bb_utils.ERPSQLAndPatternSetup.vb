@@ -700,10 +700,15 @@ Partial Module bb_utils
             Else
                 ' UPDATE not executed  20081218
                 MsgBox(LRS(48013) & vbCrLf & oMyDal.ErrorMessage, MsgBoxStyle.Critical, LRS(48016))
+                bRetValue = False
             End If
 
         Catch ex As Exception
 
+            If Not oMyDal Is Nothing Then
+                oMyDal.Close()
+                oMyDal = Nothing
+            End If
             Throw New Exception("Function: SaveArchiveInfo" & vbCrLf & ex.Message)
 
         End Try
