@@ -7,7 +7,7 @@ Partial Module bb_utils
 
     ''' <summary>
     ''' Masks password values in a connection string so it can be shown or logged. Any failure
-    ''' inside returns the input unchanged rather than throwing.
+    ''' inside returns only the mask text rather than throwing.
     ''' </summary>
     Public Function AnonymizePWD(ByVal sOriginalString As Object) As String
 
@@ -65,21 +65,21 @@ Partial Module bb_utils
                             PWDSkipEnding = -1
                             PWDSkipEnding = sResult.Substring(iStartPwd).IndexOf(";") ' gets an idea of how long the password is
                             ' With "a;PWD=secret;b" there are 6 characters before ";", so "secret"
-                            ' becomes "XXXXX". String.Replace swaps every occurrence of that text
-                            ' in the whole string, not only this one.
+                            ' becomes "XXXXX". Only the value at iStartPwd is replaced.
                             If PWDSkipEnding > 2 And PWDSkipEnding < 45 Then ' must be at least 3 chars
-                                sResult = sResult.Replace(sResult.Substring(iStartPwd, PWDSkipEnding), "XXXXX")
+                                sResult = sResult.Remove(iStartPwd, PWDSkipEnding).Insert(iStartPwd, "XXXXX")
                                 ' Searching resumes after the five mask characters.
                                 lPWDsearch = iStartPwd + 5
                             Else
-                                ' When there is no usable ";", a fixed 20 characters are masked.
-                                ' If 20 or fewer remain, the string is cut after the key instead.
+                                ' A short value is masked up to its ";". Otherwise a fixed 20
+                                ' characters are masked, or the rest when 20 or fewer remain.
                                 If sResult.Length - iStartPwd > 20 Then
-                                    sResult = sResult.Replace(sResult.Substring(iStartPwd, 20), "XXXXX")
+                                    sResult = sResult.Remove(iStartPwd, If(PWDSkipEnding > -1 AndAlso PWDSkipEnding < 3, PWDSkipEnding, 20)).Insert(iStartPwd, "XXXXX")
                                     lPWDsearch = iStartPwd + 5
                                 Else
-                                    sResult = sResult.Substring(0, iStartPwd) & "XXXXX"
-                                    Exit Do
+                                    sResult = sResult.Remove(iStartPwd, If(PWDSkipEnding > -1, PWDSkipEnding, sResult.Length - iStartPwd)).Insert(iStartPwd, "XXXXX")
+                                    If PWDSkipEnding = -1 Then Exit Do
+                                    lPWDsearch = iStartPwd + 5
                                 End If
                             End If
                         Else
@@ -90,7 +90,7 @@ Partial Module bb_utils
             Next iCounter
 
         Catch ex As Exception
-            sResult = sOriginalString
+            sResult = "XXXXX"
 
         End Try
 
