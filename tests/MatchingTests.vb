@@ -358,4 +358,18 @@ Public Class MatchingTests
         Assert.Equal(100000.0, oCurrency.MON_InvoiceAmount)
     End Sub
 
+    ' The ERP connection's error names the connection string with its password masked, also where
+    ' the user name is the same text.
+    <Fact>
+    Public Sub AutoMatching_MasksThePasswordInTheERPConnectionsError()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE DB_Profile SET Constring1 = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no such folder", "ERP.mdb") & ";User Id=manager;PWD=manager;'", "1", "On invoice", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 125000, "Faktura 10001")
+        Dim sError As String = ""
+
+        Assert.Equal(-1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Contains("ERP.mdb;User Id=manager;PWD=XXXXX;", sError)
+    End Sub
+
 End Class
