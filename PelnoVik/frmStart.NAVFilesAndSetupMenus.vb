@@ -143,6 +143,7 @@ Partial Friend Class frmStart
                 Next oBatch
             Next BabelFile1
 
+            If bFirstRecord Then
             ' Add Slutt 8 and 999998
             sLine = "8"
             ' Fra konto    pos 2-5
@@ -155,9 +156,9 @@ Partial Friend Class frmStart
             sLine = sLine & PadLeft(Trim(Str(iAntInvoices)), 7, "0")
             ' Pad the rest with blanks
             sLine = PadRight(sLine, 79, " ")
-            ' oTextFile is opened only by the first payment, so this write needs at least one
-            ' imported payment. The trailer uses the first payment's account, because sAccount is
-            ' set only once.
+            ' oTextFile is opened only by the first payment, so the trailer is written only when
+            ' at least one payment was imported. The trailer uses the first payment's account,
+            ' because sAccount is set only once.
             oTextFile.WriteLine(sLine)
 
             ' The count here is invoices plus 3, which equals every line this run writes: one
@@ -169,6 +170,7 @@ Partial Friend Class frmStart
             oTextFile.WriteLine(sLine)
 
             oTextFile.Close()
+            End If
 
         End If
 
@@ -275,7 +277,7 @@ Partial Friend Class frmStart
 
                             ' Reset for every payment, so each payment gets its own CSV. The
                             ' header and file are created at its first invoice. A payment without
-                            ' invoices reaches the D record with fT set to Nothing.
+                            ' invoices gets no file.
                             bFirstPayment = True
 
                             For Each oInvoice In oPayment.Invoices
@@ -336,6 +338,7 @@ Partial Friend Class frmStart
                             Next oInvoice
                             ' The D, A and T records all carry the payment amount, not a sum of
                             ' the invoice lines.
+                            If Not bFirstPayment Then
                             sLine = "D;"
                             sLine = sLine & Trim(Str(oPayment.MON_InvoiceAmount)) & ";"
                             fT.WriteLine(sLine)
@@ -349,6 +352,7 @@ Partial Friend Class frmStart
                             ' payment opens a new one.
                             fT.Close()
                             fT = Nothing
+                            End If
                         Next oPayment
                     Next oBatch
                 Next oBabelFile
@@ -413,6 +417,7 @@ ErrorFromFilename:
         If DALpayment.ConnectToDB() = False Then
             Throw New System.Exception(DALpayment.ErrorMessage)
         End If
+        Try
 
         ' Flag that we are running PrintOmittedPayments, so we don't need to log into PelnoVik
         sMySQL = "UPDATE Company SET OmittedReportInProgress = True WHERE Company_ID = " & Trim(Str(oProfile.Company_ID))
@@ -436,7 +441,7 @@ ErrorFromFilename:
                     bRecordLock = IsPaymentLockedByAnotherUser(BabelFile1.Index, oBatch.Index, oPayment.Index, True)
                     If bRecordLock Then
                         MsgBox("One of the payments that are marked as 'Omit' are in use by another user." & vbCrLf & vbCrLf & "Payers name: " & oPayment.E_Name & vbCrLf & "Amount:      " & ConvertFromAmountToString(oPayment.MON_InvoiceAmount, ".", ","), MsgBoxStyle.Critical)
-                        Exit Sub
+                        GoTo RemoveFlag
                     End If
                 Next
             Next
@@ -470,7 +475,7 @@ ErrorFromFilename:
                     Next iReportNo
                 Else
                     MsgBox("Can't find correct setup-file to look for reports.", MsgBoxStyle.Critical)
-                    Exit Sub
+                    GoTo RemoveFlag
                 End If
 
                 If bFoundReport Then
@@ -480,7 +485,7 @@ ErrorFromFilename:
 
                 Else
                     MsgBox("Can't find any reports to run.", MsgBoxStyle.Information)
-                    Exit Sub
+                    GoTo RemoveFlag
 
                 End If
 
@@ -491,24 +496,26 @@ ErrorFromFilename:
             MsgBox(BabelFiles1.MATCH_ErrorText, MsgBoxStyle.Critical)
         End If
 
-        ' This runs also when nothing was marked as omitted or retrieval failed; only the Exit Sub
-        ' paths above skip it.
+        ' This runs also when nothing was marked as omitted or retrieval failed; a report abandoned
+        ' above keeps the omitted payments.
         bReturnValue = BabelFiles1.MATCH_DeleteOmittedData(oProfile.Company_ID)
 
+RemoveFlag:
         ' Remove the flag so we will log into PelnoVik
         sMySQL = "UPDATE Company SET OmittedReportInProgress = False WHERE Company_ID = " & oProfile.Company_ID.ToString
-        ' This clears the flag set at the start; reaching here requires that no early exit was
-        ' taken.
+        ' This clears the flag set at the start.
         DALpayment.SQL = sMySQL
         If DALpayment.ExecuteNonQuery Then
             lReturnValue = DALpayment.RecordsAffected
         Else
             Throw New System.Exception(LRSCommon(45002) & DALpayment.ErrorMessage)
         End If
+        Finally
         If DALpayment Is Nothing = False Then
             DALpayment.Close()
             DALpayment = Nothing
         End If
+        End Try
 
     End Sub
     Public Sub RenameFiles_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles RenameFiles.Click
