@@ -342,7 +342,7 @@ Partial Friend Class frmMATCH_Manual
 								ToolbarMatchManual.Items(BtnSeekFree6).ToolTipText = sNameSeekFree6
 								ToolbarMatchManual.Items(BtnSeekFree7).ToolTipText = sNameSeekFree7
 
-								If Len(aQueryArray(iERPArrayIndex, 0, 1)) >= 0 Then
+								If Len(aQueryArray(iERPArrayIndex, 0, 1)) > 0 Then
 									ToolbarMatchManual.Items(BtnFindAmount).Enabled = True
 									mnuFindAmount.Enabled = True
 								Else
@@ -350,7 +350,7 @@ Partial Friend Class frmMATCH_Manual
 									mnuFindAmount.Enabled = False
 									mnuFindAmount.Visible = False
 								End If
-								If Len(aQueryArray(iERPArrayIndex, 0, 2)) >= 0 Then
+								If Len(aQueryArray(iERPArrayIndex, 0, 2)) > 0 Then
 									ToolbarMatchManual.Items(BtnFindAccount).Enabled = True
 									mnuFindCustomer.Enabled = True
 								Else
@@ -358,7 +358,7 @@ Partial Friend Class frmMATCH_Manual
 									mnuFindCustomer.Enabled = False
 									mnuFindCustomer.Visible = False
 								End If
-								If Len(aQueryArray(iERPArrayIndex, 0, 3)) >= 0 Then
+								If Len(aQueryArray(iERPArrayIndex, 0, 3)) > 0 Then
 									ToolbarMatchManual.Items(BtnFindInvoice).Enabled = True
 									mnuFindInvoice.Enabled = True
 								Else
