@@ -372,4 +372,16 @@ Public Class MatchingTests
         Assert.Contains("ERP.mdb;User Id=manager;PWD=XXXXX;", sError)
     End Sub
 
+    ' Print omitted payments stops when another user has an omitted payment open; payments can
+    ' then be omitted again, as its in-progress flag is cleared.
+    <Fact>
+    Public Sub PrintOmittedPayments_StoppedByAPaymentInUse_ClearsItsInProgressFlag()
+        Dim frm As PelnoVik.frmStart = ImportAndMatch()
+        MatchingData.Execute(MatchingData.ProgramDB, "UPDATE Payment SET StatusCode = '-1' WHERE E_Name = 'Lise Berg'; INSERT INTO LockedPayments (BBUserID, Company_ID, BabelFileIndex, BatchIndex, PaymentIndex, InDate, InTime) VALUES ('kari', 1, 1, 1, 4, '20240520', '101500')")
+
+        frm.PrintOmittedPayments_Click(Nothing, Nothing)
+
+        Assert.False(PelnoVik.bb_utils.IsFunctionPrintOmittedInProgress(1))
+    End Sub
+
 End Class
