@@ -62,8 +62,10 @@ Partial Module vb_Utils
                 lRet = GetLongPathName(sShortPath, sLongPath, lBufferLen)
             End If
             ' On success the return value is the length without the terminator. If the call fails,
-            ' the result is the 260-space buffer, not the input path.
+            ' the input path is returned.
             sLongPath = Trim(Left(sLongPath, lRet))
+        Else
+            sLongPath = CmdLineIn
         End If
         '
         getlongpath = sLongPath
