@@ -139,7 +139,7 @@ GetstandardError:
             Case "SE"
                 ' MAP Account in Sweden Bankgiro
                 ' Remove first 4 digits for bankcode:
-                oPayment.E_Account = Trim(oPayment.E_Account)
+                oPayment.E_Account = Trim(sTmpIBAN)
                 ' Positions 5 to 8 hold the Swedish bank code.
                 sAccount = Mid(oPayment.E_Account, 5, 4)
 
