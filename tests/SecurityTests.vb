@@ -218,4 +218,24 @@ Public Class SecurityTests
         Return New PgpObjectFactory(oCompressed.GetDataStream())
     End Function
 
+    ' A file without an extension, in a folder whose name has a dot, is unpacked beside it as
+    ' <name>_Unpacked.
+    <Fact>
+    Public Sub SecureEnvelope_WithoutExtension_InAFolderWithADot_IsUnpackedBesideIt()
+        Dim sFolder As String = NewFolder()
+        Dim sPlain As String = File.ReadAllText(Path.Combine(sFolder, "pain001.xml"))
+        Dim oSetup As New valdeNia.FileSetup
+        oSetup.secSecureEnvelope = True
+        oSetup.secUserID = "NORDLYS01"
+        oSetup.secCompression = "GZIP"
+        oSetup.secFileNamePublicKey = Path.Combine(sData, "envelope.pfx")
+        oSetup.secPassword = PelnoVik.vb_Utils.BBEncrypt("Hemmelig passord", 8197, False)
+        Assert.True(PelnoVik.vbSecurity.AddSecureEnvelope(Path.Combine(sFolder, "pain001.xml"), 0, oSetup, True, False, Nothing))
+        Dim sSub As String = Directory.CreateDirectory(Path.Combine(sFolder, "ola.nordmann")).FullName
+        File.Move(Path.Combine(sFolder, "pain001.xml"), Path.Combine(sSub, "pain001"))
+
+        Assert.Equal("62102 languagestring is missing.", RunMenu(Function(f) f.mnuExtractSecureEnvelope, Path.Combine(sSub, "pain001")))
+        Assert.Equal(sPlain, File.ReadAllText(Path.Combine(sSub, "pain001_Unpacked")))
+    End Sub
+
 End Class
