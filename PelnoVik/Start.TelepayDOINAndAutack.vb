@@ -269,10 +269,10 @@ Partial Module Start
         If Dir(sFileName) <> "" Then
 
             ' rename file
-            If InStr(sFileName, ".") > 0 Then
-                ' Every dot is replaced, so "PAY.EDI" becomes "PAYtmp.EDI". Renaming the original
-                ' frees its name for the rewritten file below.
-                sTmpFileName = Replace(sFileName, ".", "tmp.")
+            If InStrRev(sFileName, ".") > InStrRev(Replace(sFileName, "/", "\"), "\") Then
+                ' "tmp" goes before the file name's last dot, so "PAY.EDI" becomes "PAYtmp.EDI". Renaming
+                ' the original frees its name for the rewritten file below.
+                sTmpFileName = Left(sFileName, InStrRev(sFileName, ".") - 1) & "tmp" & Mid(sFileName, InStrRev(sFileName, "."))
             Else
                 sTmpFileName = sFileName & ".tmp"
             End If
