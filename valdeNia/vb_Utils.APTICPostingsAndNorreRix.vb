@@ -238,6 +238,7 @@ Partial Module vb_Utils
                 Err.Raise(Err.Number, "ValidateCyverioPartlyMatched", Err.Description)
             Else
                 sErrorMessage = "En uventet feil oppstod i rutinen ValidateCyverioPartlyMatched: " & vbCrLf & ex.Message
+                bValidateOK = False
             End If
         End Try
 
