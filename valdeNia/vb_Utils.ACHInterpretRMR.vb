@@ -83,8 +83,8 @@ Partial Module vb_Utils
             Else
                 ' Structured format:
                 If InStr(sTemp, "*") > 1 Then
-                    ' The search starts at the 4th character. "12345*PP*100.00" gives "12345".
-                    sInvoiceNo = Trim$(Left$(sTemp, InStr(4, sTemp, "*") - 1))
+                    ' Up to the first "*": "12345*PP*100.00" gives "12345".
+                    sInvoiceNo = Trim$(Left$(sTemp, InStr(sTemp, "*") - 1))
                 Else
                     ' With no further asterisk, the whole remainder is the reference.
                     sInvoiceNo = Trim$(sTemp)
