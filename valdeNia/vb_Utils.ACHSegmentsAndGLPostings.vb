@@ -303,8 +303,8 @@ ACH_Interpret_DTM_Error:
             sTemp = Left(sTemp, InStr(sTemp, "*") - 1)
             sAmount = sTemp
         Else
-            ' With no code, sAmount takes the empty code text rather than the amount.
-            sAmount = sTemp
+            sTemp = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*", CompareMethod.Text) + 4)
+            sAmount = Left(sTemp, InStr(sTemp, "*") - 1)
         End If
 
 
@@ -483,7 +483,7 @@ ACH_Interpret_ADX_Error:
     ''' exactly one invoice posting, every GL posting gets its number. With several, the result is
     ''' False if any GL posting lacks an invoice number. Any error returns False.
     ''' </summary>
-    Function TreatVelvirelGLPostings(ByVal oPayment As Payment, ByVal bCalledFromManualmatching As Boolean, ByVal sErrorText As String) As Boolean
+    Function TreatVelvirelGLPostings(ByVal oPayment As Payment, ByVal bCalledFromManualmatching As Boolean, ByRef sErrorText As String) As Boolean
         Dim oInvoice As Invoice
         Dim iNumberOfGLPostings As Integer
         Dim iNumberOfInvPostings As Integer
