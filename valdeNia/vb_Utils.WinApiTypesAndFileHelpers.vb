@@ -99,7 +99,7 @@ Partial Module vb_Utils
             ' Searches only the part after the last backslash, so dots in folder names are
             ' ignored. Example: "C:\dir\file.txt" with "_test" gives "C:\dir\file_test.txt"
             ' (backslash at 7, dot at 6 in the tail, Left 11).
-            Dim iPlaceOfExtention As Integer = InStrRev(Mid(sOriginalFilename, iLastBackSlash), ".", , CompareMethod.Text)
+            Dim iPlaceOfExtention As Integer = InStrRev(Mid("\" & sOriginalFilename, iLastBackSlash + 1), ".", , CompareMethod.Text)
             If iPlaceOfExtention > 1 Then
                 AddTextToFilename = Left(sOriginalFilename, iLastBackSlash + iPlaceOfExtention - 2) & sTextToAdd & Mid(sOriginalFilename, iLastBackSlash + iPlaceOfExtention - 1)
             Else
@@ -234,7 +234,6 @@ skip:
         ' ÷90F where ÷ = CHR(195) in ANSI = "Ö"
 
         ' CHR() values different from ANSI and UNICODE
-        s = s.Replace("©", "ö")
         ' Replacements run in the listed order over the whole string, so each later line also sees
         ' the output of the earlier ones.
         s = s.Replace(Chr("142").ToString, "Ö")
@@ -261,6 +260,7 @@ skip:
 
         s = s.Replace((Chr("195") & Chr("169")).ToString, "é")
         s = s.Replace((Chr("195") & Chr("137")).ToString, "É")
+        s = s.Replace("©", "ö")
 
         s = s.Replace(Chr("128").ToString, "ä")
         s = s.Replace(Chr("190").ToString, "ö")
@@ -280,7 +280,7 @@ skip:
         ' line is returned.
         f1 = FSo.OpenTextFile(My.Application.Info.DirectoryPath & "\language.txt", Scripting.IOMode.ForReading, False)
 
-        GetLanguageCodeFromFile = f1.ReadLine
+        If Not f1.AtEndOfStream Then GetLanguageCodeFromFile = f1.ReadLine
         f1.Close()
         FSo = Nothing
 
@@ -450,12 +450,11 @@ skip:
     Public Function GZIPUnCompress(ByVal compressed As Byte()) As Byte()
         Using outStream = New MemoryStream(compressed)
             Using unzipStream = New GZipStream(outStream, CompressionMode.Decompress, False)
-                Dim buffer As Byte()
-                Dim length As Integer = BitConverter.ToInt32(compressed, 0) - 3
-                unzipStream.Read(buffer, 0, outStream.Length)
-
+                Using decompressedStream = New MemoryStream()
+                    CopyStreamToStream(unzipStream, decompressedStream)
+                    Return decompressedStream.ToArray()
+                End Using
             End Using
-            Return outStream.ToArray()
         End Using
     End Function
     Public Function GZIPDeCompress(ByRef compress As Byte()) As Byte()
