@@ -75,7 +75,7 @@ Partial Module vb_Utils
                 oTs = oFs.OpenTextFile(My.Application.Info.DirectoryPath & "\language.txt", IOMode.ForReading, False, Tristate.TristateFalse)
                 ' If this returns "", sLanguage stays unset and the file is opened and read again
                 ' on the next call.
-                sLanguage = oTs.ReadAll()
+                If Not oTs.AtEndOfStream Then sLanguage = oTs.ReadAll()
                 oTs.Close()
                 oTs = Nothing
                 oFs = Nothing
