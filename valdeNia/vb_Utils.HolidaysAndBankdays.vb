@@ -303,9 +303,9 @@ Partial Module vb_Utils
                             bReturnValue = True
                         ElseIf Month(dDate) = 5 And Microsoft.VisualBasic.Day(dDate) = 1 Then ' Labour day
                             bReturnValue = True
-                        ElseIf Month(dDate) = 5 And Microsoft.VisualBasic.Day(dDate) = 13 Then
+                        ElseIf iEasterDiff = 39 Then ' Christi Himmelfahrt
                             bReturnValue = True
-                        ElseIf Month(dDate) = 5 And Microsoft.VisualBasic.Day(dDate) = 24 Then 'Pfingstdienstag
+                        ElseIf iEasterDiff = 50 Then 'Pfingstmontag
                             bReturnValue = True
                         ElseIf Month(dDate) = 10 And Microsoft.VisualBasic.Day(dDate) = 3 Then 'Tag der Deutschen Einheit
                             bReturnValue = True
@@ -377,27 +377,27 @@ Partial Module vb_Utils
                         ElseIf Month(dDate) = 1 And Microsoft.VisualBasic.Day(dDate) = 1 Then
                             bReturnValue = True
                             'New Year's Day (Substitution Day)
-                        ElseIf Month(dDate) = 1 And Microsoft.VisualBasic.Day(dDate) = 2 And iDOW = 2 Then
+                        ElseIf Month(dDate) = 1 And Microsoft.VisualBasic.Day(dDate) = 2 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
                             'Labour Day
                         ElseIf Month(dDate) = 5 And Microsoft.VisualBasic.Day(dDate) = 1 Then
                             bReturnValue = True
                             'Labour Day (Substitution Day)
-                        ElseIf Month(dDate) = 5 And Microsoft.VisualBasic.Day(dDate) = 2 And iDOW = 2 Then
+                        ElseIf Month(dDate) = 5 And Microsoft.VisualBasic.Day(dDate) = 2 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
                             'Singapore National Day
                         ElseIf Month(dDate) = 8 And Microsoft.VisualBasic.Day(dDate) = 9 Then
                             bReturnValue = True
                             'Singapore National Day (Substitution Day)
-                        ElseIf Month(dDate) = 8 And Microsoft.VisualBasic.Day(dDate) = 10 And iDOW = 2 Then
+                        ElseIf Month(dDate) = 8 And Microsoft.VisualBasic.Day(dDate) = 10 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
                             'Christmas Day
                         ElseIf Month(dDate) = 12 And Microsoft.VisualBasic.Day(dDate) = 25 Then
                             bReturnValue = True
                             'Christmas Day (Substitution Day)
-                        ElseIf Month(dDate) = 12 And Microsoft.VisualBasic.Day(dDate) = 26 And iDOW = 2 Then
+                        ElseIf Month(dDate) = 12 And Microsoft.VisualBasic.Day(dDate) = 26 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
-                        ElseIf Month(dDate) = 12 And Microsoft.VisualBasic.Day(dDate) = 27 And iDOW = 2 Then
+                        ElseIf Month(dDate) = 12 And Microsoft.VisualBasic.Day(dDate) = 27 And Weekday(dDate, FirstDayOfWeek.Monday) = 1 Then
                             bReturnValue = True
 
                         End If
