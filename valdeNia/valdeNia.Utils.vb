@@ -54,8 +54,9 @@ Partial Module vb_Utils
                 iDoffsettime = CShort(Val(Mid(sTmp, x + 1)))
                 sTmp = Left(sTmp, x - 1)
                 ' Add iDoffsettime days to current dat
+                sTmpDate = Now()
                 If iDoffsettime Then
-                    If bDontUseBankdays Then
+                    If Not bDontUseBankdays Then
                         sTmpDate = GetBankday(Now, "NO", iDoffsettime)
                     Else
                         sTmpDate = System.Date.FromOADate(Now.ToOADate + iDoffsettime)
@@ -115,7 +116,7 @@ Partial Module vb_Utils
 
             ' move over new replaced string:
             sFilenamePathOut = Left(sFilenamePathOut, i - 2) & sTmp & Mid(sFilenamePathOut, j + 1 + 1)
-            i = j + 1
+            i = i - 1 + Len(sTmp)
         Loop
 
         Return sFilenamePathOut
@@ -134,7 +135,7 @@ Partial Module vb_Utils
         ' Obtain the handle to the global
         ' memory block that is referencing the text.
         hClipMemory = GetClipboardData(1)
-        If IsDbNull(hClipMemory) Then
+        If hClipMemory = 0 Then
             sErrorString = "Could not allocate memory"
         Else
             ' Lock Clipboard memory so we can reference
@@ -142,7 +143,7 @@ Partial Module vb_Utils
             hMem = GlobalLock(hClipMemory)
 
             If Not IsDbNull(hMem) Then
-                MyString = Space(Bif_BrowseForComputer)
+                MyString = Space(Len(System.Runtime.InteropServices.Marshal.PtrToStringAnsi(New IntPtr(hMem))) + 1)
 
                 ' Copy the data from the global memory block
                 ' to our global string.
