@@ -91,7 +91,7 @@ Public Partial Module vb_Utils
     Public Const MAXSIZE As Short = 4096
 
     'Declarations from owrections
-    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByRef ByValnBufferLength As Integer) As Integer
+    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByVal ByValnBufferLength As Integer) As Integer
     ''' <summary>
     ''' Pointers and handles in these declarations are 32-bit Integer, so they only match a 32-bit
     ''' process.
@@ -198,6 +198,9 @@ Public Partial Module vb_Utils
             ' DoEvents keeps the form painting and handling input while it waits, so event
             ' handlers can run again during the pause.
             System.Windows.Forms.Application.DoEvents()
+            If VB.Timer < currentSeconds Then
+                currentSeconds = currentSeconds - 86400
+            End If
         Loop
 
     End Sub
@@ -231,11 +234,17 @@ Public Partial Module vb_Utils
             iStart = 0
 
             If iFieldNo = 1 Then
-                ' Field 1 is cut at the first delimiter without looking at sSurround, so a
-                ' delimiter inside a quoted first field ends it.
-                If InStr(1, sInString, sDelimiter, CompareMethod.Text) > 0 Then
+                ' A first field that opens with sSurround is cut at the first delimiter after its
+                ' closing sSurround, so a delimiter inside it does not end it.
+                iStart = 1
+                If Len(sSurround) > 0 Then
+                    If Left(sInString, Len(sSurround)) = sSurround Then
+                        iStart = InStr(Len(sSurround) + 1, sInString, sSurround, CompareMethod.Text) + 1
+                    End If
+                End If
+                If InStr(iStart, sInString, sDelimiter, CompareMethod.Text) > 0 Then
                     'Changed 4/9 07 for a bank that returns the whole text the first time
-                    xDelim = Left(sInString, InStr(1, sInString, sDelimiter, CompareMethod.Text) - 1)
+                    xDelim = Left(sInString, InStr(iStart, sInString, sDelimiter, CompareMethod.Text) - 1)
                 Else
                     xDelim = sInString
                 End If
@@ -406,9 +415,9 @@ ERR_xDelim:
 
         length = 1
 
-        ' Precondition: parser must occur in startStrg. Returns the text before its first
-        ' occurrence and shortens startStrg, passed ByRef, to the text after it. Eks: "ab;cd" with
-        ' ";" returns "ab" and leaves "cd".
+        ' Returns the text before the first parser and shortens startStrg, passed ByRef, to the
+        ' text after it. Eks: "ab;cd" with ";" returns "ab" and leaves "cd". Without parser the
+        ' whole of startStrg is returned and startStrg is left empty.
         Do
             If VB.Mid(startStrg, length, 1) = parser Then
                 remainder = VB.Mid(startStrg, 1, length - 1)
@@ -417,6 +426,11 @@ ERR_xDelim:
                 Exit Do
             Else
                 length = length + 1
+            End If
+            If length > Len(startStrg) Then
+                StripItem = startStrg
+                startStrg = ""
+                Exit Do
             End If
         Loop
 
