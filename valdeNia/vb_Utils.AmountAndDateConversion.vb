@@ -571,7 +571,7 @@ Partial Module vb_Utils
     End Function
 
     ''' <summary>
-    ''' Checks only the length, a day up to 31 and a month up to 12. "310299" passes.
+    ''' Checks the length, a year from 04 to 90, a day up to 31 and a month up to 12. "310219" passes.
     ''' </summary>
     Public Function StringContainsValidNOShortDate(ByRef sString As String) As Boolean
         'Checks that a string can be converted to a date
@@ -584,7 +584,7 @@ Partial Module vb_Utils
             Exit Function
         End If
 
-        If Val(Right(sString, 2)) < 4 And Val(Right(sString, 2)) > 90 Then
+        If Val(Right(sString, 2)) < 4 Or Val(Right(sString, 2)) > 90 Then
             StringContainsValidNOShortDate = False
             Exit Function
         End If
