@@ -432,4 +432,33 @@ Public Class SetupTests
         Assert.Equal(7L, Scalar("SELECT ERPQuery_ID FROM ERPQuery WHERE Name = 'Invoice'"))
     End Sub
 
+    <Fact>
+    Public Sub ChangeProfile_WithClientsOnTwoFilesToTheBank_MarksBothFiles()
+        NewDatabase()
+        ' A send profile whose clients go to two files to the bank, as the wizard leaves it when
+        ' two bank formats are chosen.
+        Dim oProfile As valdeNia.Profile = NewProfile()
+        Dim oSend As valdeNia.FileSetup = oProfile.FileSetups(1)
+        oSend.FileSetupOut = -1
+        Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oReturn.FileSetup_ID = 3 : oReturn.FileSetupOut = 1 : oReturn.ShortName = "PAY3"
+        oReturn.Enum_ID = valdeNia.BabelFiles.FileType.PAYMUL
+        oSend.Clients(1).FormatOut = 3
+        Dim oClient As valdeNia.Client = oSend.Clients.Add()
+        oClient.ClientNo = "1002" : oClient.Name = "Bolt" : oClient.FormatOut = 2
+        Dim oSetup As New BabelSetup.vbBabelSetup
+        oSetup.Profile = oProfile
+        oSetup.Filesetup_ID = 1
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz3_FormatFromAccount", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            Assert.False(oSetup.Setup())
+            Assert.Equal(0, oUser.StepsLeft)
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.True(oProfile.FileSetups(2).Setup_Return)
+        Assert.True(oProfile.FileSetups(2).Setup_InitReturn)
+        Assert.True(oProfile.FileSetups(3).Setup_Return)
+        Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oProfile.FileSetups(3).Status)
+    End Sub
+
 End Class
