@@ -461,4 +461,25 @@ Public Class SetupTests
         Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oProfile.FileSetups(3).Status)
     End Sub
 
+    Public Sub AutoBookRuleRemoved_AnotherClientsRuleOfTheSameNumberStays()
+        NewDatabase("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');" &
+                    "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 2, '1002', 'Birk');" &
+                    "INSERT INTO Autobook (Company_ID, Client_ID, AutoBook_ID, Name, ToAccount, Type, Active, ProposeMatch) VALUES (1, 1, 1, 'Rent', '6300', '1', 'True', 'False');" &
+                    "INSERT INTO Autobook (Company_ID, Client_ID, AutoBook_ID, Name, ToAccount, Type, Active, ProposeMatch) VALUES (1, 2, 1, 'Fees', '7770', '1', 'True', 'False');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.Answer = "Yes" ' remove the rule
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "cmdAutoBookings"))
+            oUser.At("frmClientAutoBook", Sub(f)
+                                               ScreenUser.Find(Of ListBox)(f, "lstAutoBooks").SelectedIndex = 0
+                                               ScreenUser.Press(f, "cmdRemoveAutoBook")
+                                               ScreenUser.Press(f, "cmdOK")
+                                           End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            oSetup.StartNew()
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("2|Fees" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT Client_ID, Name FROM Autobook"))
+    End Sub
+
 End Class
