@@ -482,4 +482,23 @@ Public Class SetupTests
         Assert.Equal("2|Fees" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT Client_ID, Name FROM Autobook"))
     End Sub
 
+    <Fact>
+    Public Sub NotificationRecipient_StoredWithTheNameAndAddressTyped()
+        NewDatabase("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "cmdNotifications"))
+            oUser.At("frmClientNotifications", Sub(f)
+                                                    ScreenUser.Find(Of TextBox)(f, "txtName").Text = "Ann"
+                                                    ScreenUser.Find(Of TextBox)(f, "txtMailAddress").Text = "ann@acme.example"
+                                                    ScreenUser.Press(f, "cmdAddEasy")
+                                                    ScreenUser.Press(f, "cmdOK")
+                                                End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            oSetup.StartNew()
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("Ann|ann@acme.example" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT Name, EMail_Adress FROM Notification"))
+    End Sub
+
 End Class
