@@ -46,8 +46,8 @@ Friend Class frmViewerReportDialog
 		End If
 		sString = BrowseForFilesOrFolders(txtFilename.Text, Me, LRS(60010), True)
 		If Len(sString) > 0 Then
-			If InStr(sString, ".") = 0 Then
-				txtFilename.Text = Replace(sString & sExt, "\\", "\")
+			If InStr(sString, ".") = 0 OrElse System.IO.Directory.Exists(sString) Then
+				txtFilename.Text = Microsoft.VisualBasic.Left(sString, 1) & Replace(Mid(sString & sExt, 2), "\\", "\")
 			Else
 				txtFilename.Text = sString
 			End If
