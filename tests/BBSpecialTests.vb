@@ -74,4 +74,11 @@ Public Class BBSpecialTests
         Dim aResults As New List(Of ValidationResult)
         Assert.True(Validator.TryValidateObject(oUpdate, New ValidationContext(oUpdate), aResults, True), String.Join("; ", aResults.Select(Function(o) o.ErrorMessage)))
     End Sub
+
+    ' The service can't be reached: the token request says so, rather than leaving no token behind.
+    <Fact>
+    Public Sub RunRequestToken_ReportsAServiceItCannotReach()
+        oServer.Stop()
+        Assert.Throws(Of Exception)(Function() NewUpdate(101))
+    End Sub
 End Class
