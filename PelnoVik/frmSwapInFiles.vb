@@ -394,12 +394,12 @@ ERR_Renamed:
 		End If
         sGetFolder = BrowseForFilesOrFolders(txtFileName.Text, Me, LRS(60010), True)
 		If Len(sGetFolder) > 0 Then
-			If InStr(sGetFolder, ".") = 0 Then
-				' The chosen folder has no dot, so the kept file name is appended. "C:\new\" plus
+			If InStr(sGetFolder, ".") = 0 OrElse System.IO.Directory.Exists(sGetFolder) Then
+				' A folder (no dot, or an existing folder) gets the kept file name appended. "C:\new\" plus
 				' "\pay.txt" gives "C:\new\\pay.txt", and the Replace makes it "C:\new\pay.txt".
-				txtFileName.Text = Replace(sGetFolder & sTmp, "\\", "\")
+				txtFileName.Text = VB.Left(sGetFolder, 1) & Replace(Mid(sGetFolder & sTmp, 2), "\\", "\")
 			Else
-				' A result containing a dot is taken as a full file path and replaces the text as
+				' Any other result is taken as a full file path and replaces the text as
 				' is.
 				txtFileName.Text = sGetFolder
 			End If
