@@ -127,9 +127,9 @@ Friend Class frmLog
 		
 		sReturn = BrowseForFilesOrFolders(txtFilename.Text, Me, LRS(60010, Nothing, Nothing, Nothing), True)
 		If Len(sReturn) > 0 Then
-			If InStr(sReturn, ".") = 0 Then
+			If InStr(sReturn, ".") = 0 OrElse System.IO.Directory.Exists(sReturn) Then
 				' Picking the root "D:\" gives "D:\\run.txt", and the Replace turns it into
-				' "D:\run.txt". A result with a dot is taken as a full file name and used as it
+				' "D:\run.txt". Any other result is taken as a full file name and used as it
 				' is.
 				txtFilename.Text = Microsoft.VisualBasic.Left(sReturn, 2) & Replace(Mid(sReturn & sFilename, 3), "\\", "\")
 			Else
