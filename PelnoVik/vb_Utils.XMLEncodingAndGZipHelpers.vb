@@ -232,7 +232,7 @@ L0:
         tsInput = fso.OpenTextFile(My.Application.Info.DirectoryPath & "\language.txt", Scripting.IOMode.ForReading, False, Scripting.Tristate.TristateFalse)
 
         Try
-            sTxt = tsInput.ReadLine
+            If Not tsInput.AtEndOfStream Then sTxt = tsInput.ReadLine
         Finally
             tsInput.Close()
         End Try
