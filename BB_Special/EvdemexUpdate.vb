@@ -186,6 +186,7 @@ Public Class EvdemexUpdate
         ' Set start time:
         sngStart = Timer
         Do While Timer < sngStart + iSeconds
+            If Timer < sngStart Then sngStart = sngStart - 86400
         Loop
     End Sub
     ''' <summary>
