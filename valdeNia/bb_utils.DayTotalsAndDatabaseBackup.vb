@@ -123,7 +123,7 @@ Partial Module bb_utils
                         End Select
                         ' The column chosen by sType takes dAmount. Imported, Matched_BB, Ocr and
                         ' Matched_GL are set to 0 here.
-                        sInsert = sInsert & ", AccountNo, Client_ID, Imported, Matched_BB, Ocr, Matched_GL) VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString & ", '" & Replace(sAccountNo, "'", "''") & "', " & iClient_ID.ToString & ", 0, 0, 0, 0)"
+                        sInsert = sInsert & ", AccountNo, Client_ID, Imported, Matched_BB, Ocr, Matched_GL) VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & Replace(sAccountNo, "'", "''") & "', " & iClient_ID.ToString & ", 0, 0, 0, 0)"
                         oConverterDb.SQL = sInsert
                         If oConverterDb.ExecuteNonQuery Then
                             ' Success with no row written is still treated as failure (20025).
@@ -167,7 +167,6 @@ Partial Module bb_utils
                         "WHERE C.Client_ID = A.Client_ID AND C.Company_ID = A.Company_ID AND "
                         If sAccount = "" Then
                         Else
-                            sMySQL = sMySQL & "A.Account = '" & Replace(Trim$(sAccount), "'", "''") & "' AND " 'Double to single
                             sMySQL = sMySQL & "(A.Account = '" & Replace(Trim$(sAccount), "'", "''") & "' OR A.ConvertedAccount = '" & Replace(Trim$(sAccount), "'", "''") & "') AND " 'Double to single
                         End If
                         sMySQL = sMySQL & "A.Company_ID = " & sCompanyID
@@ -197,7 +196,7 @@ Partial Module bb_utils
                                     dAmount = GetDBTotal(sCompanyID, sAccountNo)
                                 End If
                                 sUpdate = sUpdate & "UnMatched_BB = "
-                                sUpdate = sUpdate & dAmount.ToString
+                                sUpdate = sUpdate & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                                 sUpdate = sUpdate & " WHERE Company_ID = " & sCompanyID & " AND "
                                 sUpdate = sUpdate & "AccountNo = '" & Replace(Trim$(sAccountNo), "'", "''") & "'"
@@ -227,7 +226,7 @@ Partial Module bb_utils
                         lErrorNumber = 15016
                         Throw New Exception(LRS(15016))
                 End Select
-                sUpdate = sUpdate & dAmount.ToString
+                sUpdate = sUpdate & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 sUpdate = sUpdate & " WHERE Company_ID = " & sCompanyID & " AND "
                 ' Here the row is matched on the account as passed in (trimmed), not on a
                 ' converted account number.
@@ -274,6 +273,8 @@ Partial Module bb_utils
             oConverterDb.Close()
             oConverterDb = Nothing
         End If
+
+        dbUpDayTotals = True
 
     End Function
     ''' <summary>
