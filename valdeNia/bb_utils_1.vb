@@ -114,7 +114,7 @@ Partial Module bb_utils
                     sMyConString = ""
                     ' The index is carried as a string in sBBString and converted with CDbl/CInt
                     ' at each use.
-                    If CDbl(sBBString) > 0 Then
+                    If CDbl(sBBString) >= 0 Then
                         'Databasename exists;
                         sConString = sTxt.Substring(CInt(CDbl(sBBString) + "INITIAL CATALOG".Length))
                         sBBString = CStr(0)
@@ -136,7 +136,7 @@ Partial Module bb_utils
                     'If Not found in INITIAL CATALOG then try with DATABASE-keyword;
                     If EmptyString(sMyConString) Then
                         sBBString = CStr(sTxt.IndexOf("DATABASE"))
-                        If CDbl(sBBString) > 0 Then
+                        If CDbl(sBBString) >= 0 Then
                             sConString = sTxt.Substring(CInt(CDbl(sBBString) + "DATABASE".Length))
                             sBBString = CStr(0)
                             Do While CDbl(sBBString) < sConString.Length
