@@ -88,6 +88,12 @@ Partial Module bb_utils
                 bGoodAnswer = False
             End If
             If bGoodAnswer Then
+                If Day(DateSerial(CInt(sYear), CInt(sMonth), CInt(sDay))) <> CInt(sDay) Then
+                    MsgBox(LRSCommon(20034) & LRSCommon(20031), MsgBoxStyle.Information)
+                    bGoodAnswer = False
+                End If
+            End If
+            If bGoodAnswer Then
                 AskForDate = DateSerial(CInt(sYear), CInt(sMonth), CInt(sDay))
                 bValidDateStated_ReturnValue = True
                 Exit Do
@@ -185,11 +191,11 @@ ERR_Renamed:
             sMsg = LRSCommon(20036)
         End If
         ' By default, dates in the years 2000 to 2099 inclusive are accepted.
-        If StringToDate(sYear & sMonth & sDay) < dFirstValidDate Then
+        If StringToDate(sYear & PadLeft(sMonth, 2, "0") & PadLeft(sDay, 2, "0")) < dFirstValidDate Then
             'Out of range
             sMsg = LRSCommon(20037)
         End If
-        If StringToDate(sYear & sMonth & sDay) > dLastValidDate Then
+        If StringToDate(sYear & PadLeft(sMonth, 2, "0") & PadLeft(sDay, 2, "0")) > dLastValidDate Then
             'Out of range
             sMsg = LRSCommon(20037)
         End If
@@ -478,7 +484,7 @@ ERR_Renamed:
 			End If
 			
 			If iMaskDigits > 0 Then
-				For iCounter = 1 To iLen - 1
+				For iCounter = 1 To iLen
 					' Check legal characters
 					sMaskChar = Mid(sMask, iCounter, 1)
 					If InStr("$#", sMaskChar) = 0 Then
