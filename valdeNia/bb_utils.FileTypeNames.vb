@@ -361,7 +361,7 @@ Partial Module bb_utils
             Case 1082
                 GetEnumFileType = "VALMELOR_Sweden"
             Case 1083
-                GetEnumFileType = "Zenrevel_Retur = 1083"
+                GetEnumFileType = "Zenrevel_Retur"
             Case 1084
                 GetEnumFileType = "Silver_XML"
             Case 1085
