@@ -612,8 +612,9 @@ Partial Module bb_utils
                     ' Every selected column that is not aggregated must be listed here. The
                     ' UNMATCHEDAmount expression is repeated below, and it must stay textually
                     ' identical to the one in the select list. The result is one row per payment,
-                    ' however many invoices the payment has.
-                    sSQL = sSQL & "GROUP BY I.Company_ID, I.BabelFile_ID, I.Batch_ID, I.Payment_ID, BA.DATE_Production, P.I_Account, P.E_Name, P.REF_Bank1, P.MON_InvoiceAmount, P.VB_ClientNo, "
+                    ' however many invoices the payment has. The client and OCR conditions go
+                    ' before it.
+                    sSQL = sSQL & sExtraWhere & "GROUP BY I.Company_ID, I.BabelFile_ID, I.Batch_ID, I.Payment_ID, BA.DATE_Production, P.I_Account, P.E_Name, P.REF_Bank1, P.MON_InvoiceAmount, P.VB_ClientNo, "
 
                     If bSQLServer Then
                         sSQL = sSQL & "CASE WHEN P.Match_Matched < 3 THEN P.MON_InvoiceAmount/100 ELSE 0 END"
@@ -622,6 +623,7 @@ Partial Module bb_utils
                     End If
 
                     sWhere = ""
+                    sExtraWhere = ""
                     sTEMPWhere = ""
                 Case "506" 'Part 1
                     If bSQLServer Then
@@ -1011,9 +1013,9 @@ Partial Module bb_utils
                         sSQL = "SELECT VB_ClientNo AS ClientNo, C.Name AS ClientName, SUM(P.MON_InvoiceAmount)/100 As TotalAmount, Count(*) AS NoOfRecords From Payment P, Client C "
                         sWhere = "WHERE P.VB_ClientNo = C.ClientNo "
                         ' This is the only report that uses the separate group part. It is
-                        ' returned through sGROUPBYPart and appended after the sort order in the
+                        ' returned through sGROUPBYPart and comes before the sort order in the
                         ' returned text.
-                        sGroupBy = "GROUP BY P.VB_ClientNo, C.Name"
+                        sGroupBy = "GROUP BY P.VB_ClientNo, C.Name "
                         sExtraWhere = String.Empty
                         sTEMPWhere = String.Empty
                     End If
@@ -1040,9 +1042,8 @@ Partial Module bb_utils
             sGROUPBYPart = sGroupBy
 
             ' The pieces are joined with no separators. Every fragment that can be followed by
-            ' another must therefore end in a space. sGroupBy comes last and has no trailing
-            ' space.
-            RetrieveSQLForReports = sSQL & sWhere & sExtraWhere & sOrderBy & sGROUPBYPart
+            ' another must therefore end in a space. sGroupBy comes before the sort order.
+            RetrieveSQLForReports = sSQL & sWhere & sExtraWhere & sGROUPBYPart & sOrderBy
 
         Catch ex As Exception
             ' Only the message survives the rewrap. The original exception type, inner exception
