@@ -391,6 +391,7 @@ Partial Module bb_utils
 			oClient.Notification3 = iNotification3
 		Else
 			'Client already incolumn, just update some details
+			iLastClient = oClient.Client_ID
 			oClient.ClientNo = sClientNo
 			oClient.Name = sClientName
 			oClient.Division = sDivision
