@@ -77,7 +77,7 @@ Partial Module bb_utils
 			End If
 
 			'Find NoOfMatchLine 
-			sMySQLServer = "SELECT MAX(Antall) AS Occurance FROM (SELECT Count(*) AS Antall, ManualMenuItemID, PostingLine FROM ManualMenuItemPostingLine WHERE Company_ID = 1 GROUP BY ManualMenuItemID, PostingLine) AS OK"
+			sMySQLServer = "SELECT MAX(Antall) AS Occurance FROM (SELECT Count(*) AS Antall, ManualMenuItemID, PostingLine FROM ManualMenuItemPostingLine WHERE Company_ID = " & ToSqlInteger(sCompanyID) & " GROUP BY ManualMenuItemID, PostingLine) AS OK"
 			oMyDal.SQL = sMySQLServer
 
 			If oMyDal.Reader_Execute() Then
@@ -88,7 +88,7 @@ Partial Module bb_utils
 						' This is the upper bound of the second dimension: the largest row count
 						' for one item and posting line, minus one. For example, 5 rows in the
 						' biggest group gives bound 4.
-						iNoOfMatchLine = CInt(oMyDal.Reader_GetString("Occurance", True)) - 1
+						iNoOfMatchLine = CInt(Val(oMyDal.Reader_GetString("Occurance", True))) - 1
 					Loop
 				Else
 					bEmptyArray = True
@@ -652,13 +652,12 @@ Partial Module bb_utils
 			' closed. Because oMyDal is ByRef, the caller's variable is then set to Nothing.
 			If oMyDal Is Nothing Then
 				oMyDal = New DAL()
+				bOKToCloseDB = True
 				oMyDal.TypeOfDB = DAL.DatabaseType.BBDB
 
 				If Not oMyDal.ConnectToDB() Then
 					Throw New System.Exception(oMyDal.ErrorMessage)
 				End If
-
-				bOKToCloseDB = True
 			End If
 
 			sMySQL = "SELECT Label_LRSId, Label FROM Labels WHERE Company_ID = " & ToSqlInteger(sCompany_ID)
@@ -758,6 +757,10 @@ Partial Module bb_utils
 
 		Catch e As Exception
 			bReturnValue = False
+			If bOKToCloseDB AndAlso Not oMyDal Is Nothing Then
+				oMyDal.Close()
+				oMyDal = Nothing
+			End If
 			Throw New Exception(e.Message)
 		End Try
 
