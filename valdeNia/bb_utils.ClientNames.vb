@@ -117,7 +117,7 @@ Partial Module bb_utils
                                 End If
                             End If
 
-                            sSQL = "SELECT A.ACCOUNT AS KONTO FROM Account A, Client C WHERE C.ClientGroup = 'USEACCOUNTNUMBER' AND C.Company_ID = A.Company_ID AND C.Client_ID = A.Client_ID"
+                            sSQL = "SELECT A.ACCOUNT AS KONTO FROM Account A, Client C WHERE C.ClientGroup = 'USEACCOUNTNUMBER' AND C.Company_ID = 1 AND C.Company_ID = A.Company_ID AND C.Client_ID = A.Client_ID"
 
                             oMyDal2.SQL = sSQL
 
@@ -167,6 +167,11 @@ Partial Module bb_utils
                 oMyDal = Nothing
             End If
 
+            If Not oMyDal2 Is Nothing Then
+                oMyDal2.Close()
+                oMyDal2 = Nothing
+            End If
+
             Throw New Exception("Function: FindClientGroupName" & vbCrLf & ex.Message)
 
         End Try
@@ -174,6 +179,11 @@ Partial Module bb_utils
         If Not oMyDal Is Nothing Then
             oMyDal.Close()
             oMyDal = Nothing
+        End If
+
+        If Not oMyDal2 Is Nothing Then
+            oMyDal2.Close()
+            oMyDal2 = Nothing
         End If
 
         FindClientGroupName = aArray
