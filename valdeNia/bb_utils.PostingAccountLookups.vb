@@ -696,8 +696,8 @@ ERR_ReplaceTextString:
                     Else
                         bCheckFailed = True
 
-                        ' From here the answer defaults to True, so a query that fails to execute
-                        ' leaves the payment counted as open.
+                        ' From here the answer defaults to True; a query that fails to execute
+                        ' answers False.
                         bReturnValue = True
                         bCheckFailed = False
 
@@ -754,6 +754,8 @@ ERR_ReplaceTextString:
                                     End If
                                 End If
                             End If
+                        Else
+                            bReturnValue = False
                         End If
                     End If
 
