@@ -201,7 +201,7 @@ Partial Module vb_Utils
 
                                         ' Option Compare Text makes this comparison, and every
                                         ' InStr here, case-insensitive.
-                                        If sStartPath = sParentFoldername Then
+                                        If bContinueLoop And sStartPath = sParentFoldername Then
                                             nRetValue = 1
                                             bContinueLoop = False
                                         End If
