@@ -323,7 +323,7 @@ Partial Module bb_utils
                             Case Else
                                 ' The error carries the full sInCode here but only the first two
                                 ' characters in the outer Case Else.
-                                Err.Raise(10025, "vbBabel", LRS(10025), sInCode) ' Unknown PAYCODE %1
+                                Err.Raise(10025, "vbBabel", LRS(10025, sInCode)) ' Unknown PAYCODE %1
                         End Select
                     Case "51"
                         sPayCode = "150"
@@ -334,7 +334,7 @@ Partial Module bb_utils
                     Case "56"
                         sPayCode = "207"
                     Case Else
-                        Err.Raise(10025, "vbBabel", LRS(10025), Left$(sInCode, 2)) ' Unknown PAYCODE %1
+                        Err.Raise(10025, "vbBabel", LRS(10025, Left$(sInCode, 2))) ' Unknown PAYCODE %1
                 End Select
 
             Case "ShipNet"
@@ -366,7 +366,7 @@ Partial Module bb_utils
                     Case "12", "112"
                         sPayCode = "160"
                     Case Else
-                        Err.Raise(10025, "vbBabel", LRS(10025), sInCode) ' Unknown PAYCODE %1
+                        Err.Raise(10025, "vbBabel", LRS(10025, sInCode)) ' Unknown PAYCODE %1
                 End Select
 
             Case "MT940"
