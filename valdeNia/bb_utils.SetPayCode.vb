@@ -331,7 +331,7 @@ Partial Module bb_utils
                             Case "015"
                                 bbSetPayCode = "616"
                             Case Else
-                                Err.Raise(10025, "vbBabel", LRS(10025), sInCode)
+                                Err.Raise(10025, "vbBabel", LRS(10025, sInCode))
                         End Select
                     Case "51"
                         bbSetPayCode = "150"
@@ -343,7 +343,7 @@ Partial Module bb_utils
                         bbSetPayCode = "207"
                     Case Else
                         ' The error reports only the two-character prefix, not the whole code.
-                        Err.Raise(10025, "vbBabel", LRS(10025), Left$(sInCode, 2))
+                        Err.Raise(10025, "vbBabel", LRS(10025, Left$(sInCode, 2)))
                 End Select
 
             ' ShipNet accepts both the short form and the 1xx form of each code, so "5" and "105"
@@ -376,7 +376,7 @@ Partial Module bb_utils
                     Case "12", "112"
                         bbSetPayCode = "160"
                     Case Else
-                        Err.Raise(10025, "vbBabel", LRS(10025), sInCode)
+                        Err.Raise(10025, "vbBabel", LRS(10025, sInCode))
                 End Select
 
             ' The first character picks the group. For "N" and "F" the last three characters
