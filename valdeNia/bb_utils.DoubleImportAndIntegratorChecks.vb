@@ -549,6 +549,9 @@ Partial Module bb_utils
 					Exit For
 				End If
 			Next oClient
+			If bX Then
+				Exit For
+			End If
 		Next oFilesetup
 
 		' Strip away leading //SC if present, to allow wrong registration by client :-(
