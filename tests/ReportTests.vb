@@ -147,4 +147,23 @@ Public Class ReportTests
         Assert.StartsWith("13012", oError.Message)
     End Sub
 
+    ' Report 990 (clients) from its Reports row, on the payments the database holds for client
+    ' 1001, sorted by client (break level 5): the SQL groups the payments per client before it sorts
+    ' them, and the client's count and sum are exported.
+    <Fact>
+    Public Sub ClientReport_OnDatabaseSortedByClient_ListsTheClientsTotal()
+        ReportData.NewProfile()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
+        ReportData.Execute("INSERT INTO Payment (Company_ID, BabelFile_ID, Batch_ID, Payment_ID, VB_ClientNo, MON_InvoiceAmount) VALUES (1, 1, 1, 1, '1001', 125000), (1, 1, 1, 2, '1001', 30050), (1, 1, 1, 3, '1001', 9999);" &
+            "INSERT INTO Reports (Company_ID, FileSetup_ID, Report_ID, ReportNO, ReportWhen, ExportType, ExportFilename, Heading, ReportOnDatabase, ReportSort) " &
+            "VALUES (1, 1, 1, 990, " & CInt(valdeNia.BabelFiles.ReportTime.After_Import) & ", 'TXT', '" & sFile.Replace("/", "\") & "', 'Klienter', -1, 5)")
+        Dim oReport As New valdeNia.BabelReport
+        oReport.VB_ReportTime = valdeNia.BabelFiles.ReportTime.After_Import
+        oReport.BBIsInSilentMode()
+
+        Assert.True(oReport.RunReports(1))
+
+        Assert.Matches("\s3\s+1,650\.49", IO.File.ReadAllText(sFile))
+    End Sub
+
 End Class
