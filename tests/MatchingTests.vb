@@ -358,4 +358,30 @@ Public Class MatchingTests
         Assert.Equal(100000.0, oCurrency.MON_InvoiceAmount)
     End Sub
 
+    ' The ERP connection's error names the connection string with its password masked, also where
+    ' the user name is the same text.
+    <Fact>
+    Public Sub AutoMatching_MasksThePasswordInTheERPConnectionsError()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems, "UPDATE DB_Profile SET Constring1 = 'Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & IO.Path.Combine(IO.Path.GetTempPath(), "no such folder", "ERP.mdb") & ";User Id=manager;PWD=manager;'", "1", "On invoice", OnInvoice)
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 125000, "Faktura 10001")
+        Dim sError As String = ""
+
+        Assert.Equal(-1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Contains("ERP.mdb;User Id=manager;PWD=XXXXX;", sError)
+    End Sub
+
+    ' Print omitted payments stops when another user has an omitted payment open; payments can
+    ' then be omitted again, as its in-progress flag is cleared.
+    <Fact>
+    Public Sub PrintOmittedPayments_StoppedByAPaymentInUse_ClearsItsInProgressFlag()
+        Dim frm As PelnoVik.frmStart = ImportAndMatch()
+        MatchingData.Execute(MatchingData.ProgramDB, "UPDATE Payment SET StatusCode = '-1' WHERE E_Name = 'Lise Berg'; INSERT INTO LockedPayments (BBUserID, Company_ID, BabelFileIndex, BatchIndex, PaymentIndex, InDate, InTime) VALUES ('kari', 1, 1, 1, 4, '20240520', '101500')")
+
+        frm.PrintOmittedPayments_Click(Nothing, Nothing)
+
+        Assert.False(PelnoVik.bb_utils.IsFunctionPrintOmittedInProgress(1))
+    End Sub
+
 End Class

@@ -432,4 +432,73 @@ Public Class SetupTests
         Assert.Equal(7L, Scalar("SELECT ERPQuery_ID FROM ERPQuery WHERE Name = 'Invoice'"))
     End Sub
 
+    <Fact>
+    Public Sub ChangeProfile_WithClientsOnTwoFilesToTheBank_MarksBothFiles()
+        NewDatabase()
+        ' A send profile whose clients go to two files to the bank, as the wizard leaves it when
+        ' two bank formats are chosen.
+        Dim oProfile As valdeNia.Profile = NewProfile()
+        Dim oSend As valdeNia.FileSetup = oProfile.FileSetups(1)
+        oSend.FileSetupOut = -1
+        Dim oReturn As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oReturn.FileSetup_ID = 3 : oReturn.FileSetupOut = 1 : oReturn.ShortName = "PAY3"
+        oReturn.Enum_ID = valdeNia.BabelFiles.FileType.PAYMUL
+        oSend.Clients(1).FormatOut = 3
+        Dim oClient As valdeNia.Client = oSend.Clients.Add()
+        oClient.ClientNo = "1002" : oClient.Name = "Bolt" : oClient.FormatOut = 2
+        Dim oSetup As New BabelSetup.vbBabelSetup
+        oSetup.Profile = oProfile
+        oSetup.Filesetup_ID = 1
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz3_FormatFromAccount", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            Assert.False(oSetup.Setup())
+            Assert.Equal(0, oUser.StepsLeft)
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.True(oProfile.FileSetups(2).Setup_Return)
+        Assert.True(oProfile.FileSetups(2).Setup_InitReturn)
+        Assert.True(oProfile.FileSetups(3).Setup_Return)
+        Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oProfile.FileSetups(3).Status)
+    End Sub
+
+    Public Sub AutoBookRuleRemoved_AnotherClientsRuleOfTheSameNumberStays()
+        NewDatabase("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');" &
+                    "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 2, '1002', 'Birk');" &
+                    "INSERT INTO Autobook (Company_ID, Client_ID, AutoBook_ID, Name, ToAccount, Type, Active, ProposeMatch) VALUES (1, 1, 1, 'Rent', '6300', '1', 'True', 'False');" &
+                    "INSERT INTO Autobook (Company_ID, Client_ID, AutoBook_ID, Name, ToAccount, Type, Active, ProposeMatch) VALUES (1, 2, 1, 'Fees', '7770', '1', 'True', 'False');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.Answer = "Yes" ' remove the rule
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "cmdAutoBookings"))
+            oUser.At("frmClientAutoBook", Sub(f)
+                                               ScreenUser.Find(Of ListBox)(f, "lstAutoBooks").SelectedIndex = 0
+                                               ScreenUser.Press(f, "cmdRemoveAutoBook")
+                                               ScreenUser.Press(f, "cmdOK")
+                                           End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            oSetup.StartNew()
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("2|Fees" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT Client_ID, Name FROM Autobook"))
+    End Sub
+
+    <Fact>
+    Public Sub NotificationRecipient_StoredWithTheNameAndAddressTyped()
+        NewDatabase("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "cmdNotifications"))
+            oUser.At("frmClientNotifications", Sub(f)
+                                                    ScreenUser.Find(Of TextBox)(f, "txtName").Text = "Ann"
+                                                    ScreenUser.Find(Of TextBox)(f, "txtMailAddress").Text = "ann@acme.example"
+                                                    ScreenUser.Press(f, "cmdAddEasy")
+                                                    ScreenUser.Press(f, "cmdOK")
+                                                End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            oSetup.StartNew()
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("Ann|ann@acme.example" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT Name, EMail_Adress FROM Notification"))
+    End Sub
+
 End Class
