@@ -130,12 +130,7 @@ Public Class SecurityTests
         Dim sFolder As String = NewFolder()
         Dim sFile As String = Path.Combine(sFolder, "pain001.xml")
         Dim sPlain As String = File.ReadAllText(sFile)
-        Dim oSetup As New valdeNia.FileSetup
-        oSetup.secSecureEnvelope = True
-        oSetup.secUserID = "NORDLYS01"
-        oSetup.secCompression = "GZIP"
-        oSetup.secFileNamePublicKey = Path.Combine(sData, "envelope.pfx")
-        oSetup.secPassword = PelnoVik.vb_Utils.BBEncrypt("Hemmelig passord", 8197, False)
+        Dim oSetup As valdeNia.FileSetup = EnvelopeSetup()
 
         Assert.True(PelnoVik.vbSecurity.AddSecureEnvelope(sFile, 0, oSetup, True, False, Nothing))
         Dim sEnvelope As String = File.ReadAllText(sFile)
@@ -212,6 +207,17 @@ Public Class SecurityTests
         Return sShown
     End Function
 
+    ' The file setup of a signed, compressed secure envelope of customer NORDLYS01.
+    Private Shared Function EnvelopeSetup() As valdeNia.FileSetup
+        Dim oSetup As New valdeNia.FileSetup
+        oSetup.secSecureEnvelope = True
+        oSetup.secUserID = "NORDLYS01"
+        oSetup.secCompression = "GZIP"
+        oSetup.secFileNamePublicKey = Path.Combine(sData, "envelope.pfx")
+        oSetup.secPassword = PelnoVik.vb_Utils.BBEncrypt("Hemmelig passord", 8197, False)
+        Return oSetup
+    End Function
+
     ' The packets inside the compressed packet that the stream begins with.
     Private Shared Function Unpack(ByVal oStream As Stream) As PgpObjectFactory
         Dim oCompressed As PgpCompressedData = New PgpObjectFactory(oStream).NextPgpObject()
@@ -224,12 +230,7 @@ Public Class SecurityTests
     Public Sub SecureEnvelope_WithoutExtension_InAFolderWithADot_IsUnpackedBesideIt()
         Dim sFolder As String = NewFolder()
         Dim sPlain As String = File.ReadAllText(Path.Combine(sFolder, "pain001.xml"))
-        Dim oSetup As New valdeNia.FileSetup
-        oSetup.secSecureEnvelope = True
-        oSetup.secUserID = "NORDLYS01"
-        oSetup.secCompression = "GZIP"
-        oSetup.secFileNamePublicKey = Path.Combine(sData, "envelope.pfx")
-        oSetup.secPassword = PelnoVik.vb_Utils.BBEncrypt("Hemmelig passord", 8197, False)
+        Dim oSetup As valdeNia.FileSetup = EnvelopeSetup()
         Assert.True(PelnoVik.vbSecurity.AddSecureEnvelope(Path.Combine(sFolder, "pain001.xml"), 0, oSetup, True, False, Nothing))
         Dim sSub As String = Directory.CreateDirectory(Path.Combine(sFolder, "ola.nordmann")).FullName
         File.Move(Path.Combine(sFolder, "pain001.xml"), Path.Combine(sSub, "pain001"))
