@@ -105,6 +105,15 @@ Friend Module MatchingData
         Return Nothing
     End Function
 
+    ' The match ids of the payment's final invoices, each followed by a blank.
+    Friend Function FinalIDs(ByVal oPayment As valdeNia.Payment) As String
+        Dim sIDs As String = ""
+        For Each oInvoice As valdeNia.Invoice In oPayment.Invoices
+            If oInvoice.MATCH_Final Then sIDs = sIDs & oInvoice.MATCH_ID & " "
+        Next
+        Return sIDs
+    End Function
+
     ' A bank file in Telepay (BETFOR00, a BETFOR21 and BETFOR23 a payment, BETFOR99) to the client's
     ' account, of the payments given as name, account, amount in hundredths and text.
     Friend Function BankFile(ByVal ParamArray aPayments()() As String) As String

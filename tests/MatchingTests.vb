@@ -234,11 +234,7 @@ Public Class MatchingTests
         Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
 
         Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
-        Dim sIDs As String = ""
-        For Each oInvoice As valdeNia.Invoice In oPayment.Invoices
-            If oInvoice.MATCH_Final Then sIDs = sIDs & oInvoice.MATCH_ID & " "
-        Next
-        Assert.Equal("M30003 M30004 ", sIDs)
+        Assert.Equal("M30003 M30004 ", MatchingData.FinalIDs(oPayment))
     End Sub
 
     ' A special rule that does not apply to the payment (GARDAVEXKID takes OCR payments only)
@@ -331,11 +327,7 @@ Public Class MatchingTests
         Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
 
         Assert.Equal(valdeNia.BabelFiles.MatchStatus.Matched, oPayment.MATCH_Matched)
-        Dim sIDs As String = ""
-        For Each oInvoice As valdeNia.Invoice In oPayment.Invoices
-            If oInvoice.MATCH_Final Then sIDs = sIDs & oInvoice.MATCH_ID & " "
-        Next
-        Assert.Equal("M10001 M20002 ", sIDs)
+        Assert.Equal("M10001 M20002 ", MatchingData.FinalIDs(oPayment))
     End Sub
 
     ' A forward contract (SYVADEX_TERMIN) to a EUR account of the client: the amount after the
