@@ -28,6 +28,7 @@ Partial Public Class BabelFile
                     For Each oPayment In oBatch.Payments
                         If oPayment.PayCode = "602" Then
                             bSort = True
+                            Exit For
                         Else
                             bSort = False
                         End If
