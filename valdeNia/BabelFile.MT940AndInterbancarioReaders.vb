@@ -204,7 +204,7 @@ Partial Public Class BabelFile
 						Else
 							bIsCredit = False
 
-							If bImportDebits Then
+							If Not bImportCredits Then
 								bReturn = True
 								bFindNewBatch = False
 							Else
@@ -225,9 +225,9 @@ Partial Public Class BabelFile
 								bReturn = True
 								bFindNewBatch = False
 							End If
-						ElseIf Mid$(sImportLineBuffer, 15, 1) = "R" Then
+						ElseIf Mid$(sImportLineBuffer, 11, 1) = "R" Then
 
-							If Mid$(sImportLineBuffer, 16, 1) = "D" Then
+							If Mid$(sImportLineBuffer, 12, 1) = "D" Then
 								bIsCredit = False
 
 								' Credit reversal
@@ -341,7 +341,7 @@ Partial Public Class BabelFile
 						End If
 
 						'Check if the two amounts equals the difference
-						If Not (dCamtV53Amount2 - dCamtV53Amount1 = dAmountsInFile) Then
+						If Not (Math.Round(dCamtV53Amount2 - dCamtV53Amount1 - dAmountsInFile, 2) = 0) Then
 							Err.Raise(1, "ReadMT940,", "The total sum of imported amounts, differs from the difference between the opening balance and the closing balance.")
 						End If
 					End If
@@ -469,15 +469,13 @@ Partial Public Class BabelFile
 
 		bSTARTAdded = False
 		bFindNewBatch = False
+		bNewBatchAdded = False
 
 		sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, True)
 		Do While True
 			' Check first line for BabelFile
 			bFileFromBank = True
 			sStatusCode = "02"
-			' This is cleared on every pass, so it only reflects a 62 record handled in the same
-			' pass.
-			bNewBatchAdded = False
 
 			Select Case Left$(sImportLineBuffer, 3)
 
