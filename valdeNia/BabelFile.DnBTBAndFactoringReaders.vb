@@ -246,7 +246,7 @@ Partial Public Class BabelFile
 
             End If
 
-            If oFile.AtEndOfStream = True Then
+            If oFile.AtEndOfStream = True And Left(sImportLineBuffer, 2) <> "27" Then
                 Exit Do
             End If
             If sImportLineBuffer = "ERROR" Then
