@@ -362,9 +362,8 @@ Partial Public Class BabelFile
 
         sImportLineBuffer = Read_0000127_MelnoVexCustomerRecord(oFile, "?", True)
 
-        ' The end test comes before the first batch, so a file with only one line produces no
-        ' batch.
-        Do While oFile.AtEndOfStream = False
+        ' The loop runs while the stream has more lines or a read line is still waiting for import.
+        Do While oFile.AtEndOfStream = False Or Not EmptyString(sImportLineBuffer)
             ' Always add new batch
             ' --------------------
             bCreateNewBatch = False  'for each new Batch/AccountNo
