@@ -266,9 +266,9 @@ Partial Public Class BabelFile
                             bDebitPayment = True
                             bPayToOwnAccount = True
                             bLastWasCreditpayment = False
-                        ElseIf Mid$(sImportLineBuffer, 15, 1) = "R" Then
+                        ElseIf Mid$(sImportLineBuffer, 11, 1) = "R" Then
                             'Reverering or negative korreksjon
-                            If Mid$(sImportLineBuffer, 16, 1) = "D" Then
+                            If Mid$(sImportLineBuffer, 12, 1) = "D" Then
                                 bDebitPayment = False
                                 bPayToOwnAccount = False
                                 bLastWasCreditpayment = True
@@ -298,6 +298,8 @@ Partial Public Class BabelFile
                             If IsNumeric(Mid$(sImportLineBuffer, 11, 1)) Then
                                 ' 04.07.2012 - changed from 2 to 4
                                 iPos = 4
+                            Else
+                                iPos = 0
                             End If
                             ' iPos moves past the entry date (4) and the extra "R" of a reversal
                             ' mark, so 11 + iPos points at the last mark character.
