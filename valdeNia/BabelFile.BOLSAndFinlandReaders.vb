@@ -165,7 +165,7 @@ Partial Public Class BabelFile
                 ' and second: 15 March at 14:37:52 gives 0315472.
                 sEDI_MessageNo = Mid(sFilenameIn, InStrRev(FilenameIn, "\") + 1)
                 'Added the Right$(Format(Now,...),1) parts so the same file wasn't imported twice within one second
-                sFile_ID = VB6.Format(Now(), "MMDD") & Right$(VB6.Format(Now(), "h"), 1) & Right$(VB6.Format(Now(), "m"), 1) & Right$(VB6.Format(Now(), "s"), 1)
+                sFile_ID = VB6.Format(Now(), "MMDD") & Right$(VB6.Format(Now(), "h"), 1) & Right$(VB6.Format(Now(), "n"), 1) & Right$(VB6.Format(Now(), "s"), 1)
 
                 Exit Do 'Lets get out of here
 
