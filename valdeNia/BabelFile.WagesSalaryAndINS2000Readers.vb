@@ -57,12 +57,15 @@ Partial Public Class BabelFile
 
         ' Read the file header
         sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 7, 99999999)
+        bNewBatch = True
 
         ' The first line only decides whether the sheet has content at all. It is replaced by the
         ' next line before any batch is imported.
         Do While sImportLineBuffer <> ""
             ' Read the rest of the file
-            sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 7, 99999999)
+            If bNewBatch Then
+                sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 7, 99999999)
+            End If
 
             bNewBatch = False
             bFileFromBank = False
