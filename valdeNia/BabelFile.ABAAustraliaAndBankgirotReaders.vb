@@ -49,6 +49,9 @@ Partial Public Class BabelFile
                     ' The typed text replaces the reel name as FreeText. Empty input stops
                     ' reading, but the invoice total is still added below.
                     If oCargo.Special = "PAYMENTDETAIL" Then
+                        If frmTextToReceive Is Nothing Then
+                            frmTextToReceive = New frmTextToReeiver
+                        End If
                         frmTextToReceive.ShowDialog()
                         oCargo.FreeText = frmTextToReceive.DialogResultInForm
                         frmTextToReceive = Nothing
@@ -335,6 +338,7 @@ Partial Public Class BabelFile
                 ' Accumulate numer of payments
                 nNoOfTransactions = nNoOfTransactions + oBatch.Payments.Count
             Next oBatch
+            nNo_Of_Transactions = nNoOfTransactions
             ' These are cleared before the Add calls so the file totals are recomputed from the
             ' batches.
             nMON_InvoiceAmount = 0
@@ -507,7 +511,8 @@ Partial Public Class BabelFile
                     bAmountSetInvoice = True
                     bAmountSetTransferred = True
                     ' The transaction count is added to the running count, while the amount
-                    ' replaces the earlier value. Reading stops at this first MT00 record.
+                    ' replaces the earlier value. Reading goes on only when the next record starts
+                    ' another order.
                     nNo_Of_Transactions = nNo_Of_Transactions + Val(Mid$(sImportLineBuffer, 30, 7))
                     nMON_InvoiceAmount = Val(Mid$(sImportLineBuffer, 37, 15))
                     nMON_TransferredAmount = nMON_InvoiceAmount
@@ -515,7 +520,10 @@ Partial Public Class BabelFile
                     sIDENT_Receiver = CStr(Val(Mid$(sImportLineBuffer, 52, 8)))
                     sFile_ID = CStr(Val(Mid$(sImportLineBuffer, 60, 6)))
 
-                    Exit Do
+                    sImportLineBuffer = ReadRecords.ReadGiroDirektRecord(oFile)
+                    If Left$(sImportLineBuffer, 4) <> "MH00" Then
+                        Exit Do
+                    End If
 
             End Select
 
