@@ -51,15 +51,15 @@ Partial Public Class BabelFile
                 Case "9"
                     bAmountSetInvoice = True
                     bAmountSetTransferred = True
-                    ' Record and transaction counts from trailers are added together, while the
-                    ' amount at 72 is replaced, so only the last trailer's amount survives.
+                    ' Record and transaction counts and amounts from trailers are added together.
                     nNo_Of_Records = nNo_Of_Records + Val(Mid(sImportLineBuffer, 2, 6))
                     nNo_Of_Transactions = nNo_Of_Transactions + Val(Mid(sImportLineBuffer, 8, 6))
-                    nMON_InvoiceAmount = Val(Mid(sImportLineBuffer, 14, 15))
+                    nMON_InvoiceAmount = nMON_InvoiceAmount + Val(Mid(sImportLineBuffer, 14, 15))
                     nMON_TransferredAmount = nMON_InvoiceAmount
-                    ' Reading stops at the first 9 record, and invoice and transferred amounts are
-                    ' then set to the same value.
-                    Exit Do
+                    ' Reading goes on to the next record, and invoice and transferred amounts are
+                    ' set to the same value.
+                    If oFile.AtEndOfStream Then Exit Do
+                    bFinishedReadingTransaction = True
             End Select
 
             If bFinishedReadingTransaction Then
@@ -294,7 +294,7 @@ Partial Public Class BabelFile
         bContinue = False
         bImportBatchCalled = False
         sImportLineBuffer = Nothing
-        Do Until 1 = 2
+        Do Until oFile.AtEndOfStream
             sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 
             ' The message reference is the text from column 41 of the line holding "Message Output
