@@ -566,6 +566,8 @@ ERR_ReadVelrera_UK:
 
         Catch ex As System.Exception
 
+            Throw New System.Exception("Function: ReadValrobexJDE_FileNet_XLedger_BabelFile" & vbCrLf & ex.Message & vbCrLf & vbCrLf & "Filnavn: " & vbCrLf & sFilenameIn)
+
         End Try
 
     End Function
