@@ -103,6 +103,7 @@ Partial Public Class BabelFile
         ' The imported total starts from the BD batch total and then adds every payment amount, so
         ' the file total in field 7 is expected to equal batch total plus payments. Example: batch
         ' total 1000 and payments 300 and 700 give 2000.
+        ' Payment.ReadElavonFile takes each payment's share of the batch total off, so it comes back here.
         nImportedAmount = nBatchTotalAmount
 
         nFilePaymentCount = 0
