@@ -220,8 +220,6 @@ Partial Public Class BabelFile
                         sIDENT_Sender = Mid$(sImportLineBuffer, 23 + 1, 8)
                     End If
                     sFile_ID = Mid$(sImportLineBuffer, 16 + 1, 7)
-                    sIDENT_Receiver = Mid$(sImportLineBuffer, 8 + 1, 8)
-                    sIDENT_Sender = Mid$(sImportLineBuffer, 23 + 1, 8)
 
                     ' This is set so that the line after the start record is read before the next
                     ' Select.
@@ -333,7 +331,7 @@ Partial Public Class BabelFile
                     'Tautotal Z1:000010
                     nNo_Of_Transactions = Val(Mid$(sImportLineBuffer, 5))
                     bFirstInBatch = False
-                    bContinue = True
+                    bContinue = False
 
                 Case ":Z2:"
                     'Nettotal Z2:000000000200.16
@@ -362,7 +360,7 @@ Partial Public Class BabelFile
 
                 sImportLineBuffer = oBatch.Import(sImportLineBuffer)
 
-                bContinue = False
+                bContinue = True
                 bSeveralBatches = True
 
             End If
@@ -672,7 +670,7 @@ ERR_ReadSpike_UK:
 
                     If Mid$(sImportLineBuffer, 1, 1) = "0" Then
                         'New header found
-                        bNewReadNeeded = True
+                        bNewReadNeeded = False
                     End If
 
                 Case Else
