@@ -484,6 +484,10 @@ ERR_READDRIVR:
                     End If
                     bFirstOfNewFile = True
                     bNewPayment = False
+                Case Else
+                    If Not bFirstOfNewFile And Not bNewPayment Then
+                        Err.Raise(92345, "ReadSEB_Sisu", "Import does not support this file. " & vbCrLf & sImportLineBuffer)
+                    End If
             End Select
 
             ' This test runs before the read-ahead and before any batch import for this pass.
