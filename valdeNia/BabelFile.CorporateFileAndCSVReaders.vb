@@ -166,6 +166,7 @@ errReadObvoNex_Evriren:
 
         Do While True
             bGetNewBatch = False
+            bNewBatch = False
             sTmp = Mid$(sImportLineBuffer, 1, 4)
             If sTmp = "MH00" Then
                 ' Start of file
@@ -509,7 +510,7 @@ errReadVelreraBACS:
         sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 
         ' An empty file, or an empty first line, creates no batches and adds no totals.
-        If oFile.AtEndOfStream Then
+        If oFile.AtEndOfStream AndAlso sImportLineBuffer = "" Then
             ' csv-file does not contain any data
         ElseIf sImportLineBuffer = "" Then
             ' Exit sub, no OCR-lines
