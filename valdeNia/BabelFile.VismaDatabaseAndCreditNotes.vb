@@ -434,7 +434,7 @@ Visma_GeneralErr:
                             ' Found cover for creditnote
                             oBasePayment.Exported = True
 
-                            sDate_Payment = oPayment.DATE_Payment
+                            sDate_Payment = oBasePayment.DATE_Payment
 
                             sMyErrorText = "Adding invoice"
 
@@ -660,7 +660,7 @@ FindMatchingAmountForCreditNoteErr:
                                     dSumInvoiceAmount = dSumInvoiceAmount + oInvoice.MON_InvoiceAmount
                                 Next oInvoice
                                 oPayment.MON_InvoiceAmount = dSumInvoiceAmount
-                                oPayment.MON_TransferredAmount = dSumTransferredAmount
+                                oPayment.MON_TransferredAmount = dSumInvoiceAmount
                                 oPayment.MON_AccountAmount = dSumInvoiceAmount
                                 oPayment.MON_LocalAmount = dSumInvoiceAmount
 
