@@ -70,6 +70,8 @@ Partial Public Class BabelFile
                     ' 12, year 09. DateSerial decides the century of the two-digit year, and CInt
                     ' throws if any part is not numeric.
                     dDATE_Production = DateSerial(CInt(Mid$(sImportLineBuffer, 46, 2)), CInt(Mid$(sImportLineBuffer, 44, 2)), CInt(Mid$(sImportLineBuffer, 42, 2)))
+                    bNewBatch = True
+                    bNewPayment = False
                     If oFile.AtEndOfStream Then Exit Function
                 Case Else
                     BabelError.BabelImportError(iImportFormat, FilenameIn, sImportLineBuffer, "10010-009", "", "", "", 0)
@@ -295,6 +297,7 @@ Partial Public Class BabelFile
         Dim bx As Boolean
         Dim iposition As Integer
         Dim nCountedTransactions As Double
+        Dim nCountedInEarlierSections As Double
 
         ' Unlike the other readers, this one replaces any buffered record with a fresh read.
         Me.sImportLineBuffer = ReadRecords.ReadLeverantorsbetalningarRecord(oFile)
@@ -337,7 +340,7 @@ Partial Public Class BabelFile
                     bAmountSetInvoice = True
                     bAmountSetTransferred = True
                     nNo_Of_Transactions = Val(Mid$(sImportLineBuffer, 13, 8)) 'Antall transaksjoner
-                    nCountedTransactions = 0
+                    nCountedTransactions = -nCountedInEarlierSections
 
                     'Transaksjonsnr. 29-posteringen + antall invoices, må være lik totalantall records i detaljpostene på banken.
                     For Each oBatch In Me.Batches
@@ -350,11 +353,13 @@ Partial Public Class BabelFile
                         ' expected and counted numbers, and the file name replaces %3.
                         Err.Raise(11016, "ReadAvprickning", Replace(LRS(11016, Str(nNo_Of_Transactions), Str(nCountedTransactions)), "%3", sFilenameIn))
                     End If
+                    nCountedInEarlierSections = nCountedInEarlierSections + nCountedTransactions
 
                     If oFile.AtEndOfStream Then Exit Function
                     ' After the closing record the next record is read, so a file may hold more
                     ' than one section.
                     bNewBatch = True
+                    bNewPayment = False
                 Case Else
                     BabelError.BabelImportError(iImportFormat, FilenameIn, sImportLineBuffer, "10010-009", "", "", "", 0)
                     If oFile.AtEndOfStream Then Exit Function
