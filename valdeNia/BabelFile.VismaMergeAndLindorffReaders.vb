@@ -85,7 +85,7 @@ Partial Public Class BabelFile
                         nRealBatchCounter = nRealBatchCounter + 1
                         oPayment.MergeID = nRealBatchCounter
                         nAntallBetalinger = 1
-                        bFoundMerging = False
+                        bFoundMerging = True
                     End If
                 End If
             Next oPayment
@@ -111,13 +111,15 @@ Partial Public Class BabelFile
                                 ' merging, so the same index still points to the same payment.
                                 Visma_MergeUnderlayingInvoices(oBatch, nRealBatchCounter)
                                 oPayment = oBatch.Payments.Item(nPayments)
-                                nRealBatchCounter = oPayment.MergeID
                             End If
+                            nRealBatchCounter = oPayment.MergeID
                         End If
                     Next oPayment
                     ' The loop only merges when the MergeID changes, so the last group in the
                     ' batch is merged here.
-                    Visma_MergeUnderlayingInvoices(oBatch, nRealBatchCounter)
+                    If nRealBatchCounter > 0 Then
+                        Visma_MergeUnderlayingInvoices(oBatch, nRealBatchCounter)
+                    End If
 
                     ' Remove the Payments marked for deletion (MergeID = -1)
                     For nPaymentIndex = oBatch.Payments.Count To 1 Step -1
