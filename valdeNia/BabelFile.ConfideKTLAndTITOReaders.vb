@@ -56,6 +56,7 @@ Partial Public Class BabelFile
             sFilenameOnHarddrive = sFilenameOnHarddrive & "\" & sStatusCode.Trim & ".txt"
 
             If oFso.FileExists(sFilenameOnHarddrive) Then
+                ' oFile stays on this file: Payment.ReadConfide_Excel ends on its end, and Import closes it.
                 oFile = oFso.OpenTextFile(sFilenameOnHarddrive, Scripting.IOMode.ForReading)
                 ' Default when the setup file has no HEADERLINES line. If there is no setup file
                 ' at all, iHeaderLines stays 0.
@@ -592,6 +593,7 @@ Partial Public Class BabelFile
         objSignedDocument.Load(nameofSignedXML)
 
         objOriginalDocument = New System.Xml.XmlDocument()
+        objOriginalDocument.PreserveWhitespace = True
         objOriginalDocument.Load(nameofSignedXML)
 
         Dim xmlnsm As New System.Xml.XmlNamespaceManager(objSignedDocument.NameTable)
@@ -637,7 +639,7 @@ Partial Public Class BabelFile
         'Currency  (114-116)NOK
 
         'Retrieve I_Account
-        oCargo.I_Account = Trim(Mid(sImportLineBuffer, 78, 30)) 'was 1-30 in IMPORT. ONLY AvsenderKonto
+        oCargo.I_Account = Trim(Mid(sImportLineBuffer, 84, 30)) 'was 1-30 in IMPORT. ONLY AvsenderKonto
         ' The first ten characters, trimmed.
         oCargo.REF = Trim(Mid(sImportLineBuffer, 1, 10)) 'used to allocate the correct Matchprofile to 81
 
@@ -648,7 +650,7 @@ Partial Public Class BabelFile
         '20-04-2020; Adding new "Do While”, so that we don't have to read the whole file before we write the "Autopay"s. 
         '            Reason for holding them back "until the end" has not been discovered, so we could experience errors.
 
-        Do While Not oFile.AtEndOfStream
+        Do While Not oFile.AtEndOfStream Or Not EmptyString(sImportLineBuffer)
             bLineCounted = False
             bFileFromBank = False
             'NOTE Added the following:
