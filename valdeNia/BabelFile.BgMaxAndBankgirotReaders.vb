@@ -433,9 +433,9 @@ Partial Public Class BabelFile
                 sImportLineBuffer = CStr(ReadRecords.ReadBECRecord(oFile))
             End If
 
-            ' If the stream is already exhausted here, the line still in the buffer is not
-            ' imported.
-            If oFile.AtEndOfStream Then
+            ' If the stream is already exhausted here, the loop ends once a batch has been
+            ' imported or when the buffer is empty.
+            If oFile.AtEndOfStream And (bCreateBatch Or Len(sImportLineBuffer) = 0) Then
                 Exit Do
             End If
 
