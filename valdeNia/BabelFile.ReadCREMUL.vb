@@ -251,10 +251,10 @@ Partial Public Class BabelFile
                     sTemp = sTemp & vbEDI_utils.GetPropValue("babelfile/interchangereference", oCellNode, oEDIMapping, 0)
                     sEDI_MessageNo = sTemp & vbEDI_utils.GetPropValue("babelfile/edi_messageno", oXMLNodeParent, oEDIMapping, 0)
                 Case Else
-                    ' The literal is 15 characters, so comparing it with an 18-character prefix
-                    ' matches only when sSpecial is exactly that text, ignoring case under Option
+                    ' The literal is 16 characters, so comparing it with a 16-character prefix
+                    ' matches any sSpecial that starts with that text, ignoring case under Option
                     ' Compare Text.
-                    If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
+                    If Left(sSpecial, 16) = "VALROBEX_PAIN001" Then
                         'Doesn't exist a message reference for each transactions in PAIN.001
                         sEDI_MessageNo = sTemp & vbEDI_utils.GetPropValue("babelfile/interchangereference", oCellNode, oEDIMapping, 0)
                     Else
