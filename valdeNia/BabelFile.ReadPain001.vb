@@ -113,8 +113,8 @@ Partial Public Class BabelFile
                         sText = GetInnerText(xmlNodeSub, "ISO:SchmeNm/ISO:Cd", nsMgr)
 
                         ' Last matching InitgPty node wins. Here CUST gives the receiver and BANK
-                        ' the sender, which is the reverse of the mapping in the Else branch
-                        ' below.
+                        ' the sender, as the eGateway answers (CAppAdmExport) read them; the Else
+                        ' branch below maps them the other way.
                         Select Case sText
                             Case "CUST"
                                 sIDENT_Receiver = GetInnerText(xmlNodeSub, "ISO:Id", nsMgr)
