@@ -175,9 +175,9 @@ Partial Public Class BabelFile
             System.GC.Collect()
             Dim objFile As Scripting.TextStream
             If Not bContentZipped Then
-                ' An uncompressed payload is decoded as ASCII here, but as UTF-8 when it is parsed
+                ' An uncompressed payload is decoded as UTF-8 here, as it is when it is parsed
                 ' below.
-                sLine = System.Text.ASCIIEncoding.ASCII.GetString(nArray)
+                sLine = System.Text.Encoding.UTF8.GetString(nArray)
             End If
 
             Dim sOutfilename As String = ""
@@ -489,7 +489,7 @@ Partial Public Class BabelFile
                     ' this notification.
                     sMessage = GetInnerText(oNode, "ISO:Id", nsMgr)
 
-                    oCargo.I_Account = GetInnerText(oTmpNode, "ISO:IBAN", nsMgr)
+                    oCargo.I_Account = GetInnerText(oTmpNode, "ISO:Id/ISO:IBAN", nsMgr)
 
                     If EmptyString(oCargo.I_Account) Then
                         ' oTmpNode here is DbtrAcct, one level above Id, which is why the path has
@@ -502,7 +502,7 @@ Partial Public Class BabelFile
 
                         'Define if Account is BBAN or Bankaccount
                         sLine = ""
-                        sLine = GetInnerText(oTmpNode, "ISO:Othr/ISO:SchmeNm/ISO:Cd", nsMgr)
+                        sLine = GetInnerText(oTmpNode, "ISO:Id/ISO:Othr/ISO:SchmeNm/ISO:Cd", nsMgr)
 
                         ' When the BIC did not settle the country, the account is looked up across
                         ' every file setup and client of the profile, matching on Account or
@@ -766,13 +766,15 @@ Partial Public Class BabelFile
                             End If
                             ' The client lookup runs only when the account differs from the
                             ' previous payment, so payments for one account should follow each
-                            ' other. When the lookup finds no client, iClientID and bAns keep
-                            ' their values from the earlier lookup.
+                            ' other. When the lookup finds no client, bAns is False and
+                            ' iClientID is -1.
                             If sOldSortMe <> oPayment.I_Account Then
                                 If bExpMatch Then
                                     MsgBox("Nytt kontonummer: " & oPayment.I_Account)
                                 End If
                                 sOldSortMe = oPayment.I_Account
+                                bAns = False
+                                iClientID = -1
                                 'Try identifying the client
                                 If Not oProfile Is Nothing Then
                                     For Each oProfileClient In oProfile.FileSetups(iFileSetup_ID).Clients
@@ -824,6 +826,7 @@ Partial Public Class BabelFile
                                             sMySQL = sMySQL & "AND PG.DBProfile_ID = P.DBProfile_ID AND PG.PatternGroup_ID = P.PatternGroup_ID "
                                             sMySQL = sMySQL & " AND P.Client_ID = " & iClientID.ToString & " AND PG.Name = 'STRUKTURERING'"
                                             lCounter = -1
+                                            Erase aArray
 
                                             oDal.SQL = sMySQL
                                             If oDal.Reader_Execute(-1) Then
