@@ -188,6 +188,11 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
                                     End If
                                     lCounter = lCounter + 1
                                 Loop Until lCounter > 10
+                                If iReturn > 50 Then
+                                    Err.Raise(30023, "CreateBackup", "CreateBackup:" & vbCrLf & "30023 " & LRSCommon(30023, RootPath))
+                                Else
+                                    objFileSystemObject.DeleteFile(RootPath)
+                                End If
 
                             Else
                                 Err.Raise(30023, "CreateBackup", "CreateBackup:" & vbCrLf & "30023 " & LRSCommon(30023, RootPath))
@@ -214,7 +219,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             objFileSystemObject = Nothing
         End If
 
-        CreateBackup = bContinue
+        CreateBackup = True
 
     End Function
     Public Function BackupPathExists() As Boolean
