@@ -148,7 +148,7 @@ ReadKlarna_XML_Error:
         oBatchNode = Nothing
         oBatch = Nothing
 
-        If Err.Description.Length > 7 Then
+        If Err.Description.Length > 9 Then
             If Err.Description.Substring(0, 10) = "ReadKlarna" Then ' Changed to substring due to "Object Index out of bound" error.
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             Else
@@ -638,6 +638,7 @@ ReadeGlobal_Error:
                             MsgBox("Du har ikke valgt noen kreditor, ingen betalinger eksporteres", , "Prosess avbrutt")
                             ' Leaving here skips the service call entirely, so no batch is
                             ' created and nothing is reported back as read.
+                            oWCF_PelnoVikService.Abort()
                             GoTo Wcf_ReadRemittbank_Exit
                         End If
 
@@ -779,6 +780,7 @@ ReadeGlobal_Error:
             MsgBox("Det ble ikke funnet noen betalinger å eksportere for kreditor " & lClientNo.ToString) 'there's a problem with the client name Norwegian characters í.e. øæå
         End If
 
+        oWCF_PelnoVikService.Close()
         oWCF_PelnoVikService = Nothing
 
 Wcf_ReadRemittbank_Exit:
