@@ -319,6 +319,10 @@ Imports Microsoft.VisualBasic.Compatibility
                         ' PaymentCounter identifies one payment, so anything other than one
                         ' changed row raises error 4823.
                         If iNoRowsAffected <> 1 Then
+                            oMyCommand.Dispose()
+                            oMyCommand = Nothing
+                            oTransaction.Dispose()
+                            oTransaction = Nothing
                             Err.Raise(4823, "Set UserIDInPayment", "An error occured during saving of last used babelFile_ID." & vbCrLf & vbCrLf & sErrorString)
 
                         End If
@@ -1955,6 +1959,8 @@ ErrorMATCH_PreviousPayment:
             End If
         End If
 
+        On Error GoTo ErrorDeleteMatchedItems
+
         If bMATCH_RemoveMatchedPayments Then
             oMyCommand = myBBDB_AccessConnection.CreateCommand
             oMyCommand.Connection = myBBDB_AccessConnection
@@ -2414,6 +2420,7 @@ ErrorRemoveEmptyCollections:
 
         Catch ex As Exception
             sMATCH_ErrorText = sMATCH_ErrorText & vbCrLf & ex.Message
+            bRemoveAll = False
         Finally
 
             If Not oMyCommand Is Nothing Then
@@ -2720,7 +2727,7 @@ ErrorRemoveEmptyCollections:
 
                                     iNoRowsAffected = oMyCommand.ExecuteNonQuery()
                                     If iNoRowsAffected <> 1 Then
-                                        Throw New Exception(LRSCommon(30029, iNoRowsAffected) & vbCrLf & vbCrLf & "SQL: " & sSQL)
+                                        Throw New Exception(LRSCommon(30029, iNoRowsAffected) & vbCrLf & vbCrLf & "SQL: " & sCommitString)
                                     End If
                                 End If
                             End If
