@@ -449,8 +449,7 @@ Imports DataDynamics.ActiveReports
 
         Finally
 
-            ' oMyDal is Nothing once RunReports ends, so the client-notification lookup in
-            ' RunReport only works while this loop runs.
+            ' oMyDal is Nothing once RunReports ends.
             If Not (oMyDal Is Nothing) Then
                 Me.oMyDal.Close()
                 Me.oMyDal = Nothing
@@ -869,8 +868,13 @@ Imports DataDynamics.ActiveReports
                             Throw New System.Exception(LRSCommon(30052, iReportNumber.ToString))
                         End If
                         ' set up a connection against the Visma integration database;
+                        MyOleDbConnection = New System.Data.OleDb.OleDbConnection
+                        MyOleDbCommand = New System.Data.OleDb.OleDbCommand
+                        MyOleDataAdapter = New System.Data.OleDb.OleDbDataAdapter
+                        dataTable = New DataTable()
                         MyOleDbConnection.ConnectionString = sVISMA_ConnectionString
                         MyOleDbConnection.Open()
+                        Try
 
                         ' The table is named with database and dbo schema, e.g. VISMA_BBDB "BB"
                         ' gives "Select * FROM BB.dbo.bbClient".
@@ -883,6 +887,9 @@ Imports DataDynamics.ActiveReports
 
                         ' fill table from DB
                         MyOleDataAdapter.Fill(dataTable)
+                        Finally
+                            MyOleDbConnection.Close()
+                        End Try
 
                     Else
 
@@ -1043,29 +1050,38 @@ Imports DataDynamics.ActiveReports
                                     ' receivers are already added
                                 Else
                                     ' iMyClientID is set only by the per-client loop, so outside
-                                    ' it this query asks for Client_ID 0. It runs on oMyDal, which
-                                    ' only RunReports opens.
+                                    ' it this query asks for Client_ID 0. It runs on its own DAL
+                                    ' connection.
                                     If EmptyString(sEMailAddresses) Then
                                         'Get all mailaddresses for the client from Notification and ClientNotifications
                                         sMySQL = "SELECT N.EMail_Adress FROM Notification N, ClientNotifications CN WHERE CN.Notification_ID = N.Notification_ID AND CN.Client_ID = " & iMyClientID.ToString & " AND CN.Company_ID = " & iMyCompanyID.ToString
-                                        oMyDal.SQL = sMySQL
+                                        Dim oNotificationDal As New DAL
+                                        oNotificationDal.TypeOfDB = DAL.DatabaseType.BBDB
+                                        If Not oNotificationDal.ConnectToDB() Then
+                                            Throw New System.Exception(oNotificationDal.ErrorMessage)
+                                        End If
+                                        Try
+                                        oNotificationDal.SQL = sMySQL
                                         ' Starts at -1 so the first row lands at index 0. With no
                                         ' rows the address array is left as it was.
                                         iNumberOfReceivers = -1
-                                        If oMyDal.Reader_Execute() Then
+                                        If oNotificationDal.Reader_Execute() Then
 
-                                            Do While oMyDal.Reader_ReadRecord
+                                            Do While oNotificationDal.Reader_ReadRecord
                                                 iNumberOfReceivers = iNumberOfReceivers + 1
                                                 ReDim Preserve .aEMailAddresses(iNumberOfReceivers)
-                                                .aEMailAddresses(iNumberOfReceivers) = oMyDal.Reader_GetString("EMail_Adress")
+                                                .aEMailAddresses(iNumberOfReceivers) = oNotificationDal.Reader_GetString("EMail_Adress")
 
                                             Loop
 
                                         Else
 
-                                            Throw New System.Exception(LRSCommon(45002) & oMyDal.ErrorMessage)
+                                            Throw New System.Exception(LRSCommon(45002) & oNotificationDal.ErrorMessage)
 
                                         End If
+                                        Finally
+                                            oNotificationDal.Close()
+                                        End Try
 
                                     Else
                                         Do While True
@@ -1081,6 +1097,9 @@ Imports DataDynamics.ActiveReports
                                                 iNumberOfReceivers = iNumberOfReceivers + 1
                                             Else
                                                 .aEMailAddresses(iNumberOfReceivers) = Trim(Mid(sEMailAddresses, iStartCounter))
+                                                If .aEMailAddresses(iNumberOfReceivers) = "" And iNumberOfReceivers > 0 Then
+                                                    ReDim Preserve .aEMailAddresses(iNumberOfReceivers - 1)
+                                                End If
                                                 Exit Do
                                             End If
                                         Loop
