@@ -163,6 +163,7 @@ Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
                     ' The column is read as a string and converted to Boolean implicitly.
                     If oDb.Reader_GetString("EmailSMTP") Then
                         oMyMail.EMail_SMTP = True
+                        iEmlTest = 1
                     Else
                         oMyMail.EMail_SMTP = False
                         iEmlTest = 1
@@ -185,8 +186,8 @@ Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
                     sMessage = sMessage & "Windows version number: " & My.Computer.Info.OSVersion & vbCrLf
                     sMessage = sMessage & "Windows platform ID " & My.Computer.Info.OSPlatform & vbCrLf & vbCrLf
 
-                    ' iEmlTest becomes 1 only after a row reports EmailSMTP as false, and it is
-                    ' never cleared, so the mail is built and sent only after such a row.
+                    ' iEmlTest becomes 1 once a row is read, whatever EmailSMTP reports, and it is
+                    ' never cleared, so the mail is built and sent for each row read.
                     If iEmlTest = 1 Then
                         If (oDb.Reader_GetString("EmailSMTP")) And (Len(Trim$(oDb.Reader_GetString("eMailSMTPHost"))) > 0) Then
                             oMyMail.EMail_SMTP = True
