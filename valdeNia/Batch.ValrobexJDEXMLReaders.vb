@@ -286,7 +286,10 @@ Partial Public Class Batch
                 sOrderNo = InputBox("Legg inn konto for belastning", "Belastningskonto")
                 ' Or evaluates both tests. Any entry that is not 11 characters, or is not numeric,
                 ' shows the error and prompts again. A cancelled InputBox returns an empty string,
-                ' so it is rejected too and the prompt repeats.
+                ' which stops the import.
+                If sOrderNo = "" Then
+                    Err.Raise(10000, "ReadMitavioMediaExcel", "Brukeren har avbrutt prosessen")
+                End If
                 If (Len(sOrderNo) <> 11) Or (Not IsNumeric(sOrderNo)) Then
                     MsgBox("Feil belastningskonto oppgitt: " & sOrderNo & vbCrLf & _
                     "Prøv på nytt!", MsgBoxStyle.OkOnly, "Feil kontonummer")
