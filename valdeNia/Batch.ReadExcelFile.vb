@@ -61,7 +61,9 @@ Partial Public Class Batch
                     End If
 
                     'Added 06.04.2011
-                    If Not oFile.AtEndOfStream Then
+                    If bAccountAskedFor Then
+                        ' Later passes keep the unread line that Import returned.
+                    ElseIf Not oFile.AtEndOfStream Then
                         sImportLineBuffer = ReadGenericRecord(oFile, False)
                     Else
                         ' When the file ends and no payment exists, a single payment named EMPTY
@@ -220,10 +222,10 @@ Partial Public Class Batch
                                         bExcelDate = False
                                     End If
                                 End If
-                                ' February accepts up to day 29 in every year. DateSerial turns
-                                ' 29.2 of a non-leap year into 1 March.
+                                ' February accepts day 29 only in leap years, which within
+                                ' 2001-2099 are the years divisible by 4.
                                 If Val(sMonth) = 2 Then
-                                    If Val(sPayDay) > 29 Then
+                                    If Val(sPayDay) > 29 Or (Val(sPayDay) = 29 And Val(sYear) Mod 4 <> 0) Then
                                         MsgBox("Feil i dag - Prøv igjen!")
                                         bExcelDate = False
                                     End If
@@ -235,9 +237,11 @@ Partial Public Class Batch
 
                         Loop
                         ' Cancel or an empty entry leaves the date loop with sAccount empty;
-                        ' dAccountPayDate then keeps its initial value.
+                        ' the rest of the file is then skipped.
                         If sAccount = Nothing Then
                             bExcelDate = True
+                            bExcelSkipRestOfFile = True
+                            Exit Do
                         Else
                             dAccountPayDate = DateSerial(Int(sYear), Int(sMonth), Int(sPayDay))
                         End If
@@ -450,6 +454,12 @@ Partial Public Class Batch
                 If oCargo.Special = "ZENMETRO_MELVARIO" Then
                     If Not EmptyString(xDelim(sImportLineBuffer, sDelimeter, 5, sChar, "", "")) Then
                         oPayment = oPayments.Add("")
+                    ElseIf Not oFile.AtEndOfStream Then
+                        sImportLineBuffer = ReadGenericRecord(oFile, False)
+                        Continue Do
+                    Else
+                        sImportLineBuffer = ""
+                        Continue Do
                     End If
                 ElseIf oCargo.Special = "WELNOLIO" Then
                     ' WELNOLIO lines are comma-delimited. Lines whose field 10 is shorter than 6
@@ -457,6 +467,10 @@ Partial Public Class Batch
                     Do
                         sTemp = Replace(xDelim(sImportLineBuffer, ",", 10, "", "", ""), """", "")
                         If Len(sTemp) < 6 Then
+                            If oFile.AtEndOfStream Then
+                                sImportLineBuffer = ""
+                                Exit Do
+                            End If
                             sImportLineBuffer = ReadGenericRecord(oFile, False)
                         Else
                             Exit Do
@@ -465,6 +479,8 @@ Partial Public Class Batch
 
                     If Not EmptyString(sImportLineBuffer) Then
                         oPayment = oPayments.Add("")
+                    Else
+                        Continue Do
                     End If
 
                 Else
@@ -548,7 +564,7 @@ Partial Public Class Batch
                         Exit Do
                     End If
 
-                ElseIf Left(UCase(oCargo.Special), 15) = "RALNEBEX_UTBETALING" Then
+                ElseIf Left(UCase(oCargo.Special), 19) = "RALNEBEX_UTBETALING" Then
                     ' Read both last lines!
                 Else
                     ' ERROR in the buffer ends the loop as well as an empty line.
