@@ -138,6 +138,7 @@ Partial Public Class Batch
                     sImportLineBuffer = .Import(sImportLineBuffer)
                 End With
                 bFileStartWrite = True
+                ReadExcelInnbetalingFile = sImportLineBuffer
 
                 'EXIT DO if last record has been read
                 If oFile.AtEndOfStream Then Exit Do
@@ -194,6 +195,9 @@ Partial Public Class Batch
                                 If oFile.AtEndOfStream Then Exit Do
                                 If sImportLineBuffer = vbNullString Or sImportLineBuffer = "ERROR" Then Exit Do
 
+                            Case Else
+                                Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
+
                         End Select
 
                     Case BabelFiles.Bank.ZenmeTro
@@ -222,6 +226,9 @@ Partial Public Class Batch
                             ' Bare lovlig data i TBIO for ZenmeTro akseptkonto
                             Exit Do
                         End If
+
+                    Case Else
+                        Err.Raise(35026, , LRS(35026, GetEnumFileType(iImportFormat), oCargo.FilenameIn))
 
                 End Select
             End If
