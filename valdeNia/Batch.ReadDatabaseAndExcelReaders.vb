@@ -166,6 +166,7 @@ Partial Public Class Batch
             For Each oPayment In Me.Payments
                 If oPayment.I_Account <> sOldAccountNo Then
                     ' new account, new check
+                    sRemitterBIC = ""
                     For Each myClient In oProfile.FileSetups(oPayment.VB_FilenameOut_ID).Clients
                         For Each myAccount In myClient.Accounts
                             If Trim(myAccount.Account) = oPayment.I_Account Or Trim(myAccount.ConvertedAccount) = oPayment.I_Account Then
@@ -341,7 +342,7 @@ Partial Public Class Batch
                                 End If
                             Next i
                             ' Is there a SISMO-file for us, at all?
-                            If i > 99 Then
+                            If i > 100 Then
                                 Exit Do
                             End If
 
