@@ -80,10 +80,10 @@ Partial Public Class Batch
                                 ' The default is today as d.m.yyyy without leading zeros, so day 5
                                 ' of month 3 is shown as 5.3.
                                 sDatePayment = InputBox("Legg inn betalingsdato (dd.mm.yyyy)", "Utbetalingsdato", Trim(Str(DatePart(DateInterval.Day, Now))) & "." & Trim(Str(DatePart(DateInterval.Month, Now))) & "." & Trim(Str(DatePart(DateInterval.Year, Now))))
-                                ' An empty entry or Cancel leaves without a date. dDateTransferred
-                                ' then keeps its default value.
+                                ' An empty entry or Cancel leaves without a date and cancels the
+                                ' whole import.
                                 If sDatePayment = Nothing Then
-                                    bInputOK = False
+                                    bCancel = True
                                     Exit Do
                                 End If
                                 ' Exactly two dots are required, counted by how much shorter the
@@ -128,7 +128,7 @@ Partial Public Class Batch
                                         End If
                                     End If
                                     If Val(sMonthPayment) = 2 Then
-                                        If Val(sDayPayment) > 29 Then
+                                        If Val(sDayPayment) > 29 Or (Val(sDayPayment) = 29 And Val(sYearPayment) Mod 4 <> 0) Then
                                             MsgBox("Feil i dag - Prøv igjen!", MsgBoxStyle.OkOnly)
                                             bInputOK = False
                                         End If
@@ -141,7 +141,7 @@ Partial Public Class Batch
 
                             'Passed all checks - transfer to dDateTransferred
                             If sDatePayment = Nothing Then
-                                bInputOK = True
+                                GoTo NextFile
                             Else
                                 ' Reached only when every check passed. Option Strict Off lets Int
                                 ' take the strings directly.
@@ -487,13 +487,13 @@ Partial Public Class Batch
                     If Replace(Trim(xDelim(sImportLineBuffer, ";", 1, "", "", "")), " ", "") <> sI_Account Then
                         sI_Account = Replace(Trim(xDelim(sImportLineBuffer, ";", 1, "", "", "")), " ", "")
                         ReadExcelXLS = sImportLineBuffer
-                        ' Exit Function skips NextFile, so AddInvoiceAmountOnBatch is not run when
-                        ' a new account or a new field 3 ends this batch.
-                        Exit Function
+                        ' Leaving through NextFile runs AddInvoiceAmountOnBatch also when a new
+                        ' account or a new field 3 ends this batch.
+                        GoTo NextFile
                     ElseIf xDelim(sImportLineBuffer, ";", 3, "", "", "") <> sImportLineERF Then 'Added this ElseIf 05.05.2011
                         sImportLineERF = xDelim(sImportLineBuffer, ";", 3, "", "", "")
                         ReadExcelXLS = sImportLineBuffer
-                        Exit Function
+                        GoTo NextFile
                     Else
                         sI_Account = Replace(Trim(xDelim(sImportLineBuffer, ";", 1, "", "", "")), " ", "")
                         sImportLineERF = xDelim(sImportLineBuffer, ";", 3, "", "", "")
