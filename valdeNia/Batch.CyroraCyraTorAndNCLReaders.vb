@@ -56,10 +56,11 @@ Partial Public Class Batch
                 Else
                     ' Skip empty lines
                     sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 17, 99999999)
+                    lCounter = 0
                     ' A row counts as empty only when both column 1 and column 3 are blank.
                     Do While EmptyString(xDelim(sImportLineBuffer, ";", 1, "", "", "")) And EmptyString(xDelim(sImportLineBuffer, ";", 3, "", "", ""))
-                        ' lCounter is never reset, so the limit of 100 covers skipped rows across
-                        ' the whole sheet, not per gap.
+                        ' lCounter is reset before each gap, so the limit of 100 covers skipped
+                        ' rows per gap, not across the whole sheet.
                         lCounter = lCounter + 1
                         sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 17, 99999999)
                         If lCounter > 100 Then
