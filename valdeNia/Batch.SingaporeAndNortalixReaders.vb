@@ -55,7 +55,7 @@ Partial Public Class Batch
                     Dim i As Integer = Len(sImportLineBuffer)
                     ' Trailing ";" runs from empty columns would count toward the ";" test below
                     ' and could outvote the real separator.
-                    For i = i To 0 Step -1
+                    For i = i To 1 Step -1
                         If Mid$(sImportLineBuffer, i, 1) = ";" Then
                             sImportLineBuffer = Left$(sImportLineBuffer, i - 1)
                         Else
@@ -64,8 +64,8 @@ Partial Public Class Batch
                     Next i
                     ' Find fieldseparator;
                     ' 02.05.2016 - added new seperator -  vbTab, when checking what is used
-                    Dim sDelim As String
-                    ' A separator is chosen only with more than 10 occurrences. ";" is tried
+                    Dim sDelim As String = ";"
+                    ' Another separator is chosen only with more than 10 occurrences; otherwise ";" is kept. ";" is tried
                     ' first, so a line with eleven semicolons and eleven commas counts as
                     ' semicolon-separated.
                     If Len(sImportLineBuffer) - Len(Replace(sImportLineBuffer, ";", "")) > 10 Then
@@ -307,7 +307,7 @@ Partial Public Class Batch
                     End If
                 Loop
                 ' Then find paydate by asking, and check that it is a valid date.
-                Do While Not bGotPayDate
+                Do While Not bGotPayDate And sTxt <> ""
                     bGotPayDate = True
                     ' The default is built without zero padding, so day and month may each be one
                     ' digit.
@@ -346,9 +346,9 @@ Partial Public Class Batch
                                 bGotPayDate = False
                             End If
                         End If
-                        ' February accepts up to 29 in every year.
+                        ' February accepts 29 only in leap years.
                         If Val(sMonth) = 2 Then
-                            If Val(sDay) > 29 Then
+                            If Val(sDay) > 29 Or (Val(sDay) = 29 And Not ((Val(sYear) Mod 4 = 0 And Val(sYear) Mod 100 <> 0) Or Val(sYear) Mod 400 = 0)) Then
                                 MsgBox("Feil i dag - Prøv igjen!")
                                 bGotPayDate = False
                             End If
@@ -364,7 +364,7 @@ Partial Public Class Batch
                 If sTxt = "" Then
                     bGotPayDate = False
                 Else
-                    dPAY_Date = DateSerial(CInt(Int(CDbl(sYear))), CInt(Int(CDbl(sMonth))), CInt(Int(CDbl(sDay))))
+                    dPAY_Date = DateSerial(CInt(Int(Val(sYear))), CInt(Int(Val(sMonth))), CInt(Int(Val(sDay))))
                 End If
             End If
             If bGotPayDate Then
