@@ -155,7 +155,7 @@ Partial Public Class Batch
                     ' Company identification at positions 45-54 must match the header's.
                     If sI_EnterpriseNo <> Trim(Mid(sImportLineBuffer, 45, 10)) Then
                         ' XNET 16.09.2011
-                        BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "11008-025", Trim(Str(Amount1)), Trim(Str(Amount1 - Amount2)))
+                        BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "11008-025", sI_EnterpriseNo, Trim(Mid(sImportLineBuffer, 45, 10)))
                     End If
 
                     If Val(Mid$(sImportLineBuffer, 88, 7)) <> lNoOfRecords Then
@@ -348,6 +348,7 @@ Partial Public Class Batch
         Dim bVoucherAdded As Boolean = False
         Dim bReadNextRecord As Boolean = False
         Dim bDateStored As Boolean = False
+        Dim bPaymentInFile As Boolean = False
 
         sFormatType = "RTV"
 
@@ -364,7 +365,7 @@ Partial Public Class Batch
                         bVoucherAdded = False
                         bReadNextRecord = True
                     Else
-                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                     End If
                 Case "1"
                     ' Header
@@ -388,23 +389,24 @@ Partial Public Class Batch
                         End If
                         sImportLineBuffer = oPayment.Import(sImportLineBuffer)
                         bVoucherAdded = True
+                        bPaymentInFile = True
                         bReadNextRecord = True
                     Else
-                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                     End If
                 Case "2"
-                    Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+                    Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                 Case "8"
                     ' Footer, not really in use due to double entries in RTV
-                    If bVoucherAdded Then
+                    If bPaymentInFile Then
                         bReadNextRecord = True
                     Else
-                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                     End If
                 Case "9"
                     ' Footer, not really in use due to double entries in RTV
                     If bVoucherAdded Then
-                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+                        Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                     Else
                         Exit Do
                     End If
