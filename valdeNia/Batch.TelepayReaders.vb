@@ -336,13 +336,12 @@ Partial Public Class Batch
 					If EmptyString(Me.sREF_Own) Then
 						Me.sREF_Own = oCargo.REF
 					End If
-					' For pay types M and S, both currencies are set to the cargo currency and the
-					' debit SWIFT is always overwritten. The other bank fields are filled only
-					' when empty.
+					' For pay types M and S, both currencies are set to the cargo currency. The
+					' debit SWIFT and the other bank fields are filled only when empty.
 					If oPayment.PayType = "M" Or oPayment.PayType = "S" Then
 						oPayment.MON_InvoiceCurrency = oCargo.MONCurrency
 						oPayment.MON_TransferCurrency = oCargo.MONCurrency
-						oPayment.BANK_I_SWIFTCode = sBANK_I_SWIFTCode
+						If EmptyString(oPayment.BANK_I_SWIFTCode) Then oPayment.BANK_I_SWIFTCode = sBANK_I_SWIFTCode
 
 						If EmptyString(oPayment.BANK_SWIFTCode) Then oPayment.BANK_SWIFTCode = sBANK_SWIFTCode
 						If EmptyString(oPayment.E_Zip) Then oPayment.E_Zip = sE_Zip
@@ -380,6 +379,8 @@ Partial Public Class Batch
 
 					If oPayment.I_Account <> sAccount Then
 						sAccount = oPayment.I_Account
+						bAccountHitInList = False
+						bISOAdjustOverdueDates = False
 
 						For Each oFilesetup As FileSetup In oProfile.FileSetups
 							' The file setup is matched to the payment through its output filename
