@@ -225,7 +225,7 @@ Partial Public Class Batch
 
                 'XNET - 07.04.2015 - Added next If
                 If Left(sImportLineBuffer, 2) = "16" Or Left(sImportLineBuffer, 2) = "15" Then
-                    If Not EmptyString(oPayment.E_Account) Then
+                    If EmptyString(oPayment.E_Account) Then
                         oPayment.E_Account = Mid$(sImportLineBuffer, 3, 10)
                     End If
                 End If
@@ -457,6 +457,7 @@ Partial Public Class Batch
                 ' Lines are skipped until one begins with the exact ten characters compared here.
                 ' That line becomes the first payment.
                 If Left$(sImportLineBuffer, 10) <> "03.04.2017" Then
+                    If oFile.AtEndOfStream Then GoTo NormalExit
                     sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
                 Else
                     Exit Do
