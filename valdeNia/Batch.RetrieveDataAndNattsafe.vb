@@ -241,15 +241,15 @@ Partial Public Class Batch
                             If bOKDate Then
                                 dPayDate = DateSerial(Year(Now), Month(Now), CInt(sDueDate))
                                 ' A date more than ten days after today is taken to belong to the
-                                ' previous year.
-                                If dPayDate > System.DateTime.FromOADate(Now.ToOADate + 10) Then
-                                    dPayDate = DateSerial(Year(Now) - 1, Month(Now), CInt(sDueDate))
-                                End If
+                                ' previous month, or failing that to the previous year.
                                 If dPayDate > System.DateTime.FromOADate(Now.ToOADate + 10) Then
                                     If Month(Now) > 1 Then
                                         ' hjemmel, kan ikke rette år-årskifte uten å vite litt mer...
                                         dPayDate = DateSerial(Year(Now), Month(Now) - 1, CInt(Left(sDueDate, 2)))
                                     End If
+                                End If
+                                If dPayDate > System.DateTime.FromOADate(Now.ToOADate + 10) Then
+                                    dPayDate = DateSerial(Year(Now) - 1, Month(Now), CInt(sDueDate))
                                 End If
                                 ' The card date is kept only if it falls from five days before the
                                 ' due date up to the due date itself; with a due day of 20 this
@@ -348,9 +348,8 @@ Partial Public Class Batch
 
             End If
 
-            ' Import runs on every pass, TOT lines included. On a TOT line it uses the payment
-            ' added last. It returns the next unread line.
-            sImportLineBuffer = oPayment.Import(sImportLineBuffer)
+            ' Import runs only on passes that add a payment. It returns the next unread line.
+            If bAddPayment Then sImportLineBuffer = oPayment.Import(sImportLineBuffer)
 
             bNewBatch = True
 
@@ -399,22 +398,8 @@ Partial Public Class Batch
 
             Else
 
-                'Check necessairy data.
-                ' If changed, there is a new batch
-                sI_Branch = "EXIT DO" ' To be sure that test new branch / newaccountno fails
-
-                ' sI_Branch was just overwritten, so this matches only when field 5 reads EXIT DO.
-                ' Otherwise the batch ends after each payment, and sI_Branch keeps the marker
-                ' value.
-                If sI_Branch = xDelim(sImportLineBuffer, ";", 5) Then
-                    If sDate = xDelim(sImportLineBuffer, ";", 8) Then
-                        ' do nothing
-                    Else
-                        Exit Do
-                    End If
-                Else
-                    Exit Do
-                End If
+                ' Each payment line ends its batch; sI_Branch keeps the branch read from the file.
+                Exit Do
 
             End If
 
