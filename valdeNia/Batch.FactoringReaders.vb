@@ -91,9 +91,9 @@ Partial Public Class Batch
                 sImportLineBuffer = oFile.ReadLine
             End If
 
-            ' This test runs before payment creation, so a 25 record on the last line adds to the
-            ' invoice total but never becomes a payment.
-            If oFile.AtEndOfStream Then Exit Do
+            ' This test runs before payment creation, so it only ends the loop here when no
+            ' payment is pending for the current line.
+            If oFile.AtEndOfStream And Not bCreatePayment Then Exit Do
 
             If bCreatePayment Then
                 oPayment = oPayments.Add("")
@@ -105,6 +105,7 @@ Partial Public Class Batch
                 ' consume. That line becomes the next record checked here.
                 sImportLineBuffer = oPayment.Import(sImportLineBuffer)
                 bPaymentStarted = True
+                If EmptyString(sImportLineBuffer) Then Exit Do
             End If
         Loop
 
@@ -286,6 +287,7 @@ Partial Public Class Batch
 
         If bError = False Then
             AddInvoiceAmountOnBatch()
+            ReadVelrizaOutgoing = sImportLineBuffer
         Else
             'User canceled the reading
             Err.Raise(10000, "ReadVelrizaOutgoing", "Brukeren har avbrutt prosessen")
@@ -431,8 +433,7 @@ Partial Public Class Batch
                     End Select
             End Select
 
-            ' This test runs before payment creation, so a 98 record on the final line does not
-            ' become a payment.
+            ' The last line is the sum row, which the payment reader ignores: it is not made a payment.
             If oFile.AtEndOfStream Then Exit Do
 
             If bCreatePayment Then
