@@ -108,8 +108,8 @@ Partial Public Class Batch
                                     If Mid(sImportLineBuffer, 11, 1) = "D" Then
                                         bDebit = True
                                         In_Renamed = True
-                                    ElseIf Mid(sImportLineBuffer, 15, 1) = "R" Then
-                                        If Mid(sImportLineBuffer, 16, 1) = "D" Then
+                                    ElseIf Mid(sImportLineBuffer, 11, 1) = "R" Then
+                                        If Mid(sImportLineBuffer, 12, 1) = "D" Then
                                             bDebit = False
                                             In_Renamed = False
                                             bNewPayment = True
@@ -125,10 +125,12 @@ Partial Public Class Batch
 
                                 If VB.IsNumeric(Mid(sImportLineBuffer, 11, 1)) Then
                                     lPos = 4
+                                Else
+                                    lPos = 0
                                 End If
                                 ' The "R" of a reversal mark takes one more character before the
                                 ' amount.
-                                If Mid(sImportLineBuffer, 15, 1) = "R" Then
+                                If Mid(sImportLineBuffer, 11 + lPos, 1) = "R" Then
                                     lPos = lPos + 1
                                 End If
                                 If Mid(sImportLineBuffer, 11 + lPos, 1) = "C" Then
@@ -273,7 +275,7 @@ Partial Public Class Batch
                             sBatch_ID = Trim(Mid(sImportLineBuffer, 41, 10))
                             oCargo.E_Account = sBatch_ID
                             lNofDays = lNofDays + 1
-                            oCargo.REF = oCargo.REF & Mid(sImportLineBuffer, 51, 3)
+                            oCargo.REF = Left(oCargo.REF, 3) & Mid(sImportLineBuffer, 51, 3)
                             sVersion = Mid(sImportLineBuffer, 51, 3)
                             oCargo.PayCode = Mid(sImportLineBuffer, 51, 3)
                             ' "000" in the day-of-year field gives today's date.
