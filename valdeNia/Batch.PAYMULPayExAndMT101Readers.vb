@@ -132,7 +132,7 @@ ExitSub:
     ''' Reads one Velriza batch. A PAYMENT; line carries the batch header, and a second PAYMENT;
     ''' line after payments have been imported ends the batch.
     ''' </summary>
-    Private Function ReadVelrizaIncoming() As Boolean
+    Private Function ReadVelrizaIncoming() As String
 
         Dim oPayment As Payment
         Dim bContinue As Boolean
@@ -200,7 +200,7 @@ ExitSub:
             bFromLevelUnder = True
 
         Loop
-        ReadVelrizaIncoming = CBool(sImportLineBuffer)
+        ReadVelrizaIncoming = sImportLineBuffer
 
     End Function
 
