@@ -281,6 +281,7 @@ Partial Public Class Batch
                 If oFile.AtEndOfStream Or Len(sImportLineBuffer) = 0 Or sImportLineBuffer = "EOF" Then
                     Exit Do
                 End If
+                sImportLineBuffer = ReadGenericRecord(oFile, False)
             End If
 
         Loop
