@@ -310,7 +310,7 @@ ERR_ReadAdyen_XML:
 
         If Err.Description.Length > 7 Then
 
-            If Err.Description.Substring(0, 11) = "ReadAdyen" Then
+            If Left(Err.Description, 9) = "ReadAdyen" Then
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             Else
                 Err.Raise(Err.Number, "ReadAdyen_XML - Batch", Err.Description)
@@ -386,7 +386,7 @@ ERR_ReadPayex_XML:
 
         If Err.Description.Length > 7 Then
 
-            If Err.Description.Substring(0, 11) = "ReadPayex" Then
+            If Left(Err.Description, 9) = "ReadPayex" Then
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             Else
                 Err.Raise(Err.Number, "ReadPayex_XML - Batch", Err.Description)
@@ -455,7 +455,7 @@ ERR_ReadeFaktura_e2b:
 
         If Err.Description.Length > 7 Then
 
-            If Err.Description.Substring(0, 11) = "ReadPayex" Then
+            If Left(Err.Description, 12) = "ReadeFaktura" Then
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             Else
                 Err.Raise(Err.Number, "ReadeFaktura_e2b - Batch", Err.Description)
