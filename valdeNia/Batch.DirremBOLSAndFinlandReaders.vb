@@ -555,8 +555,7 @@ Partial Public Class Batch
                     bFirstOne = True
                 Case "89"
                     Exit Do
-                ' Unlike the other readers, an unknown record is reported here but does not end
-                ' the loop.
+                ' BabelImportError raises, so an unknown record ends the import here as well.
                 Case Else
                     Call BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10010-010", "", "", "", 0)
             End Select
