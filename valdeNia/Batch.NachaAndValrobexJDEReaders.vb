@@ -194,7 +194,7 @@ modErr:
                         lBatchCounter = lBatchCounter + 1
                         ' REF is "ACH" from the header plus the three-letter class code, for
                         ' example "ACHCTX". Left(REF, 6) below uses it to choose the PayCode.
-                        oCargo.REF = oCargo.REF & Mid$(sImportLineBuffer, 51, 3) 'AcCode
+                        oCargo.REF = Left$(oCargo.REF, 3) & Mid$(sImportLineBuffer, 51, 3) 'AcCode
                         sVersion = Mid$(sImportLineBuffer, 51, 3) 'AcCode
 
                         ' This is the raw three-letter class code. For CTX, CCD and PPD it is
@@ -617,6 +617,7 @@ modErr:
             ReadValrobexJDE_FileNet_XLedger = sImportLineBuffer
 
         Catch ex As Exception
+            Throw New Exception("Function: ReadValrobexJDE_FileNet_XLedger_Batch" & vbCrLf & ex.Message)
 
         End Try
 
