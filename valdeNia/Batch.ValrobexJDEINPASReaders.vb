@@ -222,6 +222,7 @@ Partial Public Class Batch
                         oPayment.MON_TransferredAmount = oPayment.MON_InvoiceAmount
                         oPayment.DATE_Payment = sDatePayment
                         oPayment.I_Account = sI_Account
+                        oPayment.MATCH_Dim1 = "Handled"
                         Dim sREF_Bank1 As String
                         ' For a February payment in a leap year this builds "NICE - 29.2 - kto
                         ' 2980100", and the month number is not zero-padded. The year is read from
@@ -360,7 +361,7 @@ Partial Public Class Batch
                 nAmount = 0
                 For Each oPayment In Payments
 
-                    If sMergeCriteriaOld = "" Then
+                    If sMergeCriteriaOld = "" And oPayment.MATCH_Dim1 <> "Handled" Then
                         sMergeCriteriaOld = oPayment.MergeCriteria
                     End If
                     If sMergeCriteriaOld = oPayment.MergeCriteria Or sMergeCriteriaOld = "" Then
