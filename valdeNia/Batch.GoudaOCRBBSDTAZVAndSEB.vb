@@ -539,7 +539,7 @@ ERR_ReadSyronex:
 
                     ' A 23-record ??
                     x = xDelim(sImportLineBuffer, i, 6, l, "", "")
-                    If x.Length < 6 Then
+                    If x.Length < 13 Then
                         ' Pad the first field with 0
                         x = PadRight(x, 13, "0")
                     End If
