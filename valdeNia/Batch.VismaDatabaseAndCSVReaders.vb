@@ -376,7 +376,7 @@ ERR_ReadObvoNex_Evriren:
                 'Batch has changed
                 Exit Do
             Else
-                sCustNoBank = oMyExternalDal.Reader_GetString("CustNoBank", True)
+                sCustNoBank = StripSpecialChars(oMyExternalDal.Reader_GetString("CustNoBank", True))
             End If
             If StripSpecialChars(oMyExternalDal.Reader_GetString("Division", True)) <> sDivision And oPayments.Count > 0 Then
                 sDivision = StripSpecialChars(oMyExternalDal.Reader_GetString("Division", True))
