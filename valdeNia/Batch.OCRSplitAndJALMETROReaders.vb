@@ -413,6 +413,7 @@ Partial Public Class Batch
 
                     bEOF = False
                     bContinue = False
+                    bSeekingEOF = True
 
                 Case "1"
                     'Start Batch
