@@ -331,6 +331,7 @@ Partial Public Class Batch
                 ' --------------
                 ' Batch recognition
                 If bNewBatch Then Exit Do
+                bGetNewRecord = True
 
             ElseIf sSpecial = "26" OrElse sSpecial = "27" Then
                 ' AvtaleGiro EDI
