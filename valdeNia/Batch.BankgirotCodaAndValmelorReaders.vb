@@ -165,11 +165,10 @@ Partial Public Class Batch
                 Exit Do
             End If
 
-            ' After a payment with PayCode 180, the batch always ends here with the next record
-            ' left in the buffer. After PayCode 510 it ends only before a 356 or :UD356 record.
+            ' After a payment with PayCode 180, the batch ends here before a 351, 357 or 358 record,
+            ' with that record left in the buffer. After PayCode 510 it ends only before a 356 or :UD356 record.
             If Not oPayment Is Nothing Then
                 ' Don't create payments for KID or FI357 -lines
-                If oPayment.PayCode = "180" Then Exit Do
                 If oPayment.PayCode = "180" And _
                         (Left$(sImportLineBuffer, 3) = "351" Or _
                         Left$(sImportLineBuffer, 3) = "357" Or _
@@ -325,8 +324,8 @@ Partial Public Class Batch
         sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 
         If Left(sImportLineBuffer, 4) <> "F01:" Then
+            BabelError.BabelImportError("ReadHexagon", resource.FilenameImported(""), sImportLineBuffer, "10011", "", "", "", 0)
             sImportLineBuffer = ""
-            BabelError.BabelImportError("ReadPSUK_Salary", resource.FilenameImported(""), sImportLineBuffer, "10011", "", "", "", 0)
         End If
 
         oCargo.I_Account = Mid(sImportLineBuffer, 5)
@@ -475,10 +474,9 @@ Partial Public Class Batch
                                 bOK = False
                             End If
                         End If
-                        ' February accepts up to 29 in every year, so 29.02.2023 passes and
-                        ' DateSerial below rolls it over to 1 March 2023.
+                        ' February accepts up to 29 in leap years and up to 28 in other years.
                         If Val(sMonth) = 2 Then
-                            If Val(sDay) > 29 Then
+                            If Val(sDay) > 29 Or (Val(sDay) = 29 And Val(sYear) Mod 4 <> 0) Then
                                 MsgBox("Feil i dag - Prøv igjen!")
                                 bOK = False
                             End If
