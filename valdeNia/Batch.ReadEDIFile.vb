@@ -176,10 +176,10 @@ Partial Public Class Batch
                     Case "SE"
                         sPaytypespecifier = GetPropValue("batch/paytypespecifier", oLIN, oEDIMapping)
 
-                        ' Left(..., 18) is compared with a 15-character text, so this matches only
-                        ' when Special is exactly that text, ignoring case under Option Compare
+                        ' Left(..., 16) is compared with a 16-character text, so this matches when
+                        ' Special starts with that text, ignoring case under Option Compare
                         ' Text.
-                        If Left(Me.oCargo.Special, 18) = "VALROBEX_PAIN001" Then
+                        If Left(Me.oCargo.Special, 16) = "VALROBEX_PAIN001" Then
                             sPayCode = sPaytypespecifier
                             Me.oCargo.PayCode = sPaytypespecifier
                         Else
