@@ -312,7 +312,11 @@ Partial Public Class Batch
                     sTmp = nodResults.selectSingleNode("child::*[name()='ActualSettlementDate']").nodeTypedValue
                     ' "2015-03-07T00:00:00" gives "20150307". DATE_Value is copied before
                     ' DATE_Payment is replaced, so the value date stays the raw settlement date.
-                    oPayment.DATE_Payment = Left(sTmp, 4) & Mid(sTmp, 6, 2) & Mid(sTmp, 9, 2)
+                    If sTmp = "T00:00:00" Then
+                        oPayment.DATE_Payment = DateToString(dDATE_Production)
+                    Else
+                        oPayment.DATE_Payment = Left(sTmp, 4) & Mid(sTmp, 6, 2) & Mid(sTmp, 9, 2)
+                    End If
                     oPayment.DATE_Value = oPayment.DATE_Payment
                     oPayment.DATE_Payment = DateToString(GetBankday(StringToDate(oPayment.DATE_Payment), "NO", 1))
 
@@ -328,11 +332,14 @@ Partial Public Class Batch
 
                     bReturnValue = oPayment.ImportTellerXMLNew_2015_DetailedImport(nodSingleTrans, nodTransaction)
                     If bReturnValue = False Then
-                        ' Exit For leaves only the inner loop, so the next BatchInfo is still
-                        ' read.
+                        ' Exit For leaves only the inner loop; the outer loop is left just
+                        ' after it.
                         Exit For
                     End If
                 Next
+                If bReturnValue = False And nodInfo.length > 0 Then
+                    Exit For
+                End If
             Next i
 
         Else
@@ -470,6 +477,9 @@ ERR_READTELLERXMLNew_2015:
                         Exit For
                     End If
                 Next nodSingleTransaction
+                If bReturnValue = False And nodTransactions.Count > 0 Then
+                    Exit For
+                End If
             Else
                 oPayment = oPayments.Add()
                 oPayment.objFile = oFile
