@@ -106,6 +106,8 @@ Partial Public Class Batch
                     Throw New System.Exception(LRS(11043))
                 Else
                     sTmp = bb_utils.GetInnerText(node, "ISO:Cd", nsMgr)
+                    sTmpDate = ""
+                    sTmpDate2 = ""
                 End If
             Else
                 sTmp = bb_utils.GetInnerText(node, "ISO:Cd", nsMgr) ' <Domn><Cd>PMNT</Cd><Fmly><Cd>ICDT</Cd><SubFmlyCd>AUTT</SubFmlyCd>
