@@ -10,15 +10,15 @@ Imports System.Runtime.InteropServices.Marshal
   Private oCargo As Cargo
 
   ''' <summary>
-  ''' The key is always Str(Count + 1), which overwrites the caller's sKey. Str puts a leading space
-  ''' before positive numbers, so keys are " 1", " 2", and so on. After a Remove, the new key can
-  ''' equal an existing one, and Collection.Add then throws.
+  ''' The key starts at Str(Count + 1), which overwrites the caller's sKey. Str puts a leading space
+  ''' before positive numbers, so keys are " 1", " 2", and so on. After a Remove, the number is raised
+  ''' until the key is not already in use.
   ''' </summary>
   Function Add(Optional ByRef sKey As String = "") As Batch
     'create a new object
     Dim objNewMember As Batch
     objNewMember = New Batch
-    sKey = Str(mCol.Count + 1)
+    sKey = NextKey()
     If Len(sKey) = 0 Then
       mCol.Add(objNewMember)
     Else
@@ -37,7 +37,7 @@ Imports System.Runtime.InteropServices.Marshal
 
     Dim sKey As String
 
-    sKey = Str(mCol.Count + 1)
+    sKey = NextKey()
 
     mCol.Add(oExistingBatch, sKey)
     oExistingBatch.Index = sKey
@@ -125,6 +125,14 @@ Imports System.Runtime.InteropServices.Marshal
 
     mCol.Remove(vntIndexKey)
   End Sub
+
+  Private Function NextKey() As String
+    Dim n As Integer = mCol.Count + 1
+    Do While mCol.Contains(Str(n))
+      n += 1
+    Loop
+    NextKey = Str(n)
+  End Function
 
   Private Sub Class_Initialize_Renamed()
     'creates the collection when this class is created
