@@ -151,7 +151,9 @@ Partial Public Class CAppAdmExport
 
                         ' The GARNOTO_FS variant uses a different sender identification and omits
                         ' the trailing "++++1" of the standard UNB.
-                        If sSpecial = "GARNOTO_FS" Then
+                        If oBabelFile.ImportFormat = BabelFiles.FileType.CREMUL And Not EmptyString(oBabelFile.UNBSegmentet) Then
+                            ' The stored UNB has already been written above
+                        ElseIf sSpecial = "GARNOTO_FS" Then
                             WriteSegment("UNB+UNOC:3+00810506482+" & sCompanyReference & "+" & VB6.Format(Now, "YYMMDD") & ":" & VB6.Format(Now, "HHMM") & "+" & sTmp, False)
                         Else
                             WriteSegment("UNB+UNOC:3+00008080+" & sCompanyReference & "+" & VB6.Format(Now, "YYMMDD") & ":" & VB6.Format(Now, "HHMM") & "+" & sTmp & "++++1", False)
@@ -215,7 +217,7 @@ Partial Public Class CAppAdmExport
                                 nDetailtext = 0
                                 sCurrency = ""
                                 For Each oPayment In oBatch.Payments
-                                    If oPayment.PaymentIsAccordingToQualifiers(iFilenameInNo, True, sClientNoToBeExported, True, "") Then
+                                    If oPayment.PaymentIsAccordingToQualifiers(iFilesetupOut, True, sClientNoToBeExported, True, "") Then
                                         nDetailtext = nDetailtext + oPayment.MON_InvoiceAmount
                                         If Len(oPayment.MON_InvoiceCurrency) = 3 Then
                                             sCurrency = oPayment.MON_InvoiceCurrency
