@@ -237,6 +237,7 @@ Partial Public Class CAppAdmExport
                                             bFromProfile = FindAccSWIFTAddr(oPayment.I_Account, oPayment.VB_Profile, Me.iFilesetupOut, sI_BankBranchNo, False, sOriginalI_Account, sOriginalI_BranchNo)
                                         End If
                                         sTempID = Trim(oPayment.I_Account)
+                                        bUseArtifial_I_Account = False
                                         ' An account of 15 characters with a space in position 7
                                         ' is split into a sort code and an account. For example,
                                         ' "123456 12345678" gives branch "123456" and account
@@ -502,6 +503,9 @@ Partial Public Class CAppAdmExport
                                     WriteSEQSegment()
 
                                     'BabelFile/Batch/Payment
+                                    If EmptyString(oPayment.MON_TransferCurrency) Then
+                                        oPayment.MON_TransferCurrency = oPayment.MON_InvoiceCurrency
+                                    End If
                                     If oPayment.MON_InvoiceCurrency = oPayment.MON_TransferCurrency Then
                                         ' Only payments whose invoice currency equals the transfer
                                         ' currency are written. Any other case aborts before the
@@ -584,7 +588,7 @@ Partial Public Class CAppAdmExport
                                         Else
                                             ' A domestic beneficiary is written with its account
                                             ' and name, in NOK and in Norway.
-                                            WriteSegment("FII+BF+" & oPayment.E_Account & ":" & Trim(oPayment.E_Name) & "::NOK++NO", False)
+                                            WriteSegment("FII+BF+" & oPayment.E_Account & ":" & Trim(CheckForSeperators((oPayment.E_Name))) & "::NOK++NO", False)
                                         End If
 
                                         'Correspondent bank
