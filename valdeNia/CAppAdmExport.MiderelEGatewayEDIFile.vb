@@ -98,7 +98,7 @@ Partial Public Class CAppAdmExport
                             ' Raised when no setup with Enum_ID 155 has a client, which stops the
                             ' export before any segment is written.
                             If Not bClientHit Then
-                                Err.Raise(35028, "CreateMiderel eGateway CREMUL", LRS(35028, oPayment.I_Account))
+                                Err.Raise(35028, "CreateMiderel eGateway CREMUL", LRS(35028, ""))
                             End If
 
                         End If
@@ -240,7 +240,7 @@ Partial Public Class CAppAdmExport
                             End If
 
                             'UNB, Interchange Header
-                            s = Format(Now, "yyMMdd") & ":" & Format(Now, "hhmm")
+                            s = Format(Now, "yyMMdd") & ":" & Format(Now, "HHmm")
                             ' The imported file's sender decides whether the test or the
                             ' production identification goes out as interchange sender; the match
                             ' ignores case.
@@ -622,7 +622,7 @@ Partial Public Class CAppAdmExport
                             Err.Raise(1, "CreateEDIFile", "No sender-ident is stated." & vbNewLine & "This may be entered in the company setup in the field 'CompanyNo'" & vbNewLine & vbNewLine & "Contact Your dealer.")
                         End If
                         'UNB, Interchange Header
-                        s = Format(Now, "yyMMdd") & ":" & Format(Now, "hhmm")
+                        s = Format(Now, "yyMMdd") & ":" & Format(Now, "HHmm")
                         If oBabelFile.IDENT_Sender = "NORDEATEST" Then
                             WriteSegment("UNB+UNOC:3+NORDEATEST:ZZ+" & sSenderID & ":ZZ+" & s & "+" & sBgMaxFileId & "++CONTRL", False)
                         Else
@@ -760,6 +760,7 @@ Partial Public Class CAppAdmExport
                             bNewBabelFile = True
                         End If
 
+                        sElement = oBabelFile.UNBSegmentet
                         If Not bNewBabelFileHeader Then
                             If Not EmptyString(oBabelFile.EDI_MessageNo) Then
 
@@ -815,7 +816,7 @@ Partial Public Class CAppAdmExport
                                 Err.Raise(1, "CreateEDIFile", "No sender-ident is stated." & vbNewLine & "This may be entered in the company setup in the field 'CompanyNo'" & vbNewLine & vbNewLine & "Contact Your dealer.")
                             End If
                             'UNB, Interchange Header
-                            s = Format(Now, "yyMMdd") & ":" & Format(Now, "hhmm")
+                            s = Format(Now, "yyMMdd") & ":" & Format(Now, "HHmm")
                             If oBabelFile.IDENT_Sender = "NORDEATEST" Then
                                 WriteSegment("UNB+UNOC:3+NORDEATEST:ZZ+" & sSenderID & ":ZZ+" & s & "+" & sBgMaxFileId & "++CREMUL", False)
                             Else
@@ -1067,7 +1068,7 @@ Partial Public Class CAppAdmExport
                                         If oPayment.PayType = "I" Then
                                             If iCountry_CheckSplit = BabelFiles.CountryName.Sweden Then
 
-                                                If Not oPayment.DATE_Payment = "19900101" Then
+                                                If Not oPayment.DATE_Value = "19900101" Then
                                                     WriteDTMSegment("193", oPayment.DATE_Value, "102", False)
                                                 Else
                                                     WriteDTMSegment("193", VB6.Format(Now, "YYYYMMDD"), "102", False)
@@ -1371,7 +1372,7 @@ Partial Public Class CAppAdmExport
                                 Err.Raise(1, "CreateEDIFile", "No receiverident is stated." & vbNewLine & "This may be entered in the company setup in the field 'CompanyNo'" & vbNewLine & vbNewLine & "Contact Your dealer.")
                             End If
                             'UNB, Interchange Header
-                            s = Format(Now, "yyMMdd") & ":" & Format(Now, "hhmm")
+                            s = Format(Now, "yyMMdd") & ":" & Format(Now, "HHmm")
                             If oBabelFile.IDENT_Sender = "NORDEATEST" Then
                                 WriteSegment("UNB+UNOC:3+NORDEATEST:ZZ+" & sSenderID & ":ZZ+" & s & "+" & sBgMaxFileId & "++DEBMUL", False)
                             Else
@@ -1750,6 +1751,8 @@ Partial Public Class CAppAdmExport
         End Select
 
         WriteSegment(vbNullString, True)
+
+        Return bReturnValue
 
     End Function
 
