@@ -420,7 +420,7 @@ Partial Public Class CAppAdmExport
                                                 lTextLength = 1050
                                             End If
                                         Case Else
-                                            Err.Raise(15126, "CreateEDIFile", lrs_VB.LRS(1526, oPayment.I_CountryCode, Nothing, Nothing))
+                                            Err.Raise(15126, "CreateEDIFile", lrs_VB.LRS(15126, oPayment.I_CountryCode, Nothing, Nothing))
                                     End Select
                                 End If
 
@@ -1679,15 +1679,21 @@ Partial Public Class CAppAdmExport
 
                     Next oBatch
 
-                    ' Every BabelFile closes its message here. Outside VISMA_FOKUS sFirstCONTRL is
+                    ' Outside VISMA_FOKUS every BabelFile closes its message here. sFirstCONTRL is
                     ' still empty, so UNT is called with an empty reference.
-                    WriteCNTSegment()
-                    WriteUNTSegment(sFirstCONTRL)
+                    If sSpecial <> "VISMA_FOKUS" Then
+                        WriteCNTSegment()
+                        WriteUNTSegment(sFirstCONTRL)
+                    End If
 
                 Next oBabelFile
 
                 ' One UNZ closes the last open interchange, with the same control reference as its
-                ' UNB.
+                ' UNB. Under VISMA_FOKUS the open message is closed just before it.
+                If sSpecial = "VISMA_FOKUS" Then
+                    WriteCNTSegment()
+                    WriteUNTSegment(sFirstCONTRL)
+                End If
                 WriteUNZSegment(sFirstUNZ)
                 lUNHCounter = 0
 
