@@ -17,6 +17,7 @@ Partial Public Class CAppAdmExport
         Dim sFreetext As String
         Dim sLineFreetext As String
         Dim nAmount As Double = 0
+        Dim nLineAmount As Double = 0
 
         sFreetext = ""
 
@@ -32,24 +33,26 @@ Partial Public Class CAppAdmExport
             ' 100 and 200 stored and a 300 invoice overflowing, the chunk gets 300 and the total
             ' restarts at 300.
             If Len(sFreetext) + Len(sLineFreetext) > lMaxLength Then
+                nLineAmount = oInvoice.MON_InvoiceAmount
                 ' A single invoice whose text alone exceeds lMaxLength becomes its own chunk, cut
                 ' by Left.
                 If Len(sFreetext) = 0 Then
                     sFreetext = sLineFreetext
                     sLineFreetext = ""
+                    nLineAmount = 0
                 End If
-                ReDim aContent(2, iCounter)
+                ReDim Preserve aContent(2, iCounter)
                 aContent(0, iCounter) = Left(sFreetext, lMaxLength)
                 ' A negative running total stops the export with error 15135.
                 If nAmount < 0 Then
                     Err.Raise(15135, "CreateFreetext", LRS(15135) & vbCrLf & vbCrLf & LRS(10016))
                 End If
-                aContent(1, iCounter) = Trim(Str(nAmount - oInvoice.MON_InvoiceAmount))
+                aContent(1, iCounter) = Trim(Str(nAmount - nLineAmount))
                 aContent(2, iCounter) = Str(iLinecounter)
                 sFreetext = sLineFreetext
                 sLineFreetext = ""
                 iCounter = iCounter + 1
-                nAmount = oInvoice.MON_InvoiceAmount
+                nAmount = nLineAmount
             Else
                 sFreetext = sFreetext & sLineFreetext
                 sLineFreetext = ""
@@ -67,7 +70,7 @@ Partial Public Class CAppAdmExport
         If Array_IsEmpty(aContent) Then
             ReDim Preserve aContent(2, iCounter)
             aContent(0, iCounter) = ""
-            aContent(0, iCounter) = "0"
+            aContent(1, iCounter) = "0"
             aContent(2, iCounter) = Str(iLinecounter)
         End If
         CreateFreetextSEQAmountArray = VB6.CopyArray(aContent)
