@@ -647,13 +647,13 @@ Partial Public Class CAppAdmExport
             Case "BBS"
 
                 If Not EmptyString((oPayment.E_Name)) Then
-                    sString = sString & ":" & Trim(oPayment.E_Name)
+                    sString = sString & ":" & Trim(CheckForSeperators((oPayment.E_Name)))
 
                 ElseIf Not EmptyString((oPayment.E_Adr1)) Then
-                    sString = sString & ":" & Trim(oPayment.E_Adr1)
+                    sString = sString & ":" & Trim(CheckForSeperators((oPayment.E_Adr1)))
 
                 ElseIf Not EmptyString((oPayment.E_Adr2)) Then
-                    sString = sString & ":" & Trim(oPayment.E_Adr2)
+                    sString = sString & ":" & Trim(CheckForSeperators((oPayment.E_Adr2)))
                 Else
                     ' The first non-empty of E_Name, E_Adr1 and E_Adr2 is used. If all are empty,
                     ' an empty component keeps zip and city in their position.
@@ -662,7 +662,7 @@ Partial Public Class CAppAdmExport
 
                 ' City is written only together with a zip code; a city without a zip is dropped.
                 If Not EmptyString((oPayment.E_Zip)) Then
-                    sString = sString & ":" & Trim(oPayment.E_Zip) & " " & Trim(oPayment.E_City)
+                    sString = sString & ":" & Trim(CheckForSeperators((oPayment.E_Zip))) & " " & Trim(CheckForSeperators((oPayment.E_City)))
                 End If
 
             Case Else
@@ -772,7 +772,7 @@ Partial Public Class CAppAdmExport
 
                     'The strange handling of addresses here
                     'should be controlled by the SWIFT MT103 documentation.
-                    sAdress = CheckForSeperators((oPayment.BANK_NameAddressCorrBank2)) & " " & Trim(CheckForSeperators((oPayment.BANK_NameAddressCorrBank3))) & " " & _
+                    sAdress = CheckForSeperators((oPayment.BANK_NameAddressCorrBank1)) & " " & Trim(CheckForSeperators((oPayment.BANK_NameAddressCorrBank2))) & " " & Trim(CheckForSeperators((oPayment.BANK_NameAddressCorrBank3))) & " " & _
                     Trim(CheckForSeperators((oPayment.BANK_NameAddressCorrBank4)))
 
                     If VB.Len(sAdress) > 70 Then
