@@ -408,7 +408,6 @@ Partial Public Class CAppAdmExport
                         Else
                             sPartOfSegment = "+:::" & CheckForSeperators((oPayment.BANK_BranchNo)) & ":"
                         End If
-                    End If
 
                     Select Case sCountryCode
                         Case "DE"
@@ -431,6 +430,7 @@ Partial Public Class CAppAdmExport
                             bBankCodesTruncStated = True
                         Case Else
                     End Select
+                    End If
 
                 Else
                     ' SE, FI and DK get a fixed code without a branch number. NO and other
