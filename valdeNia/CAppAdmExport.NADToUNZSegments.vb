@@ -175,9 +175,9 @@ Partial Public Class CAppAdmExport
 				' Neste del skal alltid med, da navn er obligatorisk
 				If Not EmptyString(oPayment.E_Name) Then
 					bSegmentOK = True
-					' Each text part is cut to 35 characters after escaping, so escape characters
-					' count toward the 35.
-					sTxt = sTxt & Left(Trim(CheckForSeperators(oPayment.E_Name)), 35)
+					' The name is cut to 35 characters before escaping, so escape characters
+					' do not count toward the 35.
+					sTxt = sTxt & CheckForSeperators(Left(Trim(oPayment.E_Name), 35))
 				End If
 				If Not bJustTheName Then
 					' sValue holds separators that are owed but not yet written, so an empty part
@@ -450,7 +450,7 @@ Partial Public Class CAppAdmExport
                 ' error.
                 Err.Raise(lNumber, sSource, sMessage)
             Else
-                ErrorWritingEDI(lNumber, sSource, sMessage)
+                Err.Raise(lNumber, sSource, sMessage)
             End If
         End If
 
