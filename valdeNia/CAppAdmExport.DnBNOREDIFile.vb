@@ -586,8 +586,8 @@ Partial Public Class CAppAdmExport
 
                 For Each oBabelFile In oBabelFiles
 
-                    ' A file is written only when it has a payment still to export. Without a
-                    ' client filter the search stops at the first unexported payment. Files with
+                    ' A file is written only when it has a payment still to export (of the
+                    ' client, when filtered); the search stops at the first one. Files with
                     ' nothing to export get no UNH.
                     bFound = False
                     For Each oBatch In oBabelFile.Batches
@@ -596,6 +596,7 @@ Partial Public Class CAppAdmExport
                             If sClientNoToBeExported <> "" Then
                                 If Not oPayment.Exported And oPayment.VB_ClientNo = sClientNoToBeExported Then
                                     bFound = True
+                                    Exit For
                                 Else
                                     bFound = False
                                 End If
@@ -670,6 +671,7 @@ Partial Public Class CAppAdmExport
                                 If sClientNoToBeExported <> "" Then
                                     If Not oPayment.Exported And oPayment.VB_ClientNo = sClientNoToBeExported Then
                                         bFromPaymentExportCollections = True
+                                        Exit For
                                     Else
                                         bFromPaymentExportCollections = False
                                     End If
