@@ -170,6 +170,7 @@ Public Class CAppAdmImport
         Dim bGroupLoopOK As Boolean
 
         bFirstIteration = True
+        Try
         If Not oCEDIMessage.Init(Me, mrXmlDoc, mrEDISettingsImport) Then
             Err.Raise(vbObjectError + 15006, , LRS(15006))
         End If
@@ -188,11 +189,11 @@ Public Class CAppAdmImport
         End If
 
 
-        If Left(sTemp, 3) <> "UNA" And Left(sTemp, 3) <> "UNB" Then
+        If sTemp = "ERROR" Then
+            Err.Raise(vbObjectError + 15008, , LRS(15008, msEDIFilePath))
+        ElseIf Left(sTemp, 3) <> "UNA" And Left(sTemp, 3) <> "UNB" Then
             'error in UNA-segment
             Err.Raise(vbObjectError + 15007, , LRS(15007, msEDIFilePath))
-        ElseIf sTemp = "ERROR" Then
-            Err.Raise(vbObjectError + 15008, , LRS(15008, msEDIFilePath))
         End If
 
         If oCEDIMessage Is Nothing Then
@@ -326,7 +327,7 @@ Public Class CAppAdmImport
                         bOK = CheckSegment(sTemp, nodMessageBody, (mrEDISettingsImport.LINCounter), mrEDISettingsImport.SEQCounter, msEDIFilePath, nodValidCurrencyCodes, True)
 
                         sElementStack = VB6.CopyArray(GetSegmentInfo)
-                        nodsegment = AddXMLElement(mrXmlDoc.childNodes.item(1), "UNG", -1, -1, sElementStack)
+                        nodsegment = AddXMLElement(nodsegment, "UNG", -1, -1, sElementStack)
 
                         'get tag valued of UNA-entered fields
                         nodTemp = nodsegment.selectSingleNode("TG030/T0048")
@@ -436,7 +437,7 @@ Public Class CAppAdmImport
                         If bFunctionalAcknowledgement Then
                             Do While Not bAtEndOfStream Or lStack_Counter > 100
                                 'Loop till the next group
-                                If Left(sTemp, 3) = "CNT" Or Left(sTemp, 3) = "UNT" Then Exit Do
+                                If Left(sTemp, 3) = "CNT" Or Left(sTemp, 3) = "UNT" Or sTemp = "ENDOFFILE" Then Exit Do
                                 sTemp = GetSegment()
                                 sLastSegment = sTemp
 
@@ -446,7 +447,7 @@ Public Class CAppAdmImport
                             Exit While
                         ElseIf sTemp = "ERROR" Then
                             Err.Raise(vbObjectError + 15014, , Replace(LRS(15014, msEDIFilePath, Str(mrEDISettingsImport.LINCounter)), "%3", Str(mrEDISettingsImport.SEQCounter)))
-                        ElseIf sTemp = "ENDOFFILEERROR" Then
+                        ElseIf sTemp = "ENDOFFILE" Then
                             Err.Raise(vbObjectError + 15045, , LRS(15045) & vbCrLf & LRS(15030, msEDIFilePath) & vbCrLf & LRS(15031, Str(mrEDISettingsImport.LINCounter)) & vbCrLf & LRS(15032, Str(mrEDISettingsImport.SEQCounter)))
                         End If
                         If Left(sTemp, 3) = "SEQ" Then
@@ -803,9 +804,11 @@ Public Class CAppAdmImport
         nodsegment = Nothing
         bOK = mrEDISettingsImport.KillStdElements
         oCEDIMessage = Nothing
-        mrStreamEDI.Close()
-        mrStreamEDI = Nothing
-        oFs = Nothing
+        Finally
+            If mrStreamEDI IsNot Nothing Then mrStreamEDI.Close()
+            mrStreamEDI = Nothing
+            oFs = Nothing
+        End Try
         ' Reading is the first half of the import, so 50 is reported here.
         RaiseEvent ProgressUpdated(50)
 
@@ -1063,7 +1066,7 @@ skipCheck:
             End If
 
         End If
-        If sTemp.IndexOf(Chr(26)) > 0 Then
+        If sTemp.IndexOf(Chr(26)) >= 0 Then
             sTemp = sTemp.Replace("" & Chr(26), "")
         End If
 
@@ -1133,13 +1136,14 @@ EndOfFileErr:
         miCharacterSet = CShort(iCharacterSet)
         'get the settings class
         If mrEDISettingsImport.Init(Me, sMappingFile, sTagSettingsFile, sFormat, sValues) = False Then
+            Return False
         End If
 
 
         msXmlOutputPath = sOutputPath
         sSpecial = sTreatSpecial
 
-        OpenEDIFile(sEDIFile)
+        If Not OpenEDIFile(sEDIFile) Then Return False
 
         'We have to set the document property, otherwise it cannot be saved correctly
         mrXmlDoc.loadXML("<EDIFACT></EDIFACT>")
