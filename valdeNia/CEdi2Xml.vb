@@ -339,6 +339,9 @@ ERR_export:
 
         If Not (rAppAdmImport.Init(sImportFilename, _
         iCharacterSet, sMappingFile, sTagSettingsFile, sFormat, sOutputPath, sCodeValues, sSpecial)) Then
+            mbInitOk = False
+            InitImport = False
+            Exit Function
         End If
         mbInitOk = True
         InitImport = True
@@ -363,6 +366,7 @@ ERR_Init:
         iFilenameInNo, _
         sOutputPath, sMappingFile, sTagSettingsFile, sFormat, sSpecial, _
         sI_Account, sClientNo)) Then
+            mbInitOk = False
         Else
             mbInitOk = True
             InitExport = True
@@ -436,6 +440,8 @@ ERR_Init:
                     Exit Do
                 End If
             Loop
+            oFile.Close()
+            oFile = Nothing
 
             'Remove all vbCr and vbLf
             sData = Replace(sData, vbCr, "")
