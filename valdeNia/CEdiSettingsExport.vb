@@ -106,11 +106,11 @@ Imports MSXML2
 
             'If no more repetitions or a group element
             If iRepetitionCounter >= Val(mrCurrentElement.getAttribute("reps")) Or mrCurrentElement.nodeName = "GROUP" Then
-                ' On the last sibling, a group in use is entered at its first child. Otherwise the
-                ' cursor climbs to the parent with bDirDown True, so the parent is passed rather
-                ' than entered again.
+                ' On the last sibling, a group in use is entered at its first child unless the
+                ' cursor came up from it. Otherwise the cursor climbs to the parent with bDirDown
+                ' True, so the parent is passed rather than entered again.
                 If mrCurrentElement.nextSibling Is Nothing Then
-                    If InUse(mrCurrentElement) And mrCurrentElement.nodeName = "GROUP" Then
+                    If InUse(mrCurrentElement) And mrCurrentElement.nodeName = "GROUP" And Not bDirDown Then
                         If mrCurrentElement.hasChildNodes Then
                             mrCurrentElement = mrCurrentElement.firstChild
                             bDirDown = False
@@ -125,6 +125,7 @@ Imports MSXML2
                             iRepetitionCounter = 0
                         End If
                     Else
+                        If Not TypeOf mrCurrentElement.parentNode Is MSXML2.IXMLDOMElement Then Exit Function
                         mrCurrentElement = mrCurrentElement.parentNode
                         bDirDown = True
                         'Always try to process this element
@@ -268,15 +269,13 @@ Imports MSXML2
 	End Function
 
 	''' <summary>
-	''' External references are not resolved while loading. The load result is not checked, so this
-	''' always returns True.
+	''' External references are not resolved while loading. Returns the result of the load.
 	''' </summary>
 	Friend Function Init(ByRef sXMLTagSettingsFile As String) As Boolean
 
         'The file holding the settings for the Message Tags.
         mrXMLTagSettings.resolveExternals = False
-        mrXMLTagSettings.load(sXMLTagSettingsFile)
-		Init = True
+        Init = mrXMLTagSettings.load(sXMLTagSettingsFile)
 	End Function
 	
     ''' <summary>
@@ -285,24 +284,27 @@ Imports MSXML2
     ''' </summary>
     Public Function FindNextPossibleSegment() As Boolean
         Dim bNextSegmentFound As Boolean
+        Dim bCameUp As Boolean
 
         bNextSegmentFound = False
 
         While Not bNextSegmentFound
             'If CurrentElement is not a TG or any of it's brothers and no repetitions left and hasn't children
             'in use return false
-            If CurrentElementHasChildrenInUse() Then 'not more repetitions of current element
+            If Not bCameUp AndAlso CurrentElementHasChildrenInUse() Then 'not more repetitions of current element
                 If Not isGroupCurrentElement() Then 'Is not a group
                     bNextSegmentFound = True
                 Else 'Is a group element. I.e., go down one level
                 End If
             Else
+                bCameUp = False
                 If CurrentElementHasMoreSiblingsInUse() Then
                     If Not isGroupCurrentElement() Then 'Is not a group
                         bNextSegmentFound = True
                     Else 'Is a group element. I.e., go down one level
                     End If
                 Else : CurrentElement = CurrentElement.parentNode
+                    bCameUp = True
                 End If
             End If
         End While
@@ -339,7 +341,7 @@ Imports MSXML2
 
             'If the next brother is the last child then no children in use
             'Previous solution did not consider the situation with a TG.
-            If mrCurrentElement.childNodes.Item(lCounter).nodeName = mrCurrentElement.lastChild.nodeName Then
+            If lCounter >= mrCurrentElement.childNodes.length - 1 Then
                 CurrentElementHasChildrenInUse = False
                 Exit Function
             End If
