@@ -455,8 +455,8 @@ ErrLoadValues:
     ''' <summary>
     ''' Loads the mapping, then the values file, then the tag settings; the values are appended into
     ''' the mapping already loaded. Although sValues is optional it has to name a file, because
-    ''' LoadXMLValues raises 15087 for an empty string. Returns True; errors from LoadXMLValues come
-    ''' back as exceptions.
+    ''' LoadXMLValues raises 15087 for an empty string. Returns False when the tag settings file
+    ''' cannot be loaded, otherwise True; errors from LoadXMLValues come back as exceptions.
     ''' </summary>
     Friend Function Init(ByRef rAppAdmImport As CAppAdmImport, ByRef sXmlFile As String, ByRef sXMLTagSettingsFile As String, ByRef sFormat As String, Optional ByRef sValues As String = "") As Boolean
 
@@ -469,9 +469,7 @@ ErrLoadValues:
 
         Dim bResult As Boolean = LoadXMLValues(sValues)
 
-        mrXMLTagSettings.load(sXMLTagSettingsFile)
-
-        Return True
+        Return mrXMLTagSettings.load(sXMLTagSettingsFile)
 
     End Function
 
