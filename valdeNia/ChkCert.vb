@@ -28,6 +28,7 @@ Class ChkCert
 
         ' The current-user store is searched only when the machine store gave no match.
         If collection.Count = 0 Then
+            store.Close()
             ' try with CurrentUser
             store = New System.Security.Cryptography.X509Certificates.X509Store(System.Security.Cryptography.X509Certificates.StoreLocation.CurrentUser)
             store.Open(X509Certificates.OpenFlags.OpenExistingOnly)
