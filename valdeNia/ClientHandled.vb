@@ -29,10 +29,9 @@
             Index = nIndex
         End Get
         Set(ByVal Value As Double)
-            ' The value passes through text and Val. Whole numbers come back unchanged, but Val
-            ' reads only a period as the decimal point. Where the culture writes 2.5 as "2,5", the
-            ' stored value is 2.
-            nIndex = Val(CStr(Value))
+            ' The value passes through text and Val. Val reads only a period as the decimal point,
+            ' so the text is written with the invariant culture and fractions are kept.
+            nIndex = Val(Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
         End Set
     End Property
 
