@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 ''' <summary>
-''' Keyed collection of Client objects. Keys come from the member count, never from the caller.
+''' Keyed collection of Client objects. Keys start from the member count and skip any key still in use, never from the caller.
 ''' </summary>
 <System.Runtime.InteropServices.ProgId("Clients_NET.Clients")> Public Class Clients
     Implements System.Collections.IEnumerable
@@ -15,11 +15,11 @@ Option Explicit On
 
 
         'set the properties passed into the method
-        sKey = Str(mCol.Count + 1)
+        sKey = NextKey()
         If Len(sKey) = 0 Then
             mCol.Add(objNewMember)
         Else
-            ' Collection keys must be unique. Add throws if the generated key is still held by
+            ' Collection keys must be unique. The generated key is one not held by
             ' another member.
             mCol.Add(objNewMember, sKey)
             objNewMember.Index = sKey
@@ -93,11 +93,19 @@ Option Explicit On
         Dim sKey As String
 
         'set the properties passed into the method
-        sKey = Str(mCol.Count + 1)
+        sKey = NextKey()
         ' Uses the same key scheme as Add. Index is overwritten, so a client held by several
         ' collections keeps only its last key.
         mCol.Add(oExistingClient, sKey)
         oExistingClient.Index = sKey
         VB_AddWithObject = oExistingClient
+    End Function
+
+    Private Function NextKey() As String
+        Dim n As Integer = mCol.Count + 1
+        Do While mCol.Contains(Str(n))
+            n += 1
+        Loop
+        Return Str(n)
     End Function
 End Class
