@@ -26,8 +26,8 @@ Imports valdeNia.BabelFiles
 	Private sEmailDisplayName As String
 	
 	''' <summary>
-	''' One form per instance, reused by every NotificationToSpread call. Columns and rows added in
-	''' one call stay for the next.
+	''' One form per instance, reused by every NotificationToSpread call. Each call clears the
+	''' columns and rows of the one before.
 	''' </summary>
 	Private frmClientsHandled As New frmClientsHandled
 	
@@ -156,6 +156,9 @@ Imports valdeNia.BabelFiles
 
         'Settings for columns
         frmClientsHandled.gridClientsHandled.ReadOnly = True
+
+        frmClientsHandled.gridClientsHandled.Rows.Clear()
+        frmClientsHandled.gridClientsHandled.Columns.Clear()
 
         Dim column As New System.Windows.Forms.DataGridViewTextBoxColumn()
         column.HeaderText = LRS(40030)
