@@ -254,6 +254,7 @@ Imports valdeNia.BabelFiles
         frmCorrectBank.cmbCorrBank_IDType.Items.Add("Bankleitzahl_Austria")
         frmCorrectBank.cmbCorrBank_IDType.Items.Add("MEPS")
         frmCorrectBank.cmbCorrBank_IDType.Items.Add("BSB")
+        frmCorrectBank.cmbCorrBank_IDType.Items.Add("CC")
         frmCorrectBank.cmbCorrBank_IDType.Items.Add("ZA bankcode")
         'End added 18.12.2020
         If oPayment.BANK_BranchTypeCorrBank = BankBranchType.NoBranchType Then
@@ -646,7 +647,7 @@ Imports valdeNia.BabelFiles
                     frmCorrectBank.txtBank_Adr4.Enabled = True
                     frmCorrectBank.txtBank_Adr4.Tag = sError
 
-                Case "PAYMENT_BANK_SWIFTCODECORRBANK", "PAYMENT_BANK_BRANCHNO_CORRBANK", "PAYMENT_BANK_BRANCHTYPECORRBANK"
+                Case "PAYMENT_BANK_SWIFTCODECORRBANK", "PAYMENT_BANK_BRANCHNO_CORRBANK", "PAYMENT_BANK_BRANCHNOCODECORRBANK", "PAYMENT_BANK_BRANCHTYPECORRBANK"
                     If bThisInfoIsError Then
                         frmCorrectX.Image2.Item(16).Visible = True
                         frmCorrectBank.txtCorrBank_ID.ForeColor = System.Drawing.Color.Red
@@ -1069,7 +1070,7 @@ Imports valdeNia.BabelFiles
                                 oPayment.BANK_Adr1 = frmCorrectBank.txtBank_Adr2.Text
                                 oPayment.BANK_Adr2 = frmCorrectBank.txtBank_Adr3.Text
                                 oPayment.BANK_Adr3 = frmCorrectBank.txtBank_Adr4.Text
-                            Case "PAYMENT_BANK_SWIFTCODECORRBANK", "PAYMENT_BANK_BRANCHTYPECORRBANK", "PAYMENT_BANK_BRANCHNOCODECORRBANK"
+                            Case "PAYMENT_BANK_SWIFTCODECORRBANK", "PAYMENT_BANK_BRANCHTYPECORRBANK", "PAYMENT_BANK_BRANCHNOCODECORRBANK", "PAYMENT_BANK_BRANCHNO_CORRBANK"
                                 oPayment.BANK_BranchTypeCorrBank = vb_Translate_FromBranchType(frmCorrectBank.cmbCorrBank_IDType.Text)
                                 If oPayment.BANK_BranchTypeCorrBank = BabelFiles.BankBranchType.SWIFT Then
                                     oPayment.BANK_SWIFTCodeCorrBank = frmCorrectBank.txtCorrBank_ID.Text
@@ -1088,7 +1089,7 @@ Imports valdeNia.BabelFiles
                             Case "PAYMENT_MON_CHARGEMEDOMESTIC"
                                 oPayment.MON_ChargeMeDomestic = bVal(frmCorrectBank.chkChargeMeDomestic.CheckState)
                             Case "PAYMENT_ERA_DATE", "PAYMENT_ERA_DEALMADEWITH", "PAYMENT_ERA_EXCHRATEAGREED", "PAYMENT_FRW_FORWARDCONTRACTNO"
-                                If Not IsDBNull(frmCorrectOther.txtDate_Contract.Text) Then
+                                If Not EmptyString(frmCorrectOther.txtDate_Contract.Text) Then
                                     oPayment.ERA_Date = DateToString(frmCorrectOther.txtDate_Contract.Text)
                                 Else
                                     oPayment.ERA_Date = "19900101"
@@ -1311,15 +1312,15 @@ Imports valdeNia.BabelFiles
                                 aFreetexts(3, iCounter) = frmCorrectOther.txtERA_DealMadeWith.Text
                             Case "PAYMENT_ERA_EXCHRATEAGREED"
                                 aFreetexts(2, iCounter) = oPayment.ERA_ExchRateAgreed
-                                aFreetexts(3, iCounter) = CDbl(frmCorrectOther.txtERA_ExchangeRateAgreed.Text)
+                                aFreetexts(3, iCounter) = If(Len(Trim(frmCorrectOther.txtERA_ExchangeRateAgreed.Text)) > 0, CDbl(frmCorrectOther.txtERA_ExchangeRateAgreed.Text), 0)
                             Case "PAYMENT_FRW_FORWARDCONTRACTNO"
                                 aFreetexts(2, iCounter) = oPayment.FRW_ForwardContractNo
                                 aFreetexts(3, iCounter) = frmCorrectOther.txtERA_ContractRef.Text
                             Case "INVOICE_STATEBANK_CODE"
-                                aFreetexts(2, iCounter) = oInvoice.STATEBANK_Code
+                                aFreetexts(2, iCounter) = oPayment.Invoices(1).STATEBANK_Code
                                 aFreetexts(3, iCounter) = Left(frmCorrectOther.cmbStateBank_Code.Text, 2)
                             Case "INVOICE_STATEBANK_TEXT"
-                                aFreetexts(2, iCounter) = oInvoice.STATEBANK_Text
+                                aFreetexts(2, iCounter) = oPayment.Invoices(1).STATEBANK_Text
                                 aFreetexts(3, iCounter) = frmCorrectOther.txtStateBank_Text.Text
                             Case "PAYMENT_PRIORITY"
                                 aFreetexts(2, iCounter) = oPayment.Priority
@@ -1330,6 +1331,10 @@ Imports valdeNia.BabelFiles
         Loop
 
         frmCorrectX.Close()
+        frmCorrectX.Dispose()
+        frmCorrectNameAddress.Dispose()
+        frmCorrectBank.Dispose()
+        frmCorrectOther.Dispose()
         frmCorrectX = Nothing
 
     End Sub
