@@ -21,6 +21,10 @@ Module CreateServiceSeg
 		' set just before becomes the result.
 		For lCounter = 0 To 0
 			ixmlElement = XMLDoc.selectSingleNode("//UNA")
+			If ixmlElement Is Nothing Then
+				CreateUNA = "ERROR, Not able to find the component data element seperator under UNA."
+				Exit For
+			End If
 			
 			sElement = ixmlElement.getAttribute("elementsep")
 			If Len(sElement) = 0 Then
@@ -205,6 +209,7 @@ Module CreateServiceSeg
 		sNodeName = Mid(sXPath, InStrRev(sXPath, "/") + 1)
 		
 		
+		If Not ixmlElement Is Nothing Then
 		For i = 0 To ixmlElement.childNodes.length - 1
 			' Under Option Compare Text this name test ignores case.
 			If ixmlElement.childNodes.item(i).nodeName = sNodeName Then
@@ -212,6 +217,7 @@ Module CreateServiceSeg
 				Exit For
 			End If
 		Next i
+		End If
 		
 		If bDoesNodeExists Then
 			ixmlElement = XMLDoc.selectSingleNode(sXPath)
