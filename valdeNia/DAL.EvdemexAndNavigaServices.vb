@@ -67,6 +67,7 @@ Partial Public Class DAL
             ' Parentheses are stripped from every filter value, after the decimal change
             ' above.
             sValueOfAmount = sValueOfAmount.Replace("(", "").Replace(")", "")
+            sValueOfAmount = sValueOfAmount.Replace("'", "''")
 
             readerWCF = New ReaderWCF
             readerWCF.NameOfCompany = sCompanyName
@@ -86,7 +87,7 @@ Partial Public Class DAL
                         Case "soknadsnr"
                             sSelectString = "soknadsnr eq '" & sValueOfAmount & "'"
                         Case "documentNo+amount"
-                            sSelectString = "documentno eq " & sValueOfAmount & " amount eq " & sValueOfAmount2
+                            sSelectString = "documentno eq " & sValueOfAmount & " and amount eq " & sValueOfAmount2
                         Case "restAmount"
                             sSelectString = "restAmount eq " & sValueOfAmount
                         Case "amount"
@@ -111,11 +112,10 @@ Partial Public Class DAL
                             sSelectString = "kid eq '" & sValueOfAmount & "'"
 
                     End Select
-                    ' Spaces are encoded before "?filter=" is added, so the prefix itself is
+                    ' The filter is encoded before "?filter=" is added, so the prefix itself is
                     ' never changed. CR and LF are dropped from values pasted in from payment
                     ' text.
-                    sSelectString = sSelectString.Replace(" ", "%20")
-                    sSelectString = sSelectString.Replace(vbLf, "").Replace(vbCr, "")
+                    sSelectString = Uri.EscapeDataString(sSelectString.Replace(vbLf, "").Replace(vbCr, ""))
                     sSelectString = "?filter=" & sSelectString
 
                     If bDoRecord Then
@@ -319,6 +319,7 @@ Partial Public Class DAL
                     readerWCF.LoadXMLDefintions(sFieldNameOfSelect)
 
                     readerWCF.LoadXMLDefintions(sFieldNameOfSelect) ' invoices
+                    sValueOfAmount = Uri.EscapeDataString(sValueOfAmount)
 
                     Select Case sFieldNameOfOrderID
 
