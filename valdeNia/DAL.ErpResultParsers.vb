@@ -24,7 +24,7 @@ Partial Public Class DAL
 
         sTemp = sResult
 
-        If sTemp.IndexOf("{" & sChar & "name" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET 
+        If sTemp.Length >= constBBRET_Address2 AndAlso sTemp.IndexOf("{" & sChar & "name" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET 
             'The creditor name is now usually added to the same line as the account number, like under;
             '{"name":"16828105580GL-MUNTLIGEFORSKUD-Refundering af medari {","value":{"value":"01-10-2019","type":"Date"},"type":"Record"},{"name":"","value":{"value":"0.00","type":"Text"},"type":"Record"},
             '= Account no and text - Separated by GL-... where the account is the start to GL-...
@@ -214,7 +214,7 @@ Partial Public Class DAL
                 Else
                     'Extract the record up to the start of the next one
                     sAns = sTemp.Substring(0, sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2))
-                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2) + 1)
+                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2))
 
                 End If
 
