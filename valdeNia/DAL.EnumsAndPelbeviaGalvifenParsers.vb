@@ -124,7 +124,7 @@ Partial Public Class DAL
                 Else
                     sTempResult = Left(sRetString, sRetString.IndexOf("{" & s & "@odata.etag" & s & ":", constBBRET_Address2))
                     sRetString = Mid(sRetString, sRetString.IndexOf("{" & s & "@odata.etag" & s & ":", constBBRET_Address2) + 1)
-
+                    ' Only the last record (the newest rate) is kept: the caller reads that one.
                 End If
             Loop
 
@@ -204,7 +204,7 @@ Partial Public Class DAL
                             sTempResult = sRetString  'Get remaining results from string
                         Else
                             'End the record in next }
-                            sTempResult = Mid(sRetString, InStr(sRetString, s & "ID" & s & ":"))
+                            sTempResult = Mid(sRetString, InStr(sRetString, "{" & s & "Date" & s & ":"))
                             ' The invoice ends at its first "}", and that brace is included.
                             sTempResult = Left(sTempResult, InStr(sTempResult, "}"))
                             sRetString = Replace(sRetString, sTempResult, "")
