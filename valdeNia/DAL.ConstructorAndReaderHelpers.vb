@@ -474,6 +474,7 @@ Partial Public Class DAL
         Catch ex As Exception
             If bShowErrorMessage = True Then
                 MsgBox(ex.Message, MsgBoxStyle.Critical, LRS(70007))
+                ' Shown, the field stays empty and the read goes on: the SQL screens show the rest.
             Else
                 ' In silent mode the error text is kept in sErrorMessage, with the SQL
                 ' statement appended, and "" is returned. Callers cannot tell an empty field
