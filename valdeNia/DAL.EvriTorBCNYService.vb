@@ -128,13 +128,15 @@ Partial Public Class DAL
 
 						Case "ExternalDocumentNo"
 							objBC_NY_Filter1.Field = EvriTorBC_Ny.BB_GetInvoiceItems_Fields.ExternalDocumentNo
-						' For DCCaseNo and any unknown field, Field is never set on the filter.
+						' For DCCaseNo and any unknown field, no filter is sent.
 						Case "DCCaseNo"
 							'No filtering for DC or other approaches
+							sOperator = ""
 						Case "YourReference"
 							objBC_NY_Filter1.Field = EvriTorBC_Ny.BB_GetInvoiceItems_Fields.YourReference
 
 						Case Else
+							sOperator = ""
 
 					End Select
 
@@ -160,7 +162,13 @@ Partial Public Class DAL
 					Dim objBC_NY_Item() As EvriTorBC_Ny.BB_GetInvoiceItems
 					' A null bookmark and a size of 100 read one page, so at most 100 invoices
 					' come back.
-					objBC_NY_Item = objBC_NY_Service.ReadMultiple(objBC_NY_Filter, Nothing, 100)
+					Try
+						objBC_NY_Item = objBC_NY_Service.ReadMultiple(objBC_NY_Filter, Nothing, 100)
+						objBC_NY_Service.Close()
+					Catch
+						objBC_NY_Service.Abort()
+						Throw
+					End Try
 
 					sXMLString = "<?xml version=""1.0"" encoding=""utf-8""?>" & vbCrLf
 					sXMLString = sXMLString & "<Returns>" & vbCrLf
@@ -169,14 +177,14 @@ Partial Public Class DAL
 					' stays empty.
 					For lCounter = 0 To objBC_NY_Item.GetUpperBound(0)
 						sCustomerNo = objBC_NY_Item(lCounter).Customer_No
-						sInvoiceNo = objBC_NY_Item(lCounter).Document_No 'Her bruker vi DocumentNo som fakturanr, ikke Ext_Doc_No
+						sInvoiceNo = System.Security.SecurityElement.Escape(objBC_NY_Item(lCounter).Document_No) 'Her bruker vi DocumentNo som fakturanr, ikke Ext_Doc_No
 						sAmount = objBC_NY_Item(lCounter).GrossAmount
 						' "C" is turned into a minus sign and "D" is removed before the amount is
 						' parsed.
 						sAmount = sAmount.Replace("C", "-").Replace("D", "")
 
 						'Må hente ut MatchID for første faktura som må inn i 300 og 14 post
-						sMatchID = objBC_NY_Item(lCounter).Document_No
+						sMatchID = System.Security.SecurityElement.Escape(objBC_NY_Item(lCounter).Document_No)
 
 						sCurrencyCode = objBC_NY_Item(lCounter).Currency_Code
 						If EmptyString(sCurrencyCode) Then
@@ -186,7 +194,7 @@ Partial Public Class DAL
 
 						sName = RemoveIllegalXMLCharacters(objBC_NY_Item(lCounter).Name)
 						sAddress = RemoveIllegalXMLCharacters(objBC_NY_Item(lCounter).Address)
-						sCity = objBC_NY_Item(lCounter).City
+						sCity = System.Security.SecurityElement.Escape(objBC_NY_Item(lCounter).City)
 						sZip = objBC_NY_Item(lCounter).PostCode
 						dtDueDate = objBC_NY_Item(lCounter).Due_Date.ToString
 						bFilter = objBC_NY_Item(lCounter).Open
@@ -194,7 +202,7 @@ Partial Public Class DAL
 						sOriginalPmtTermPossible = objBC_NY_Item(lCounter).Original_Pmt_Disc_Possible
 						sOriginalPmtTermPossible = sOriginalPmtTermPossible.Replace("C", "-").Replace("D", "")
 						dDateValue = objBC_NY_Item(lCounter).Pmt_Discount_Date
-						sDim2 = objBC_NY_Item(lCounter).GlobalDimension1
+						sDim2 = System.Security.SecurityElement.Escape(objBC_NY_Item(lCounter).GlobalDimension1)
 
 						sMyField = bb_utils.CheckForValidCharacters(objBC_NY_Item(lCounter).YourReference, True, True, True, True, "", False, "", False)
 						' The discount is kept for 5 days after its date; with a discount date of
