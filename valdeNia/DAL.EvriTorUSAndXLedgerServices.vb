@@ -162,6 +162,10 @@ Partial Public Class DAL
                     ' At most 100 rows are read in one call, and no bookmark is passed, so rows
                     ' past the first 100 are never fetched.
                     BBGet_InvoiceItemsResult = PortClient.ReadMultiple(aFilters, Nothing, 100)
+                    PortClient.Close()
+                    If BBGet_InvoiceItemsResult Is Nothing Then
+                        BBGet_InvoiceItemsResult = New EvriTorUS.BB_GetInvoiceItems() {}
+                    End If
 
                     'Convert the result to XML
 
@@ -184,11 +188,12 @@ Partial Public Class DAL
                         End If
 
                         ' Name and address are cleaned of characters that would break the XML
-                        ' built below. The other fields are inserted as received.
+                        ' built below. City and zip are escaped. The other fields are inserted as
+                        ' received.
                         sNAVName = RemoveIllegalXMLCharacters(BBGet_InvoiceItemsResult(lCounter).Name)
                         sNAVAddress = RemoveIllegalXMLCharacters(BBGet_InvoiceItemsResult(lCounter).Address)
-                        sNAVCity = BBGet_InvoiceItemsResult(lCounter).City
-                        sNAVZip = BBGet_InvoiceItemsResult(lCounter).PostCode
+                        sNAVCity = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).City)
+                        sNAVZip = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).PostCode)
 
                         sMACCRET_Due_Date = BBGet_InvoiceItemsResult(lCounter).Due_Date.ToString()
                         bNAVFilter = BBGet_InvoiceItemsResult(lCounter).Open
@@ -400,6 +405,7 @@ Partial Public Class DAL
                         End If
 
                         sReturnXML = oExportSoapClient.GetCustomers2Data(sERPUID, db, sURL, iERPClientno, "", sCriteria, XLedger_Export.DataOption.All)
+                        oExportSoapClient.Close()
 
                         If Len(sReturnXML) > 50 Then
                             readerWCF.LoadFromXMLString(sReturnXML, "/ISO:Customers/ISO:Customer2")
@@ -430,6 +436,7 @@ Partial Public Class DAL
                             ' needed before the main query loads its own definitions.
                             readerWCF = New ReaderWCF()
                             readerWCF.NameOfCompany = sCompanyName
+                            bReader_HasRows = False
                         Else
                             sWCFField = ""
                         End If
@@ -504,6 +511,7 @@ Partial Public Class DAL
                             ' Reader state is set only after the last value, once the combined
                             ' document exists.
                             If lCounter = aXLedgerDetails.GetUpperBound(0) Then
+                                oExportSoapClient.Close()
                                 ' Make sure the last big XMLstring is correct
                                 sTmpString = "<CustomerTransactions>" & sTmpString
                                 sTmpString = sTmpString & "</CustomerTransactions>"
