@@ -85,7 +85,7 @@ Partial Public Class DAL
                     Dim dLeft As Double
                     dLeft = CDbl(xDelim(sDim2, "/", 1, "", "", ""))
                     sDim2 = (dLeft / CDbl(xDelim(sDim2, "/", 2, "", "", ""))).ToString
-                Else
+                ElseIf InStr(sDim2, "/") > 0 Then
                     sDim2 = Left(sDim2, InStr(sDim2, "/") - 1)
                 End If
                 'Fix for different decimal delimeters 
@@ -152,7 +152,7 @@ Partial Public Class DAL
                     ' single quote, as OData string literals require.
                     Select Case sDim1
                         Case "documentNo+amount"
-                            sFilter = "documentno eq " & sDim2 & " amount eq " & sDim3
+                            sFilter = "documentNo eq '" & sDim2.Replace("'", "''") & "' and amount eq " & sDim3
                         Case "amount"
                             sFilter = "amount eq " & sDim2 ' amount is 'number' in JSON
                         Case "name2"
@@ -170,7 +170,7 @@ Partial Public Class DAL
                         Case "customerNo"
                             sFilter = "customerNo eq '" & sDim2.Replace("'", "''") & "'"
                     End Select
-                    sFilter = "?$filter=" & sFilter
+                    sFilter = "?$filter=" & Uri.EscapeDataString(sFilter)
                     ' call url with filter
                     'https://api.businesscentral.dynamics.com/v2.0/<TenantID>/<EnvironmentString>/api/{publisher}/{group}/{version}/companies({id})/{endpoint}?$filter=<FILTER_STRING>
 
