@@ -156,7 +156,9 @@ Partial Public Class DAL
                         Select Case sTable
                             Case "Amount"
                                 If bDebug Then MsgBox("The searchfield Is set to Amount.")
-                                If Not vb_Utils.EmptyString(sWCFCriteria) Then
+                                If sWCFCriteria.IndexOf(".") > -1 Then
+                                    ' A criteria that already has a decimal point is sent as it is.
+                                ElseIf Not vb_Utils.EmptyString(sWCFCriteria) Then
                                     If sWCFCriteria.Length <> 1 Then
                                         If sWCFCriteria.Length <> 2 Then
                                             ' Amount criteria are taken as minor units with no
@@ -319,12 +321,14 @@ Partial Public Class DAL
                                             sDueDate = Syvoza_ExtractFieldInfo(aCustomer(lLoopCounter), "Due_Date")
                                             sCustomerStillInactive = Syvoza_ExtractFieldInfo(aCustomer(lLoopCounter), "Open")
                                             ' Open is mapped to the BBRET_Filter value. "1" gives
-                                            ' "0", "TRUE" gives "1", and anything else, including
-                                            ' "FALSE" or empty, gives "1".
+                                            ' "0", "TRUE" gives "1", "FALSE" gives "0", and
+                                            ' anything else, including empty, gives "1".
                                             If sCustomerStillInactive.ToUpper = "1" Then
                                                 sCustomerStillInactive = "0"
                                             ElseIf sCustomerStillInactive.ToUpper = "TRUE" Then
                                                 sCustomerStillInactive = "1"
+                                            ElseIf sCustomerStillInactive.ToUpper = "FALSE" Then
+                                                sCustomerStillInactive = "0"
                                             Else
                                                 sCustomerStillInactive = "1"
                                             End If
