@@ -978,10 +978,13 @@ Partial Public Class DAL
             ' not throw here, so its body is returned like any other response.
             Dim response As System.Net.Http.HttpResponseMessage = client.PostAsync(sMethod, content).Result
             sResponse = response.Content.ReadAsStringAsync().Result
+            response.Dispose()
         Catch e As Exception
             ' Every failure in this method reaches the caller as error 11103. The message holds
             ' the exception text and the current record counter.
             Err.Raise(11103, "DAL.Reader_ReadRecord", "Errormessage: " & e.Message & vbNewLine & "lNumberOfRecordsRead: " & lNumberOfRecordsRead.ToString)
+        Finally
+            client.Dispose()
         End Try
         Return sResponse
     End Function
@@ -1133,6 +1136,8 @@ Partial Public Class DAL
             If bTestMode Then sMessage = sMessage & vbNewLine & LRS(70005)
             If bShowErrorMessage Then
                 MsgBox(sMessage, MsgBoxStyle.Critical, LRS(70007))
+                ConnectToDB = False
+                Exit Function
             Else
                 ' Stored for ErrorMessage and InnerException. lErrorNumber is not changed here.
                 sErrorMessage = sMessage
