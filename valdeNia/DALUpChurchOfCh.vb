@@ -322,12 +322,13 @@ Partial Public Class DAL
 				' Commit if ok!
 				If Not TEST_bUseCommitFromOutside Then
 					MyTrans.Commit()
+					MyTrans = Nothing
 				End If
 			End If
 			ExecuteNonQuery = True
 
 		Catch ex As Data.Common.DbException
-			If Not TEST_bUseCommitFromOutside Then
+			If Not TEST_bUseCommitFromOutside AndAlso MyTrans IsNot Nothing Then
 				MyTrans.Rollback()
 			End If
 			iRecordsAffected = 0
@@ -340,7 +341,7 @@ Partial Public Class DAL
 			End If
 			ExecuteNonQuery = False
 		Catch ex As System.Exception
-			If Not TEST_bUseCommitFromOutside Then
+			If Not TEST_bUseCommitFromOutside AndAlso MyTrans IsNot Nothing Then
 				MyTrans.Rollback()
 			End If
 			iRecordsAffected = 0
@@ -427,7 +428,7 @@ Partial Public Class DAL
 		' in Microsoft.VisualBasic.VariantType enumeration
 
 		Try
-			If readerERP.HasRows Then
+			If eProviderType = ProviderType.WCF OrElse readerERP.HasRows Then
 
 				If eProviderType = ProviderType.WCF Then
 					Reader_GetFieldType = GetWCFFieldType(readerWCF.GetDataTypeName(iFieldNo))
