@@ -4,6 +4,8 @@ Public Class ErrorObjects
 
     ' local variable to hold collection
     Private mCol As Collection
+    ' last key number handed out; never reused after a Remove
+    Private mLastKey As Long
 
     ''' <summary>
     ''' sKey is ByRef and is always overwritten, so any key the caller passes is replaced. Str gives
@@ -15,14 +17,14 @@ Public Class ErrorObjects
         objNewMember = New ErrorObject
 
         'set the properties passed into the method
-        sKey = Str(mCol.Count + 1)
+        mLastKey = mLastKey + 1
+        sKey = Str(mLastKey)
         ' Str never returns an empty string, so only the Else branch runs.
         If Len(sKey) = 0 Then
             mCol.Add(objNewMember)
         Else
-            ' Keys come from Count. After a Remove, Count+1 can equal a key still in use, and
-            ' Collection.Add then raises an error. For example, remove " 1" from three items and
-            ' the next key is " 3" again.
+            ' Keys come from a running number that only grows, so a key is not handed out twice,
+            ' even after a Remove.
             mCol.Add(objNewMember, sKey)
             objNewMember.Index = CDbl(sKey)
         End If
@@ -41,7 +43,8 @@ Public Class ErrorObjects
         Dim sKey As String
 
         'set the properties passed into the method
-        sKey = Str(mCol.Count + 1)
+        mLastKey = mLastKey + 1
+        sKey = Str(mLastKey)
 
         mCol.Add(oExistingErrorObject, sKey)
         oExistingErrorObject.Index = CDbl(sKey)
