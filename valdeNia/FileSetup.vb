@@ -1693,7 +1693,7 @@ Option Compare Text
         End If
         If Not myBBDB_AccessFileSetupReader.IsDBNull(105) Then sCurrencyToUse = Trim$(myBBDB_AccessFileSetupReader.GetString(105))
         If Not myBBDB_AccessFileSetupReader.IsDBNull(106) Then sDivision2 = Trim$(myBBDB_AccessFileSetupReader.GetString(106))
-        bTelepayDebitNO = Trim$(myBBDB_AccessFileSetupReader.GetBoolean(107))
+        If Not myBBDB_AccessFileSetupReader.IsDBNull(107) Then bTelepayDebitNO = Trim$(myBBDB_AccessFileSetupReader.GetBoolean(107))
         If Not myBBDB_AccessFileSetupReader.IsDBNull(108) Then sStandardPurposeCode = Trim$(myBBDB_AccessFileSetupReader.GetString(108))
         If Not myBBDB_AccessFileSetupReader.IsDBNull(109) Then bSplitFiles = Trim$(myBBDB_AccessFileSetupReader.GetBoolean(109))
         If Not myBBDB_AccessFileSetupReader.IsDBNull(110) Then bISO20022 = Trim$(myBBDB_AccessFileSetupReader.GetBoolean(110))
