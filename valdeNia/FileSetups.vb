@@ -92,8 +92,8 @@ Public Class FileSetups
 	End Function
 
 	''' <summary>
-	''' With iSetNext, moves the cursor to that value and returns it. Without it, each send setup
-	''' whose ID is above the running cursor moves the cursor on. A result of -1 means no setup was
+	''' With iSetNext, moves the cursor to that value and returns it. Without it, the first send setup
+	''' whose ID is above the cursor moves the cursor to it. A result of -1 means no setup was
 	''' above the cursor, which marks the end.
 	''' </summary>
 	Public Function Setup_GoToNextSend(Optional ByRef iSetNext As Object = Nothing) As Object
@@ -113,6 +113,7 @@ Public Class FileSetups
 				If aFileSetup.Setup_Send And Val(CStr(aFileSetup.FileSetup_ID)) > dLastNextSend Then
 					dLastNextSend = CShort(aFileSetup.FileSetup_ID)
 					Setup_GoToNextSend = aFileSetup.FileSetup_ID
+					Exit For
 				End If
 			Next aFileSetup
 		End If
@@ -137,6 +138,7 @@ Public Class FileSetups
 				If aFileSetup.Setup_Return And Val(CStr(aFileSetup.FileSetup_ID)) > dLastNextReturn Then
 					dLastNextReturn = CShort(aFileSetup.FileSetup_ID)
 					Setup_GoToNextReturn = aFileSetup.FileSetup_ID
+					Exit For
 				End If
 			Next aFileSetup
 		End If
@@ -159,19 +161,18 @@ Public Class FileSetups
 
 	''' <summary>
 	''' Returns the first setup marked Setup_InitSend and moves the send cursor to it. If the
-	''' collection is empty or no setup is marked, aFileSetup is Nothing after the loop and reading
-	''' its FileSetup_ID raises an error.
+	''' collection is empty or no setup is marked, the send cursor is left as it is.
 	''' </summary>
 	Public Function Setup_GotoInitSend() As Object
 		Dim aFileSetup As FileSetup
 		For Each aFileSetup In mCol
 			If aFileSetup.Setup_InitSend = True Then
 				Setup_GotoInitSend = aFileSetup.FileSetup_ID
+				'Initialize to next Send setup
+				Setup_GoToNextSend(aFileSetup.FileSetup_ID)
 				Exit For
 			End If
 		Next aFileSetup
-		'Initialize to next Send setup
-		Setup_GoToNextSend(aFileSetup.FileSetup_ID)
 
 	End Function
 
@@ -183,11 +184,11 @@ Public Class FileSetups
 		For Each aFileSetup In mCol
 			If aFileSetup.Setup_InitReturn = True Then
 				Setup_GotoInitReturn = aFileSetup.FileSetup_ID
+				'Initialize to next return setup
+				Setup_GoToNextReturn(aFileSetup.FileSetup_ID)
 				Exit For
 			End If
 		Next aFileSetup
-		'Initialize to next return setup
-		Setup_GoToNextReturn(aFileSetup.FileSetup_ID)
 
 	End Function
 
@@ -218,9 +219,9 @@ Public Class FileSetups
 
 
 	''' <summary>
-	''' The key is always Str(Count + 1), e.g. " 3" when two entries exist, and it is written back
-	''' to the caller's sKey. After a Remove this key can already be taken, and Collection.Add then
-	''' raises an error.
+	''' The key is Str(Count + 1), e.g. " 3" when two entries exist, and it is written back
+	''' to the caller's sKey. After a Remove, if this key is already taken, the next free
+	''' higher number is used instead.
 	''' </summary>
 	Public Function Add(Optional ByRef sKey As String = "") As FileSetup
 		' create a new object
@@ -232,7 +233,11 @@ Public Class FileSetups
 		' Must add with "Before and After" in certain order to keep correct sequence
 		' set the Index (Name) to support the For...Next syntax to loop through collections
 		' The key property then becomes the index, no need to convert it back :-)
-		sKey = Str(mCol.Count + 1)
+		Dim lKeyNo As Integer = mCol.Count + 1
+		Do While mCol.Contains(Str(lKeyNo))
+			lKeyNo = lKeyNo + 1
+		Loop
+		sKey = Str(lKeyNo)
 
 		If Len(sKey) = 0 Then
 			' The same, but with a serial number auto-filled as the key
