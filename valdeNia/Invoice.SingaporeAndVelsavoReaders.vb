@@ -41,7 +41,7 @@ Partial Public Class Invoice
             If Not EmptyString(sImportLineBuffer) Then
                 ' Strips trailing ";" one at a time and stops at the first other character, so
                 ' "a;b;;;" becomes "a;b".
-                For i = Len(sImportLineBuffer) To 0 Step -1
+                For i = Len(sImportLineBuffer) To 1 Step -1
                     If Mid$(sImportLineBuffer, i, 1) = ";" Then
                         sImportLineBuffer = Left$(sImportLineBuffer, i - 1)
                     Else
