@@ -51,7 +51,7 @@ Partial Public Class Invoice
             ' is cut hard at 40.
             Do While Len(sMessage) > 0
                 If Len(sMessage) > 40 Then
-                    nLineNo = InStr(1, Left(sMessage, 40), "#CrLf#")
+                    nLineNo = InStr(1, Left(sMessage, 45), "#CrLf#")
                     If nLineNo > 0 And nLineNo < 41 Then
                         oFreetext = oFreetexts.Add("")
                         sMessage = Replace(sMessage, "#CrLf#", "", 1, 1)
