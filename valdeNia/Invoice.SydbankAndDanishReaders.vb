@@ -402,7 +402,7 @@ Partial Public Class Invoice
                 For i = 1 To iNoOfFreeTexts
                     oFreeText = oFreetexts.Add
                     'Text: Sender Viser besked
-                    oFreeText.Text = Mid(sImportLineBuffer, 129 + iNoOfAdrLines + ((i - 1) * 35), 35).Trim()
+                    oFreeText.Text = Mid(sImportLineBuffer, 131 + (iNoOfAdrLines * 35) + ((i - 1) * 35), 35).Trim()
                 Next i
                 ' 5.3.2022 : Removes the two first bytes, if there are 22 characters
                 ' Shall contain ID + KID, but the receiving system reads the KID again and adds the two first digits on position 0 and 1, so we have to remove the two first here
