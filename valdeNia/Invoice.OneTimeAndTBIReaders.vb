@@ -226,6 +226,8 @@ Partial Public Class Invoice
 
         sFreetext = "Forikringstaker " & xDelim(sImportLineBuffer, ";", 1)
         oFreeText = oFreetexts.Add
+        oFreeText.Text = sFreetext
+        oFreeText = oFreetexts.Add
         oFreeText.Text = "Utbetaling av eierverdier ifm omdanning "
         oFreeText = oFreetexts.Add
         oFreeText.Text = "av Fjellvik Forsikring til "
