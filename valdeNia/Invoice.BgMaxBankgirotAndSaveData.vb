@@ -203,10 +203,10 @@ Partial Public Class Invoice
                             ' digits, e.g. "000000000000012550" gives "125,50".
                             sInfotext = Left$(sInfotext, Len(sInfotext) - 2) & "," & VB.Right(sInfotext, 2)
                             ' oFreetext still points at the last free text added in this call, so
-                            ' the amount text overwrites that line's text (the reference just
-                            ' added, or one from an earlier record); a new line is added only when
-                            ' none was added yet.
-                            If oFreetext Is Nothing Then
+                            ' the amount text overwrites that line's text (one from an earlier
+                            ' record); a new line is added when none was added yet or when this
+                            ' record added the reference.
+                            If oFreetext Is Nothing OrElse Not EmptyString(Mid$(sImportLineBuffer, 13, 25)) Then
                                 oFreetext = oFreetexts.Add()
                             End If
                             oFreetext.Text = LRS(60060) & ":  " & sInfotext & " / "
@@ -241,8 +241,9 @@ Partial Public Class Invoice
                             sInfotext = RemoveLeadingCharacters(tmp, "0")
                             sInfotext = "-" & Left$(sInfotext, Len(sInfotext) - 2) & "," & VB.Right(sInfotext, 2)
                             ' As in record 22, the amount text overwrites the last free text added
-                            ' in this call, or goes into a new one when there is none.
-                            If oFreetext Is Nothing Then
+                            ' in this call, or goes into a new one when there is none or this
+                            ' record added the reference.
+                            If oFreetext Is Nothing OrElse Not EmptyString(Mid$(sImportLineBuffer, 13, 25)) Then
                                 oFreetext = oFreetexts.Add()
                             End If
                             oFreetext.Text = LRS(60060) & ":  " & sInfotext & " / "
