@@ -47,10 +47,11 @@ Partial Public Class Invoice
                 If EmptyString(oCargo.Temp) Then
                     oCargo.Temp = xDelim(sImportLineBuffer, sDelimeter, 8, sQuoteChar) 'Put in OCR, KID, InvoiceNo, - temporary
                 End If
-                ' Exactly three semicolons means one entry of four parts: type, reference, a third
-                ' part left unused, and amount. Any other count goes to the Else branch, which
-                ' writes the whole of Temp as one freetext and clears it.
-                If Len(oCargo.Temp) - Len(Replace(oCargo.Temp, ";", "")) = 3 Then
+                ' Three or more semicolons means at least one entry of four parts: type, reference,
+                ' a third part left unused, and amount. The first entry is handled now and the rest
+                ' stays in Temp. Fewer goes to the Else branch, which writes the whole of Temp as
+                ' one freetext and clears it.
+                If Len(oCargo.Temp) - Len(Replace(oCargo.Temp, ";", "")) >= 3 Then
                     'Type of statement
                     Select Case xDelim(oCargo.Temp, ";", 1)
                         Case "KID", "KID Credit Note"
