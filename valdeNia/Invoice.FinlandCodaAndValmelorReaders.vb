@@ -173,7 +173,7 @@ Partial Public Class Invoice
                     ' Added 20.02.2006
                     ' No longer any detailed records after invoice "header record"
                     oFreetext = oFreetexts.Add("")
-                    oFreetext.Text = Trim$(Mid$(sImportLineBuffer, 261, 30))
+                    oFreetext.Text = Trim$(Mid$(sImportLineBuffer, 261 - i, 30))
                 End If
             End If
         ElseIf oCargo.Special = "DORROREL" And Left$(Trim$(Replace(Mid(sImportLineBuffer, 226 - i, 27), "Invno.:", "")), 1) = "+" Then
