@@ -84,7 +84,7 @@ Partial Public Class Invoice
             ' Test if we are at end of file
             If EmptyString(sImportLineBuffer) Then Exit Do
             ' If not, test if new factura
-            If Not xDelim(sImportLineBuffer, sDelim, 1, sTexts, "", "") = "F" Then Exit Do
+            If Not xDelim(sImportLineBuffer, sDelim, 1, sTexts, "", "").Trim() = "F" Then Exit Do
         Loop
         ReadGarnoto_Migrering = sImportLineBuffer
 
