@@ -611,18 +611,14 @@ Partial Public Class Invoice
                                 ' after the first 70-character chunk has been handled.
                                 If Trim$(Mid$(s, 41, 30)) <> "" Then
                                     nPadPos = 2
-                                    'Restore the string
-                                    s = sStore
+                                    'Add positions 41-70 of this chunk as their own line
+                                    ftx = oFreetexts.Add("")
+                                    ftx.Text = Mid$(s, 41, 30)
 
-                                    ' This drops every free-text line collected so far for this
-                                    ' invoice, including the "Faktnr"/KID lines added above and
-                                    ' the lines from earlier FTX nodes. It happens when a later
-                                    ' 70-character chunk has text in positions 41-70. The current
-                                    ' segment is then rebuilt from its full text in the 40/30
-                                    ' layout.
-                                    oFreetexts = Nothing
-
-                                    oFreetexts = New valdeNia.Freetexts
+                                    ' Lines already collected are kept. The rest of the current
+                                    ' segment, after this 70-character chunk, continues in the
+                                    ' 40/30 layout.
+                                    s = Mid$(s, 71)
 
                                     Exit Do
                                 Else
