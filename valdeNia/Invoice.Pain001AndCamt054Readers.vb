@@ -25,7 +25,7 @@ Partial Public Class Invoice
             Dim iContactsCounter As Integer
 
             nodeList = nodInvoice.SelectNodes("ISO:Ustrd", nsMgr)
-            For Each nodInvoicenumber In nodInvoice
+            For Each nodInvoicenumber In nodeList
                 sTemp = nodInvoicenumber.InnerText
                 ' Splits the text into 40-character freetexts. For example, 95 characters become
                 ' lines of 40, 40 and 15.
@@ -447,7 +447,7 @@ Partial Public Class Invoice
                 iStart = sTemp.IndexOf("SCOR", iStart, StringComparison.CurrentCulture)
 
                 'Check if SCOR exists
-                If iStart > 0 Then
+                If iStart >= 0 Then
                     'Second SCOR should not exists
                     If sTemp.IndexOf("SCOR", iStart + 5, StringComparison.CurrentCulture) = -1 Then
                         ' Skips the four letters of SCOR plus the one character after them, so the
