@@ -423,7 +423,10 @@ Partial Public Class Invoice
 
         If oCargo.Special = "GARTEVO" Then
             ' All payments in norwegian currency, but first transaction in original currency
-            sUnique_Id = nodTransaction.selectSingleNode("child::*[name()='TransactionRefNum2']").nodeTypedValue
+            oElement = nodTransaction.selectSingleNode("child::*[name()='TransactionRefNum2']")
+            If Not oElement Is Nothing Then
+                sUnique_Id = oElement.nodeTypedValue
+            End If
         ElseIf oCargo.Special = "SERGELNORGE" Then
             ' 06.04.2015 added special for SERGELNORGE. OBS! This expects totally one cargo for NETS-files
             oElement = nodTransaction.selectSingleNode("child::*[name()='TransactionRefNum2']")
