@@ -102,9 +102,9 @@ Partial Public Class Invoice
                 Freetext = oFreetexts.Add()
                 Freetext.Text = xDelim(sImportLineBuffer, ";", 10)
                 Me.sREF_Own = xDelim(sImportLineBuffer, ";", 11)
+                sTemp = Freetext.Text
+                If EmptyString(sTemp) Then Freetext.Text = "-"
             End If
-            sTemp = Freetext.Text
-            If EmptyString(sTemp) Then Freetext.Text = "-"
 
         ElseIf UCase$(oCargo.Special) = "NESPRESSO" Then
             sTemp = xDelim(sImportLineBuffer, ";", 4)
