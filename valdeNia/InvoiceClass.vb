@@ -38,9 +38,8 @@ Partial Public Class Invoice
                         ' These specials keep only the whole-number part.
                         sTmp = sTmp.Substring(0, nComma - 1)
                     End If
-
+                    nMON_InvoiceAmount = CDbl(sTmp)
                 End If
-                nMON_InvoiceAmount = CDbl(sTmp)
             Else
                 ' Option Strict Off lets the trimmed string convert implicitly to Double here.
                 nMON_InvoiceAmount = Trim$(Replace(oMyDal.Reader_GetString("BBRET_Amount", True), ",", ".", 1, -1, CompareMethod.Text))
@@ -355,7 +354,7 @@ Partial Public Class Invoice
 
                 ' Drops trailing empty fields so the delimiter count below is not inflated by
                 ' empty columns. For example "a;b;;;" becomes "a;b".
-                For iCounter = Len(sImportLineBuffer) To 0 Step -1
+                For iCounter = Len(sImportLineBuffer) To 1 Step -1
                     If Mid(sImportLineBuffer, iCounter, 1) = ";" Then
                         sImportLineBuffer = Left(sImportLineBuffer, iCounter - 1)
                     Else
