@@ -89,7 +89,7 @@ Partial Public Class Invoice
                         End If
                     End If
                 ElseIf sProprietary = "AGJ" Then
-                    sREF_Bank = GetInnerText(nodInvoice, "ISO:Nb", nsMgr)
+                    sREF_Bank = GetInnerText(nodeReference, "ISO:Nb", nsMgr)
 
                 ElseIf sProprietary = "IT" Then
 
