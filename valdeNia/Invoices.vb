@@ -19,10 +19,13 @@ Imports System.Linq
 		
 		'set the properties passed into the method
 		sKey = Str(mCol.Count + 1)
+		Do While mCol.Contains(sKey)
+			sKey = Str(Val(sKey) + 1)
+		Loop
 		If Len(sKey) = 0 Then
 			mCol.Add(objNewMember)
 		Else
-			' Str gives positive numbers a leading space, so with 2 invoices the key and Index are
+			' Str gives positive numbers a leading space, so with 2 invoices and no removals the key and Index are
 			' " 3". The caller's ByRef sKey is overwritten with it.
 			mCol.Add(objNewMember, sKey)
 			objNewMember.Index = sKey
