@@ -239,7 +239,7 @@ Public Class Mapping
                 ' Handle date formats
                 oXMLMappingNode = oXMLMappingObject.selectSingleNode("//*/General")
 
-                sVariableFixed = oXMLMappingNode.attributes.getNamedItem("DateFormat").nodeValue
+                sVariableFixed = sDateFormat
                 If sVariableFixed = "Today" Then
                     sYear = DateToString(Today)
                 Else
