@@ -118,7 +118,7 @@ Partial Public Class Payment
 							bPriority = True
 						End If
 						If Left$(sImportLineBuffer, 1) = "6" Then
-							If Mid$(sImportLineBuffer, 69 + 1, 1) = "0" Then
+							If Mid$(sImportLineBuffer, 77 + 1, 1) = "0" Then
 								sStatusCode = "110"
 								bCancel = True
 							End If
@@ -170,7 +170,7 @@ Partial Public Class Payment
 						If oInvoices.Count = 0 Then
 							oInvoice = oInvoices.Add()
 						End If
-						sStatusCode = oCargo.StatusCode
+						oInvoice.StatusCode = oCargo.StatusCode
 						If Not vb_Utils.EmptyString(Mid$(sImportLineBuffer, 1 + 1, 33)) Then
 							oFreetext = oInvoice.Freetexts.Add()
 							oFreetext.Text = Trim$(Mid$(sImportLineBuffer, 1 + 1, 33))
