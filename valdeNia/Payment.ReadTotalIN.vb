@@ -297,17 +297,17 @@ Partial Public Class Payment
                     End If
                     bIsNOTInvoiceRecord = True
                     bIsInvoiceRecord = False
-                ' This case sets neither record flag, so whether the next line is read depends on
-                ' the flags left by the previous record.
+                ' This case marks itself as a non-invoice record, so the next line is read.
                 Case "70"   ' Payment Amounts
                     nAmountSign = Val(Mid$(sImportLineBuffer, 3, 15))
-                    ' The value in columns 3-17 is added to the amount in columns 39-53, not
-                    ' multiplied by it.
+                    ' Columns 3-17 hold a 15-digit amount, added as ReadTotal_IN_NOTINUSE adds it.
                     nMON_OriginallyPaidAmount = Val(Mid$(sImportLineBuffer, 39, 15)) + nAmountSign
                     sMON_OriginallyPaidCurrency = Trim$(Mid$(sImportLineBuffer, 54, 3))
                     ' The rate carries four implied decimals: "000000105000" gives Val 105000,
                     ' which divided by 10000 gives 10.5.
                     nMON_AccountExchRate = Val(Mid$(sImportLineBuffer, 57, 12)) / 10000
+                    bIsNOTInvoiceRecord = True
+                    bIsInvoiceRecord = False
                 Case "90"   'Footer
                     bIsNOTInvoiceRecord = False
                     bIsInvoiceRecord = False
