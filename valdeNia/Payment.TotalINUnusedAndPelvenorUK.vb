@@ -106,9 +106,7 @@ Private Function ReadTotal_IN_NOTINUSE() As String
                             sInvoiceNo = sInvoiceNo & " " & sTotal
                         End If
                         lInvoiceNoCounter = lInvoiceNoCounter + 1
-                        If vbIsNumeric(sTotal, "0123456789") Then
-                            lInvoiceNoCounter = lInvoiceNoCounter + 1
-                        Else
+                        If Not vbIsNumeric(sTotal, "0123456789") Then
                             sTotal = "" 'Not numeric, set empty
                         End If
                     End If
