@@ -63,8 +63,8 @@ Partial Public Class Payment
                     sPayType = "I"
                     sPayCode = "150"
 
-                    ' The record after a sender record is always used up here; when it is not a
-                    ' "3", the read at the end of the loop skips past it.
+                    ' The record after a sender record is read here; when it is not a "3", it
+                    ' stays in the buffer and is handled by the next pass of the loop.
                     sImportLineBuffer = ReadRecords.ReadSEBSisuRecord(oFile)
 
                     'Information records
@@ -86,7 +86,7 @@ Partial Public Class Payment
                                 sE_CountryCode = Mid(sImportLineBuffer, 76, 2)
                             Else
                                 sE_Adr1 = Trim(Mid(sImportLineBuffer, 13, 30))
-                                sE_Adr2 = Trim(Mid(sImportLineBuffer, 43, 33))
+                                sE_Adr2 = Trim(Mid(sImportLineBuffer, 43, 35))
                                 sE_CountryCode = Mid(sImportLineBuffer, 78, 2)
 
                             End If
@@ -95,7 +95,7 @@ Partial Public Class Payment
                             ' Nothing needs top be done on the other records right now!
 
                     End Select
-                    bReadNextRecord = True
+                    bReadNextRecord = (Left(sImportLineBuffer, 1) = "3")
                     bCreateNewInvoice = False
 
 
