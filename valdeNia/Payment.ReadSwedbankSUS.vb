@@ -697,7 +697,6 @@ Partial Public Class Payment
                     bx = True
                     bAddFreetext = False
                     bAdd = False
-                    Throw New System.Exception("Item type 33 Is Not implemented - Correction item")
 
                 Case "37"
                     ' The first record 37 fills Adr2 when it is empty. Any further record 37
