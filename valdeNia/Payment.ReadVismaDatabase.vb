@@ -83,7 +83,7 @@ Partial Public Class Payment
             sVoucherType = oMyExternalDal.Reader_GetString("LineType", True).Replace(" ", "")
 
             ' 27.12.2018 - Added next If
-            If CType(oMyExternalDal.Reader_GetString("AllowNegativValue", True), Double) = 1 Then
+            If Val(oMyExternalDal.Reader_GetString("AllowNegativValue", True)) = 1 Then
                 bMATCH_DifferenceExact = True   ' Don't allow match diff
             Else
                 bMATCH_DifferenceExact = False  ' Allow Match_DifferentExact
@@ -188,7 +188,7 @@ Partial Public Class Payment
             sE_Name = StripSpecialChars(oMyExternalDal.Reader_GetString("ReceiptNm", True))
 
             sCheckString = "ReceiptAd1"
-            sE_Adr1 = oMyExternalDal.Reader_GetString("ReceiptAd1", True)
+            sE_Adr1 = StripSpecialChars(oMyExternalDal.Reader_GetString("ReceiptAd1", True))
 
             sCheckString = "ReceiptAd2"
             sE_Adr2 = StripSpecialChars(oMyExternalDal.Reader_GetString("ReceiptAd2", True))
