@@ -176,7 +176,7 @@ Partial Public Class Payment
 					If Mid(sImportLineBuffer, 21 - pos, 35) = sE_Account And _
 						Replace(Mid(sImportLineBuffer, 102 - pos, 30), "+", "") = sE_Name And _
 						Mid(sImportLineBuffer, 14 - pos, 6) = sOldCodaDate And _
-						Mid(sImportLineBuffer, 3, 11 - pos) = sI_Account And _
+						Replace(Mid(sImportLineBuffer, 3, 11 - pos), " ", "") = sI_Account And _
 						Mid(sImportLineBuffer, 20 - pos, 1) = sOldCodaType And _
 						Mid(sImportLineBuffer, 296 - pos, 3) = sMON_InvoiceCurrency And _
 						Mid(sImportLineBuffer, 299 - pos, 11) = sBANK_SWIFTCode Then
@@ -186,7 +186,7 @@ Partial Public Class Payment
 					End If
 				Else
 					If Mid(sImportLineBuffer, 21 - pos, 35) = sE_Account And _
-						Mid(sImportLineBuffer, 102 - pos, 30) = sE_Name And _
+						Mid(sImportLineBuffer, 102 - pos, 30) = If(bToOwnAccount, "+", "") & sE_Name And _
 						Mid(sImportLineBuffer, 14 - pos, 6) = sOldCodaDate And _
 						Replace(Mid(sImportLineBuffer, 3, 11 - pos), " ", "") = sI_Account And _
 						Mid(sImportLineBuffer, 20 - pos, 1) = sOldCodaType Then
