@@ -398,7 +398,7 @@ Partial Public Class Payment
                         If oInvoice.MON_InvoiceAmount < 0 Then
                             oErr = oInvoice.ErrorObjects.Add("")
                             oErr.PropertyName = "MON_InvoiceAmount"
-                            oErr.PropertyValue = CStr(nMON_InvoiceAmount)
+                            oErr.PropertyValue = CStr(oInvoice.MON_InvoiceAmount)
                             oErr.ErrorMessage = LRS(36064)
                             oErr.CollectionLevel = "Invoice"
                             oErr.ErrorType = "Error"
