@@ -117,7 +117,6 @@ Partial Public Class Payment
             nMON_AccountExchRate = 100
             nMON_LocalExchRate = 100
 
-        End If
         oInvoice = oInvoices.Add("")
         oInvoice.objFile = oFile
         oInvoice.VB_Profile = oProfile
@@ -129,6 +128,7 @@ Partial Public Class Payment
         ' Characters 65-82 hold the reference text, which sits between the reference field and the
         ' name.
         oFreetext.Text = Trim(Mid(sImportLineBuffer, 65, 18))
+        End If
 
         If bx Then
             If bProfileInUse Then
