@@ -83,7 +83,7 @@ Partial Public Class Payment
 				Select Case Left(vb_Utils.xDelim(sImportLineBuffer, ";", 11, """", "", ""), 2)
 					Case "SC"
 						'Sort code
-						sBANK_BranchNo = Trim(Mid(vb_Utils.xDelim(sImportLineBuffer, ";", 11, "", "", ""), 3))
+						sBANK_BranchNo = Trim(Mid(vb_Utils.xDelim(sImportLineBuffer, ";", 11, """", "", ""), 3))
 						eBANK_BranchType = valdeNia.BabelFiles.BankBranchType.SortCode
 					Case "FW"
 						sBANK_BranchNo = Trim(Mid(vb_Utils.xDelim(sImportLineBuffer, ";", 11, """", "", ""), 3))
@@ -278,7 +278,7 @@ ERR_ReIndexInvoices:
 							oInvoice.Freetexts.Item(1).Text = "0"
 						End If
 					Else
-						oInvoice.Freetexts.Item(1).Text = "0"
+						oInvoice.Freetexts.Add("").Text = "0"
 					End If
 					
 				End If
