@@ -445,12 +445,12 @@ SetError:
             End If
 
             If oCargo.PayCode = "10" Then
+                sPayType = "I"
                 sPayCode = "150"
             Else
                 sPayType = "S"
                 sPayCode = "203"
             End If
-            sPayType = "I"
 
         End If
 
