@@ -41,8 +41,7 @@ Partial Public Class Payment
         bx = True
 
         ' Only a line of exactly 72 characters is parsed. For any other length none of these
-        ' fields are reassigned, and the invoice below is built from whatever the fields already
-        ' hold.
+        ' fields are reassigned, and no invoice is created.
         If Len(sImportLineBuffer) = 72 Then
 
             sI_Account = oCargo.I_Account
@@ -70,18 +69,18 @@ Partial Public Class Payment
             nMON_AccountExchRate = 100
             nMON_LocalExchRate = 100
 
+            'Create a new Invoice object
+            oInvoice = oInvoices.Add("")               'Create a new invoice object
+            oInvoice.objFile = oFile
+            oInvoice.VB_Profile = oProfile
+            oInvoice.ImportFormat = iImportFormat
+
+            oInvoice.MON_InvoiceAmount = nMON_InvoiceAmount
+            oInvoice.REF_Own = sREF_Own
+            oFreetext = oInvoice.Freetexts.Add("")
+            oFreetext.Text = "Garlavia Payroll"
+
         End If
-
-        'Create a new Invoice object
-        oInvoice = oInvoices.Add("")               'Create a new invoice object
-        oInvoice.objFile = oFile
-        oInvoice.VB_Profile = oProfile
-        oInvoice.ImportFormat = iImportFormat
-
-        oInvoice.MON_InvoiceAmount = nMON_InvoiceAmount
-        oInvoice.REF_Own = sREF_Own
-        oFreetext = oInvoice.Freetexts.Add("")
-        oFreetext.Text = "Garlavia Payroll"
 
         If bx = True Then
             If bProfileInUse = True Then
@@ -394,7 +393,7 @@ Partial Public Class Payment
                 End If
             End If
 
-            oInvoice.MON_TransferredAmount = nMON_InvoiceAmount
+            oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
 
             'Add the textline if not empty
             If EmptyString(sInvoiceNo) = False Then
