@@ -105,13 +105,14 @@ Partial Public Class Payment
             ' in this file !
 
             ' Check if new payment
+            i = 0
             Do Until xDelim(sImportLineBuffer, ";", 2, "", "", "") <> vbNullString And xDelim(sImportLineBuffer, ";", 3, "", "", "") <> vbNullString And xDelim(sImportLineBuffer, ";", 7, "", "", "") <> vbNullString
                 ' counter for avoid infinite loop
                 i = i + 1
                 sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 30, 99999999)
 
-                ' i is set to 0 only once, so the limit of 10 counts every skipped row in the
-                ' whole payment, not just the rows in one gap.
+                ' i is set to 0 before each gap, so the limit of 10 counts only the rows skipped
+                ' in the current gap.
                 If i > 10 Then
                     ' Clearing the buffer tells the caller there is no next payment.
                     sImportLineBuffer = ""
