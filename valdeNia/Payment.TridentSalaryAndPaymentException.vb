@@ -37,9 +37,9 @@ Partial Public Class Payment
             sE_Name = Trim$(Mid$(sImportLineBuffer, 74, 30))
             sE_Account = Trim$(Mid$(sImportLineBuffer, 40, 34))
             eBANK_BranchType = BabelFiles.BankBranchType.SWIFT
-            ' Positions 29-39 are not trimmed, unlike the name and account, so a shorter code
-            ' keeps its trailing spaces.
-            sBANK_SWIFTCode = Mid$(sImportLineBuffer, 29, 11) 'SWIFT code receiving bank
+            ' Positions 29-39 are trimmed, like the name and account, so a shorter code
+            ' keeps no trailing spaces.
+            sBANK_SWIFTCode = Trim$(Mid$(sImportLineBuffer, 29, 11)) 'SWIFT code receiving bank
 
             sREF_Own = oCargo.REF
 
