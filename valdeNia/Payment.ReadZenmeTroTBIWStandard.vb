@@ -118,7 +118,7 @@ Partial Public Class Payment
                 If Len(xDelim(sImportLineBuffer, ";", 16, """")) = 10 Then
                     Me.dERA_Date = DateSerial(Int(CDbl(Left(xDelim(sImportLineBuffer, ";", 16, """"), 4))), Int(CDbl(Mid(xDelim(sImportLineBuffer, ";", 16, """"), 6, 2))), Int(CDbl(Right(xDelim(sImportLineBuffer, ";", 16, """"), 2))))
                 End If
-                Me.sFRW_ForwardContractNo = xDelim(sImportLineBuffer, ";", 16, """")
+                Me.sFRW_ForwardContractNo = xDelim(sImportLineBuffer, ";", 17, """")
                 ' The payer name and address are only taken when field 18 holds text. Otherwise
                 ' any values already set are kept.
                 If Len(Trim(xDelim(sImportLineBuffer, ";", 18, """"))) > 0 Then
@@ -143,7 +143,7 @@ Partial Public Class Payment
                 Me.sBANK_Adr2 = xDelim(sImportLineBuffer, ";", 29, """")
                 Me.sBANK_Adr3 = xDelim(sImportLineBuffer, ";", 30, """")
                 ' Unknown codes fall back to NoBranchType, the same as an empty field.
-                Select Case xDelim(sImportLineBuffer, ";", 30, """")
+                Select Case xDelim(sImportLineBuffer, ";", 31, """")
                     Case ""
                         Me.eBANK_BranchType = BabelFiles.BankBranchType.NoBranchType
                     Case "SW"
