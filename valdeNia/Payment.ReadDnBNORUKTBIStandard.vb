@@ -303,7 +303,7 @@ Partial Public Class Payment
                         ' keeps whatever value it held before.
                         dERA_Date = DateSerial(Int(Left(xDelim(sImportLineBuffer, sDelim, 32 + i, Chr(34), "", ""), 4)), Int(Mid(xDelim(sImportLineBuffer, sDelim, 32 + i, Chr(34), "", ""), 5, 2)), Int(Right(xDelim(sImportLineBuffer, sDelim, 32 + i, Chr(34), "", ""), 2)))
                     End If
-                    sERA_DealMadeWith = xDelim(sImportLineBuffer, sDelim, 33 + i, Chr(34), "", "")
+                    sFRW_ForwardContractNo = xDelim(sImportLineBuffer, sDelim, 33 + i, Chr(34), "", "")
                 End If
 
                 sFormatType = "ZenmeTro_UK_TBI_Standard"
