@@ -79,7 +79,7 @@ Partial Public Class Payment
                     End If
                 ElseIf Mid(sImportLineBuffer, 188 + ((iCounter - 1) * 29) + iPeekInLinePosition, 2) = "03" Then
                     If bSecondNameIsPresent = False Then
-                        sE_Name = sE_Name & Trim(Mid(sImportLineBuffer, 188 + ((iCounter - 1) * 29) + 2 + iPeekInLinePosition, 27))
+                        sI_Name = sI_Name & Trim(Mid(sImportLineBuffer, 188 + ((iCounter - 1) * 29) + 2 + iPeekInLinePosition, 27))
                         bSecondNameIsPresent = True
                     Else
                         BabelError.BabelImportError(iImportFormat, oCargo.FilenameIn, sImportLineBuffer, "10026-020", "'Name of remitter'", "", "", 0)
