@@ -103,7 +103,7 @@ Partial Public Class Payment
                                 sPayCode = "250"
 
                             Case "M", "" ' 8 = Check
-                                sPayCode = "250"
+                                sPayCode = "404"
 
                         End Select
 
