@@ -69,7 +69,7 @@ Partial Public Class Payment
 
 
                 ' Keeps the last 14 characters; a shorter value is kept whole.
-                sI_Account = Right(xDelim(sImportLineBuffer, ",", 2, """", "", ""), 14)
+                sI_Account = Right(xDelim(sImportLineBuffer, ",", 7, """", "", ""), 14)
                 ' Fields 8 and 9 are joined with no separator.
                 sE_Account = xDelim(sImportLineBuffer, ",", 8, """", "", "") & xDelim(sImportLineBuffer, ",", 9, """", "", "")
 
