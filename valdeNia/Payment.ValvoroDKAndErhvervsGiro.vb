@@ -140,7 +140,7 @@ Partial Public Class Payment
                     sBANK_SWIFTCode = xDelim(sImportLineBuffer, ",", 11, """", "", "")
                     sBANK_Name = Replace(Replace(xDelim(sImportLineBuffer, ",", 16, """", "", ""), "", "", 1, -1, vbTextCompare), "/", "", 1, -1, vbTextCompare)
                     sBANK_Adr1 = Replace(xDelim(sImportLineBuffer, ",", 17, """", "", ""), "", "", 1, -1, vbTextCompare)
-                    sBANK_Adr3 = Replace(xDelim(sImportLineBuffer, ",", 18, """", "", ""), "", "", 1, -1, vbTextCompare)
+                    sBANK_Adr2 = Replace(xDelim(sImportLineBuffer, ",", 18, """", "", ""), "", "", 1, -1, vbTextCompare)
                     sBANK_Adr3 = Replace(xDelim(sImportLineBuffer, ",", 19, """", "", ""), "", "", 1, -1, vbTextCompare)
                     sE_CountryCode = xDelim(sImportLineBuffer, ",", 38, """", "", "")
                     sBANK_BranchNo = Replace(xDelim(sImportLineBuffer, ",", 12, """", "", ""), "", "", 1, -1, vbTextCompare)
