@@ -52,7 +52,7 @@ Partial Public Class Payment
 			If xDelim(sImportLineBuffer, ",", 5) = "TP" Then
 				' Dots are stripped before conversion, so "1.250" is taken as 1250.
 				nMON_TransferredAmount = nMON_TransferredAmount + CDbl(Replace(xDelim(sImportLineBuffer, ",", 7), ".", ""))
-				nMON_InvoiceAmount = nMON_AccountAmount + CDbl(Replace(xDelim(sImportLineBuffer, ",", 7), ".", ""))
+				nMON_InvoiceAmount = nMON_InvoiceAmount + CDbl(Replace(xDelim(sImportLineBuffer, ",", 7), ".", ""))
 				nMON_AccountAmount = nMON_AccountAmount + CDbl(Replace(xDelim(sImportLineBuffer, ",", 6), ".", ""))
 				sMON_AccountCurrency = xDelim(sImportLineBuffer, ",", 11)
 				nMON_OriginallyPaidAmount = nMON_InvoiceAmount
@@ -74,7 +74,7 @@ Partial Public Class Payment
 				iFilenameOut_ID = CheckAccountNo(sI_Account, sREF_Own, oProfile)
 				
 				
-				Dim sCurrentClientNo As String
+				Dim sCurrentClientNo As String = ""
 				Dim bClientFound As Boolean = False
 				' Searches only the clients of the file setup chosen by CheckAccountNo, and the
 				' first matching account wins. If none matches, the client number stays empty and
@@ -121,16 +121,16 @@ Partial Public Class Payment
 					If Right(sREF_Own, 2) = "99" Then
 						sPayCode = "651"
 						' For references ending in 99, characters 6-7 give a day in the current
-						' month. A date more than 10 days ahead moves back a year, and then a
-						' month, except in January.
+						' month. A date more than 10 days ahead moves back a month, or back a
+						' year in January.
 						sMyString = Mid(sREF_Own, 6, 2)
 						dNewDate = DateSerial(Year(Now), Month(Now), CInt(sMyString))
-						If dNewDate > Date.FromOADate(Now.ToOADate + 10) Then dNewDate = DateSerial(Year(Now) - 1, Month(Now), CInt(sMyString))
 						If dNewDate > Date.FromOADate(Now.ToOADate + 10) Then
 							If Month(Now) > 1 Then
 								dNewDate = DateSerial(Year(Now), Month(Now) - 1, CInt(Left$(sMyString, 2)))
 							End If
 						End If
+						If dNewDate > Date.FromOADate(Now.ToOADate + 10) Then dNewDate = DateSerial(Year(Now) - 1, Month(Now), CInt(sMyString))
 						' The derived date is accepted only if it is no later than the file's
 						' value date and at most 5 days before it.
 						If Not (dNewDate > dDATE_Value Or dNewDate < Date.FromOADate(dDATE_Value.ToOADate - 5)) Then
@@ -176,7 +176,7 @@ Partial Public Class Payment
 					' against field 6 of 950 shows 50,00.
 					If xDelim(sImportLineBuffer, ",", 7) <> xDelim(sImportLineBuffer, ",", 6) Then
 						oFreeText = oInvoice.Freetexts.Add
-						oFreeText.Text = ("AVVIK i POSE: " & VB6.Format(Val(xDelim(sImportLineBuffer, ",", 7)) - Val(xDelim(sImportLineBuffer, ",", 6)), "##,##0.00"))
+						oFreeText.Text = ("AVVIK i POSE: " & VB6.Format(CDbl(Replace(xDelim(sImportLineBuffer, ",", 7), ".", "")) - CDbl(Replace(xDelim(sImportLineBuffer, ",", 6), ".", "")), "##,##0.00"))
 					End If
 				Else
 					oFreeText.Text = xDelim(sImportLineBuffer, ",", 10) & "-" & xDelim(sImportLineBuffer, ",", 5) & "-" & xDelim(sImportLineBuffer, ",", 4) & "-" & xDelim(sImportLineBuffer, ",", 2) & "-" & PadLeft(VB6.Format(xDelim(sImportLineBuffer, ",", 7), "##,##0.00"), 12, " ")
