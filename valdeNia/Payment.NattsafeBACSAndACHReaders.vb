@@ -433,7 +433,7 @@ Partial Public Class Payment
 
             ' The next line is read before the invoice is added. This still works because the
             ' invoice is filled from values already taken from the entry record.
-            If bCreateInvoice Then
+            If bCreateInvoice Or bReadNewRecord Then
                 sImportLineBuffer = ReadRecords.ReadFirst_Union_ACHRecord(oFile)
             End If
             If bReadNewRecord Then
