@@ -18,6 +18,7 @@ Partial Public Class Payment
         Dim sMonth As String
         Dim sYear As String
         Dim bAddInvoice As Boolean
+        Dim sAccountRead As String
 
         bFirstPaymentRecordFound = False
         bFileEnd = False
@@ -58,6 +59,7 @@ Partial Public Class Payment
                 ' that form is kept only if it passes the Norwegian account check, e.g.
                 ' "2345.67.8901" becomes "02345678901".
                 sE_Account = Trim$(Replace(Replace(vb_Utils.xDelim(sImportLineBuffer, ",", 14, """", "", ""), "-", "", , , CompareMethod.Text), ".", "", , , CompareMethod.Text))
+                sAccountRead = sE_Account
                 Dim bAccountno As Boolean
                 bAccountno = False
                 If IsNumeric(sE_Account) Then
@@ -124,7 +126,7 @@ Partial Public Class Payment
 
                 ' Per now we have found one payment record, we will import everything into that one payment
 
-                If Trim$(Replace(Replace(vb_Utils.xDelim(sImportLineBuffer, ",", 14, """", "", ""), "-", "", , , CompareMethod.Text), ".", "", , , CompareMethod.Text)) = sE_Account And vb_Utils.xDelim(sImportLineBuffer, ",", 3, """", "", "") = sE_Name Then
+                If Trim$(Replace(Replace(vb_Utils.xDelim(sImportLineBuffer, ",", 14, """", "", ""), "-", "", , , CompareMethod.Text), ".", "", , , CompareMethod.Text)) = sAccountRead And vb_Utils.xDelim(sImportLineBuffer, ",", 3, """", "", "") = sE_Name Then
                     sSentence = Trim$(vb_Utils.xDelim(sImportLineBuffer, ",", 26, """", "", ""))
                     sDay = Left$(sSentence, InStr(sSentence, "/", CompareMethod.Text) - 1)
                     sMonth = Replace(Mid(sSentence, InStr(sSentence, "/", CompareMethod.Text) + 1, 2), "/", "", , , CompareMethod.Text)
@@ -248,7 +250,7 @@ Partial Public Class Payment
                     End If
                     'Testing of amount
                     If Not vb_Utils.vbIsNumeric(sNonVBTransactionNo, "0123456789") Then
-                        Err.Raise(27002, "ReadRTVFile", "Beløpsfeltet inneholder ugyldige tegn." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Personnavn:       " & Mid$(sImportLineBuffer, 10, 11) & vbCrLf & "Beløp:            " & sNonVBTransactionNo & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "FEIL I BELØP")
+                        Err.Raise(27002, "ReadRTVFile", "Beløpsfeltet inneholder ugyldige tegn." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Personnavn:       " & Mid$(sImportLineBuffer, 10, 11) & vbCrLf & "Beløp:            " & sNonVBTransactionNo & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                         bFileEnd = True
                     Else
                         oInvoice.MON_InvoiceAmount = Val(sNonVBTransactionNo)
@@ -301,7 +303,7 @@ Partial Public Class Payment
                     iInvCount = Val(Mid$(sImportLineBuffer, 2, 6))
 
                     If iInvCount <> (Invoices.Count) Then
-                        Err.Raise(27003, "ReadRTVFile", "Antall transaksjoner angitt i fil," & vbCrLf & " avviker fra antall transaksjoner importert." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Antall i fil:     " & Trim$(Str(iInvCount)) & vbCrLf & "Antall importert: " & Trim$(Str(Val(Mid$(sImportLineBuffer, 21, 7)))) & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "FEIL I KONTROLL AV ANTALL TRANSAKSJONER")
+                        Err.Raise(27003, "ReadRTVFile", "Antall transaksjoner angitt i fil," & vbCrLf & " avviker fra antall transaksjoner importert." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Antall i fil:     " & Trim$(Str(iInvCount)) & vbCrLf & "Antall importert: " & Trim$(Str(Val(Mid$(sImportLineBuffer, 21, 7)))) & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                     End If
 
                     ' Amounts are summed before the total check, so nMON_InvoiceAmount holds the
@@ -314,7 +316,7 @@ Partial Public Class Payment
 
                     sNonVBTransactionNo = Mid$(sImportLineBuffer, 8, 10)
                     If Not vb_Utils.vbIsNumeric(sNonVBTransactionNo, "0123456789") Then
-                        Err.Raise(27002, "ReadRTVFile", "Totalbeløpsfeltet inneholder ugyldige tegn." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Beløp:            " & sNonVBTransactionNo & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "FEIL I BELØP")
+                        Err.Raise(27002, "ReadRTVFile", "Totalbeløpsfeltet inneholder ugyldige tegn." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Beløp:            " & sNonVBTransactionNo & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                         bFileEnd = True
                     Else
                         dTotalAmount = Val(sNonVBTransactionNo)
@@ -326,7 +328,7 @@ Partial Public Class Payment
                         End If
 
                         If dTotalAmount <> nMON_InvoiceAmount Then
-                            Err.Raise(27003, "ReadRTVFile", "Totalbeløp angitt i fil," & vbCrLf & " avviker fra sum av alle poster importert." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Totalbeløp i fil:     " & Trim$(Str(dTotalAmount)) & vbCrLf & "Totalbeløp importert: " & Trim$(Str(nMON_InvoiceAmount)) & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "FEIL I KONTROLL AV BELØP")
+                            Err.Raise(27003, "ReadRTVFile", "Totalbeløp angitt i fil," & vbCrLf & " avviker fra sum av alle poster importert." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Totalbeløp i fil:     " & Trim$(Str(dTotalAmount)) & vbCrLf & "Totalbeløp importert: " & Trim$(Str(nMON_InvoiceAmount)) & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                         End If
                     End If
 
@@ -338,7 +340,7 @@ Partial Public Class Payment
                     iInvCount = Val(Mid$(sImportLineBuffer, 21, 7))
 
                     If iInvCount <> (Invoices.Count) Then
-                        Err.Raise(27003, "ReadRTVFile", "Antall transaksjoner angitt i fil," & vbCrLf & " avviker fra antall transaksjoner importert." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Antall i fil:     " & Trim$(Str(iInvCount)) & vbCrLf & "Antall importert: " & Trim$(Str(Val(Mid$(sImportLineBuffer, 21, 7)))) & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "FEIL I KONTROLL AV ANTALL TRANSAKSJONER")
+                        Err.Raise(27003, "ReadRTVFile", "Antall transaksjoner angitt i fil," & vbCrLf & " avviker fra antall transaksjoner importert." & vbCrLf & "Kommunenavn:      " & sE_Name & vbCrLf & "Antall i fil:     " & Trim$(Str(iInvCount)) & vbCrLf & "Antall importert: " & Trim$(Str(Val(Mid$(sImportLineBuffer, 21, 7)))) & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                     End If
 
                     bAddInvoice = AddInvoiceAmountOnPayment()
