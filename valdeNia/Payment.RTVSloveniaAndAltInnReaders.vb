@@ -51,6 +51,7 @@ Partial Public Class Payment
                     Else
                         ' The other header types already hold yymmdd in columns 22-27, so
                         ' those are read in order.
+                        ' Their types 000008-000011 are record 0000 followed by this date's year, 08-11.
                         dDate_Payment = StringToDate("20" & Mid$(sImportLineBuffer, 22, 2) & Mid$(sImportLineBuffer, 24, 2) & Mid$(sImportLineBuffer, 26, 2))
                         dDATE_Value = dDate_Payment
                         sEnterprise = Mid$(sImportLineBuffer, 14, 4)
