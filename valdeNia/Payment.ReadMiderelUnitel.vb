@@ -61,10 +61,11 @@ Partial Public Class Payment
                         sPayCode = "203"
                         sPayType = "S"
                         oCargo.PayCode = "203"
-                    Case "34", "36", "37", "38", "39", "40", "43", "49"
+                    Case "34", "36", "37", "39", "40", "43", "49"
                         'Drafts
                         sPayType = "I"
                     Case "38"
+                        sPayType = "I"
                         bPriority = True
                     Case "35"
                         'Cheque
