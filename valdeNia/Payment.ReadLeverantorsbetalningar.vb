@@ -57,7 +57,6 @@ Partial Public Class Payment
                             sPayType = "D"
                             sPayCode = "150"
                         End If
-                        sREF_Bank2 = VB.Mid$(sImportLineBuffer, 3, 10)
                         If Not bNormalInvoice Then
                             sE_Account = VB.Mid$(sImportLineBuffer, 3, 10)
                             If oCargo.Special = "VALROBEX_PAIN001_GFSVERIGE" Then
@@ -138,6 +137,7 @@ Partial Public Class Payment
                             End If
                             dDATE_Value = dDate_Payment
                         End If
+                        sREF_Bank2 = VB.Mid$(sImportLineBuffer, 3, 10)
                         sREF_Own = Trim$(VB.Mid$(sImportLineBuffer, 61, 20))
                         ' A new invoice is opened only when there is none or the last one already
                         ' has free text. Otherwise the invoice held in oInvoice is reused.
@@ -385,9 +385,9 @@ Partial Public Class Payment
                         Exit Do
                     Case "40" 'Type Transaksjon tilleggs info , belopinformsjon
                         bNormalInvoice = True
-                        ' The stored reference is compared with positions 13-28, the field that
-                        ' becomes the account below.
-                        If sREF_Bank2 <> vbNullString And sREF_Bank2 <> VB.Mid$(sImportLineBuffer, 13, 16) Then
+                        ' The stored reference is compared with positions 3-12, the field that
+                        ' becomes the reference below.
+                        If sREF_Bank2 <> vbNullString And sREF_Bank2 <> VB.Mid$(sImportLineBuffer, 3, 10) Then
                             bContinue = False
                             Exit Do
                         Else
