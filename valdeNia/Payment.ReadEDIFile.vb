@@ -583,7 +583,7 @@ Partial Public Class Payment
                     If Len(sCLE) = 3 Then
                         sMON_TransferCurrency = sCLE
                     End If
-                    sCLE = vbEDI_utils.GetPropValue("payment/mon_transfercurrency", oSEQ, oEDIMapping, 0)
+                    sCLE = vbEDI_utils.GetPropValue("payment/mon_invoicecurrency", oSEQ, oEDIMapping, 0)
                     If Len(sCLE) = 3 Then
                         sMON_InvoiceCurrency = sCLE
                     End If
@@ -1829,7 +1829,7 @@ Partial Public Class Payment
                                 oFreeText = Me.Invoices(1).Freetexts.Add("")
                                 If Len(sCLE) > 40 Then
                                     oFreeText.Text = Left(sCLE, 40)
-                                    sCLE = Right(sCLE, Len(sCLE) - 70)
+                                    sCLE = Right(sCLE, Len(sCLE) - 40)
                                 Else
                                     oFreeText.Text = Mid(sCLE, 1, Len(sCLE))
                                     sCLE = ""
