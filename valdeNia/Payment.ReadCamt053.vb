@@ -136,7 +136,7 @@ Partial Public Class Payment
                                     sREF_Bank1 = sInnerText
                                 Else
                                     If EmptyString(sREF_Bank2) Then
-                                        sREF_Bank1 = sInnerText
+                                        sREF_Bank2 = sInnerText
                                     End If
                                 End If
                                 ' move first "reference" to first ref?
@@ -197,7 +197,7 @@ Partial Public Class Payment
                                     sREF_Bank1 = sInnerText
                                 Else
                                     If EmptyString(sREF_Bank2) Then
-                                        sREF_Bank1 = sInnerText
+                                        sREF_Bank2 = sInnerText
                                     End If
                                 End If
                                 ' move first "reference" to first ref?
@@ -660,7 +660,7 @@ Partial Public Class Payment
                     sE_CountryCode = bb_utils.GetInnerText(nodAdr, "ISO:Ctry", nsMgr)
                 End If
                 ' Orgnr
-                nodAdr = nodList.SelectSingleNode("ISO:Nm/ISO:Id", nsMgr)
+                nodAdr = nodList.SelectSingleNode("ISO:Id", nsMgr)
                 ' OrgId text is used first, then the OrgId/Othr/Id path.
                 If Not nodAdr Is Nothing Then
                     sInnerText = bb_utils.GetInnerText(nodAdr, "ISO:OrgId", nsMgr)
@@ -890,7 +890,7 @@ Partial Public Class Payment
                     sInnerText = Mid(sInnerText, 36)
                 End If
                 ' Address
-                nodAdr = nodList.SelectSingleNode("ISO:Nm/ISO:PstlAdr", nsMgr)
+                nodAdr = nodList.SelectSingleNode("ISO:PstlAdr", nsMgr)
                 If Not nodAdr Is Nothing Then
                     nodAddressLines = nodAdr.SelectNodes("ISO:AdrLine", nsMgr)
                     If Not nodAddressLines Is Nothing Then
