@@ -89,6 +89,7 @@ Partial Public Class Payment
             ' Create Payment elements
             'XNET 23.09.2011 Next Line is added
             sI_Account = oCargo.I_Account
+            sAccountNo = sI_Account
 
             ' Double check the PayType
             sPayType = oCargo.PayType
