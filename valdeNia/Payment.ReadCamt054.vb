@@ -178,7 +178,7 @@ Partial Public Class Payment
                                 If EmptyString(sREF_Bank1) Then
                                     sREF_Bank1 = sValue
                                 ElseIf EmptyString(sREF_Bank2) Then
-                                    sREF_Bank1 = sValue
+                                    sREF_Bank2 = sValue
                                 End If
                         End Select
                     End If
@@ -273,7 +273,7 @@ Partial Public Class Payment
                                 If EmptyString(sREF_Bank1) Then
                                     sREF_Bank1 = sValue
                                 ElseIf EmptyString(sREF_Bank2) Then
-                                    sREF_Bank1 = sValue
+                                    sREF_Bank2 = sValue
                                 End If
                         End Select
                     End If
@@ -653,11 +653,11 @@ Partial Public Class Payment
                 '                                                 in the service level and/or scheme.
                 Select Case sValue
                     Case "CRED"
-                        bMON_ChargeMeDomestic = True
-                        bMON_ChargeMeAbroad = True
-                    Case "DEBT"
                         bMON_ChargeMeDomestic = False
                         bMON_ChargeMeAbroad = False
+                    Case "DEBT"
+                        bMON_ChargeMeDomestic = True
+                        bMON_ChargeMeAbroad = True
                     Case "SHAR"
                         bMON_ChargeMeDomestic = True
                         bMON_ChargeMeAbroad = False
@@ -1044,22 +1044,22 @@ Partial Public Class Payment
                             sText = GetInnerText(nod, "ISO:Id/ISO:Othr/ISO:SchmeNm/ISO:Prtry", nsMgr)
 
                         End If
-                        ' The target depends on oCargo.Credit alone. In a credit file the account
-                        ' goes to sI_Account even for entries read in the debit view.
+                        ' The account goes to sI_Account in both branches, also for entries read
+                        ' in the debit view.
                         If oCargo.Credit = False Then
                             If Not EmptyString(sValue) Then
                                 ' sAccount is always IBAN-account
-                                sE_Account = sValue
+                                sI_Account = sValue
                             Else
                                 If Not EmptyString(sValue_2) Then
-                                    sE_Account = sValue_2
+                                    sI_Account = sValue_2
                                 End If
                             End If
                             Select Case sText
                                 Case "BGNR"
-                                    eE_AccountType = AccountType.SE_Bankgiro
+                                    eI_AccountType = AccountType.SE_Bankgiro
                                 Case "PGNR"
-                                    eE_AccountType = AccountType.SE_PlusGiro
+                                    eI_AccountType = AccountType.SE_PlusGiro
                             End Select
                         Else
                             If Not EmptyString(sValue) Then
@@ -1169,7 +1169,12 @@ Partial Public Class Payment
                                     End If
                                     dictNameInfo("Adr2") = dictNameInfo("Adr2") & " " & sValue.Substring(70)
                                 Else
-                                    sI_Name = sValue
+                                    If bOK Then
+                                        sUltimateI_Name = sValue
+                                    Else
+                                        sI_Name = sValue
+                                    End If
+                                    dictNameInfo("Adr1") = ""
                                 End If
                             End If
 
