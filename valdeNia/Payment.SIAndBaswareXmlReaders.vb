@@ -409,10 +409,10 @@ Partial Public Class Payment
                     End If
                     ' Row fields, including the GL amount, are read only when the row has child
                     ' nodes.
-                    If Not nodRow Is Nothing And Not nodRow.firstChild Is Nothing Then
+                    If Not nodRow Is Nothing AndAlso Not nodRow.firstChild Is Nothing Then
                         ' E_Account
                         sE_Account = nodRow.selectSingleNode("child::*[name()='ACCOUNT']").nodeTypedValue
-                        If Not nodRow.selectSingleNode("child::*[name()='UNDERKONTO']").nodeTypedValue Is Nothing Then
+                        If Not nodRow.selectSingleNode("child::*[name()='UNDERKONTO']") Is Nothing Then
                             If nodRow.selectSingleNode("child::*[name()='UNDERKONTO']").nodeTypedValue <> "" Then
                                 ' A sub-account is appended after a "+". For example, "4000" with
                                 ' sub-account "10" gives "4000+10".
