@@ -322,7 +322,7 @@ Partial Public Class Payment
                         bZipOK = False
                     End If
                 Else
-                    bZipOK = True
+                    bZipOK = IsNumeric(sE_Zip)
                 End If
                 If bZipOK = False Then
                     ' The user must confirm the message before the rest of the file is skipped.
