@@ -255,7 +255,7 @@ Partial Public Class BabelFile
 						Else
 							bIsCredit = False
 
-							If bImportDebits Then
+							If Not bImportCredits Then
 								bReturn = True
 								bFindNewBatch = False
 							Else
