@@ -70,4 +70,35 @@ Public Class ImportTests
         Assert.Equal("01", oPayment.StatusCode)
     End Sub
 
+    ' A bank file of the lines given, read as a file of the format.
+    Private Shared Function ImportLines(ByVal iFormat As valdeNia.BabelFiles.FileType, ByVal aLines As List(Of String)) As valdeNia.BabelFile
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "bank" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, aLines)
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.ImportFormat = iFormat
+        oFile.FilenameIn = sFile
+        oFile.VB_FileSetupID = -1
+        oFile.VB_ProfileInUse = False
+        oFile.Import()
+        Return oFile
+    End Function
+
+    ' A Girodirekt file of two orders (MH00, a PI00 payment, MT00), the first from account
+    ' 5555555555 paying 125,50, the second from 6666666666 paying 300,00.
+    <Fact>
+    Public Sub GirodirektFileWithTwoOrdersReadsBoth()
+        Dim aLines As New List(Of String)
+        For Each p In {({"5555555555", "0000000012550"}), ({"6666666666", "0000000030000"})}
+            aLines.Add(("MH00" & Space(8) & "1234567890" & Space(12) & p(0) & "SEK").PadRight(80))
+            aLines.Add(("PI0001" & "123456789012345678" & "20240520" & p(1)).PadRight(80))
+            aLines.Add(("MT00" & Space(25) & "0000001" & "00" & p(1) & "00000001" & "000001").PadRight(80))
+        Next
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.GiroDirekt_Plusgiro, aLines)
+
+        Assert.Equal({12550.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.MON_InvoiceAmount))
+        Assert.Equal("6666666666", oFile.Batches(2).Payments(1).I_Account)
+    End Sub
+
 End Class
