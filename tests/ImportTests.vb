@@ -101,4 +101,22 @@ Public Class ImportTests
         Assert.Equal("6666666666", oFile.Batches(2).Payments(1).I_Account)
     End Sub
 
+    ' An ISABEL (APS130) file of two batches, each a header (0), one payment (1, its records 01 and
+    ' 07) and the batch's trailer (9): 125,00 and 300,00.
+    <Fact>
+    Public Sub IsabelFileReadsEveryBatchAndAddsUpTheirTrailers()
+        Dim aLines As New List(Of String)
+        For Each p In {({"KID1", "000000000012500"}), ({"KID2", "000000000030000"})}
+            aLines.Add(("0" & Space(44) & "SENDER12345").PadRight(125))
+            aLines.Add(("1    01" & "200524" & p(0).PadRight(16) & "EUR" & "  " & p(1) & Space(10) & "BE1234567890").PadRight(125))
+            aLines.Add("1    07".PadRight(125))
+            aLines.Add(("9" & "000003" & "000001" & p(1)).PadRight(125))
+        Next
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.ISABEL_APS130_Foreign, aLines)
+
+        Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.MON_InvoiceAmount))
+        Assert.Equal(42500.0, oFile.MON_InvoiceAmount)
+        Assert.Equal(2.0, CDbl(oFile.No_Of_Transactions))
+    End Sub
+
 End Class
