@@ -207,4 +207,25 @@ Public Class VismaTests
         Return aLines
     End Function
 
+    ' The credit notes of the payment lines read from Visma are set off against the lines of the
+    ' same merge criteria: a credit of -300,00 that no single line covers is spread over two lines
+    ' of 200,00 as -200,00 and -100,00, and what is left of each is also the amount it transfers.
+    <Fact>
+    Public Sub CreditNote_SpreadOverTwoLines_LeavesEachTheAmountItTransfers()
+        Dim oFile As valdeNia.BabelFile = MatchingData.NewFiles(New valdeNia.Profile)(1)
+        Dim oBatch As valdeNia.Batch = oFile.Batches(1)
+        For Each nAmount As Double In {20000, 20000, -30000}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.MergeCriteria = "12345678903"
+            oPayment.DATE_Payment = "20240520"
+            oPayment.MON_InvoiceAmount = nAmount
+            oPayment.MON_TransferredAmount = nAmount
+            oPayment.Invoices.Add().MON_InvoiceAmount = nAmount
+        Next
+
+        oFile.Visma_MergeCreditNotes()
+
+        Assert.Equal({0.0, 10000.0}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.MON_TransferredAmount))
+    End Sub
+
 End Class
