@@ -119,4 +119,21 @@ Public Class ImportTests
         Assert.Equal(2.0, CDbl(oFile.No_Of_Transactions))
     End Sub
 
+    ' A reconciliation file (Avprickning) of two sections, each an 11 record for its account, one
+    ' payment (26 and 01) of 125,00 and 300,00, and the section's closing 29 record.
+    <Fact>
+    Public Sub AvprickningFileWithTwoSectionsReadsBoth()
+        Dim aLines As New List(Of String)
+        For Each p In {({"0012345678", "000000012500"}), ({"0087654321", "000000030000"})}
+            aLines.Add(("11" & p(0) & "240520" & "LEVER").PadRight(59) & "SEK")
+            aLines.Add("26" & "0000099999" & "Ola Hansen")
+            aLines.Add("01" & p(0) & "0000099999" & "240520" & "Faktura".PadRight(25) & p(1))
+            aLines.Add("29" & p(0) & "00000001" & p(1))
+        Next
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Avprickning, aLines)
+
+        Assert.Equal({"12345678", "87654321"}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.Payments(1).I_Account))
+        Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.Payments(1).MON_InvoiceAmount))
+    End Sub
+
 End Class
