@@ -136,4 +136,28 @@ Public Class ImportTests
         Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.Payments(1).MON_InvoiceAmount))
     End Sub
 
+    ' A camt.054 of debits whose notification names no account of its own ("Debitoppdrag"): the
+    ' account is the debtor account of its entry, given as an IBAN.
+    <Fact>
+    Public Sub Camt054WithoutAccountTakesTheDebtorsIban()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "camt054" & Guid.NewGuid.ToString("N") & ".xml")
+        IO.File.WriteAllText(sFile, "<?xml version=""1.0"" encoding=""UTF-8""?>" &
+            "<Document xmlns=""urn:iso:std:iso:20022:tech:xsd:camt.054.001.02""><BkToCstmrDbtCdtNtfctn>" &
+            "<GrpHdr><MsgId>NTF1</MsgId><CreDtTm>2024-05-20T10:00:00</CreDtTm></GrpHdr>" &
+            "<Ntfctn><Id>N1</Id><CreDtTm>2024-05-20T10:00:00</CreDtTm><Ntry><Amt Ccy=""NOK"">125.00</Amt><CdtDbtInd>DBIT</CdtDbtInd>" &
+            "<NtryDtls><TxDtls><Amt Ccy=""NOK"">125.00</Amt><CdtDbtInd>DBIT</CdtDbtInd>" &
+            "<RltdPties><DbtrAcct><Id><IBAN>NO9386011117947</IBAN></Id></DbtrAcct></RltdPties></TxDtls></NtryDtls></Ntry></Ntfctn>" &
+            "</BkToCstmrDbtCdtNtfctn></Document>")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.ImportFormat = valdeNia.BabelFiles.FileType.Camt054
+        oFile.FilenameIn = sFile
+        oFile.VB_FileSetupID = -1
+        oFile.VB_ProfileInUse = False
+        oFile.Import()
+
+        Assert.Equal("NO9386011117947", oFile.Batches(1).Payments(1).I_Account)
+    End Sub
+
 End Class
