@@ -954,7 +954,7 @@ Partial Public Class Payment
                     Else
                         oNodes = oSEQ.selectNodes("GROUP[@group = ' 16']")
                     End If
-                    If Left(oCargo.Special, 18) = "VALROBEX_PAIN001" Then
+                    If Left(oCargo.Special, 16) = "VALROBEX_PAIN001" Then
                         ' New 30.08.2019
                         ' no specific PayCode, it's regulated in Modulus check
                         ' Due to the limitation in Mapping concerning mandatory fields, we can get into
@@ -1647,7 +1647,7 @@ Partial Public Class Payment
                                     Loop
                                 End If
                                 'OPPTER-7226 Problem with ref_own from FTX if there is an advice text on a structured payment
-                                If oCargo.Bank = BabelFiles.Bank.Miderel_eGateway Or Left(oCargo.Special, 18) = "VALROBEX_PAIN001" Then
+                                If oCargo.Bank = BabelFiles.Bank.Miderel_eGateway Or Left(oCargo.Special, 16) = "VALROBEX_PAIN001" Then
                                     ' Update 30.08.2019: Also used for VALROBEX PAIN001
                                     sRefKID = ""
                                     sRefKID = vbEDI_utils.GetPropValue("payment/ref_KID", oSEQ, oEDIMapping, 0)
