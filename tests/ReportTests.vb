@@ -166,4 +166,36 @@ Public Class ReportTests
         Assert.Matches("\s3\s+1,650\.49", IO.File.ReadAllText(sFile))
     End Sub
 
+    ' Two reports after import, the first mailed to the notification addresses as its row names
+    ' none of its own: the second report is exported after it.
+    <Fact>
+    Public Sub MailedReport_ToTheNotificationAddresses_IsFollowedByTheNextReport()
+        Dim oServer As New Servers.SmtpServer
+        oServer.Start()
+        Try
+            Dim oProfile As valdeNia.Profile = ReportData.NewProfile()
+            oProfile.EmailSMTP = True
+            oProfile.EmailSender = "pelnovik@nordlys.no"
+            Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(oProfile)
+            Dim sMailed As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
+            Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
+            ReportData.Execute("INSERT INTO Notification (Company_ID, Notification_ID, EMail_Adress) VALUES (1, 1, 'clerk@nordlys.no');" &
+                "INSERT INTO ClientNotifications (Company_ID, Notification_ID, Client_ID) VALUES (1, 1, 0);" &
+                "INSERT INTO Reports (Company_ID, FileSetup_ID, Report_ID, ReportNO, ReportWhen, ExportType, ExportFilename, Heading, EMail) " &
+                "VALUES (1, 1, 1, 2, " & CInt(valdeNia.BabelFiles.ReportTime.After_Import) & ", 'TXT', '" & sMailed.Replace("/", "\") & "', 'Betalinger', -1), " &
+                "(1, 1, 2, 990, " & CInt(valdeNia.BabelFiles.ReportTime.After_Import) & ", 'TXT', '" & sFile.Replace("/", "\") & "', 'Klienter', 0)")
+            Dim oReport As New valdeNia.BabelReport
+            oReport.BabelFiles = oBabelFiles
+            oReport.VB_ReportTime = valdeNia.BabelFiles.ReportTime.After_Import
+            oReport.BBIsInSilentMode()
+
+            Assert.True(oReport.RunReports(1))
+
+            Assert.Equal({"clerk@nordlys.no"}, oServer.Messages().Single().Recipients)
+            Assert.Matches("\s3\s+1,650\.49", IO.File.ReadAllText(sFile))
+        Finally
+            oServer.Stop()
+        End Try
+    End Sub
+
 End Class
