@@ -317,7 +317,7 @@ Partial Public Class Payment
         ReadValrobex_S2000_PAYMULFile = sImportLineBuffer
 
     End Function
-    Private Function ReadVelrizaIncoming() As Boolean
+    Private Function ReadVelrizaIncoming() As String
         Dim bReadLine As Boolean
         Dim bLinebufferIsSet As Boolean
         Dim oInvoice As valdeNia.Invoice
