@@ -100,7 +100,7 @@ Partial Public Class Payment
             ' The header line is consumed with ReadLine, while invoice lines are consumed by
             ' Import.
             If bInvoiceRead = True Then
-                sImportLineBuffer = oFile.ReadLine()
+                If oFile.AtEndOfStream Then sImportLineBuffer = "" Else sImportLineBuffer = oFile.ReadLine()
             End If
             If bDoInvoice Then
                 bInvoicesAdded = True
