@@ -69,12 +69,12 @@ Partial Public Class Batch
 						SaveLine = True
 						RecordSelected = False
 					Else
-						Err.Raise(27004, "ReadRTVFile2", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+						Err.Raise(27004, "ReadRTVFile2", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
 					End If
 				Case "0003  "
 					Exit Do
 				Case Else
-					Err.Raise(27004, "ReadRTVFile2", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+					Err.Raise(27004, "ReadRTVFile2", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
 			End Select
 
 			If sImportLineBuffer = "ERROR" Then
@@ -146,7 +146,7 @@ Partial Public Class Batch
 						SaveLine = True
 						RecordSelected = False
 					Else
-						Err.Raise(27004, "ReadRTVFileAltInn", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+						Err.Raise(27004, "ReadRTVFileAltInn", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
 					End If
                 Case "A" ' 15.09.2021
                     SaveLine = True
@@ -154,7 +154,7 @@ Partial Public Class Batch
 				Case "T"
 					Exit Do
 				Case Else
-					Err.Raise(27004, "ReadRTVFile2", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "UVENTET RECORD")
+					Err.Raise(27004, "ReadRTVFile2", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
 			End Select
 
 			If sImportLineBuffer = "ERROR" Then
