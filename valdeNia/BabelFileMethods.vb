@@ -220,7 +220,7 @@ ReadAdyen_XML_Error:
         oBatchNode = Nothing
         oBatch = Nothing
 
-        If Err.Description.Length > 7 Then
+        If Err.Description.Length > 9 Then
             If Err.Description.Substring(0, 10) = "ReadAdyen_XML" Then ' Changed to substring due to "Object Index out of bound" error.
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             Else
@@ -311,7 +311,7 @@ ReadPayex_XML_Error:
         oBatchNode = Nothing
         oBatch = Nothing
 
-        If Err.Description.Length > 7 Then
+        If Err.Description.Length > 9 Then
             If Err.Description.Substring(0, 10) = "ReadPayex" Then ' Changed to substring due to "Object Index out of bound" error.
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             Else
@@ -382,7 +382,7 @@ ReadeFaktura_e2b_Error:
         oBuildingBlockNode = Nothing
         oBatch = Nothing
 
-        If Err.Description.Length > 7 Then
+        If Err.Description.Length > 9 Then
             If Err.Description.Substring(0, 10) = "ReadeFaktura_e2b" Then ' Changed to substring due to "Object Index out of bound" error.
                 Err.Raise(Err.Number, Err.Source, Err.Description)
             Else
