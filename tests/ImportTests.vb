@@ -160,4 +160,35 @@ Public Class ImportTests
         Assert.Equal("NO9386011117947", oFile.Batches(1).Payments(1).I_Account)
     End Sub
 
+    ' Imports the lines as a file of the format, without a profile, as the tests above do.
+    Private Shared Function ImportLines(ByVal iFormat As valdeNia.BabelFiles.FileType, ByVal ParamArray aLines() As String) As valdeNia.BabelFile
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "in" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, aLines)
+        Dim oFile As valdeNia.BabelFile = New valdeNia.BabelFiles().Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.ImportFormat = iFormat
+        oFile.FilenameIn = sFile
+        oFile.VB_FileSetupID = -1
+        oFile.VB_ProfileInUse = False
+        oFile.Import()
+        Return oFile
+    End Function
+
+    ' An RTV file whose payment ends with both end records, 3 and then 8 (the double entry of
+    ' RTV), followed by the file's 9 record: one payment of 125,00 to 12345678901.
+    <Fact>
+    Public Sub RtvPaymentWithBothEndRecordsIsRead()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.RTV,
+            "0 20240520",
+            "10301      150524   " & "Kommune".PadRight(40),
+            "2        12345678901" & "Ola Nordmann".PadRight(30) & "000012500",
+            "3000001" & "0000012500",
+            "8" & New String(" "c, 19) & "0000001",
+            "9" & New String(" "c, 19) & "0000004")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12500.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("12345678901", oPayment.Invoices(1).Unique_Id)
+    End Sub
+
 End Class
