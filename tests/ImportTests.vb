@@ -191,4 +191,18 @@ Public Class ImportTests
         Assert.Equal("12345678901", oPayment.Invoices(1).Unique_Id)
     End Sub
 
+    ' A bank's incoming-payment file (account record 21, balance 23, payments 25 with their text
+    ' 26) whose last line is a payment of 300,00 with no closing record after it.
+    <Fact>
+    Public Sub MiderelFileEndingWithAPaymentKeepsThatPayment()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Miderel_Innbet_Ktoinf_utl,
+            "21" & "12345678903".PadRight(35) & "NOK",
+            "23" & "240520" & "1234567890" & "00000000000000000",
+            "25" & "240520" & "240520" & "0100" & "00000000000012500" & "REF1".PadRight(16),
+            "26" & "  " & "Faktura 1001".PadRight(65),
+            "25" & "240520" & "240520" & "0100" & "00000000000030000" & "REF2".PadRight(16))
+
+        Assert.Equal({12500.0, 30000.0}, oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.MON_InvoiceAmount))
+    End Sub
+
 End Class
