@@ -137,7 +137,7 @@ Partial Public Class BabelFile
                     'Check for erroneous recordcodes
                     Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & _
                         "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & _
-                        "Pelnovik avbrytes!", vbOKOnly, "UVENTET RECORD")
+                        "Pelnovik avbrytes!")
                 End If
 
                 If oFile.AtEndOfStream Or Len(sImportLineBuffer) = 0 Then Exit Do
