@@ -540,11 +540,10 @@ Partial Public Class BabelFile
         ' 1) Read the header-row
         sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 
-        ' The first line must be exactly "$FN:1". The buffer is cleared first, so the error
-        ' receives an empty line.
+        ' The first line must be exactly "$FN:1".
         If Not sImportLineBuffer = "$FN:1" Then
-            sImportLineBuffer = ""
             BabelError.BabelImportError("ReadHexagon", resource.FilenameImported(""), sImportLineBuffer, "10011", "", "", "", 0)
+            sImportLineBuffer = ""
         End If
 
         ' Read "wrong" lines
