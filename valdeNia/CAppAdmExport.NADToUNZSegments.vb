@@ -240,7 +240,7 @@ Partial Public Class CAppAdmExport
 				' Neste del skal alltid med, da navn er obligatorisk
 				If Not EmptyString(oPayment.E_Name) Then
 					bSegmentOK = True
-					sTxt = sTxt & Left(Trim(CheckForSeperators(oPayment.E_Name)), 35)
+					sTxt = sTxt & CheckForSeperators(Left(Trim(oPayment.E_Name), 35))
 				End If
                 If Not bJustTheName Then
                     ' Name and address lines go as colon-separated components of one element, and
@@ -284,7 +284,7 @@ Partial Public Class CAppAdmExport
 				' Next block must always be included, because name is mandatory:
 				If Not EmptyString(oPayment.I_Name) Then
 					bSegmentOK = True
-					sTxt = sTxt & Left(Trim(CheckForSeperators(oPayment.I_Name)), 35)
+					sTxt = sTxt & CheckForSeperators(Left(Trim(oPayment.I_Name), 35))
 				End If
 				If Not bJustTheName Then
 					sValue = "+"
@@ -342,7 +342,7 @@ Partial Public Class CAppAdmExport
                 ' Next block must always be included, because name is mandatory:
                 If Not EmptyString(oPayment.I_Name) Then
                     bSegmentOK = True
-                    sTxt = sTxt & Left(Trim(CheckForSeperators(oPayment.I_Name)), 35)
+                    sTxt = sTxt & CheckForSeperators(Left(Trim(oPayment.I_Name), 35))
                 End If
                 If Not bJustTheName Then
                     If bAdr1 Then
