@@ -149,6 +149,23 @@ Public Class EdifactTests
         Assert.Equal("UNZ+1+CR0001", aSegments.Last())
     End Sub
 
+    ' The CREMUL passed on to Nets keeps the imported interchange's own UNB as its only header.
+    <Fact>
+    Public Sub Export_PassesAnImportedCremulToNetsUnderItsOwnUNBOnly()
+        Dim oEdi2Xml As New valdeNia.CEdi2Xml
+        oEdi2Xml.BabelFiles = Import(valdeNia.BabelFiles.FileType.CREMUL, CREMUL)
+        oEdi2Xml.BabelFiles(1).VB_FilenameInNo = 1     ' the setup's first input file, which Export picks
+        oEdi2Xml.CompanyNo = "987654321"
+        oEdi2Xml.OutputPath = IO.Path.Combine(IO.Path.GetTempPath(), "cremul_" & Guid.NewGuid.ToString("N") & ".edi")
+        oEdi2Xml.BankByCode = valdeNia.BabelFiles.Bank.BBS
+        oEdi2Xml.Format_Renamed = "CREMUL"
+        Assert.True(oEdi2Xml.Export())
+
+        Dim aSegments As List(Of String) = Segments(oEdi2Xml.OutputPath)
+        Assert.Equal({"UNB+UNOC:3+00810506482+987654321+240315:1200+CR0001++CREMUL"}, aSegments.Where(Function(s) s.StartsWith("UNB+")))
+        Assert.Equal("UNH+1+CREMUL:D:96A:UN", aSegments(1))
+    End Sub
+
     <Fact>
     Public Sub Import_ReadsABanstasStatusOfEachPayment()
         Dim oFile As valdeNia.BabelFile = Import(valdeNia.BabelFiles.FileType.BANSTA,
