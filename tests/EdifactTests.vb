@@ -166,6 +166,26 @@ Public Class EdifactTests
         Assert.Equal("UNH+1+CREMUL:D:96A:UN", aSegments(1))
     End Sub
 
+    ' A CREMUL of one client's payments, from a batch whose last payment is another client's.
+    <Fact>
+    Public Sub Export_WritesTheCremulOfOneClientFromABatchItSharesWithAnother()
+        Dim oEdi2Xml As New valdeNia.CEdi2Xml
+        oEdi2Xml.BabelFiles = Import(valdeNia.BabelFiles.FileType.CREMUL, CREMUL)
+        oEdi2Xml.BabelFiles(1).Batches(1).Payments(1).VB_ClientNo = "1"
+        oEdi2Xml.BabelFiles(1).Batches(1).Payments(2).VB_ClientNo = "2"
+        oEdi2Xml.ClientNo = "1"
+        oEdi2Xml.CompanyNo = "987654321"
+        oEdi2Xml.OutputPath = IO.Path.Combine(IO.Path.GetTempPath(), "cremul_" & Guid.NewGuid.ToString("N") & ".edi")
+        oEdi2Xml.BankByCode = valdeNia.BabelFiles.Bank.ZenmeTro
+        oEdi2Xml.Format_Renamed = "CREMUL"
+        Assert.True(oEdi2Xml.Export())
+
+        Dim aSegments As List(Of String) = Segments(oEdi2Xml.OutputPath)
+        Assert.Equal({"LIN+1"}, aSegments.Where(Function(s) s.StartsWith("LIN+")))
+        Assert.Equal({"SEQ++1"}, aSegments.Where(Function(s) s.StartsWith("SEQ+")))
+        Assert.Equal({"FII+OR+98765432101"}, aSegments.Where(Function(s) s.StartsWith("FII+OR+")))
+    End Sub
+
     <Fact>
     Public Sub Import_ReadsABanstasStatusOfEachPayment()
         Dim oFile As valdeNia.BabelFile = Import(valdeNia.BabelFiles.FileType.BANSTA,
