@@ -176,4 +176,30 @@ Public Class CorrectionTests
         Assert.Contains(vbCrLf & "Receiver Two AS   60012345672", ReportData.TextReport(oBabelFiles, 2))
     End Sub
 
+    ' Findings, not to be edited, on the state bank code and the agreed rate (none, so its box is
+    ' empty): the user picks Correct & copy, and the dialog comes back for the save.
+    <Fact>
+    Public Sub Correction_CopiedWithStateBankAndRateFindings_ComesBackToSave()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim aInfo(5, 1) As Object
+        aInfo(0, 0) = "1,1,2,1"
+        aInfo(1, 0) = "INVOICE_STATEBANK_CODE"
+        aInfo(1, 1) = "PAYMENT_ERA_EXCHRATEAGREED"
+        For i As Integer = 0 To 1
+            aInfo(2, i) = "10" & i
+            aInfo(3, i) = "1"
+            aInfo(4, i) = "0"
+            aInfo(5, i) = ""
+        Next
+        Dim oCorrect As New valdeNia.Correct
+        oCorrect.BabelFiles = oBabelFiles
+        oCorrect.InfoArray = aInfo
+        oCorrect.Filename = "telepay.txt"
+
+        Assert.True(UiScript.Run(AddressOf oCorrect.Show,
+            UiScript.On("frmCorrect", Sub(f) UiScript.Click(f, "cmdPrint")),
+            UiScript.On("frmCorrect", Sub(f) UiScript.Click(f, "cmdNext"))))
+        Assert.Equal(1, CInt(oCorrect.CorrectReturn))
+    End Sub
+
 End Class
