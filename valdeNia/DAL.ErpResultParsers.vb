@@ -204,7 +204,7 @@ Partial Public Class DAL
 
         sTemp = sResult
 
-        If sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET
+        If sTemp.Length >= constBBRET_Address2 AndAlso sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET
             sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":"))
 
             Do While True
@@ -247,7 +247,7 @@ Partial Public Class DAL
         sTemp = sResult
 
         ' Offset 7 is used here instead of 10, so a BBRET_Type marker at index 7 or later counts.
-        If sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7) > 1 Then 'Found at least one BET
+        If sTemp.Length >= 7 AndAlso sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7) > 1 Then 'Found at least one BET
             sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":"))
 
             Do While True
