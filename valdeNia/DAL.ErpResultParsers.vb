@@ -257,7 +257,7 @@ Partial Public Class DAL
                 Else
                     'Extract the record up to the start of the next one
                     sAns = sTemp.Substring(0, sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7))
-                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7) + 1)
+                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7))
                 End If
 
                 iIndex += 1
