@@ -139,8 +139,11 @@ Partial Public Class DAL
 
                         Case "DCCaseNo"
                             ' not in BB_GetInvoiceItems
+                            sWCFField = ""
                         Case "YourReference"
                             oReqF.Field = EvriTorUS.BB_GetInvoiceItems_Fields.YourReference
+                        Case Else
+                            sWCFField = ""
 
                     End Select
                     oReqF.Criteria = sWCFField
