@@ -176,13 +176,13 @@ Partial Public Class DAL
                     For lCounter = 0 To BBGet_InvoiceItemsResult.GetUpperBound(0)
 
                         sNAVCustomerNo = BBGet_InvoiceItemsResult(lCounter).Customer_No
-                        sNAVInvoiceNo = BBGet_InvoiceItemsResult(lCounter).Document_No
+                        sNAVInvoiceNo = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).Document_No)
                         sNAVAmount = BBGet_InvoiceItemsResult(lCounter).GrossAmount
                         ' XNET 28.04.2015
 
                         sNAVAmount = sNAVAmount.Replace("C", "-").Replace("D", "")
 
-                        sNAVMatchID = BBGet_InvoiceItemsResult(lCounter).Document_No
+                        sNAVMatchID = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).Document_No)
                         sNAVCurrency = BBGet_InvoiceItemsResult(lCounter).Currency_Code
                         ' XNET 26.10.2020
                         If vb_Utils.EmptyString(sNAVCurrency) Then
@@ -191,8 +191,8 @@ Partial Public Class DAL
                         End If
 
                         ' Name and address are cleaned of characters that would break the XML
-                        ' built below. City and zip are escaped. The other fields are inserted as
-                        ' received.
+                        ' built below. City, zip, invoice number and dimension are escaped. The
+                        ' other fields are inserted as received.
                         sNAVName = RemoveIllegalXMLCharacters(BBGet_InvoiceItemsResult(lCounter).Name)
                         sNAVAddress = RemoveIllegalXMLCharacters(BBGet_InvoiceItemsResult(lCounter).Address)
                         sNAVCity = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).City)
@@ -208,7 +208,7 @@ Partial Public Class DAL
                         ' 27.03.2019
                         ' If the discount date is passed by more than 5 days, the discount is set to 0
 
-                        sNAVDimension1 = BBGet_InvoiceItemsResult(lCounter).GlobalDimension1
+                        sNAVDimension1 = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).GlobalDimension1)
                         sMyField = bb_utils.CheckForValidCharacters(BBGet_InvoiceItemsResult(lCounter).YourReference, True, True, True, True, "", False, "", False)
 
                         ' A discount whose date is more than 5 days in the past is dropped. For
