@@ -601,6 +601,7 @@ Partial Public Class DAL
                             sTmpString = sTmpString & sReturnXML
 
                             If lCounter = aXLedgerDetails.GetUpperBound(0) Then
+                                oExportSoapClient.Close()
                                 ' Make sure the last big XMLstring is correct
                                 sTmpString = "<GetExchangeRateData>" & sTmpString
                                 sTmpString = sTmpString & "</GetExchangeRateData>"
