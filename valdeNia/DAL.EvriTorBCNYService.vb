@@ -169,6 +169,9 @@ Partial Public Class DAL
 						objBC_NY_Service.Abort()
 						Throw
 					End Try
+					If objBC_NY_Item Is Nothing Then
+						objBC_NY_Item = New EvriTorBC_Ny.BB_GetInvoiceItems() {}
+					End If
 
 					sXMLString = "<?xml version=""1.0"" encoding=""utf-8""?>" & vbCrLf
 					sXMLString = sXMLString & "<Returns>" & vbCrLf
@@ -195,7 +198,7 @@ Partial Public Class DAL
 						sName = RemoveIllegalXMLCharacters(objBC_NY_Item(lCounter).Name)
 						sAddress = RemoveIllegalXMLCharacters(objBC_NY_Item(lCounter).Address)
 						sCity = System.Security.SecurityElement.Escape(objBC_NY_Item(lCounter).City)
-						sZip = objBC_NY_Item(lCounter).PostCode
+						sZip = System.Security.SecurityElement.Escape(objBC_NY_Item(lCounter).PostCode)
 						dtDueDate = objBC_NY_Item(lCounter).Due_Date.ToString
 						bFilter = objBC_NY_Item(lCounter).Open
 
