@@ -100,6 +100,11 @@ Public Class ErpTests
         Assert.True(oDal.Reader_ReadRecord())
         Assert.Equal("10024", oDal.Reader_GetString("BBRET_InvoiceNo"))
         Assert.Equal("NOK", oDal.Reader_GetString("BBRET_Currency"))
+        ' "300": the amount itself, without a share.
+        oDal.SQL = "customers,""amount"",""300"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Assert.True(oDal.Reader_ReadRecord())
+        Assert.Equal("10024", oDal.Reader_GetString("BBRET_InvoiceNo"))
 
         Dim oRefused As valdeNia.DAL = ZenritecDal("wrong")
         oRefused.SQL = "customers,""documentNo"",""10023"""
