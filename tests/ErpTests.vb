@@ -138,6 +138,11 @@ Public Class ErpTests
         Assert.Equal("10023 125050 NOK C100 Fjordkraft AS Kaigata 3 5016 Bergen", String.Join(" ",
             From s In {"InvoiceNo", "Amount", "Currency", "CustomerNo", "Name", "Address", "Zip", "City"} Select oDal.Reader_GetString("BBRET_" & s)))
         Assert.False(oDal.Reader_ReadRecord())
+        ' "125050/100": the amount divided out, with its decimal point.
+        oDal.SQL = "ZenlaFen_Customer_Ledger_Entries,""Amount"",""125050/100"""
+        Assert.True(oDal.Reader_Execute(-1), oDal.ErrorMessage)
+        Assert.True(oDal.Reader_ReadRecord())
+        Assert.Equal("10023", oDal.Reader_GetString("BBRET_InvoiceNo"))
     End Sub
 
     ' The OData sets of company Pelbevia, at the address its profile gives, signed in with the
