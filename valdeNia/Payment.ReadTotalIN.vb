@@ -96,16 +96,11 @@ Partial Public Class Payment
                         Else
                             sInvoiceText = sInvoiceText & " " & sInvoiceID
                         End If
-                        ' In records 25 and 30 every non-blank reference counts once, and a purely
-                        ' numeric one counts twice. In record 20 only numeric references count.
-                        ' Only a total of exactly 1 leads to the single-invoice branch below.
+                        ' Every non-blank reference counts once here, so one numeric reference
+                        ' alone leads to the single-invoice branch below, as in record 20. In
+                        ' record 30 a purely numeric one counts twice.
                         lNumbersInInvoiceID = lNumbersInInvoiceID + 1
-                        If vbIsNumeric(sInvoiceID, "0123456789") Then
-                            'The only way to find out what is EndToEndId is to count numbers in the whole sTextLine. If more than 2 numbers
-                            '  found, assume this is EndToEndId
-                            'Remember, these are two different lines, that are to be concatenated
-                            lNumbersInInvoiceID = lNumbersInInvoiceID + 1
-                        Else
+                        If Not vbIsNumeric(sInvoiceID, "0123456789") Then
                             'This is also a <Text>
                             sInvoiceID = ""
                         End If
