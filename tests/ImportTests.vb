@@ -205,4 +205,30 @@ Public Class ImportTests
         Assert.Equal({12500.0, 30000.0}, oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.MON_InvoiceAmount))
     End Sub
 
+    ' A Total-IN file from the bank: one payment of 125,00 whose reference is followed by a message
+    ' record (40) and the payment amounts record (70). The import reads past the 70 record to the
+    ' end of the file.
+    <Fact>
+    Public Sub TotalInAmountsRecordAfterAMessageIsReadPast()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "totalin" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, {"00" & "RECEIVER0001" & "20240520" & "00000000000001",
+            "10" & "50501055".PadRight(36) & "SEK" & "20240520",
+            "20" & "INV4711".PadRight(35) & "000000000012500",
+            "40" & "Thanks for the delivery",
+            "70" & "000000000000001".PadRight(36) & "000000000012500" & "SEK" & "000000010000",
+            "90" & "00000001", "99"})
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.ImportFormat = valdeNia.BabelFiles.FileType.Total_IN
+        oFile.FilenameIn = sFile
+        oFile.VB_FileSetupID = -1
+        oFile.VB_ProfileInUse = False
+        Assert.True(Threading.Tasks.Task.Run(Sub() oFile.Import()).Wait(TimeSpan.FromSeconds(30)), "The import did not finish")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12500.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("Thanks for the delivery", oPayment.Invoices(1).Freetexts(1).Text)
+    End Sub
+
 End Class
