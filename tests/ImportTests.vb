@@ -231,4 +231,25 @@ Public Class ImportTests
         Assert.Equal("Thanks for the delivery", oPayment.Invoices(1).Freetexts(1).Text)
     End Sub
 
+    ' A First Union ACH file: one batch with one credit of 123,45 whose addenda record follows it.
+    <Fact>
+    Public Sub AchEntryWithAddendaIsReadAsOnePaymentWithOneInvoice()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "ach" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, {"101 12345678912345678902405201200A094", "5200PELNOVIK TEST" & Space(23) & "1234567890PPDPAYMENTS  240520240520   1123456780000001",
+            "62212345678098765432101      0000012345CUST0001       JOHN DOE" & Space(16) & "1123456780000001", "705" & Space(80) & "00010000001",
+            "820000000200123456780000000000000000000123451234567890" & Space(25) & "123456780000001", "9000001000001000000020012345678000000000000000000012345"}.Select(Function(s) s.PadRight(94)))
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.ImportFormat = valdeNia.BabelFiles.FileType.First_Union_ACH
+        oFile.FilenameIn = sFile
+        oFile.VB_FileSetupID = -1
+        oFile.VB_ProfileInUse = False
+        Assert.True(Threading.Tasks.Task.Run(Sub() oFile.Import()).Wait(30000), "the import did not end")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(1, oPayment.Invoices.Count)
+        Assert.Equal(12345.0, oPayment.MON_InvoiceAmount)
+    End Sub
+
 End Class
