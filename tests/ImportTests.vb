@@ -70,18 +70,17 @@ Public Class ImportTests
         Assert.Equal("01", oPayment.StatusCode)
     End Sub
 
-    ' A bank file of the lines given, read as a file of the format.
-    Private Shared Function ImportLines(ByVal iFormat As valdeNia.BabelFiles.FileType, ByVal aLines As List(Of String)) As valdeNia.BabelFile
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "bank" & Guid.NewGuid.ToString("N") & ".txt")
+    ' Imports the lines as a file of the format, without a profile, and fails if the import hangs.
+    Private Shared Function ImportLines(ByVal iFormat As valdeNia.BabelFiles.FileType, ByVal ParamArray aLines() As String) As valdeNia.BabelFile
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "in" & Guid.NewGuid.ToString("N") & ".txt")
         IO.File.WriteAllLines(sFile, aLines)
-        Dim oFiles As New valdeNia.BabelFiles
-        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        Dim oFile As valdeNia.BabelFile = New valdeNia.BabelFiles().Add()
         oFile.VB_Profile = New valdeNia.Profile
         oFile.ImportFormat = iFormat
         oFile.FilenameIn = sFile
         oFile.VB_FileSetupID = -1
         oFile.VB_ProfileInUse = False
-        oFile.Import()
+        Assert.True(Threading.Tasks.Task.Run(Sub() oFile.Import()).Wait(TimeSpan.FromSeconds(30)), "The import did not finish")
         Return oFile
     End Function
 
@@ -95,7 +94,7 @@ Public Class ImportTests
             aLines.Add(("PI0001" & "123456789012345678" & "20240520" & p(1)).PadRight(80))
             aLines.Add(("MT00" & Space(25) & "0000001" & "00" & p(1) & "00000001" & "000001").PadRight(80))
         Next
-        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.GiroDirekt_Plusgiro, aLines)
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.GiroDirekt_Plusgiro, aLines.ToArray())
 
         Assert.Equal({12550.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.MON_InvoiceAmount))
         Assert.Equal("6666666666", oFile.Batches(2).Payments(1).I_Account)
@@ -112,7 +111,7 @@ Public Class ImportTests
             aLines.Add("1    07".PadRight(125))
             aLines.Add(("9" & "000003" & "000001" & p(1)).PadRight(125))
         Next
-        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.ISABEL_APS130_Foreign, aLines)
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.ISABEL_APS130_Foreign, aLines.ToArray())
 
         Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.MON_InvoiceAmount))
         Assert.Equal(42500.0, oFile.MON_InvoiceAmount)
@@ -130,7 +129,7 @@ Public Class ImportTests
             aLines.Add("01" & p(0) & "0000099999" & "240520" & "Faktura".PadRight(25) & p(1))
             aLines.Add("29" & p(0) & "00000001" & p(1))
         Next
-        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Avprickning, aLines)
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Avprickning, aLines.ToArray())
 
         Assert.Equal({"12345678", "87654321"}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.Payments(1).I_Account))
         Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.Payments(1).MON_InvoiceAmount))
@@ -140,39 +139,16 @@ Public Class ImportTests
     ' account is the debtor account of its entry, given as an IBAN.
     <Fact>
     Public Sub Camt054WithoutAccountTakesTheDebtorsIban()
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "camt054" & Guid.NewGuid.ToString("N") & ".xml")
-        IO.File.WriteAllText(sFile, "<?xml version=""1.0"" encoding=""UTF-8""?>" &
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Camt054, "<?xml version=""1.0"" encoding=""UTF-8""?>" &
             "<Document xmlns=""urn:iso:std:iso:20022:tech:xsd:camt.054.001.02""><BkToCstmrDbtCdtNtfctn>" &
             "<GrpHdr><MsgId>NTF1</MsgId><CreDtTm>2024-05-20T10:00:00</CreDtTm></GrpHdr>" &
             "<Ntfctn><Id>N1</Id><CreDtTm>2024-05-20T10:00:00</CreDtTm><Ntry><Amt Ccy=""NOK"">125.00</Amt><CdtDbtInd>DBIT</CdtDbtInd>" &
             "<NtryDtls><TxDtls><Amt Ccy=""NOK"">125.00</Amt><CdtDbtInd>DBIT</CdtDbtInd>" &
             "<RltdPties><DbtrAcct><Id><IBAN>NO9386011117947</IBAN></Id></DbtrAcct></RltdPties></TxDtls></NtryDtls></Ntry></Ntfctn>" &
             "</BkToCstmrDbtCdtNtfctn></Document>")
-        Dim oFiles As New valdeNia.BabelFiles
-        Dim oFile As valdeNia.BabelFile = oFiles.Add()
-        oFile.VB_Profile = New valdeNia.Profile
-        oFile.ImportFormat = valdeNia.BabelFiles.FileType.Camt054
-        oFile.FilenameIn = sFile
-        oFile.VB_FileSetupID = -1
-        oFile.VB_ProfileInUse = False
-        oFile.Import()
 
         Assert.Equal("NO9386011117947", oFile.Batches(1).Payments(1).I_Account)
     End Sub
-
-    ' Imports the lines as a file of the format, without a profile, as the tests above do.
-    Private Shared Function ImportLines(ByVal iFormat As valdeNia.BabelFiles.FileType, ByVal ParamArray aLines() As String) As valdeNia.BabelFile
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "in" & Guid.NewGuid.ToString("N") & ".txt")
-        IO.File.WriteAllLines(sFile, aLines)
-        Dim oFile As valdeNia.BabelFile = New valdeNia.BabelFiles().Add()
-        oFile.VB_Profile = New valdeNia.Profile
-        oFile.ImportFormat = iFormat
-        oFile.FilenameIn = sFile
-        oFile.VB_FileSetupID = -1
-        oFile.VB_ProfileInUse = False
-        oFile.Import()
-        Return oFile
-    End Function
 
     ' An RTV file whose payment ends with both end records, 3 and then 8 (the double entry of
     ' RTV), followed by the file's 9 record: one payment of 125,00 to 12345678901.
@@ -210,21 +186,12 @@ Public Class ImportTests
     ' end of the file.
     <Fact>
     Public Sub TotalInAmountsRecordAfterAMessageIsReadPast()
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "totalin" & Guid.NewGuid.ToString("N") & ".txt")
-        IO.File.WriteAllLines(sFile, {"00" & "RECEIVER0001" & "20240520" & "00000000000001",
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Total_IN, {"00" & "RECEIVER0001" & "20240520" & "00000000000001",
             "10" & "50501055".PadRight(36) & "SEK" & "20240520",
             "20" & "INV4711".PadRight(35) & "000000000012500",
             "40" & "Thanks for the delivery",
             "70" & "000000000000001".PadRight(36) & "000000000012500" & "SEK" & "000000010000",
             "90" & "00000001", "99"})
-        Dim oFiles As New valdeNia.BabelFiles
-        Dim oFile As valdeNia.BabelFile = oFiles.Add()
-        oFile.VB_Profile = New valdeNia.Profile
-        oFile.ImportFormat = valdeNia.BabelFiles.FileType.Total_IN
-        oFile.FilenameIn = sFile
-        oFile.VB_FileSetupID = -1
-        oFile.VB_ProfileInUse = False
-        Assert.True(Threading.Tasks.Task.Run(Sub() oFile.Import()).Wait(TimeSpan.FromSeconds(30)), "The import did not finish")
 
         Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
         Assert.Equal(12500.0, oPayment.MON_InvoiceAmount)
@@ -234,18 +201,9 @@ Public Class ImportTests
     ' A First Union ACH file: one batch with one credit of 123,45 whose addenda record follows it.
     <Fact>
     Public Sub AchEntryWithAddendaIsReadAsOnePaymentWithOneInvoice()
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "ach" & Guid.NewGuid.ToString("N") & ".txt")
-        IO.File.WriteAllLines(sFile, {"101 12345678912345678902405201200A094", "5200PELNOVIK TEST" & Space(23) & "1234567890PPDPAYMENTS  240520240520   1123456780000001",
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.First_Union_ACH, {"101 12345678912345678902405201200A094", "5200PELNOVIK TEST" & Space(23) & "1234567890PPDPAYMENTS  240520240520   1123456780000001",
             "62212345678098765432101      0000012345CUST0001       JOHN DOE" & Space(16) & "1123456780000001", "705" & Space(80) & "00010000001",
-            "820000000200123456780000000000000000000123451234567890" & Space(25) & "123456780000001", "9000001000001000000020012345678000000000000000000012345"}.Select(Function(s) s.PadRight(94)))
-        Dim oFiles As New valdeNia.BabelFiles
-        Dim oFile As valdeNia.BabelFile = oFiles.Add()
-        oFile.VB_Profile = New valdeNia.Profile
-        oFile.ImportFormat = valdeNia.BabelFiles.FileType.First_Union_ACH
-        oFile.FilenameIn = sFile
-        oFile.VB_FileSetupID = -1
-        oFile.VB_ProfileInUse = False
-        Assert.True(Threading.Tasks.Task.Run(Sub() oFile.Import()).Wait(30000), "the import did not end")
+            "820000000200123456780000000000000000000123451234567890" & Space(25) & "123456780000001", "9000001000001000000020012345678000000000000000000012345"}.Select(Function(s) s.PadRight(94)).ToArray())
 
         Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
         Assert.Equal(1, oPayment.Invoices.Count)
