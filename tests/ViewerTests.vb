@@ -133,26 +133,33 @@ End Class
 
 Public Class CorrectionTests
 
-    ' Two findings on the second payment, its payee's name and its bank: the user corrects the name
-    ' on the name and address form and gives the SWIFT code on the bank form, then saves. The
-    ' payment holds both, and the payment report shows the new name.
-    <Fact>
-    Public Sub Correction_OfNameAndBank_IsSavedInThePayment()
-        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+    ' A Correct of two findings on the second payment of the file, on the fields given, which the
+    ' user may edit or not.
+    Private Shared Function NewCorrect(ByVal oBabelFiles As valdeNia.BabelFiles, ByVal sField1 As String, ByVal sField2 As String, ByVal bEditable As Boolean) As valdeNia.Correct
         Dim aInfo(5, 1) As Object
         aInfo(0, 0) = "1,1,2,1"
-        aInfo(1, 0) = "PAYMENT_E_NAME"
-        aInfo(1, 1) = "PAYMENT_BANK_SWIFTCODE"
+        aInfo(1, 0) = sField1
+        aInfo(1, 1) = sField2
         For i As Integer = 0 To 1
             aInfo(2, i) = "10" & i
             aInfo(3, i) = "1"
-            aInfo(4, i) = "1"
+            aInfo(4, i) = If(bEditable, "1", "0")
             aInfo(5, i) = ""
         Next
         Dim oCorrect As New valdeNia.Correct
         oCorrect.BabelFiles = oBabelFiles
         oCorrect.InfoArray = aInfo
         oCorrect.Filename = "telepay.txt"
+        Return oCorrect
+    End Function
+
+    ' Two findings on the second payment, its payee's name and its bank: the user corrects the name
+    ' on the name and address form and gives the SWIFT code on the bank form, then saves. The
+    ' payment holds both, and the payment report shows the new name.
+    <Fact>
+    Public Sub Correction_OfNameAndBank_IsSavedInThePayment()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim oCorrect As valdeNia.Correct = NewCorrect(oBabelFiles, "PAYMENT_E_NAME", "PAYMENT_BANK_SWIFTCODE", True)
 
         Dim bDone As Boolean = UiScript.Run(AddressOf oCorrect.Show,
             UiScript.On("frmCorrect", Sub(f) UiScript.Click(f, "cmdENameAdress")),
@@ -181,20 +188,7 @@ Public Class CorrectionTests
     <Fact>
     Public Sub Correction_CopiedWithStateBankAndRateFindings_ComesBackToSave()
         Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
-        Dim aInfo(5, 1) As Object
-        aInfo(0, 0) = "1,1,2,1"
-        aInfo(1, 0) = "INVOICE_STATEBANK_CODE"
-        aInfo(1, 1) = "PAYMENT_ERA_EXCHRATEAGREED"
-        For i As Integer = 0 To 1
-            aInfo(2, i) = "10" & i
-            aInfo(3, i) = "1"
-            aInfo(4, i) = "0"
-            aInfo(5, i) = ""
-        Next
-        Dim oCorrect As New valdeNia.Correct
-        oCorrect.BabelFiles = oBabelFiles
-        oCorrect.InfoArray = aInfo
-        oCorrect.Filename = "telepay.txt"
+        Dim oCorrect As valdeNia.Correct = NewCorrect(oBabelFiles, "INVOICE_STATEBANK_CODE", "PAYMENT_ERA_EXCHRATEAGREED", False)
 
         Assert.True(UiScript.Run(AddressOf oCorrect.Show,
             UiScript.On("frmCorrect", Sub(f) UiScript.Click(f, "cmdPrint")),
