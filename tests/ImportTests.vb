@@ -70,4 +70,144 @@ Public Class ImportTests
         Assert.Equal("01", oPayment.StatusCode)
     End Sub
 
+    ' Imports the lines as a file of the format, without a profile, and fails if the import hangs.
+    Private Shared Function ImportLines(ByVal iFormat As valdeNia.BabelFiles.FileType, ByVal ParamArray aLines() As String) As valdeNia.BabelFile
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "in" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, aLines)
+        Dim oFile As valdeNia.BabelFile = New valdeNia.BabelFiles().Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.ImportFormat = iFormat
+        oFile.FilenameIn = sFile
+        oFile.VB_FileSetupID = -1
+        oFile.VB_ProfileInUse = False
+        Assert.True(Threading.Tasks.Task.Run(Sub() oFile.Import()).Wait(TimeSpan.FromSeconds(30)), "The import did not finish")
+        Return oFile
+    End Function
+
+    ' A Girodirekt file of two orders (MH00, a PI00 payment, MT00), the first from account
+    ' 5555555555 paying 125,50, the second from 6666666666 paying 300,00.
+    <Fact>
+    Public Sub GirodirektFileWithTwoOrdersReadsBoth()
+        Dim aLines As New List(Of String)
+        For Each p In {({"5555555555", "0000000012550"}), ({"6666666666", "0000000030000"})}
+            aLines.Add(("MH00" & Space(8) & "1234567890" & Space(12) & p(0) & "SEK").PadRight(80))
+            aLines.Add(("PI0001" & "123456789012345678" & "20240520" & p(1)).PadRight(80))
+            aLines.Add(("MT00" & Space(25) & "0000001" & "00" & p(1) & "00000001" & "000001").PadRight(80))
+        Next
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.GiroDirekt_Plusgiro, aLines.ToArray())
+
+        Assert.Equal({12550.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.MON_InvoiceAmount))
+        Assert.Equal("6666666666", oFile.Batches(2).Payments(1).I_Account)
+    End Sub
+
+    ' An ISABEL (APS130) file of two batches, each a header (0), one payment (1, its records 01 and
+    ' 07) and the batch's trailer (9): 125,00 and 300,00.
+    <Fact>
+    Public Sub IsabelFileReadsEveryBatchAndAddsUpTheirTrailers()
+        Dim aLines As New List(Of String)
+        For Each p In {({"KID1", "000000000012500"}), ({"KID2", "000000000030000"})}
+            aLines.Add(("0" & Space(44) & "SENDER12345").PadRight(125))
+            aLines.Add(("1    01" & "200524" & p(0).PadRight(16) & "EUR" & "  " & p(1) & Space(10) & "BE1234567890").PadRight(125))
+            aLines.Add("1    07".PadRight(125))
+            aLines.Add(("9" & "000003" & "000001" & p(1)).PadRight(125))
+        Next
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.ISABEL_APS130_Foreign, aLines.ToArray())
+
+        Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.MON_InvoiceAmount))
+        Assert.Equal(42500.0, oFile.MON_InvoiceAmount)
+        Assert.Equal(2.0, CDbl(oFile.No_Of_Transactions))
+    End Sub
+
+    ' A reconciliation file (Avprickning) of two sections, each an 11 record for its account, one
+    ' payment (26 and 01) of 125,00 and 300,00, and the section's closing 29 record.
+    <Fact>
+    Public Sub AvprickningFileWithTwoSectionsReadsBoth()
+        Dim aLines As New List(Of String)
+        For Each p In {({"0012345678", "000000012500"}), ({"0087654321", "000000030000"})}
+            aLines.Add(("11" & p(0) & "240520" & "LEVER").PadRight(59) & "SEK")
+            aLines.Add("26" & "0000099999" & "Ola Hansen")
+            aLines.Add("01" & p(0) & "0000099999" & "240520" & "Faktura".PadRight(25) & p(1))
+            aLines.Add("29" & p(0) & "00000001" & p(1))
+        Next
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Avprickning, aLines.ToArray())
+
+        Assert.Equal({"12345678", "87654321"}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.Payments(1).I_Account))
+        Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.Payments(1).MON_InvoiceAmount))
+    End Sub
+
+    ' A camt.054 of debits whose notification names no account of its own ("Debitoppdrag"): the
+    ' account is the debtor account of its entry, given as an IBAN.
+    <Fact>
+    Public Sub Camt054WithoutAccountTakesTheDebtorsIban()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Camt054, "<?xml version=""1.0"" encoding=""UTF-8""?>" &
+            "<Document xmlns=""urn:iso:std:iso:20022:tech:xsd:camt.054.001.02""><BkToCstmrDbtCdtNtfctn>" &
+            "<GrpHdr><MsgId>NTF1</MsgId><CreDtTm>2024-05-20T10:00:00</CreDtTm></GrpHdr>" &
+            "<Ntfctn><Id>N1</Id><CreDtTm>2024-05-20T10:00:00</CreDtTm><Ntry><Amt Ccy=""NOK"">125.00</Amt><CdtDbtInd>DBIT</CdtDbtInd>" &
+            "<NtryDtls><TxDtls><Amt Ccy=""NOK"">125.00</Amt><CdtDbtInd>DBIT</CdtDbtInd>" &
+            "<RltdPties><DbtrAcct><Id><IBAN>NO9386011117947</IBAN></Id></DbtrAcct></RltdPties></TxDtls></NtryDtls></Ntry></Ntfctn>" &
+            "</BkToCstmrDbtCdtNtfctn></Document>")
+
+        Assert.Equal("NO9386011117947", oFile.Batches(1).Payments(1).I_Account)
+    End Sub
+
+    ' An RTV file whose payment ends with both end records, 3 and then 8 (the double entry of
+    ' RTV), followed by the file's 9 record: one payment of 125,00 to 12345678901.
+    <Fact>
+    Public Sub RtvPaymentWithBothEndRecordsIsRead()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.RTV,
+            "0 20240520",
+            "10301      150524   " & "Kommune".PadRight(40),
+            "2        12345678901" & "Ola Nordmann".PadRight(30) & "000012500",
+            "3000001" & "0000012500",
+            "8" & New String(" "c, 19) & "0000001",
+            "9" & New String(" "c, 19) & "0000004")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12500.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("12345678901", oPayment.Invoices(1).Unique_Id)
+    End Sub
+
+    ' A bank's incoming-payment file (account record 21, balance 23, payments 25 with their text
+    ' 26) whose last line is a payment of 300,00 with no closing record after it.
+    <Fact>
+    Public Sub MiderelFileEndingWithAPaymentKeepsThatPayment()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Miderel_Innbet_Ktoinf_utl,
+            "21" & "12345678903".PadRight(35) & "NOK",
+            "23" & "240520" & "1234567890" & "00000000000000000",
+            "25" & "240520" & "240520" & "0100" & "00000000000012500" & "REF1".PadRight(16),
+            "26" & "  " & "Faktura 1001".PadRight(65),
+            "25" & "240520" & "240520" & "0100" & "00000000000030000" & "REF2".PadRight(16))
+
+        Assert.Equal({12500.0, 30000.0}, oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.MON_InvoiceAmount))
+    End Sub
+
+    ' A Total-IN file from the bank: one payment of 125,00 whose reference is followed by a message
+    ' record (40) and the payment amounts record (70). The import reads past the 70 record to the
+    ' end of the file.
+    <Fact>
+    Public Sub TotalInAmountsRecordAfterAMessageIsReadPast()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Total_IN, {"00" & "RECEIVER0001" & "20240520" & "00000000000001",
+            "10" & "50501055".PadRight(36) & "SEK" & "20240520",
+            "20" & "INV4711".PadRight(35) & "000000000012500",
+            "40" & "Thanks for the delivery",
+            "70" & "000000000000001".PadRight(36) & "000000000012500" & "SEK" & "000000010000",
+            "90" & "00000001", "99"})
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12500.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("Thanks for the delivery", oPayment.Invoices(1).Freetexts(1).Text)
+    End Sub
+
+    ' A First Union ACH file: one batch with one credit of 123,45 whose addenda record follows it.
+    <Fact>
+    Public Sub AchEntryWithAddendaIsReadAsOnePaymentWithOneInvoice()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.First_Union_ACH, {"101 12345678912345678902405201200A094", "5200PELNOVIK TEST" & Space(23) & "1234567890PPDPAYMENTS  240520240520   1123456780000001",
+            "62212345678098765432101      0000012345CUST0001       JOHN DOE" & Space(16) & "1123456780000001", "705" & Space(80) & "00010000001",
+            "820000000200123456780000000000000000000123451234567890" & Space(25) & "123456780000001", "9000001000001000000020012345678000000000000000000012345"}.Select(Function(s) s.PadRight(94)).ToArray())
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(1, oPayment.Invoices.Count)
+        Assert.Equal(12345.0, oPayment.MON_InvoiceAmount)
+    End Sub
+
 End Class

@@ -433,9 +433,9 @@ Partial Public Class BabelFile
                 sImportLineBuffer = CStr(ReadRecords.ReadBECRecord(oFile))
             End If
 
-            ' If the stream is already exhausted here, the line still in the buffer is not
-            ' imported.
-            If oFile.AtEndOfStream Then
+            ' If the stream is already exhausted here, the loop ends once a batch has been
+            ' imported or when the buffer is empty.
+            If oFile.AtEndOfStream And (bCreateBatch Or Len(sImportLineBuffer) = 0) Then
                 Exit Do
             End If
 
@@ -540,11 +540,10 @@ Partial Public Class BabelFile
         ' 1) Read the header-row
         sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 
-        ' The first line must be exactly "$FN:1". The buffer is cleared first, so the error
-        ' receives an empty line.
+        ' The first line must be exactly "$FN:1".
         If Not sImportLineBuffer = "$FN:1" Then
-            sImportLineBuffer = ""
             BabelError.BabelImportError("ReadHexagon", resource.FilenameImported(""), sImportLineBuffer, "10011", "", "", "", 0)
+            sImportLineBuffer = ""
         End If
 
         ' Read "wrong" lines

@@ -24,7 +24,7 @@ Partial Public Class DAL
 
         sTemp = sResult
 
-        If sTemp.IndexOf("{" & sChar & "name" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET 
+        If sTemp.Length >= constBBRET_Address2 AndAlso sTemp.IndexOf("{" & sChar & "name" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET 
             'The creditor name is now usually added to the same line as the account number, like under;
             '{"name":"16828105580GL-MUNTLIGEFORSKUD-Refundering af medari {","value":{"value":"01-10-2019","type":"Date"},"type":"Record"},{"name":"","value":{"value":"0.00","type":"Text"},"type":"Record"},
             '= Account no and text - Separated by GL-... where the account is the start to GL-...
@@ -204,7 +204,7 @@ Partial Public Class DAL
 
         sTemp = sResult
 
-        If sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET
+        If sTemp.Length >= constBBRET_Address2 AndAlso sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2) > 1 Then 'Found at least one BET
             sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":"))
 
             Do While True
@@ -214,7 +214,7 @@ Partial Public Class DAL
                 Else
                     'Extract the record up to the start of the next one
                     sAns = sTemp.Substring(0, sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2))
-                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2) + 1)
+                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_MyField" & sChar & ":", constBBRET_Address2))
 
                 End If
 
@@ -247,7 +247,7 @@ Partial Public Class DAL
         sTemp = sResult
 
         ' Offset 7 is used here instead of 10, so a BBRET_Type marker at index 7 or later counts.
-        If sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7) > 1 Then 'Found at least one BET
+        If sTemp.Length >= 7 AndAlso sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7) > 1 Then 'Found at least one BET
             sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":"))
 
             Do While True
@@ -257,7 +257,7 @@ Partial Public Class DAL
                 Else
                     'Extract the record up to the start of the next one
                     sAns = sTemp.Substring(0, sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7))
-                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7) + 1)
+                    sTemp = sTemp.Substring(sTemp.IndexOf("{" & sChar & "BBRET_Type" & sChar & ":", 7))
                 End If
 
                 iIndex += 1

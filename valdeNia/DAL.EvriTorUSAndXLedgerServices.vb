@@ -139,8 +139,11 @@ Partial Public Class DAL
 
                         Case "DCCaseNo"
                             ' not in BB_GetInvoiceItems
+                            sWCFField = ""
                         Case "YourReference"
                             oReqF.Field = EvriTorUS.BB_GetInvoiceItems_Fields.YourReference
+                        Case Else
+                            sWCFField = ""
 
                     End Select
                     oReqF.Criteria = sWCFField
@@ -162,6 +165,10 @@ Partial Public Class DAL
                     ' At most 100 rows are read in one call, and no bookmark is passed, so rows
                     ' past the first 100 are never fetched.
                     BBGet_InvoiceItemsResult = PortClient.ReadMultiple(aFilters, Nothing, 100)
+                    PortClient.Close()
+                    If BBGet_InvoiceItemsResult Is Nothing Then
+                        BBGet_InvoiceItemsResult = New EvriTorUS.BB_GetInvoiceItems() {}
+                    End If
 
                     'Convert the result to XML
 
@@ -169,13 +176,13 @@ Partial Public Class DAL
                     For lCounter = 0 To BBGet_InvoiceItemsResult.GetUpperBound(0)
 
                         sNAVCustomerNo = BBGet_InvoiceItemsResult(lCounter).Customer_No
-                        sNAVInvoiceNo = BBGet_InvoiceItemsResult(lCounter).Document_No
+                        sNAVInvoiceNo = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).Document_No)
                         sNAVAmount = BBGet_InvoiceItemsResult(lCounter).GrossAmount
                         ' XNET 28.04.2015
 
                         sNAVAmount = sNAVAmount.Replace("C", "-").Replace("D", "")
 
-                        sNAVMatchID = BBGet_InvoiceItemsResult(lCounter).Document_No
+                        sNAVMatchID = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).Document_No)
                         sNAVCurrency = BBGet_InvoiceItemsResult(lCounter).Currency_Code
                         ' XNET 26.10.2020
                         If vb_Utils.EmptyString(sNAVCurrency) Then
@@ -184,11 +191,12 @@ Partial Public Class DAL
                         End If
 
                         ' Name and address are cleaned of characters that would break the XML
-                        ' built below. The other fields are inserted as received.
+                        ' built below. City, zip, invoice number and dimension are escaped. The
+                        ' other fields are inserted as received.
                         sNAVName = RemoveIllegalXMLCharacters(BBGet_InvoiceItemsResult(lCounter).Name)
                         sNAVAddress = RemoveIllegalXMLCharacters(BBGet_InvoiceItemsResult(lCounter).Address)
-                        sNAVCity = BBGet_InvoiceItemsResult(lCounter).City
-                        sNAVZip = BBGet_InvoiceItemsResult(lCounter).PostCode
+                        sNAVCity = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).City)
+                        sNAVZip = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).PostCode)
 
                         sMACCRET_Due_Date = BBGet_InvoiceItemsResult(lCounter).Due_Date.ToString()
                         bNAVFilter = BBGet_InvoiceItemsResult(lCounter).Open
@@ -200,7 +208,7 @@ Partial Public Class DAL
                         ' 27.03.2019
                         ' If the discount date is passed by more than 5 days, the discount is set to 0
 
-                        sNAVDimension1 = BBGet_InvoiceItemsResult(lCounter).GlobalDimension1
+                        sNAVDimension1 = SecurityElement.Escape(BBGet_InvoiceItemsResult(lCounter).GlobalDimension1)
                         sMyField = bb_utils.CheckForValidCharacters(BBGet_InvoiceItemsResult(lCounter).YourReference, True, True, True, True, "", False, "", False)
 
                         ' A discount whose date is more than 5 days in the past is dropped. For
@@ -400,6 +408,7 @@ Partial Public Class DAL
                         End If
 
                         sReturnXML = oExportSoapClient.GetCustomers2Data(sERPUID, db, sURL, iERPClientno, "", sCriteria, XLedger_Export.DataOption.All)
+                        oExportSoapClient.Close()
 
                         If Len(sReturnXML) > 50 Then
                             readerWCF.LoadFromXMLString(sReturnXML, "/ISO:Customers/ISO:Customer2")
@@ -430,6 +439,7 @@ Partial Public Class DAL
                             ' needed before the main query loads its own definitions.
                             readerWCF = New ReaderWCF()
                             readerWCF.NameOfCompany = sCompanyName
+                            bReader_HasRows = False
                         Else
                             sWCFField = ""
                         End If
@@ -504,6 +514,7 @@ Partial Public Class DAL
                             ' Reader state is set only after the last value, once the combined
                             ' document exists.
                             If lCounter = aXLedgerDetails.GetUpperBound(0) Then
+                                oExportSoapClient.Close()
                                 ' Make sure the last big XMLstring is correct
                                 sTmpString = "<CustomerTransactions>" & sTmpString
                                 sTmpString = sTmpString & "</CustomerTransactions>"
@@ -590,6 +601,7 @@ Partial Public Class DAL
                             sTmpString = sTmpString & sReturnXML
 
                             If lCounter = aXLedgerDetails.GetUpperBound(0) Then
+                                oExportSoapClient.Close()
                                 ' Make sure the last big XMLstring is correct
                                 sTmpString = "<GetExchangeRateData>" & sTmpString
                                 sTmpString = sTmpString & "</GetExchangeRateData>"

@@ -96,16 +96,11 @@ Partial Public Class Payment
                         Else
                             sInvoiceText = sInvoiceText & " " & sInvoiceID
                         End If
-                        ' In records 25 and 30 every non-blank reference counts once, and a purely
-                        ' numeric one counts twice. In record 20 only numeric references count.
-                        ' Only a total of exactly 1 leads to the single-invoice branch below.
+                        ' Every non-blank reference counts once here, so one numeric reference
+                        ' alone leads to the single-invoice branch below, as in record 20. In
+                        ' record 30 a purely numeric one counts twice.
                         lNumbersInInvoiceID = lNumbersInInvoiceID + 1
-                        If vbIsNumeric(sInvoiceID, "0123456789") Then
-                            'The only way to find out what is EndToEndId is to count numbers in the whole sTextLine. If more than 2 numbers
-                            '  found, assume this is EndToEndId
-                            'Remember, these are two different lines, that are to be concatenated
-                            lNumbersInInvoiceID = lNumbersInInvoiceID + 1
-                        Else
+                        If Not vbIsNumeric(sInvoiceID, "0123456789") Then
                             'This is also a <Text>
                             sInvoiceID = ""
                         End If
@@ -297,17 +292,17 @@ Partial Public Class Payment
                     End If
                     bIsNOTInvoiceRecord = True
                     bIsInvoiceRecord = False
-                ' This case sets neither record flag, so whether the next line is read depends on
-                ' the flags left by the previous record.
+                ' This case marks itself as a non-invoice record, so the next line is read.
                 Case "70"   ' Payment Amounts
                     nAmountSign = Val(Mid$(sImportLineBuffer, 3, 15))
-                    ' The value in columns 3-17 is added to the amount in columns 39-53, not
-                    ' multiplied by it.
+                    ' Columns 3-17 hold a 15-digit amount, added as ReadTotal_IN_NOTINUSE adds it.
                     nMON_OriginallyPaidAmount = Val(Mid$(sImportLineBuffer, 39, 15)) + nAmountSign
                     sMON_OriginallyPaidCurrency = Trim$(Mid$(sImportLineBuffer, 54, 3))
                     ' The rate carries four implied decimals: "000000105000" gives Val 105000,
                     ' which divided by 10000 gives 10.5.
                     nMON_AccountExchRate = Val(Mid$(sImportLineBuffer, 57, 12)) / 10000
+                    bIsNOTInvoiceRecord = True
+                    bIsInvoiceRecord = False
                 Case "90"   'Footer
                     bIsNOTInvoiceRecord = False
                     bIsInvoiceRecord = False
