@@ -14,10 +14,7 @@ Public Class Accounts
 		objNewMember = New Account
 		
 		'set the properties passed into the method
-		sKey = Str((mCol.Count + 1))
-		Do While mCol.Contains(sKey)
-			sKey = Str(CDbl(sKey) + 1)
-		Loop
+		sKey = NextFreeKey(mCol)
 		' sKey is ByRef and overwritten above, so any key passed in is ignored and the caller's
 		' variable receives the generated one. Str puts a leading space before positive numbers:
 		' the third member gets key " 3", which string lookups must match, while CDbl still reads

@@ -18,7 +18,7 @@ Imports System.Runtime.InteropServices.Marshal
     'create a new object
     Dim objNewMember As Batch
     objNewMember = New Batch
-    sKey = NextKey()
+    sKey = NextFreeKey(mCol)
     If Len(sKey) = 0 Then
       mCol.Add(objNewMember)
     Else
@@ -37,7 +37,7 @@ Imports System.Runtime.InteropServices.Marshal
 
     Dim sKey As String
 
-    sKey = NextKey()
+    sKey = NextFreeKey(mCol)
 
     mCol.Add(oExistingBatch, sKey)
     oExistingBatch.Index = sKey
@@ -125,14 +125,6 @@ Imports System.Runtime.InteropServices.Marshal
 
     mCol.Remove(vntIndexKey)
   End Sub
-
-  Private Function NextKey() As String
-    Dim n As Integer = mCol.Count + 1
-    Do While mCol.Contains(Str(n))
-      n += 1
-    Loop
-    NextKey = Str(n)
-  End Function
 
   Private Sub Class_Initialize_Renamed()
     'creates the collection when this class is created

@@ -15,7 +15,7 @@ Option Explicit On
 
 
         'set the properties passed into the method
-        sKey = NextKey()
+        sKey = NextFreeKey(mCol)
         If Len(sKey) = 0 Then
             mCol.Add(objNewMember)
         Else
@@ -93,19 +93,11 @@ Option Explicit On
         Dim sKey As String
 
         'set the properties passed into the method
-        sKey = NextKey()
+        sKey = NextFreeKey(mCol)
         ' Uses the same key scheme as Add. Index is overwritten, so a client held by several
         ' collections keeps only its last key.
         mCol.Add(oExistingClient, sKey)
         oExistingClient.Index = sKey
         VB_AddWithObject = oExistingClient
-    End Function
-
-    Private Function NextKey() As String
-        Dim n As Integer = mCol.Count + 1
-        Do While mCol.Contains(Str(n))
-            n += 1
-        Loop
-        Return Str(n)
     End Function
 End Class

@@ -233,11 +233,7 @@ Public Class FileSetups
 		' Must add with "Before and After" in certain order to keep correct sequence
 		' set the Index (Name) to support the For...Next syntax to loop through collections
 		' The key property then becomes the index, no need to convert it back :-)
-		Dim lKeyNo As Integer = mCol.Count + 1
-		Do While mCol.Contains(Str(lKeyNo))
-			lKeyNo = lKeyNo + 1
-		Loop
-		sKey = Str(lKeyNo)
+		sKey = NextFreeKey(mCol)
 
 		If Len(sKey) = 0 Then
 			' The same, but with a serial number auto-filled as the key

@@ -15,10 +15,7 @@ Imports System.Linq
 
         ' Any key passed in is replaced and handed back through ByRef. Str adds a leading space
         ' for positive numbers, so with two lines present the key is " 3" and Index then reads 3.
-        sKey = Str(mCol.Count() + 1)
-        Do While mCol.Contains(sKey)
-            sKey = Str(Val(sKey) + 1)
-        Loop
+        sKey = NextFreeKey(mCol)
         If Len(sKey) = 0 Then
             mCol.Add(oImportedLine)
         Else

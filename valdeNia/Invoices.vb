@@ -18,10 +18,7 @@ Imports System.Linq
 		objNewMember = New Invoice
 		
 		'set the properties passed into the method
-		sKey = Str(mCol.Count + 1)
-		Do While mCol.Contains(sKey)
-			sKey = Str(Val(sKey) + 1)
-		Loop
+		sKey = NextFreeKey(mCol)
 		If Len(sKey) = 0 Then
 			mCol.Add(objNewMember)
 		Else

@@ -461,4 +461,13 @@ ERR_xDelim:
         DateToDatabase = "#" & VB6.Format(dDate, "YYYY") & "/" & VB6.Format(dDate, "MM") & "/" & VB6.Format(dDate, "DD") & "#"
 
     End Function
+    ' The key of a new member of a keyed collection: Str(Count + 1), raised while a member still
+    ' holds it, as after a Remove. Str puts a leading space before the number.
+    Friend Function NextFreeKey(ByVal oCol As Collection) As String
+        Dim n As Integer = oCol.Count + 1
+        Do While oCol.Contains(Str(n))
+            n += 1
+        Loop
+        Return Str(n)
+    End Function
 End Module
