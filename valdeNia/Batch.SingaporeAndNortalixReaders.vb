@@ -348,7 +348,7 @@ Partial Public Class Batch
                         End If
                         ' February accepts 29 only in leap years.
                         If Val(sMonth) = 2 Then
-                            If Val(sDay) > 29 Or (Val(sDay) = 29 And Not ((Val(sYear) Mod 4 = 0 And Val(sYear) Mod 100 <> 0) Or Val(sYear) Mod 400 = 0)) Then
+                            If Val(sDay) > 29 Or (Val(sDay) = 29 And Val(sYear) Mod 4 <> 0) Then
                                 MsgBox("Feil i dag - Prøv igjen!")
                                 bGotPayDate = False
                             End If
