@@ -107,7 +107,7 @@ Partial Public Class Payment
             ' already set to today also compares as earlier, because it holds midnight, but keeps
             ' the same value. A payment with no date column has an empty date and therefore also
             ' becomes today. SG_REVISJON_OPENITEMS keeps its date as read.
-            If Left(UCase(oCargo.Special), 19) <> "MIDEREL LIV HENTDATA" And UCase(oCargo.Special) <> "SG_REVISJON_OPENITEMS" Then
+            If Left(UCase(oCargo.Special), 20) <> "MIDEREL LIV HENTDATA" And UCase(oCargo.Special) <> "SG_REVISJON_OPENITEMS" Then
                 ' If (sPayment = payment date) is before current date, then set to current day
                 '20091228 - Could result in a Bankdays-error if the db decides the next release day
                 ' 3 + months away. We must avoid changing the payment date in this case. In the
@@ -139,7 +139,7 @@ Partial Public Class Payment
 
             End If
 
-            If Left(UCase(oCargo.Special), 19) <> "MIDEREL LIV HENTDATA" And UCase(oCargo.Special) <> "SG_REVISJON_OPENITEMS" Then
+            If Left(UCase(oCargo.Special), 20) <> "MIDEREL LIV HENTDATA" And UCase(oCargo.Special) <> "SG_REVISJON_OPENITEMS" Then
                 ' If (sDate_Value= valuedate) is before current date, then set to current day
                 '20091228 - Could result in a Bankdays-error if the db decides the next release day
                 ' 3 + months away. We must avoid changing the payment date in this case. In the
@@ -150,7 +150,7 @@ Partial Public Class Payment
                 End If
             Else
                 'BugFix 20160523
-                If Left(UCase(oCargo.Special), 19) = "MIDEREL LIV HENTDATA" Then
+                If Left(UCase(oCargo.Special), 20) = "MIDEREL LIV HENTDATA" Then
                     dDATE_Value = dDate_Payment
                 End If
 
