@@ -299,6 +299,8 @@ Partial Public Class Payment
                             oInvoice.MON_InvoiceAmount = nMON_InvoiceAmount
                             oInvoice.MON_TransferredAmount = nMON_InvoiceAmount
 
+                            sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
+
                             bPaymentCreated = True
                             bInvoiceRecord = False
                         ElseIf oCargo.Special = "UAVST_RAPP" Then
