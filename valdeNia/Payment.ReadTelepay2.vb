@@ -767,7 +767,7 @@ Partial Public Class Payment
                             sUltimateI_Name = Trim$(Mid(sImportLineBuffer, 81, 35))
                             sUltimateE_Name = Trim$(Mid(sImportLineBuffer, 321, 35))
                             If Len(Trim$(Mid(sImportLineBuffer, 593, 140))) > 0 Then
-                                sUltimateI_Name = Trim$(Mid(sImportLineBuffer, 593, 140))
+                                sUltimateE_Name = Trim$(Mid(sImportLineBuffer, 593, 140))
                             End If
 
                             bReadNextRecord = True
@@ -939,7 +939,7 @@ Partial Public Class Payment
                     sBANK_NameAddressCorrBank1 = Trim(Mid(sImportLineBuffer, 223, 35))
                     sBANK_NameAddressCorrBank2 = Trim(Mid(sImportLineBuffer, 258, 35))
                     sBANK_NameAddressCorrBank3 = Trim(Mid(sImportLineBuffer, 293, 35))
-                    sBANK_NameAddressCorrBank4 = Trim(Mid(sImportLineBuffer, 338, 35))
+                    sBANK_NameAddressCorrBank4 = Trim(Mid(sImportLineBuffer, 328, 35))
 
                     sBANK_BranchNoCorrBank = Trim(Mid(sImportLineBuffer, 363, 23))
                     sBANK_SWIFTCodeCorrBank = Trim(Mid(sImportLineBuffer, 386, 11))
