@@ -312,7 +312,11 @@ Partial Public Class Payment
 		End If
 
 		' CDate throws if column 1 cannot be read as a date, so a header or junk row fails here.
-		dDate_Payment = CDate(Trim$(xDelim(sImportLineBuffer, ";", 1, "", "", "")))
+		If bCheckLine Then
+			dDate_Payment = StringToDate(sTmpString)
+		Else
+			dDate_Payment = CDate(Trim$(xDelim(sImportLineBuffer, ";", 1, "", "", "")))
+		End If
 		sI_Name = Trim$(xDelim(sImportLineBuffer, ";", 2, "", "", ""))
 		sI_Account = Trim$(xDelim(sImportLineBuffer, ";", 3, "", "", ""))
 		sREF_Own = Trim$(xDelim(sImportLineBuffer, ";", 5, "", "", ""))
