@@ -213,7 +213,7 @@ Partial Public Class Payment
                 sREF_Own = xDelim(sImportLineBuffer, ";", 8, "", "", "").Trim
                 '9          REF_VÅR                             Tekst (t35)
                 '10         MOTTAKER_NUMMER                        Heltall (n16)
-                sI_Account = xDelim(sImportLineBuffer, ";", 9, "", "", "").Trim.Replace(".", "")
+                sI_Account = xDelim(sImportLineBuffer, ";", 10, "", "", "").Trim.Replace(".", "")
                 '11         VALUTA_KODE                         Tekst (t3)
                 sMON_InvoiceCurrency = xDelim(sImportLineBuffer, ";", 11, "", "", "").Trim
                 sMON_TransferCurrency = sMON_InvoiceCurrency
