@@ -185,7 +185,7 @@ Partial Public Class Payment
                         bPostNo = False
                     End If
                 Else
-                    bPostNo = True
+                    bPostNo = IsNumeric(sE_Zip)
                 End If
 
                 If Not bPostNo Then
