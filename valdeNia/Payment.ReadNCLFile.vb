@@ -289,7 +289,7 @@ Partial Public Class Payment
                         ' The single invoice carries the whole payee amount, so its sum matches
                         ' the payment total by construction.
                         curInvoice.MON_InvoiceAmount = nMON_InvoiceAmount
-
+                        ' The payee line stays in the buffer: Batch.ReadNCLFile reads the next line after each payment.
                         bInvoicesImported = True
                         Exit Do
 
