@@ -22,8 +22,8 @@ Partial Public Class Payment
     Private Function ReadCyraTorExcelFile() As String
         ' Excel-export, oppsett kommet fra CyraTor
         Dim oInvoice As Invoice = Nothing
-        ' Set once the first data line has been imported. After that the loop only steps past D
-        ' lines.
+        ' Set once the first data line has been imported. After that the loop steps past D lines
+        ' until another record is met.
         Dim bFoundD As Boolean = False
         Dim bCreateNewBatch As Boolean
         Dim lCancelValidation As Boolean = False
@@ -107,12 +107,12 @@ Partial Public Class Payment
                     If Len(sE_Zip) <> 4 Then
                         If Len(sE_Zip) = 3 Then
                             sE_Zip = "0" & sE_Zip
-                            bPostalCodeCheckOK = True
+                            bPostalCodeCheckOK = IsNumeric(sE_Zip)
                         Else
                             bPostalCodeCheckOK = False
                         End If
                     Else
-                        bPostalCodeCheckOK = True
+                        bPostalCodeCheckOK = IsNumeric(sE_Zip)
                     End If
                     If bPostalCodeCheckOK = False Then
                         MsgBox("Feil i mottakers postnummer!" & vbCrLf & "Navn:      " & sE_Name & vbCrLf & "Postnr.:    " & sE_Zip & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "Feil postnummer")
@@ -136,6 +136,8 @@ Partial Public Class Payment
                     ' loop looks at the following record.
                     If Not oFile.AtEndOfStream Then
                         sImportLineBuffer = ReadGenericRecord(oFile, False)
+                    Else
+                        sImportLineBuffer = ""
                     End If
                     bCreateNewBatch = False
 
@@ -149,7 +151,7 @@ Partial Public Class Payment
                     Else
                         sDatoRec = vb_Utils.xDelim(sImportLineBuffer, ";", 1, "", "", "")
                         sDateFormat = "F"
-                        dDate_Payment = DateSerial(CInt(Microsoft.VisualBasic.Right(sDatoRec, 2)), CInt(Mid(sDatoRec, 4, 2)), CInt(Microsoft.VisualBasic.Left(sDatoRec, 2)))
+                        dDate_Payment = DateSerial(CInt(Mid(sDatoRec, 7)), CInt(Mid(sDatoRec, 4, 2)), CInt(Microsoft.VisualBasic.Left(sDatoRec, 2)))
                         ' sImportLineBuffer blir brukt til å sende tilbake neste dbatch- record
 
                         sFormatType = "CyraTorExcel"
@@ -196,12 +198,12 @@ Partial Public Class Payment
                         If Len(sE_Zip) <> 4 Then
                             If Len(sE_Zip) = 3 Then
                                 sE_Zip = "0" & sE_Zip
-                                bPostalCodeCheckOK = True
+                                bPostalCodeCheckOK = IsNumeric(sE_Zip)
                             Else
                                 bPostalCodeCheckOK = False
                             End If
                         Else
-                            bPostalCodeCheckOK = True
+                            bPostalCodeCheckOK = IsNumeric(sE_Zip)
                         End If
                         If bPostalCodeCheckOK = False Then
                             MsgBox("Feil i mottakers postnummer!" & vbCrLf & "Navn:      " & sE_Name & vbCrLf & "Postnr.:    " & sE_Zip & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "Feil postnummer")
@@ -213,7 +215,7 @@ Partial Public Class Payment
                         iNOTI_NotificationParty = 4
                         sNOTI_NotificationAttention = vb_Utils.xDelim(sImportLineBuffer, ";", 32, "", "", "")
                         sNOTI_NotificationIdent = vb_Utils.xDelim(sImportLineBuffer, ";", 31, "", "", "")
-                        If (Len(Microsoft.VisualBasic.Trim(sNOTI_NotificationIdent)) > 0 Or (Len(Microsoft.VisualBasic.Trim(sNOTI_NotificationAttention)) = 0) > 0) Then
+                        If (Len(Microsoft.VisualBasic.Trim(sNOTI_NotificationIdent)) > 0 Or Len(Microsoft.VisualBasic.Trim(sNOTI_NotificationAttention)) = 0) Then
                             sNOTI_NotificationType = "FAX"
                         Else
                             sNOTI_NotificationType = "EMAIL"
@@ -242,6 +244,8 @@ Partial Public Class Payment
                     If Not oFile.AtEndOfStream Then
                         sImportLineBuffer = ReadGenericRecord(oFile, False)
                     End If
+                Else
+                    bFoundD = False
                 End If
             End If
 
