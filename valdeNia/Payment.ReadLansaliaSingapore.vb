@@ -81,7 +81,7 @@ Partial Public Class Payment
                         ' match as well.
                         Select Case Left(xDelim(sImportLineBuffer, ";", 9, """", "", ""), 2)
                             Case "SC"
-                                sBANK_BranchNo = Trim(Mid(xDelim(sImportLineBuffer, ";", 9, "", "", ""), 3))
+                                sBANK_BranchNo = Trim(Mid(xDelim(sImportLineBuffer, ";", 9, """", "", ""), 3))
                                 eBANK_BranchType = valdeNia.BabelFiles.BankBranchType.SortCode
                                 bBankCodeFound = True
 
