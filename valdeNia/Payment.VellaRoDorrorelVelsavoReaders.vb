@@ -364,7 +364,7 @@ Partial Public Class Payment
                 If EmptyString(sBANK_SWIFTCode) Then
                     sBANK_SWIFTCode = Trim(Replace(UCase(Trim(xDelim(sImportLineBuffer, ",", 12, """", "", ""))), "SWIFT CODE:", ""))
                     If EmptyString(sBANK_SWIFTCode) Or InStr(UCase(sBANK_SWIFTCode), "SWIFT CODE") Then
-                        sBANK_SWIFTCode = Trim(Replace(UCase(Trim(xDelim(sImportLineBuffer, ",", 10, """", "", ""))), "SWIFT CODE :", ""))
+                        sBANK_SWIFTCode = Trim(Replace(Replace(UCase(Trim(xDelim(sImportLineBuffer, ",", 10, """", "", ""))), "SWIFT CODE:", ""), "SWIFT CODE :", ""))
                         If EmptyString(sBANK_SWIFTCode) Then
                             sBANK_SWIFTCode = "XXXXSGXX"
                         End If
