@@ -294,7 +294,7 @@ Partial Public Class Payment
 				If VB.IsNumeric(sE_Zip) Then
 					bx = True
 				End If
-				' Four chars are accepted. Three or two chars are zero-padded to four only when
+				' Four numeric chars are accepted. Three or two chars are zero-padded to four only when
 				' the city starts with OSL: "150" gives "0150". Any other length stops the import.
 				If Not VB.Len(sE_Zip) = 4 Then
 					If VB.Len(sE_Zip) = 3 And UCase(VB.Left(sE_City, 3)) = "OSL" Then
@@ -309,7 +309,7 @@ Partial Public Class Payment
 				Else
 					bx = True
 				End If
-				If Not bx Then
+				If Not bx Or Not VB.IsNumeric(sE_Zip) Then
 					MsgBox("Feil i mottakers postnummer!" & vbCrLf & "Navn:      " & sE_Name & vbCrLf & "Postnr.:    " & sE_Zip & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "Feil postnummer")
 					bEOF_InFirstInvoice = True
 				End If
