@@ -59,7 +59,7 @@ Partial Public Class Payment
 					oInvoice.MON_InvoiceAmount = Trim(nMON_InvoiceAmount)
                     If sStatusCode = "02" Then
                         oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
-                        oInvoice.MON_AccountAmount = oInvoice.MON_AccountAmount
+                        oInvoice.MON_AccountAmount = nMON_AccountAmount
                     End If
                     oInvoice.ImportFormat = iImportFormat
 
@@ -328,19 +328,19 @@ Partial Public Class Payment
                 oInvoice.MON_InvoiceAmount = Trim(nMON_InvoiceAmount)
                 If sStatusCode = "02" Then
                     oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
-                    oInvoice.MON_AccountAmount = oInvoice.MON_AccountAmount
+                    oInvoice.MON_AccountAmount = nMON_AccountAmount
                 End If
                 oInvoice.ImportFormat = iImportFormat
 
                 nPos3 = 0
                 If bThirdEmpty Then
                     bContinue = False
-                    i1 = InStr(sImportLineBuffer, " 10")
+                    i1 = InStr(Replace(sImportLineBuffer, "#", " "), " 10")
                     ' The text between position 11 and subfield 10 is kept as statement text.
                     sText_I_Statement = Mid(sImportLineBuffer, 11, i1 - 11)
                     ' i1 ends on the "2" of subfield 20, because the Select below reads the
                     ' two-digit code at i1.
-                    i1 = i1 + InStr(Mid(sImportLineBuffer, i1, 20), " 20")
+                    i1 = i1 + InStr(Mid(Replace(sImportLineBuffer, "#", " "), i1, 20), " 20")
                     sTmp = ""
                     Do While nPos3 > -1
                         nPos3 = FindNextSubfieldMT940(Mid$(sImportLineBuffer, i1), i1)
@@ -516,8 +516,8 @@ Partial Public Class Payment
                                 End If
                             Else
                                 ' A slash not followed by a code and a closing slash is skipped
-                                ' with the three characters after it.
-                                iCounter = nPos1 + 4
+                                ' by itself.
+                                iCounter = nPos1 + 1
                             End If
                         Else
                             'No more slash, the last part runs to the end
@@ -536,7 +536,7 @@ Partial Public Class Payment
                         ReDim Preserve arrDC(2, iDCNo)
                         arrDC(0, iDCNo) = sTmp
                         arrDC(1, iDCNo) = CStr(i1)
-                        arrDC(2, iDCNo) = CStr(nPos1 - i1)
+                        arrDC(2, iDCNo) = CStr(Len(sLine2) + 1 - i1)
                     End If
 
                     If Not Array_IsEmpty(arrDC) Then
@@ -685,6 +685,8 @@ Partial Public Class Payment
                         ' Extract possible other party from last part of :86:
                         sLine86 = Replace(Mid(sImportLineBuffer, 37), " ", "")
                         sLine86 = PadRight(sLine86, 20, " ")
+                    Else
+                        sLine86 = ""
                     End If
                     If Len(sREF_Bank1) > 20 Then
                         ' If the bank reference, or its first 20 characters with spaces removed,
@@ -794,7 +796,7 @@ Partial Public Class Payment
 			oInvoice.MON_InvoiceAmount = Trim(nMON_InvoiceAmount)
             If sStatusCode = "02" Then
                 oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
-                oInvoice.MON_AccountAmount = oInvoice.MON_AccountAmount
+                oInvoice.MON_AccountAmount = nMON_AccountAmount
             End If
             oInvoice.ImportFormat = iImportFormat
 
