@@ -114,7 +114,7 @@ Partial Public Class Payment
                 nMON_TransferredAmount = nMON_InvoiceAmount
                 nMON_AccountAmount = nMON_InvoiceAmount
 
-                sTxt = Mid(sImportLineBuffer, 42, 4)
+                sTxt = Mid(sImportLineBuffer, 42, 2)
                 ' The pay code follows the sign: 160 or 609 when the field at column 42 equals
                 ' "13", and 150 or 601 otherwise. REF_Bank2 is read only in the "13" case.
                 If sTxt = "13" Then
