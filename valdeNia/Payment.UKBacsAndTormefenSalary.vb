@@ -208,8 +208,19 @@ Partial Public Class Payment
                 ' Hyphens are removed from the sort code, so "12-34-56" becomes "123456".
                 sBANK_BranchNo = Replace(xDelim(sImportLineBuffer, ",", 3, Chr(34), "", ""), "-", "")
                 sMON_InvoiceAmount = xDelim(sImportLineBuffer, ",", 5, Chr(34), "", "")
+            ElseIf Left(sImportLineBuffer, 4) = Chr(34) + "B" + Chr(34) + "," Then
+                'Deposit
+                sI_Account = oCargo.I_Account
+                'Use default date
+                DATE_Payment = VB6.Format(Date.Today, "YYYYMMDD")
+                'Name, sort code, account, amount
+                sE_Name = xDelim(sImportLineBuffer, ",", 2, Chr(34), "", "")
+                sE_Account = xDelim(sImportLineBuffer, ",", 4, Chr(34), "", "")
+                eBANK_BranchType = BabelFiles.BankBranchType.SortCode
+                sBANK_BranchNo = Replace(xDelim(sImportLineBuffer, ",", 3, Chr(34), "", ""), "-", "")
+                sMON_InvoiceAmount = xDelim(sImportLineBuffer, ",", 5, Chr(34), "", "")
             Else
-                ' Every line that is not an S line, B lines included, takes its debit account from
+                ' Every line that is neither an S nor a B line takes its debit account from
                 ' oCargo and today's date.
                 sI_Account = oCargo.I_Account
                 'Use default date
@@ -221,7 +232,7 @@ Partial Public Class Payment
                 sBANK_BranchNo = Replace(xDelim(sImportLineBuffer, ",", 1, "", "", ""), "-", "")
                 sMON_InvoiceAmount = xDelim(sImportLineBuffer, ",", 4, "", "", "")
                 ' The pay type, pay code and own reference set above are overwritten here for
-                ' every non-S line.
+                ' every line that is neither S nor B.
                 sPayType = "M"
                 sPayCode = "250"
                 sREF_Own = "Payment"
