@@ -364,7 +364,8 @@ Partial Public Class Payment
                     If InStr(sImportLineBuffer, "FAKTURANUMMER BELØP FAKTURADATO KUNDENUMMER") > 0 Then
                         sImportLineBuffer = Trim(ReadRecords.ReadGenericRecord(oFile, False))
                         If Left(sImportLineBuffer, 20) = "--------------------" Then
-                            sREF = Replace(sImportLineBuffer, "-", "").Trim()
+                            sImportLineBuffer = Trim(ReadRecords.ReadGenericRecord(oFile, False))
+                            sREF = Trim(xDelim(sImportLineBuffer, " ", 1, "", "", ""))
                         End If
                     Else
                         sREF = "99999999999"
