@@ -452,14 +452,15 @@ Partial Public Class Payment
                     If oInvoice.MATCH_Final Then
                         nInvAmount_VS_PayAmount = oInvoice.MON_InvoiceAmount / nMON_InvoiceAmount
                         ' Math.Round to 0 digits uses banker's rounding, so a share of 2.5 becomes
-                        ' 2. The remainder step below makes the shares add up to
-                        ' nMON_TransferredAmount again.
+                        ' 2. The remainder step below makes the shares add up to their
+                        ' rounded unrounded total again.
                         oInvoice.MON_TransferredAmount = System.Math.Round(nMON_TransferredAmount * nInvAmount_VS_PayAmount, 0)
                         ntotalTransferredAmount = ntotalTransferredAmount + oInvoice.MON_TransferredAmount
+                        ndiff = ndiff + nMON_TransferredAmount * nInvAmount_VS_PayAmount
                     End If
                 Next oInvoice
 
-                ndiff = nMON_TransferredAmount - ntotalTransferredAmount
+                ndiff = System.Math.Round(ndiff, 0) - ntotalTransferredAmount
 
                 iCounterInvoices = 0
                 ' The loop hands out the rounding remainder one unit per step to invoices with
