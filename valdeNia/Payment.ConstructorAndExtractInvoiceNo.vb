@@ -51,6 +51,7 @@ Partial Public Class Payment
         ' invoice gets more than one unit. In the example above, the first final invoice drops to
         ' 66.
         For nCounter2 = 1 To CInt(nDifference)
+          If nCounter >= Me.Invoices.Count Then Exit For
           nCounter = nCounter + 1
           If Me.Invoices.Item(nCounter).MATCH_Final Then
             If nMON_AccountSum2 < 0 Then
@@ -450,15 +451,15 @@ Partial Public Class Payment
             sText = " " & sText & " "
             sText = UCase$(sText)
 
-            ' This is the number of windows of the pattern length. The loops stop one short, so
-            ' the window ending on the trailing pad blank is never tested. Example: " AB123 " has
-            ' length 7; with a pattern length of 5, iCounter2 is 3 and windows start at 1 and 2
-            ' only. Text shorter than the pattern runs no window at all.
+            ' This is the number of windows of the pattern length. The loops run up to it, so
+            ' the window ending on the trailing pad blank is also tested. Example: " AB123 " has
+            ' length 7; with a pattern length of 5, iCounter2 is 3 and windows start at 1, 2
+            ' and 3. Text shorter than the pattern runs no window at all.
             iCounter2 = Len(sText) - iLengthOfInvoiceNo + 1
 
             If iActualDescrLength > 0 Then 'If SpcChars are used
 
-              For iPosInText = 1 To iCounter2 - 1
+              For iPosInText = 1 To iCounter2
 
                 sTempInvoiceNo = Mid$(sText, iPosInText, iLengthOfInvoiceNo)
 
@@ -519,7 +520,7 @@ Partial Public Class Payment
               Next iPosInText
             Else 'If SpcChars are not used
 
-              For iPosInText = 1 To iCounter2 - 1
+              For iPosInText = 1 To iCounter2
 
                 sTempInvoiceNo = Mid$(sText, iPosInText, iLengthOfInvoiceNo)
                 If Len(sTempInvoiceNo) = iLengthOfInvoiceNo Then
