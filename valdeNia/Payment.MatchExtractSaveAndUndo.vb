@@ -194,9 +194,9 @@ Partial Public Class Payment
                             sTmp = UCase(sTmp)
 
                             ' Window starts run from 1 to iEnd - 1. Example: a padded text of 12
-                            ' characters and a 7-character pattern give iEnd 6, so starts 1 to 5.
+                            ' characters and a 7-character pattern give iEnd 7, so starts 1 to 6.
                             ' A text shorter than the pattern gives no window at all.
-                            iEnd = Len(sTmp) - iLength + 1
+                            iEnd = Len(sTmp) - iLength + 2
 
                             ' iLengthOfNumber counts the pattern characters that are neither # nor
                             ' $, e.g. 2 for "AB###". Underscores count too, since the count is
@@ -561,17 +561,16 @@ Partial Public Class Payment
                     ' Do a trick to keep the unique_id from the invoice, but still correct a bug regarding unique_ID /uniqueId
                     ' Loop through all freetexts, take first that has more than 10 characters and which has 11 first that is numeric as unique_Id
                     For Each oFreetext In oInvoice.Freetexts
-                        ' The Exit For below ends the loop after the first freetext, so only that
-                        ' one is examined. Unique_Id is set when its first 11 characters pass
-                        ' vbIsNumeric against the digits 0-9.
+                        ' The loop stops at the first freetext whose first 11 characters pass
+                        ' vbIsNumeric against the digits 0-9, and Unique_Id is set from them.
                         If Len(oFreetext.Text) > 10 Then
                             If vbIsNumeric(Left(oFreetext.Text, 11), "0123456789") Then
                                 oInvoice.Unique_Id = Left(oFreetext.Text, 11)
+                                Exit For
                             Else
                                 ' do nothing
                             End If
                         End If
-                        Exit For
                     Next oFreetext
 
                 End If
@@ -664,7 +663,7 @@ erd:
         TestFixedChars = bTest
     End Function
     ''' <summary>
-    ''' Each # position must hold a character IsNumeric accepts. A pattern without # passes
+    ''' Each # position within sTmp must hold a character IsNumeric accepts. A pattern without # passes
     ''' anything.
     ''' </summary>
     Public Function TestNumerics(ByRef sTmp As String, ByRef sInvoiceDescription As String) As Boolean
@@ -673,7 +672,7 @@ erd:
         bTest = True
         If InStr(sInvoiceDescription, "#", CompareMethod.Text) Then
             i = 1
-            Do While i < Len(sInvoiceDescription) + 1
+            Do While i < Len(sInvoiceDescription) + 1 And i < Len(sTmp) + 1
                 If Mid(sInvoiceDescription, i, 1) = "#" Then
                     If Not IsNumeric(Mid(sTmp, i, 1)) Then
                         bTest = False
@@ -686,7 +685,7 @@ erd:
         TestNumerics = bTest
     End Function
     ''' <summary>
-    ''' Each $ position must be an ASCII digit or letter (codes 48-57, 65-90, 97-122). Spaces,
+    ''' Each $ position within sTmp must be an ASCII digit or letter (codes 48-57, 65-90, 97-122). Spaces,
     ''' punctuation and accented letters fail. A pattern without $ passes anything.
     ''' </summary>
     Public Function TestCharacters(ByVal sTmp As String, ByVal sInvoiceDescription As String) As Boolean
@@ -696,7 +695,7 @@ erd:
         bTest = True
         If InStr(sInvoiceDescription, "$", CompareMethod.Text) Then
             i = 1
-            Do While i < Len(sInvoiceDescription) + 1
+            Do While i < Len(sInvoiceDescription) + 1 And i < Len(sTmp) + 1
                 If Mid(sInvoiceDescription, CInt(i), 1) = "$" Then
                     iTmp = Asc(Mid(sTmp, CInt(i), 1))
                     If ((iTmp > 47 And iTmp < 58) Or (iTmp > 64 And iTmp < 91) Or (iTmp > 96 And iTmp < 123)) Then
