@@ -75,7 +75,7 @@ Partial Public Class Payment
                     Next i
 
                     'If nDeviationAmount is 0, then there is nothing more to search for; Exit
-                    If nDeviationAmount = 0 Then Exit For
+                    If nDeviationAmount = 0 Or iMatchedInvoices <> -1 Then Exit For
 
                     'If not, then we look one more time for positiv amounts
                 Next iTryOnPositiv
