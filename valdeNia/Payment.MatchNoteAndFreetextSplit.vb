@@ -183,7 +183,7 @@ errorMatch_Save:
         If Len(sTempAmount) > 12 Then
             sTempAmount = "ERROR"
         Else
-            If iDecimalsCounter > 2 Then
+            If iDecimalsCounter > 3 Then
                 sTempAmount = "ERROR"
             ElseIf Not RunTime() Then
                 If Left(sTempAmount, 2) = "0-" Then
