@@ -70,7 +70,7 @@ Partial Public Class Payment
 
             sSaveMySQL = sSaveMySQL & ", " & Trim$(Str(lBatch_ID)) & ", " & Trim$(Str(lMyID))
 
-            sSaveMySQL = sSaveMySQL & ", '" & sStatusCode & "', '" & sStatusText
+            sSaveMySQL = sSaveMySQL & ", '" & EscapeSqlText(sStatusCode) & "', '" & EscapeSqlText(sStatusText)
 
             If bSQLServer Then
                 sSaveMySQL = sSaveMySQL & "', " & -bCancel & ", '" & DateToString(dDate_Payment)
@@ -85,8 +85,8 @@ Partial Public Class Payment
             sSaveMySQL = sSaveMySQL & "', " & Trim$(Str(nMON_OriginallyPaidAmount)) & ", '" & sMON_OriginallyPaidCurrency
             sSaveMySQL = sSaveMySQL & "', '" & Left$(ReplaceIllegalCharactersInString(sREF_Own), 50) & "', '" & Left$(ReplaceIllegalCharactersInString(sREF_Bank1), 50)
             sSaveMySQL = sSaveMySQL & "', '" & Left$(ReplaceIllegalCharactersInString(sREF_Bank2), 50) & "', '" & sFormatType
-            sSaveMySQL = sSaveMySQL & "', '" & Left$(sE_Account, 35) & "', '" & sE_AccountPrefix
-            sSaveMySQL = sSaveMySQL & "', '" & sE_AccountSuffix & "', '" & Left$(ReplaceIllegalCharactersInString(sE_Name), 70)
+            sSaveMySQL = sSaveMySQL & "', '" & EscapeSqlText(Left$(sE_Account, 35)) & "', '" & EscapeSqlText(sE_AccountPrefix)
+            sSaveMySQL = sSaveMySQL & "', '" & EscapeSqlText(sE_AccountSuffix) & "', '" & Left$(ReplaceIllegalCharactersInString(sE_Name), 70)
             sSaveMySQL = sSaveMySQL & "', '" & Left$(ReplaceIllegalCharactersInString(sE_OrgNo), 15) & "', '" & Left$(ReplaceIllegalCharactersInString(sE_Adr1), 70)
             sSaveMySQL = sSaveMySQL & "', '" & Left$(ReplaceIllegalCharactersInString(sE_Adr2), 70) & "', '" & Left$(ReplaceIllegalCharactersInString(sE_Adr3), 70)
             sSaveMySQL = sSaveMySQL & "', '" & Left$(sE_Zip, 8) & "', '" & Left$(ReplaceIllegalCharactersInString(sE_City), 35)
@@ -106,7 +106,7 @@ Partial Public Class Payment
             Else
                 sSaveMySQL = sSaveMySQL & ", " & Str(bToOwnAccount) & ", '" & sPayCode
             End If
-            sSaveMySQL = sSaveMySQL & "', '" & sPayType & "', '" & sI_Account & "', '" & Left$(ReplaceIllegalCharactersInString(sI_Name), 70)
+            sSaveMySQL = sSaveMySQL & "', '" & sPayType & "', '" & EscapeSqlText(sI_Account) & "', '" & Left$(ReplaceIllegalCharactersInString(sI_Name), 70)
             sSaveMySQL = sSaveMySQL & "', '" & Left$(ReplaceIllegalCharactersInString(sI_Adr1), 70) & "', '" & Left$(ReplaceIllegalCharactersInString(sI_Adr2), 70)
             sSaveMySQL = sSaveMySQL & "', '" & Left$(ReplaceIllegalCharactersInString(sI_Adr3), 70) & "', '" & Left$(sI_Zip, 8)
             sSaveMySQL = sSaveMySQL & "', '" & Left$(ReplaceIllegalCharactersInString(sI_City), 35)
@@ -117,9 +117,9 @@ Partial Public Class Payment
                 sSaveMySQL = sSaveMySQL & "', '" & Left$(sI_CountryCode, 2) & "', " & Str(bStructured)
             End If
 
-            sSaveMySQL = sSaveMySQL & ", '" & Left$(sVB_ClientNo, 15) & "', '" & sExtraD1
-            sSaveMySQL = sSaveMySQL & "', '" & sExtraD2 & "', '" & sExtraD3
-            sSaveMySQL = sSaveMySQL & "', '" & sExtraD4 & "', '" & sExtraD5
+            sSaveMySQL = sSaveMySQL & ", '" & EscapeSqlText(Left$(sVB_ClientNo, 15)) & "', '" & EscapeSqlText(sExtraD1)
+            sSaveMySQL = sSaveMySQL & "', '" & EscapeSqlText(sExtraD2) & "', '" & EscapeSqlText(sExtraD3)
+            sSaveMySQL = sSaveMySQL & "', '" & EscapeSqlText(sExtraD4) & "', '" & EscapeSqlText(sExtraD5)
             sSaveMySQL = sSaveMySQL & "', " & Trim$(Str(nMON_LocalAmount)) & ", '" & sMON_LocalCurrency
             sSaveMySQL = sSaveMySQL & "', " & Trim$(Str(nMON_AccountAmount)) & ", '" & sMON_AccountCurrency
             sSaveMySQL = sSaveMySQL & "', " & Trim$(Str(nMON_InvoiceAmount)) & ", '" & sMON_InvoiceCurrency
@@ -286,9 +286,9 @@ Partial Public Class Payment
                         sSaveMySQL = sSaveMySQL & ", DoNotShow = " & Str(bDoNotShow)
                     End If
                     sSaveMySQL = sSaveMySQL & ", PayCode = '" & sPayCode
-                    sSaveMySQL = sSaveMySQL & "', StatusCode = '" & sStatusCode & "' WHERE PaymentCounter = "
+                    sSaveMySQL = sSaveMySQL & "', StatusCode = '" & EscapeSqlText(sStatusCode) & "' WHERE PaymentCounter = "
                     sSaveMySQL = sSaveMySQL & nPaymentCounter.ToString & " AND BabelFile_ID = " & lBabelFile_ID.ToString
-                    sSaveMySQL = sSaveMySQL & " AND VB_ClientNo = '" & sVB_ClientNo & "'"
+                    sSaveMySQL = sSaveMySQL & " AND VB_ClientNo = '" & EscapeSqlText(sVB_ClientNo) & "'"
 
                     myBBDB_AccessCommand.CommandText = sSaveMySQL
                     lCount = myBBDB_AccessCommand.ExecuteNonQuery
@@ -304,7 +304,7 @@ Partial Public Class Payment
                     sSaveMySQL = "SELECT Company_ID, Babelfile_ID, Batch_ID, Payment_ID FROM Payment WHERE PaymentCounter = "
                     sSaveMySQL = sSaveMySQL & nPaymentCounter.ToString & _
                                  " AND BabelFile_ID = " & lBabelFile_ID.ToString
-                    sSaveMySQL = sSaveMySQL & " AND VB_ClientNo = '" & sVB_ClientNo & "'"
+                    sSaveMySQL = sSaveMySQL & " AND VB_ClientNo = '" & EscapeSqlText(sVB_ClientNo) & "'"
 
                     myBBDB_AccessCommand.CommandText = sSaveMySQL
                     Dim myReader As System.Data.OleDb.OleDbDataReader = myBBDB_AccessCommand.ExecuteReader
@@ -377,6 +377,13 @@ SaveData_Error:
             Err.Raise(999, "Payment", Err.Description & vbCrLf & vbCrLf & "SQL: " & sSaveMySQL)
         End If
 
+    End Function
+
+    Private Function EscapeSqlText(ByVal sText As String) As String
+        If sText Is Nothing Then
+            Return ""
+        End If
+        Return sText.Replace("'", "''")
     End Function
 
 End Class
