@@ -210,7 +210,7 @@ Partial Public Class Payment
                         ' Column 6 equal to "9" always gives 150. Otherwise column 108 "1" gives
                         ' 301, and "5" gives 301 only when oCargo.Special is NORMELOR.
                         If Mid$(sImportLineBuffer, 6, 1) <> "9" Then
-                            If Mid$(sImportLineBuffer, 108, 1) = 1 Then
+                            If Mid$(sImportLineBuffer, 108, 1) = "1" Then
                                 sPayCode = "301"
                             ElseIf Mid$(sImportLineBuffer, 108, 1) = "5" And oCargo.Special = "NORMELOR" Then
                                 sPayCode = "301"
@@ -240,7 +240,7 @@ Partial Public Class Payment
 
                     sFormatType = "LM_Domestic_Finland"
                     If Mid$(sImportLineBuffer, 6, 1) <> "9" Then
-                        If Mid$(sImportLineBuffer, 108, 1) = 1 Then
+                        If Mid$(sImportLineBuffer, 108, 1) = "1" Then
                             sPayCode = "301"
                         ElseIf Mid$(sImportLineBuffer, 108, 1) = "5" And oCargo.Special = "NORMELOR" Then
                             sPayCode = "301"
