@@ -482,7 +482,7 @@ Partial Public Class Payment
                     sPayCode = "710"
                     bWritePayment = False
                     oCargo.PayCode = "701"
-                    bWriteInvoice = True
+                    bWriteInvoice = False
                     bReadNext = True
 
 
