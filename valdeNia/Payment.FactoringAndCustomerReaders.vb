@@ -293,7 +293,7 @@ Partial Public Class Payment
             sE_OrgNo = "948760738"
             sE_Name = Mid(sImportLineBuffer, 9, 30)
             sE_Adr1 = Mid(sImportLineBuffer, 39, 30)
-            sE_Adr1 = Mid(sImportLineBuffer, 70, 30)
+            sE_Adr2 = Mid(sImportLineBuffer, 70, 30)
             sE_Zip = Mid(sImportLineBuffer, 101, 4)
             sE_City = Mid(sImportLineBuffer, 105, 20)
             ' The same ten columns feed both the notification ident and ExtraD3.
