@@ -241,15 +241,17 @@ Partial Public Class Payment
                 bFirstRecord = False
             End If
 
-            ' Each P70 line adds its own invoice, carrying the full payment amount and one
-            ' freetext line.
+            ' The first P70 line adds one invoice carrying the full payment amount; each P70
+            ' line adds one freetext line to that invoice.
             If bFreetext Then
-                o_Invoice = oInvoices.Add("")
-                o_Invoice.objFile = oFile
-                o_Invoice.ImportFormat = iImportFormat
-                o_Invoice.VB_Profile = oProfile
-                o_Invoice.MON_InvoiceAmount = nMON_InvoiceAmount
-                o_Invoice.MON_TransferredAmount = nMON_InvoiceAmount
+                If Not bNewFiletransfer Then
+                    o_Invoice = oInvoices.Add("")
+                    o_Invoice.objFile = oFile
+                    o_Invoice.ImportFormat = iImportFormat
+                    o_Invoice.VB_Profile = oProfile
+                    o_Invoice.MON_InvoiceAmount = nMON_InvoiceAmount
+                    o_Invoice.MON_TransferredAmount = nMON_InvoiceAmount
+                End If
                 o_Freetext = o_Invoice.Freetexts.Add("")
                 o_Freetext.Text = sFreetext
                 bNewFiletransfer = True
