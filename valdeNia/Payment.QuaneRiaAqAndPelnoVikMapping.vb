@@ -419,7 +419,7 @@ Partial Public Class Payment
                     ' passes 100, the buffer becomes "EXIT" instead of a data line.
                     Do While EmptyString(Replace(sImportLineBuffer, ";", ""))
                         lCounter = lCounter + 1
-                        sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 12, 99999999)
+                        sImportLineBuffer = ReadRecords.ReadLineFromExcel(oXLWSheet, 99, 99999999)
                         If lCounter > 100 Then
                             sImportLineBuffer = "EXIT"
                             Exit Do
