@@ -91,6 +91,7 @@ Partial Public Class Payment
                     eBANK_BranchType = BabelFiles.BankBranchType.SWIFT
 
                 Case "W"    ' wire payment
+                    ' 150 stays: the writers send pay code 160 as a cheque (PAYMUL PAI 23 for pay type I)
                     sPayCode = "150"
                     sPayType = "I"
                     sDnBNORTBIPayType = "GEN"
