@@ -202,6 +202,9 @@ Partial Public Class Payment
                     bFoundInvoiceRecord = True
                     bReadNextRecord = False
                     bInvoiceRecordExists = False
+                    If oInvoice Is Nothing Then
+                        oInvoice = oInvoices.Item(oInvoices.Count)
+                    End If
                     oFreeText = oInvoice.Freetexts.Add("")
                     oFreeText.Text = Mid$(sImportLineBuffer, 21, 40)
 
