@@ -276,7 +276,7 @@ Partial Public Class Payment
             If sStatusCode = "02" Then
                 sTxt1 = nodPayment.SelectSingleNode("child::*[name()='VALUEDATE']").InnerText
                 If sTxt1 <> "" Then
-                    dDate_Payment = DateSerial(CInt(Left(sTxt1, 4)), CInt(Mid(sTxt1, 7, 2)), CInt(Right(sTxt1, 2)))
+                    dDATE_Value = DateSerial(CInt(Left(sTxt1, 4)), CInt(Mid(sTxt1, 6, 2)), CInt(Right(sTxt1, 2)))
                 Else
                     ' No date given, use the program date
                     dDate_Payment = DateSerial(Year(Now), Month(Now), Day(Now))
