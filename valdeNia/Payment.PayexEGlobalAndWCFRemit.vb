@@ -310,6 +310,7 @@ Partial Public Class Payment
                     sBANK_SWIFTCodeCorrBank = nodPayment.selectSingleNode("child::*[name()='RECIEVERCORRESPONDENCE']").nodeTypedValue
                 End If
             End If
+            nodListInvoice = nodChildList.item(0).selectNodes("child::*[name()='OURTRANSACTIONID']")
             If nodListInvoice.length > 0 Then
                 ' Split transactionid into own reference and cargo reference
                 sTmp = nodChildList.item(0).selectSingleNode("child::*[name()='OURTRANSACTIONID']").nodeTypedValue
@@ -434,7 +435,7 @@ Partial Public Class Payment
                 ' added 30.10.2017
                 If sE_Account = vbNullString Then
                     sE_Account = String.Empty
-                    sPayType = "160"
+                    sPayCode = "160"
                 Else
                     ' An invoice without Unique_Id gives pay code 150; otherwise it gives 301.
                     If EmptyString(oInvoice.Unique_Id) Then
