@@ -73,6 +73,7 @@ Partial Public Class Payment
                             sE_Account = Replace(Trim$(Mid$(sImportLineBuffer, 12, 13)), " ", "")
 
                         Case "05" ' Kontonummer for avregningsoverforing
+                            ' Bankgiro stays: WriteGiroDirekt writes subtype 05 from SE_Bankgiro with a pay code other than 301
                             eE_AccountType = BabelFiles.AccountType.SE_Bankgiro
                             sPayCode = "150"
                             sE_Account = Replace(Trim$(Mid$(sImportLineBuffer, 7, 18)), " ", "")
