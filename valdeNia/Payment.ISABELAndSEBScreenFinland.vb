@@ -151,7 +151,7 @@ Partial Public Class Payment
 							bReadLine = True
 
 						Case "10" '8
-							If Not EmptyString(Trim(Mid(sImportLineBuffer, 8, 35))) Then
+							If Not EmptyString(Trim(Mid(sImportLineBuffer, 78, 35))) Then
 								sNOTI_NotificationMessageToBank = sNOTI_NotificationMessageToBank & Trim(Mid(sImportLineBuffer, 78, 35))
 								iNOTI_NotificationParty = 1 'USE BY RECEiVER
 							End If
@@ -303,9 +303,9 @@ Partial Public Class Payment
 					sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 					Do While Left(sImportLineBuffer, 1) <> ":" And Not oFile.AtEndOfStream
 						'Next line of info, if not ":72:" only free text
-						sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 						oFreeText = oInvoice.Freetexts.Add()
 						oFreeText.Text = sImportLineBuffer
+						sImportLineBuffer = ReadRecords.ReadGenericRecord(oFile, False)
 					Loop
 					' The tag line that ended the free-text loop is still in the buffer and is
 					' handled on the next pass.
