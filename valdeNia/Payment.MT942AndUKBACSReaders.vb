@@ -88,12 +88,12 @@ Partial Public Class Payment
 
                     'Special handling over the turning of the year
                     ' Skal ikke være mer enn x dager - Size 16,32,50 days?
-                    If DateDiff("d", dDate_Payment, dDATE_Value) > 50 Then
-                        ' If the value date is more than 50 days after the built payment date, the
+                    If DateDiff("d", dDATE_Value, dDate_Payment) > 50 Then
+                        ' If the built payment date is more than 50 days after the value date, the
                         ' entry month and day are taken to belong to the year before. Str puts a
                         ' leading space before a positive number and Trim$ removes it. Example:
-                        ' value 170601 and entry 0301 first give 20170301, which is 92 days
-                        ' earlier, so it is rebuilt as 20160301.
+                        ' value 180105 and entry 1229 first give 20181229, which is 358 days
+                        ' later, so it is rebuilt as 20171229.
                         dDate_Payment = StringToDate("20" & Trim$(Str(Val(Mid$(sImportLineBuffer, 13, 2)) - 1)) & Mid$(sImportLineBuffer, 20, 4))
                     End If
 
@@ -114,9 +114,9 @@ Partial Public Class Payment
                     'Find amount
 
                     sLine = Mid$(sImportLineBuffer, InStr(sImportLineBuffer, "#", CompareMethod.Text) + 1)
-                    ' Only this assignment counts: the amount is the text before the first '#'.
-                    ' With no '#' the length is -1 and Left$ throws.
-                    sLine = Left$(sImportLineBuffer, InStr(sImportLineBuffer, "#", CompareMethod.Text) - 1)
+                    ' The amount is the text between the first and second '#'.
+                    ' With no second '#' the length is -1 and Left$ throws.
+                    sLine = Left$(sLine, InStr(sLine, "#", CompareMethod.Text) - 1)
                     ' Pads the decimals to two digits: "16827," becomes "16827,00" and "16827,8"
                     ' becomes "16827,80".
                     If Right$(sLine, 1) = "," Then
