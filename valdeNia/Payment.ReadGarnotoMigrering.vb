@@ -33,10 +33,10 @@ Partial Public Class Payment
 
             Select Case xDelim(sImportLineBuffer, x, 1, y)
                 Case "P" '--------------- Payment level ------------------------------
-                    ' A P line that comes after an invoice starts the next payment. The loop ends
+                    ' A P line that comes after this payment's own P line starts the next payment. The loop ends
                     ' without reading further, so that line stays in the buffer and is returned to
                     ' the caller.
-                    If bParseSI Then
+                    If bParseSE Or bParseSI Then
                         Exit Do
                     End If
                     bParseSE = True
