@@ -131,6 +131,7 @@ Partial Public Class Payment
 
 			Dim bIsBBAN As Boolean = False
 			Dim bIsPayment As Boolean = False
+			bx = True
 
 			' The loop ends when the next ":20:" line starts a new message; that line stays in the
 			' buffer and is returned to the caller.
