@@ -167,27 +167,27 @@ Partial Public Class Payment
 
                     sTmp = sE_Name
                     sTmp = Replace(Replace(Replace(Replace(Replace(sTmp, "‘", "æ"), "›", "ø"), "†", "å"), ChrW(157), "Ø"), ChrW(143), "Å")
-                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "Å"), Chr(130), "é"), Chr(152), "")
+                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "É"), Chr(130), "é"), Chr(152), "")
                     sE_Name = sTmp
 
                     sTmp = sE_Adr1
                     sTmp = Replace(Replace(Replace(Replace(Replace(sTmp, "‘", "æ"), "›", "ø"), "†", "å"), ChrW(157), "Ø"), ChrW(143), "Å")
-                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "Å"), Chr(130), "é"), Chr(152), "")
+                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "É"), Chr(130), "é"), Chr(152), "")
                     sE_Adr1 = sTmp
 
                     sTmp = sE_Adr2
                     sTmp = Replace(Replace(Replace(Replace(Replace(sTmp, "‘", "æ"), "›", "ø"), "†", "å"), ChrW(157), "Ø"), ChrW(143), "Å")
-                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "Å"), Chr(130), "é"), Chr(152), "")
+                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "É"), Chr(130), "é"), Chr(152), "")
                     sE_Adr2 = sTmp
 
                     sTmp = sE_Adr3
                     sTmp = Replace(Replace(Replace(Replace(Replace(sTmp, "‘", "æ"), "›", "ø"), "†", "å"), ChrW(157), "Ø"), ChrW(143), "Å")
-                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "Å"), Chr(130), "é"), Chr(152), "")
+                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "É"), Chr(130), "é"), Chr(152), "")
                     sE_Adr3 = sTmp
 
                     sTmp = sE_City
                     sTmp = Replace(Replace(Replace(Replace(Replace(sTmp, "‘", "æ"), "›", "ø"), "†", "å"), ChrW(157), "Ø"), ChrW(143), "Å")
-                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "Å"), Chr(130), "é"), Chr(152), "")
+                    sTmp = Replace(Replace(Replace(Replace(Replace(Replace(Replace(sTmp, "„", "ä"), "Ž", "Ä"), "™", "Ö"), Chr(148), "ö"), Chr(144), "É"), Chr(130), "é"), Chr(152), "")
                     sE_City = sTmp
                 End If
 
@@ -231,7 +231,9 @@ Partial Public Class Payment
                 If sI_Client = "47" And (oCargo.Special = "P2000" Or oCargo.Special = "P2000_NY") Then
                     sMON_InvoiceCurrency = "SEK"
                 End If
-                oInvoice.Unique_Id = Trim(Mid(sImportLineBuffer, 149, 25))
+                If Mid(sImportLineBuffer, 96, 3) <> "KID" Then
+                    oInvoice.Unique_Id = Trim(Mid(sImportLineBuffer, 149, 25))
+                End If
 
             ElseIf Mid(sImportLineBuffer, 3, 4) = "LE02" Or Mid(sImportLineBuffer, 3, 4) = "LE03" Then
                 sPayType = "GL"
