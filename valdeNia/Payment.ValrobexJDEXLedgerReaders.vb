@@ -328,9 +328,9 @@ Partial Public Class Payment
                 oInvoice.InvoiceNo = Trim$(Mid$(sImportLineBuffer, 49, 10))
                 'Mulig denne må oppdateres til at en faktura er per konto...
                 nMON_InvoiceAmount = Val(vb_Utils.RemoveLeadingCharacters(Mid$(sImportLineBuffer, 67, 11), "0"))
-                ' LE03 amounts are forced positive, while LE01 keeps the sign as read.
+                ' LE03 amounts have their sign reversed, while LE01 keeps the sign as read.
                 If Mid$(Me.sImportLineBuffer, 3, 4) = "LE03" Then
-                    nMON_InvoiceAmount = System.Math.Abs(nMON_InvoiceAmount)
+                    nMON_InvoiceAmount = -nMON_InvoiceAmount
                 End If
                 nMON_TransferredAmount = nMON_InvoiceAmount
                 oInvoice.MON_InvoiceAmount = nMON_InvoiceAmount
@@ -400,7 +400,7 @@ Partial Public Class Payment
             End If
 
             If sPayType = "SU_P2000" Then
-                If sEntity <> vb_Utils.xDelim(oCargo.FreeText, "|", 1, "", "", "") And vb_Utils.DateToString(dDate_Payment) <> vb_Utils.xDelim(oCargo.FreeText, "|", 2, "", "", "") And sMON_InvoiceCurrency <> vb_Utils.xDelim(oCargo.FreeText, "|", 3, "", "", "") Then
+                If sEntity <> vb_Utils.xDelim(oCargo.FreeText, "|", 1, "", "", "") Or vb_Utils.DateToString(dDate_Payment) <> vb_Utils.xDelim(oCargo.FreeText, "|", 2, "", "", "") Or sMON_InvoiceCurrency <> vb_Utils.xDelim(oCargo.FreeText, "|", 3, "", "", "") Then
                     oCargo.LastPayment_ID = oCargo.LastPayment_ID + 1
                 End If
                 ' FreeText holds the entity, payment date and currency of this SU line, separated
