@@ -148,8 +148,12 @@ Partial Public Class Payment
             If EmptyString(sMON_InvoiceCurrency) Then
                 sMON_InvoiceCurrency = "NOK"      '**
             End If
-            ' The notification ident starts right after the three-character currency (147+3).
-            sNOTI_NotificationIdent = Mid$(sImportLineBuffer, 150, 25)
+            ' The notification ident starts right after the three-character currency (147+3, or 142+3 for "22").
+            If sUnique_ERPID = "22" Then
+                sNOTI_NotificationIdent = Mid$(sImportLineBuffer, 145, 25)
+            Else
+                sNOTI_NotificationIdent = Mid$(sImportLineBuffer, 150, 25)
+            End If
 
             '***** Balancing *****
             'StartOfBalance     'BalanceIN
@@ -459,7 +463,7 @@ Partial Public Class Payment
 
                     ' Each format passes its own separator pair to ConvertToAmount, matching the
                     ' sample amount noted below each call.
-                    nMON_InvoiceAmount = ConvertToAmount(xDelim(sImportLineBuffer, ";", 6, "", "", ""), ",", ".", True, False)
+                    nMON_InvoiceAmount = ConvertToAmount(xDelim(sImportLineBuffer, ";", 6, "", "", ""), "", ",", True, False)
                     'Amount = 55,00 Rest = tom sesje = tom
 
                 ElseIf iImportFormat = valdeNia.BabelFiles.FileType.ValrobexJDE_LANLARA_VIZMA_CSV Then
