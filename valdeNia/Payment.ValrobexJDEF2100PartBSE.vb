@@ -141,7 +141,7 @@ Partial Public Class Payment
                     sResult = "27544+275"
 
                 Case "741000"
-                    sResult = "30895+286 "
+                    sResult = "30895+286"
 
                 Case "741002"
                     sResult = "55614"
