@@ -360,9 +360,10 @@ Partial Public Class Payment
                 sMap = My.Application.Info.DirectoryPath & "\Mapping\" & Dir(My.Application.Info.DirectoryPath & "\Mapping\GL02b mapping table*.xlsx")
             End If
 
-            If Not vb_Utils.EmptyString(sMap) Then
+            If Not vb_Utils.EmptyString(sMap) AndAlso File.Exists(sMap) Then
                 ' Open Excel
                 xlApp = New Microsoft.Office.Interop.Excel.Application
+                Try
                 ' The third argument opens the workbook read-only, so the mapping file is never
                 ' changed.
                 xlWb = xlApp.Workbooks.Open(vb_Utils.getlongpath(sMap), , True)
@@ -383,8 +384,10 @@ Partial Public Class Payment
                 xlWs = Nothing
                 xlWb.Close()
                 xlWb = Nothing
-                xlApp.Quit()
-                xlApp = Nothing
+                Finally
+                    xlApp.Quit()
+                    xlApp = Nothing
+                End Try
             End If
         End If
 
