@@ -264,9 +264,9 @@ Partial Public Class Payment
                     If sVoucherType = "D" Then
                         If nMON_InvoiceAmount < 0 Then
                             ' Debit amounts are rounded to whole hundreds toward zero, e.g. -250
-                            ' gives Int(-2.5) = -3, so -300 + 100 = -200, and 250 gives 200. Other
+                            ' gives Fix(-2.5) = -2, so -200, and 250 gives 200. Other
                             ' voucher types always floor, so -250 gives -300.
-                            nMON_InvoiceAmount = Int(nMON_InvoiceAmount / 100) * 100 + 100
+                            nMON_InvoiceAmount = Fix(nMON_InvoiceAmount / 100) * 100
                         Else
                             nMON_InvoiceAmount = Int(nMON_InvoiceAmount / 100) * 100
                         End If
