@@ -69,8 +69,9 @@ Partial Public Class Payment
 
             ' Dir returns the first file matching the pattern.
             sSeachFile = sPath & Dir(sPath & "Evtetro Faktura mapping*.xlsx")
-            If Not vb_Utils.EmptyString(sSeachFile) Then
+            If sSeachFile <> sPath Then
                 xlsMapApp = New Microsoft.Office.Interop.Excel.Application
+                Try
                 ' The third argument opens the workbook read-only.
                 xlsMapBook = xlsMapApp.Workbooks.Open(CStr(vb_Utils.getlongpath(sSeachFile)), , True) ' filename, updatelinks, readonly
                 xlsMapSheet = xlsMapBook.Worksheets(y)
@@ -98,14 +99,16 @@ Partial Public Class Payment
                         xlsLine.Text = sLine
                     End If
                 Loop
+                Finally
 
                 ' Closing the workbook and quitting Excel ends the Excel instance this call
                 ' opened.
                 xlsMapSheet = Nothing
-                xlsMapBook.Close()
+                If xlsMapBook IsNot Nothing Then xlsMapBook.Close()
                 xlsMapBook = Nothing
                 xlsMapApp.Quit()
                 xlsMapApp = Nothing
+                End Try
             End If
         End If
 
