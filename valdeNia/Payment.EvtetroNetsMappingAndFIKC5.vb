@@ -38,7 +38,7 @@ Partial Public Class Payment
         End If
         ' If already xferred to Cargo, the lines are already there
         If oCargo.ImportedLines.Count = 0 Then
-            If Not EmptyString(sMappingFilename) Then
+            If Not EmptyString(sMappingFilename) AndAlso Not sMappingFilename.EndsWith("\") Then
                 xlApp = New Excel.Application
                 xlBook = xlApp.Workbooks.Open(getlongpath(sMappingFilename), ReadOnly:=True)
                 xlSheet = xlBook.Worksheets(iCountryCol)
