@@ -35,7 +35,7 @@ Partial Public Class Payment
                 If Not bx Then  'If at start of file then read first line with Header
                     sFormatType = "SEB_CSV_Innbetaling"
 
-                    If Left(xDelim(sImportLineBuffer, sDelimiter, 5, sTxtDelimiter, "", ""), 3) = "DOM" Then
+                    If Left(xDelim(sImportLineBuffer, sDelimiter, 6, sTxtDelimiter, "", ""), 3) = "DOM" Then
                         sPayType = "D"
                         sPayCode = "150"
                     Else
