@@ -869,6 +869,7 @@ Partial Public Class Payment
         Set(ByVal Value As String)
             If sBANK_AccountCountryCode = "SG" And Value = "GEN" Then
                 'This is a  SEPA
+                ' SG is no SEPA country (IsSEPACountry, FindDomesticCurrency), so IsSEPA is not set here.
                 sBANK_AccountCountryCode = "SG"
             End If
             sDnBNORTBIPayType = Value
