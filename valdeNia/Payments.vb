@@ -16,16 +16,15 @@ Option Explicit On
 
 
         'set the properties passed into the method
-        sKey = Str(mCol.Count + 1)
+        sKey = NextFreeKey(mCol)
         ' Because Str never returns an empty string, the unkeyed branch is not taken.
         If Len(sKey) = 0 Then
             mCol.Add(objNewMember)
         Else
-            ' Keys stay unique only while nothing has been removed. After a Remove, count+1 can
-            ' repeat an existing key, and Collection.Add then raises an error.
+            ' The key starts at count+1 and moves up past any key already in use, so it stays
+            ' unique after a Remove.
             mCol.Add(objNewMember, sKey)
-            ' Val ignores the leading space, so Index is the 1-based position at the time of
-            ' adding.
+            ' Val ignores the leading space, so Index is the number in the key.
             objNewMember.Index = Val(sKey)
         End If
         objNewMember.Cargo = oCargo
