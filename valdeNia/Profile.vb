@@ -796,6 +796,7 @@ Imports valdeNia.Constants
                 If bDebug Then MsgBox("Før StartLoad" & sMyDatabasePath, MsgBoxStyle.Information, "DEBUG")
 
                 bOK = StartLoad(iCompanyNo, myBBDB_AccessCommand, myBBDB_AccessReader)
+                Load = bOK
 
                 If bOK Then
                     If bDebug Then MsgBox("bStartLoad=True", MsgBoxStyle.Information, "DEBUG")
@@ -1599,12 +1600,12 @@ ErrorHandler:
             oLicense = Nothing
 
             sMySQL = "UPDATE Company SET " & _
-                "Name = '" & Trim(sCompanyName) & "', " & _
-                "Adr1= '" & Trim(sCompanyAdr1) & "', " & _
-                "Adr2 = '" & Trim(sCompanyAdr2) & "', " & _
-                "Adr3= '" & Trim(sCompanyAdr3) & "', " & _
+                "Name = '" & Replace(Trim(sCompanyName), "'", "''") & "', " & _
+                "Adr1= '" & Replace(Trim(sCompanyAdr1), "'", "''") & "', " & _
+                "Adr2 = '" & Replace(Trim(sCompanyAdr2), "'", "''") & "', " & _
+                "Adr3= '" & Replace(Trim(sCompanyAdr3), "'", "''") & "', " & _
                 "Zip = '" & sCompanyZip & "', " & _
-                "City= '" & Trim(sCompanyCity) & "', " & _
+                "City= '" & Replace(Trim(sCompanyCity), "'", "''") & "', " & _
                 "CompanyNo = '" & sCompanyNo & "', " & _
                 "AdditionalNo = '" & sAdditionalNo
             If bSQLServer Then
@@ -1658,6 +1659,7 @@ ErrorHandler:
                 sMySQL = sMySQL & ", LockPelnoVik = " & Str(bLockPelnoVik)
             End If
             sMySQL = sMySQL & ", BaseCurrency = '" & Trim(sBaseCurrency) & "'"
+            ' ERPPaymentID is left out: matching keeps it as a running counter (UpdateUniqueERPIDInfo), which a loaded value would set back.
             sMySQL = sMySQL & ", StructuredOCR = '" & Trim(sStructuredOCR) & "'"
             sMySQL = sMySQL & ", StructuredInvoice = '" & Trim(sStructuredInvoice) & "'"
             sMySQL = sMySQL & ", StructuredCreditNote = '" & Trim(sStructuredCreditNote) & "'"
@@ -2897,6 +2899,11 @@ ErrorHandler:
                     myBBDB_AccessSelectCommand.Connection = myBBDB_AccessConnection
                 End If
 
+                If Not myBBDB_AccessReader Is Nothing Then
+                    If Not myBBDB_AccessReader.IsClosed() Then
+                        myBBDB_AccessReader.Close()
+                    End If
+                End If
                 myBBDB_AccessSelectCommand.CommandText = sMySQL
                 myBBDB_AccessReader = myBBDB_AccessSelectCommand.ExecuteReader
 
