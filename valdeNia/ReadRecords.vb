@@ -252,7 +252,8 @@ Module ReadRecords
 
         ' Empty lines are skipped. The first non-empty line is returned padded to 60, even after
         ' it has been reported for not being type 11, 13, 15, 17 or 19.
-        Do
+        sImportRecord = ""
+        Do While Not oFile.AtEndOfStream
             sImportLineBuffer = oFile.ReadLine
             If Len(sImportLineBuffer) = 0 Then
 
@@ -328,6 +329,10 @@ Module ReadRecords
 
 
             If Len(sImportLineBuffer) = 0 Then
+                If oFile.AtEndOfStream Then
+                    sImportRecord = ""
+                    Exit Do
+                End If
 
             Else
                 If Asc(Mid(sImportLineBuffer, 1, 1)) = 26 Then '^Z - End of File
@@ -446,6 +451,7 @@ Module ReadRecords
                 End If
                 ' A line is accepted when it starts "000" and is longer than 20 characters. A bad
                 ' last line becomes "" without a report.
+                ' The position-8 test stays a no-op: record types 10, 20, 30 and 41x carry 1-4 there.
                 If Not (Mid(sImportLineBuffer, 1, 3) = "000" And InStr(Mid(sImportLineBuffer, 8, 1), "12345") = 0 And Len(sImportLineBuffer) > 20) Then
                     sImportRecord = ""
                     If Not oFile.AtEndOfStream Then
@@ -588,7 +594,7 @@ Module ReadRecords
 
         Do While Not oFile.AtEndOfStream
             sImportLineBuffer = oFile.ReadLine
-            If Asc(Mid(sImportLineBuffer, 1, 1)) = 26 Then '^Z - End of File
+            If Len(sImportLineBuffer) > 0 AndAlso Asc(Mid(sImportLineBuffer, 1, 1)) = 26 Then '^Z - End of File
                 Exit Do
             End If
             ' A last line under 5 characters is dropped as "".
@@ -709,6 +715,7 @@ Module ReadRecords
                     ' Only a valid line longer than 200 characters is returned. Valid lines of 200
                     ' or fewer are passed over without a report, and at end of stream "" is
                     ' returned.
+                    ' The 200 stays: Payment.ReadISS_LonnsTrekk takes the receiver's account from 210-220.
                     If Len(sImportLineBuffer) > 200 Then
                         sImportRecord = sImportLineBuffer
                         Exit Do
@@ -2448,6 +2455,7 @@ Module ReadRecords
             If Len(Trim(sImportLineBuffer)) = 0 Then
                 sImportLineBuffer = oFile.ReadLine
             End If
+            sNextline = vbNullString
             sImportLineBuffer = sImportLineBuffer & Trim$(sNextline)
             ' XNET 09.05.2017
             ' Read one row more IF first record is ACH
@@ -3119,6 +3127,7 @@ Module ReadRecords
 
     End Function
     Public Function ReadSEBSisuRecord(oFile As Scripting.TextStream)
+        Dim bRecordFound As Boolean = False
 
         sImportLineBuffer = Nothing
 
@@ -3140,6 +3149,7 @@ Module ReadRecords
                         sImportLineBuffer = Nothing
                     Else
                         sImportRecord = sImportLineBuffer
+                        bRecordFound = True
                         Exit Do
                     End If
                 End If
@@ -3149,6 +3159,8 @@ Module ReadRecords
             End If
         Loop
 
+        ' Without a record taken in this call, the previous one is not returned again
+        If Not bRecordFound Then sImportRecord = Nothing
         Return sImportRecord
 
 
@@ -3156,13 +3168,14 @@ Module ReadRecords
     Public Function ReadSwedbankSUSRecord(oFile As Scripting.TextStream)
 
         sImportLineBuffer = Nothing
+        sImportRecord = Nothing
 
         Do While Not oFile.AtEndOfStream
 
             sImportLineBuffer = oFile.ReadLine
 
             If Len(Trim(sImportLineBuffer)) = 0 Then
-                Exit Do
+                ' Empty lines are skipped
             Else
                 If Asc(Mid(sImportLineBuffer, 1, 1)) = 26 Then '^Z - End of File
                     Exit Do
@@ -3245,7 +3258,7 @@ Module ReadRecords
 
             sImportLineBuffer = oFile.ReadLine
 
-            If Asc(Mid(sImportLineBuffer, 1, 1)) = 26 Then '^Z - End of File
+            If Len(sImportLineBuffer) > 0 AndAlso Asc(Mid(sImportLineBuffer, 1, 1)) = 26 Then '^Z - End of File
                 Exit Do
             Else
                 If Len(sImportLineBuffer) < 5 And oFile.AtEndOfStream Then
