@@ -291,8 +291,8 @@ Public Class ReaderWCF
                         sReturnvalue = sReturnvalue.Replace(sOldDecimalSeparator, sNewDecimalSeparator)
                     End If
                     iDecs = Len(sFormat) - Len(Replace(sFormat, "#", ""))
-                    If Not VB_Utils.EmptyString(sFieldMultiplier) Then
-                        sFieldMultiplier = VB_Utils.KeepNumericsOnly(sFormat)
+                    sFieldMultiplier = VB_Utils.KeepNumericsOnly(sFormat)
+                    If Not VB_Utils.EmptyString(sFieldMultiplier) AndAlso Val(sFieldMultiplier) <> 0 Then
                         ' CDbl parses with the current culture, so the comma is read as a decimal
                         ' sign only where that culture uses one.
                         sReturnvalue = (CDbl(sReturnvalue) * Val(sFieldMultiplier)).ToString
