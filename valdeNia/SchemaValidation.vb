@@ -59,13 +59,17 @@ Public Class SchemaValidation
 
             ' Pass the settings object to the reader.
             objXMLReader = System.Xml.XmlReader.Create(fs, objXMLReaderSettings)
+            While objXMLReader.Read()
+            End While
+            Return Not bValidationErrorExists
 
         Catch e As Exception
             ' The rethrow keeps the original stack trace, so the caller sees schema-load and
             ' file-open failures.
             Throw
         Finally
-
+            If Not objXMLReader Is Nothing Then objXMLReader.Close()
+            If Not fs Is Nothing Then fs.Close()
         End Try
 
     End Function
