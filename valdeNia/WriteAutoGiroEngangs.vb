@@ -88,11 +88,12 @@ Module WriteAutoGiroEngangs
                 ' Positions the reader on the second-to-last line, so the next loop checks that
                 ' line and then the last one for the totals record. A single line after the totals
                 ' record is tolerated.
-                Do While Not (oFile.Line = nFileCounter - 1)
+                Do While oFile.Line < nFileCounter - 1
                     oFile.SkipLine()
                 Loop
                 iPos = 1
                 Do
+                    If oFile.AtEndOfStream Then Exit Do
                     sLine = oFile.ReadLine()
                     If VB.Len(sLine) > 8 Then
                         If VB.Left(sLine, 8) = "NY000089" Then
@@ -394,8 +395,8 @@ Module WriteAutoGiroEngangs
         ssLine = ssLine & vb_Utils.PadLeft(Str(oInvoice.MON_InvoiceAmount), 17, "0")
 
         ' dd 45 - 69 : Kid
-        If Len(Trim$(oPayment.Invoices.Item(1).Unique_Id)) > 0 Then
-            ssLine = ssLine & vb_Utils.PadLeft(oPayment.Invoices.Item(1).Unique_Id, 25, " ")
+        If Len(Trim$(oInvoice.Unique_Id)) > 0 Then
+            ssLine = ssLine & vb_Utils.PadLeft(oInvoice.Unique_Id, 25, " ")
         Else
             ssLine = ssLine & Space(25) 'no Unique_Id
 
