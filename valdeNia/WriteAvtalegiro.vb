@@ -95,12 +95,12 @@ Module WriteAvtalegiro
                 ' TextStream.Line is the 1-based number of the next line to read, so this stops
                 ' with the second-to-last line next. The loop below reads at most that line and
                 ' the last one.
-                Do Until tsOut.Line = (nNoOfLines - 1)
+                Do Until tsOut.Line >= (nNoOfLines - 1) Or tsOut.AtEndOfStream
                     tsOut.SkipLine()
                 Loop
 
                 iLineCounter = 1
-                Do
+                Do While iLineCounter >= 0 And Not tsOut.AtEndOfStream
 
                     sLine = tsOut.ReadLine
 
@@ -114,7 +114,7 @@ Module WriteAvtalegiro
                         End If
                     End If
                     iLineCounter = iLineCounter - 1
-                Loop Until iLineCounter < 0
+                Loop
 
                 tsOut.Close()
                 tsOut = Nothing
@@ -294,7 +294,7 @@ Module WriteAvtalegiro
 
                                             ' Max 21 lines in each column
                                             If nLine = 21 Then
-                                                nCol = 2
+                                                nCol = nCol + 1
                                                 nLine = 1
                                             Else
                                                 nLine = nLine + 1
@@ -437,8 +437,8 @@ Module WriteAvtalegiro
 
         sLine = sLine & PadLeft(Str(oInvoice.MON_InvoiceAmount), 17, "0") 'AMOUNT
 
-        If Len(Trim(oPayment.Invoices.Item(1).Unique_Id)) > 0 Then
-            sLine = sLine & PadLeft(oPayment.Invoices.Item(1).Unique_Id, 25, " ") 'KID
+        If Len(Trim(oInvoice.Unique_Id)) > 0 Then
+            sLine = sLine & PadLeft(oInvoice.Unique_Id, 25, " ") 'KID
         Else
             sLine = sLine & Space(25) 'KID
         End If
