@@ -233,9 +233,9 @@ Module WriteBAILockbox
 											' exported without any record being written.
 											oPayment.Exported = True
 										End If
-									Else
-										' Cancelled, already exported or wrong-format payments
-										' with this format ID are also flagged as exported here.
+									ElseIf CorrectBAIOutFormat(oPayment, iFiletype) Then
+										' Cancelled or already exported payments of this file
+										' type with this format ID are also flagged as exported here.
 										oPayment.Exported = True
 									End If
 								End If
