@@ -9,6 +9,7 @@ Module WriteBGAutogiro
     Dim sSpecial As String = ""
     Dim oBatch As Batch
     Dim bFileStartWritten As Boolean
+    Dim sStartAccount As String = ""
 	
 	Public Function WriteBGAutogiroFile(ByVal oBabelFiles As BabelFiles, ByVal bMultiFiles As Boolean, ByVal sFilenameOut As String, ByVal iFormat_ID As Integer, ByVal sI_Account As String, ByVal sOwnRef As String, ByVal sAdditionalID As String, ByVal sSpecial As String) As Boolean
 		Dim oBabelFile As BabelFile
@@ -102,7 +103,9 @@ Module WriteBGAutogiro
                     ' The header goes out once per output file, not once per BabelFile. The flag
                     ' stays set across the rest of the loop.
                     If Not bFileStartWritten Then
+                        sStartAccount = oPayment.I_Account
                         sLine = WriteBGAutogiroFileStart(oBabelFile, sAdditionalID)
+                        sStartAccount = ""
                         oFile.WriteLine(sLine)
                         bFileStartWritten = True
                     End If
@@ -252,9 +255,12 @@ Module WriteBGAutogiro
             sLine = sLine & PadLeft(sAdditionalNo, 6, "0")
         End If
 
-        ' The account comes from the first payment of the first batch. With no payments, those 10
-        ' positions are left out and the record is shorter.
-        If oBabelFile.Batches.Count > 0 Then
+        ' The account comes from the first exported payment when the writer supplies it, otherwise
+        ' from the first payment of the first batch. With neither, those 10 positions are left out
+        ' and the record is shorter.
+        If Not EmptyString(sStartAccount) Then
+            sLine = sLine & PadLeft(sStartAccount, 10, "0")
+        ElseIf oBabelFile.Batches.Count > 0 Then
             If oBabelFile.Batches.Item(1).Payments.Count > 0 Then
                 sLine = sLine & PadLeft(oBabelFile.Batches.Item(1).Payments.Item(1).I_Account, 10, "0")
             End If
@@ -306,7 +312,7 @@ Module WriteBGAutogiro
         End If
 
         'Belop
-        sLine = sLine & PadLeft(Str(Math.Abs(oInvoice.MON_InvoiceAmount)), 12, "0")
+        sLine = sLine & PadLeft(Trim(Str(Math.Abs(oInvoice.MON_InvoiceAmount))), 12, "0")
 
         'I_Account - Avtalenummer
         sLine = sLine & PadLeft(oPayment.I_Account, 10, "0")
