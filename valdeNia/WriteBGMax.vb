@@ -9,8 +9,7 @@ Module WriteBGMax
     Dim nFileSumAmount As Double
     Dim nFileNoRecords As Double
     ''' <summary>
-    ''' These three counters are set only here. WriteBGMaxFileStart does not reset them, so they
-    ''' keep accumulating across calls within one process.
+    ''' These three counters are reset at the start of every WriteBGMaxFile call.
     ''' </summary>
     Dim nFileNoAvdragsRecords As Double = 0
     Dim nFileNoExtraRefRecords As Double = 0
@@ -49,6 +48,7 @@ Module WriteBGMax
         Dim sPaymentI_Account As String = ""
         Dim sPaymentE_Account As String = ""
         Dim bOpeningBatch As Boolean = False
+        Dim bOpeningWrittenThisCall As Boolean = False
         Dim sDate As String = ""
         Dim iPayType As Integer
         Dim sPayType As String
@@ -60,8 +60,13 @@ Module WriteBGMax
 
         Try
             ' Reset on every call, so the closing records are written only when this call produced
-            ' at least one 20 record.
+            ' at least one 20 or 21 record.
             nFileNoRecords = 0
+            nFileNoAvdragsRecords = 0
+            nFileNoExtraRefRecords = 0
+            nNoOfInsattningsposter = 0
+            nBatchSumAmount = 0
+            nBatchNoRecords = 0
 
             ' Start values that differ from real payment data, so the first payment is treated as
             ' a change of account, date and currency.
@@ -194,10 +199,6 @@ Module WriteBGMax
                                     ' sI_Account_Profile normally send the first selected payment
                                     ' through this branch.
                                     If sDate <> oPayment.DATE_Payment Or sCurrency <> oPayment.MON_TransferCurrency Or (sSpecial <> "DRANONEX_INCOMING" And sI_Account_Profile <> oPayment.I_Account) Then
-                                        sCurrency = oPayment.MON_TransferCurrency
-                                        sI_Account_Profile = oPayment.I_Account
-                                        sDate = oPayment.DATE_Payment
-                                        bOpeningBatch = False
                                         ' nBatchNoRecords counts invoice records written since the
                                         ' last 05 record, so a 15 deposit record is written only
                                         ' when the previous group received records.
@@ -207,17 +208,22 @@ Module WriteBGMax
                                             'Add the data to the textstream
                                             oTrFile.WriteLine(sLine)
                                         End If
-                                        ' On a new file nBatchNoRecords is zero here, so
-                                        ' bFileStartWritten alone triggers the first 05 record.
+                                        sCurrency = oPayment.MON_TransferCurrency
+                                        sI_Account_Profile = oPayment.I_Account
+                                        sDate = oPayment.DATE_Payment
+                                        bOpeningBatch = False
+                                        ' The first group of each call always opens with an 05
+                                        ' record.
                                         ' After that, a group opens with an 05 record only when
                                         ' the previous group had records.
-                                        If bFileStartWritten = False Or nBatchNoRecords > 0 Then
+                                        If Not bOpeningWrittenThisCall Or nBatchNoRecords > 0 Then
 
                                             sLine = WriteBGMaxOppningspost(oPayment)
                                             'Add the data to the textstream
                                             oTrFile.WriteLine(sLine)
                                             bOpeningBatch = True
                                             bFileStartWritten = True
+                                            bOpeningWrittenThisCall = True
                                         End If
                                     End If
                                     For Each oInvoice In oPayment.Invoices
@@ -232,7 +238,7 @@ Module WriteBGMax
                                             If Not EmptyString(oInvoice.Unique_Id) Then
                                                 oInvoice.Unique_Id = RemoveLeadingCharacters(oInvoice.Unique_Id, "0")
 
-                                                If oPayment.MON_InvoiceCurrency = "EUR" Then
+                                                If oPayment.MON_InvoiceCurrency = "EUR" AndAlso Not EmptyString(oInvoice.Unique_Id) Then
                                                     If Left(oInvoice.Unique_Id, 1) = "9" And (Len(oInvoice.Unique_Id) = 5 Or Len(oInvoice.Unique_Id) = 6) Then
                                                         ' do nothing
                                                     Else
@@ -347,7 +353,7 @@ Module WriteBGMax
             Next 'oBabel
 
             ' The last group still needs its 15 record before the 70 closing record.
-            If nFileNoRecords > 0 Then
+            If nFileNoRecords > 0 Or nFileNoAvdragsRecords > 0 Then
 
                 If nBatchNoRecords > 0 Then
 
@@ -479,9 +485,9 @@ Module WriteBGMax
         ' The last digit of the month plus day and hour makes 5 characters. Month 11 contributes
         ' 1.
         sReturnString = sReturnString & Right(Format(Now, "MM"), 1) & Format(Now, "ddHH")
-        sReturnString = sReturnString & PadLeft(Str(Math.Abs(nBatchSumAmount)), 18, "0")
+        sReturnString = sReturnString & PadLeft(Trim(Str(Math.Abs(nBatchSumAmount))), 18, "0")
         sReturnString = sReturnString & PadRight(sCurrency, 3, " ")
-        sReturnString = sReturnString & PadLeft(Str(Math.Abs(nBatchNoRecords)), 8, "0")
+        sReturnString = sReturnString & PadLeft(Trim(Str(Math.Abs(nBatchNoRecords))), 8, "0")
         sReturnString = sReturnString & Space(1)
 
         WriteBGMaxIsattningspost = sReturnString
@@ -527,6 +533,7 @@ Module WriteBGMax
             ' The reference is InvoiceNo when present, else Unique_Id with type 2, else the
             ' freetexts with a space before each one and type 3.
             sI_Text = oinvoice.InvoiceNo
+            sOCR_BGTypeString = "3" 'text
         Else
             If EmptyString(oinvoice.Unique_Id) Then
                 For Each oFreetext In oinvoice.Freetexts
@@ -545,7 +552,7 @@ Module WriteBGMax
 
         'Ending to sReturnString
         sReturnString = sReturnString & PadRight(sI_Text, 25, " ")
-        sReturnString = sReturnString & PadLeft(Str(Math.Abs(oinvoice.MON_InvoiceAmount)), 18, "0")
+        sReturnString = sReturnString & PadLeft(Trim(Str(Math.Abs(oinvoice.MON_InvoiceAmount))), 18, "0")
         'Add Ledger 3 (Ledger 1 = Insskottningstidpunkt) to OCR_BGTypeString
         ' Ledger 1 = Insättare
         ' Ledger 2 = Uppdragets insättningsref.
@@ -556,7 +563,7 @@ Module WriteBGMax
         sReturnString = sReturnString & "1" 'Löpnr
         ' Ledger 1 = Insskottningstidpunkt - på formen MMDDhhmmssff, där MM anger månad,
         '   DD dag, hh tim, mm min, ss sek och ff hundradels sekund.
-        sReturnString = sReturnString & Format(Now, "MMddhhmmssff") 'Ska det vara samma datum som på betalningen ?
+        sReturnString = sReturnString & Format(Now, "MMddHHmmssff") 'Ska det vara samma datum som på betalningen ?
         ' Ledger 2 = Status - 0 om Insättningen är godkänd.
         sReturnString = sReturnString & "0"
         sReturnString = sReturnString & Space(10) 'Filler
