@@ -163,11 +163,13 @@ Module WriteBankDataDK
                             Next oPayment
                         End If
                     Next oBatch
-                    sLine = WriteBankdata_Slut()
-                    oFile.WriteLine(sLine)
 
                 End If
             Next oBabelFile
+            If bFileStartWritten Then
+                sLine = WriteBankdata_Slut()
+                oFile.WriteLine(sLine)
+            End If
 
         Catch ex As Exception
 
