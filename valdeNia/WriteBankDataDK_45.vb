@@ -73,7 +73,7 @@ Module WriteBankDataDK_45
                     ' The file number is put in front of every dot in the name, so "pay.csv" with
                     ' file 1 gives "pay1.csv". Trim$ removes the leading space Str puts before
                     ' positive numbers.
-                    sFilenameJustForUs = Replace(sFilename, ".", Trim$(Str(iFileCounter)) & ".")
+                    sFilenameJustForUs = Path.Combine(Path.GetDirectoryName(sFilename), Replace(Path.GetFileName(sFilename), ".", Trim$(Str(iFileCounter)) & "."))
                 Else
                     sFilenameJustForUs = sFilename
                 End If
@@ -175,7 +175,7 @@ Module WriteBankDataDK_45
                                             oFile.Close()
                                             iFileCounter = iFileCounter + 1
                                             iPostCounter = 1
-                                            sFilenameJustForUs = Replace(sFilename, ".", Trim$(Str(iFileCounter)) & ".")
+                                            sFilenameJustForUs = Path.Combine(Path.GetDirectoryName(sFilename), Replace(Path.GetFileName(sFilename), ".", Trim$(Str(iFileCounter)) & "."))
                                             oFile = oFs.OpenTextFile(sFilenameJustForUs, Scripting.IOMode.ForAppending, True)
                                             bFileStartWritten = False
                                             If Not bFileStartWritten Then
@@ -235,6 +235,7 @@ Module WriteBankDataDK_45
                                             ' same holds for the PayCode test and the account and
                                             ' reference matches.
                                             If oPayment.PayType <> "I" Then
+                                                sFreetext = BuildDomesticFreetext(oPayment)
                                                 sLine = WriteBankdata_Indland(oPayment, sFreetext)
                                                 oFile.WriteLine(sLine)
                                                 oPayment.Exported = True
@@ -389,8 +390,8 @@ Module WriteBankDataDK_45
         Dim iCounter As Integer
         Dim dTotalAmount As Double
         ' The passed-in text is not used. It is cleared and rebuilt from the unexported invoices'
-        ' freetexts, joined with no separator and with no 35-character cut, so the advice text
-        ' here can differ from the caller's space-joined text.
+        ' freetexts, joined with no separator and with no 35-character cut, the same text the
+        ' caller builds with BuildDomesticFreetext for the advice lines.
         sFreetext = ""
         '01
         sLine = """IB030202000005"","
@@ -446,6 +447,7 @@ Module WriteBankDataDK_45
 
         If oPayment.Cheque > 2 Then
             sLine = sLine & """2"","
+            sLine = sLine & """" & vb_Utils.PadRight("", 35, " ") & ""","
             '141029
         ElseIf oPayment.PayCode = "404" Or oPayment.Priority Then
             ' PayCode 404 or a priority payment writes type 3 with an empty text field.
@@ -546,10 +548,30 @@ Module WriteBankDataDK_45
 
     End Function
 
+    Private Function BuildDomesticFreetext(ByVal oPayment As Payment) As String
+        Dim oInvoice As Invoice
+        Dim oFreetext As Freetext
+        Dim sText As String = ""
+        For Each oInvoice In oPayment.Invoices
+            If Not oInvoice.Exported Then
+                For Each oFreetext In oInvoice.Freetexts
+                    sText = sText & oFreetext.Text
+                Next oFreetext
+            End If
+        Next oInvoice
+        Return sText
+    End Function
+
     Public Function WriteBankdata_Udland(ByRef oPayment As Payment, ByVal sFreetext As String) As String
 
         Dim sLine As String
         Dim iCounter As Short
+        Dim sStatebankCode As String = ""
+        Dim sStatebankText As String = ""
+        If oPayment.Invoices.Count > 0 Then
+            sStatebankCode = oPayment.Invoices.Item(1).STATEBANK_Code
+            sStatebankText = oPayment.Invoices.Item(1).STATEBANK_Text
+        End If
 
         ' Like WriteBankdata_OwnAccount, uses the payment's MON_InvoiceAmount rather than a sum
         ' over invoices.
@@ -605,7 +627,7 @@ Module WriteBankDataDK_45
             sLine = sLine & """" & """" & ","
         End If
         '18 Bankens identifikationskode
-        sLine = sLine & """" & vb_Utils.PadRight(Left(oPayment.Invoices.Item(1).STATEBANK_Code, 4), 4, " ") & ""","
+        sLine = sLine & """" & vb_Utils.PadRight(Left(sStatebankCode, 4), 4, " ") & ""","
         '19 Bankens filial, rutes ikke videre til Nationalbanken
 
 
@@ -613,18 +635,18 @@ Module WriteBankDataDK_45
         '20 Bankens landekode
         sLine = sLine & """" & vb_Utils.PadRight(Left(oPayment.E_CountryCode, 2), 2, " ") & ""","
         '21 Statistikoplysning efter nationalbankens bestemmelser
-        sLine = sLine & """" & vb_Utils.PadRight(Left(oPayment.Invoices.Item(1).STATEBANK_Text, 75), 75, " ") & ""","
+        sLine = sLine & """" & vb_Utils.PadRight(Left(sStatebankText, 75), 75, " ") & ""","
 
 
         ' STATEBANK_Text of the first invoice is spread over three 75-character fields, characters
         ' 1-75, 76-150 and 151-225; anything beyond 225 is dropped.
-        If Len(oPayment.Invoices.Item(1).STATEBANK_Text) > 75 Then
-            sLine = sLine & """" & vb_Utils.PadRight(Mid(oPayment.Invoices.Item(1).STATEBANK_Text, 76, 75), 75, " ") & ""","
+        If Len(sStatebankText) > 75 Then
+            sLine = sLine & """" & vb_Utils.PadRight(Mid(sStatebankText, 76, 75), 75, " ") & ""","
         Else
             sLine = sLine & """" & Space(75) & ""","
         End If
-        If Len(oPayment.Invoices.Item(1).STATEBANK_Text) > 150 Then
-            sLine = sLine & """" & vb_Utils.PadRight(Mid(oPayment.Invoices.Item(1).STATEBANK_Text, 151, 75), 75, " ") & ""","
+        If Len(sStatebankText) > 150 Then
+            sLine = sLine & """" & vb_Utils.PadRight(Mid(sStatebankText, 151, 75), 75, " ") & ""","
         Else
             sLine = sLine & """" & Space(75) & ""","
         End If
