@@ -187,6 +187,7 @@ Module WriteBols
             Next oBabelFile
 
             ' ---- batch end
+            If bWriteBolsFile Then
             sLine = WriteBOLSBatchEnd()
             a.WriteLine(sLine)
 
@@ -206,6 +207,7 @@ Module WriteBols
                 a.WriteLine(sLine)
             End If
             ' ------------------------
+            End If
 
             WriteBolsFile = True
 
@@ -275,7 +277,7 @@ Module WriteBols
         If sSpecial = "SGBOLS" Then
             WriteBOLSBatchStart = WriteBOLSBatchStart & "8601"
         Else
-            If EmptyString(oBatch.I_Branch) Then
+            If Not EmptyString(oBatch.I_Branch) Then
                 WriteBOLSBatchStart = WriteBOLSBatchStart & PadLeft(Left(oBatch.I_Branch, 4), 4, "0")
             Else
                 WriteBOLSBatchStart = WriteBOLSBatchStart & PadRight(oBatch.VB_Profile.AdditionalNo, 4, "0")
@@ -375,6 +377,7 @@ Module WriteBols
         ' In this variant only payment lines raise iSequenceNo, so the closing line reports how
         ' many payment lines were written.
         iSequenceNo = 0
+        nFileAmount = 0
 
         On Error GoTo errWriteQUANERIA_BOLSExport
 
