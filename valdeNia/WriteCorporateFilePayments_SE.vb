@@ -64,6 +64,7 @@ Module WriteCorporateFilePayments_SE
         Dim sInvoiceCurrency, sTransferCurrency As String
 
         Dim bFileHasNegativeAmounts As Boolean
+        Dim sSectionStatus As String = ""
 		
 		Try
 			
@@ -96,6 +97,7 @@ Module WriteCorporateFilePayments_SE
                         If oBatch.Payments.Count > 0 Then
                             sLocalErrorCode = "120"
 
+                            bExportoBatch = False
                             If oBatch.BatchContainsPaymentsAccordingToQualifiers(iFormat_ID, bMultiFiles, sClientNo, 0, True, sOwnRef) Then
                                 bExportoBatch = True
                             End If
@@ -166,10 +168,10 @@ Module WriteCorporateFilePayments_SE
                                                     ' header is written, because the header writers set
                                                     ' iPayNumber and nFileSumAmount back to zero. The
                                                     ' trailer type follows the status code of the
-                                                    ' payment that starts the new section.
+                                                    ' payment that opened the previous section.
                                                     If iPayNumber > 0 Then
                                                         ' Må legge til avslutningspost
-                                                        If oPayment.StatusCode = "00" Then
+                                                        If sSectionStatus = "00" Then
                                                             sLine = WriteAvslutningspost_MT00()
                                                             ' skriv til fil:
                                                             oFile.WriteLine(sLine)
@@ -181,6 +183,8 @@ Module WriteCorporateFilePayments_SE
 
 
                                                     End If
+
+                                                    sSectionStatus = oPayment.StatusCode
 
                                                     ' An own account in IBAN form, or status code 02,
                                                     ' gets the MH01 layout; all others get MH00.
@@ -561,7 +565,7 @@ Module WriteCorporateFilePayments_SE
         If EmptyString(oPayment.MON_AccountCurrency) Then
             oPayment.MON_AccountCurrency = "SEK"
         End If
-        sLine = sLine & oPayment.MON_TransferCurrency
+        sLine = sLine & oPayment.MON_AccountCurrency
         ' 57-80 Blankt
         sLine = sLine & Space(24)
 
