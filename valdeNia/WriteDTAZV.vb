@@ -155,6 +155,7 @@ Module WriteDTAZV
                                     'The criterias are:
                                     'a) FilenameOut_ID = FilenameOut_ID && Exported = False
                                     '-------------------------------------------------------
+                                    bExportoPayment = False
                                     If oPayment.VB_FilenameOut_ID = iFormat_ID And oPayment.Exported = False Then
                                         If Not bMultiFiles Then
                                             bExportoPayment = True
@@ -284,9 +285,11 @@ Module WriteDTAZV
                     End If
                     ' Stores the sequence number of the last header on the profile and marks the
                     ' profile and file setup as changed.
-                    oBabel.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = nSequenceNoTotal
-                    oBabel.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
-                    oBabel.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.SeqNoChange
+                    If bFileAlreadyOpened Then
+                        oBabel.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = nSequenceNoTotal
+                        oBabel.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
+                        oBabel.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.SeqNoChange
+                    End If
                 Next oBabel
                 ' No trailer is written when this pass exported nothing, and then no header was
                 ' written either.
@@ -446,7 +449,7 @@ Module WriteDTAZV
                 bCorrectName_Adress = False
             Else
                 If Not EmptyString(oPayment.BANK_BranchNo) Then
-                    If oPayment.BANK_BranchNo = 4 Then
+                    If oPayment.BANK_BranchType = BabelFiles.BankBranchType.Bankleitzahl Then
                         sLine = sLine & PadRight("///" & Trim(UCase(oPayment.BANK_BranchNo)), 11, " ")
                         bCorrectName_Adress = False
                     Else
