@@ -133,7 +133,7 @@ Module WriteDanskeBankTeleService
                                         ' "1234.56". The format has no thousands separator, so the
                                         ' replace only forces a dot as the decimal sign whatever
                                         ' the regional settings.
-                                        sLine = sLine & Replace(VB6.Format(oPayment.Invoices.Item(1).MON_InvoiceAmount / 100, "####0.00"), ",", ".") & "," '6
+                                        sLine = sLine & Replace(VB6.Format(oPayment.MON_InvoiceAmount / 100, "####0.00"), ",", ".") & "," '6
                                     Else
                                         ' ikke kredittnota
                                         sLine = sLine & PadLeft(Mid(oPayment.REF_Own, 3), 19, "0") & "," '5
