@@ -306,7 +306,7 @@ Module WriteDanskebankLokaleDanske
                                             Dim sE_Name As String = Trim(Left(oPayment.E_Name, 35))
                                             Dim nAmount As Double
                                             Dim sDate As String
-                                            sOwnRef = Trim(Left(oPayment.REF_Own, 20))
+                                            Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
                                             Dim iInvCounter As Integer
                                             ' One CMBO line is written per invoice not yet
                                             ' exported. Invoices.Item is indexed from 1 here.
@@ -462,7 +462,6 @@ Module WriteDanskebankLokaleDanske
                                                             If nFreetexts > 67 Then Exit For
                                                             sLine = sLine & """" & Trim(Left(oFreetext.Text, 35)) & ""","
                                                         Next oFreetext
-                                                        If nFreetexts > 67 Then Exit For
                                                     End If
 
                                                     If Len(sLine) > 0 Then
@@ -550,7 +549,11 @@ Module WriteDanskebankLokaleDanske
                                                     ' 27.04.06 - handle no freetext article
                                                     If oInvoice.Freetexts.Count < 5 Then
                                                         'SRI - Supplementary Remit Info
-                                                        sLine = sLine & """" & Trim(oInvoice.Freetexts.Item(1).Text) & ""","
+                                                        If oInvoice.Freetexts.Count > 0 Then
+                                                            sLine = sLine & """" & Trim(oInvoice.Freetexts.Item(1).Text) & ""","
+                                                        Else
+                                                            sLine = sLine & """" & "" & ""","
+                                                        End If
                                                         ' With fewer than five texts, each text gets its own
                                                         ' column. Missing ones are sent empty so there are
                                                         ' always four columns.
@@ -856,11 +859,14 @@ Module WriteDanskebankLokaleDanske
 
                             For Each oPayment In oBatch.Payments
                                 bExportoBabel = False
-                                ' Only the format ID is tested here. In multi-file mode, every
-                                ' payment of a selected batch is written whatever its account and
-                                ' reference.
+                                ' Exported is not tested here. In multi-file mode, account and
+                                ' reference must also match.
                                 If oPayment.VB_FilenameOut_ID = iFormat_ID Then
-                                    bExportoBabel = True
+                                    If Not bMultiFiles Then
+                                        bExportoBabel = True
+                                    ElseIf oPayment.I_Account = sI_Account And oPayment.REF_Own = sOwnRef Then
+                                        bExportoBabel = True
+                                    End If
                                 End If
                                 If bExportoBabel Then
 
@@ -1077,7 +1083,7 @@ Module WriteDanskebankLokaleDanske
                                         sI_AccountNo = Trim(oPayment.I_Account)
                                         sE_AccountNo = Trim(oPayment.E_Account)
                                         sE_Name = Trim(Left(oPayment.E_Name, 35))
-                                        sOwnRef = Trim(Left(oPayment.REF_Own, 20))
+                                        Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
 
                                         For iInvCounter = 1 To oPayment.Invoices.Count
 
@@ -1094,12 +1100,12 @@ Module WriteDanskebankLokaleDanske
 
 
                                                 If Not IsNumeric(Left$(sE_AccountNo, 2)) Then
-                                                    If Len(sE_AccountNo) < 14 Then
-                                                        ' An account starting with a non-digit and shorter
-                                                        ' than 14 characters is padded with zeros after the
+                                                    If Len(sE_AccountNo) < 14 And Len(sE_AccountNo) >= 4 Then
+                                                        ' An account starting with a non-digit and 4 to 13
+                                                        ' characters long is padded with zeros after the
                                                         ' fourth character to 14. DK1234567 becomes
-                                                        ' DK120000034567. Unlike CMBO, there is no lower
-                                                        ' length bound here.
+                                                        ' DK120000034567. Unlike CMBO, accounts of four and
+                                                        ' five characters are padded too.
                                                         sE_AccountNo = Left$(sE_AccountNo, 4) & New String("0"c, (14 - (sE_AccountNo.Length))) & Right$(sE_AccountNo, Len(sE_AccountNo) - 4)
                                                     End If
                                                 End If
@@ -1219,7 +1225,6 @@ Module WriteDanskebankLokaleDanske
                                                             If nFreetexts > 38 Then Exit For
                                                             sLine = sLine & """" & Trim(Left(oFreetext.Text, 35)) & ""","
                                                         Next oFreetext
-                                                        If nFreetexts > 38 Then Exit For
 
                                                     End If
 
@@ -1497,7 +1502,6 @@ Module WriteDanskebankLokaleDanske
                                                             If nFreetexts > 56 Then Exit For
                                                             sLine = sLine & """" & Trim(Left(oFreetext.Text, 35)) & ""","
                                                         Next oFreetext
-                                                        If nFreetexts > 56 Then Exit For
                                                     End If
                                                 Else
                                                     nFreetexts = 27
@@ -1592,6 +1596,7 @@ Module WriteDanskebankLokaleDanske
         ' Opened for appending with the system's default ANSI code page. Existing content is kept
         ' and new records go after it.
         oStream = New StreamWriter(sFilenameOut, True, System.Text.Encoding.Default)
+        Try
 
         For Each oBabelFile In oBabelFiles
             bFoundOne = False
@@ -1768,7 +1773,7 @@ Module WriteDanskebankLokaleDanske
                                     ' The amount goes in as CStr of the stored value, left-filled
                                     ' with zeros to 15 characters. 12345 becomes 000000000012345.
                                     ' The value is expected in minor units with no decimal part.
-                                    sLine = sLine & PadLeft(CStr(oPayment.MON_InvoiceAmount), 15, "0") ' DEBEL
+                                    sLine = sLine & PadLeft(CStr(oInvoice.MON_InvoiceAmount), 15, "0") ' DEBEL
                                     sLine = sLine & "000000000000000" ' 63
                                     sLine = sLine & "      " ' 64
                                     sLine = sLine & "000" ' 65
@@ -1827,6 +1832,13 @@ Module WriteDanskebankLokaleDanske
             oStream.Close()
             oStream = Nothing
         End If
+
+        Finally
+            If Not oStream Is Nothing Then
+                oStream.Close()
+                oStream = Nothing
+            End If
+        End Try
 
         Return True
 
