@@ -634,6 +634,7 @@ Module WriteDatabase
                                                 ' replaced here.
                                                 sSQL_P_Add_Parameters = Replace(sSQL_P_Add_Parameters, "BB_CustomerNo", EscapeSqlText(Trim(oInvoice.CustomerNo)), , , CompareMethod.Text)
                                                 sSQL_P_Add_Parameters = Replace(sSQL_P_Add_Parameters, "BB_InvoiceNo", EscapeSqlText(Trim(oInvoice.InvoiceNo)), , , CompareMethod.Text)
+                                                sSQL_P_Add_Parameters = Replace(sSQL_P_Add_Parameters, "BB_InvoiceIdentifier", EscapeSqlText(Trim(oInvoice.InvoiceNo)), , , CompareMethod.Text)
                                                 sSQL_P_Add_Parameters = Replace(sSQL_P_Add_Parameters, "BB_Currency", EscapeSqlText(Trim(oPayment.MON_InvoiceCurrency)), , , CompareMethod.Text)
                                                 sSQL_P_Add_Parameters = Replace(sSQL_P_Add_Parameters, "BB_Amount", ConvertFromAmountToString(CDbl(oInvoice.MON_InvoiceAmount), "", "."), , , CompareMethod.Text)
                                                 sSQL_P_Add_Parameters = Replace(sSQL_P_Add_Parameters, "BB_ValueDate", EscapeSqlText(oPayment.DATE_Value), , , CompareMethod.Text)
