@@ -432,6 +432,7 @@ Module WriteDravobex
                                                     While bContinue
                                                         If iPaymentIndex <= oBatch.Payments.Count Then
                                                             oMassPayment = oBatch.Payments.Item(iPaymentIndex)
+                                                            bExportMassPayment = False
 
                                                             If oMassPayment.VB_FilenameOut_ID = iFormat_ID And (oMassPayment.PayType = "S" Or oMassPayment.PayType = "M") Then
                                                                 If oMassPayment.I_Account = sI_Account Then
@@ -492,7 +493,7 @@ Module WriteDravobex
                                                 If oInvoice.MATCH_Final Then
                                                     nInvoiceCounter = nInvoiceCounter + 1
 
-                                                    If oPayment.PayType = "I" Or oBatch.Payments.Item(1).PayType = "D" Or oBatch.Payments.Item(1).PayType = "M" Then
+                                                    If oPayment.PayType = "I" Or oBatch.Payments.Item(1).PayType = "D" Then
                                                         sLine = WriteBETFOR04(oPayment.I_Account, oInvoice, nInvoiceCounter, nSequenceNoTotal, sCompanyNo, oPayment, sGLAccount, sSpecial)
                                                         bLineWritten = WriteLine_Renamed(sLine, nNoOfBETFOR, nSequenceNoTotal)
                                                     ElseIf oPayment.PayType = "M" Or oPayment.PayType = "S" Then
@@ -519,7 +520,10 @@ Module WriteDravobex
                                                                 iCounter = 1
                                                             End If
                                                             If Val(oPayment.StatusCode) > 99 Then
-                                                                If Val(CStr(oBabelFile.BankByCode)) = 47001 Then
+                                                                ' For bank code 47001 an invoice with neither freetext
+                                                                ' nor Unique_Id gets no record; others are written below.
+                                                                If Val(CStr(oBabelFile.BankByCode)) = 47001 And oInvoice.Freetexts.Count = 0 And oInvoice.Unique_Id = "" Then
+                                                                    Exit Do
                                                                 Else
                                                                     ' In this branch a status above 99 is replaced on
                                                                     ' the payment itself, with 02 for files from the
@@ -1431,9 +1435,9 @@ Module WriteDravobex
             ' A cancelled payment also rewrites characters 4 and 5, the status in the application
             ' header, to 02 or 00 depending on the file's source.
             If bFileFromBank Then
-                sReturnString = Left$(sReturnString, 3) & "02" & Mid$(sReturnString, 7)
+                sReturnString = Left$(sReturnString, 3) & "02" & Mid$(sReturnString, 6)
             Else
-                sReturnString = Left$(sReturnString, 3) & "00" & Mid$(sReturnString, 7)
+                sReturnString = Left$(sReturnString, 3) & "00" & Mid$(sReturnString, 6)
             End If
         Else
             sReturnString = sReturnString & Space(1)
@@ -2067,6 +2071,7 @@ Module WriteDravobex
                         If oBatch.VB_ProfileInUse Then
                             Select Case oBatch.VB_Profile.FileSetups(iFormat_ID).SeqnoType
                                 Case BabelFiles.SeqnoType.PerFilesetup
+                                    nSequenceNoTotal = oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal
                                     oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = nSequenceNoTotal
                                     oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
                                     oBatch.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.SeqNoChange
