@@ -43,8 +43,8 @@ Module WriteErhvervsGiro
             oTStream = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForAppending, True)
 
             bExportoBabel = False
-            ' This flag is True until the first 10 record of the run is written. Later groups are
-            ' opened by the change test on each payment.
+            ' This flag is True until the first 10 record of each exported file is written. Later
+            ' groups within a file are opened by the change test on each payment.
             bFileStartWritten = True
             lNoOfTransactions = 0
             lSeqNoTotal = 0
@@ -197,6 +197,9 @@ Module WriteErhvervsGiro
                                             '16.02.2010
                                             sLine = WriteRecord10(sI_Account, bEuroAccount, oPayment.ERA_ExchRateAgreed, oPayment.ERA_DealMadeWith, oPayment.MON_TransferCurrency, sFilenameOut)
                                             oTStream.WriteLine(sLine)
+                                            sOldRate = oPayment.ERA_ExchRateAgreed
+                                            sOldI_Account = oPayment.I_Account
+                                            ssOldCurrency = oPayment.MON_TransferCurrency
 
                                             lSeqNoTotal = lSeqNoTotal + 1
 
@@ -247,6 +250,7 @@ Module WriteErhvervsGiro
                                                 '------------------
                                                 sLine = WriteRecord31(lNoOfTransactions, oPayment, oInvoice, oBabelFile.FilenameIn)
                                                 oTStream.WriteLine(sLine)
+                                                lSeqNoTotal = lSeqNoTotal + 1
 
                                                 ' Record 31 holds the first 70 characters of the
                                                 ' central-bank text, and record 32 holds characters
@@ -329,15 +333,18 @@ Module WriteErhvervsGiro
                     End If
                 End If
 
-                ' This runs for every BabelFile the loop visits, after the If blocks. The counter
+                ' This runs for each BabelFile with matching payments, after the If blocks. The counter
                 ' is increased first, so the trailer counts itself: header 1, record 20 gives 2,
                 ' record 30 gives 3, and the trailer gives 4.
+                If oBabelFile.VB_FilenameInNo = iFilenameInNo And bExportoBabel Then
                 lSeqNoTotal = lSeqNoTotal + 1
                 sLine = WriteRecord99(bEuroAccount, sI_Account, lSeqNoTotal, lNoOfSubTransactions, lNoOfSubAmount)
                 oTStream.WriteLine(sLine)
                 lNoOfSubTransactions = 0
                 lSeqNoTotal = 0
                 lNoOfSubAmount = 0
+                bFileStartWritten = True
+                End If
 
 
             Next oBabelFile
@@ -412,12 +419,9 @@ Module WriteErhvervsGiro
                 Err.Raise(35008, , LRS(35008) & vbCrLf & LRS(35004, "Erhvervsgiro") & vbCrLf & LRS(35005, sFilenameOut) & vbCrLf & vbCrLf & LRS(10017))
                 bMissingValues = True
             Else
-                ' The integer part is padded to 5 digits. The fraction is written as CStr gives
-                ' it, leading 0 and current-culture decimal separator included, right-padded with
-                ' zeros. A rate of 7.5 gives "00007" and then "0.500000", or "0,500000" under a
-                ' comma culture.
-                sReturnString = sReturnString & vb_Utils.PadLeft(CStr(Int(nAgreedRate)), 5, "0") 'Helt tall, null hvis kurs settes til 1 for FIN
-                sReturnString = sReturnString & vb_Utils.PadRight(CStr(nAgreedRate - Int(nAgreedRate)), 8, "0") 'Desimalpos, null hvis kurs settes til 1 for FIN
+                ' The integer part is padded to 5 digits and the fraction is written as 8 digits
+                ' without a separator. A rate of 7.5 gives "00007" and then "50000000".
+                sReturnString = sReturnString & Replace(nAgreedRate.ToString("00000.00000000", System.Globalization.CultureInfo.InvariantCulture), ".", "") 'Helt tall og desimalpos, null hvis kurs settes til 1 for FIN
                 sReturnString = sReturnString & vb_Utils.PadLeft(sContractNo, 16, "0")  '61-69  avtalenummer
 
             End If
