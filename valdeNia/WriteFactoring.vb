@@ -178,7 +178,7 @@ Module WriteFactoring
                                             sLine = sLine & Mid(oPayment.DATE_Value, 3) 'YYMMDD
 
                                             '(fakturert) Beløp med for-og etterkomma : 48
-                                            sLine = sLine & PadLeft(Math.Abs(oPayment.MON_InvoiceAmount), 11, "0")
+                                            sLine = sLine & PadLeft(Math.Abs(oInvoice.MON_InvoiceAmount), 11, "0")
 
                                             'Kr.type : 49
                                             If oInvoice.MON_InvoiceAmount > 0 Then
@@ -328,6 +328,7 @@ Module WriteFactoring
         Dim sTelepayFilename As String
         Dim sBackupPath As String
         Dim aCustomersWritten() As String
+        Dim bCustomerWritten As Boolean
         Dim lCounter As Long
         Dim iTelepayFileCounter As Integer = 0
         Dim bFileInUse As Boolean = True 'Intialized to True because the test when write to TelePayFile is made on first level in these factoring-exports.
@@ -424,9 +425,11 @@ Module WriteFactoring
                                 If bExportThisPayment And Not oPayment.OmitExport Then
 
                                     ' Check if oPayment.Invoices(1).CustomerNo is already written in kundefil.
+                                    bCustomerWritten = False
                                     If Not Array_IsEmpty(aCustomersWritten) Then
-                                        For lCounter = 0 To UBound(aCustomersWritten) - 1
+                                        For lCounter = 0 To UBound(aCustomersWritten)
                                             If oPayment.Invoices(1).CustomerNo = aCustomersWritten(lCounter) Then
+                                                bCustomerWritten = True
                                                 Exit For
                                             End If
                                         Next lCounter
@@ -434,7 +437,7 @@ Module WriteFactoring
 
                                     ' Only PayCode 710 produces a customer line. Exported stops
                                     ' the same payment being written again later in this call.
-                                    If oPayment.PayCode = 710 And Not oPayment.Exported Then
+                                    If oPayment.PayCode = 710 And Not oPayment.Exported And Not bCustomerWritten Then
                                         bFileInUse = False
                                         lCounterTotal = lCounterTotal + 1
                                         'FIX: KUNDEFIL
@@ -539,8 +542,12 @@ Module WriteFactoring
                                             aCustomersWritten(0) = oPayment.Invoices(1).CustomerNo
                                         Else
                                             ReDim Preserve aCustomersWritten(UBound(aCustomersWritten) + 1)
+                                            aCustomersWritten(UBound(aCustomersWritten)) = oPayment.Invoices(1).CustomerNo
                                         End If
 
+                                    ElseIf oPayment.PayCode = 710 And bCustomerWritten Then
+                                        ' The customer's line is already written.
+                                        oPayment.Exported = True
                                     End If  ' If oPayment.PayCode = 710 And Not oPayment.Exported Then
 
                                 End If
