@@ -1213,6 +1213,12 @@ Module WriteFile
                                 bExportPayment = False
                                 If Not bMultiFiles Then
                                     bExportPayment = True
+                                    If Not bOrdreAdmin Then
+                                        If vb_Utils.IsOCR(oPayment.PayCode) Then
+                                            'Skip OCR-posts
+                                            bExportPayment = False
+                                        End If
+                                    End If
                                 Else
                                     If oPayment.I_Account = sI_Account Or EmptyString(sI_Account) Then
                                         If Len(oPayment.VB_ClientNo) > 0 Then
