@@ -19,7 +19,7 @@ Module WriteGiroDirekt
     ''' Writes every payment that matches iFormat_ID and is not cancelled. When bMultiFiles is set,
     ''' the payment must also match sI_Account and the own reference after "&amp;?". The file is
     ''' opened for appending and created if missing. A header is written when this call starts the
-    ''' file, a trailer is written at the end, and each written payment is marked exported.
+    ''' file, a trailer is written at the end once the file has a header, and each written payment is marked exported.
     ''' </summary>
     Function WriteGiroDirektFile(ByVal oBabelFiles As BabelFiles, ByVal bMultiFiles As Boolean, ByVal sFilenameOut As String, ByVal iFormat_ID As Integer, ByVal sI_Account As String, ByVal sOwnRef As String, ByVal sAdditionalID As String, ByVal sCompanyNo As String) As Boolean
         Dim oFs As Scripting.FileSystemObject
@@ -177,9 +177,8 @@ Module WriteGiroDirekt
                                     sOldnum = ""
                                     ' sOldnum is passed ByRef and comes back as the code PI00
                                     ' chose ("00" to "09"). The final Else branch in PI00 writes
-                                    ' "09" but leaves sOldnum as "". The name, address and
-                                    ' short-text rules keyed on "09" then do not apply to that
-                                    ' payment.
+                                    ' and returns "09". The name, address and short-text rules
+                                    ' keyed on "09" then apply to that payment as well.
                                     sLine = WriteGiroDirekt_PI00(oPayment, sOldnum)
                                     oFile.WriteLine(sLine)
 
@@ -295,8 +294,10 @@ Module WriteGiroDirekt
             Next oBabelFile
 
             'Write the endrecord
-            sLine = WriteGiroDirekt_MT00(oBabelFiles.Item(1), sAdditionalID, sCompanyNo)
-            oFile.WriteLine(sLine)
+            If bFileStartWritten Then
+                sLine = WriteGiroDirekt_MT00(oBabelFiles.Item(1), sAdditionalID, sCompanyNo)
+                oFile.WriteLine(sLine)
+            End If
 
         Catch exCamt As Exception
 
@@ -440,9 +441,9 @@ Module WriteGiroDirekt
         Dim sRecord As String
 
         ' Totals grow once per PI00 record, so the trailer's count is the number of payments
-        ' written. The sum adds the signed amount, while the amount field below is written with
-        ' Abs and carries no sign.
-        nFileSumAmount = nFileSumAmount + oPayment.MON_InvoiceAmount
+        ' written. The sum adds the absolute amount, matching the amount field below, which is
+        ' written with Abs and carries no sign.
+        nFileSumAmount = nFileSumAmount + System.Math.Abs(oPayment.MON_InvoiceAmount)
         nFileNoRecords = nFileNoRecords + 1
 
         ' 1 - 4           4               A               Identifikation, ”PI00”
@@ -563,6 +564,7 @@ Module WriteGiroDirekt
             End If
 
         Else
+            sTmp = "09"
             sRecord = sRecord & "09"
 
             If Len(oPayment.E_Account) > 8 Then
