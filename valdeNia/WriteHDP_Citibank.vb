@@ -213,7 +213,7 @@ Module WriteHDP_Citibank
                                                     ' last two digits, treating the amount as whole
                                                     ' hundredths: 12345 becomes "12345" and is written
                                                     ' as "123.45".
-                                                    t.WriteLine(Left(Trim(Str(oInvoice.MON_InvoiceAmount)), Len(Trim(Str(oInvoice.MON_InvoiceAmount))) - 2) & "." & Right(Trim(Str(oInvoice.MON_InvoiceAmount)), 2))
+                                                    t.WriteLine(Left(Trim(Str(oInvoice.MON_InvoiceAmount)), Math.Max(Len(Trim(Str(oInvoice.MON_InvoiceAmount))) - 2, 0)) & "." & Right("0" & Trim(Str(oInvoice.MON_InvoiceAmount)), 2))
                                                 Else
                                                     sString = LRS(35040)
                                                     sString = sString & vbCrLf & vbCrLf & LRS(35001, "") & oBabel.FilenameIn
@@ -332,7 +332,7 @@ Module WriteHDP_Citibank
                                                         t.WriteLine(Left(sTmp, 27))
                                                         If oInvoice.Freetexts.Count > 1 Then
                                                             sTmp = sTmp & " " & Trim(oInvoice.Freetexts(2).Text)
-                                                            sTmp = Mid(sTmp, Len(sTmp) - 27)
+                                                            sTmp = Mid(sTmp, 28)
                                                         Else
                                                             If Len(sTmp) = 27 Then
                                                                 sTmp = ""
