@@ -144,6 +144,9 @@ Partial Module WriteISO20022
 
                 For Each oBabel In oBabelFiles
                     If oBabel.VB_ProfileInUse Then
+                        If Not oDAL Is Nothing Then
+                            oDAL.Close()
+                        End If
                         oDAL = New DAL
                         oDAL.TypeOfDB = DAL.DatabaseType.BBDB
                         If Not oDAL.ConnectToDB() Then
@@ -568,7 +571,7 @@ Partial Module WriteISO20022
 
                                             'Check for currency
                                             If Len(sSourceAccount) <> 3 Then
-                                                Err.Raise(15144, "WriteISO_Camt_054_001_02", LRS(15145, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
+                                                Err.Raise(15145, "WriteISO_Camt_054_001_02", LRS(15145, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
                                             End If
 
                                             ' Once any payment gets this far, the file is kept,
@@ -740,6 +743,7 @@ Partial Module WriteISO20022
                                                     oIsoWriter.WriteEndElement()
 
                                                     bTxDtlsCreated = False
+                                                    bISOFirstNtry = True
                                                 End If
 
                                                 bNewNtfctn = False
@@ -919,7 +923,7 @@ Partial Module WriteISO20022
                                                 bCurrencyFound = False
 
                                                 If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                    sCurrency = oPayment.MON_InvoiceCurrency
+                                                    sCurrency = sSourceAccount
                                                 Else
                                                     sCurrency = oPayment.MON_InvoiceCurrency
                                                 End If
@@ -1364,7 +1368,7 @@ Partial Module WriteISO20022
 
                                                 'START Cd
                                                 oIsoWriter.WriteStartElement("Cd")
-                                                If IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                                If IsIBANNumber(oPayment.E_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                     oIsoWriter.WriteString("IBAN")
                                                 Else
                                                     oIsoWriter.WriteString("BBAN")
@@ -1550,7 +1554,7 @@ Partial Module WriteISO20022
                                                 'START Cd
                                                 oIsoWriter.WriteStartElement("Cd")
 
-                                                If IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                                If IsIBANNumber(oPayment.I_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                     oIsoWriter.WriteString("IBAN")
                                                 Else
                                                     oIsoWriter.WriteString("BBAN")
@@ -1609,6 +1613,14 @@ Partial Module WriteISO20022
                                                 'PstlAdr
                                                 oIsoWriter.WriteStartElement("PstlAdr")
 
+                                                If Not EmptyString(oPayment.BANK_CountryCode) Then
+                                                    'Ctry
+                                                    oIsoWriter.WriteStartElement("Ctry")
+                                                    oIsoWriter.WriteString(oPayment.BANK_CountryCode)
+                                                    'END Ctry
+                                                    oIsoWriter.WriteEndElement()
+                                                End If
+
                                                 If Not EmptyString(oPayment.BANK_Adr1) Then
                                                     'AdrLine
                                                     oIsoWriter.WriteStartElement("AdrLine")
@@ -1630,14 +1642,6 @@ Partial Module WriteISO20022
                                                     oIsoWriter.WriteStartElement("AdrLine")
                                                     oIsoWriter.WriteString(oPayment.BANK_Adr3)
                                                     'END AdrLine
-                                                    oIsoWriter.WriteEndElement()
-                                                End If
-
-                                                If Not EmptyString(oPayment.BANK_CountryCode) Then
-                                                    'Ctry
-                                                    oIsoWriter.WriteStartElement("Ctry")
-                                                    oIsoWriter.WriteString(oPayment.BANK_CountryCode)
-                                                    'END Ctry
                                                     oIsoWriter.WriteEndElement()
                                                 End If
 
