@@ -181,9 +181,10 @@ Partial Module WriteISO20022
                         sID = ""
 
                         ' Local time as yyyy-MM-ddTHH:mm:ss, with no zone offset.
-                        sID = Format(Now, "yyyy-MM-dd")
+                        Dim dNow As Date = Now
+                        sID = Format(dNow, "yyyy-MM-dd")
                         sID = sID & "T"
-                        sID = sID & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                        sID = sID & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                         oWriter.WriteStartElement("CreDtTm")
                         oWriter.WriteString(sID)
