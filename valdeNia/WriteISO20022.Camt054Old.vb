@@ -751,11 +751,8 @@ Partial Module WriteISO20022
                                         oWriter.WriteEndElement()
 
                                         'Amount
-                                        If oBatch.MON_InvoiceAmount > -0.000001 Then
-                                            ' Written only when the batch's MON_InvoiceAmount is
-                                            ' not negative. Otherwise the entry has no Amt element
-                                            ' and an AMOUNT error is added. The -0.000001 limit
-                                            ' lets tiny negative rounding residue count as zero.
+                                            ' Written for every entry, from the payment's own
+                                            ' amount, whatever the sign of the batch total.
                                             oWriter.WriteStartElement("Amt")
                                             oWriter.WriteStartAttribute("Ccy")
                                             ' The invoice currency is upper-cased only in this
@@ -778,9 +775,6 @@ Partial Module WriteISO20022
                                             'Add total amount
                                             dAmount2 = dAmount2 + oPayment.MON_TransferredAmount
                                             oWriter.WriteEndElement()
-                                        Else
-                                            Call AddToErrorArray("AMOUNT", LRS(35040, Nothing, Nothing, Nothing), "1")
-                                        End If
 
                                         oWriter.WriteStartElement("CdtDbtInd")
 
@@ -1287,7 +1281,7 @@ Partial Module WriteISO20022
                                             oWriter.WriteEndElement()
                                             oWriter.WriteStartElement("SchmeNm")
                                             oWriter.WriteStartElement("Cd")
-                                            If vb_Utils.IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                            If vb_Utils.IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
                                                 oWriter.WriteString("IBAN")
                                             Else
                                                 oWriter.WriteString("BBAN")
