@@ -538,7 +538,7 @@ Partial Module WriteISO20022
                                                 oXmlWriter.WriteStartElement("PmtInf")
 
                                                 sTxt = ""
-                                                If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
+                                                If Left(sSpecial, 16) = "VALROBEX_PAIN001" Then
                                                     ' Must include FileNumber
                                                     If EmptyString(oBatch.REF_Own) Then
                                                         sOwnRef = Right(ValidateISO20022Characters(oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString, ""), 35)
@@ -1711,6 +1711,7 @@ Partial Module WriteISO20022
                                                         ' become one AdrLine of 70 characters, and three
                                                         ' lines give 105 characters, split into lines of 70
                                                         ' and 35.
+                                                        sTxt = ""
                                                         If Not EmptyString(oPayment.E_Adr1) Then
                                                             sTxt = PadRight(oPayment.E_Adr1, 35, " ")
                                                         End If
