@@ -95,7 +95,7 @@ Partial Module WriteISO20022
         ' case, so pay types, currencies and account numbers match in any case. VALROBEX_PAIN001
         ' mode turns off validation and grouping, cuts over-long free text and re-encodes the file
         ' afterwards.
-        If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
+        If Left(sSpecial, 16) = "VALROBEX_PAIN001" Then
             bPAYMUL = True
             ' No validation
             eControlLevel = BabelFiles.ControlLevel.NoControl
@@ -424,7 +424,7 @@ Partial Module WriteISO20022
                                                 sTmp = ""
                                                 sTmp = Format(Now, "yyyy-MM-dd")
                                                 sTmp = sTmp & "T"
-                                                sTmp = sTmp & Format(Now, "hh:mm:ss")
+                                                sTmp = sTmp & Format(Now, "HH:mm:ss")
                                                 writer.WriteStartElement("CreDtTm")
                                                 writer.WriteString(sTmp)
                                                 writer.WriteEndElement()
@@ -488,7 +488,7 @@ Partial Module WriteISO20022
                                                 ' or the batch REF_Own with babel, batch and payment
                                                 ' indexes, keeping the last 35 characters so the
                                                 ' indexes survive.
-                                                If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
+                                                If Left(sSpecial, 16) = "VALROBEX_PAIN001" Then
                                                     If EmptyString(oBatch.REF_Own) Then
                                                         ' Create from date,BB-profile index,BB-batch index,BB-payment index
                                                         sTmp = Right(Format(Now, "yyMMddHHmmss") & "-" & ValidateISO20022Characters(oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString, ""), 35)
@@ -1125,7 +1125,6 @@ Partial Module WriteISO20022
                                                         End If
                                                     End If
                                                     writer.WriteStartElement("PstlAdr")
-                                                    writer.WriteString(ValidateISO20022Characters(Left(Trim(oPayment.BANK_Adr1), 140), ""))
                                                     If Not EmptyString(oPayment.BANK_CountryCode) Then
                                                         If eControlLevel = BabelFiles.ControlLevel.TightControl Then
                                                             If Not (Len(oPayment.BANK_CountryCode) = 2) Then
@@ -1136,6 +1135,9 @@ Partial Module WriteISO20022
                                                         writer.WriteString(oPayment.BANK_CountryCode)
                                                         writer.WriteEndElement()
                                                     End If
+                                                    writer.WriteStartElement("AdrLine")
+                                                    writer.WriteString(ValidateISO20022Characters(Left(Trim(oPayment.BANK_Adr1), 140), ""))
+                                                    writer.WriteEndElement()
                                                     writer.WriteEndElement()
                                                 End If
                                             End If
@@ -1400,12 +1402,13 @@ Partial Module WriteISO20022
                                                             writer.WriteEndElement()
                                                         Else
                                                             If oPayment.PayType = "I" Then
-                                                                If eControlLevel = BabelFiles.ControlLevel.NoControl Then
+                                                                If eControlLevel > 0 Then
                                                                     AddToErrorArray("BENEFICIARYCOUNTRY", LRS(15174), "1")
                                                                 End If
                                                             End If
                                                         End If
 
+                                                        sTmp = ""
                                                         If Not EmptyString(oPayment.E_Adr1) Then
                                                             sTmp = PadRight(oPayment.E_Adr1, 35, " ")
                                                         End If
@@ -1587,7 +1590,7 @@ Partial Module WriteISO20022
                                                                         AddToErrorArray("E_ACCOUNT", LRS(15176, sTmp, "14"), "1")
                                                                     End If
                                                                 Case BabelFiles.CountryName.Estonia
-                                                                    If Len(sTmp) < 4 And Len(sTmp) > 20 Then
+                                                                    If Len(sTmp) < 4 Or Len(sTmp) > 20 Then
                                                                         AddToErrorArray("E_ACCOUNT", LRS(15176, sTmp, "4", "20"), "1")
                                                                     End If
                                                                 Case BabelFiles.CountryName.Finland
@@ -2249,7 +2252,7 @@ Partial Module WriteISO20022
             ' In pain.001.001.03, GrpHdr runs MsgId, CreDtTm, NbOfTxs, then InitgPty, so NbOfTxs
             ' is inserted before InitgPty. No Grpg element is written in this function, so the
             ' lookup above always falls through to InitgPty.
-            wantedNode.InsertBefore(nodOrgId, nodAdd)
+            If Not wantedNode Is Nothing Then wantedNode.InsertBefore(nodOrgId, nodAdd)
 
             ' Find all PmtInf
             nodeList = ISO20022XMLDocument.SelectNodes("/Document/CstmrCdtTrfInitn/PmtInf")
@@ -2347,7 +2350,7 @@ Partial Module WriteISO20022
             End If
 
             ' Re-encode the characters of the file
-            If bConvertFinskaChar Then
+            If bConvertFinskaChar And bPaymentsExported Then
                 ' The written file is copied and the original deleted. EncodeFromFile then
                 ' rebuilds it from the copy using sFinskaISO2022, taken from PreJCL of the output
                 ' file setup at the last debtor lookup.
