@@ -188,9 +188,11 @@ Partial Module WriteISO20022
         Catch exThrown As System.Exception
 
             If Not oFile Is Nothing Then
+                oFile.Close()
                 oFile = Nothing
             End If
             If Not oTarget Is Nothing Then
+                oTarget.Close()
                 oTarget = Nothing
             End If
             If Not oFs Is Nothing Then
@@ -231,7 +233,7 @@ Partial Module WriteISO20022
         Dim oAttributeGroup As System.Xml.XmlElement
         Dim oAttributeItem As System.Xml.XmlElement
         Dim oFs As Scripting.FileSystemObject
-        Dim bValidateFile As Boolean
+        Dim bValidateFile As Boolean = True
 
         Try
 
@@ -262,6 +264,8 @@ Partial Module WriteISO20022
             oRoot.SetAttribute("xmlns:xsi", sPain002SchemaInstance)
             oRoot.SetAttribute("schemaLocation", sPain002SchemaInstance, "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02 pain.001.001.02.xsd")
 
+            oAttributeGroup = oExportXml.CreateElement("GrpHdr")
+            oLevel.AppendChild(oAttributeGroup)
             oAttributeGroup = oExportXml.SelectSingleNode("/Document/pain.001.001.02/GrpHdr")
             ' Grpg is the preferred insertion point, with InitgPty as the fallback. If neither
             ' exists, InsertBefore with Nothing appends at the end of GrpHdr.
@@ -414,6 +418,7 @@ Partial Module WriteISO20022
 
         'Vi rydder opp i aValidationError før validereing, slik at denne bare inneholder valideringsfeil fra dette XML-dokumentet
         aValidationError.Clear()
+        bValidationWarningExists = False
 
         Schemas.Add(sNameSpace, Schema)
 
@@ -468,7 +473,7 @@ Partial Module WriteISO20022
                 ' starts with "Error:" so it can be told apart from warnings in the joined text.
                 aValidationError.Add("Error: " & vbCrLf & "LineNo: " & (e.Exception.LineNumber).ToString & "      LinePos: " & e.Exception.LinePosition & vbCrLf & e.Message & vbCrLf)
             Case System.Xml.Schema.XmlSeverityType.Warning
-                bValidationWarningExists = False
+                bValidationWarningExists = True
                 aValidationError.Add("Warning: " & vbCrLf & "LineNo: " & (e.Exception.LineNumber).ToString & "      LinePos: " & e.Exception.LinePosition & vbCrLf & e.Message & vbCrLf)
         End Select
     End Sub
