@@ -321,6 +321,7 @@ Partial Module WriteISO20022
         Dim objReader As System.Xml.XmlReader
         ' This reads the file that Write_XML writes.
         objReader = New System.Xml.XmlTextReader("C:\test.xml")
+        Try
 
         Do While objReader.Read()
             Select Case objReader.NodeType
@@ -333,7 +334,9 @@ Partial Module WriteISO20022
                 Case System.Xml.XmlNodeType.Comment
             End Select
         Loop
-        objReader.Close()
+        Finally
+            objReader.Close()
+        End Try
         MsgBox("Done", MsgBoxStyle.Exclamation, "XML")
 
     End Sub
