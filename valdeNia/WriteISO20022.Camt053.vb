@@ -876,7 +876,7 @@ Partial Module WriteISO20022
 
 
                                                 If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                    sCustomerAccountCurrency = oPayment.MON_InvoiceCurrency
+                                                    sCustomerAccountCurrency = sStmtInf_Ccy
                                                 Else
                                                     sCustomerAccountCurrency = oPayment.MON_InvoiceCurrency
                                                 End If
@@ -1274,7 +1274,7 @@ Partial Module WriteISO20022
                                                     xmlW.WriteStartElement("Cd")
 
                                                     ' "IBAN" or "BBAN"
-                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") < 0 Then
                                                         xmlW.WriteString("IBAN")
                                                     Else
                                                         xmlW.WriteString("BBAN")
@@ -1395,7 +1395,7 @@ Partial Module WriteISO20022
                                                     xmlW.WriteStartElement("SchmeNm")
                                                     xmlW.WriteStartElement("Cd")
 
-                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") < 0 Then
                                                         xmlW.WriteString("IBAN")
                                                     Else
                                                         xmlW.WriteString("BBAN")
@@ -1689,7 +1689,7 @@ Partial Module WriteISO20022
                     ' application directory.
                     If RunTime() Then
                         If oFs.FileExists(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd") Then
-                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.054.001.02", sFILE_Name, False, Nothing)
+                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.053.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
 
