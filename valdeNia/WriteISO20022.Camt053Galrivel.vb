@@ -275,12 +275,12 @@ Partial Module WriteISO20022
                                                         Else
                                                             bExportLine = True
                                                         End If
-                                                    End If
-                                                    If sVB_I_Account <> "" Then
-                                                        If oPayment.I_Account = sVB_I_Account Then
-                                                            bExportLine = True
-                                                        Else
-                                                            bExportLine = False
+                                                        If sVB_I_Account <> "" Then
+                                                            If oPayment.I_Account = sVB_I_Account Then
+                                                                bExportLine = True
+                                                            Else
+                                                                bExportLine = False
+                                                            End If
                                                         End If
                                                     End If
                                                 End If
@@ -1689,7 +1689,7 @@ Partial Module WriteISO20022
                     'Validating the created file
                     If RunTime() Then
                         If oFs.FileExists(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd") Then
-                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.054.001.02", sFILE_Name_GLO, False, Nothing)
+                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.053.001.02", sFILE_Name_GLO, False, Nothing)
                         End If
                     End If
                     ' Validation errors, and also warnings, stop the export once validation is
