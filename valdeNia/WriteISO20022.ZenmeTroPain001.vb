@@ -95,7 +95,7 @@ Partial Module WriteISO20022
             ' CstmrCdtTrfInitn. This name must match the paths used for the totals below.
             If eBank = BabelFiles.Bank.DnBNOR_D Then
                 PaymentElement = xmldoc.CreateElement("CstmrCdtTrfInitn")
-            ElseIf eBank = BabelFiles.Bank.ZenmeTro Then
+            ElseIf eBank = BabelFiles.Bank.ZenmeTro Or eBank = BabelFiles.Bank.ZENMETRO_FI Then
                 '29/11/2012 - New format set 001.001.02:
                 '           - NbOfTxs
                 '           - CtrlSum
@@ -144,9 +144,11 @@ Partial Module WriteISO20022
                     Next oBatch
                     If bWriteNewPayment Then
 
-                        ' bIsInvoiceModePayment is never reset within this call.
+                        ' bIsInvoiceModePayment is set again for each file.
                         If oBabel.ImportFormat = BabelFiles.FileType.PAYMUL Then
                             bIsInvoiceModePayment = True
+                        Else
+                            bIsInvoiceModePayment = False
                         End If
 
                         'Changed 23.07.2012
@@ -779,8 +781,8 @@ Partial Module WriteISO20022
                                                     oWriter.WriteStartElement("InstrId")
                                                     sOwnRef = ""
                                                     ' A payment's own reference becomes InstrId only for
-                                                    ' PAYMUL imports. bIsInvoiceModePayment stays True
-                                                    ' for every later file in this call once it is set.
+                                                    ' PAYMUL imports. bIsInvoiceModePayment is set again
+                                                    ' for each file in this call.
                                                     If Len(oPayment.REF_Own) > 0 And bIsInvoiceModePayment Then
                                                         sOwnRef = Microsoft.VisualBasic.Right(ValidateISO20022Characters(Trim(oPayment.REF_Own), "PAYERSREFERENCE"), 35)
                                                     Else
