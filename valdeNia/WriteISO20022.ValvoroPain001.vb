@@ -165,6 +165,7 @@ Partial Module WriteISO20022
                             Next oPayment
 
                             If bExportoBatch Then
+                                lPaymentCounter = 0
 
                                 ' The batch is written in repeated passes. Each pass lets the
                                 ' grouping mark one set of identical payments, writes only those,
@@ -181,7 +182,6 @@ Partial Module WriteISO20022
                                     ' SpecialMark test below. The header fields of the new PmtInf
                                     ' come from the first such payment.
                                     oGrouping.MarkIdenticalPayments(True)
-                                    lPaymentCounter = 0
 
                                     For Each oPayment In oBatch.Payments
                                         bSpecialMark = False
@@ -394,10 +394,10 @@ Partial Module WriteISO20022
 
                                                 sTmp = ""
                                                 If Len(oBatch.REF_Own) > 0 Then
-                                                    ' lPaymentCounter is already 1 here, because it is
-                                                    ' incremented before the block is opened and reset
-                                                    ' at the start of each pass. With REF_Own "ABC" the
-                                                    ' id is "ABC-00000001".
+                                                    ' lPaymentCounter already counts this payment here,
+                                                    ' because it is incremented before the block is
+                                                    ' opened and reset once per batch. With REF_Own "ABC"
+                                                    ' the batch's first id is "ABC-00000001".
                                                     sTmp = Right(ValidateISO20022Characters(Trim(oBatch.REF_Own) & "-" & PadLeft(lPaymentCounter.ToString, 8, "0"), ""), 35)
                                                 Else
                                                     ' Message id, then the BabelFile index padded to 4
@@ -837,12 +837,12 @@ Partial Module WriteISO20022
                                                                 Case Else
                                                                     If eControlLevel > 0 Then
                                                                         AddToErrorArray("E_Account", LRS(35024, oPayment.E_Account, Nothing, Nothing), "0")
+                                                                        oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
                                                                     Else
                                                                         oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
                                                                         oPayment.BANK_BranchNo = "SESBA9900"
                                                                     End If
                                                             End Select
-                                                            oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
                                                         End If
                                                     End If
                                                 End If
@@ -1053,6 +1053,8 @@ Partial Module WriteISO20022
                                             ' payments from a Norwegian own BIC.
                                             If Mid(sOwnAccountSWIFTAddress, 5, 2) = "NO" And oPayment.PayType = "I" Then
                                                 bStateBankFound = False
+                                                sStateBankCode = ""
+                                                sStateBankText = ""
                                                 ' The first invoice with a code or a text ends the
                                                 ' search. The values come from that invoice only.
                                                 For Each oInvoice In oPayment.Invoices
@@ -1183,6 +1185,7 @@ Partial Module WriteISO20022
                                                                 writer.WriteEndElement() ' CdtrRefInf
                                                             End If
 
+                                                            sFreetext = ""
                                                             For Each oFreetext In oInvoice.Freetexts
                                                                 If oFreetext.Index = 1 Then
                                                                     sFreetext = sFreetext & " " & LRS(35002, ConvertFromAmountToString(oInvoice.MON_InvoiceAmount, "", ","), Nothing, Nothing) & oFreetext.Text
@@ -1321,15 +1324,17 @@ Partial Module WriteISO20022
                 xmlSettings = xmlDOc.SelectSingleNode("/Document/pain.001.001.02/GrpHdr/InitgPty")
             End If
 
-            xmlC = xmlDOc.CreateElement("NbOfTxs")
-            xmlC.InnerText = nNoOfTxs.ToString
-            ' NbOfTxs and CtrlSum are inserted in front of Grpg, or in front of InitgPty if Grpg
-            ' is absent, to keep the schema's element order.
-            xmlNode.InsertBefore(xmlC, xmlSettings)
+            If Not xmlNode Is Nothing Then
+                xmlC = xmlDOc.CreateElement("NbOfTxs")
+                xmlC.InnerText = nNoOfTxs.ToString
+                ' NbOfTxs and CtrlSum are inserted in front of Grpg, or in front of InitgPty if Grpg
+                ' is absent, to keep the schema's element order.
+                xmlNode.InsertBefore(xmlC, xmlSettings)
 
-            xmlC = xmlDOc.CreateElement("CtrlSum")
-            xmlC.InnerText = ConvertFromAmountToString(nCtrlSum, "", ".")
-            xmlNode.InsertBefore(xmlC, xmlSettings)
+                xmlC = xmlDOc.CreateElement("CtrlSum")
+                xmlC.InnerText = ConvertFromAmountToString(nCtrlSum, "", ".")
+                xmlNode.InsertBefore(xmlC, xmlSettings)
+            End If
 
             xmlNode = Nothing
             xmlSettings = Nothing
