@@ -121,7 +121,7 @@ Partial Module WriteISO20022
         ' Both special modes switch validation off. The first one also cuts over-long free text
         ' and takes EndToEndId from REF_Own. The normal path uses NormalControl and passes True to
         ' MarkIdenticalPayments.
-        If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
+        If Left(sSpecial, 16) = "VALROBEX_PAIN001" Then
             bUseValrobexOW_tobank = True
             eControlLevel = BabelFiles.ControlLevel.NoControl
             bUseValrobexCorrect = False
@@ -449,7 +449,7 @@ Partial Module WriteISO20022
                                                 ' This is local time with no UTC offset.
                                                 sTmp = Format(Now, "yyyy-MM-dd")
                                                 sTmp = sTmp & "T"
-                                                sTmp = sTmp & Format(Now, "hh:mm:ss")
+                                                sTmp = sTmp & Format(Now, "HH:mm:ss")
                                                 ow.WriteStartElement("CreDtTm")
                                                 ow.WriteString(sTmp)
                                                 ow.WriteEndElement() 'CreDtTm
@@ -775,7 +775,6 @@ Partial Module WriteISO20022
                                                                     oElement = oXMLNodes.Item(lOrgNo - 1)
                                                                     sID = GetInnerText(oElement, "No")
                                                                     sSchemeName = GetInnerText(oElement, "Type")
-                                                                    lCounter = lCounter + 1
                                                                 End If
                                                             End If
 
@@ -1609,7 +1608,7 @@ Partial Module WriteISO20022
                                                             ow.WriteEndElement()
                                                         Else
                                                             If oPayment.PayType = "I" Then
-                                                                If eControlLevel = BabelFiles.ControlLevel.NoControl Then
+                                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                     sValidationError = "BENEFICIARYCOUNTRY"
                                                                     sMessage = LRS(15174)
                                                                     iError = 1
@@ -1883,7 +1882,7 @@ Partial Module WriteISO20022
                                                                         AddToErrorArray(sValidationError, sMessage, iError)
                                                                     End If
                                                                 Case BabelFiles.CountryName.Estonia
-                                                                    If Len(sTmp) < 4 And Len(sTmp) > 20 Then
+                                                                    If Len(sTmp) < 4 Or Len(sTmp) > 20 Then
                                                                         sValidationError = "E_ACCOUNT"
                                                                         sMessage = LRS(15176, sTmp, "4", "20")
                                                                         iError = 1 'warning
@@ -2627,7 +2626,7 @@ Partial Module WriteISO20022
             ' PmtInf blocks with 3 and 2 transactions give 5.
             xnErrElement.InnerText = nNoOfPayments.ToString
 
-            xmlBabelRoot.InsertBefore(xnErrElement, xmlE_elmGrpHdr)
+            If Not xmlBabelRoot Is Nothing Then xmlBabelRoot.InsertBefore(xnErrElement, xmlE_elmGrpHdr)
             xmlBabelRoot = Nothing
             xmlE_elmGrpHdr = Nothing
             xnErrElement = Nothing
