@@ -158,6 +158,9 @@ Partial Module WriteISO20022
                     ' use. Files without one keep the direction found for the previous file.
                     If oBabel.VB_ProfileInUse Then
                         ' Find out what kind of file we're writing; Outgoing, incoming or both ways
+                        If Not oDal Is Nothing Then
+                            oDal.Close()
+                        End If
                         oDal = New DAL
                         oDal.TypeOfDB = DAL.DatabaseType.BBDB
                         ' A failed connection stops the export with a PaymentException
@@ -868,7 +871,7 @@ Partial Module WriteISO20022
 
                                                 bNegativeInvoice = False
 
-                                                If EmptyString(oPayment.MON_InvoiceCurrency) Then sCurrency = oPayment.MON_InvoiceCurrency Else sCurrency = oPayment.MON_InvoiceCurrency
+                                                If EmptyString(oPayment.MON_InvoiceCurrency) Then sCurrency = sDbtrAcctCcy Else sCurrency = oPayment.MON_InvoiceCurrency
 
                                                 dAmountSum = dAmountSum + oPayment.MON_TransferredAmount
 
@@ -1595,7 +1598,7 @@ Partial Module WriteISO20022
                                                                 xmlW5.WriteEndElement() 'End Tp
 
                                                                 xmlW5.WriteStartElement("Nb")
-                                                                xmlW5.WriteString(oInvoice.InvoiceNo)
+                                                                xmlW5.WriteString(sInvoiceNo)
                                                                 xmlW5.WriteEndElement() ' End Nb
 
                                                                 xmlW5.WriteEndElement() ' End RfrdDocInf
@@ -2146,7 +2149,7 @@ Partial Module WriteISO20022
                                                                 xmlW5.WriteEndElement() 'End Tp
 
                                                                 xmlW5.WriteStartElement("Nb")
-                                                                xmlW5.WriteString(oInvoice.InvoiceNo)
+                                                                xmlW5.WriteString(sInvoiceNo)
                                                                 xmlW5.WriteEndElement() ' End Nb
 
                                                                 xmlW5.WriteEndElement() ' End RfrdDocInf
