@@ -156,6 +156,9 @@ Partial Module WriteISO20022
                 For Each oBabel In oBabelFiles
 
                     If oBabel.VB_ProfileInUse Then
+                        If Not oDAL Is Nothing Then
+                            oDAL.Close()
+                        End If
                         oDAL = New DAL
 
                         oDAL.TypeOfDB = DAL.DatabaseType.BBDB
@@ -766,6 +769,7 @@ Partial Module WriteISO20022
 
                                                             bFirstLine = False
                                                             bNtfctnStarted = True
+                                                            bFirstBatchLine = True
 
                                                             '-----------------------------------------------------------------------
                                                             ' Write Ntfctn
@@ -1352,6 +1356,11 @@ Partial Module WriteISO20022
                                                                 xmlWriter.WriteEndElement()
                                                             End If
                                                             xmlWriter.WriteStartElement("PstlAdr")
+                                                            If Not EmptyString(oPayment.BANK_CountryCode) Then
+                                                                xmlWriter.WriteStartElement("Ctry")
+                                                                xmlWriter.WriteString(oPayment.BANK_CountryCode)
+                                                                xmlWriter.WriteEndElement()
+                                                            End If
                                                             If Not EmptyString(oPayment.BANK_Adr1) Then
                                                                 xmlWriter.WriteStartElement("AdrLine")
                                                                 xmlWriter.WriteString(oPayment.BANK_Adr1)
@@ -1367,11 +1376,6 @@ Partial Module WriteISO20022
                                                             If Not EmptyString(oPayment.BANK_Adr3) Then
                                                                 xmlWriter.WriteStartElement("AdrLine")
                                                                 xmlWriter.WriteString(oPayment.BANK_Adr3)
-                                                                xmlWriter.WriteEndElement()
-                                                            End If
-                                                            If Not EmptyString(oPayment.BANK_CountryCode) Then
-                                                                xmlWriter.WriteStartElement("Ctry")
-                                                                xmlWriter.WriteString(oPayment.BANK_CountryCode)
                                                                 xmlWriter.WriteEndElement()
                                                             End If
                                                             xmlWriter.WriteEndElement() '.BANK.PstlAdr
