@@ -41,6 +41,7 @@ Module WriteJPMorgan
         Try
 
             nFileNoRecords = 0
+            bFileStartWritten = False
 
             ' Opens for appending and creates the file if missing, so lines from earlier calls
             ' stay and new ones follow them.
