@@ -726,7 +726,7 @@ Module WriteLeverantorBetalningar
     ''' 2 type, 10 payee, 25 text, 12 amount, 11 date/reserve and 20 reference, 80 in all. The payee
     ''' field is the account, or "0000" plus the five-digit sPayNumber and a space.
     ''' </summary>
-    Public Function WriteLevBetPayment(ByVal oBatch As Batch, ByVal oPayment As Payment, ByVal oInvoice As Invoice, ByVal sTxt As String) As String
+    Public Function WriteLevBetPayment(ByVal oBatch As Batch, ByVal oPayment As Payment, ByVal oInvoice As Invoice, ByRef sTxt As String) As String
         Dim oFreetext As Freetext
         Dim bInternetPayment As Boolean
 
