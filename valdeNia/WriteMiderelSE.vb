@@ -135,7 +135,7 @@ Module WriteMiderelSE
                                         ' account or the payment type changes from the previous
                                         ' exported payment. The dashes seeded above make the first
                                         ' exported payment write one.
-                                        If oPayment.I_Account <> sStartOfPayRecord Or oPayment.PayType <> sPayType Then
+                                        If oPayment.I_Account <> sStartOfPayRecord Or If(oPayment.PayType = "I", "I", "D") <> sPayType Then
                                             'Lag ny sender/mottaker-start
                                             If oPayment.VB_ProfileInUse Then
                                                 Dim bBreakloop As Boolean = False
@@ -259,7 +259,7 @@ Module WriteMiderelSE
                                                         End If
                                                     End If
                                                     sStartOfInvoiceRecord = oPayment.E_Account
-                                                    sStartOfFreetext = oPayment.Invoices.Item(1).SupplierNo
+                                                    sStartOfFreetext = oInvoice.SupplierNo
 
                                                     'Betaling - Innland: Tekst osv
                                                     If oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankaccount Or IsOCR(oPayment.PayCode) Then
@@ -892,7 +892,7 @@ Module WriteMiderelSE
 		
 		If oPayment.E_AccountType = BabelFiles.AccountType.SE_PlusGiro Then
 			sString = sString & "3"
-		ElseIf Not oPayment.E_AccountType = BabelFiles.AccountType.SE_PlusGiro Then 
+		ElseIf oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro Then 
 			sString = sString & "4"
 		ElseIf Not EmptyString(oInvoice.SupplierNo) Then 
 			sString = sString & "5"
@@ -1092,7 +1092,7 @@ Module WriteMiderelSE
 		
 		' The international summary writes the local and invoice totals in 12 and 16 digits, each
 		' followed by a separate sign character, then the record count in 7 digits.
-		sTmpString = sTmpString & PadLeft(LTrim(Str(nFileSumAmountFicka)), 12, "0") '12 pos.
+		sTmpString = sTmpString & PadLeft(LTrim(Str(Abs(nFileSumAmountFicka))), 12, "0") '12 pos.
 		If nFileSumAmountFicka < 0 Then
 			sTmpString = sTmpString & "-"
 		Else
@@ -1101,7 +1101,7 @@ Module WriteMiderelSE
 		
 		sTmpString = sTmpString & Space(2)
 		
-		sTmpString = sTmpString & PadLeft(LTrim(Str(nFileSumAmount)), 16, "0") '16 pos.
+		sTmpString = sTmpString & PadLeft(LTrim(Str(Abs(nFileSumAmount))), 16, "0") '16 pos.
 		If nFileSumAmount < 0 Then
 			sTmpString = sTmpString & "-"
 		Else
@@ -1208,7 +1208,7 @@ Module WriteMiderelSE
             ' do not exist an update the db, must insert a record
             ' First remove older production numbers
             sErrString = "DELETE FROM " & sBBDatabase & ".dbo.bbParameter "
-            sSQL = "DELETE FROM " & sBBDatabase & ".dbo.bbParameter WHERE ParameterId < " & iNextID.ToString
+            sSQL = "DELETE FROM " & sBBDatabase & ".dbo.bbParameter WHERE ParameterId < " & iNextID.ToString & " AND SubString(BB_ID,1,5) = 'PROD#'"
             oExternalUpdateConnection.SQL = sSQL
             oExternalUpdateConnection.ExecuteNonQuery()
 
