@@ -155,6 +155,7 @@ Module WriteMiderel_DK
                                         ' aInvoiceRef is rebuilt from scratch with ReDim rather
                                         ' than appended to across invoices.
                                         iNoOfInvoiceRefs = -1
+                                        ReDim aInvoiceRef(0)
                                         If oInvoice.Exported = False Then
                                             ' A non-empty InvoiceNo gives exactly one reference.
                                             ' Only when it is empty is each non-blank freetext
@@ -452,7 +453,7 @@ Module WriteMiderel_DK
 
                                                 sLine = sLine & ","  'CODE BALANCE OFF (ingen FIK-kode på denne)
 
-                                                If xDelim(sLine, ",", 2, "", "", "") = "45" And sPayCode = "100" Then
+                                                If xDelim(sLine, ",", 2, "", "", "") = """45""" And sPayCode = "100" Then
                                                     sFreetext = aInvoiceRef(0)
                                                     sLine = sLine & """" & sFreetext & """"
                                                 Else
