@@ -77,6 +77,7 @@ Module WriteNacha
                     sOldCompanyName = oBabelFile.VB_Profile.CompanyName
                 End If
                 sOldCompanyNo = oBabelFile.VB_Profile.CompanyNo
+                sOldI_Account = vbNullString
 
                 bExportOBabel = True
 
@@ -125,7 +126,7 @@ Module WriteNacha
                             For Each oPayment In oBatch.Payments
                                 ' The account lookup runs only when I_Account differs from the
                                 ' previous payment, and that includes payments in earlier batches
-                                ' and files of this call.
+                                ' of this file.
                                 If oPayment.I_Account <> sOldI_Account Then
                                     For Each oFilesetup In oBabelFile.VB_Profile.FileSetups
                                         For Each oclient In oFileSetup.Clients
@@ -194,7 +195,7 @@ Module WriteNacha
                                 bExportInvoice = False
                                 If oPayment.VB_FilenameOut_ID = iFormat_ID Then
                                     If oPayment.Cancel = False And oPayment.Exported = False Then
-                                        If Left$(oPayment.BANK_I_SWIFTCode, 6) = "DNBAUS" And oPayment.PayType <> "I" And oPayment.MON_InvoiceCurrency = "USD" Then
+                                        If Left$(oPayment.BANK_I_SWIFTCode, 6) = "DNBAUS" And oPayment.PayType <> "I" And oPayment.MON_InvoiceCurrency = "USD" And (oPayment.DnBNORTBIPayType = "ACH" Or EmptyString(oPayment.DnBNORTBIPayType)) Then
                                             'Multifiles, check for account
                                             If bMultiFiles = False Then
                                                 bExportInvoice = True
@@ -312,6 +313,7 @@ Module WriteNacha
         Dim sReturnString As String
         nFileSumAmount = 0
         nFileNoRecords = 0
+        nFileHash = 0
         dFileFirstDate = System.DateTime.FromOADate(Now.ToOADate + 1000)
         iBatchNumber = 0
         nLines = 1
@@ -355,9 +357,9 @@ Module WriteNacha
         BatchSumAmount = BatchSumAmount + oInvoice.MON_InvoiceAmount
         BatchNoRecords = BatchNoRecords + 1
         ' nEntryNumber is not reset by the file or batch header, so it keeps counting across every
-        ' file and batch written through this module. The trace number, the addenda and the hash
-        ' all use it.
+        ' file and batch written through this module. The trace number and the addenda use it.
         nEntryNumber = nEntryNumber + 1
+        nBatchHash = nBatchHash + Val(Left$(PadLeft(oPayment.BANK_BranchNo, 9, "0"), 8))
 
         '6
         sReturnString = "6"
@@ -431,7 +433,7 @@ Module WriteNacha
         '00000008 - number of entries
         sReturnString = sReturnString & PadLeft(CStr(nFileNoRecords), 8, "0")
         '0000000080400906 - TransitSum
-        sReturnString = sReturnString & PadLeft(CStr(nFileHash), 10, "0")
+        sReturnString = sReturnString & PadLeft(CStr(nFileHash Mod 10000000000), 10, "0")
         '000000000000
         sReturnString = sReturnString & PadLeft(CStr(0), 12, "0")
         '000000005111584443
@@ -455,6 +457,7 @@ Module WriteNacha
         ' file header.
         BatchSumAmount = 0
         BatchNoRecords = 0
+        nBatchHash = 0
 
         iBatchNumber = iBatchNumber + 1
         nLines = nLines + 1
@@ -543,7 +546,7 @@ Module WriteNacha
         '0000000001 - no of records in batch, excluding batch header and batch control
         sReturnString = sReturnString & PadLeft(CStr(BatchNoRecords), 6, "0")
         '0008040090
-        nBatchHash = Val(Left$(sEnterpriseNo, 8)) * nEntryNumber
+        nBatchHash = nBatchHash Mod 10000000000
         'Totalt Sum
         nFileHash = nFileHash + nBatchHash
         'Batch;nTotSum,A5
