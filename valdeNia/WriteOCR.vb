@@ -322,7 +322,6 @@ Module WriteOCR
                     Else
                         sLine = sLine & VB6.Format(StringToDate(oPayment.DATE_Payment), "DDMMYY")
                     End If
-                    sLine = sLine & New String("0", 6)
                 Else
                     sLine = sLine & VB6.Format(StringToDate(oPayment.DATE_Value), "DDMMYY") 'VerdiDato
 
@@ -851,6 +850,7 @@ Module WriteOCR
         Dim sBatchAccount As String
         Dim sUnique_InvoiceID As String
         Dim eBank As BabelFiles.Bank
+        Dim sOutFilenameFBO As String = ""
 
         Try
             oFs = New Scripting.FileSystemObject
@@ -1314,7 +1314,7 @@ Module WriteOCR
                             nFileNoRecords = 0
                             nFileNoTransactions = 0
                             Dim nDelimiterLastBackslash As Int16 = InStrRev(sFilenameOut, "\") + 1
-                            Dim sOutFilenameFBO As String = Left(sFilenameOut, nDelimiterLastBackslash - 1) & "FBO_" & Mid(sFilenameOut, nDelimiterLastBackslash)
+                            sOutFilenameFBO = Left(sFilenameOut, nDelimiterLastBackslash - 1) & "FBO_" & Mid(sFilenameOut, nDelimiterLastBackslash)
                             oTsOut = oFs.OpenTextFile(sOutFilenameFBO, Scripting.IOMode.ForWriting, True)
                             bFileHeaderWritten = False
                         End If
@@ -1381,7 +1381,7 @@ Module WriteOCR
             Else
                 oTsOut.Close()
                 oTsOut = Nothing
-                oFs.DeleteFile((sFilenameOut), False)
+                oFs.DeleteFile(If(EmptyString(sOutFilenameFBO), sFilenameOut, sOutFilenameFBO), False)
             End If
 
         Catch ex As Exception
