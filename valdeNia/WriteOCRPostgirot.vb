@@ -301,7 +301,7 @@ Module WriteOCRPostgirot
                                             End If
 
                                             'set total amount for company
-                                            nBatchSumAmount = nBatchSumAmount + oPayment.MON_TransferredAmount
+                                            nBatchSumAmount = nBatchSumAmount + oInvoice.MON_TransferredAmount
 
                                             ' Counts TK40 records, one per invoice, not payments.
                                             nBatchNoTransactions = nBatchNoTransactions + 1
@@ -323,8 +323,10 @@ Module WriteOCRPostgirot
                                 ' write total for company
 
                                 ' bel Tot firma sum summer
-                                sLine = wr_TK50(oLastPayment, sContractNo)
-                                oFile.WriteLine(sLine)
+                                If Not oLastPayment Is Nothing Then
+                                    sLine = wr_TK50(oLastPayment, sContractNo)
+                                    oFile.WriteLine(sLine)
+                                End If
 
                                 ' Resetting per batch makes the next batch write its own TK20 and
                                 ' TK30.
