@@ -408,7 +408,7 @@ Module WriteOCR_Special
                         If oBatch.FormatType = "OCR_FBO" Then
                             For Each oPayment In oBatch.Payments
                                 If sI_Account = oPayment.I_Account Then
-                                    If Not bFileHeaderExported Then
+                                    If (Not bFileHeaderExported) And (Not bFileStart) Then
                                         sLine = Wr_OCRFileStart(oBabelFile, sAdditionalID, bFalseOCR, bOCRTransactions, sSpecial)
                                         oFile.WriteLine(sLine)
                                         bFileHeaderExported = True
