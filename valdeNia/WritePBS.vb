@@ -115,8 +115,12 @@ Module WritePBS
                     sLine = oFsT.ReadLine
                     oFile.WriteLine(sLine)
                 Loop
-                ' Reads the old trailer line, which is not copied.
+                ' Reads the old trailer line, which is not copied; its counts start the file totals.
                 sLine = oFsT.ReadLine
+                nType20 = Val(Mid(sLine, 34, 11))
+                nTotalType30 = Val(Mid(sLine, 45, 11))
+                nTotalType40 = Val(Mid(sLine, 56, 11))
+                nTotalType41 = Val(Mid(sLine, 67, 11))
                 oFsT.Close()
                 oFsT = Nothing
                 oFile.Close()
@@ -329,9 +333,9 @@ Module WritePBS
                 End If
             Next oBabelFile
 
-            ' When this call wrote no FI020 section, no FI090 is written and the output file is
-            ' closed and deleted.
-            If nType20 > 0 Then
+            ' When the file holds no FI020 section and was not appended to, no FI090 is written
+            ' and the output file is closed and deleted.
+            If nType20 > 0 Or bAppendFile Then
                 ' The trailer takes its identifiers from the first BabelFile, whichever file
                 ' supplied the header.
                 sTxt = Wr_PBSFileEnd090(oBabelFiles.Item(1), sAdditionalID)
@@ -401,6 +405,7 @@ Module WritePBS
 		' Type 73 is fixed in the record since FI040 is only written for references starting with
 		' 73.
 		sLine = "FI04073"
+		nType40 = nType40 + 1
 		' Trim drops the leading space Str gives a positive number, so record 3 becomes "03".
 		sLine = sLine & PadLeft(Trim(Str(nRecNo)), 2, "0")
 		sLine = sLine & PadRight(oPayment.REF_Bank1, 22, " ")
@@ -414,6 +419,7 @@ Module WritePBS
 		Dim sLine As String
 		
 		sLine = "FI041"
+		nType41 = nType41 + 1
 		If oPayment.Invoices.Count > 0 Then
 			sLine = sLine & Left(oInvoice.Unique_Id, 2)
 		Else
@@ -455,10 +461,10 @@ Module WritePBS
                 sLine = sLine & PadRight(Mid(oBabelFile.IDENT_Receiver, 1, 8), 10, "0")
             End If
         End If
+		' Month, day, hour, minute and second as MMDDHHMMSS, e.g. 0315143005; the CYVENO
+		' branch keeps only the first five characters behind five spaces.
+		sTmpDate = VB6.Format(Month(Now), "00") & VB6.Format(Day(Now), "00") & VB6.Format(Hour(Now), "00") & VB6.Format(Minute(Now), "00") & VB6.Format(Second(Now), "00")
 		If Len(oBabelFile.File_id) = 0 Then
-			' Month, day, hour, minute and second as MMDDHHMMSS, e.g. 0315143005; the CYVENO
-			' branch keeps only the first five characters behind five spaces.
-			sTmpDate = VB6.Format(Month(Now), "00") & VB6.Format(Day(Now), "00") & VB6.Format(Hour(Now), "00") & VB6.Format(Minute(Now), "00") & VB6.Format(Second(Now), "00")
             If UCase(oBabelFile.Special) = "CYVENO" Then
                 sLine = sLine & Space(5) & Left(sTmpDate, 5)
             Else
