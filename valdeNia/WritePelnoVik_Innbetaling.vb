@@ -1698,13 +1698,13 @@ Module WritePelnoVik_Innbetaling
         End If
 
         ' =========== Client ================
-        If sSpecial = "EVSAREL_R" Or sSpecial = "EVSAREL" Or sSpecial = "EVSAREL_GEBYR" And oClient.ClientNo = "412" Then
+        If sSpecial = "EVSAREL_R" Or ((sSpecial = "EVSAREL" Or sSpecial = "EVSAREL_GEBYR") And oClient.ClientNo = "412") Then
             ' For EvsarelNO : Amounts in NOK on compnr 412 shall be recorded to company 411
             sLine = sLine & PadRight("411", 8, " ") & ";"
         Else
-            ' The test above reads as EVSAREL_R Or EVSAREL Or (EVSAREL_GEBYR And 412), because And
-            ' binds tighter than Or. So EVSAREL_R and EVSAREL always get 411 and never reach this
-            ' ClientNo branch.
+            ' The test above reads as EVSAREL_R Or ((EVSAREL Or EVSAREL_GEBYR) And 412). So
+            ' EVSAREL_R always gets 411, while EVSAREL and EVSAREL_GEBYR reach this ClientNo
+            ' branch for any client other than 412.
             sLine = sLine & PadRight(oClient.ClientNo, 8, " ") & ";" 'd-m-tag 6 (*Companynumber*)
         End If
         sLine = sLine & PadRight(oClient.VoucherType, 10, " ") & ";" 'd-m-tag 7 (*Vouchertype*)
@@ -2166,7 +2166,7 @@ Module WritePelnoVik_Innbetaling
         sLine = sLine & PadRight(Replace(Replace(oPayment.E_Name, ";", ""), Chr(157), ""), 35, " ") & ";"  'd-m-tag 20  (Text)
 
         ' ref JIRA 2046, change requested by ZENRITEC. Always add invoiceno to freetext
-        If Left(oClient.Name.ToUpper, 4) = "ZENRITEC" Then
+        If Left(oClient.Name.ToUpper, 8) = "ZENRITEC" Then
             sFreetext = oInvoice.InvoiceNo & " " & sFreetext
         End If
         sLine = sLine & PadRight(Replace(Replace(sFreetext, ";", ""), Chr(157), ""), 80, " ") & ";" 'd-m-tag 21   (Text)
