@@ -78,12 +78,13 @@ Module WritePostbOCROld
                 ' second-to-last line.
                 b = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForReading, False)
 
-                Do Until b.Line = iBackup - 1
+                Do Until b.Line >= iBackup - 1
                     b.SkipLine()
                 Loop
                 ' After this loop, we shold have removed lines but the ones we read here;
 
                 For iRecordID = 1 To 0 Step -1
+                    If b.AtEndOfStream Then Exit For
                     sLine = b.ReadLine()
                     ' legge inn test på LenB
                     If Len(sLine) > 8 Then
@@ -121,8 +122,8 @@ Module WritePostbOCROld
                 sLine = b2.ReadLine()
                 ' Seeds the running totals from the old totals record, so the new totals record
                 ' also counts the kept detail lines.
-                nNoOfTransactions = Val(Mid(sLine, 45, 7))
-                nSumAmount = Val(Mid(sLine, 34, 11))
+                nNoOfTransactions = Val(Mid(sLine, 46, 6))
+                nSumAmount = Val(Mid(sLine, 34, 12))
 
                 b2.Close()
                 'UPGRADE_NOTE: Object b2 may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v80/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
@@ -292,17 +293,16 @@ Module WritePostbOCROld
         Else
             sLine = sLine & VB6.Format(Now, "ddmmyy")
         End If
-        ' The account comes from the batch's first payment, so every detail line in a batch
-        ' carries the same account.
-        sLine = sLine & PadRight(Mid(oBatch.Payments.Item(1).I_Account, 1, 11), 11, " ")  'First 11 of IaccountNo
+        ' The account comes from the payment being written.
+        sLine = sLine & PadRight(Mid(oPayment.I_Account, 1, 11), 11, " ")  'First 11 of IaccountNo
 
         If Len(Trim(oPayment.Invoices(1).Unique_Id)) > 16 Then
             sLine = sLine & PadLeft((oPayment.Invoices(1).Unique_Id), 16, "0")
         Else
             sLine = sLine & PadLeft((oPayment.Invoices(1).Unique_Id), 16, "0")
         End If
-        ' Str puts a leading space before a non-negative amount, and that space ends up inside the
-        ' zero-filled field. With every field at full width the line is 51 characters:
+        ' PadLeft trims the leading space Str puts before a non-negative amount, so the zero-filled
+        ' field holds digits only. With every field at full width the line is 51 characters:
         ' 1+6+11+16+11+6.
         sLine = sLine & PadLeft(Str(oPayment.MON_TransferredAmount), 11, "0") & "000000"
         Return sLine
@@ -323,7 +323,7 @@ Module WritePostbOCROld
         ' Positions so far: "3" at 1, date at 2-7, account at 8-18, and the 15 spaces fill 19-33.
         sLine = sLine & PadRight(Mid(sIAccountNo, 1, 11), 11, " ") 'First 11 of IaccountNo
         sLine = sLine & Space(15)
-        ' CStr adds no leading space, while Str on the count below does.
+        ' CStr adds no leading space, and PadLeft trims the one Str puts before the count below.
         sLine = sLine & PadLeft((CStr(nSumAmount)), 12, "0") ' 34-45: Sum amount
         sLine = sLine & PadLeft(Str(nNoOfTransactions), 6, "0") ' 46-51: Sum noof records
 
