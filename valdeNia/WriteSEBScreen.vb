@@ -243,11 +243,12 @@ Friend Module WriteSEBScreen
         ' within "\pay.txt". Left(…, 7 + 5 - 2 = 10) gives "C:\Out\pay", so the template becomes
         ' "C:\Out\payXXXYYYZZZ.txt" and then "C:\Out\pay_International.txt".
         iPos1 = InStrRev(sFilenameOut, sDivider, , CompareMethod.Text)
+        If iPos1 = 0 Then iPos1 = 1
         iPos2 = InStrRev(Mid(sFilenameOut, iPos1), ".", , CompareMethod.Text)
         If iPos2 > 1 Then
             sFilenameOutFixed = Left(sFilenameOut, iPos1 + iPos2 - 2) & "XXXYYYZZZ" & Mid(sFilenameOut, iPos1 + iPos2 - 1)
         Else
-            sFilenameOutFixed = Left(sFilenameOut, iPos1 - 1) & "XXXYYYZZZ" & Mid(sFilenameOut, iPos1)
+            sFilenameOutFixed = sFilenameOut & "XXXYYYZZZ"
         End If
             ' -------------------------------------------------------------------------------------
 
@@ -696,7 +697,7 @@ Friend Module WriteSEBScreen
                                                 If Len(oPayment.BANK_NameAddressCorrBank1) > 0 Then
                                                     sLine = ":54A:" & oPayment.BANK_SWIFTCodeCorrBank
                                                     oFile.WriteLine(sLine)
-                                                    sLine = ":54D" & oPayment.BANK_NameAddressCorrBank1
+                                                    sLine = ":54D:" & oPayment.BANK_NameAddressCorrBank1
                                                     oFile.WriteLine(sLine)
                                                     sLine = Left(oPayment.BANK_NameAddressCorrBank2 & oPayment.BANK_NameAddressCorrBank3 & oPayment.BANK_NameAddressCorrBank4, 35)
                                                     oFile.WriteLine(sLine)
@@ -1623,13 +1624,13 @@ Friend Module WriteSEBScreen
                                                     Err.Raise(1000, "DoTheExport_SEBScreen", "No beneficiary name stated on the payment. It's mandatory." & vbCrLf & vbCrLf & sMessage)
                                                 End If
 
-                                                ' Text for this type is limited to 108 characters.
-                                                If Len(sFreetext) > 108 Then
+                                                ' Text for this type is limited to 104 characters.
+                                                If Len(sFreetext) > 104 Then
                                                     If oBabelFile.VB_ProfileInUse Then
-                                                        iAllowedLength = 108
+                                                        iAllowedLength = 104
                                                         sFreetext = DiminishFreetext(sFreetext, iAllowedLength, sMessage)
                                                     Else
-                                                        sFreetext = Left(sFreetext, 108)
+                                                        sFreetext = Left(sFreetext, 104)
                                                     End If
                                                 End If
 
@@ -1646,12 +1647,12 @@ Friend Module WriteSEBScreen
                                                     oFile.WriteLine(sLine)
                                                 End If
 
-                                                If Len(sFreetext) > 54 Then
+                                                If Len(sFreetext) > 52 Then
                                                     sLine = "2" & Mid(sFreetext, 53, 26)
                                                     oFile.WriteLine(sLine)
                                                 End If
 
-                                                If Len(sFreetext) > 81 Then
+                                                If Len(sFreetext) > 78 Then
                                                     sLine = "2" & Mid(sFreetext, 79, 26)
                                                     oFile.WriteLine(sLine)
                                                 End If
@@ -2055,7 +2056,7 @@ Friend Module WriteSEBScreen
                                             If Len(oPayment.BANK_NameAddressCorrBank1) > 0 Then
                                                 sLine = ":54A:" & oPayment.BANK_SWIFTCodeCorrBank
                                                 oFile.WriteLine(sLine)
-                                                sLine = ":54D" & oPayment.BANK_NameAddressCorrBank1
+                                                sLine = ":54D:" & oPayment.BANK_NameAddressCorrBank1
                                                 oFile.WriteLine(sLine)
                                                 sLine = Left(oPayment.BANK_NameAddressCorrBank2 & oPayment.BANK_NameAddressCorrBank3 & oPayment.BANK_NameAddressCorrBank4, 35)
                                                 oFile.WriteLine(sLine)
@@ -2479,15 +2480,15 @@ Friend Module WriteSEBScreen
                     End If
                 Next oAccount
 
-                If Len(sSWIFTAddress) > 0 Then
+                If Left(sSWIFTAddress, 8) = "ESSEDEFF" Then
                     Exit For
                 End If
             Next oClient
 
-            If Len(sSWIFTAddress) > 0 Then
+            If Left(sSWIFTAddress, 8) = "ESSEDEFF" Then
                 sLine = ":E2:" & sSWIFTAddress
             Else
-                sLine = ":E2:ESSEDEFFXXX' Find SWIFT from accountstable. If not set, use Frankfurt?"
+                sLine = ":E2:ESSEDEFFXXX" ' Find SWIFT from accountstable. If not set, use Frankfurt?
             End If
             oFile.WriteLine(sLine)
 
@@ -2757,9 +2758,10 @@ Friend Module WriteSEBScreen
 
         ' Only the kept box is returned. The overflow text is dropped.
         If Not myForm.bCancelled Then
-            Return myForm.txtTextWithinLimit.Text
+            DiminishFreetext = myForm.txtTextWithinLimit.Text
         Else
-            Return sFreetext
+            DiminishFreetext = sFreetext
         End If
+        myForm.Dispose()
     End Function
 End Module
