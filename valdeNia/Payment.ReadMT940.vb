@@ -75,7 +75,7 @@ Partial Public Class Payment
                     'Check amount
                     If sStatusCode = "02" Then
                         oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
-                        oInvoice.MON_AccountAmount = oInvoice.MON_AccountAmount
+                        oInvoice.MON_AccountAmount = nMON_AccountAmount
                     End If
                     oInvoice.ImportFormat = iImportFormat
 
@@ -437,7 +437,7 @@ Partial Public Class Payment
                 'Check amount
                 If sStatusCode = "02" Then
                     oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
-                    oInvoice.MON_AccountAmount = oInvoice.MON_AccountAmount
+                    oInvoice.MON_AccountAmount = nMON_AccountAmount
                 End If
                 oInvoice.ImportFormat = iImportFormat
 
