@@ -483,12 +483,12 @@ Partial Public Class Payment
 
                 If bFound Then
                     bFinished = False
-                    nx = CShort(InStr(sImportLineBuffer, " 10"))
+                    nx = CShort(InStr(Replace(sImportLineBuffer, "#", " "), " 10"))
                     ' The text between position 11 and subfield 10 goes to sText_I_Statement.
                     sText_I_Statement = Mid(sImportLineBuffer, 11, nx - 11)
                     ' InStr on the substring returns an offset from nx, so the sum lands on the
                     ' "2" of "20", the code digits of the first text subfield.
-                    nx = nx + InStr(Mid$(sImportLineBuffer, nx, 20), " 20")
+                    nx = nx + InStr(Mid$(Replace(sImportLineBuffer, "#", " "), nx, 20), " 20")
                     sText = ""
                     Do While (ny > -1)
                         ' ny is used as the content length of the subfield at nx. The content is
