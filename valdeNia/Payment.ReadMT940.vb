@@ -674,19 +674,18 @@ Partial Public Class Payment
                                 End If
                             Else
                                 'False Start - Do nothing
-                                nz = ny + 4
+                                nz = ny + 1
                             End If
                         End If
                     Loop
-                    ' ny holds the last slash found, or Len + 1 when none was left, so the last
-                    ' section runs up to there. When no code was found, the array is never
-                    ' dimensioned and the whole line becomes freetext.
+                    ' The last section runs to the end of the line. When no code was found, the
+                    ' array is never dimensioned and the whole line becomes freetext.
                     If i > 0 Then
                         'We have found at least one code
                         ReDim Preserve aMT940_details(2, i) 'Store the last element
                         aMT940_details(0, i) = sLine86
                         aMT940_details(1, i) = nx
-                        aMT940_details(2, i) = ny - nx
+                        aMT940_details(2, i) = Len(sLine86Original) + 1 - nx
                     End If
                     If Not Array_IsEmpty(aMT940_details) Then
                         For i = 0 To UBound(aMT940_details, 2)
