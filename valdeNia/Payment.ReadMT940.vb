@@ -835,6 +835,8 @@ Partial Public Class Payment
                     ' padded to at least 20 characters.
                     If Len(sImportLineBuffer) > 57 Then
                         sLine86 = PadRight(Replace(Mid$(sImportLineBuffer, 37), " ", ""), 20, " ")
+                    Else
+                        sLine86 = ""
                     End If
 
                     'If long Ref, searhing for match found in the beginning of the string
