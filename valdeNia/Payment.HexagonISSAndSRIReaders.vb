@@ -213,7 +213,7 @@ Partial Public Class Payment
 
                 End If
 
-                ' The length rule below decides the result in every branch. A 3-character code is
+                ' A 4-character code must be numeric. A 3-character code is
                 ' accepted only when the city starts with "OSL", and it gets a leading zero, so
                 ' "150" with "OSLO" becomes "0150".
                 If Len(sE_Zip) <> 4 Then
@@ -227,7 +227,7 @@ Partial Public Class Payment
                     End If
 
                 Else
-                    bPostcodeExists = True
+                    bPostcodeExists = IsNumeric(sE_Zip)
                 End If
                 If Not bPostcodeExists Then
                     ' MsgBox waits for the user to click OK. The import of this file then stops.
@@ -389,7 +389,7 @@ Partial Public Class Payment
                             bPostcodeOK = False
                         End If
                     Else
-                        bPostcodeOK = True
+                        bPostcodeOK = IsNumeric(sE_Zip)
                     End If
                     If Not bPostcodeOK Then
                         MsgBox("Feil i mottakers postnummer!" & vbCrLf & "Navn:      " & sE_Name & vbCrLf & "Postnr.:    " & sE_Zip & vbCrLf & vbCrLf & "Pelnovik avbrytes!", MsgBoxStyle.OkOnly, "Feil postnummer")
