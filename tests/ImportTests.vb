@@ -210,4 +210,18 @@ Public Class ImportTests
         Assert.Equal(12345.0, oPayment.MON_InvoiceAmount)
     End Sub
 
+    ' A Sage bulk Bacs file of a salary (S) line and a deposit (B) line, both quoted: the deposit of
+    ' 250.00 goes to account 33334444 at sort code 65-43-21.
+    <Fact>
+    Public Sub SageQuotedDepositLineIsReadWithItsQuotedColumns()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Sage_UK_Bacs,
+            """S"",""Ola Salary"",""12-34-56"",""11112222"",""100.00"",""Salary May"",""99998888"","""",""20240520""",
+            """B"",""Deposit Ltd"",""65-43-21"",""33334444"",""250.00"",""Inv 17""")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(2)
+        Assert.Equal("33334444", oPayment.E_Account)
+        Assert.Equal("654321", oPayment.BANK_BranchNo)
+        Assert.Equal(25000.0, oPayment.MON_InvoiceAmount)
+    End Sub
+
 End Class
