@@ -224,4 +224,20 @@ Public Class ImportTests
         Assert.Equal(25000.0, oPayment.MON_InvoiceAmount)
     End Sub
 
+    ' An MT940 statement with one credit of 125,00 whose structured :86: (subfields 00, 10, 20, 30,
+    ' 31 and 32) runs over several lines, so the subfield codes follow the "#" that joins them.
+    <Fact>
+    Public Sub Mt940StructuredTextOverSeveralLinesIsRead()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.MT940_E_Valvoro,
+            "{1:F01TESTNOKKAXXX0000000000}{2:O9401200240520TESTNOKKAXXX00000000002405201200N}{4:",
+            ":20:STMT1", ":25:12345678903", ":28C:1/1", ":60F:C240520NOK1000,00",
+            ":61:2405200520C125,00NTRFREF1//BANKREF1",
+            ":86:166 00GUTSCHRIFT", "10999", "20Invoice 4711", "30DNBANOKK", "3112345678901", "32Hans Meier",
+            ":62F:C240520NOK1125,00", "-}")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12500.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("Hans Meier", oPayment.E_Name)
+    End Sub
+
 End Class
