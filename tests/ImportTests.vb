@@ -240,4 +240,19 @@ Public Class ImportTests
         Assert.Equal("Hans Meier", oPayment.E_Name)
     End Sub
 
+    ' A Bank of America UK file: one payment of 1250.50 GBP whose remittance is two P70 lines. The
+    ' payment has one invoice of the payment's amount, which carries both lines.
+    <Fact>
+    Public Sub BankOfAmericaUkPaymentWithTwoFreetextLinesHasOneInvoice()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.BankOfAmerica_UK,
+            "SIGNON".PadRight(9) & "SENDER0001" & "20240520" & Space(6) & "FILE0001",
+            "CRF".PadRight(19) & "12345678",
+            "P20".PadRight(39) & "20240520" & "000000000001250.50" & "GBP",
+            "P70" & Space(3) & "Invoice 4711", "P70" & Space(3) & "Invoice 4712", "P80")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal({125050.0}, oPayment.Invoices.Cast(Of valdeNia.Invoice).Select(Function(i) i.MON_InvoiceAmount))
+        Assert.Equal(2, oPayment.Invoices(1).Freetexts.Count)
+    End Sub
+
 End Class
