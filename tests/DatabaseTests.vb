@@ -85,6 +85,7 @@ Public Class DatabaseTests
         Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
         oPayment.VB_Profile = oProfile
         oPayment.E_Name = "Payer"
+        oPayment.StatusText = "Beneficiary's account closed"
         oPayment.MON_InvoiceAmount = 12500
         Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
         oInvoice.VB_Profile = oProfile
@@ -96,6 +97,7 @@ Public Class DatabaseTests
         Assert.True(oRead.MATCH_RetrieveData(False, 1, False, False))
         Dim oBack As valdeNia.Payment = oRead(1).Batches(1).Payments(1)
         Assert.Equal("Payer", oBack.E_Name)
+        Assert.Equal("Beneficiary's account closed", oBack.StatusText)
         Assert.Equal(12500.0, oBack.MON_InvoiceAmount)
         Assert.Equal(12500.0, oBack.Invoices(1).MON_InvoiceAmount)
     End Sub
