@@ -33,9 +33,11 @@ Partial Public Class Payment
                 sFilename = My.Application.Info.DirectoryPath & "\Mapping\" & Dir(My.Application.Info.DirectoryPath & "\Mapping\" & "GL02b mapping table" & "*.xlsx", vbNormal)
             End If
 
-            If Not EmptyString(sFilename) Then
+            If Not EmptyString(sFilename) AndAlso Not sFilename.EndsWith("\") Then
 
                 xLAnAr = New Microsoft.Office.Interop.Excel.Application()
+                xWrkB = Nothing
+                Try
                 ' Opened read-only, so the mapping workbook is never changed.
                 xWrkB = xLAnAr.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
                 xSheet = xWrkB.Worksheets(3)
@@ -64,14 +66,16 @@ Partial Public Class Payment
 
                 Loop
 
+                Finally
                 xSheet = Nothing
                 'Closes  the workbook
-                xWrkB.Close() 'close the work book
+                If xWrkB IsNot Nothing Then xWrkB.Close() 'close the work book
                 xWrkB = Nothing
 
                 'Destroy Excel object
                 xLAnAr.Quit()
                 xLAnAr = Nothing
+                End Try
 
                 oCargo.StatusCode = oCargo.ImportedLines.Count.ToString
 
@@ -132,6 +136,8 @@ Partial Public Class Payment
             If Not EmptyString(sFilename) Then
 
                 xLAnAr = New Microsoft.Office.Interop.Excel.Application()
+                xWrkB = Nothing
+                Try
                 xWrkB = xLAnAr.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
                 xSheet = xWrkB.Worksheets(4)
 
@@ -163,14 +169,16 @@ Partial Public Class Payment
                 Loop
                 oCargo.Temp = oCargo.Temp & "|"
 
+                Finally
                 xSheet = Nothing
                 'Closes  the workbooks
-                xWrkB.Close() 'close the work book
+                If xWrkB IsNot Nothing Then xWrkB.Close() 'close the work book
                 xWrkB = Nothing
 
                 'Destroy Excel object
                 xLAnAr.Quit()
                 xLAnAr = Nothing
+                End Try
 
             End If 'If EmptyString(sFilename) Then
 
