@@ -133,7 +133,7 @@ Partial Public Class Payment
                 sFilename = My.Application.Info.DirectoryPath & "\Mapping\" & Dir(My.Application.Info.DirectoryPath & "\Mapping\" & "GL02b mapping table" & "*.xlsx", vbNormal)
             End If
 
-            If Not EmptyString(sFilename) Then
+            If Not EmptyString(sFilename) AndAlso Not sFilename.EndsWith("\") Then
 
                 xLAnAr = New Microsoft.Office.Interop.Excel.Application()
                 xWrkB = Nothing
@@ -221,7 +221,7 @@ Partial Public Class Payment
                 sFilename = My.Application.Info.DirectoryPath & "\Mapping\" & Dir(My.Application.Info.DirectoryPath & "\Mapping\" & "GL02b mapping table" & "*.xlsx", vbNormal)
             End If
 
-            If Not EmptyString(sFilename) Then
+            If Not EmptyString(sFilename) AndAlso Not sFilename.EndsWith("\") Then
 
                 xLAnAr = New Microsoft.Office.Interop.Excel.Application()
                 xWrkB = xLAnAr.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
