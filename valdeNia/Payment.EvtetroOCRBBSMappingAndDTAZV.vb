@@ -54,6 +54,7 @@ Partial Public Class Payment
             If Not EmptyString(sMappingFile) Then
                 'Create a new application
                 noMappingFileExcel = New Excel.Application
+                Try
                 'Point to the book
                 oBk2 = noMappingFileExcel.Workbooks.Open(getlongpath(sMappingFile), ReadOnly:=True)
                 oSheet = oBk2.Worksheets(lCounter)
@@ -76,12 +77,14 @@ Partial Public Class Payment
                     End If
                 Loop
 
+                Finally
                 'Destruction from Excel
                 oSheet = Nothing
-                oBk2.Close()
+                If oBk2 IsNot Nothing Then oBk2.Close()
                 oBk2 = Nothing
                 noMappingFileExcel.Quit()
                 noMappingFileExcel = Nothing
+                End Try
             End If
         End If
 
@@ -112,6 +115,7 @@ Partial Public Class Payment
                 End If
             Next i
 
+            If bFoundValue Then
             Dim sTmpREF_Bank As String
             '19.02.2023 - Must remove "-attars
             sTmp = Replace(Trim(xDelim(oCargo.ImportedLines(i).Text, ";", 6, "", "", "")), """", "")
@@ -127,6 +131,7 @@ Partial Public Class Payment
             sExtraD1 = Trim(xDelim(oCargo.ImportedLines(i).Text, ";", 5, "", "", ""))
 
             sExtraD2 = sAccountPrefix
+            End If
 
         Else
             ' So line is same as we look for, use line
@@ -175,7 +180,7 @@ Partial Public Class Payment
         ' The two-digit year is prefixed with "20", so "240315" becomes 15 March 2024.
         dDate_Payment = DateSerial(CInt("20" & Mid(sImportLineBuffer, 27, 2)), CInt(Mid(sImportLineBuffer, 29, 2)), CInt(Mid(sImportLineBuffer, 31, 2))) 'JJMMTT
 
-        bIsAcceptGiroLine = Mid(sImportLineBuffer, 54, 3) = "///"
+        bIsAcceptGiroLine = Mid(sImportLineBuffer, 54, 3) = "///" And Mid(sImportLineBuffer, 54, 5) <> "/////"
         If bIsAcceptGiroLine Then
             sBANK_BranchNo = Mid(sImportLineBuffer, 57, 8) 'Bank-Leitzahl des Empfängers
             eBANK_BranchType = BankBranchType.Bankleitzahl
@@ -201,7 +206,7 @@ Partial Public Class Payment
         sBANK_Name = Mid(sImportLineBuffer, 68, 35) 'Bankbezeichnung
         sBANK_Adr1 = Mid(sImportLineBuffer, 103, 35)
         sBANK_Adr2 = Mid(sImportLineBuffer, 138, 35)
-        sBANK_Adr1 = Mid(sImportLineBuffer, 173, 35)
+        sBANK_Adr3 = Mid(sImportLineBuffer, 173, 35)
         sE_CountryCode = Mid(sImportLineBuffer, 208, 2)
         sE_Name = Mid(sImportLineBuffer, 211, 35)
         sE_Adr1 = Mid(sImportLineBuffer, 246, 35)
