@@ -47,8 +47,8 @@ Partial Public Class Payment
 
                 ' Find first record with Account Instruktion type
                 sMappingInputLine = ReadRecords.ReadLineFromExcel(oExcelWS, 1, 1)
-                ' lEmtpyCounter is never reset, so reading stops at the tenth empty line in total,
-                ' not the tenth in a row.
+                ' lEmtpyCounter is reset on each non-empty line, so reading stops at the tenth empty
+                ' line in a row.
                 Do While lEmtpyCounter < 10
                     sMappingInputLine = ReadRecords.ReadLineFromExcel(oExcelWS, 9, 9999)
                     If EmptyString(sMappingInputLine) Then
@@ -57,6 +57,7 @@ Partial Public Class Payment
                         ' Import text into a list
                         oLine = oCargo.ImportedLines.Add("")
                         oLine.Text = sMappingInputLine
+                        lEmtpyCounter = 0
                     End If
                 Loop
 
@@ -93,6 +94,7 @@ Partial Public Class Payment
                     Exit For
                 End If
             Next
+            If bFound Then
             sTmp = Replace(Trim$(xDelim(oCargo.ImportedLines(lCounter).Text, ";", 6, "", "", "")), """", "")
             ' The incoming sREF_Bank1 is kept in sTmp2 because it is overwritten on the next line
             ' and then put into the "+ Input ID 5" placeholder.
@@ -102,6 +104,7 @@ Partial Public Class Payment
             sREF_Bank1 = Replace(Replace(sTmp, "+ Input ID 4 pos 20-24 +", sAccountPrefix), "  ", " ")
             sREF_Bank1 = Replace(Replace(sREF_Bank1, "+ Input ID 5", sTmp2), "  ", " ")
             sExtraD1 = Trim$(xDelim(oCargo.ImportedLines(lCounter).Text, ";", 5, "", "", ""))
+            End If
             sExtraD2 = sAccountPrefix
         Else
             sAccountPrefix = Trim$(xDelim(oCargo.ImportedLines(lCounter).Text, ";", 4, "", "", ""))
