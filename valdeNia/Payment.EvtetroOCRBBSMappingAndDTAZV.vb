@@ -51,7 +51,7 @@ Partial Public Class Payment
         If oCargo.ImportedLines.Count = 0 Then
             ' The sheet is only read while oCargo holds no imported lines, so later calls on the
             ' same cargo reuse the cached rows.
-            If Not EmptyString(sMappingFile) Then
+            If Not EmptyString(sMappingFile) AndAlso Not sMappingFile.EndsWith("\") Then
                 'Create a new application
                 noMappingFileExcel = New Excel.Application
                 Try
