@@ -37,7 +37,7 @@ Partial Public Class Payment
         ' The mapping table is read from Excel only while oCargo.ImportedLines is empty, so later
         ' calls reuse the rows cached on the cargo.
         If oCargo.ImportedLines.Count = 0 Then
-            If Not EmptyString(sMappingFile) Then
+            If Not EmptyString(sMappingFile) AndAlso Not sMappingFile.EndsWith("\") Then
 
                 oExcel = New Microsoft.Office.Interop.Excel.Application
                 oExcelWB = oExcel.Workbooks.Open(FileName:=getlongpath(sMappingFile), ReadOnly:=True)
