@@ -63,8 +63,8 @@ Partial Public Class Payment
                 ReadLineFromExcel(oSheet, 0, -1)
                 sTmp = ReadLineFromExcel(oSheet, 1, 1)
 
-                ' The counter is never reset, so ten empty rows in total end the read, not ten in
-                ' a row; any data after the tenth empty row is not loaded.
+                ' The counter is reset on each row with data, so ten empty rows in a row end the
+                ' read.
                 Do While lCheckForEmptyLineCounter < 10
                     sTmp = ReadLineFromExcel(oSheet, 9, 9999)
 
@@ -74,6 +74,7 @@ Partial Public Class Payment
                         'Imported from Excel
                         oImportedLine = oCargo.ImportedLines.Add("")
                         oImportedLine.Text = sTmp
+                        lCheckForEmptyLineCounter = 0
                     End If
                 Loop
 
