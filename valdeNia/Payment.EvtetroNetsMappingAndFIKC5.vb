@@ -55,6 +55,7 @@ Partial Public Class Payment
                     Else
                         oImportedLine = oCargo.ImportedLines.Add()
                         oImportedLine.Text = sExcelLine
+                        nMissingRows = 0
                     End If
                 Loop
 
