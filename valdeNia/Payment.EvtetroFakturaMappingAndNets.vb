@@ -81,8 +81,8 @@ Partial Public Class Payment
                 ' read first sheet line
                 sLine = ReadRecords.ReadLineFromExcel(xlsMapSheet, 1, 1)
 
-                ' y is reused here as a count of empty lines. It is never reset, so reading stops
-                ' after the fifth empty line in total.
+                ' y is reused here as a count of empty lines in a row, so reading stops after the
+                ' fifth empty line in a row.
                 y = 0
                 Do
                     sLine = ReadRecords.ReadLineFromExcel(xlsMapSheet, 9, 9999)
@@ -90,6 +90,8 @@ Partial Public Class Payment
                         ' Newline in DATA
                         y = y + 1
                         If y > 4 Then Exit Do
+                    Else
+                        y = 0
                     End If
                     sSplitChar = ";"
                     sFieldSplitString = vb_Utils.xDelim(sLine, sSplitChar, 2, "", "", "")
