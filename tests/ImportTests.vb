@@ -255,4 +255,21 @@ Public Class ImportTests
         Assert.Equal(2, oPayment.Invoices(1).Freetexts.Count)
     End Sub
 
+    ' A SWIFT MT100 message: 125,50 GBP from Ola Nordmann (:50: and its three address lines), a free
+    ' text (:70:) followed by the beneficiary's bank (:57A:) and the beneficiary (:59:) John Smith.
+    <Fact>
+    Public Sub Mt100FreeTextFollowedByTheBankTagIsReadPast()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.MT100,
+            ":20:REF1", ":32A:240520GBP125,50",
+            ":50:Ola Nordmann", "Storgata 1", "0150 Oslo", "Norway",
+            ":70:Invoice 1001",
+            ":57A:NWBKGB2L",
+            ":59:/12345678", "John Smith")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12550.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("NWBKGB2L", oPayment.BANK_BranchNo)
+        Assert.Equal("12345678", oPayment.E_Account)
+    End Sub
+
 End Class
