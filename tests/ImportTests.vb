@@ -272,4 +272,28 @@ Public Class ImportTests
         Assert.Equal("12345678", oPayment.E_Account)
     End Sub
 
+    ' An OCR giro file for the ERP (no mapping workbook in the mapping folder): two payments, each
+    ' its amount item 1 (NY091330) and item 2 (NY091331) records, of 125,00 (invoice 1001) and
+    ' 300,50 (invoice 20029), booked with their sign turned.
+    <Fact>
+    Public Sub OcrBbsFileWithoutMappingWorkbookReadsEveryPayment()
+        Dim aLines As New List(Of String)
+        Dim Add = Sub(sRecord As String) aLines.Add(sRecord.PadRight(80, "0"c))
+        Add("NY000010" & "00008080" & "0000017" & "00012345")
+        Add("NY090020" & "000000001" & "0000001" & "12345678903")
+        Dim n As Integer = 1
+        For Each p In {({"12500", "00001001"}), ({"30050", "00020029"})}
+            Add("NY091330" & n.ToString("0000000") & "200524" & "0100100001" & "0" & p(0).PadLeft(17, "0"c) & "0000000000" & "12345" & p(1))
+            Add("NY091331" & n.ToString("0000000") & "0000000000" & "000000001" & "0000000" & "200524" & "99998888777")
+            n += 1
+        Next
+        Add("NY090088" & "00000002" & "00000006" & "00000000000042550" & "200524" & "200524" & "200524")
+        Add("NY000089" & "00000002" & "00000008" & "00000000000042550" & "200524")
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS, aLines.ToArray())
+
+        Dim oPayments = oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Take(2)
+        Assert.Equal({-12500.0, -30050.0}, oPayments.Select(Function(p) p.MON_InvoiceAmount))
+        Assert.Equal({"1001", "20029"}, oPayments.Select(Function(p) p.Invoices(1).InvoiceNo))
+    End Sub
+
 End Class
