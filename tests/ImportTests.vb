@@ -296,4 +296,29 @@ Public Class ImportTests
         Assert.Equal({"1001", "20029"}, oPayments.Select(Function(p) p.Invoices(1).InvoiceNo))
     End Sub
 
+    ' A migration file (Garnoto Migrering): its header and two payments (P lines) with no invoice
+    ' lines between them, to Ola Hansen and to Kari Nordmann.
+    <Fact>
+    Public Sub GarnotoMigreringPaymentFollowedByTheNextPaymentKeepsBoth()
+        Dim PLine = Function(sId As String, sName As String)
+                        Dim aFields(93) As String
+                        For i As Integer = 0 To 93
+                            aFields(i) = ""
+                        Next
+                        For Each i As Integer In {5, 7, 44, 46, 48, 50, 51, 52, 54, 55, 59, 61, 65}
+                            aFields(i - 1) = "0"
+                        Next
+                        aFields(0) = "P"
+                        aFields(1) = sId
+                        aFields(3) = "20240520"
+                        aFields(14) = sName
+                        aFields(21) = "20240520"
+                        Return String.Join(";", aFields)
+                    End Function
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Garnoto_Migrering,
+            "H;Garnoto", PLine("1", "Ola Hansen"), PLine("2", "Kari Nordmann"))
+
+        Assert.Equal({"Ola Hansen", "Kari Nordmann"}, oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Name))
+    End Sub
+
 End Class
