@@ -613,10 +613,11 @@ RemoveFlag:
     Public Sub MatchingManualSetup_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MatchingManualSetup.Click
         VB6.ShowForm(frmMATCH_ManualSetup, 1, Me)
         If Not frmMATCH_ManualSetup.WasFormCanceled Then
-            ' CheckState Checked (1) and Indeterminate (2) both convert to True; nothing is saved
-            ' to storage here.
+            ' CheckState Checked (1) and Indeterminate (2) both convert to True. Only the ERP ID
+            ' base is saved to storage here, where matching keeps it (Profile.Save leaves it out).
             oProfile.ManMatchFromERP = CBool(frmMATCH_ManualSetup.chkMatchARItem.CheckState)
             oProfile.ERPPaymentID = frmMATCH_ManualSetup.txtERPID.Text
+            bb_utils.UpdateUniqueERPIDInfo(oProfile.Company_ID, oProfile.ERPPaymentID)
         End If
         frmMATCH_ManualSetup.Close()
 
