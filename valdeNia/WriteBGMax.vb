@@ -392,8 +392,7 @@ Module WriteBGMax
     End Function
     ''' <summary>
     ''' Builds the 80-character 01 header and resets file and batch totals. Date.Today carries no
-    ''' time of day, so the time part of the stamp is 12 (the 12-hour hh at midnight) followed by
-    ''' zeros.
+    ''' time of day, so the time part of the stamp is all zeros.
     ''' </summary>
     Function WriteBGMaxFileStart() As String
         Dim sDate As String
@@ -414,7 +413,7 @@ Module WriteBGMax
         '-----------------------------------------
         sReturnString = sReturnString & "01"
         '-----------------------------------------
-        sReturnString = sReturnString & Format(Date.Today, "yyyyMMddhhmmssffffff") 'Ska det vara samma datum som p? betalningen ?
+        sReturnString = sReturnString & Format(Date.Today, "yyyyMMddHHmmssffffff") 'Ska det vara samma datum som p? betalningen ?
         '-----------------------------------------
         'Find filetype
         sReturnString = sReturnString & "P" 'P-Prod, T-Test
