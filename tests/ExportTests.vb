@@ -86,4 +86,53 @@ Public Class ExportTests
         Assert.Equal("HEAD2" & vbCrLf & "PAYMENT" & vbCrLf, IO.File.ReadAllText(aExport(3, 1)))
     End Sub
 
+    ' One direct debit payment (pay code 670) of two invoices, KID 1001 and KID 20029: each
+    ' invoice's amount record (NY212130) carries its own KID in positions 50-74.
+    <Fact>
+    Public Sub Avtalegiro_PaymentOfTwoInvoices_WritesEachInvoicesKid()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "avtalegiro_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.PayCode = "670"
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.DATE_Payment = "20240520"
+        For Each p In {({"1001", "12500"}), ({"20029", "30050"})}
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.Unique_Id = p(0)
+            oInvoice.MON_InvoiceAmount = CDbl(p(1))
+        Next
+
+        valdeNia.WriteAvtalegiro.WriteAvtalegiroFile(oFiles, False, sFile, 1, "", "", "")
+
+        Dim aKid = IO.File.ReadAllLines(sFile).Where(Function(s) s.StartsWith("NY212130")).Select(Function(s) s.Substring(49, 25).Trim())
+        Assert.Equal({"1001", "20029"}, aKid)
+    End Sub
+
+    ' Two payments to account 5050-1055 on 20.05 and 21.05.2024 make two deposit groups: the deposit
+    ' record (15) that closes the first group carries that group's date, the second one its own.
+    <Fact>
+    Public Sub BGMax_TwoPaymentDates_EachDepositRecordCarriesItsGroupsDate()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "bgmax_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each sDate As String In {"20240520", "20240521"}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.I_Account = "50501055"
+            oPayment.DATE_Payment = sDate
+            oPayment.MON_TransferCurrency = "SEK"
+            oPayment.MON_InvoiceCurrency = "SEK"
+            oPayment.Invoices.Add().MON_InvoiceAmount = 10000
+        Next
+
+        valdeNia.WriteBGMax.WriteBGMaxFile(oFiles, False, sFile, 1, "", "", "", "")
+
+        Dim aDates = IO.File.ReadAllLines(sFile).Where(Function(s) s.StartsWith("15")).Select(Function(s) s.Substring(37, 8))
+        Assert.Equal({"20240520", "20240521"}, aDates)
+    End Sub
+
 End Class
