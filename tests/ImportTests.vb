@@ -321,4 +321,26 @@ Public Class ImportTests
         Assert.Equal({"Ola Hansen", "Kari Nordmann"}, oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Name))
     End Sub
 
+    ' A SEB Sisu customer file (D header, one payment of 125,00 under its 1 record, the 6 clearing
+    ' sum) that ends with an empty line: the clearing sum is counted once. No licence file is
+    ' where BabelLicense points, as the payment reader asks it for the integrator service.
+    <Fact>
+    Public Sub SebSisuFileEndingWithAnEmptyLineCountsItsClearingSumOnce()
+        Environment.SetEnvironmentVariable("BabelLicense", IO.Path.Combine(IO.Path.GetTempPath(), "licence_" & Guid.NewGuid().ToString("N")))
+        Try
+            Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.SEB_Sisu,
+                (("D" & "00012345678").PadRight(18) & "SESISUVERSION2").PadRight(80),
+                ("1".PadRight(12) & "PAYER".PadRight(60) & "240520").PadRight(80),
+                ("2".PadRight(8) & "SENDER").PadRight(80),
+                (("5".PadRight(8) & "REF1").PadRight(54) & "SEK".PadRight(11) & "0000000012500").PadRight(80),
+                (("6".PadRight(32) & "000000000001").PadRight(63) & "000000000012500").PadRight(80),
+                "")
+
+            Assert.Equal(12500.0, oFile.MON_InvoiceAmount)
+            Assert.Equal(12500.0, oFile.Batches(1).Payments(1).MON_InvoiceAmount)
+        Finally
+            Environment.SetEnvironmentVariable("BabelLicense", Nothing)
+        End Try
+    End Sub
+
 End Class
