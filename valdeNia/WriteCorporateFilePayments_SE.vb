@@ -485,11 +485,11 @@ Module WriteCorporateFilePayments_SE
 
             Next oBabelFile
 
-            ' Closes the last open section. oPayment holds whatever the loops left in it, and its
-            ' status code picks MT00 or MT01.
+            ' Closes the last open section. The status code of the payment that opened it picks
+            ' MT00 or MT01.
             If iPayNumber > 0 Then
                 ' Må legge til avslutningspost
-                If oPayment.StatusCode = "00" Then
+                If sSectionStatus = "00" Then
                     sLine = WriteAvslutningspost_MT00()
                     ' skriv til fil:
                     oFile.WriteLine(sLine)
