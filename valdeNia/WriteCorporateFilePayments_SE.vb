@@ -648,7 +648,7 @@ Module WriteCorporateFilePayments_SE
             If EmptyString(oPayment.MON_AccountCurrency) Then
                 oPayment.MON_AccountCurrency = "SEK"
             End If
-            sLine = sLine & oPayment.MON_TransferCurrency
+            sLine = sLine & oPayment.MON_AccountCurrency
             ' 72-79 Blank
             sLine = sLine & Space(8)
 
