@@ -488,7 +488,7 @@ Module WriteDanskebankLokaleDanske
                                             Dim sE_Name As String = Trim(Left(oPayment.E_Name, 35))
                                             Dim nAmount As Double
                                             Dim sDate As String
-                                            sOwnRef = Trim(Left(oPayment.REF_Own, 20))
+                                            Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
                                             Dim iInvCounter As Integer
                                             For iInvCounter = 1 To oPayment.Invoices.Count
                                                 oInvoice = oPayment.Invoices.Item(iInvCounter)
@@ -1378,7 +1378,7 @@ Module WriteDanskebankLokaleDanske
                                         sI_AccountNo = Trim(oPayment.I_Account)
                                         sE_AccountNo = Trim(oPayment.E_Account)
                                         sE_Name = Trim(Left(oPayment.E_Name, 35))
-                                        sOwnRef = Trim(Left(oPayment.REF_Own, 20))
+                                        Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
 
 
                                         For iInvCounter = 1 To oPayment.Invoices.Count
