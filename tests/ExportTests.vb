@@ -135,4 +135,43 @@ Public Class ExportTests
         Assert.Equal({"20240520", "20240521"}, aDates)
     End Sub
 
+    ' A BabelFile (input file 1) with one batch and one payment routed to output 1.
+    Private Shared Function OnePaymentFiles(ByRef oPayment As valdeNia.Payment) As valdeNia.BabelFiles
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        oFile.VB_FilenameInNo = 1
+        oPayment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.I_Account = "12345678901"
+        oPayment.DATE_Payment = "20260105"
+        Return oFiles
+    End Function
+
+    ' Dravobex (BETFOR): a returned domestic payment (status above 99) in a file from bank 47001
+    ' whose invoice has a freetext gets its BETFOR23 record, as in the other BETFOR writers; the
+    ' export ends.
+    <Fact>
+    Public Sub Dravobex_ReturnedPaymentOfBank47001_WritesItsInvoiceRecord()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oFiles.Item(1).BankByCode = CType(47001, valdeNia.BabelFiles.Bank)
+        oFiles.Item(1).Batches.Item(1).VB_ProfileInUse = False
+        oPayment.StatusCode = "101"
+        oPayment.E_Account = "98765432109"
+        oPayment.MON_InvoiceAmount = 10000
+        Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+        oInvoice.MATCH_Final = True
+        oInvoice.MON_InvoiceAmount = 10000
+        oInvoice.Freetexts.Add().Text = "Invoice 4711"
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "betfor_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        Dim oExport As Task = Task.Run(Sub() valdeNia.WriteDravobex.WriteDravobexFile(oFiles, False, sFile, 1, "", "", 1, "", "", "", False, "", ""))
+
+        Assert.True(oExport.Wait(TimeSpan.FromSeconds(60)), "the export did not end")
+        Dim sText As String = IO.File.ReadAllText(sFile)
+        Assert.Contains("BETFOR23", sText)
+        Assert.Contains("INVOICE 4711", sText)
+    End Sub
+
 End Class
