@@ -174,4 +174,22 @@ Public Class ExportTests
         Assert.Contains("INVOICE 4711", sText)
     End Sub
 
+    ' Danske Bank CMFI: a payment without a receiver account (a cheque) is written with its amount;
+    ' the account column stays empty.
+    <Fact>
+    Public Sub DanskeBankCMFI_PaymentWithoutReceiverAccount_IsWritten()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oPayment.E_Account = ""
+        oPayment.MON_InvoiceAmount = 10000
+        oPayment.Invoices.Add().MON_InvoiceAmount = 10000
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "cmfi_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        valdeNia.WriteDanskebankLokaleDanske.WriteDanskeBankCMFI(oFiles, False, sFile, 1, "", "")
+
+        Dim sText As String = IO.File.ReadAllText(sFile)
+        Assert.StartsWith("""CMFI"",""12345678901"","""",", sText)
+        Assert.Contains("""05012026""", sText)
+    End Sub
+
 End Class
