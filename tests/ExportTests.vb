@@ -192,4 +192,24 @@ Public Class ExportTests
         Assert.Contains("""05012026""", sText)
     End Sub
 
+    ' Danske Bank TeleService: the amount of an OCR payment line is the payment's total, not the
+    ' first of its invoices.
+    <Fact>
+    Public Sub DanskeBankTeleService_OcrPaymentWithTwoInvoices_CarriesThePaymentTotal()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oPayment.PayCode = "510"
+        oPayment.MON_InvoiceAmount = 30000
+        For Each nAmount As Double In {10000, 20000}
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.MON_InvoiceAmount = nAmount
+            oInvoice.Unique_Id = "71000000000001234"
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "teleservice_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        valdeNia.WriteDanskeBankTeleService.WriteDanskeBankFI(oFiles, False, sFile, 1, "", "")
+
+        Assert.Equal("300.00", IO.File.ReadAllText(sFile).Split(","c)(6))
+    End Sub
+
 End Class
