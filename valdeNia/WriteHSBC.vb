@@ -46,11 +46,16 @@ Module WriteHSBC
                 If iBabelCount = 2 Then
                     ' Pass 1 marks payments as Exported. Those marks are cleared here so that the
                     ' grouping rounds in pass 2 start over and produce the same batches.
-                    For Each oBatch In oBabel.Batches
-                        For Each oPayment In oBatch.Payments
-                            oPayment.Exported = False
-                        Next oPayment
-                    Next oBatch
+                    For Each oBabel In oBabelFiles
+                        For Each oBatch In oBabel.Batches
+                            For Each oPayment In oBatch.Payments
+                                If oPayment.VB_FilenameOut_ID = iFormat_ID Then
+                                    oPayment.Exported = False
+                                End If
+                            Next oPayment
+                        Next oBatch
+                    Next oBabel
+                    bFileStartWritten = False
                 End If
 
                 oGroupPayments = New GroupPayments
@@ -115,11 +120,11 @@ Module WriteHSBC
                             sLine = WriteHSBC_SG_ACH_FileStart(sCompanyNo, sBranch)
                             If iBabelCount = 2 Then
                                 oTS.WriteLine(sLine)
-                                bFileStartWritten = True
                             Else
                                 ' In pass 1 the header is only counted, never written.
                                 iNoOfRecords = iNoOfRecords + 1
                             End If
+                            bFileStartWritten = True
                         End If
 
                         'Loop thorugh all the batch elements of the1BabelFiles collection
@@ -163,7 +168,7 @@ Module WriteHSBC
                                     oGroupPayments.MarkIdenticalPayments(True)
 
                                     'Write BatchStart record
-                                    sLine = WriteHSBC_SG_ACH_BatchStart(oBabel, oBabel.Batches.Item(1))
+                                    sLine = WriteHSBC_SG_ACH_BatchStart(oBabel, oBatch)
                                     If iBabelCount = 2 Then
                                         oTS.WriteLine(sLine)
                                     Else
@@ -306,7 +311,7 @@ Module WriteHSBC
                       & "/" _
                       & vb_Utils.PadLeft(CStr(Microsoft.VisualBasic.DateAndTime.Day(Now)), 2, "0") _
                       & ","
-        sLine = sLine & Format(TimeOfDay, "hh:mm:ss") & ","
+        sLine = sLine & Format(TimeOfDay, "HH:mm:ss") & ","
         sLine = sLine & "P,"
         sLine = sLine & "1.0,"
         ' In pass 2 this holds the total counted in pass 1.
@@ -400,7 +405,7 @@ Module WriteHSBC
         ' CLass Duty or Tax Amount Currency Coe
         sLine = sLine & ","
         ' Class Duty or Tax Amount
-        sLine = sLine & vb_Utils.ConvertToAmount(oPayment.MON_InvoiceAmount, "", ".", True, False) & ","
+        sLine = sLine & vb_Utils.ConvertToAmount(oInvoice.MON_InvoiceAmount, "", ".", True, False) & ","
         ' empty
         sLine = sLine & ","
         ' Invoice/Creditor Ref No
