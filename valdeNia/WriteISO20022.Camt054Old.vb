@@ -1143,9 +1143,9 @@ Partial Module WriteISO20022
                                             oWriter.WriteEndElement()
                                             oWriter.WriteStartElement("SchmeNm")
                                             oWriter.WriteStartElement("Cd")
-                                            ' Only a positive IsIBANNumber result yields the code
-                                            ' IBAN; zero and negative results yield BBAN.
-                                            If vb_Utils.IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                            ' An IsIBANNumber result other than TristateFalse
+                                            ' yields the code IBAN; TristateFalse yields BBAN.
+                                            If vb_Utils.IsIBANNumber(oPayment.E_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                 oWriter.WriteString("IBAN")
                                             Else
                                                 oWriter.WriteString("BBAN")
@@ -1281,7 +1281,7 @@ Partial Module WriteISO20022
                                             oWriter.WriteEndElement()
                                             oWriter.WriteStartElement("SchmeNm")
                                             oWriter.WriteStartElement("Cd")
-                                            If vb_Utils.IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                            If vb_Utils.IsIBANNumber(oPayment.I_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                 oWriter.WriteString("IBAN")
                                             Else
                                                 oWriter.WriteString("BBAN")
