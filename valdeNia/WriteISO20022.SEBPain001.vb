@@ -1697,9 +1697,9 @@ Partial Module WriteISO20022
                                                         Else
                                                             If oPayment.PayType = "I" Then
                                                                 ' An international creditor without a derivable
-                                                                ' country is reported only under NoControl, and no
-                                                                ' Ctry is written.
-                                                                If eControlLevel = BabelFiles.ControlLevel.NoControl Then
+                                                                ' country is reported under normal and tight
+                                                                ' control, and no Ctry is written.
+                                                                If eControlLevel > 0 Then
                                                                     AddToErrorArray("BENEFICIARYCOUNTRY", LRS(15174), "1")
                                                                 End If
                                                             End If
