@@ -274,9 +274,10 @@ Partial Module WriteISO20022
                         If eBank <> BabelFiles.Bank.Miderel_eGateway Then
                             oWriter.WriteStartElement("OrgnlCreDtTm")
                             sID = ""
-                            sID = Format(Now, "yyyy-MM-dd")
+                            Dim dNow As Date = Now
+                            sID = Format(dNow, "yyyy-MM-dd")
                             sID = sID & "T"
-                            sID = sID & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                            sID = sID & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
                             oWriter.WriteString(sID)
                             oWriter.WriteEndElement() 'CreDtTm
                         End If
