@@ -620,11 +620,11 @@ Partial Module WriteISO20022
 
                                                 sReference = ""
                                                 ' This is local time in the form yyyy-MM-ddTHH:mm:ss
-                                                ' with no zone offset. Each part reads Now on its
-                                                ' own.
-                                                sReference = Format(Now, "yyyy-MM-dd")
+                                                ' with no zone offset, all parts from one read of Now.
+                                                Dim dNow As Date = Now
+                                                sReference = Format(dNow, "yyyy-MM-dd")
                                                 sReference = sReference & "T"
-                                                sReference = sReference & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                                sReference = sReference & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                                 oIsoWriter.WriteStartElement("CreDtTm")
                                                 oIsoWriter.WriteString(sReference)
@@ -779,9 +779,10 @@ Partial Module WriteISO20022
                                                 oIsoWriter.WriteEndElement()
 
                                                 sReference = ""
-                                                sReference = Format(Now, "yyyy-MM-dd")
+                                                Dim dNow As Date = Now
+                                                sReference = Format(dNow, "yyyy-MM-dd")
                                                 sReference = sReference & "T"
-                                                sReference = sReference & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                                sReference = sReference & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                                 'START CreDtTm
                                                 oIsoWriter.WriteStartElement("CreDtTm")
