@@ -540,9 +540,10 @@ Partial Module WriteISO20022
                                             ' Local time, with no zone offset and no fractions, in
                                             ' the yyyy-MM-ddTHH:mm:ss form required by the CreDtTm
                                             ' pattern.
-                                            sLocalEntityValue = Format(Now, "yyyy-MM-dd")
+                                            Dim dNow As Date = Now
+                                            sLocalEntityValue = Format(dNow, "yyyy-MM-dd")
                                             sLocalEntityValue = sLocalEntityValue & "T"
-                                            sLocalEntityValue = sLocalEntityValue & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                            sLocalEntityValue = sLocalEntityValue & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                             oWriter.WriteStartElement("CreDtTm")
                                             oWriter.WriteString(sLocalEntityValue)
@@ -652,9 +653,10 @@ Partial Module WriteISO20022
 
                                             'Creation Date Time - ISODateTime - Restriction Pattern: '\d{4}-[01]\d-[0-3]\dT[0-2]\d:[0-5]\d:[0-5]\d'
                                             sLocalEntityValue = ""
-                                            sLocalEntityValue = Format(Now, "yyyy-MM-dd")
+                                            Dim dNow As Date = Now
+                                            sLocalEntityValue = Format(dNow, "yyyy-MM-dd")
                                             sLocalEntityValue = sLocalEntityValue & "T"
-                                            sLocalEntityValue = sLocalEntityValue & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                            sLocalEntityValue = sLocalEntityValue & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                             oWriter.WriteStartElement("CreDtTm")
                                             oWriter.WriteString(sLocalEntityValue)
