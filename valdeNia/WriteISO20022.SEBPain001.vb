@@ -479,9 +479,10 @@ Partial Module WriteISO20022
                                                 sTxt = ""
                                                 ' The timestamp is local time in yyyy-MM-ddTHH:mm:ss
                                                 ' form, with no zone offset.
-                                                sTxt = Format(Now, "yyyy-MM-dd")
+                                                Dim dNow As Date = Now
+                                                sTxt = Format(dNow, "yyyy-MM-dd")
                                                 sTxt = sTxt & "T"
-                                                sTxt = sTxt & Format(Now, "HH:mm:ss")
+                                                sTxt = sTxt & Format(dNow, "HH:mm:ss")
                                                 oXmlWriter.WriteStartElement("CreDtTm")
                                                 oXmlWriter.WriteString(sTxt)
                                                 oXmlWriter.WriteEndElement()
