@@ -422,9 +422,10 @@ Partial Module WriteISO20022
                                                 writer.WriteEndElement()
 
                                                 sTmp = ""
-                                                sTmp = Format(Now, "yyyy-MM-dd")
+                                                Dim dNow As Date = Now
+                                                sTmp = Format(dNow, "yyyy-MM-dd")
                                                 sTmp = sTmp & "T"
-                                                sTmp = sTmp & Format(Now, "HH:mm:ss")
+                                                sTmp = sTmp & Format(dNow, "HH:mm:ss")
                                                 writer.WriteStartElement("CreDtTm")
                                                 writer.WriteString(sTmp)
                                                 writer.WriteEndElement()
