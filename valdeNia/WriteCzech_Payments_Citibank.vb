@@ -160,7 +160,7 @@ Module WriteCzech_Payments_Citibank
 
                                                 'Fourth record
                                                 'InvoiceAmount
-                                                oFile.WriteLine(Left(Trim(Str(oInvoice.MON_InvoiceAmount)), Len(Trim(Str(oInvoice.MON_InvoiceAmount))) - 2) & "." & Right(Trim(Str(oInvoice.MON_InvoiceAmount)), 2))
+                                                oFile.WriteLine(Left(Trim(Str(oInvoice.MON_InvoiceAmount)), Math.Max(Len(Trim(Str(oInvoice.MON_InvoiceAmount))) - 2, 0)) & "." & Right("0" & Trim(Str(oInvoice.MON_InvoiceAmount)), 2))
 
                                                 'Sixth record
                                                 oFile.WriteLine("2")
@@ -480,7 +480,7 @@ Module WriteCzech_Payments_Citibank
                                                 'Third record
                                                 'InvoiceAmount
                                                 oFile.WriteLine("5")
-                                                oFile.WriteLine(Left(Trim(Str(oInvoice.MON_InvoiceAmount)), Len(Trim(Str(oInvoice.MON_InvoiceAmount))) - 2) & "." & Right(Trim(Str(oInvoice.MON_InvoiceAmount)), 2))
+                                                oFile.WriteLine(Left(Trim(Str(oInvoice.MON_InvoiceAmount)), Math.Max(Len(Trim(Str(oInvoice.MON_InvoiceAmount))) - 2, 0)) & "." & Right("0" & Trim(Str(oInvoice.MON_InvoiceAmount)), 2))
 
                                                 'Fourth record
                                                 'Payment date
