@@ -212,4 +212,33 @@ Public Class ExportTests
         Assert.Equal("300.00", IO.File.ReadAllText(sFile).Split(","c)(6))
     End Sub
 
+    ' An HSBC ACH file of two batches of a payment each, from accounts 0011223341 and 0011223342:
+    ' each batch's header counts and names its own payment, the second's too.
+    <Fact>
+    Public Sub HsbcAch_SecondBatchGetsItsOwnHeader()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.Batches = New valdeNia.Batches
+        For i As Integer = 1 To 2
+            Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+            oBatch.VB_Profile = oFile.VB_Profile
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.I_Account = "001122334" & i
+            oPayment.E_Account = "556677889" & i
+            oPayment.E_Name = "Payee " & i
+            oPayment.DATE_Payment = "20240520"
+            oPayment.MON_InvoiceAmount = 10000 * i
+            oPayment.Invoices.Add().MON_InvoiceAmount = 10000 * i
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "hsbc_" & Guid.NewGuid().ToString("N") & ".csv")
+
+        valdeNia.WriteHSBC.WriteHSBC_SG_ACH(oFiles, False, sFile, 1, "", "", "123456789", "001")
+
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Assert.Equal({"IFH", "BATHDR", "SEQPTY", "BATHDR", "SEQPTY"}, aLines.Select(Function(l) l.Split(","c)(0)))
+        Assert.Equal({"1 0011223341", "1 0011223342"}, aLines.Where(Function(l) l.StartsWith("BATHDR,")).Select(Function(l) l.Split(","c)(2) & " " & l.Split(","c)(11)))
+    End Sub
+
 End Class
