@@ -241,4 +241,30 @@ Public Class ExportTests
         Assert.Equal({"1 0011223341", "1 0011223342"}, aLines.Where(Function(l) l.StartsWith("BATHDR,")).Select(Function(l) l.Split(","c)(2) & " " & l.Split(","c)(11)))
     End Sub
 
+    ' A factoring invoice file of one payment of two invoices, 100,00 and 25,50: each invoice's line
+    ' carries its own amount (11 digits from position 35).
+    <Fact>
+    Public Sub SGFinansInvoiceFile_EachInvoiceLineCarriesItsOwnAmount()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.VB_Profile.FileSetups.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.PayCode = "701"
+        oPayment.VB_ClientNo = "1234"
+        oPayment.DATE_Payment = "20240520"
+        oPayment.DATE_Value = "20240620"
+        oPayment.MON_InvoiceAmount = 12550
+        For Each nAmount As Double In {10000.0, 2550.0}
+            oPayment.Invoices.Add().MON_InvoiceAmount = nAmount
+        Next
+        Dim sName As String = IO.Path.Combine(IO.Path.GetTempPath(), "factoring_" & Guid.NewGuid().ToString("N"))
+
+        valdeNia.WriteFactoring.WriteSGFinans_Fakturafil(oFiles, False, sName & ".txt", 1, "", "")
+
+        Assert.Equal({"00000010000", "00000002550"}, IO.File.ReadAllLines(sName & "1.txt").Select(Function(l) l.Substring(34, 11)))
+    End Sub
+
 End Class
