@@ -267,4 +267,29 @@ Public Class ExportTests
         Assert.Equal({"00000010000", "00000002550"}, IO.File.ReadAllLines(sName & "1.txt").Select(Function(l) l.Substring(34, 11)))
     End Sub
 
+    ' A Girodirekt file of a payment of 100,00 and a credit note of -25,00: the records show both
+    ' amounts without sign, and the trailer's control total is their sum, 125,00.
+    <Fact>
+    Public Sub GiroDirekt_TrailerSumsTheAmountsAsTheRecordsShowThem()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.StatusCode = "00"
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each nAmount As Double In {10000.0, -2500.0}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.E_Account = "12345678"
+            oPayment.DATE_Payment = "20240520"
+            oPayment.MON_InvoiceAmount = nAmount
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "girodirekt_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        valdeNia.WriteGiroDirekt.WriteGiroDirektFile(oFiles, False, sFile, 1, "", "", "", "")
+
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Assert.Equal({"0000000010000", "0000000002500"}, aLines.Where(Function(l) l.StartsWith("PI00")).Select(Function(l) l.Substring(32, 13)))
+        Assert.Equal("0000002" & "000000000012500", aLines.Last().Substring(29, 22))
+    End Sub
+
 End Class
