@@ -1314,11 +1314,11 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    ' A positive result from this IsIBANNumber call
+                                                    ' A negative (true) result from this IsIBANNumber call
                                                     ' selects scheme code IBAN. The account itself is
                                                     ' always written in Othr/Id, never in the IBAN
                                                     ' element.
-                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
@@ -1443,7 +1443,7 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
@@ -1875,7 +1875,7 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
@@ -2000,7 +2000,7 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
