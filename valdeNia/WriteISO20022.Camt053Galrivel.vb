@@ -1227,7 +1227,7 @@ Partial Module WriteISO20022
 
                                                         Select Case IsIBANNumber(oPayment.E_Account, False, False, "")
 
-                                                            Case Is > 0
+                                                            Case Is < 0
                                                                 xWriter.WriteString("IBAN")
                                                             Case Else
                                                                 xWriter.WriteString("BBAN")
@@ -1367,7 +1367,7 @@ Partial Module WriteISO20022
                                                         xWriter.WriteStartElement("Cd")
                                                         Select Case IsIBANNumber(oPayment.I_Account, False, 0, "")
 
-                                                            Case Is > 0
+                                                            Case Is < 0
                                                                 xWriter.WriteString("IBAN")
                                                             Case Else
                                                                 xWriter.WriteString("BBAN")
