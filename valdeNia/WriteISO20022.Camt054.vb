@@ -1479,6 +1479,13 @@ Partial Module WriteISO20022
 
                                                     xmlW5.WriteStartElement("PstlAdr")
 
+                                                    ' Country
+                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
+                                                        xmlW5.WriteStartElement("Ctry")
+                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
+                                                        xmlW5.WriteEndElement() 'End Ctry
+                                                    End If
+
                                                     ' Address line 1
                                                     If Not EmptyString(oPayment.BANK_Adr1) Then
                                                         xmlW5.WriteStartElement("AdrLine")
@@ -1498,13 +1505,6 @@ Partial Module WriteISO20022
                                                         xmlW5.WriteStartElement("AdrLine")
                                                         xmlW5.WriteString(oPayment.BANK_Adr3)
                                                         xmlW5.WriteEndElement() 'End AdrLine
-                                                    End If
-
-                                                    ' Country
-                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
-                                                        xmlW5.WriteStartElement("Ctry")
-                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
-                                                        xmlW5.WriteEndElement() 'End Ctry
                                                     End If
 
                                                     xmlW5.WriteEndElement() '  End PstlAdr
@@ -2037,6 +2037,13 @@ Partial Module WriteISO20022
 
                                                     xmlW5.WriteStartElement("PstlAdr")
 
+                                                    ' Country
+                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
+                                                        xmlW5.WriteStartElement("Ctry")
+                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
+                                                        xmlW5.WriteEndElement() 'End Ctry
+                                                    End If
+
                                                     ' Address line 1
                                                     If Not EmptyString(oPayment.BANK_Adr1) Then
                                                         xmlW5.WriteStartElement("AdrLine")
@@ -2056,13 +2063,6 @@ Partial Module WriteISO20022
                                                         xmlW5.WriteStartElement("AdrLine")
                                                         xmlW5.WriteString(oPayment.BANK_Adr3)
                                                         xmlW5.WriteEndElement() 'End AdrLine
-                                                    End If
-
-                                                    ' Country
-                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
-                                                        xmlW5.WriteStartElement("Ctry")
-                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
-                                                        xmlW5.WriteEndElement() 'End Ctry
                                                     End If
 
                                                     xmlW5.WriteEndElement() '  End PstlAdr
