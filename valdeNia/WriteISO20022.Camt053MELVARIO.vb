@@ -890,7 +890,7 @@ Partial Module WriteISO20022
                                                 oXmlWriter.WriteStartElement("Ntry")
 
                                                 If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                    sLastCurrency = oPayment.MON_InvoiceCurrency
+                                                    sLastCurrency = sCountry
                                                 Else
                                                     sLastCurrency = oPayment.MON_InvoiceCurrency
                                                 End If
