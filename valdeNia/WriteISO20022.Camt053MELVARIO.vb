@@ -2695,7 +2695,7 @@ Partial Module WriteISO20022
                     ' the application folder. Otherwise no check is made.
                     If RunTime() Then
                         If oFs3.FileExists(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd") Then
-                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.054.001.02", sFILE_Name, False, Nothing)
+                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.053.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
 
