@@ -2408,7 +2408,7 @@ Partial Module WriteISO20022
                                                             oXmlWriter.WriteEndElement()
                                                             oXmlWriter.WriteEndElement()
                                                             oXmlWriter.WriteStartElement("Nb")
-                                                            oXmlWriter.WriteString(oInvoice.InvoiceNo)
+                                                            oXmlWriter.WriteString(sCRNM)
                                                             oXmlWriter.WriteEndElement()
                                                             oXmlWriter.WriteEndElement() 'RfrdDocInf
                                                         End If
