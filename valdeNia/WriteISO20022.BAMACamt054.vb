@@ -915,7 +915,7 @@ Partial Module WriteISO20022
                                                             bAmountSetInTransferCurrency = False
 
                                                             If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                                sOldCurrency = oPayment.MON_InvoiceCurrency
+                                                                sOldCurrency = sCurrency
                                                             Else
                                                                 sOldCurrency = oPayment.MON_InvoiceCurrency
                                                             End If
@@ -1069,8 +1069,8 @@ Partial Module WriteISO20022
                                                             xmlWriter.WriteStartAttribute("Ccy")
                                                             ' Every Ccy in TxDtls comes from
                                                             ' MON_InvoiceCurrency, not from the account currency
-                                                            ' checked above. An empty invoice currency gives an
-                                                            ' empty Ccy attribute.
+                                                            ' checked above. An empty invoice currency gives the
+                                                            ' account currency.
                                                             xmlWriter.WriteValue(sOldCurrency)
                                                             xmlWriter.WriteEndAttribute()
                                                             xmlWriter.WriteString(ConvertFromAmountToString(oPayment.MON_TransferredAmount, "", "."))
