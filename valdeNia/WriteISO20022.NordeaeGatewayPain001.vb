@@ -489,7 +489,7 @@ Partial Module WriteISO20022
                                                 ow.WriteStartElement("PmtInf")
                                                 sTmp = ""
 
-                                                If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
+                                                If Left(sSpecial, 16) = "VALROBEX_PAIN001" Then
                                                     ' Add paymentnumber to make unique, max 35 characters
                                                     If EmptyString(oBatch.REF_Own) Then
                                                         ' When there is no own batch reference in this mode,
