@@ -130,10 +130,11 @@ Partial Module WriteISO20022
                     Next oBatch
 
                     If bExportoBabel Then
-                        ' Once a PAYMUL file has been seen, bImportBabel stays True for the rest
-                        ' of the call.
+                        ' bImportBabel is set again for each file.
                         If oBabel.ImportFormat = BabelFiles.FileType.PAYMUL Then
                             bImportBabel = True
+                        Else
+                            bImportBabel = False
                         End If
 
                         For Each oBatch In oBabel.Batches
@@ -609,9 +610,8 @@ Partial Module WriteISO20022
 
                                             sEndToEndId = ""
                                             ' The payer's own reference becomes the EndToEndId
-                                            ' only when a PAYMUL file has been seen in this call.
-                                            ' bImportBabel is never reset, so later BabelFiles
-                                            ' keep this behaviour too.
+                                            ' only for a PAYMUL file. bImportBabel is set again
+                                            ' for each file in this call.
                                             If Len(oPayment.REF_Own) > 0 And bImportBabel Then
                                                 sEndToEndId = Right(ValidateISO20022Characters(Trim(oPayment.REF_Own), "PAYERSREFERENCE"), 35)
                                             Else
