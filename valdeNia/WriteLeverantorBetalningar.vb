@@ -1397,7 +1397,7 @@ Module WriteLeverantorBetalningar
     ''' in WriteLeverantorsBetalningar. The message shows the amount divided by 100. The layout is 2
     ''' + 10 + 25 + 12 + 6 + 5 + 20 = 80.
     ''' </summary>
-    Function WriteLevBetPaymentPlusgirot(ByVal oBatch As Batch, ByVal oPayment As Payment, ByVal oInvoice As Invoice, ByVal sTxt As String) As String
+    Function WriteLevBetPaymentPlusgirot(ByVal oBatch As Batch, ByVal oPayment As Payment, ByVal oInvoice As Invoice, ByRef sTxt As String) As String
         Dim oFreetext As Freetext
 
         nFileSumAmount = nFileSumAmount + oInvoice.MON_InvoiceAmount
