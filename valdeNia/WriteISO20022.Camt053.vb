@@ -260,7 +260,7 @@ Partial Module WriteISO20022
                                                     End If
                                                 End If
 
-                                                If sVB_I_Account <> "" Then
+                                                If bPmtInf And sVB_I_Account <> "" Then
                                                     If oPayment.I_Account = sVB_I_Account Then
                                                         '20.5.2019
                                                         bPmtInf = True
