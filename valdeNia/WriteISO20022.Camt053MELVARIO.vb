@@ -227,7 +227,7 @@ Partial Module WriteISO20022
                                                         bExportoBabel_Payment = True
                                                     End If
                                                 End If
-                                                If sVB_I_Account <> "" Then
+                                                If bExportoBabel_Payment And sVB_I_Account <> "" Then
                                                     If oPayment.I_Account = sVB_I_Account Then
                                                         bExportoBabel_Payment = True
                                                     Else
