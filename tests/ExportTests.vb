@@ -292,4 +292,44 @@ Public Class ExportTests
         Assert.Equal("0000002" & "000000000012500", aLines.Last().Substring(29, 22))
     End Sub
 
+    ' A pain.001 export to Svenska Valvoro whose files hold no payment for this output: no group
+    ' header is written, and the empty file is deleted instead of the export failing.
+    <Fact>
+    Public Sub Pain001Valvoro_NoPaymentForTheOutput_DeletesTheEmptyFile()
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.Add().Batches = New valdeNia.Batches
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "pain001_" & Guid.NewGuid().ToString("N") & ".xml")
+
+        Assert.True(valdeNia.WriteISO20022.WriteISO_20022(oFiles, False, sFile, 1, "", "", "", "", "", "", valdeNia.BabelFiles.Bank.Svenska_Valvoro, valdeNia.BabelFiles.FileType.Pain001))
+
+        Assert.False(IO.File.Exists(sFile))
+    End Sub
+
+    ' JP Morgan in multi-file mode, one call per client as the export makes them: the second
+    ' client's file gets its own header, and its trailer counts only its own payment of 125,00.
+    <Fact>
+    Public Sub JPMorgan_SecondClientsFile_HasItsHeaderAndItsOwnTotals()
+        Dim aLines() As String = Nothing
+        For Each sClient As String In {"1", "2"}
+            Dim oFiles As New valdeNia.BabelFiles
+            Dim oFile As valdeNia.BabelFile = oFiles.Add()
+            oFile.Batches = New valdeNia.Batches
+            oFile.StatusCode = "00"
+            Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.VB_ClientNo = sClient
+            oPayment.I_Account = "12345678903"
+            oPayment.E_Account = "99991111111"
+            oPayment.E_Name = "Ola Hansen"
+            oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+            Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "jpm_" & Guid.NewGuid().ToString("N") & ".txt")
+
+            Assert.True(valdeNia.WriteJPMorgan.WriteJPMorgan_Norway(oFiles, True, sFile, 1, "COMP", sClient, ""))
+            aLines = IO.File.ReadAllLines(sFile)
+        Next
+
+        Assert.StartsWith("FH,COMP,", aLines(0))
+        Assert.Equal("FT,0000000001,0000000003,0000000000000000000012500", aLines.Last())
+    End Sub
+
 End Class
