@@ -167,7 +167,7 @@ Partial Module WriteSpecificERP
             End If
 
             oImportDataNode.setAttribute("NumberOfTransactions", Trim(Str(lNumberOfTransactions)))
-            oImportDataNode.setAttribute("ProductionDate", Format(Now, "yyyy-MM-dd") & "T" & Format(Now, "hh:mm:ss"))
+            oImportDataNode.setAttribute("ProductionDate", Format(Now, "yyyy-MM-dd") & "T" & Format(Now, "HH:mm:ss"))
             oImportDataNode.setAttribute("TotalAmount", ConvertFromAmountToString(dAmount_Total, vbNullString, "."))
             oImportDataNode.setAttribute("xmlns", "clr-namespace:Draranex.DomainModel.Domain;assembly=Draranex.DomainModel.Domain")
             oImportDataNode.setAttribute("xmlns:bof", "clr-namespace:Draranex.DomainModel.Domain.FileImport;assembly=Draranex.DomainModel.Domain")
