@@ -478,7 +478,7 @@ Module WriteMiderel_DK
                                                     Next iNoOfInvoiceRefs
                                                     sLine = sLine & "0,"
                                                     sLine = sLine & ""","""
-                                                    If xDelim(sLine, ",", 2, "", "", "") = "45" Then
+                                                    If xDelim(sLine, ",", 2, "", "", "") = """45""" Then
                                                         sLine = sLine & """" & Trim$(oInvoice.InvoiceNo) & """"
                                                     Else
                                                         sLine = sLine & """"""
