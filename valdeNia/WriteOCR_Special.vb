@@ -110,11 +110,12 @@ Module WriteOCR_Special
                 oFile = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForReading)
                 ' Stops on the next-to-last line so the loop below reads only the last two lines,
                 ' allowing one extra line after the end record.
-                Do While oFile.Line <> i - 1
+                Do While oFile.Line < i - 1
                     oFile.SkipLine()
                 Loop
                 ' Check if the same type of file
                 For X = 1 To 0 Step -1
+                    If oFile.AtEndOfStream Then Exit For
                     sLine = oFile.ReadLine
                     If Len(sLine) > 8 Then
                         If Left(sLine, 8) = "NY000089" Then
