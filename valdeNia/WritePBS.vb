@@ -81,13 +81,14 @@ Module WritePBS
                 oFile.Close()
                 oFile = Nothing
                 oFile = oFs.OpenTextFile(sFilenameOut, 1, False, 0)
-                Do While oFile.Line <> iLineCorrection - 1
+                Do While oFile.Line < iLineCorrection - 1
                     oFile.SkipLine()
                 Loop
                 ' Only the last two lines are checked for the FI090 trailer: i = 1 reads the
                 ' next-to-last line, i = 0 the last one, and iLineCorrection becomes the trailer's
                 ' line number.
                 For i = 1 To 0 Step -1
+                    If oFile.AtEndOfStream Then Exit For
                     sLine = oFile.ReadLine
                     If Len(sLine) > 8 Then
                         If Left(sLine, 5) = "FI090" Then
