@@ -896,13 +896,14 @@ Module WriteOCR
                 oTsOut = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForReading, False)
                 ' TextStream.Line is the 1-based number of the next line to read, so this stops
                 ' with the second-to-last line next in turn.
-                Do While oTsOut.Line <> nFileLength - 1
+                Do While oTsOut.Line < nFileLength - 1
                     oTsOut.SkipLine()
                 Loop
                 ' Reads the second-to-last line (i = 1) and then the last line (i = 0), so the
                 ' trailer is still found when one extra line follows it. In that case nFileLength
                 ' is shortened by one, so the extra line is dropped along with the trailer.
                 For i = 1 To 0 Step -1
+                    If oTsOut.AtEndOfStream Then Exit For
                     sLine = oTsOut.ReadLine
                     If Len(sLine) > 8 Then
                         If Left(sLine, 8) = "NY000089" Then
