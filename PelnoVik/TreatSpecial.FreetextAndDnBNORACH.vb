@@ -158,6 +158,7 @@ Partial Module TreatSpecial
         Else
             DiminishFreetext = "##CANCELLED##"
         End If
+        frmDiminishFreetext.Dispose()
 
 
     End Function
