@@ -332,4 +332,22 @@ Public Class ExportTests
         Assert.Equal("FT,0000000001,0000000003,0000000000000000000012500", aLines.Last())
     End Sub
 
+    ' Miderel (DK): an invoice with neither an invoice number nor a free text is written with
+    ' empty reference fields; the export does not stop at the references it lacks.
+    <Fact>
+    Public Sub MiderelUnitel_InvoiceWithoutReference_IsWrittenWithEmptyReference()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "miderel_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.E_Account = "12345678"
+        oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+
+        Assert.True(valdeNia.WriteMiderelUnitel(oFiles, False, sFile, 1, "", ""))
+
+        Assert.StartsWith("""0"",""45""", IO.File.ReadAllText(sFile))
+    End Sub
+
 End Class
