@@ -350,4 +350,26 @@ Public Class ExportTests
         Assert.StartsWith("""0"",""45""", IO.File.ReadAllText(sFile))
     End Sub
 
+    ' Postbanken OCR (old): a second export to the same file takes the old totals record off and
+    ' carries its sum (34-45) and count (46-51) on: two payments of 123,45 give 246,90 in 2.
+    <Fact>
+    Public Sub PostbOCROld_SecondExportToTheFile_CarriesTheOldTotalsOn()
+        Dim sFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "postbocr_" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(sFolder)
+        Dim sFile As String = sFolder & "\ocr.txt"
+        For i As Integer = 1 To 2
+            Dim oFiles As New valdeNia.BabelFiles
+            Dim oFile As valdeNia.BabelFile = oFiles.Add()
+            oFile.Batches = New valdeNia.Batches
+            Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.I_Account = "12345678903"
+            oPayment.MON_TransferredAmount = 12345
+            oPayment.Invoices.Add().Unique_Id = "1001"
+            Assert.True(valdeNia.WritePostbOCROldFile(oFiles, False, sFile, 1, "", ""))
+        Next
+
+        Assert.Equal("000000024690000002", IO.File.ReadAllLines(IO.Path.Combine(sFolder, "ocr.txt")).Last().Substring(33))
+    End Sub
+
 End Class
