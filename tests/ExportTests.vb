@@ -372,4 +372,26 @@ Public Class ExportTests
         Assert.Equal("000000024690000002", IO.File.ReadAllLines(IO.Path.Combine(sFolder, "ocr.txt")).Last().Substring(33))
     End Sub
 
+    ' Postbanken OCR (old): a detail line carries the account of its own payment, also when the
+    ' first payment of the batch goes to another file.
+    <Fact>
+    Public Sub PostbOCROld_DetailLine_CarriesTheAccountOfItsPayment()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "postbocr_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each sAccount As String In {"11111111111", "22222222222"}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = If(sAccount = "11111111111", 2, 1)
+            oPayment.I_Account = sAccount
+            oPayment.MON_TransferredAmount = 12500
+            oPayment.Invoices.Add().Unique_Id = "1001"
+        Next
+
+        Assert.True(valdeNia.WritePostbOCROldFile(oFiles, False, sFile, 1, "", ""))
+
+        Assert.Equal("22222222222", IO.File.ReadAllLines(sFile)(0).Substring(7, 11))
+    End Sub
+
 End Class
