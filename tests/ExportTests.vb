@@ -394,4 +394,25 @@ Public Class ExportTests
         Assert.Equal("22222222222", IO.File.ReadAllLines(sFile)(0).Substring(7, 11))
     End Sub
 
+    ' OCR for SERGELNORGE: a payment with no date at all gets six zeros as the date of its
+    ' record 31, and the payer's account follows right after them.
+    <Fact>
+    Public Sub Ocr_SergelNorgePaymentWithoutDates_KeepsTheAccountInPlace()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "ocr_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.PayCode = "510"
+        oPayment.E_Account = "99998888777"
+        oPayment.MON_TransferredAmount = 12500
+        oPayment.Invoices.Add().Unique_Id = "1001"
+
+        Assert.True(valdeNia.WriteOCRFile(oFiles, False, sFile, 1, "", "", "", False, False, "SERGELNORGE"))
+
+        Dim sRecord31 As String = IO.File.ReadAllLines(sFile).Single(Function(s) Mid(s, 7, 2) = "31")
+        Assert.Equal("000000" & "99998888777", sRecord31.Substring(41, 17))
+    End Sub
+
 End Class
