@@ -86,4 +86,333 @@ Public Class ExportTests
         Assert.Equal("HEAD2" & vbCrLf & "PAYMENT" & vbCrLf, IO.File.ReadAllText(aExport(3, 1)))
     End Sub
 
+    ' One direct debit payment (pay code 670) of two invoices, KID 1001 and KID 20029: each
+    ' invoice's amount record (NY212130) carries its own KID in positions 50-74.
+    <Fact>
+    Public Sub Avtalegiro_PaymentOfTwoInvoices_WritesEachInvoicesKid()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "avtalegiro_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.PayCode = "670"
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.DATE_Payment = "20240520"
+        For Each p In {({"1001", "12500"}), ({"20029", "30050"})}
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.Unique_Id = p(0)
+            oInvoice.MON_InvoiceAmount = CDbl(p(1))
+        Next
+
+        valdeNia.WriteAvtalegiro.WriteAvtalegiroFile(oFiles, False, sFile, 1, "", "", "")
+
+        Dim aKid = IO.File.ReadAllLines(sFile).Where(Function(s) s.StartsWith("NY212130")).Select(Function(s) s.Substring(49, 25).Trim())
+        Assert.Equal({"1001", "20029"}, aKid)
+    End Sub
+
+    ' Two payments to account 5050-1055 on 20.05 and 21.05.2024 make two deposit groups: the deposit
+    ' record (15) that closes the first group carries that group's date, the second one its own.
+    <Fact>
+    Public Sub BGMax_TwoPaymentDates_EachDepositRecordCarriesItsGroupsDate()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "bgmax_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each sDate As String In {"20240520", "20240521"}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.I_Account = "50501055"
+            oPayment.DATE_Payment = sDate
+            oPayment.MON_TransferCurrency = "SEK"
+            oPayment.MON_InvoiceCurrency = "SEK"
+            oPayment.Invoices.Add().MON_InvoiceAmount = 10000
+        Next
+
+        valdeNia.WriteBGMax.WriteBGMaxFile(oFiles, False, sFile, 1, "", "", "", "")
+
+        Dim aDates = IO.File.ReadAllLines(sFile).Where(Function(s) s.StartsWith("15")).Select(Function(s) s.Substring(37, 8))
+        Assert.Equal({"20240520", "20240521"}, aDates)
+    End Sub
+
+    ' A BabelFile (input file 1) with one batch and one payment routed to output 1.
+    Private Shared Function OnePaymentFiles(ByRef oPayment As valdeNia.Payment) As valdeNia.BabelFiles
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        oFile.VB_FilenameInNo = 1
+        oPayment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.I_Account = "12345678901"
+        oPayment.DATE_Payment = "20260105"
+        Return oFiles
+    End Function
+
+    ' Dravobex (BETFOR): a returned domestic payment (status above 99) in a file from bank 47001
+    ' whose invoice has a freetext gets its BETFOR23 record, as in the other BETFOR writers; the
+    ' export ends.
+    <Fact>
+    Public Sub Dravobex_ReturnedPaymentOfBank47001_WritesItsInvoiceRecord()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oFiles.Item(1).BankByCode = CType(47001, valdeNia.BabelFiles.Bank)
+        oFiles.Item(1).Batches.Item(1).VB_ProfileInUse = False
+        oPayment.StatusCode = "101"
+        oPayment.E_Account = "98765432109"
+        oPayment.MON_InvoiceAmount = 10000
+        Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+        oInvoice.MATCH_Final = True
+        oInvoice.MON_InvoiceAmount = 10000
+        oInvoice.Freetexts.Add().Text = "Invoice 4711"
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "betfor_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        Dim oExport As Task = Task.Run(Sub() valdeNia.WriteDravobex.WriteDravobexFile(oFiles, False, sFile, 1, "", "", 1, "", "", "", False, "", ""))
+
+        Assert.True(oExport.Wait(TimeSpan.FromSeconds(60)), "the export did not end")
+        Dim sText As String = IO.File.ReadAllText(sFile)
+        Assert.Contains("BETFOR23", sText)
+        Assert.Contains("INVOICE 4711", sText)
+    End Sub
+
+    ' Danske Bank CMFI: a payment without a receiver account (a cheque) is written with its amount;
+    ' the account column stays empty.
+    <Fact>
+    Public Sub DanskeBankCMFI_PaymentWithoutReceiverAccount_IsWritten()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oPayment.E_Account = ""
+        oPayment.MON_InvoiceAmount = 10000
+        oPayment.Invoices.Add().MON_InvoiceAmount = 10000
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "cmfi_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        valdeNia.WriteDanskebankLokaleDanske.WriteDanskeBankCMFI(oFiles, False, sFile, 1, "", "")
+
+        Dim sText As String = IO.File.ReadAllText(sFile)
+        Assert.StartsWith("""CMFI"",""12345678901"","""",", sText)
+        Assert.Contains("""05012026""", sText)
+    End Sub
+
+    ' Danske Bank TeleService: the amount of an OCR payment line is the payment's total, not the
+    ' first of its invoices.
+    <Fact>
+    Public Sub DanskeBankTeleService_OcrPaymentWithTwoInvoices_CarriesThePaymentTotal()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oPayment.PayCode = "510"
+        oPayment.MON_InvoiceAmount = 30000
+        For Each nAmount As Double In {10000, 20000}
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.MON_InvoiceAmount = nAmount
+            oInvoice.Unique_Id = "71000000000001234"
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "teleservice_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        valdeNia.WriteDanskeBankTeleService.WriteDanskeBankFI(oFiles, False, sFile, 1, "", "")
+
+        Assert.Equal("300.00", IO.File.ReadAllText(sFile).Split(","c)(6))
+    End Sub
+
+    ' An HSBC ACH file of two batches of a payment each, from accounts 0011223341 and 0011223342:
+    ' each batch's header counts and names its own payment, the second's too.
+    <Fact>
+    Public Sub HsbcAch_SecondBatchGetsItsOwnHeader()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.Batches = New valdeNia.Batches
+        For i As Integer = 1 To 2
+            Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+            oBatch.VB_Profile = oFile.VB_Profile
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.I_Account = "001122334" & i
+            oPayment.E_Account = "556677889" & i
+            oPayment.E_Name = "Payee " & i
+            oPayment.DATE_Payment = "20240520"
+            oPayment.MON_InvoiceAmount = 10000 * i
+            oPayment.Invoices.Add().MON_InvoiceAmount = 10000 * i
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "hsbc_" & Guid.NewGuid().ToString("N") & ".csv")
+
+        valdeNia.WriteHSBC.WriteHSBC_SG_ACH(oFiles, False, sFile, 1, "", "", "123456789", "001")
+
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Assert.Equal({"IFH", "BATHDR", "SEQPTY", "BATHDR", "SEQPTY"}, aLines.Select(Function(l) l.Split(","c)(0)))
+        Assert.Equal({"1 0011223341", "1 0011223342"}, aLines.Where(Function(l) l.StartsWith("BATHDR,")).Select(Function(l) l.Split(","c)(2) & " " & l.Split(","c)(11)))
+    End Sub
+
+    ' A factoring invoice file of one payment of two invoices, 100,00 and 25,50: each invoice's line
+    ' carries its own amount (11 digits from position 35).
+    <Fact>
+    Public Sub SGFinansInvoiceFile_EachInvoiceLineCarriesItsOwnAmount()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.VB_Profile.FileSetups.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.PayCode = "701"
+        oPayment.VB_ClientNo = "1234"
+        oPayment.DATE_Payment = "20240520"
+        oPayment.DATE_Value = "20240620"
+        oPayment.MON_InvoiceAmount = 12550
+        For Each nAmount As Double In {10000.0, 2550.0}
+            oPayment.Invoices.Add().MON_InvoiceAmount = nAmount
+        Next
+        Dim sName As String = IO.Path.Combine(IO.Path.GetTempPath(), "factoring_" & Guid.NewGuid().ToString("N"))
+
+        valdeNia.WriteFactoring.WriteSGFinans_Fakturafil(oFiles, False, sName & ".txt", 1, "", "")
+
+        Assert.Equal({"00000010000", "00000002550"}, IO.File.ReadAllLines(sName & "1.txt").Select(Function(l) l.Substring(34, 11)))
+    End Sub
+
+    ' A Girodirekt file of a payment of 100,00 and a credit note of -25,00: the records show both
+    ' amounts without sign, and the trailer's control total is their sum, 125,00.
+    <Fact>
+    Public Sub GiroDirekt_TrailerSumsTheAmountsAsTheRecordsShowThem()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.StatusCode = "00"
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each nAmount As Double In {10000.0, -2500.0}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.E_Account = "12345678"
+            oPayment.DATE_Payment = "20240520"
+            oPayment.MON_InvoiceAmount = nAmount
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "girodirekt_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        valdeNia.WriteGiroDirekt.WriteGiroDirektFile(oFiles, False, sFile, 1, "", "", "", "")
+
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Assert.Equal({"0000000010000", "0000000002500"}, aLines.Where(Function(l) l.StartsWith("PI00")).Select(Function(l) l.Substring(32, 13)))
+        Assert.Equal("0000002" & "000000000012500", aLines.Last().Substring(29, 22))
+    End Sub
+
+    ' A pain.001 export to Svenska Valvoro whose files hold no payment for this output: no group
+    ' header is written, and the empty file is deleted instead of the export failing.
+    <Fact>
+    Public Sub Pain001Valvoro_NoPaymentForTheOutput_DeletesTheEmptyFile()
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.Add().Batches = New valdeNia.Batches
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "pain001_" & Guid.NewGuid().ToString("N") & ".xml")
+
+        Assert.True(valdeNia.WriteISO20022.WriteISO_20022(oFiles, False, sFile, 1, "", "", "", "", "", "", valdeNia.BabelFiles.Bank.Svenska_Valvoro, valdeNia.BabelFiles.FileType.Pain001))
+
+        Assert.False(IO.File.Exists(sFile))
+    End Sub
+
+    ' JP Morgan in multi-file mode, one call per client as the export makes them: the second
+    ' client's file gets its own header, and its trailer counts only its own payment of 125,00.
+    <Fact>
+    Public Sub JPMorgan_SecondClientsFile_HasItsHeaderAndItsOwnTotals()
+        Dim aLines() As String = Nothing
+        For Each sClient As String In {"1", "2"}
+            Dim oFiles As New valdeNia.BabelFiles
+            Dim oFile As valdeNia.BabelFile = oFiles.Add()
+            oFile.Batches = New valdeNia.Batches
+            oFile.StatusCode = "00"
+            Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.VB_ClientNo = sClient
+            oPayment.I_Account = "12345678903"
+            oPayment.E_Account = "99991111111"
+            oPayment.E_Name = "Ola Hansen"
+            oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+            Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "jpm_" & Guid.NewGuid().ToString("N") & ".txt")
+
+            Assert.True(valdeNia.WriteJPMorgan.WriteJPMorgan_Norway(oFiles, True, sFile, 1, "COMP", sClient, ""))
+            aLines = IO.File.ReadAllLines(sFile)
+        Next
+
+        Assert.StartsWith("FH,COMP,", aLines(0))
+        Assert.Equal("FT,0000000001,0000000003,0000000000000000000012500", aLines.Last())
+    End Sub
+
+    ' Miderel (DK): an invoice with neither an invoice number nor a free text is written with
+    ' empty reference fields; the export does not stop at the references it lacks.
+    <Fact>
+    Public Sub MiderelUnitel_InvoiceWithoutReference_IsWrittenWithEmptyReference()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "miderel_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.E_Account = "12345678"
+        oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+
+        Assert.True(valdeNia.WriteMiderelUnitel(oFiles, False, sFile, 1, "", ""))
+
+        Assert.StartsWith("""0"",""45""", IO.File.ReadAllText(sFile))
+    End Sub
+
+    ' Postbanken OCR (old): a second export to the same file takes the old totals record off and
+    ' carries its sum (34-45) and count (46-51) on: two payments of 123,45 give 246,90 in 2.
+    <Fact>
+    Public Sub PostbOCROld_SecondExportToTheFile_CarriesTheOldTotalsOn()
+        Dim sFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), "postbocr_" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(sFolder)
+        Dim sFile As String = sFolder & "\ocr.txt"
+        For i As Integer = 1 To 2
+            Dim oFiles As New valdeNia.BabelFiles
+            Dim oFile As valdeNia.BabelFile = oFiles.Add()
+            oFile.Batches = New valdeNia.Batches
+            Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.I_Account = "12345678903"
+            oPayment.MON_TransferredAmount = 12345
+            oPayment.Invoices.Add().Unique_Id = "1001"
+            Assert.True(valdeNia.WritePostbOCROldFile(oFiles, False, sFile, 1, "", ""))
+        Next
+
+        Assert.Equal("000000024690000002", IO.File.ReadAllLines(IO.Path.Combine(sFolder, "ocr.txt")).Last().Substring(33))
+    End Sub
+
+    ' Postbanken OCR (old): a detail line carries the account of its own payment, also when the
+    ' first payment of the batch goes to another file.
+    <Fact>
+    Public Sub PostbOCROld_DetailLine_CarriesTheAccountOfItsPayment()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "postbocr_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each sAccount As String In {"11111111111", "22222222222"}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = If(sAccount = "11111111111", 2, 1)
+            oPayment.I_Account = sAccount
+            oPayment.MON_TransferredAmount = 12500
+            oPayment.Invoices.Add().Unique_Id = "1001"
+        Next
+
+        Assert.True(valdeNia.WritePostbOCROldFile(oFiles, False, sFile, 1, "", ""))
+
+        Assert.Equal("22222222222", IO.File.ReadAllLines(sFile)(0).Substring(7, 11))
+    End Sub
+
+    ' OCR for SERGELNORGE: a payment with no date at all gets six zeros as the date of its
+    ' record 31, and the payer's account follows right after them.
+    <Fact>
+    Public Sub Ocr_SergelNorgePaymentWithoutDates_KeepsTheAccountInPlace()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "ocr_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.PayCode = "510"
+        oPayment.E_Account = "99998888777"
+        oPayment.MON_TransferredAmount = 12500
+        oPayment.Invoices.Add().Unique_Id = "1001"
+
+        Assert.True(valdeNia.WriteOCRFile(oFiles, False, sFile, 1, "", "", "", False, False, "SERGELNORGE"))
+
+        Dim sRecord31 As String = IO.File.ReadAllLines(sFile).Single(Function(s) Mid(s, 7, 2) = "31")
+        Assert.Equal("000000" & "99998888777", sRecord31.Substring(41, 17))
+    End Sub
+
 End Class

@@ -210,4 +210,137 @@ Public Class ImportTests
         Assert.Equal(12345.0, oPayment.MON_InvoiceAmount)
     End Sub
 
+    ' A Sage bulk Bacs file of a salary (S) line and a deposit (B) line, both quoted: the deposit of
+    ' 250.00 goes to account 33334444 at sort code 65-43-21.
+    <Fact>
+    Public Sub SageQuotedDepositLineIsReadWithItsQuotedColumns()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Sage_UK_Bacs,
+            """S"",""Ola Salary"",""12-34-56"",""11112222"",""100.00"",""Salary May"",""99998888"","""",""20240520""",
+            """B"",""Deposit Ltd"",""65-43-21"",""33334444"",""250.00"",""Inv 17""")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(2)
+        Assert.Equal("33334444", oPayment.E_Account)
+        Assert.Equal("654321", oPayment.BANK_BranchNo)
+        Assert.Equal(25000.0, oPayment.MON_InvoiceAmount)
+    End Sub
+
+    ' An MT940 statement with one credit of 125,00 whose structured :86: (subfields 00, 10, 20, 30,
+    ' 31 and 32) runs over several lines, so the subfield codes follow the "#" that joins them.
+    <Fact>
+    Public Sub Mt940StructuredTextOverSeveralLinesIsRead()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.MT940_E_Valvoro,
+            "{1:F01TESTNOKKAXXX0000000000}{2:O9401200240520TESTNOKKAXXX00000000002405201200N}{4:",
+            ":20:STMT1", ":25:12345678903", ":28C:1/1", ":60F:C240520NOK1000,00",
+            ":61:2405200520C125,00NTRFREF1//BANKREF1",
+            ":86:166 00GUTSCHRIFT", "10999", "20Invoice 4711", "30DNBANOKK", "3112345678901", "32Hans Meier",
+            ":62F:C240520NOK1125,00", "-}")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12500.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("Hans Meier", oPayment.E_Name)
+    End Sub
+
+    ' A Bank of America UK file: one payment of 1250.50 GBP whose remittance is two P70 lines. The
+    ' payment has one invoice of the payment's amount, which carries both lines.
+    <Fact>
+    Public Sub BankOfAmericaUkPaymentWithTwoFreetextLinesHasOneInvoice()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.BankOfAmerica_UK,
+            "SIGNON".PadRight(9) & "SENDER0001" & "20240520" & Space(6) & "FILE0001",
+            "CRF".PadRight(19) & "12345678",
+            "P20".PadRight(39) & "20240520" & "000000000001250.50" & "GBP",
+            "P70" & Space(3) & "Invoice 4711", "P70" & Space(3) & "Invoice 4712", "P80")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal({125050.0}, oPayment.Invoices.Cast(Of valdeNia.Invoice).Select(Function(i) i.MON_InvoiceAmount))
+        Assert.Equal(2, oPayment.Invoices(1).Freetexts.Count)
+    End Sub
+
+    ' A SWIFT MT100 message: 125,50 GBP from Ola Nordmann (:50: and its three address lines), a free
+    ' text (:70:) followed by the beneficiary's bank (:57A:) and the beneficiary (:59:) John Smith.
+    <Fact>
+    Public Sub Mt100FreeTextFollowedByTheBankTagIsReadPast()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.MT100,
+            ":20:REF1", ":32A:240520GBP125,50",
+            ":50:Ola Nordmann", "Storgata 1", "0150 Oslo", "Norway",
+            ":70:Invoice 1001",
+            ":57A:NWBKGB2L",
+            ":59:/12345678", "John Smith")
+
+        Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
+        Assert.Equal(12550.0, oPayment.MON_InvoiceAmount)
+        Assert.Equal("NWBKGB2L", oPayment.BANK_BranchNo)
+        Assert.Equal("12345678", oPayment.E_Account)
+    End Sub
+
+    ' An OCR giro file for the ERP (no mapping workbook in the mapping folder): two payments, each
+    ' its amount item 1 (NY091330) and item 2 (NY091331) records, of 125,00 (invoice 1001) and
+    ' 300,50 (invoice 20029), booked with their sign turned.
+    <Fact>
+    Public Sub OcrBbsFileWithoutMappingWorkbookReadsEveryPayment()
+        Dim aLines As New List(Of String)
+        Dim Add = Sub(sRecord As String) aLines.Add(sRecord.PadRight(80, "0"c))
+        Add("NY000010" & "00008080" & "0000017" & "00012345")
+        Add("NY090020" & "000000001" & "0000001" & "12345678903")
+        Dim n As Integer = 1
+        For Each p In {({"12500", "00001001"}), ({"30050", "00020029"})}
+            Add("NY091330" & n.ToString("0000000") & "200524" & "0100100001" & "0" & p(0).PadLeft(17, "0"c) & "0000000000" & "12345" & p(1))
+            Add("NY091331" & n.ToString("0000000") & "0000000000" & "000000001" & "0000000" & "200524" & "99998888777")
+            n += 1
+        Next
+        Add("NY090088" & "00000002" & "00000006" & "00000000000042550" & "200524" & "200524" & "200524")
+        Add("NY000089" & "00000002" & "00000008" & "00000000000042550" & "200524")
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.ValrobexJDE_GoudaOCRBBS, aLines.ToArray())
+
+        Dim oPayments = oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Take(2)
+        Assert.Equal({-12500.0, -30050.0}, oPayments.Select(Function(p) p.MON_InvoiceAmount))
+        Assert.Equal({"1001", "20029"}, oPayments.Select(Function(p) p.Invoices(1).InvoiceNo))
+    End Sub
+
+    ' A migration file (Garnoto Migrering): its header and two payments (P lines) with no invoice
+    ' lines between them, to Ola Hansen and to Kari Nordmann.
+    <Fact>
+    Public Sub GarnotoMigreringPaymentFollowedByTheNextPaymentKeepsBoth()
+        Dim PLine = Function(sId As String, sName As String)
+                        Dim aFields(93) As String
+                        For i As Integer = 0 To 93
+                            aFields(i) = ""
+                        Next
+                        For Each i As Integer In {5, 7, 44, 46, 48, 50, 51, 52, 54, 55, 59, 61, 65}
+                            aFields(i - 1) = "0"
+                        Next
+                        aFields(0) = "P"
+                        aFields(1) = sId
+                        aFields(3) = "20240520"
+                        aFields(14) = sName
+                        aFields(21) = "20240520"
+                        Return String.Join(";", aFields)
+                    End Function
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Garnoto_Migrering,
+            "H;Garnoto", PLine("1", "Ola Hansen"), PLine("2", "Kari Nordmann"))
+
+        Assert.Equal({"Ola Hansen", "Kari Nordmann"}, oFile.Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Name))
+    End Sub
+
+    ' A SEB Sisu customer file (D header, one payment of 125,00 under its 1 record, the 6 clearing
+    ' sum) that ends with an empty line: the clearing sum is counted once. No licence file is
+    ' where BabelLicense points, as the payment reader asks it for the integrator service.
+    <Fact>
+    Public Sub SebSisuFileEndingWithAnEmptyLineCountsItsClearingSumOnce()
+        Environment.SetEnvironmentVariable("BabelLicense", IO.Path.Combine(IO.Path.GetTempPath(), "licence_" & Guid.NewGuid().ToString("N")))
+        Try
+            Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.SEB_Sisu,
+                (("D" & "00012345678").PadRight(18) & "SESISUVERSION2").PadRight(80),
+                ("1".PadRight(12) & "PAYER".PadRight(60) & "240520").PadRight(80),
+                ("2".PadRight(8) & "SENDER").PadRight(80),
+                (("5".PadRight(8) & "REF1").PadRight(54) & "SEK".PadRight(11) & "0000000012500").PadRight(80),
+                (("6".PadRight(32) & "000000000001").PadRight(63) & "000000000012500").PadRight(80),
+                "")
+
+            Assert.Equal(12500.0, oFile.MON_InvoiceAmount)
+            Assert.Equal(12500.0, oFile.Batches(1).Payments(1).MON_InvoiceAmount)
+        Finally
+            Environment.SetEnvironmentVariable("BabelLicense", Nothing)
+        End Try
+    End Sub
+
 End Class

@@ -69,8 +69,9 @@ Partial Public Class Payment
 
             ' Dir returns the first file matching the pattern.
             sSeachFile = sPath & Dir(sPath & "Evtetro Faktura mapping*.xlsx")
-            If Not vb_Utils.EmptyString(sSeachFile) Then
+            If sSeachFile <> sPath Then
                 xlsMapApp = New Microsoft.Office.Interop.Excel.Application
+                Try
                 ' The third argument opens the workbook read-only.
                 xlsMapBook = xlsMapApp.Workbooks.Open(CStr(vb_Utils.getlongpath(sSeachFile)), , True) ' filename, updatelinks, readonly
                 xlsMapSheet = xlsMapBook.Worksheets(y)
@@ -80,8 +81,8 @@ Partial Public Class Payment
                 ' read first sheet line
                 sLine = ReadRecords.ReadLineFromExcel(xlsMapSheet, 1, 1)
 
-                ' y is reused here as a count of empty lines. It is never reset, so reading stops
-                ' after the fifth empty line in total.
+                ' y is reused here as a count of empty lines in a row, so reading stops after the
+                ' fifth empty line in a row.
                 y = 0
                 Do
                     sLine = ReadRecords.ReadLineFromExcel(xlsMapSheet, 9, 9999)
@@ -89,6 +90,8 @@ Partial Public Class Payment
                         ' Newline in DATA
                         y = y + 1
                         If y > 4 Then Exit Do
+                    Else
+                        y = 0
                     End If
                     sSplitChar = ";"
                     sFieldSplitString = vb_Utils.xDelim(sLine, sSplitChar, 2, "", "", "")
@@ -98,14 +101,16 @@ Partial Public Class Payment
                         xlsLine.Text = sLine
                     End If
                 Loop
+                Finally
 
                 ' Closing the workbook and quitting Excel ends the Excel instance this call
                 ' opened.
                 xlsMapSheet = Nothing
-                xlsMapBook.Close()
+                If xlsMapBook IsNot Nothing Then xlsMapBook.Close()
                 xlsMapBook = Nothing
                 xlsMapApp.Quit()
                 xlsMapApp = Nothing
+                End Try
             End If
         End If
 

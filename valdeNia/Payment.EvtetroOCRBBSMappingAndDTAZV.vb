@@ -51,9 +51,10 @@ Partial Public Class Payment
         If oCargo.ImportedLines.Count = 0 Then
             ' The sheet is only read while oCargo holds no imported lines, so later calls on the
             ' same cargo reuse the cached rows.
-            If Not EmptyString(sMappingFile) Then
+            If Not EmptyString(sMappingFile) AndAlso Not sMappingFile.EndsWith("\") Then
                 'Create a new application
                 noMappingFileExcel = New Excel.Application
+                Try
                 'Point to the book
                 oBk2 = noMappingFileExcel.Workbooks.Open(getlongpath(sMappingFile), ReadOnly:=True)
                 oSheet = oBk2.Worksheets(lCounter)
@@ -62,8 +63,8 @@ Partial Public Class Payment
                 ReadLineFromExcel(oSheet, 0, -1)
                 sTmp = ReadLineFromExcel(oSheet, 1, 1)
 
-                ' The counter is never reset, so ten empty rows in total end the read, not ten in
-                ' a row; any data after the tenth empty row is not loaded.
+                ' The counter is reset on each row with data, so ten empty rows in a row end the
+                ' read.
                 Do While lCheckForEmptyLineCounter < 10
                     sTmp = ReadLineFromExcel(oSheet, 9, 9999)
 
@@ -73,15 +74,18 @@ Partial Public Class Payment
                         'Imported from Excel
                         oImportedLine = oCargo.ImportedLines.Add("")
                         oImportedLine.Text = sTmp
+                        lCheckForEmptyLineCounter = 0
                     End If
                 Loop
 
+                Finally
                 'Destruction from Excel
                 oSheet = Nothing
-                oBk2.Close()
+                If oBk2 IsNot Nothing Then oBk2.Close()
                 oBk2 = Nothing
                 noMappingFileExcel.Quit()
                 noMappingFileExcel = Nothing
+                End Try
             End If
         End If
 
@@ -112,6 +116,7 @@ Partial Public Class Payment
                 End If
             Next i
 
+            If bFoundValue Then
             Dim sTmpREF_Bank As String
             '19.02.2023 - Must remove "-attars
             sTmp = Replace(Trim(xDelim(oCargo.ImportedLines(i).Text, ";", 6, "", "", "")), """", "")
@@ -127,6 +132,7 @@ Partial Public Class Payment
             sExtraD1 = Trim(xDelim(oCargo.ImportedLines(i).Text, ";", 5, "", "", ""))
 
             sExtraD2 = sAccountPrefix
+            End If
 
         Else
             ' So line is same as we look for, use line
@@ -175,7 +181,7 @@ Partial Public Class Payment
         ' The two-digit year is prefixed with "20", so "240315" becomes 15 March 2024.
         dDate_Payment = DateSerial(CInt("20" & Mid(sImportLineBuffer, 27, 2)), CInt(Mid(sImportLineBuffer, 29, 2)), CInt(Mid(sImportLineBuffer, 31, 2))) 'JJMMTT
 
-        bIsAcceptGiroLine = Mid(sImportLineBuffer, 54, 3) = "///"
+        bIsAcceptGiroLine = Mid(sImportLineBuffer, 54, 3) = "///" And Mid(sImportLineBuffer, 54, 5) <> "/////"
         If bIsAcceptGiroLine Then
             sBANK_BranchNo = Mid(sImportLineBuffer, 57, 8) 'Bank-Leitzahl des Empfängers
             eBANK_BranchType = BankBranchType.Bankleitzahl
@@ -201,7 +207,7 @@ Partial Public Class Payment
         sBANK_Name = Mid(sImportLineBuffer, 68, 35) 'Bankbezeichnung
         sBANK_Adr1 = Mid(sImportLineBuffer, 103, 35)
         sBANK_Adr2 = Mid(sImportLineBuffer, 138, 35)
-        sBANK_Adr1 = Mid(sImportLineBuffer, 173, 35)
+        sBANK_Adr3 = Mid(sImportLineBuffer, 173, 35)
         sE_CountryCode = Mid(sImportLineBuffer, 208, 2)
         sE_Name = Mid(sImportLineBuffer, 211, 35)
         sE_Adr1 = Mid(sImportLineBuffer, 246, 35)

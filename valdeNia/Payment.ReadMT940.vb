@@ -75,7 +75,7 @@ Partial Public Class Payment
                     'Check amount
                     If sStatusCode = "02" Then
                         oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
-                        oInvoice.MON_AccountAmount = oInvoice.MON_AccountAmount
+                        oInvoice.MON_AccountAmount = nMON_AccountAmount
                     End If
                     oInvoice.ImportFormat = iImportFormat
 
@@ -437,7 +437,7 @@ Partial Public Class Payment
                 'Check amount
                 If sStatusCode = "02" Then
                     oInvoice.MON_TransferredAmount = oInvoice.MON_InvoiceAmount
-                    oInvoice.MON_AccountAmount = oInvoice.MON_AccountAmount
+                    oInvoice.MON_AccountAmount = nMON_AccountAmount
                 End If
                 oInvoice.ImportFormat = iImportFormat
 
@@ -483,12 +483,12 @@ Partial Public Class Payment
 
                 If bFound Then
                     bFinished = False
-                    nx = CShort(InStr(sImportLineBuffer, " 10"))
+                    nx = CShort(InStr(Replace(sImportLineBuffer, "#", " "), " 10"))
                     ' The text between position 11 and subfield 10 goes to sText_I_Statement.
                     sText_I_Statement = Mid(sImportLineBuffer, 11, nx - 11)
                     ' InStr on the substring returns an offset from nx, so the sum lands on the
                     ' "2" of "20", the code digits of the first text subfield.
-                    nx = nx + InStr(Mid$(sImportLineBuffer, nx, 20), " 20")
+                    nx = nx + InStr(Mid$(Replace(sImportLineBuffer, "#", " "), nx, 20), " 20")
                     sText = ""
                     Do While (ny > -1)
                         ' ny is used as the content length of the subfield at nx. The content is
@@ -674,19 +674,18 @@ Partial Public Class Payment
                                 End If
                             Else
                                 'False Start - Do nothing
-                                nz = ny + 4
+                                nz = ny + 1
                             End If
                         End If
                     Loop
-                    ' ny holds the last slash found, or Len + 1 when none was left, so the last
-                    ' section runs up to there. When no code was found, the array is never
-                    ' dimensioned and the whole line becomes freetext.
+                    ' The last section runs to the end of the line. When no code was found, the
+                    ' array is never dimensioned and the whole line becomes freetext.
                     If i > 0 Then
                         'We have found at least one code
                         ReDim Preserve aMT940_details(2, i) 'Store the last element
                         aMT940_details(0, i) = sLine86
                         aMT940_details(1, i) = nx
-                        aMT940_details(2, i) = ny - nx
+                        aMT940_details(2, i) = Len(sLine86Original) + 1 - nx
                     End If
                     If Not Array_IsEmpty(aMT940_details) Then
                         For i = 0 To UBound(aMT940_details, 2)
@@ -836,6 +835,8 @@ Partial Public Class Payment
                     ' padded to at least 20 characters.
                     If Len(sImportLineBuffer) > 57 Then
                         sLine86 = PadRight(Replace(Mid$(sImportLineBuffer, 37), " ", ""), 20, " ")
+                    Else
+                        sLine86 = ""
                     End If
 
                     'If long Ref, searhing for match found in the beginning of the string

@@ -227,7 +227,7 @@ Partial Module WriteISO20022
                                                         bExportoBabel_Payment = True
                                                     End If
                                                 End If
-                                                If sVB_I_Account <> "" Then
+                                                If bExportoBabel_Payment And sVB_I_Account <> "" Then
                                                     If oPayment.I_Account = sVB_I_Account Then
                                                         bExportoBabel_Payment = True
                                                     Else
@@ -890,7 +890,7 @@ Partial Module WriteISO20022
                                                 oXmlWriter.WriteStartElement("Ntry")
 
                                                 If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                    sLastCurrency = oPayment.MON_InvoiceCurrency
+                                                    sLastCurrency = sCountry
                                                 Else
                                                     sLastCurrency = oPayment.MON_InvoiceCurrency
                                                 End If
@@ -2408,7 +2408,7 @@ Partial Module WriteISO20022
                                                             oXmlWriter.WriteEndElement()
                                                             oXmlWriter.WriteEndElement()
                                                             oXmlWriter.WriteStartElement("Nb")
-                                                            oXmlWriter.WriteString(oInvoice.InvoiceNo)
+                                                            oXmlWriter.WriteString(sCRNM)
                                                             oXmlWriter.WriteEndElement()
                                                             oXmlWriter.WriteEndElement() 'RfrdDocInf
                                                         End If
@@ -2695,7 +2695,7 @@ Partial Module WriteISO20022
                     ' the application folder. Otherwise no check is made.
                     If RunTime() Then
                         If oFs3.FileExists(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd") Then
-                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.054.001.02", sFILE_Name, False, Nothing)
+                            XMLValidate(My.Application.Info.DirectoryPath & "\camt.053.001.02.xsd", "urn:iso:std:iso:20022:tech:xsd:camt.053.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
 

@@ -158,6 +158,9 @@ Partial Module WriteISO20022
                     ' use. Files without one keep the direction found for the previous file.
                     If oBabel.VB_ProfileInUse Then
                         ' Find out what kind of file we're writing; Outgoing, incoming or both ways
+                        If Not oDal Is Nothing Then
+                            oDal.Close()
+                        End If
                         oDal = New DAL
                         oDal.TypeOfDB = DAL.DatabaseType.BBDB
                         ' A failed connection stops the export with a PaymentException
@@ -868,7 +871,7 @@ Partial Module WriteISO20022
 
                                                 bNegativeInvoice = False
 
-                                                If EmptyString(oPayment.MON_InvoiceCurrency) Then sCurrency = oPayment.MON_InvoiceCurrency Else sCurrency = oPayment.MON_InvoiceCurrency
+                                                If EmptyString(oPayment.MON_InvoiceCurrency) Then sCurrency = sDbtrAcctCcy Else sCurrency = oPayment.MON_InvoiceCurrency
 
                                                 dAmountSum = dAmountSum + oPayment.MON_TransferredAmount
 
@@ -1311,11 +1314,11 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    ' A positive result from this IsIBANNumber call
+                                                    ' A negative (true) result from this IsIBANNumber call
                                                     ' selects scheme code IBAN. The account itself is
                                                     ' always written in Othr/Id, never in the IBAN
                                                     ' element.
-                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
@@ -1440,7 +1443,7 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
@@ -1476,6 +1479,13 @@ Partial Module WriteISO20022
 
                                                     xmlW5.WriteStartElement("PstlAdr")
 
+                                                    ' Country
+                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
+                                                        xmlW5.WriteStartElement("Ctry")
+                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
+                                                        xmlW5.WriteEndElement() 'End Ctry
+                                                    End If
+
                                                     ' Address line 1
                                                     If Not EmptyString(oPayment.BANK_Adr1) Then
                                                         xmlW5.WriteStartElement("AdrLine")
@@ -1495,13 +1505,6 @@ Partial Module WriteISO20022
                                                         xmlW5.WriteStartElement("AdrLine")
                                                         xmlW5.WriteString(oPayment.BANK_Adr3)
                                                         xmlW5.WriteEndElement() 'End AdrLine
-                                                    End If
-
-                                                    ' Country
-                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
-                                                        xmlW5.WriteStartElement("Ctry")
-                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
-                                                        xmlW5.WriteEndElement() 'End Ctry
                                                     End If
 
                                                     xmlW5.WriteEndElement() '  End PstlAdr
@@ -1595,7 +1598,7 @@ Partial Module WriteISO20022
                                                                 xmlW5.WriteEndElement() 'End Tp
 
                                                                 xmlW5.WriteStartElement("Nb")
-                                                                xmlW5.WriteString(oInvoice.InvoiceNo)
+                                                                xmlW5.WriteString(sInvoiceNo)
                                                                 xmlW5.WriteEndElement() ' End Nb
 
                                                                 xmlW5.WriteEndElement() ' End RfrdDocInf
@@ -1872,7 +1875,7 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.E_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
@@ -1997,7 +2000,7 @@ Partial Module WriteISO20022
                                                     xmlW5.WriteStartElement("SchmeNm")
                                                     xmlW5.WriteStartElement("Cd")
 
-                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                                    If IsIBANNumber(oPayment.I_Account, False, False, "") < 0 Then
                                                         xmlW5.WriteString("IBAN")
                                                     Else
                                                         xmlW5.WriteString("BBAN")
@@ -2034,6 +2037,13 @@ Partial Module WriteISO20022
 
                                                     xmlW5.WriteStartElement("PstlAdr")
 
+                                                    ' Country
+                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
+                                                        xmlW5.WriteStartElement("Ctry")
+                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
+                                                        xmlW5.WriteEndElement() 'End Ctry
+                                                    End If
+
                                                     ' Address line 1
                                                     If Not EmptyString(oPayment.BANK_Adr1) Then
                                                         xmlW5.WriteStartElement("AdrLine")
@@ -2053,13 +2063,6 @@ Partial Module WriteISO20022
                                                         xmlW5.WriteStartElement("AdrLine")
                                                         xmlW5.WriteString(oPayment.BANK_Adr3)
                                                         xmlW5.WriteEndElement() 'End AdrLine
-                                                    End If
-
-                                                    ' Country
-                                                    If Not EmptyString(oPayment.BANK_CountryCode) Then
-                                                        xmlW5.WriteStartElement("Ctry")
-                                                        xmlW5.WriteString(oPayment.BANK_CountryCode)
-                                                        xmlW5.WriteEndElement() 'End Ctry
                                                     End If
 
                                                     xmlW5.WriteEndElement() '  End PstlAdr
@@ -2146,7 +2149,7 @@ Partial Module WriteISO20022
                                                                 xmlW5.WriteEndElement() 'End Tp
 
                                                                 xmlW5.WriteStartElement("Nb")
-                                                                xmlW5.WriteString(oInvoice.InvoiceNo)
+                                                                xmlW5.WriteString(sInvoiceNo)
                                                                 xmlW5.WriteEndElement() ' End Nb
 
                                                                 xmlW5.WriteEndElement() ' End RfrdDocInf

@@ -540,9 +540,10 @@ Partial Module WriteISO20022
                                             ' Local time, with no zone offset and no fractions, in
                                             ' the yyyy-MM-ddTHH:mm:ss form required by the CreDtTm
                                             ' pattern.
-                                            sLocalEntityValue = Format(Now, "yyyy-MM-dd")
+                                            Dim dNow As Date = Now
+                                            sLocalEntityValue = Format(dNow, "yyyy-MM-dd")
                                             sLocalEntityValue = sLocalEntityValue & "T"
-                                            sLocalEntityValue = sLocalEntityValue & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                            sLocalEntityValue = sLocalEntityValue & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                             oWriter.WriteStartElement("CreDtTm")
                                             oWriter.WriteString(sLocalEntityValue)
@@ -652,9 +653,10 @@ Partial Module WriteISO20022
 
                                             'Creation Date Time - ISODateTime - Restriction Pattern: '\d{4}-[01]\d-[0-3]\dT[0-2]\d:[0-5]\d:[0-5]\d'
                                             sLocalEntityValue = ""
-                                            sLocalEntityValue = Format(Now, "yyyy-MM-dd")
+                                            Dim dNow As Date = Now
+                                            sLocalEntityValue = Format(dNow, "yyyy-MM-dd")
                                             sLocalEntityValue = sLocalEntityValue & "T"
-                                            sLocalEntityValue = sLocalEntityValue & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                            sLocalEntityValue = sLocalEntityValue & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                             oWriter.WriteStartElement("CreDtTm")
                                             oWriter.WriteString(sLocalEntityValue)
@@ -751,11 +753,8 @@ Partial Module WriteISO20022
                                         oWriter.WriteEndElement()
 
                                         'Amount
-                                        If oBatch.MON_InvoiceAmount > -0.000001 Then
-                                            ' Written only when the batch's MON_InvoiceAmount is
-                                            ' not negative. Otherwise the entry has no Amt element
-                                            ' and an AMOUNT error is added. The -0.000001 limit
-                                            ' lets tiny negative rounding residue count as zero.
+                                            ' Written for every entry, from the payment's own
+                                            ' amount, whatever the sign of the batch total.
                                             oWriter.WriteStartElement("Amt")
                                             oWriter.WriteStartAttribute("Ccy")
                                             ' The invoice currency is upper-cased only in this
@@ -778,9 +777,6 @@ Partial Module WriteISO20022
                                             'Add total amount
                                             dAmount2 = dAmount2 + oPayment.MON_TransferredAmount
                                             oWriter.WriteEndElement()
-                                        Else
-                                            Call AddToErrorArray("AMOUNT", LRS(35040, Nothing, Nothing, Nothing), "1")
-                                        End If
 
                                         oWriter.WriteStartElement("CdtDbtInd")
 
@@ -1149,9 +1145,9 @@ Partial Module WriteISO20022
                                             oWriter.WriteEndElement()
                                             oWriter.WriteStartElement("SchmeNm")
                                             oWriter.WriteStartElement("Cd")
-                                            ' Only a positive IsIBANNumber result yields the code
-                                            ' IBAN; zero and negative results yield BBAN.
-                                            If vb_Utils.IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                            ' An IsIBANNumber result other than TristateFalse
+                                            ' yields the code IBAN; TristateFalse yields BBAN.
+                                            If vb_Utils.IsIBANNumber(oPayment.E_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                 oWriter.WriteString("IBAN")
                                             Else
                                                 oWriter.WriteString("BBAN")
@@ -1287,7 +1283,7 @@ Partial Module WriteISO20022
                                             oWriter.WriteEndElement()
                                             oWriter.WriteStartElement("SchmeNm")
                                             oWriter.WriteStartElement("Cd")
-                                            If vb_Utils.IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                            If vb_Utils.IsIBANNumber(oPayment.I_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                 oWriter.WriteString("IBAN")
                                             Else
                                                 oWriter.WriteString("BBAN")

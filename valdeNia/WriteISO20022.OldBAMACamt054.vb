@@ -144,6 +144,9 @@ Partial Module WriteISO20022
 
                 For Each oBabel In oBabelFiles
                     If oBabel.VB_ProfileInUse Then
+                        If Not oDAL Is Nothing Then
+                            oDAL.Close()
+                        End If
                         oDAL = New DAL
                         oDAL.TypeOfDB = DAL.DatabaseType.BBDB
                         If Not oDAL.ConnectToDB() Then
@@ -568,7 +571,7 @@ Partial Module WriteISO20022
 
                                             'Check for currency
                                             If Len(sSourceAccount) <> 3 Then
-                                                Err.Raise(15144, "WriteISO_Camt_054_001_02", LRS(15145, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
+                                                Err.Raise(15145, "WriteISO_Camt_054_001_02", LRS(15145, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
                                             End If
 
                                             ' Once any payment gets this far, the file is kept,
@@ -617,11 +620,11 @@ Partial Module WriteISO20022
 
                                                 sReference = ""
                                                 ' This is local time in the form yyyy-MM-ddTHH:mm:ss
-                                                ' with no zone offset. Each part reads Now on its
-                                                ' own.
-                                                sReference = Format(Now, "yyyy-MM-dd")
+                                                ' with no zone offset, all parts from one read of Now.
+                                                Dim dNow As Date = Now
+                                                sReference = Format(dNow, "yyyy-MM-dd")
                                                 sReference = sReference & "T"
-                                                sReference = sReference & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                                sReference = sReference & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                                 oIsoWriter.WriteStartElement("CreDtTm")
                                                 oIsoWriter.WriteString(sReference)
@@ -740,6 +743,7 @@ Partial Module WriteISO20022
                                                     oIsoWriter.WriteEndElement()
 
                                                     bTxDtlsCreated = False
+                                                    bISOFirstNtry = True
                                                 End If
 
                                                 bNewNtfctn = False
@@ -775,9 +779,10 @@ Partial Module WriteISO20022
                                                 oIsoWriter.WriteEndElement()
 
                                                 sReference = ""
-                                                sReference = Format(Now, "yyyy-MM-dd")
+                                                Dim dNow As Date = Now
+                                                sReference = Format(dNow, "yyyy-MM-dd")
                                                 sReference = sReference & "T"
-                                                sReference = sReference & Format(Now, "HH") & ":" & Format(Now, "mm") & ":" & Format(Now, "ss")
+                                                sReference = sReference & Format(dNow, "HH") & ":" & Format(dNow, "mm") & ":" & Format(dNow, "ss")
 
                                                 'START CreDtTm
                                                 oIsoWriter.WriteStartElement("CreDtTm")
@@ -919,7 +924,7 @@ Partial Module WriteISO20022
                                                 bCurrencyFound = False
 
                                                 If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                    sCurrency = oPayment.MON_InvoiceCurrency
+                                                    sCurrency = sSourceAccount
                                                 Else
                                                     sCurrency = oPayment.MON_InvoiceCurrency
                                                 End If
@@ -1364,7 +1369,7 @@ Partial Module WriteISO20022
 
                                                 'START Cd
                                                 oIsoWriter.WriteStartElement("Cd")
-                                                If IsIBANNumber(oPayment.E_Account, False, False, "") > 0 Then
+                                                If IsIBANNumber(oPayment.E_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                     oIsoWriter.WriteString("IBAN")
                                                 Else
                                                     oIsoWriter.WriteString("BBAN")
@@ -1550,7 +1555,7 @@ Partial Module WriteISO20022
                                                 'START Cd
                                                 oIsoWriter.WriteStartElement("Cd")
 
-                                                If IsIBANNumber(oPayment.I_Account, False, False, "") > 0 Then
+                                                If IsIBANNumber(oPayment.I_Account, False, False, "") <> Scripting.Tristate.TristateFalse Then
                                                     oIsoWriter.WriteString("IBAN")
                                                 Else
                                                     oIsoWriter.WriteString("BBAN")
@@ -1609,6 +1614,14 @@ Partial Module WriteISO20022
                                                 'PstlAdr
                                                 oIsoWriter.WriteStartElement("PstlAdr")
 
+                                                If Not EmptyString(oPayment.BANK_CountryCode) Then
+                                                    'Ctry
+                                                    oIsoWriter.WriteStartElement("Ctry")
+                                                    oIsoWriter.WriteString(oPayment.BANK_CountryCode)
+                                                    'END Ctry
+                                                    oIsoWriter.WriteEndElement()
+                                                End If
+
                                                 If Not EmptyString(oPayment.BANK_Adr1) Then
                                                     'AdrLine
                                                     oIsoWriter.WriteStartElement("AdrLine")
@@ -1630,14 +1643,6 @@ Partial Module WriteISO20022
                                                     oIsoWriter.WriteStartElement("AdrLine")
                                                     oIsoWriter.WriteString(oPayment.BANK_Adr3)
                                                     'END AdrLine
-                                                    oIsoWriter.WriteEndElement()
-                                                End If
-
-                                                If Not EmptyString(oPayment.BANK_CountryCode) Then
-                                                    'Ctry
-                                                    oIsoWriter.WriteStartElement("Ctry")
-                                                    oIsoWriter.WriteString(oPayment.BANK_CountryCode)
-                                                    'END Ctry
                                                     oIsoWriter.WriteEndElement()
                                                 End If
 

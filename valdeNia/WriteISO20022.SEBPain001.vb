@@ -479,9 +479,10 @@ Partial Module WriteISO20022
                                                 sTxt = ""
                                                 ' The timestamp is local time in yyyy-MM-ddTHH:mm:ss
                                                 ' form, with no zone offset.
-                                                sTxt = Format(Now, "yyyy-MM-dd")
+                                                Dim dNow As Date = Now
+                                                sTxt = Format(dNow, "yyyy-MM-dd")
                                                 sTxt = sTxt & "T"
-                                                sTxt = sTxt & Format(Now, "HH:mm:ss")
+                                                sTxt = sTxt & Format(dNow, "HH:mm:ss")
                                                 oXmlWriter.WriteStartElement("CreDtTm")
                                                 oXmlWriter.WriteString(sTxt)
                                                 oXmlWriter.WriteEndElement()
@@ -538,7 +539,7 @@ Partial Module WriteISO20022
                                                 oXmlWriter.WriteStartElement("PmtInf")
 
                                                 sTxt = ""
-                                                If Left(sSpecial, 18) = "VALROBEX_PAIN001" Then
+                                                If Left(sSpecial, 16) = "VALROBEX_PAIN001" Then
                                                     ' Must include FileNumber
                                                     If EmptyString(oBatch.REF_Own) Then
                                                         sOwnRef = Right(ValidateISO20022Characters(oBabel.Index.ToString & "-" & oBatch.Index.ToString & "-" & oPayment.Index.ToString, ""), 35)
@@ -1697,9 +1698,9 @@ Partial Module WriteISO20022
                                                         Else
                                                             If oPayment.PayType = "I" Then
                                                                 ' An international creditor without a derivable
-                                                                ' country is reported only under NoControl, and no
-                                                                ' Ctry is written.
-                                                                If eControlLevel = BabelFiles.ControlLevel.NoControl Then
+                                                                ' country is reported under normal and tight
+                                                                ' control, and no Ctry is written.
+                                                                If eControlLevel > 0 Then
                                                                     AddToErrorArray("BENEFICIARYCOUNTRY", LRS(15174), "1")
                                                                 End If
                                                             End If
@@ -1711,6 +1712,7 @@ Partial Module WriteISO20022
                                                         ' become one AdrLine of 70 characters, and three
                                                         ' lines give 105 characters, split into lines of 70
                                                         ' and 35.
+                                                        sTxt = ""
                                                         If Not EmptyString(oPayment.E_Adr1) Then
                                                             sTxt = PadRight(oPayment.E_Adr1, 35, " ")
                                                         End If

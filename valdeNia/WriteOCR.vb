@@ -322,7 +322,6 @@ Module WriteOCR
                     Else
                         sLine = sLine & VB6.Format(StringToDate(oPayment.DATE_Payment), "DDMMYY")
                     End If
-                    sLine = sLine & New String("0", 6)
                 Else
                     sLine = sLine & VB6.Format(StringToDate(oPayment.DATE_Value), "DDMMYY") 'VerdiDato
 
@@ -851,6 +850,7 @@ Module WriteOCR
         Dim sBatchAccount As String
         Dim sUnique_InvoiceID As String
         Dim eBank As BabelFiles.Bank
+        Dim sOutFilenameFBO As String = ""
 
         Try
             oFs = New Scripting.FileSystemObject
@@ -896,13 +896,14 @@ Module WriteOCR
                 oTsOut = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForReading, False)
                 ' TextStream.Line is the 1-based number of the next line to read, so this stops
                 ' with the second-to-last line next in turn.
-                Do While oTsOut.Line <> nFileLength - 1
+                Do While oTsOut.Line < nFileLength - 1
                     oTsOut.SkipLine()
                 Loop
                 ' Reads the second-to-last line (i = 1) and then the last line (i = 0), so the
                 ' trailer is still found when one extra line follows it. In that case nFileLength
                 ' is shortened by one, so the extra line is dropped along with the trailer.
                 For i = 1 To 0 Step -1
+                    If oTsOut.AtEndOfStream Then Exit For
                     sLine = oTsOut.ReadLine
                     If Len(sLine) > 8 Then
                         If Left(sLine, 8) = "NY000089" Then
@@ -1314,7 +1315,7 @@ Module WriteOCR
                             nFileNoRecords = 0
                             nFileNoTransactions = 0
                             Dim nDelimiterLastBackslash As Int16 = InStrRev(sFilenameOut, "\") + 1
-                            Dim sOutFilenameFBO As String = Left(sFilenameOut, nDelimiterLastBackslash - 1) & "FBO_" & Mid(sFilenameOut, nDelimiterLastBackslash)
+                            sOutFilenameFBO = Left(sFilenameOut, nDelimiterLastBackslash - 1) & "FBO_" & Mid(sFilenameOut, nDelimiterLastBackslash)
                             oTsOut = oFs.OpenTextFile(sOutFilenameFBO, Scripting.IOMode.ForWriting, True)
                             bFileHeaderWritten = False
                         End If
@@ -1381,7 +1382,7 @@ Module WriteOCR
             Else
                 oTsOut.Close()
                 oTsOut = Nothing
-                oFs.DeleteFile((sFilenameOut), False)
+                oFs.DeleteFile(If(EmptyString(sOutFilenameFBO), sFilenameOut, sOutFilenameFBO), False)
             End If
 
         Catch ex As Exception
