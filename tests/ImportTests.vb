@@ -48,22 +48,13 @@ Public Class ImportTests
     ' ACCP) and its one payment E2E1 carries no status of its own, so it takes the accepted one.
     <Fact>
     Public Sub Pain002PaymentWithoutOwnStatusTakesItsAcceptedBatchStatus()
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "pain002" & Guid.NewGuid.ToString("N") & ".xml")
-        IO.File.WriteAllText(sFile, "<?xml version=""1.0"" encoding=""UTF-8""?>" &
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Pain002, "<?xml version=""1.0"" encoding=""UTF-8""?>" &
             "<Document xmlns=""urn:iso:std:iso:20022:tech:xsd:pain.002.001.03""><CstmrPmtStsRpt>" &
             "<GrpHdr><MsgId>STS1</MsgId><CreDtTm>2024-05-20T10:00:00</CreDtTm></GrpHdr>" &
             "<OrgnlGrpInfAndSts><OrgnlMsgId>PAY1</OrgnlMsgId><OrgnlMsgNmId>pain.001.001.03</OrgnlMsgNmId></OrgnlGrpInfAndSts>" &
             "<OrgnlPmtInfAndSts><OrgnlPmtInfId>PMT1</OrgnlPmtInfId><PmtInfSts>ACCP</PmtInfSts>" &
             "<TxInfAndSts><OrgnlEndToEndId>E2E1</OrgnlEndToEndId></TxInfAndSts></OrgnlPmtInfAndSts>" &
             "</CstmrPmtStsRpt></Document>")
-        Dim oFiles As New valdeNia.BabelFiles
-        Dim oFile As valdeNia.BabelFile = oFiles.Add()
-        oFile.VB_Profile = New valdeNia.Profile
-        oFile.ImportFormat = valdeNia.BabelFiles.FileType.Pain002
-        oFile.FilenameIn = sFile
-        oFile.VB_FileSetupID = -1
-        oFile.VB_ProfileInUse = False
-        oFile.Import()
 
         Dim oPayment As valdeNia.Payment = oFile.Batches(1).Payments(1)
         Assert.Equal("E2E1", oPayment.REF_EndToEnd)
