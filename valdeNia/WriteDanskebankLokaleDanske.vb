@@ -306,7 +306,6 @@ Module WriteDanskebankLokaleDanske
                                             Dim sE_Name As String = Trim(Left(oPayment.E_Name, 35))
                                             Dim nAmount As Double
                                             Dim sDate As String
-                                            Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
                                             Dim iInvCounter As Integer
                                             ' One CMBO line is written per invoice not yet
                                             ' exported. Invoices.Item is indexed from 1 here.
@@ -488,7 +487,6 @@ Module WriteDanskebankLokaleDanske
                                             Dim sE_Name As String = Trim(Left(oPayment.E_Name, 35))
                                             Dim nAmount As Double
                                             Dim sDate As String
-                                            Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
                                             Dim iInvCounter As Integer
                                             For iInvCounter = 1 To oPayment.Invoices.Count
                                                 oInvoice = oPayment.Invoices.Item(iInvCounter)
@@ -1083,7 +1081,6 @@ Module WriteDanskebankLokaleDanske
                                         sI_AccountNo = Trim(oPayment.I_Account)
                                         sE_AccountNo = Trim(oPayment.E_Account)
                                         sE_Name = Trim(Left(oPayment.E_Name, 35))
-                                        Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
 
                                         For iInvCounter = 1 To oPayment.Invoices.Count
 
@@ -1378,7 +1375,6 @@ Module WriteDanskebankLokaleDanske
                                         sI_AccountNo = Trim(oPayment.I_Account)
                                         sE_AccountNo = Trim(oPayment.E_Account)
                                         sE_Name = Trim(Left(oPayment.E_Name, 35))
-                                        Dim sPaymentOwnRef As String = Trim(Left(oPayment.REF_Own, 20))
 
 
                                         For iInvCounter = 1 To oPayment.Invoices.Count
