@@ -379,11 +379,5 @@ SaveData_Error:
 
     End Function
 
-    Private Function EscapeSqlText(ByVal sText As String) As String
-        If sText Is Nothing Then
-            Return ""
-        End If
-        Return sText.Replace("'", "''")
-    End Function
 
 End Class

@@ -801,7 +801,7 @@ Module WriteDatabase
     ''' Doubles single quotes so the value can sit inside a quoted SQL literal, for example AB'C
     ''' becomes AB''C. Nothing becomes "". No other characters are changed.
     ''' </summary>
-    Private Function EscapeSqlText(ByVal sValue As String) As String
+    Friend Function EscapeSqlText(ByVal sValue As String) As String
         If sValue Is Nothing Then
             Return ""
         End If
