@@ -102,6 +102,7 @@ Partial Module Setup
         frmMapping = New frmMapping
         frmZenmeTro_TBIW_Advanced = New frmZenmeTro_TBIW_Advanced
         frmZenmeTro_TBIW_MailPrint = New frmZENMETRO_TBIW_MailPrint
+        frmZenmeTro_TBIW_Advanced.Set_frmMailPrint(frmZenmeTro_TBIW_MailPrint)
         frmZenmeTro_TBIW_Charges = New frmZenmeTro_TBIW_Charges
         frmZenmeTro_TBIW_MergePayments = New frmZENMETRO_TBIW_MergePayments
         frmZenmeTro_TBIW_Accounts = New frmZenmeTro_TBIW_Accounts

@@ -6,11 +6,11 @@ Partial Friend Class frmZenmeTro_TBIW_Advanced
 	Dim frmZenmeTro_TBIW_Accounts As frmZenmeTro_TBIW_Accounts
 	Dim frmZenmeTro_TBIW_Charges As frmZenmeTro_TBIW_Charges
 	Dim frmLog As frmLog
-	Dim frmZenmeTro_TBIW_MailPrint As New frmZENMETRO_TBIW_MailPrint
+	Dim frmZenmeTro_TBIW_MailPrint As frmZENMETRO_TBIW_MailPrint
 	Dim frmZenmeTro_TBIW_MergePayments As frmZENMETRO_TBIW_MergePayments
 	Dim frmZenmeTro_TBIW_NBcodes As frmZenmeTro_TBIW_NBcodes
 	''' <summary>
-	''' Like the mail/print dialog and unlike the others, this one is created by the form itself rather than passed to
+	''' Unlike the other sub-dialogs, this one is created by the form itself rather than passed to
 	''' Set_frms.
 	''' </summary>
 	Dim frmSpecial As New frmSpecial
@@ -28,6 +28,9 @@ Partial Friend Class frmZenmeTro_TBIW_Advanced
 		frmZenmeTro_TBIW_Charges = frm5
 		frmZenmeTro_TBIW_NBcodes = frm6
 		frmZENMETRO_TBIW_CurrencyField = frm7
+	End Sub
+	Public Sub Set_frmMailPrint(ByVal frm As frmZENMETRO_TBIW_MailPrint)
+		frmZenmeTro_TBIW_MailPrint = frm
 	End Sub
 
 	Private Sub CmdAccounts_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdAccounts.Click
