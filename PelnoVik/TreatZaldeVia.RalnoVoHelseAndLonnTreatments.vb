@@ -166,7 +166,6 @@ Partial Module TreatZaldeVia
                     oFsT = Nothing
                 End If
 
-                sTmp = Left(sTmp, InStrRev(sTmp, "\")) & Replace(Mid(sTmp, InStrRev(sTmp, "\") + 1), ".", ".Anonym")
                 sTmp = Left(sTmp, InStr(InStrRev(sTmp, "\") + 1, sTmp, ".")) & "Anonym"
 
                 ' Any earlier anonymised copy is replaced.
