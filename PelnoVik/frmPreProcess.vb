@@ -651,7 +651,7 @@ Public Class frmPreProcess
             End If
 
             If sTotalReadLine.Length > 7 Then
-                If VB.Mid(sTotalReadLine, 41, 8) = "BETFOR00" Then
+                If sBETFOR = "BETFOR00" Then
                     If sPrevBatchID <> sTotalReadLine.Substring(60, 11) Then
                         lPrevRecIDNo = 0
                         sPrevBatchID = sTotalReadLine.Substring(60, 11)
