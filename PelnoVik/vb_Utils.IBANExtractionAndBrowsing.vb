@@ -163,8 +163,8 @@ ErrorExtractAccountFromIBAN:
 
                 oPayment.E_Account = Trim(sAccount)
 
-                ' Uses E_Account, not sAccount, and trims it first so these fixed positions line
-                ' up.
+                ' E_Account now holds the IBAN from sAccount, trimmed, so these fixed positions
+                ' line up.
                 Select Case Mid(oPayment.E_Account, 5, 4)
                     Case "6000" 'Bankgiro
                         oPayment.E_Account = Mid(oPayment.E_Account, 5, 4) & RemoveLeadingCharacters(Mid(oPayment.E_Account, 9), "0") 'Trim away when <> 7 digits (Bankgiro)
