@@ -158,13 +158,9 @@ Imports Microsoft.VisualBasic
         bStatus = frmWiz1_Company.bStatus
         Start = bStatus
 
-        ' frmWiz1_Company is Shared across all Company instances, so it is cleared here and the
+        ' frmWiz1_Company is Shared across all Company instances, so DisposeForms clears it and the
         ' next Start builds a new form.
         Call DisposeForms()
-        frmWiz1_Company = Nothing
-        frmCustomized = Nothing
-        frmDatabase = Nothing
-        frmEmail = Nothing
 
         Exit Function
 
@@ -172,10 +168,6 @@ Imports Microsoft.VisualBasic
 ErrorHandler:
         MsgBox("Err")
         Call DisposeForms()
-        frmWiz1_Company = Nothing
-        frmCustomized = Nothing
-        frmDatabase = Nothing
-        frmEmail = Nothing
 
     End Function
 
@@ -184,6 +176,10 @@ ErrorHandler:
         If Not frmCustomized Is Nothing Then frmCustomized.Dispose()
         If Not frmDatabase Is Nothing Then frmDatabase.Dispose()
         If Not frmEmail Is Nothing Then frmEmail.Dispose()
+        frmWiz1_Company = Nothing
+        frmCustomized = Nothing
+        frmDatabase = Nothing
+        frmEmail = Nothing
     End Sub
 
 End Class
