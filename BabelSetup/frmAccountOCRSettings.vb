@@ -221,14 +221,10 @@ Friend Class frmAccountOCRSettings
 	Public Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
         Dim bOK As Boolean
 
-        ' Saves without asking. The connection is closed and the form shut only when the save
-        ' succeeds; a thrown error leaves both open.
+        ' Saves without asking. The form is shut, and the connection closed by FormClosed, only
+        ' when the save succeeds; a thrown error leaves both open.
         bOK = SaveCurrentOCRSettings(False)
         If bOK Then
-            If Not oMyDal Is Nothing Then
-                oMyDal.Close()
-                oMyDal = Nothing
-            End If
             Me.Close()
         End If
 

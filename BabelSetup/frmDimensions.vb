@@ -131,15 +131,10 @@ Public Class frmDimensions
         Dim bResult As Boolean
         bResult = True
         If bAnythingChanged Then
-            If SaveCurrentAccountDimensionSettings() Then
-                ' Cleanup and end
-                If Not oMyDal Is Nothing Then
-                    oMyDal.Close()
-                    oMyDal = Nothing
-                End If
-            End If
+            SaveCurrentAccountDimensionSettings()
         End If
 
+        ' Cleanup and end, whether or not anything was saved
         If Not oMyDal Is Nothing Then
             oMyDal.Close()
             oMyDal = Nothing
