@@ -46,15 +46,7 @@ Friend Class frmSignalFile
             ' A result with no dot, or an existing folder, is taken as a folder. The old filename is
             ' appended and the doubled backslash collapsed, so "C:\new\" with "\ok.sig" gives
             ' "C:\new\ok.sig".
-            If InStr(sNewPath, ".") = 0 OrElse System.IO.Directory.Exists(sNewPath) Then
-                'Only a path is added - not the filename
-
-                'The filename replaced and the Foldername might stay the same
-                txtFilename.Text = Microsoft.VisualBasic.Left(sNewPath, 1) & Replace(Mid(sNewPath & sFilename, 2), "\\", "\")
-
-            Else
-                txtFilename.Text = sNewPath
-            End If
+            txtFilename.Text = vb_Utils.FolderPickToFilename(sNewPath, sFilename)
         End If
 
     End Sub
@@ -107,15 +99,7 @@ Friend Class frmSignalFile
         sNewPath = vb_Utils.BrowseForFilesOrFolders(txtFilenameError.Text, Me, LRS(60010, Nothing, Nothing, Nothing), True)
 
         If Len(sNewPath) > 0 Then
-            If InStr(sNewPath, ".") = 0 OrElse System.IO.Directory.Exists(sNewPath) Then
-                'Only a path is added - not the filename
-
-                'The filename replaced and the Foldername might stay the same
-                txtFilenameError.Text = Microsoft.VisualBasic.Left(sNewPath, 1) & Replace(Mid(sNewPath & sFilename, 2), "\\", "\")
-
-            Else
-                txtFilenameError.Text = sNewPath
-            End If
+            txtFilenameError.Text = vb_Utils.FolderPickToFilename(sNewPath, sFilename)
         End If
 
     End Sub

@@ -114,11 +114,7 @@ Friend Class frmWiz11_FilenameFromBank
             ' A result with no dot, or an existing folder, is taken as a folder, so the saved
             ' file name is appended. The doubled separator is collapsed, so "C:\in\" &
             ' "\bank.txt" becomes "C:\in\bank.txt".
-            If InStr(sName, ".") = 0 OrElse System.IO.Directory.Exists(sName) Then
-                txtFilename1.Text = Microsoft.VisualBasic.Left(sName, 1) & Replace(Mid(sName & sFilter, 2), "\\", "\")
-            Else
-                txtFilename1.Text = sName
-            End If
+            txtFilename1.Text = vb_Utils.FolderPickToFilename(sName, sFilter)
         End If
 
 
@@ -141,11 +137,7 @@ Friend Class frmWiz11_FilenameFromBank
         sName = vb_Utils.BrowseForFilesOrFolders(txtFilename2.Text, Me, LRS(60010), True)
 
         If Len(sName) > 0 Then
-            If InStr(sName, ".") = 0 OrElse System.IO.Directory.Exists(sName) Then
-                txtFilename2.Text = Microsoft.VisualBasic.Left(sName, 1) & Replace(Mid(sName & sFilter, 2), "\\", "\")
-            Else
-                txtFilename2.Text = sName
-            End If
+            txtFilename2.Text = vb_Utils.FolderPickToFilename(sName, sFilter)
         End If
 
 
@@ -167,11 +159,7 @@ Friend Class frmWiz11_FilenameFromBank
         sName = vb_Utils.BrowseForFilesOrFolders(txtFilename3.Text, Me, LRS(60010), True)
 
         If Len(sName) > 0 Then
-            If InStr(sName, ".") = 0 OrElse System.IO.Directory.Exists(sName) Then
-                txtFilename3.Text = Microsoft.VisualBasic.Left(sName, 1) & Replace(Mid(sName & sFilter, 2), "\\", "\")
-            Else
-                txtFilename3.Text = sName
-            End If
+            txtFilename3.Text = vb_Utils.FolderPickToFilename(sName, sFilter)
         End If
 
     End Sub

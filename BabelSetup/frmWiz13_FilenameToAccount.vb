@@ -57,12 +57,7 @@ Friend Class frmWiz13_FilenameToAccount
 			' A result with no ".", or an existing folder, is taken as a folder, and the old name
 			' is appended to it.
 			' Replace folds the doubled backslash that appears when the folder ends in "\".
-			If InStr(sPath, ".") = 0 OrElse System.IO.Directory.Exists(sPath) Then
-				'Append filename read from sDefFilename
-				txtFilename1.Text = Microsoft.VisualBasic.Left(sPath, 1) & Replace(Mid(sPath & sDefFilename, 2), "\\", "\")
-			Else
-				txtFilename1.Text = sPath
-			End If
+			txtFilename1.Text = FolderPickToFilename(sPath, sDefFilename)
 		End If
 		
 	End Sub
@@ -82,12 +77,7 @@ Friend Class frmWiz13_FilenameToAccount
         sPath = BrowseForFilesOrFolders(txtFilename2.Text, Me, LRS(60010), True)
 
 		If Len(sPath) > 0 Then 
-			If InStr(sPath, ".") = 0 OrElse System.IO.Directory.Exists(sPath) Then
-				'Append filename read from sDefFilename
-				txtFilename2.Text = Microsoft.VisualBasic.Left(sPath, 1) & Replace(Mid(sPath & sDefFilename, 2), "\\", "\")
-			Else
-				txtFilename2.Text = sPath
-			End If
+			txtFilename2.Text = FolderPickToFilename(sPath, sDefFilename)
 		End If
 		
 	End Sub
@@ -107,12 +97,7 @@ Friend Class frmWiz13_FilenameToAccount
         sPath = BrowseForFilesOrFolders(txtFilename3.Text, Me, LRS(60010), True)
 
 		If Len(sPath) > 0 Then 
-			If InStr(sPath, ".") = 0 OrElse System.IO.Directory.Exists(sPath) Then
-				'Append filename read from sDefFilename
-				txtFilename3.Text = Microsoft.VisualBasic.Left(sPath, 1) & Replace(Mid(sPath & sDefFilename, 2), "\\", "\")
-			Else
-				txtFilename3.Text = sPath
-			End If
+			txtFilename3.Text = FolderPickToFilename(sPath, sDefFilename)
 		End If
 		
 	End Sub

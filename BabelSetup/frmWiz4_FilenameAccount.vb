@@ -78,12 +78,7 @@ Friend Class frmWiz4_FilenameAccount
 		If Len(sPath) > 0 Then
 			' A path without a dot, or an existing folder, counts as a folder and is given the old
 			' file name.
-			If InStr(sPath, ".") = 0 OrElse System.IO.Directory.Exists(sPath) Then
-				'This is a folder
-				Me.txtFromInternal.Text = VB.Left(sPath, 1) & Replace(Mid(sPath & sOldString, 2), "\\", "\")
-			Else
-				Me.txtFromInternal.Text = sPath
-			End If
+			Me.txtFromInternal.Text = vb_Utils.FolderPickToFilename(sPath, sOldString)
 		End If
 		
 	End Sub

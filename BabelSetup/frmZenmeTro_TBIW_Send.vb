@@ -87,12 +87,7 @@ Friend Class frmZenmeTro_TBIW_Send
             ' A result with no dot, or an existing folder, is taken as a folder. Picking "D:\New"
             ' with the earlier "\*.txt" gives "D:\New\*.txt", and the Replace collapses the doubled
             ' backslash when the folder already ends in one.
-            If InStr(fil, ".") = 0 OrElse System.IO.Directory.Exists(fil) Then
-                'User has only chosen a folder, make new textbox using the fil "\*.*" added to the chosen folder
-                Me.txtAccountsPath.Text = VB.Left(fil, 1) & Replace(Mid(fil & directory, 2), "\\", "\")
-            Else
-                Me.txtAccountsPath.Text = fil
-            End If
+            Me.txtAccountsPath.Text = vb_Utils.FolderPickToFilename(fil, directory)
         End If
     End Sub
     Private Sub cmdFileOpenIn_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdFileOpenIn.Click
@@ -111,12 +106,7 @@ Friend Class frmZenmeTro_TBIW_Send
         fil = vb_Utils.BrowseForFilesOrFolders(Me.txtFromInternal.Text, Me, lrs_Setup.LRS(60010), True) 'Legger inn ledetekst
 
         If Len(fil) > 0 Then
-            If InStr(fil, ".") = 0 OrElse System.IO.Directory.Exists(fil) Then
-                'User has only chosen a folder, make new textbox using the fil "\*.*" added to the chosen folder
-                Me.txtFromInternal.Text = VB.Left(fil, 1) & Replace(Mid(fil & directory, 2), "\\", "\")
-            Else
-                Me.txtFromInternal.Text = fil
-            End If
+            Me.txtFromInternal.Text = vb_Utils.FolderPickToFilename(fil, directory)
         End If
     End Sub
     Private Sub cmdFileOpenOut_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdFileOpenOut.Click
@@ -135,12 +125,7 @@ Friend Class frmZenmeTro_TBIW_Send
         fil = vb_Utils.BrowseForFilesOrFolders(Me.txtToBank.Text, Me, lrs_Setup.LRS(60010), True) 'Legger inn ledetekst
 
         If Len(fil) > 0 Then
-            If InStr(fil, ".") = 0 OrElse System.IO.Directory.Exists(fil) Then
-                'User has only chosen a folder, make new textbox using the fil "\*.*" added to the chosen folder
-                Me.txtToBank.Text = VB.Left(fil, 1) & Replace(Mid(fil & directory, 2), "\\", "\")
-            Else
-                Me.txtToBank.Text = fil
-            End If
+            Me.txtToBank.Text = vb_Utils.FolderPickToFilename(fil, directory)
         End If
     End Sub
     Private Sub CmdHelp_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CmdHelp.Click

@@ -394,15 +394,9 @@ ERR_Renamed:
 		End If
         sGetFolder = BrowseForFilesOrFolders(txtFileName.Text, Me, LRS(60010), True)
 		If Len(sGetFolder) > 0 Then
-			If InStr(sGetFolder, ".") = 0 OrElse System.IO.Directory.Exists(sGetFolder) Then
-				' A folder (no dot, or an existing folder) gets the kept file name appended. "C:\new\" plus
-				' "\pay.txt" gives "C:\new\\pay.txt", and the Replace makes it "C:\new\pay.txt".
-				txtFileName.Text = VB.Left(sGetFolder, 1) & Replace(Mid(sGetFolder & sTmp, 2), "\\", "\")
-			Else
-				' Any other result is taken as a full file path and replaces the text as
-				' is.
-				txtFileName.Text = sGetFolder
-			End If
+			' A folder (no dot, or an existing folder) gets the kept file name appended; any other
+			' result is taken as a full file path and replaces the text as it is.
+			txtFileName.Text = FolderPickToFilename(sGetFolder, sTmp)
 		End If
 	End Sub
 	

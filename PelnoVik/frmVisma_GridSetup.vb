@@ -694,11 +694,7 @@ errorSaveProfile:
         If (Len(sPath) > 0) Then
             ' If user specified BOTH folder and file, do NOT add any file
             ' Else concateane sPath with sFilename
-            If (InStr(sPath, ".") = 0) OrElse System.IO.Directory.Exists(sPath) Then
-                sFF = VB.Left(sPath, 1) & Replace(Mid(sPath & sFilename, 2), "\\", "\")
-            Else
-                sFF = sPath
-            End If
+            sFF = FolderPickToFilename(sPath, sFilename)
         Else
             sFF = ""
         End If

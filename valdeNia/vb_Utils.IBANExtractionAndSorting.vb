@@ -391,6 +391,21 @@ GetstandardError:
         End If
 
     End Function
+    ''' <summary>
+    ''' Turns what BrowseForFilesOrFolders returned into the file name to use. A result with no
+    ''' dot, or an existing folder, is taken as a folder: sOldName (the old file name with its
+    ''' leading backslash, or "") is appended, and a doubled backslash after the first character
+    ''' is collapsed, so "C:\new\" with "\pay.txt" gives "C:\new\pay.txt" while a UNC path keeps
+    ''' its leading "\\". Any other result is a full file name and is returned as it is. The
+    ''' search and the Replace compare binary, whatever the Option Compare of this file.
+    ''' </summary>
+    Public Function FolderPickToFilename(ByVal sPicked As String, ByVal sOldName As String) As String
+        If InStr(sPicked, ".", CompareMethod.Binary) = 0 OrElse System.IO.Directory.Exists(sPicked) Then
+            FolderPickToFilename = Microsoft.VisualBasic.Left(sPicked, 1) & Replace(Mid(sPicked & sOldName, 2), "\\", "\", 1, -1, CompareMethod.Binary)
+        Else
+            FolderPickToFilename = sPicked
+        End If
+    End Function
     Private Function GetPIDLFromPath(ByRef sPath As String) As Integer
 
         If IsWinNT() Then
