@@ -475,17 +475,7 @@ L0:
         Return uncompressedText
     End Function
     Public Function GZIPUnCompress(ByVal compressed As Byte()) As Byte()
-        Dim decompressed As Byte()
-        Using memoryStream As New IO.MemoryStream(compressed)
-            Using gzipStream As New IO.Compression.GZipStream(memoryStream, IO.Compression.CompressionMode.Decompress, False)
-                Dim length As Integer = (BitConverter.ToInt32(compressed, 0)) - 3
-                Using output As New IO.MemoryStream()
-                    CopyStreamToStream(gzipStream, output)
-                    decompressed = output.ToArray()
-                End Using
-            End Using
-        End Using
-        Return decompressed
+        Return GZIPDeCompress(compressed)
     End Function
     Public Function GZIPDeCompress(ByRef compress() As Byte) As Byte()
         Using output As New IO.MemoryStream()

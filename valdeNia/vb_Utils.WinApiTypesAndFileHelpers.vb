@@ -448,14 +448,7 @@ skip:
         Return uncompressedText
     End Function
     Public Function GZIPUnCompress(ByVal compressed As Byte()) As Byte()
-        Using outStream = New MemoryStream(compressed)
-            Using unzipStream = New GZipStream(outStream, CompressionMode.Decompress, False)
-                Using decompressedStream = New MemoryStream()
-                    CopyStreamToStream(unzipStream, decompressedStream)
-                    Return decompressedStream.ToArray()
-                End Using
-            End Using
-        End Using
+        Return GZIPDeCompress(compressed)
     End Function
     Public Function GZIPDeCompress(ByRef compress As Byte()) As Byte()
         Using decompressedStream = New MemoryStream()
