@@ -263,14 +263,10 @@ errACH_Interpret_DTM:
             End If
             oFile = Nothing
             oFs = Nothing
-            'Get Amount
-            sREFTest = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*") + 4)
-            sREFTest = Left(sREFTest, InStr(sREFTest, "*") - 1)
-            sAmount = sREFTest
-        Else
-            sREFTest = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*") + 4)
-            sAmount = Left(sREFTest, InStr(sREFTest, "*") - 1)
         End If
+        'Get Amount
+        sREFTest = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*") + 4)
+        sAmount = Left(sREFTest, InStr(sREFTest, "*") - 1)
 
         'Get Text
         sREFTest = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*"))

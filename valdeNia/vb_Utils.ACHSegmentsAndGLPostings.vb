@@ -297,15 +297,11 @@ ACH_Interpret_DTM_Error:
             End If
             bx = Nothing
             FilSys = Nothing
-
-            sTemp = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*", CompareMethod.Text) + 4)
-            ' This needs a '*' after the amount. Without one, Left raises and the handler runs.
-            sTemp = Left(sTemp, InStr(sTemp, "*") - 1)
-            sAmount = sTemp
-        Else
-            sTemp = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*", CompareMethod.Text) + 4)
-            sAmount = Left(sTemp, InStr(sTemp, "*") - 1)
         End If
+
+        sTemp = Mid(sImportLineBuffer, InStr(sImportLineBuffer, "ADX*", CompareMethod.Text) + 4)
+        ' This needs a '*' after the amount. Without one, Left raises and the handler runs.
+        sAmount = Left(sTemp, InStr(sTemp, "*") - 1)
 
 
         'Find Text
