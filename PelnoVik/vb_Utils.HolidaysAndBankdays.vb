@@ -353,15 +353,15 @@ Partial Module vb_Utils
                         bReturnValue = True
                     Case 1 'Easter Monday
                         bReturnValue = True
+                    Case 39 ' Ascension Day
+                        bReturnValue = True
+                    Case 50 ' Whit Monday
+                        bReturnValue = True
                     Case Else
                         ' Rest of the year;
                         If Month(dDate) = 1 And Day(dDate) = 1 Then  ' New Years Day
                             bReturnValue = True
                         ElseIf Month(dDate) = 5 And Day(dDate) = 1 Then  ' May 1
-                            bReturnValue = True
-                        ElseIf iDaysDifference = 39 Then  ' Ascension Day
-                            bReturnValue = True
-                        ElseIf iDaysDifference = 50 Then  ' Whit Monday
                             bReturnValue = True
                         ElseIf Month(dDate) = 10 And Day(dDate) = 3 Then  ' German Unity Day
                             bReturnValue = True

@@ -298,14 +298,12 @@ Partial Module vb_Utils
                     Case 1
                         ' Good Friday (-2), Easter Sunday (0), Easter Monday (1)
                         bReturnValue = True
+                    Case 39, 50 ' Christi Himmelfahrt (39), Pfingstmontag (50)
+                        bReturnValue = True
                     Case Else
                         If Month(dDate) = 1 And Microsoft.VisualBasic.Day(dDate) = 1 Then ' New Year
                             bReturnValue = True
                         ElseIf Month(dDate) = 5 And Microsoft.VisualBasic.Day(dDate) = 1 Then ' Labour day
-                            bReturnValue = True
-                        ElseIf iEasterDiff = 39 Then ' Christi Himmelfahrt
-                            bReturnValue = True
-                        ElseIf iEasterDiff = 50 Then 'Pfingstmontag
                             bReturnValue = True
                         ElseIf Month(dDate) = 10 And Microsoft.VisualBasic.Day(dDate) = 3 Then 'Tag der Deutschen Einheit
                             bReturnValue = True
