@@ -50,11 +50,11 @@ Partial Module vb_Utils
             ' A comma separates a day offset, as in "D,-3". Val reads "-3" and the token becomes
             ' "D".
             x = InStr(1, sTmp, ",")
+            sTmpDate = Now()
             If x > 0 Then  ' ID,-3
                 iDoffsettime = CShort(Val(Mid(sTmp, x + 1)))
                 sTmp = Left(sTmp, x - 1)
                 ' Add iDoffsettime days to current dat
-                sTmpDate = Now()
                 If iDoffsettime Then
                     If Not bDontUseBankdays Then
                         sTmpDate = GetBankday(Now, "NO", iDoffsettime)
@@ -64,7 +64,6 @@ Partial Module vb_Utils
                 End If
             Else
                 iDoffsettime = 0
-                sTmpDate = Now()
             End If
 
             If InStr(sTmp, "Y-", CompareMethod.Text) > 0 Then
