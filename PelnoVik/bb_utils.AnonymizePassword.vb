@@ -51,30 +51,19 @@ Partial Module bb_utils
                                 ' find end of password, ;
                                 iTemp = -1
                                 iTemp = sReturnString.Substring(iFirst).IndexOf(";")
-                                ' Values of 3 to 44 characters are masked up to the ";", e.g.
+                                ' Values of up to 44 characters are masked up to the ";", e.g.
                                 ' "a;PWD=secret;b" becomes "a;PWD=XXXXX;b".
-                                If iTemp > 2 And iTemp < 45 Then
-                                    ' Only the value at iFirst is replaced.
-                                    sReturnString = sReturnString.Remove(iFirst, iTemp).Insert(iFirst, "XXXXX")
-                                    ' Resumes after the five-character placeholder so the search
-                                    ' moves past it.
-                                    iStartSearch = iFirst + 5
-                                Else
-                                    ' Not found, or too long ( > 45 characters)
-                                    ' try to anonymize first 20 characters
-                                    If (sReturnString.Length - iFirst) > 20 Then
-                                        ' A short value is masked up to its ";", otherwise a fixed
-                                        ' 20 characters are masked when more than 20 remain.
-                                        sReturnString = sReturnString.Remove(iFirst, If(iTemp > -1 AndAlso iTemp < 3, iTemp, 20)).Insert(iFirst, "XXXXX")
-                                        iStartSearch = iFirst + 5
-                                    Else
-                                        ' string is shorter then 20 character. Will anonymize the value
-                                        ' (up to ";" or the end)
-                                        sReturnString = sReturnString.Remove(iFirst, If(iTemp > -1, iTemp, sReturnString.Length - iFirst)).Insert(iFirst, "XXXXX")
-                                        If iTemp = -1 Then Exit Do
-                                        iStartSearch = iFirst + 5
-                                    End If
+                                If iTemp < 0 Or iTemp >= 45 Then
+                                    ' Not found, or too long (45 characters or more): anonymize
+                                    ' the first 20 characters, or the rest when 20 or fewer remain
+                                    iTemp = Math.Min(20, sReturnString.Length - iFirst)
                                 End If
+                                ' Only the value at iFirst is replaced.
+                                sReturnString = sReturnString.Remove(iFirst, iTemp).Insert(iFirst, "XXXXX")
+                                ' Resumes after the five-character placeholder so the search
+                                ' moves past it (when the rest was masked, the next pass finds
+                                ' nothing and leaves the loop).
+                                iStartSearch = iFirst + 5
                             Else
                                 ' exit the do loop, no more !
                                 Exit Do

@@ -25,8 +25,7 @@ Partial Module bb_utils
         ' Will search through all and replace everything we find
         ' with "XXXXX"
         '
-        ' Currently, it will replace everything between "PWD=" and ";"
-        ' (There must be more than 2 chars between them (if not, may be more than one PWD-string in (?))
+        ' Currently, it will replace everything between "PWD=" and ";", when the ";" comes within 44 chars
         ' If there is no such ";", it replaces the next 20 chars, or the rest of the string if it is shorter
         Try
             If EmptyString(sOriginalString) Then
@@ -53,7 +52,7 @@ Partial Module bb_utils
                 End Select
                 If sResult.Contains(sPWDString) Then
                     iStartPwd = -1
-                    PWDSkipEnding = -1 ' find the first occurance that is > 2 chars.
+                    PWDSkipEnding = -1
                     lPWDsearch = 0
                     Do
                         ' The search starts at lPWDsearch so the text just masked is not found
@@ -66,22 +65,15 @@ Partial Module bb_utils
                             PWDSkipEnding = sResult.Substring(iStartPwd).IndexOf(";") ' gets an idea of how long the password is
                             ' With "a;PWD=secret;b" there are 6 characters before ";", so "secret"
                             ' becomes "XXXXX". Only the value at iStartPwd is replaced.
-                            If PWDSkipEnding > 2 And PWDSkipEnding < 45 Then ' must be at least 3 chars
-                                sResult = sResult.Remove(iStartPwd, PWDSkipEnding).Insert(iStartPwd, "XXXXX")
-                                ' Searching resumes after the five mask characters.
-                                lPWDsearch = iStartPwd + 5
-                            Else
-                                ' A short value is masked up to its ";". Otherwise a fixed 20
-                                ' characters are masked, or the rest when 20 or fewer remain.
-                                If sResult.Length - iStartPwd > 20 Then
-                                    sResult = sResult.Remove(iStartPwd, If(PWDSkipEnding > -1 AndAlso PWDSkipEnding < 3, PWDSkipEnding, 20)).Insert(iStartPwd, "XXXXX")
-                                    lPWDsearch = iStartPwd + 5
-                                Else
-                                    sResult = sResult.Remove(iStartPwd, If(PWDSkipEnding > -1, PWDSkipEnding, sResult.Length - iStartPwd)).Insert(iStartPwd, "XXXXX")
-                                    If PWDSkipEnding = -1 Then Exit Do
-                                    lPWDsearch = iStartPwd + 5
-                                End If
+                            ' With no ";" within 44 characters, a fixed 20 characters are masked,
+                            ' or the rest when 20 or fewer remain.
+                            If PWDSkipEnding < 0 Or PWDSkipEnding >= 45 Then
+                                PWDSkipEnding = Math.Min(20, sResult.Length - iStartPwd)
                             End If
+                            sResult = sResult.Remove(iStartPwd, PWDSkipEnding).Insert(iStartPwd, "XXXXX")
+                            ' Searching resumes after the five mask characters. When the rest was
+                            ' masked, nothing is left to search and the next pass leaves the loop.
+                            lPWDsearch = iStartPwd + 5
                         Else
                             Exit Do
                         End If
