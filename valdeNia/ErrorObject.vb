@@ -1,6 +1,6 @@
 ''' <summary>
-''' Holds one validation error found in imported data. ErrorObjects sets Index to the item's 1-based
-''' position when it is added.
+''' Holds one validation error found in imported data. ErrorObjects sets Index to the number in the
+''' item's key: its 1-based position when it is added, or the next free number after a Remove.
 ''' </summary>
 Public Class ErrorObject
 

@@ -4,8 +4,6 @@ Public Class ErrorObjects
 
     ' local variable to hold collection
     Private mCol As Collection
-    ' last key number handed out; never reused after a Remove
-    Private mLastKey As Long
 
     ''' <summary>
     ''' sKey is ByRef and is always overwritten, so any key the caller passes is replaced. Str gives
@@ -17,14 +15,13 @@ Public Class ErrorObjects
         objNewMember = New ErrorObject
 
         'set the properties passed into the method
-        mLastKey = mLastKey + 1
-        sKey = Str(mLastKey)
+        sKey = NextFreeKey(mCol)
         ' Str never returns an empty string, so only the Else branch runs.
         If Len(sKey) = 0 Then
             mCol.Add(objNewMember)
         Else
-            ' Keys come from a running number that only grows, so a key is not handed out twice,
-            ' even after a Remove.
+            ' The key starts at Count + 1 and moves up past any key still in use, so it stays
+            ' unique after a Remove.
             mCol.Add(objNewMember, sKey)
             objNewMember.Index = CDbl(sKey)
         End If
@@ -43,8 +40,7 @@ Public Class ErrorObjects
         Dim sKey As String
 
         'set the properties passed into the method
-        mLastKey = mLastKey + 1
-        sKey = Str(mLastKey)
+        sKey = NextFreeKey(mCol)
 
         mCol.Add(oExistingErrorObject, sKey)
         oExistingErrorObject.Index = CDbl(sKey)
