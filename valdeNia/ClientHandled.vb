@@ -29,9 +29,7 @@
             Index = nIndex
         End Get
         Set(ByVal Value As Double)
-            ' The value passes through text and Val. Val reads only a period as the decimal point,
-            ' so the text is written with the invariant culture and fractions are kept.
-            nIndex = Val(Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            nIndex = Value
         End Set
     End Property
 
