@@ -1136,16 +1136,13 @@ Partial Public Class DAL
             If bTestMode Then sMessage = sMessage & vbNewLine & LRS(70005)
             If bShowErrorMessage Then
                 MsgBox(sMessage, MsgBoxStyle.Critical, LRS(70007))
-                ConnectToDB = False
-                Exit Function
             Else
                 ' Stored for ErrorMessage and InnerException. lErrorNumber is not changed here.
                 sErrorMessage = sMessage
                 oException = ex
-                ConnectToDB = False
-                Exit Function
-
             End If
+            ConnectToDB = False
+            Exit Function
 
 
         End Try
