@@ -22,7 +22,7 @@ Public Class Accounts
 		If Len(sKey) = 0 Then
 			mCol.Add(objNewMember)
 		Else
-			' After a Remove, Count + 1 can equal a key still held, so the loop above moves
+			' After a Remove, Count + 1 can equal a key still held, so NextFreeKey moves
 			' on to the next free number.
 			mCol.Add(objNewMember, sKey)
             objNewMember.Index = CDbl(sKey)

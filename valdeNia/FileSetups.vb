@@ -245,7 +245,7 @@ Public Class FileSetups
 		Else
 			' you must use " & x & " as the key, if x is a number
 			mCol.Add(objNewMember, sKey)
-			' CDbl ignores the leading space, so Index holds the position, e.g. 3.
+			' CDbl ignores the leading space, so Index holds the key's number, e.g. 3.
 			objNewMember.Index = CDbl(sKey)
 		End If
 
