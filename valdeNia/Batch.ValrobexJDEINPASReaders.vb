@@ -361,9 +361,6 @@ Partial Public Class Batch
                 nAmount = 0
                 For Each oPayment In Payments
 
-                    If sMergeCriteriaOld = "" And oPayment.MATCH_Dim1 <> "Handled" Then
-                        sMergeCriteriaOld = oPayment.MergeCriteria
-                    End If
                     If sMergeCriteriaOld = oPayment.MergeCriteria Or sMergeCriteriaOld = "" Then
                         If oPayment.MATCH_Dim1 <> "Handled" Then
                             If sMergeCriteriaOld = "" Then
@@ -451,7 +448,7 @@ Partial Public Class Batch
                 nAmount = 0
                 For Each oPayment In Payments
                     If oPayment.MATCH_Dim1 <> "Handled" Then
-                        ' Unlike the MergeCriteria loop, the first key here is taken only from an
+                        ' As in the MergeCriteria loop, the first key is taken only from an
                         ' unhandled payment.
                         If sMergeCriteriaOld = "" Then
                             sMergeCriteriaOld = oPayment.I_Account
