@@ -242,10 +242,6 @@ Partial Public Class BabelFile
                 If bContinue Then
                     MsgBox("No 'uttrekksnummer' was selected." & vbCrLf & vbCrLf & "PelnoVik avbrytes!", MsgBoxStyle.OkOnly, "PelnoVik avbrytes!")
                     ReadDatabase = "NORECORDS"
-                    If DB IsNot Nothing Then
-                        DB.Close()
-                        DB = Nothing
-                    End If
                     GoTo ExitTheFunction
                 End If
 
@@ -288,10 +284,6 @@ Partial Public Class BabelFile
                     frmS.ShowDialog()
                     If frmS.bAbandon Then
                         ReadDatabase = "NORECORDS"
-                        If DB IsNot Nothing Then
-                            DB.Close()
-                            DB = Nothing
-                        End If
                         GoTo ExitTheFunction
                     End If
                     bHasExported = True
@@ -403,13 +395,8 @@ Partial Public Class BabelFile
                             bFoundCompany = False
                         Loop
                     Else
-                        ' No rows: the connection is closed here because the jump skips the normal
-                        ' close at the end.
+                        ' No rows: nothing is imported.
                         ReadDatabase = "NORECORDS"
-                        If DB IsNot Nothing Then
-                            DB.Close()
-                            DB = Nothing
-                        End If
                         GoTo ExitTheFunction
                     End If
                 Else
@@ -509,11 +496,6 @@ Partial Public Class BabelFile
                 End If
             End If 'miderel codeblock
 
-            If Not DB Is Nothing Then
-                DB.Close()
-                DB = Nothing
-            End If
-
             ' Return convention: "NORECORDS" means nothing was imported or the user stopped;
             ' otherwise the result is an empty string.
             If Not ReadDatabase = "NORECORDS" Then
@@ -521,7 +503,11 @@ Partial Public Class BabelFile
             End If
         End If ' sSpecial = "NORVANIX" Then
 ExitTheFunction:
-
+        ' Every way out that does not throw comes here, so the connection is closed once, here.
+        If Not DB Is Nothing Then
+            DB.Close()
+            DB = Nothing
+        End If
 
     End Function 'ReadDatabase
 End Class
