@@ -138,7 +138,6 @@ Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
         Dim sMessage As String
         Dim sShortMessage As String
         Dim i As Integer
-        Dim iEmlTest As Integer
         Dim oDb As DAL = Nothing
         Dim sSQL As String = ""
         Dim sCompanyNo As String = ""
@@ -163,10 +162,8 @@ Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
                     ' The column is read as a string and converted to Boolean implicitly.
                     If oDb.Reader_GetString("EmailSMTP") Then
                         oMyMail.EMail_SMTP = True
-                        iEmlTest = 1
                     Else
                         oMyMail.EMail_SMTP = False
-                        iEmlTest = 1
                     End If
 
                     ' sMessage starts as Nothing, which VB concatenates as an empty string. The
@@ -186,52 +183,49 @@ Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
                     sMessage = sMessage & "Windows version number: " & My.Computer.Info.OSVersion & vbCrLf
                     sMessage = sMessage & "Windows platform ID " & My.Computer.Info.OSPlatform & vbCrLf & vbCrLf
 
-                    ' iEmlTest becomes 1 once a row is read, whatever EmailSMTP reports, and it is
-                    ' never cleared, so the mail is built and sent for each row read.
-                    If iEmlTest = 1 Then
-                        If (oDb.Reader_GetString("EmailSMTP")) And (Len(Trim$(oDb.Reader_GetString("eMailSMTPHost"))) > 0) Then
-                            oMyMail.EMail_SMTP = True
-                            oMyMail.eMailSMTPHost = oDb.Reader_GetString("eMailSMTPHost")
-                        End If
-
-                        oMyMail.eMailSender = oDb.Reader_GetString("eMailSender")
-                        oMyMail.eMailSenderDisplayName = oDb.Reader_GetString("eMailDisplayName")
-                        'Recipient
-                        If Len(oDb.Reader_GetString("EMailSupport")) > 0 Then
-                            oMyMail.AddReceivers(Trim$(oDb.Reader_GetString("EMailSupport")), oDb.Reader_GetString("eMailAutoDisplayName"))
-                        Else
-                            oMyMail.AddReceivers("support@vendor-help.example", oDb.Reader_GetString("eMailAutoDisplayName"))
-                        End If
-                        'Replyto
-                        oMyMail.eMailReplyTo = oDb.Reader_GetString("eMailReplyAdress")
-
-                        'Attachment
-                        oMyMail.Subject = "Backupfiles PelnoVik " & sCompanyName
-                        ' This attaches the database path with "_copy" appended, not the database
-                        ' itself. Nothing here creates that file.
-                        oMyMail.AddAttachment(BB_DatabasePath() & "_copy")
-                        oMyMail.AddAttachment(BB_LicensePath())
-
-                        If Not Array_IsEmpty(aFilesArray) Then
-                            For i = 0 To UBound(aFilesArray, 2)
-                                ' Column 0 marks a chosen file with "TRUE" and column 7 holds its
-                                ' path. Option Compare Text makes this match case-insensitive.
-                                If aFilesArray(0, i) = "TRUE" Then
-                                    oMyMail.AddAttachment(CStr(aFilesArray(7, i)))
-                                End If
-                            Next i
-                        End If
-
-                        oMyMail.Body = sMessage
-
-                        oMyMail.Send()
-
-                        ' Only success is reported to the user. A failed send shows nothing here.
-                        If oMyMail.Success Then
-                            MsgBox(LRS(60224), MsgBoxStyle.Information)
-                        End If
-                        oMyMail = Nothing
+                    ' The mail is built and sent once a row is read, whatever EmailSMTP reports.
+                    If (oDb.Reader_GetString("EmailSMTP")) And (Len(Trim$(oDb.Reader_GetString("eMailSMTPHost"))) > 0) Then
+                        oMyMail.EMail_SMTP = True
+                        oMyMail.eMailSMTPHost = oDb.Reader_GetString("eMailSMTPHost")
                     End If
+
+                    oMyMail.eMailSender = oDb.Reader_GetString("eMailSender")
+                    oMyMail.eMailSenderDisplayName = oDb.Reader_GetString("eMailDisplayName")
+                    'Recipient
+                    If Len(oDb.Reader_GetString("EMailSupport")) > 0 Then
+                        oMyMail.AddReceivers(Trim$(oDb.Reader_GetString("EMailSupport")), oDb.Reader_GetString("eMailAutoDisplayName"))
+                    Else
+                        oMyMail.AddReceivers("support@vendor-help.example", oDb.Reader_GetString("eMailAutoDisplayName"))
+                    End If
+                    'Replyto
+                    oMyMail.eMailReplyTo = oDb.Reader_GetString("eMailReplyAdress")
+
+                    'Attachment
+                    oMyMail.Subject = "Backupfiles PelnoVik " & sCompanyName
+                    ' This attaches the database path with "_copy" appended, not the database
+                    ' itself. Nothing here creates that file.
+                    oMyMail.AddAttachment(BB_DatabasePath() & "_copy")
+                    oMyMail.AddAttachment(BB_LicensePath())
+
+                    If Not Array_IsEmpty(aFilesArray) Then
+                        For i = 0 To UBound(aFilesArray, 2)
+                            ' Column 0 marks a chosen file with "TRUE" and column 7 holds its
+                            ' path. Option Compare Text makes this match case-insensitive.
+                            If aFilesArray(0, i) = "TRUE" Then
+                                oMyMail.AddAttachment(CStr(aFilesArray(7, i)))
+                            End If
+                        Next i
+                    End If
+
+                    oMyMail.Body = sMessage
+
+                    oMyMail.Send()
+
+                    ' Only success is reported to the user. A failed send shows nothing here.
+                    If oMyMail.Success Then
+                        MsgBox(LRS(60224), MsgBoxStyle.Information)
+                    End If
+                    oMyMail = Nothing
                 Loop
             End If
         Catch ex As Exception
