@@ -172,6 +172,8 @@ Partial Public Class BabelExport
             For Each oBatch In oBabelFile.Batches
                 oBatch.I_Branch = "FENVIREX"
                 oBatch.StatusCode = "00"
+                ' Every payment of the batch is kept out of the export, except the first transfer
+                ' payment, prepared below.
                 For Each oPayment In oBatch.Payments
                     oPayment.Exported = True
                 Next oPayment
@@ -223,10 +225,6 @@ Partial Public Class BabelExport
                         ' never reaches later payments in the batch, so they keep their
                         ' previous StatusCode and stay marked exported from the pass above.
                         Exit For
-                    Else
-                        ' Every payment before the transfer payment in the batch is kept out
-                        ' of the export.
-                        oPayment.Exported = True
                     End If
                 Next oPayment
             Next oBatch
