@@ -348,7 +348,6 @@ Partial Public Class Batch
         Dim bVoucherAdded As Boolean = False
         Dim bReadNextRecord As Boolean = False
         Dim bDateStored As Boolean = False
-        Dim bPaymentInFile As Boolean = False
 
         sFormatType = "RTV"
 
@@ -389,7 +388,6 @@ Partial Public Class Batch
                         End If
                         sImportLineBuffer = oPayment.Import(sImportLineBuffer)
                         bVoucherAdded = True
-                        bPaymentInFile = True
                         bReadNextRecord = True
                     Else
                         Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
@@ -397,8 +395,9 @@ Partial Public Class Batch
                 Case "2"
                     Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
                 Case "8"
-                    ' Footer, not really in use due to double entries in RTV
-                    If bPaymentInFile Then
+                    ' Footer, not really in use due to double entries in RTV. The batch is new
+                    ' for each read, so it holds a payment once a "1" header has been read.
+                    If oPayments.Count > 0 Then
                         bReadNextRecord = True
                     Else
                         Err.Raise(27004, "ReadRTVFile", "Uventet record i fil." & vbCrLf & "Linje lest:     " & sImportLineBuffer & vbCrLf & vbCrLf & "Pelnovik avbrytes!")
