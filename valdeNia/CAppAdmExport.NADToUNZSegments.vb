@@ -445,13 +445,9 @@ Partial Public Class CAppAdmExport
                     sMessage = oPayment.E_Name & " - " & oPayment.DATE_Payment & " - " & oPayment.MON_InvoiceCurrency & " " & VB6.Format(oPayment.MON_InvoiceAmount / 100, "##,##0.00") & vbCrLf & sMessage
                 End If
             End If
-            If bJustWarning Then
-                ' Err.Raise throws, so the caller's write stops unless the caller handles the
-                ' error.
-                Err.Raise(lNumber, sSource, sMessage)
-            Else
-                Err.Raise(lNumber, sSource, sMessage)
-            End If
+            ' A warning is raised the same way as an error. Err.Raise throws, so the caller's
+            ' write stops unless the caller handles the error.
+            Err.Raise(lNumber, sSource, sMessage)
         End If
 
     End Function
