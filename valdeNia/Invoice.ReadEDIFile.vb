@@ -587,7 +587,6 @@ Partial Public Class Invoice
                     ' The text is read through the FTX node's parent, not through the FTX node
                     ' itself.
                     s = GetPropValue("freetext/text", oNode.parentNode, oEDIMapping, 0)
-                    sStore = s
 
                     'Test if a text line consists of up to 40 and the next 30 positions should also be free
 
