@@ -315,7 +315,7 @@ Partial Public Class Payment
 		If bCheckLine Then
 			dDate_Payment = StringToDate(sTmpString)
 		Else
-			dDate_Payment = CDate(Trim$(xDelim(sImportLineBuffer, ";", 1, "", "", "")))
+			dDate_Payment = CDate(sTmpString)
 		End If
 		sI_Name = Trim$(xDelim(sImportLineBuffer, ";", 2, "", "", ""))
 		sI_Account = Trim$(xDelim(sImportLineBuffer, ";", 3, "", "", ""))
