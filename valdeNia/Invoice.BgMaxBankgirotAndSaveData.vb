@@ -206,7 +206,7 @@ Partial Public Class Invoice
                             ' the amount text overwrites that line's text (one from an earlier
                             ' record); a new line is added when none was added yet or when this
                             ' record added the reference.
-                            If oFreetext Is Nothing OrElse Not EmptyString(Mid$(sImportLineBuffer, 13, 25)) Then
+                            If oFreetext Is Nothing OrElse Not EmptyString(sUnique_Id) Then
                                 oFreetext = oFreetexts.Add()
                             End If
                             oFreetext.Text = LRS(60060) & ":  " & sInfotext & " / "
@@ -243,7 +243,7 @@ Partial Public Class Invoice
                             ' As in record 22, the amount text overwrites the last free text added
                             ' in this call, or goes into a new one when there is none or this
                             ' record added the reference.
-                            If oFreetext Is Nothing OrElse Not EmptyString(Mid$(sImportLineBuffer, 13, 25)) Then
+                            If oFreetext Is Nothing OrElse Not EmptyString(sUnique_Id) Then
                                 oFreetext = oFreetexts.Add()
                             End If
                             oFreetext.Text = LRS(60060) & ":  " & sInfotext & " / "
