@@ -452,8 +452,8 @@ Partial Public Class Payment
                     If oInvoice.MATCH_Final Then
                         nInvAmount_VS_PayAmount = oInvoice.MON_InvoiceAmount / nMON_InvoiceAmount
                         ' Math.Round to 0 digits uses banker's rounding, so a share of 2.5 becomes
-                        ' 2. The remainder step below makes the shares add up to their
-                        ' rounded unrounded total again.
+                        ' 2. The remainder step below makes the shares add up to the
+                        ' rounded sum of the unrounded shares.
                         oInvoice.MON_TransferredAmount = System.Math.Round(nMON_TransferredAmount * nInvAmount_VS_PayAmount, 0)
                         ntotalTransferredAmount = ntotalTransferredAmount + oInvoice.MON_TransferredAmount
                         ndiff = ndiff + nMON_TransferredAmount * nInvAmount_VS_PayAmount
