@@ -192,31 +192,29 @@ Partial Public Class Payment
             ' The deposit test above runs on the untrimmed line; the salary and free-text tests
             ' below run on the trimmed one.
             sImportLineBuffer = Trim(sImportLineBuffer)
-            If Left(sImportLineBuffer, 4) = Chr(34) + "S" + Chr(34) + "," Then
-                'Salary
-                sI_Account = xDelim(sImportLineBuffer, ",", 7, Chr(34), "", "")
-                ' An empty date field falls back to today.
-                If EmptyString(xDelim(sImportLineBuffer, ",", 9, Chr(34), "", "")) Then
-                    dDate_Payment = DateSerial(Year(Date.Today), Month(Date.Today), Day(Date.Today))
+            If Left(sImportLineBuffer, 4) = Chr(34) + "S" + Chr(34) + "," Or Left(sImportLineBuffer, 4) = Chr(34) + "B" + Chr(34) + "," Then
+                ' S and B lines share the quoted layout; only the debit account and the date
+                ' come from different places.
+                If Left(sImportLineBuffer, 4) = Chr(34) + "S" + Chr(34) + "," Then
+                    'Salary
+                    sI_Account = xDelim(sImportLineBuffer, ",", 7, Chr(34), "", "")
+                    ' An empty date field falls back to today.
+                    If EmptyString(xDelim(sImportLineBuffer, ",", 9, Chr(34), "", "")) Then
+                        dDate_Payment = DateSerial(Year(Date.Today), Month(Date.Today), Day(Date.Today))
+                    Else
+                        dDate_Payment = StringToDate(xDelim(sImportLineBuffer, ",", 9, Chr(34), "", ""))
+                    End If
                 Else
-                    dDate_Payment = StringToDate(xDelim(sImportLineBuffer, ",", 9, Chr(34), "", ""))
+                    'Deposit
+                    sI_Account = oCargo.I_Account
+                    'Use default date
+                    DATE_Payment = VB6.Format(Date.Today, "YYYYMMDD")
                 End If
                 'Name, sort code, account, amount
                 sE_Name = xDelim(sImportLineBuffer, ",", 2, Chr(34), "", "")
                 sE_Account = xDelim(sImportLineBuffer, ",", 4, Chr(34), "", "")
                 eBANK_BranchType = BabelFiles.BankBranchType.SortCode
                 ' Hyphens are removed from the sort code, so "12-34-56" becomes "123456".
-                sBANK_BranchNo = Replace(xDelim(sImportLineBuffer, ",", 3, Chr(34), "", ""), "-", "")
-                sMON_InvoiceAmount = xDelim(sImportLineBuffer, ",", 5, Chr(34), "", "")
-            ElseIf Left(sImportLineBuffer, 4) = Chr(34) + "B" + Chr(34) + "," Then
-                'Deposit
-                sI_Account = oCargo.I_Account
-                'Use default date
-                DATE_Payment = VB6.Format(Date.Today, "YYYYMMDD")
-                'Name, sort code, account, amount
-                sE_Name = xDelim(sImportLineBuffer, ",", 2, Chr(34), "", "")
-                sE_Account = xDelim(sImportLineBuffer, ",", 4, Chr(34), "", "")
-                eBANK_BranchType = BabelFiles.BankBranchType.SortCode
                 sBANK_BranchNo = Replace(xDelim(sImportLineBuffer, ",", 3, Chr(34), "", ""), "-", "")
                 sMON_InvoiceAmount = xDelim(sImportLineBuffer, ",", 5, Chr(34), "", "")
             Else
