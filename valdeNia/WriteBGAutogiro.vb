@@ -9,7 +9,6 @@ Module WriteBGAutogiro
     Dim sSpecial As String = ""
     Dim oBatch As Batch
     Dim bFileStartWritten As Boolean
-    Dim sStartAccount As String = ""
 	
 	Public Function WriteBGAutogiroFile(ByVal oBabelFiles As BabelFiles, ByVal bMultiFiles As Boolean, ByVal sFilenameOut As String, ByVal iFormat_ID As Integer, ByVal sI_Account As String, ByVal sOwnRef As String, ByVal sAdditionalID As String, ByVal sSpecial As String) As Boolean
 		Dim oBabelFile As BabelFile
@@ -103,9 +102,7 @@ Module WriteBGAutogiro
                     ' The header goes out once per output file, not once per BabelFile. The flag
                     ' stays set across the rest of the loop.
                     If Not bFileStartWritten Then
-                        sStartAccount = oPayment.I_Account
-                        sLine = WriteBGAutogiroFileStart(oBabelFile, sAdditionalID)
-                        sStartAccount = ""
+                        sLine = WriteBGAutogiroFileStart(oBabelFile, sAdditionalID, oPayment.I_Account)
                         oFile.WriteLine(sLine)
                         bFileStartWritten = True
                     End If
@@ -236,7 +233,7 @@ Module WriteBGAutogiro
     ''' customer number, a 10-digit account and 2 spaces. That makes 2+8+8+44+6+10+2 = 80 characters
     ''' when no padded value is longer than its width.
     ''' </summary>
-    Public Function WriteBGAutogiroFileStart(ByVal oBabelFile As BabelFile, ByVal sAdditionalNo As String) As String
+    Public Function WriteBGAutogiroFileStart(ByVal oBabelFile As BabelFile, ByVal sAdditionalNo As String, ByVal sStartAccount As String) As String
         Dim sLine As String = "01"
         'Date
 
