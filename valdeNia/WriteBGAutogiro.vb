@@ -309,7 +309,7 @@ Module WriteBGAutogiro
         End If
 
         'Belop
-        sLine = sLine & PadLeft(Trim(Str(Math.Abs(oInvoice.MON_InvoiceAmount))), 12, "0")
+        sLine = sLine & PadLeft(Str(Math.Abs(oInvoice.MON_InvoiceAmount)), 12, "0")
 
         'I_Account - Avtalenummer
         sLine = sLine & PadLeft(oPayment.I_Account, 10, "0")

@@ -484,9 +484,9 @@ Module WriteBGMax
         ' The last digit of the month plus day and hour makes 5 characters. Month 11 contributes
         ' 1.
         sReturnString = sReturnString & Right(Format(Now, "MM"), 1) & Format(Now, "ddHH")
-        sReturnString = sReturnString & PadLeft(Trim(Str(Math.Abs(nBatchSumAmount))), 18, "0")
+        sReturnString = sReturnString & PadLeft(Str(Math.Abs(nBatchSumAmount)), 18, "0")
         sReturnString = sReturnString & PadRight(sCurrency, 3, " ")
-        sReturnString = sReturnString & PadLeft(Trim(Str(Math.Abs(nBatchNoRecords))), 8, "0")
+        sReturnString = sReturnString & PadLeft(Str(Math.Abs(nBatchNoRecords)), 8, "0")
         sReturnString = sReturnString & Space(1)
 
         WriteBGMaxIsattningspost = sReturnString
@@ -551,7 +551,7 @@ Module WriteBGMax
 
         'Ending to sReturnString
         sReturnString = sReturnString & PadRight(sI_Text, 25, " ")
-        sReturnString = sReturnString & PadLeft(Trim(Str(Math.Abs(oinvoice.MON_InvoiceAmount))), 18, "0")
+        sReturnString = sReturnString & PadLeft(Str(Math.Abs(oinvoice.MON_InvoiceAmount)), 18, "0")
         'Add Ledger 3 (Ledger 1 = Insskottningstidpunkt) to OCR_BGTypeString
         ' Ledger 1 = Insättare
         ' Ledger 2 = Uppdragets insättningsref.
