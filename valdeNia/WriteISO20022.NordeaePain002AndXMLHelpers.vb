@@ -266,9 +266,9 @@ Partial Module WriteISO20022
 
             oAttributeGroup = oExportXml.CreateElement("GrpHdr")
             oLevel.AppendChild(oAttributeGroup)
-            oAttributeGroup = oExportXml.SelectSingleNode("/Document/pain.001.001.02/GrpHdr")
-            ' Grpg is the preferred insertion point, with InitgPty as the fallback. If neither
-            ' exists, InsertBefore with Nothing appends at the end of GrpHdr.
+            ' Grpg is the preferred insertion point, with InitgPty as the fallback. GrpHdr has just
+            ' been created empty, so neither exists here and InsertBefore with Nothing appends at
+            ' the end of GrpHdr.
             oAttributeSubGroup = oExportXml.SelectSingleNode("/Document/pain.001.001.02/GrpHdr/Grpg")
             If oAttributeSubGroup Is Nothing Then
                 oAttributeSubGroup = oExportXml.SelectSingleNode("/Document/pain.001.001.02/GrpHdr/InitgPty")
