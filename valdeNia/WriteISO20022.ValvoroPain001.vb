@@ -837,11 +837,10 @@ Partial Module WriteISO20022
                                                                 Case Else
                                                                     If eControlLevel > 0 Then
                                                                         AddToErrorArray("E_Account", LRS(35024, oPayment.E_Account, Nothing, Nothing), "0")
-                                                                        oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
                                                                     Else
-                                                                        oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
                                                                         oPayment.BANK_BranchNo = "SESBA9900"
                                                                     End If
+                                                                    oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
                                                             End Select
                                                         End If
                                                     End If
