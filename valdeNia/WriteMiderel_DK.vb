@@ -162,21 +162,13 @@ Module WriteMiderel_DK
                                             ' line used instead, in collection order.
                                             If Not EmptyString(oInvoice.InvoiceNo) Then
                                                 iNoOfInvoiceRefs = iNoOfInvoiceRefs + 1
-                                                If iNoOfInvoiceRefs = 0 Then
-                                                    ReDim aInvoiceRef(0)
-                                                Else
-                                                    ReDim Preserve aInvoiceRef(iNoOfInvoiceRefs)
-                                                End If
+                                                ReDim Preserve aInvoiceRef(iNoOfInvoiceRefs)
                                                 aInvoiceRef(iNoOfInvoiceRefs) = Trim$(oInvoice.InvoiceNo)
                                             Else
                                                 For Each oFreetext In oInvoice.Freetexts
                                                     If Trim$(oFreetext.Text) <> vbNullString Then
                                                         iNoOfInvoiceRefs = iNoOfInvoiceRefs + 1
-                                                        If iNoOfInvoiceRefs = 0 Then
-                                                            ReDim aInvoiceRef(0)
-                                                        Else
-                                                            ReDim Preserve aInvoiceRef(iNoOfInvoiceRefs)
-                                                        End If
+                                                        ReDim Preserve aInvoiceRef(iNoOfInvoiceRefs)
                                                         aInvoiceRef(iNoOfInvoiceRefs) = Trim$(oFreetext.Text)
                                                     End If
                                                 Next oFreetext
