@@ -447,9 +447,10 @@ Partial Module WriteISO20022
                                                 sTmp = ""
 
                                                 ' This is local time with no UTC offset.
-                                                sTmp = Format(Now, "yyyy-MM-dd")
+                                                Dim dNow As Date = Now
+                                                sTmp = Format(dNow, "yyyy-MM-dd")
                                                 sTmp = sTmp & "T"
-                                                sTmp = sTmp & Format(Now, "HH:mm:ss")
+                                                sTmp = sTmp & Format(dNow, "HH:mm:ss")
                                                 ow.WriteStartElement("CreDtTm")
                                                 ow.WriteString(sTmp)
                                                 ow.WriteEndElement() 'CreDtTm

@@ -353,9 +353,10 @@ Partial Module WriteISO20022
                                                 sTmp = ""
                                                 ' The creation time is local time in the form
                                                 ' yyyy-MM-ddTHH:mm:ss with no time-zone offset.
-                                                sTmp = Format(Now, "yyyy-MM-dd")
+                                                Dim dNow As Date = Now
+                                                sTmp = Format(dNow, "yyyy-MM-dd")
                                                 sTmp = sTmp & "T"
-                                                sTmp = sTmp & Format(Now, "HH:mm:ss")
+                                                sTmp = sTmp & Format(dNow, "HH:mm:ss")
                                                 writer.WriteStartElement("CreDtTm")
                                                 writer.WriteString(sTmp)
                                                 writer.WriteEndElement()
