@@ -186,7 +186,7 @@ Public Class Archive
 								Throw New Exception(LRSCommon(45002) & oMyArchiveSelectDAL.ErrorMessage)
 							End If
 						End If
-						If Not bPaymentExists And Not bBatchExists Then
+						If Not bBatchExists Then
 							sMySQL = "SELECT Batch_ID FROM " & sOwner & "Batch WHERE Company_ID = " & sCompanyID
 							sMySQL = sMySQL & " AND Babelfile_ID = " & oBabelFile.Index.ToString
 							sMySQL = sMySQL & " AND Batch_ID = " & oBatch.Index.ToString
