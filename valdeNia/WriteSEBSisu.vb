@@ -150,9 +150,9 @@ Module WriteSEBSisu
                             i = i + 1
 
                             ' Up to Payments.Count passes. Each pass writes at most one sender
-                            ' record, then every payment that has SpecialMark set and is not yet
-                            ' Exported. Marking those Exported keeps later passes from writing
-                            ' them again.
+                            ' record, then every payment that has SpecialMark set, is not yet
+                            ' Exported and is selected for this file. Marking those Exported keeps
+                            ' later passes from writing them again.
                             For lCounter1 = 1 To oBatch.Payments.Count
 
                                 bExportDivider = False
@@ -163,14 +163,6 @@ Module WriteSEBSisu
                                 l = 0
                                 For Each oPayment In oBatch.Payments
                                     If oPayment.SpecialMark = True And oPayment.Exported = False Then
-                                        If bExportDivider = False Then
-                                            ' The sender record takes the payment date of the
-                                            ' first marked payment in this pass.
-                                            sLine = WriteSEBSisu_SenderRecord(oBabelFile, oBatch, oPayment.DATE_Payment)
-                                            oFileStream.WriteLine(sLine)
-                                            bExportDivider = True
-                                        End If
-
                                         bExportThisPayment = False
                                         If oPayment.VB_FilenameOut_ID = iFormat_ID Then
                                             If oPayment.SpecialMark = True And oPayment.Cancel = False And oPayment.Exported = False Then
@@ -192,59 +184,69 @@ Module WriteSEBSisu
                                                 oPayment.Exported = True 'Not export selected
                                             End If
                                         End If
-                                        l = l + 1
-
-                                        'Invoice
-                                        For Each oInvoice In oPayment.Invoices
-                                            ' iPayNumber rises once per invoice and becomes the
-                                            ' 7-digit payee number whenever SupplierNo is empty.
-                                            iPayNumber = iPayNumber + 1
-
-                                            '20.09.2019 - changes because of new features of Sisu
-                                            sLine = WriteSEBSisu_Namnpost(oPayment)
-                                            oFileStream.WriteLine(sLine)
-
-                                            sLine = WriteSEBSisu_Adresspost(oPayment)
-                                            oFileStream.WriteLine(sLine)
-
-                                            sLine = WriteSEBSisu_Bankpost(oPayment)
-                                            oFileStream.WriteLine(sLine)
-
-                                            ' Free texts are joined with single spaces, and the
-                                            ' final Trim removes the leading one, so " a" and " b"
-                                            ' give "a b".
-                                            sTmp = vbNullString
-                                            For Each oFreetext In oInvoice.Freetexts
-                                                sTmp = sTmp & " " & Trim(oFreetext.Text)
-                                            Next oFreetext
-                                            sTmp = Trim(sTmp)
-                                            sLine = WriteSEBSisu_VoucherRecord(oPayment, oInvoice, sTmp, False)
-                                            oFileStream.WriteLine(sLine)
-
-                                            sLine = WriteSEBSisu_Riksbankpost(oInvoice)
-                                            oFileStream.WriteLine(sLine)
-
-                                            ' Make a copy of original line with Own Reference
-                                            If oBabelFile.UseReturnFiles Then
-                                                If Not EmptyString(oInvoice.REF_Own) Then
-                                                    sLine = WriteSEBSisu_VoucherRecord(oPayment, oInvoice, oInvoice.REF_Own, True)
-                                                    oFileStream.WriteLine(sLine)
-                                                    sLine = WriteSEBSisu_Riksbankpost(oInvoice)
-                                                    oFileStream.WriteLine(sLine)
-                                                End If
+                                        If bExportThisPayment Then
+                                            If bExportDivider = False Then
+                                                ' The sender record takes the payment date of the
+                                                ' first payment written in this pass.
+                                                sLine = WriteSEBSisu_SenderRecord(oBabelFile, oBatch, oPayment.DATE_Payment)
+                                                oFileStream.WriteLine(sLine)
+                                                bExportDivider = True
                                             End If
 
-                                            ' Invoices and then their payment are marked Exported
-                                            ' only after their records have been written.
-                                            oInvoice.Exported = True
+                                            l = l + 1
 
-                                        Next oInvoice
-                                        oPayment.Exported = True
+                                            'Invoice
+                                            For Each oInvoice In oPayment.Invoices
+                                                ' iPayNumber rises once per invoice and becomes the
+                                                ' 7-digit payee number whenever SupplierNo is empty.
+                                                iPayNumber = iPayNumber + 1
+
+                                                '20.09.2019 - changes because of new features of Sisu
+                                                sLine = WriteSEBSisu_Namnpost(oPayment)
+                                                oFileStream.WriteLine(sLine)
+
+                                                sLine = WriteSEBSisu_Adresspost(oPayment)
+                                                oFileStream.WriteLine(sLine)
+
+                                                sLine = WriteSEBSisu_Bankpost(oPayment)
+                                                oFileStream.WriteLine(sLine)
+
+                                                ' Free texts are joined with single spaces, and the
+                                                ' final Trim removes the leading one, so " a" and " b"
+                                                ' give "a b".
+                                                sTmp = vbNullString
+                                                For Each oFreetext In oInvoice.Freetexts
+                                                    sTmp = sTmp & " " & Trim(oFreetext.Text)
+                                                Next oFreetext
+                                                sTmp = Trim(sTmp)
+                                                sLine = WriteSEBSisu_VoucherRecord(oPayment, oInvoice, sTmp, False)
+                                                oFileStream.WriteLine(sLine)
+
+                                                sLine = WriteSEBSisu_Riksbankpost(oInvoice)
+                                                oFileStream.WriteLine(sLine)
+
+                                                ' Make a copy of original line with Own Reference
+                                                If oBabelFile.UseReturnFiles Then
+                                                    If Not EmptyString(oInvoice.REF_Own) Then
+                                                        sLine = WriteSEBSisu_VoucherRecord(oPayment, oInvoice, oInvoice.REF_Own, True)
+                                                        oFileStream.WriteLine(sLine)
+                                                        sLine = WriteSEBSisu_Riksbankpost(oInvoice)
+                                                        oFileStream.WriteLine(sLine)
+                                                    End If
+                                                End If
+
+                                                ' Invoices and then their payment are marked Exported
+                                                ' only after their records have been written.
+                                                oInvoice.Exported = True
+
+                                            Next oInvoice
+                                            oPayment.Exported = True
+                                        End If
                                     End If
                                 Next oPayment
 
                                 'EOF-1 Sender
-                                If nFileNoRecords > 0 Then
+                                If bExportDivider Then
                                     ' Totals are taken from the module counters, but the Batches
                                     ' and Payments checks are made on the first BabelFile of the
                                     ' collection, not the current one. If that file has no batch
@@ -332,7 +334,7 @@ Module WriteSEBSisu
         If oBatch.Payments.Count > 0 Then
             If oBatch.Payments.Count > 0 Then
                 'Ratepayers account                          11      2
-                sLine = sLine & vb_Utils.PadLeft(Replace(Replace(oBatch.Payments.Item(1).I_Account, "-", ""), " ", "0"), 11, "0") 'Debetkonto
+                sLine = sLine & vb_Utils.PadLeft(Replace(Replace(oBatch.Payments.Item(1).I_Account, "-", ""), " ", ""), 11, "0") 'Debetkonto
                 ' Vismaintegrations
                 If oBatch.VB_ProfileInUse Then
                     'Name of the company                        25      13
