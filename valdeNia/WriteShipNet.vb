@@ -24,6 +24,7 @@ Module WriteShipNet
         Dim sT As String
         Dim bFileStartWritten As Boolean
         Dim sFreetext As String
+        Dim sBranchNo As String
         Dim iBabelFileCounter As Integer
         Dim bx As Boolean, ba As Boolean, bd As Boolean
 
@@ -107,6 +108,7 @@ Module WriteShipNet
 
                                 If bd = True Then
 
+                                    sBranchNo = oPayment.BANK_BranchNo
                                     For Each oInvoice In oPayment.Invoices
 
                                         ' Fields are positional and separated by semicolons. The
@@ -164,6 +166,7 @@ Module WriteShipNet
                                         sLine = sLine & ";" & oInvoice.Unique_Id
                                         sLine = sLine & ";" & oPayment.BANK_SWIFTCode '37
 
+                                        oPayment.BANK_BranchNo = sBranchNo
                                         Select Case oPayment.BANK_BranchType
                                             Case BabelFiles.BankBranchType.Fedwire
                                                 ' The prefix is written into the payment object
@@ -186,7 +189,7 @@ Module WriteShipNet
                                         End Select
 
                                         sLine = sLine & ";" & oPayment.BANK_BranchNo
-                                        sLine = sLine & oPayment.BANK_SWIFTCodeCorrBank & ";"
+                                        sLine = sLine & ";" & oPayment.BANK_SWIFTCodeCorrBank
 
                                         ' ta vare p? kodene;
                                         ' 30 Detaljer, SWIFT/BIC for neste bank
@@ -194,6 +197,8 @@ Module WriteShipNet
                                         'disse m? med
                                         If oPayment.NOTI_NotificationParty = 1 Then 'BEN
                                             sLine = sLine & ";" & oPayment.NOTI_NotificationMessageToBank
+                                        Else
+                                            sLine = sLine & ";"
                                         End If
 
                                         sLine = sLine & ";" & oInvoice.STATEBANK_Code '41
@@ -299,7 +304,7 @@ Module WriteShipNet
 
                                 End If
                                 ' melding div
-                                oPayment.Exported = True
+                                If bd = True Then oPayment.Exported = True
                             Next oPayment
                         End If
                     Next oBatch
