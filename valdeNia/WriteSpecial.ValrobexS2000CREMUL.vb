@@ -97,11 +97,11 @@ Partial Module WriteSpecial
                     sSPecial_ReceiverCompanyNo = ""
                     ' Find CompanyNo and AdditionalNo from the FileSetup
                     For Each oFileSetup In oBabel.VB_Profile.FileSetups
-                        ' The FileSetup is chosen by the format ID of the first payment in the
-                        ' first batch, and the first match with a non-empty CompanyNo wins. If
+                        ' The FileSetup is chosen by the format ID being exported, and the first
+                        ' match with a non-empty CompanyNo wins. If
                         ' none matches, both values stay empty and WriteValrobex_000 uses the
                         ' BabelFile idents.
-                        If oFileSetup.FileSetup_ID = oBabel.Batches.Item(1).Payments(1).VB_FilenameOut_ID Then
+                        If oFileSetup.FileSetup_ID = iFormat_ID Then
                             If Not EmptyString(oFileSetup.CompanyNo) Then
                                 sSPecial_ReceiverCompanyNo = oFileSetup.CompanyNo
                                 sSpecial_ReceiverAdditionalNo = oFileSetup.AdditionalNo
