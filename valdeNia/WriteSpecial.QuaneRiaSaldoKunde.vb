@@ -85,7 +85,7 @@ Partial Module WriteSpecial
                     sLine = sLine & """Antall P3""" & sDelimiter & """Antall Inkasso""" & sDelimiter
                     sLine = sLine & """DecisionScore""" & sDelimiter & """Valuta""" & sDelimiter
                     sLine = sLine & """Avtalenr."""
-                    sLine = sLine & sDelimiter & """Avtalenr."""
+                    sLine = sLine & sDelimiter & """Org nr."""
 
                     ' The extra header column matches the exchange rate appended at the end of
                     ' each 6401 row.
