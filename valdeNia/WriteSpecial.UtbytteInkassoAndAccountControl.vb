@@ -168,10 +168,9 @@ Partial Module WriteSpecial
                                                 Next
                                             Next
                                             sLine = sLine & "F;"
-                                            ' oInvoice still holds the last invoice the loop above
-                                            ' visited, so that invoice's status code is written
-                                            ' for the whole payment.
-                                            sLine = sLine & oInvoice.StatusCode & ";"
+                                            ' The status text collected from the OCR lines above
+                                            ' is written for the whole payment.
+                                            sLine = sLine & sTmp & ";"
                                         Else
                                             sLine = sLine & "F;"
                                             sLine = sLine & oPayment.StatusCode & ";"
