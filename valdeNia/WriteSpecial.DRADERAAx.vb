@@ -450,7 +450,7 @@ Partial Module WriteSpecial
                 If sDATE_Payment <> "19900101" Then
                     sDate = Right(sDATE_Payment, 2) & "." & Mid(sDATE_Payment, 5, 2) & "." & Left(sDATE_Payment, 4)
                 Else
-                    sDate = Format(Now, "DDMMYYYY")
+                    sDate = Format(Now, "dd.MM.yyyy")
                 End If
             End If
 
