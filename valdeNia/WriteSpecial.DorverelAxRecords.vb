@@ -60,9 +60,9 @@ Partial Module WriteSpecial
                         End If
                     Next oPayment
                 Else
-                    sCurrency = oPayment.MON_InvoiceCurrency ' If FB we use invoice values
-                    sExchangeRate = Trim$(Str(oPayment.MON_LocalExchRate))
-                    nEntryAmount = oPayment.MON_LocalAmount
+                    sCurrency = oBatch.Payments.Item(1).MON_InvoiceCurrency ' If FB we use invoice values
+                    sExchangeRate = Trim$(Str(oBatch.Payments.Item(1).MON_LocalExchRate))
+                    nEntryAmount = oBatch.Payments.Item(1).MON_LocalAmount
                 End If
             Else
                 ' If payment is given we have on record for each payment
