@@ -240,7 +240,7 @@ Partial Module WriteSpecial
                 If oPayment.DATE_Value <> "19900101" Then
                     sDateText = Right$(oPayment.DATE_Value, 2) & "." & Mid$(oPayment.DATE_Value, 5, 2) & "." & Left$(oPayment.DATE_Value, 4)
                 Else
-                    sDateText = Format$(Now, "DDMMYYYY")
+                    sDateText = Format$(Now, "dd.MM.yyyy")
                 End If
             End If
             sLine = sLine & sDateText
@@ -531,7 +531,7 @@ Partial Module WriteSpecial
 
             ' The file is written with the extension "pending" and renamed when all data is written
 
-            oFile = oFs.OpenTextFile(Left$(sFilenameOut, lPos) & "pending", Scripting.IOMode.ForAppending, True, Scripting.Tristate.TristateFalse)
+            oFile = oFs.OpenTextFile(Left$(sFilenameOut, lPos) & "pending", Scripting.IOMode.ForWriting, True, Scripting.Tristate.TristateFalse)
 
             For Each oBabelFile In oBabelFiles
                 bExportoBabelFile = False
