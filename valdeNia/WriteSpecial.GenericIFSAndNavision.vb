@@ -91,16 +91,16 @@ Partial Module WriteSpecial
         Else
             sContent = sContent & CStr(False) & ";"
         End If
-        sContent = sContent & sDate_Value & "12:00:00;" '5)	Dato Verdi, lagt inn som DateTime
-        sContent = sContent & sDate_Invoice & "12:00:00;" '6)	Regnskapsdato / transaksjonstidspunkt
+        sContent = sContent & sDate_Value & " 12:00:00;" '5)	Dato Verdi, lagt inn som DateTime
+        sContent = sContent & sDate_Invoice & " 12:00:00;" '6)	Regnskapsdato / transaksjonstidspunkt
         If IsOCR(oPayment.PayCode) Then
             sContent = sContent & oPayment.Invoices.Item(1).Unique_Id & ";" '7)	Gjelder kun for tekstlig informasjon, OCR (full tekst) og KID-nummer (KID-nummer uten foranstilte nuller og uten sjekkiffer Mod10+Mod11)
         Else
             sContent = sContent & ";"
         End If
         ' Str gives a period decimal and a leading space for positive values, which Trim removes.
-        ' No division by 100 is done here, unlike the ledger writers.
-        sContent = sContent & Trim(Str(oPayment.MON_InvoiceAmount)) & ";"  '8)	Beløp på rad / transaksjon
+        ' The amount is held in minor units and is divided by 100 here.
+        sContent = sContent & Trim(Str(oPayment.MON_InvoiceAmount / 100)) & ";"  '8)	Beløp på rad / transaksjon
         ' An empty currency is treated as NOK. Any other currency raises, so no line is returned
         ' and Exported is left False.
         If EmptyString(oPayment.MON_InvoiceCurrency) Then
@@ -428,12 +428,10 @@ Partial Module WriteSpecial
 
                                     Next oInvoice
 
-                                End If
+                                    ' This is set only for payments written above.
+                                    oPayment.Exported = True
 
-                                ' This is set for every payment in a matching batch, including
-                                ' those the test above skipped, so they are marked exported
-                                ' without a line being written.
-                                oPayment.Exported = True
+                                End If
 
                             Next oPayment
 
@@ -614,11 +612,9 @@ Partial Module WriteSpecial
                                             oFile.WriteLine(sLine)
 
                                         Next oInvoice
+                                        ' This is set only for payments that got T lines.
+                                        oPayment.Exported = True
                                     End If
-
-                                    ' This is set for every payment in the batch, including those
-                                    ' that failed the qualifier test and got no T line.
-                                    oPayment.Exported = True
 
                                 Next oPayment
                             End If
