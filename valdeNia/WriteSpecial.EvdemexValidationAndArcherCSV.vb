@@ -32,6 +32,7 @@ Partial Module WriteSpecial
         Dim oFileSetup As FileSetup
         Dim bEmptyReport As Boolean = False
 
+        Try
         ' myDAL reads, myDAL2 writes and myERPDAL queries the ERP. A failed connection throws with
         ' that connection's error message.
         myDAL = New DAL()
@@ -77,6 +78,7 @@ Partial Module WriteSpecial
                      "[InvoiceNo] Text(25) WITH Compression, " & _
                      "[Match_ID] Text(35) WITH Compression, " & _
                      "[DoublettType] Integer, " & _
+                     "[Amount] Double, " & _
                      "CONSTRAINT [pk_Index] PRIMARY KEY (Company_Id, BabelFile_Id, Batch_ID, Payment_ID, Invoice_Id))"
             myDAL.SQL = sMySQL
             myDAL.ExecuteNonQuery()
@@ -333,7 +335,7 @@ Partial Module WriteSpecial
                             ' has no OrderPayableId.
                             If myERPDAL.Reader_HasRows Then
                                 ' Flag this record as an doublicate
-                                sSQL = "UPDATE PatentDoubleCheck SET DoublettType = DoublettType + 2 WHERE Match_ID = '" & Replace(myDAL.Reader_GetString("Match_ID", True), "'", "''") & "'"
+                                sSQL = "UPDATE PatentDoubleCheck SET DoublettType = DoublettType + 2 WHERE Match_ID = '" & Replace(myDAL.Reader_GetString("Match_ID", True), "'", "''") & "' AND DoublettType < 2"
 
                                 myDAL2.SQL = sSQL
 
@@ -380,6 +382,18 @@ Partial Module WriteSpecial
         End If
 
         Return bEmptyReport
+
+        Finally
+            If Not myERPDAL Is Nothing Then
+                myERPDAL.Close()
+            End If
+            If Not myDAL2 Is Nothing Then
+                myDAL2.Close()
+            End If
+            If Not myDAL Is Nothing Then
+                myDAL.Close()
+            End If
+        End Try
 
     End Function
 
@@ -513,10 +527,12 @@ Partial Module WriteSpecial
                                 oPayment.VoucherType = "49" Or _
                                 oPayment.VoucherType = "55" Or _
                                 oPayment.VoucherType = "56" Then
+                                    ' Excluded vouchers of this output are still marked exported,
+                                    ' so they count as handled without producing a line.
+                                    If bWriteOtherExtracts Then
+                                        oPayment.Exported = True
+                                    End If
                                     bWriteOtherExtracts = False
-                                    ' Excluded vouchers are still marked exported, so they count
-                                    ' as handled without producing a line.
-                                    oPayment.Exported = True
                                 End If
 
                                 If bWriteOtherExtracts Then ' All other extracts
@@ -526,12 +542,11 @@ Partial Module WriteSpecial
                                     sLine = vbNullString
 
                                     For Each oInvoice In oPayment.Invoices
-                                        ' Or does not short-circuit, so CDbl(PayCode) is evaluated
-                                        ' for every invoice. A non-numeric PayCode throws, and the
-                                        ' Catch block wraps it. An invoice is written when it is
+                                        ' Val reads an empty or non-numeric PayCode as 0, so it
+                                        ' does not throw. An invoice is written when it is
                                         ' the only one, when it is not an original, or when
                                         ' PayCode is 665.
-                                        If oPayment.Invoices.Count = 1 Or oInvoice.MATCH_Original = False Or CDbl(oPayment.PayCode) = 665 Then
+                                        If oPayment.Invoices.Count = 1 OrElse oInvoice.MATCH_Original = False OrElse Val(oPayment.PayCode) = 665 Then
                                             ' Exporting invoice
                                             lCounter = lCounter + 1
 
