@@ -263,19 +263,19 @@ Module WriteSpecial
                                         ' An 8-character Unique_Id keeps only its first 7
                                         ' characters. Any other length keeps up to 9 characters.
                                         If Len(Trim$(oPayment.Invoices.Item(1).Unique_Id)) = 8 Then
-                                            ' MON_TransferredAmount is in hundredths. The integer
-                                            ' part and the last two digits are joined with a dot,
+                                            ' MON_TransferredAmount is in hundredths. It is written
+                                            ' with two decimals after a dot,
                                             ' for example 12345 gives "123.45".
-                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 7) & "," & Trim$(Str(Int(oPayment.MON_TransferredAmount / 100)) & "." & Right$(Str(oPayment.MON_TransferredAmount), 2))
+                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 7) & "," & Trim$(Replace(VB6.Format(oPayment.MON_TransferredAmount / 100, "0.00"), ",", "."))
                                             oExcelTS.WriteLine(sLine)
                                         Else 'NB Må endres hvis endring i OCR-ref
-                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 9) & "," & Trim$(Str(Int(oPayment.MON_TransferredAmount / 100)) & "." & Right$(Str(oPayment.MON_TransferredAmount), 2))
+                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 9) & "," & Trim$(Replace(VB6.Format(oPayment.MON_TransferredAmount / 100, "0.00"), ",", "."))
                                             oExcelTS.WriteLine(sLine)
                                         End If
                                     Else
                                         ' A payment without invoices is written with the reference
                                         ' 0000000.
-                                        sLine = "0000000," & Trim$((Str(Int(oPayment.MON_TransferredAmount / 100)) & "." & Right$(Str(oPayment.MON_TransferredAmount), 2)))
+                                        sLine = "0000000," & Trim$(Replace(VB6.Format(oPayment.MON_TransferredAmount / 100, "0.00"), ",", "."))
                                         oExcelTS.WriteLine(sLine)
                                     End If
                                     ' In a batch that has a match, a matching payment is marked
