@@ -132,7 +132,7 @@ Partial Module WriteSpecial
                                 End If
                             Next oInvoice
                             ' 08.10.2020
-                            sTmpConto = sTmpConto & oPayment.E_Name
+                            sLine = sLine & sTmpConto
                             oFile.WriteLine(sLine)
 
                         End If
