@@ -176,6 +176,7 @@ Partial Module WriteSpecial
                             ' error 12002, which the Catch wraps in a PaymentException.
                             Select Case oBatch.VB_Profile.FileSetups(iFormat_ID).SeqnoType
                                 Case BabelFiles.SeqnoType.PerFilesetup
+                                    dSeqNoTotal = oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal
                                     oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = dSeqNoTotal
                                     oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
                                     oBatch.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.SeqNoChange
@@ -185,8 +186,10 @@ Partial Module WriteSpecial
                                     ' For example, prefix "A", number 42 and length 5 give
                                     ' "A00042".
                                     sVoucherNo = sVoucherPrefix & PadLeft(Trim(Str(dSeqNoTotal)), iVoucherNoLength, "0")
-                                    oClient.VoucherNo = sVoucherNo
-                                    oClient.Status = Profile.CollectionStatus.Changed
+                                    If Not oClient Is Nothing Then
+                                        oClient.VoucherNo = sVoucherNo
+                                        oClient.Status = Profile.CollectionStatus.Changed
+                                    End If
                                     oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
                                     oBatch.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.ChangeUnder
                                 Case Else
