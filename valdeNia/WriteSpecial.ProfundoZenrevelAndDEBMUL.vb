@@ -136,8 +136,8 @@ Module WriteSpecial
                 ' ByRef, so the caller's empty country code becomes "NO" as well.
                 sCountryCode = "NO"
             End If
-            ' This field is padded to 2 but not cut, so a longer code moves every later field.
-            sTmp = sTmp & PadRight(sCountryCode, 2)
+            ' This field is padded and cut to 2, so a longer code does not move later fields.
+            sTmp = sTmp & Left(PadRight(sCountryCode, 2), 2)
             'Landkode (2, but normally only 3. I am not sure)
             sTmp = sTmp & Left(PadLeft(sFromAccount, 11, "0"), 11)
             'Kontonr (11)
@@ -268,9 +268,9 @@ Module WriteSpecial
                                         ' written as "123,45". When DATE_Value equals "19900101",
                                         ' DATE_Payment is written instead and the line ends in
                                         ' "S".
-                                        oFile.WriteLine(Trim(Str(Int(oPayment.MON_TransferredAmount / 100)) & "," & Right(Str(oPayment.MON_TransferredAmount), 2)) & ";" & oPayment.DATE_Payment & ";" & Trim(oPayment.REF_Own) & ";S")
+                                        oFile.WriteLine((oPayment.MON_TransferredAmount / 100).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture).Replace(".", ",") & ";" & oPayment.DATE_Payment & ";" & Trim(oPayment.REF_Own) & ";S")
                                     Else
-                                        oFile.WriteLine(Trim(Str(Int(oPayment.MON_TransferredAmount / 100)) & "," & Right(Str(oPayment.MON_TransferredAmount), 2)) & ";" & oPayment.DATE_Value & ";" & Trim(oPayment.REF_Own) & ";")
+                                        oFile.WriteLine((oPayment.MON_TransferredAmount / 100).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture).Replace(".", ",") & ";" & oPayment.DATE_Value & ";" & Trim(oPayment.REF_Own) & ";")
                                     End If
 
                                     oPayment.Exported = True
