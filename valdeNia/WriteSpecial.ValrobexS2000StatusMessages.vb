@@ -71,23 +71,20 @@ Partial Module WriteSpecial
 
                     For Each oPayment In oBatch.Payments
 
+                        bExportoFilenameOut = False
+
                         'Only export payments matching the present export format
                         If oPayment.VB_FilenameOut_ID = iFormat_ID Then
                             'Must have outgoing StatusCode >= 3 to export the BANSTA_submessage
                             If IsNumeric(oPayment.StatusCode) Then
                                 ' Val above 2 means status 3 or higher. A qualifying numeric
-                                ' status marks the file at once and leaves the payment loop. A
-                                ' non-numeric status also marks the file.
+                                ' status marks the payment for the checks below. A non-numeric
+                                ' status also marks it.
                                 If Val(oPayment.StatusCode) > 2 Then
                                     bExportoFilenameOut = True
-                                    'Export only payments with StatusCode >= 3
-                                    bExportoBabel = True
-
-                                    Exit For
                                 End If
                             Else
                                 bExportoFilenameOut = True
-                                bExportoBabel = True
                             End If
                             ' A numeric invoice status above 2, or any non-numeric one, also
                             ' qualifies the payment. So a payment with a low status of its own
@@ -770,15 +767,14 @@ Partial Module WriteSpecial
 
                     For Each oPayment In oBatch.Payments
 
+                        bExportoFilenameOut = False
+
                         'Only export payments matching the present export format
                         If oPayment.VB_FilenameOut_ID = iFormat_ID Then
                             ' Val gives 0 for a non-numeric code, so a payment with a text status
                             ' does not qualify here. The BANSTA routine does export such payments.
                             If Val(oPayment.StatusCode) > 2 Then
                                 bExportoFilenameOut = True
-                                bExportoBabel = True
-
-                                Exit For
                             End If
 
                             For Each oInvoice In oPayment.Invoices
