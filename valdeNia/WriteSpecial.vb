@@ -63,7 +63,7 @@ Partial Module WriteSpecial
 
             ' The sort depends on the first file's Special only. Grouping by I_Account lets the
             ' account lookup below be reused for consecutive payments.
-            If UCase(oBabelFiles.Item(1).Special) = "KN" Then
+            If oBabelFiles.Count > 0 AndAlso UCase(oBabelFiles.Item(1).Special) = "KN" Then
 
                 ' XNET 03.09.2012 - sort
                 ' Sort on I_Account, Date_Payment, Amount
