@@ -443,7 +443,7 @@ Partial Module WriteSpecial
             End If
 
             ' Kundens navn
-            sLine = sLine & Chr(34) & sName.Trim & Chr(34) & ";"
+            sLine = sLine & Chr(34) & Replace(sName.Trim, Chr(34), vbNullString) & Chr(34) & ";"
 
             ' Fakturanummer
             Dim bInvoiceNotEqualMatchID As Boolean
@@ -511,9 +511,9 @@ Partial Module WriteSpecial
             sLine = sLine & sFromAccount & ";"
 
             ' Tekst
-            sFreetextLocal = Replace(Replace(sFreetextLocal, "|", "1"), Chr(34), vbNullString)
-            ' Pipes become "1" and double quotes are removed, so the text cannot close a quoted
-            ' field.
+            sFreetextLocal = Replace(Replace(Replace(sFreetextLocal, "|", "1"), Chr(34), vbNullString), ";", ",")
+            ' Pipes become "1", double quotes are removed and semicolons become commas, so the
+            ' text cannot close a quoted field or add a column.
             sLine = sLine & sFreetextLocal & ";"
 
             ' Transferannotation "Fra Konto"
