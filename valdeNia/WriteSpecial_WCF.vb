@@ -95,9 +95,9 @@ Module WriteSpecial_WCF
             ' Find WCF
             sActionSection = "Find WCF-connection"
 
-            ' The connection comes from the active company of the first file, not from the client
+            ' The connection comes from the active company of the profile, not from the client
             ' setup. When several rows are named GARDAVEX_WCF, the last one wins.
-            aImpFiles = GetERPDBInfo(oBabelFiles.Item(1).VB_Profile.Company_ID, 5, -1) 'Stemmer ikke i forhold til companyno fra kundeoppsettet, men i forhold til aktivt selskap.
+            aImpFiles = GetERPDBInfo(oBabelFiles.VB_Profile.Company_ID, 5, -1) 'Stemmer ikke i forhold til companyno fra kundeoppsettet, men i forhold til aktivt selskap.
             For li = 0 To aImpFiles.GetUpperBound(0)
 
                 If UCase(aImpFiles(li, 4, 0)) = "GARDAVEX_WCF" Then
@@ -249,6 +249,8 @@ Module WriteSpecial_WCF
                                 ' hente VB_BS_Account fra første Payment
                                 If oBatch.Payments.Item(1).I_Account <> sI_AccountCurrent Then
                                     sClientNoCurrent = Nothing
+                                    sClientBalanceAccount = Nothing
+                                    sI_AccountCurrent = Nothing
                                     ' oPayment here is the first qualifying payment that stopped
                                     ' the loop above, not necessarily Payments.Item(1).
                                     If oPayment.VB_ProfileInUse Then
@@ -644,6 +646,7 @@ Module WriteSpecial_WCF
             Throw New Payment.PaymentException("Function: WriteConnect_WCF_Inkasso" & vbCrLf & ex.Message & vbCrLf & vbCrLf & sErrorString, ex, oPayment, "", sFILE_Name)
 
         Finally
+            CloseGardavexClient(oConnect)
 
         End Try
 
@@ -656,6 +659,19 @@ Module WriteSpecial_WCF
     Private Function SetupGardavexService() As Gardavex.PelnoVikServiceClient
 
     End Function
+
+    Private Sub CloseGardavexClient(ByVal oConnect As Gardavex.PelnoVikServiceClient)
+        If oConnect Is Nothing Then Exit Sub
+        Try
+            If oConnect.State = CommunicationState.Faulted Then
+                oConnect.Abort()
+            Else
+                oConnect.Close()
+            End If
+        Catch
+            oConnect.Abort()
+        End Try
+    End Sub
 
     ''' <summary>
     ''' Reports the outcome of remittances back to the service. Invoices go in three groups:
@@ -967,13 +983,14 @@ Module WriteSpecial_WCF
             End If
 
         Catch ex As Exception
-            ' Only the message text of the original exception is carried on, together with the
+            ' The original exception is carried on as the inner exception, together with the
             ' current step.
-            Throw New Exception("Function: WriteConnect_WCF_Remit_Update" & vbCrLf & sActionSection & vbCrLf & ex.Message)
+            Throw New Exception("Function: WriteConnect_WCF_Remit_Update" & vbCrLf & sActionSection & vbCrLf & ex.Message, ex)
 
         Finally
 
             If Not oConnect Is Nothing Then
+                CloseGardavexClient(oConnect)
                 oConnect = Nothing
             End If
 
