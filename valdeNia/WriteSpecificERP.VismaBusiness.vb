@@ -259,6 +259,9 @@ Partial Module WriteSpecificERP
                                                                                     'Write end firm. This indicates the end of the information 
                                                                                     sLine = "@FIRM_END(" & KeepNumericsOnly(sLastClientnumber) & ")"
                                                                                     oFile.WriteLine(sLine)
+                                                                                    If sLastClientnumber = "F14080" Then
+                                                                                        bFirstLine = True
+                                                                                    End If
                                                                                 End If
 
                                                                             End If
@@ -552,9 +555,7 @@ Partial Module WriteSpecificERP
             If nRecCount = 0 Then
                 If oBabelFiles.Item(1).Special.ToUpper <> "SOLVETRO_INNBETALINGER" Then
                     oFs.DeleteFile(sFilenameOut, False)
-                End If
-
-                If sClientNo = "F14080" Then
+                ElseIf sClientNo = "F14080" Then
                     oFs.DeleteFile(sFilenameOut, False)
                 End If
 
@@ -567,6 +568,10 @@ Partial Module WriteSpecificERP
             Throw New Payment.PaymentException("Function: WriteVisma_Business" & vbCrLf & ex.Message, ex, oPayment, "", sFilenameOut)
 
         Finally
+            If Not oFile Is Nothing Then
+                oFile.Close()
+                oFile = Nothing
+            End If
             If Not oFs Is Nothing Then
                 oFs = Nothing
             End If
