@@ -40,12 +40,12 @@ Partial Module WriteSpecificERP
 			sTmpGLAccount = ""
 			sGLCustomerNo = ""
 			sTmpPayDate = ""
+			sSourceSystem = ""
 		
 			bExportStarted = False
 			For Each oBabel In oLocalBabelFiles
 				For Each oBatch In oBabel.Batches
 					For Each oPayment In oBatch.Payments
-						iCounter = iCounter + 1
 						
 						If oPayment.VB_ClientNo = sClientNo Then
 							
@@ -53,7 +53,7 @@ Partial Module WriteSpecificERP
 							For Each oInvoice In oPayment.Invoices
 								' Extra1 marks an invoice as already totalled, so each pass of the
 								' Do loop skips invoices that earlier passes summed.
-								If xDelim(oInvoice.MyField.ToUpper, "|", 1) = "INFOSOFT" And oInvoice.Extra1 <> "HandledInfosoft" Then
+								If xDelim(oInvoice.MyField.ToUpper, "|", 1) = "INFOSOFT" And oInvoice.Extra1 <> "HandledInfosoft" And sSourceSystem <> "Naviga" Then
 									If oInvoice.MATCH_Final And oInvoice.MATCH_Matched Then ' Only final matches
 										
 										sTmpGLAccount = oInvoice.MyField
@@ -86,7 +86,7 @@ Partial Module WriteSpecificERP
 		                
 								' Naviga
 								' -------------
-								If (oInvoice.MATCH_MatchType = valdeNia.BabelFiles.MatchType.MatchedOnCustomer Or (xDelim(oInvoice.MyField.ToUpper, "|", 1) = "NAVIGA" Or IsOCR(oPayment.PayCode))) And oInvoice.Extra1 <> "HandledNaviga" Then
+								If (oInvoice.MATCH_MatchType = valdeNia.BabelFiles.MatchType.MatchedOnCustomer Or (xDelim(oInvoice.MyField.ToUpper, "|", 1) = "NAVIGA" Or IsOCR(oPayment.PayCode))) And xDelim(oInvoice.MyField.ToUpper, "|", 1) <> "INFOSOFT" And oInvoice.Extra1 <> "HandledNaviga" And sSourceSystem <> "Infosoft" Then
 									' OCR payments are taken even when the invoice is not a final
 									' match.
 									If (oInvoice.MATCH_Final And oInvoice.MATCH_Matched) Or (IsOCR(oPayment.PayCode)) Then
@@ -98,8 +98,8 @@ Partial Module WriteSpecificERP
 											sGLCustomerNo = "15200"
 											sTmpPayDate = oPayment.DATE_Payment
 											sSourceSystem = "Naviga"
-											' Naviga amounts are added to the same running total
-											' as the Infosoft amounts in this pass.
+											' Naviga amounts are totalled in a pass of their own,
+											' apart from the Infosoft amounts.
 											dTotalAmount = dTotalAmount + oInvoice.MON_InvoiceAmount
 											oInvoice.Extra1 = "HandledNaviga"
 											bExportStarted = True
@@ -118,6 +118,7 @@ Partial Module WriteSpecificERP
 				' Each pass writes at most one total line, for the key chosen in that pass.
 				sLine = WriteVisma_Business_SOLVETRO_MotpostRecord(dTotalAmount, sTmpPayDate, oClient, nVoucherNo, sVoucherSerial, sVoucherType, sGLCustomerNo, sTmpBankAccountNo, sClientNo, sSourceSystem)
 				oFile.WriteLine(sLine)
+				iCounter = iCounter + 1
 		        
 				dTotalAmount = 0
 				sTmpGLAccountNo = ""
@@ -132,8 +133,7 @@ Partial Module WriteSpecificERP
 			If Not bExportStarted Then
 				Exit Do
 			Else
-				' iCounter counts every payment visited, across all passes and all clients, and is
-				' never reset, so this cap limits the payments scanned rather than the lines
+				' iCounter counts the total lines written, so this cap limits the lines
 				' written.
 				If iCounter > 1000 Then
 					Exit Do
@@ -291,8 +291,8 @@ Partial Module WriteSpecificERP
                 Else
                     sLine = sLine & sSeparator & """" & xDelim(oInvoice.MyField, "|", 2) & """" & sSeparator 'Set AGRef to ERPPolicy-field in case of SOLVETRO
                 End If
-                ' The two separators keep the column count equal to the other branch.
-                sLine = sLine & sSeparator & sSeparator 'ValDt - VAT SlsDed minus
+                ' The separator keeps the column count equal to the other branch.
+                sLine = sLine & sSeparator 'ValDt - VAT SlsDed minus
             End If
 		End If
 
@@ -307,6 +307,7 @@ Partial Module WriteSpecificERP
         Dim sTmpInvoiceNo As String
 		Dim oGLFreeText As valdeNia.Freetext
         Dim dLocalAmount As Double = 0
+        Dim oBatchPayment As valdeNia.Payment
 		
 		
 		sLine = ""
@@ -338,8 +339,20 @@ Partial Module WriteSpecificERP
         sLine = sLine & """" & ConvertFromAmountToString(Abs(oBatch.MON_InvoiceAmount), , ".") & """" & sSeparator 'CurAm - ved bruk av Format forsvinner desimaler i Engl. Format
 
         If sSpecialHandling = "EVRITOR" Then
-            ' The Am column repeats the batch amount that was written to CurAm.
-            dLocalAmount = oBatch.MON_InvoiceAmount
+            ' The Am column holds the local amounts of the batch's final invoices, as on the invoice lines.
+            dLocalAmount = 0
+            For Each oBatchPayment In oBatch.Payments
+                For Each oInvoice In oBatchPayment.Invoices
+                    If Not oInvoice.MATCH_Final Then
+                    ElseIf oInvoice.MON_LocalAmount <> 0 Then
+                        dLocalAmount = dLocalAmount + oInvoice.MON_LocalAmount
+                    ElseIf oInvoice.MON_AccountAmount <> 0 Then
+                        dLocalAmount = dLocalAmount + oInvoice.MON_AccountAmount
+                    Else
+                        dLocalAmount = dLocalAmount + oInvoice.MON_InvoiceAmount
+                    End If
+                Next oInvoice
+            Next oBatchPayment
             sLine = sLine & """" & ConvertFromAmountToString(Abs(dLocalAmount), , ".") & """" & sSeparator 'Am
         End If
 
