@@ -35,6 +35,7 @@ Partial Module WriteSpecificERP
         Dim nPreviousVoucherNo As Double
         Dim sGLAccount As String = Nothing
         Dim sOldAccountNo As String
+        Dim sPaymentAccount As String
         Dim bAccountFound As Boolean = False
         Dim sVoucherSerial As String, sVoucherType As String
         Dim sOldClientNo As String = Nothing
@@ -120,14 +121,16 @@ Partial Module WriteSpecificERP
                                 If sSupplier = "HANDS" Or sSupplier = "ADVANIA" Then
                                     ' Runs for every payment in the batch, including those the
                                     ' filter below leaves out, so nPreviousVoucherNo follows batch
-                                    ' order. VoucherNo must convert with CDbl here, unlike the
-                                    ' guarded read further down.
-                                    If CDbl(oPayment.VoucherNo) <> nPreviousVoucherNo And Not EmptyString(sGLLine) Then
+                                    ' order. An empty VoucherNo keeps the previous number, as in
+                                    ' the guarded read further down.
+                                    If Not EmptyString(oPayment.VoucherNo) AndAlso CDbl(oPayment.VoucherNo) <> nPreviousVoucherNo And Not EmptyString(sGLLine) Then
                                         oFile.WriteLine(sGLLine)
                                         sGLLine = ""
                                     End If
                                 End If
-                                nPreviousVoucherNo = CDbl(oPayment.VoucherNo)
+                                If Not EmptyString(oPayment.VoucherNo) Then
+                                    nPreviousVoucherNo = CDbl(oPayment.VoucherNo)
+                                End If
 
                                 bExportoPayment = False
                                 If Not bMultiFiles Then
@@ -148,12 +151,12 @@ Partial Module WriteSpecificERP
                                     ' Find the client and the GL account of the receiving account
                                     If oPayment.I_Account <> sOldAccountNo Then
                                         If oPayment.VB_ProfileInUse Then
-                                            sI_Account = oPayment.I_Account
+                                            sPaymentAccount = oPayment.I_Account
                                             bAccountFound = False
                                             For Each oFilesetup In oBabel.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sI_Account = oaccount.Account Then
+                                                        If sPaymentAccount = oaccount.Account Then
                                                             sGLAccount = Trim(oaccount.GLAccount)
                                                             sOldAccountNo = oPayment.I_Account
                                                             bAccountFound = True
