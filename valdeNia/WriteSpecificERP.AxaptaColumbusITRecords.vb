@@ -211,10 +211,10 @@ Partial Module WriteSpecificERP
                 sLine = sLine & "NOK;"
             End If
 
-            ' The rate is 100 only when the invoice currency is literally NOK. Otherwise it is the
+            ' The rate is 100 when the invoice currency is NOK or empty (written as NOK). Otherwise it is the
             ' account amount divided by the originally paid amount, e.g. 1050 / 100 gives 10.5.
             ' When the paid and account currencies are equal it is written as 0.
-            If oPayment.MON_InvoiceCurrency = "NOK" Then
+            If oPayment.MON_InvoiceCurrency = "NOK" Or EmptyString(oPayment.MON_InvoiceCurrency) Then
                 sLine = sLine & "100;"
             Else
                 If oPayment.MON_OriginallyPaidCurrency <> oPayment.MON_AccountCurrency Then
