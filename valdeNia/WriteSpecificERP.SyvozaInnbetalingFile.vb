@@ -385,7 +385,7 @@ Partial Module WriteSpecificERP
                         End If
 
                         'Updating ERPSequenceNumbers
-                        If oBatch.VB_ProfileInUse Then
+                        If bExportoPayment AndAlso oBatch.VB_ProfileInUse Then
                             Select Case oBatch.VB_Profile.FileSetups(iFormat_ID).SeqnoType
                                 Case BabelFiles.SeqnoType.PerFilesetup
                                     oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = nSequenceNumber
@@ -461,6 +461,7 @@ Partial Module WriteSpecificERP
                             For Each oPayment In oBatch.Payments
                                 ' OCR payments are not checked
                                 If Not IsOCR(oPayment.PayCode) Then
+                                    oClient = FindSyvozaClient(oFile, oPayment, oClient)
                                     For Each oInvoice In oPayment.Invoices
                                         If oInvoice.MATCH_Final Then
 
@@ -551,6 +552,10 @@ Partial Module WriteSpecificERP
             Throw New Payment.PaymentException("Function: WriteSyvoza_InnbetalingFile" & vbCrLf & ex.Message, ex, oPayment, "", sFilenameOut)
 
         Finally
+            If Not oERPDB Is Nothing Then
+                oERPDB.Close()
+                oERPDB = Nothing
+            End If
             If Not swOUT Is Nothing Then
                 swOUT.Close()
             End If
@@ -561,6 +566,23 @@ Partial Module WriteSpecificERP
         Return True
 
     End Function 'WriteSyvoza_InnbetalingFile
+    Private Function FindSyvozaClient(ByVal oFile As valdeNia.BabelFile, ByVal oPayment As valdeNia.Payment, ByVal oDefaultClient As valdeNia.Client) As valdeNia.Client
+        Dim oFs As FileSetup
+        Dim oClient As valdeNia.Client
+        Dim oaccount As valdeNia.Account
+        If oPayment.VB_ProfileInUse Then
+            For Each oFs In oFile.VB_Profile.FileSetups
+                For Each oClient In oFs.Clients
+                    For Each oaccount In oClient.Accounts
+                        If oPayment.I_Account = oaccount.Account Then
+                            Return oClient
+                        End If
+                    Next oaccount
+                Next oClient
+            Next oFs
+        End If
+        Return oDefaultClient
+    End Function
     ''' <summary>
     ''' Bank line: date;document type;BANK;GL account;text;debit;credit; followed by an empty last
     ''' field. The date is DATE_Payment, else DATE_Value, else today, all as YYYYMMDD and rewritten
