@@ -333,11 +333,13 @@ Partial Module WriteSpecificERP
                                         ' exactly one candidate passes the modulus-10 check. With
                                         ' none or several, sInvoiceNo goes back to empty and
                                         ' nothing is marked matched.
+                                        oPayment.MATCH_FirstInvoice()
                                         For iCounter2 = 1 To oPayment.MATCH_PossibleNumberOfInvoices
                                             If IsModulus10(Trim(oPayment.MATCH_InvoiceNumber)) Then
                                                 iCount = iCount + 1
                                                 sInvoiceNo = Trim(oPayment.MATCH_InvoiceNumber)
                                             End If
+                                            oPayment.MATCH_NextInvoice()
                                         Next iCounter2
                                         ' When exactly one candidate is found, the payment and
                                         ' every invoice under it are marked matched, not just the
