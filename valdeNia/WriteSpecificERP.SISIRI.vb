@@ -51,6 +51,9 @@ Partial Module WriteSpecificERP
         Dim bTransOK As Boolean = False
         Dim sSpecial As String
         Dim nClientVoucherNo As Double
+        Dim sPaymentAccount As String
+        Dim oVoucherClient As Client = Nothing
+        Dim oVoucherFilesetup As FileSetup = Nothing
 
         Try
             If Format(Date.Today, "yyyyMMdd").Substring(0, 6) = "201605" Then MsgBox("Starte pålogging.")
@@ -456,13 +459,13 @@ Partial Module WriteSpecificERP
 
                                         If oPayment.VB_ProfileInUse Then
 
-                                            sI_Account = oPayment.I_Account
+                                            sPaymentAccount = oPayment.I_Account
 
                                             bFoundClient = False
                                             For Each oFilesetup In oFile.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sI_Account = oaccount.Account Then
+                                                        If sPaymentAccount = oaccount.Account Then
                                                             ' Keep track of own GL-account:
                                                             sGLAccountCurrent = Trim$(oaccount.GLAccount)
 
@@ -476,10 +479,18 @@ Partial Module WriteSpecificERP
 
                                                         ' New Client account, new voucherno
                                                         If oClient.ClientNo.Trim <> sClientNoHeadeBlack Then
+                                                            If bVoucherNoChanged And Not oVoucherClient Is Nothing Then
+                                                                oVoucherClient.VoucherNo2 = sClientVoucherNo
+                                                                oVoucherClient.Status = Profile.CollectionStatus.Changed
+                                                                oVoucherFilesetup.Status = Profile.CollectionStatus.ChangeUnder
+                                                            End If
+                                                            oVoucherClient = oClient
+                                                            oVoucherFilesetup = oFilesetup
                                                             sClientNoHeadeBlack = oClient.ClientNo.Trim
 
                                                             nClientVoucherNo = oClient.VoucherNo2
                                                             sClientVoucherNo = nClientVoucherNo.ToString
+                                                            bFoundCurrentBatch = False
                                                         End If
                                                         Exit For
                                                     End If
