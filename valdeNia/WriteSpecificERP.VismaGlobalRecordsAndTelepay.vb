@@ -581,9 +581,8 @@ Partial Module WriteSpecificERP
                     sFileExtensionToUse = ".Dat"
                 End If
 
-                ' iFilenameOut_ID is 0 until the input setup is reached, so the out setup's
-                ' SeqNoTotal is only read if that setup comes after the input setup in the
-                ' collection.
+                ' The input setup is found first; the out setup's SeqNoTotal is read in a second
+                ' pass, wherever that setup sits in the collection.
                 For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
                     If oFileSetup.FileSetup_ID = iVB_FilenameInNo Then
                         sOldCustomerNo = oFileSetup.AdditionalNo.Trim
@@ -591,10 +590,11 @@ Partial Module WriteSpecificERP
                         'The filesetup_ID for the Telepayfile_out
                         iFilenameOut_ID = oFileSetup.FileSetupOut
                     End If
+                Next oFileSetup
+                For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
                     If oFileSetup.FileSetup_ID = iFilenameOut_ID Then
                         iSeqNoTotal = oFileSetup.SeqNoTotal
                     End If
-
                 Next oFileSetup
 
                 ' The return-payment file is written before the exported flags are checked; the
