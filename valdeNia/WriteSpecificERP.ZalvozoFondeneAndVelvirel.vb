@@ -221,6 +221,7 @@ Partial Module WriteSpecificERP
         Dim oBatch As Batch
         Dim iPayCounter As Short
         Dim sLine, sAccount As String
+        Dim sCurrentI_Account As String
 
         Dim nCounter As Double
 
@@ -412,12 +413,12 @@ Partial Module WriteSpecificERP
 
                                     If oPayment.I_Account <> sAccount Then
                                         If oPayment.VB_ProfileInUse Then
-                                            sI_Account = oPayment.I_Account
+                                            sCurrentI_Account = oPayment.I_Account
                                             bFoundOKAccount = False
                                             For Each oFilesetup In oBabel.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sI_Account = oaccount.Account Then
+                                                        If sCurrentI_Account = oaccount.Account Then
                                                             sGLAccount = Trim(oaccount.GLAccount)
                                                             sAccount = oPayment.I_Account
                                                             bFoundOKAccount = True
