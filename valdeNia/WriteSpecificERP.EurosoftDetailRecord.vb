@@ -314,14 +314,14 @@ Partial Module WriteSpecificERP
             ' rows are handled the same way.
             If Not IsEqualAmount(iSelectRecord, 1) Then
                 ' add empty values when not exactly one record is found
-                sMySQL = sMySQL & ", "     ' Klient_nr
-                sMySQL = sMySQL & ", "     ' Resk_nr
-                sMySQL = sMySQL & ", "     ' Faktura_nr
-                sMySQL = sMySQL & ", "     ' Gard_nr
-                sMySQL = sMySQL & ", "     ' Objekt_nr
-                sMySQL = sMySQL & ", "     ' Kontrakt_nr
-                sMySQL = sMySQL & ", "     ' Kontakt_NR
-                sMySQL = sMySQL & EurosoftSQLText(oInvoice.Unique_Id) & "', " ' KID
+                sMySQL = sMySQL & "NULL, "     ' Klient_nr
+                sMySQL = sMySQL & "NULL, "     ' Resk_nr
+                sMySQL = sMySQL & "NULL, "     ' Faktura_nr
+                sMySQL = sMySQL & "NULL, "     ' Gard_nr
+                sMySQL = sMySQL & "NULL, "     ' Objekt_nr
+                sMySQL = sMySQL & "NULL, "     ' Kontrakt_nr
+                sMySQL = sMySQL & "NULL, "     ' Kontakt_NR
+                sMySQL = sMySQL & "'" & EurosoftSQLText(oInvoice.Unique_Id) & "', " ' KID
                 sMySQL = sMySQL & "'', "    ' KONTO_NR
             Else
                 sMySQL = sMySQL & sSelectText
