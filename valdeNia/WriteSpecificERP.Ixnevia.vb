@@ -229,11 +229,12 @@ Partial Module WriteSpecificERP
                                     ' sClientNumber, oClient and bCreditAccountFound carry over
                                     ' from the earlier payment.
                                     If oPayment.I_Account <> sOldCompany_Account Then
+                                        bCreditAccountFound = False
                                         ' 03.07.2018 - have to fetch clientnumber also
                                         If oPayment.VB_ProfileInUse Then
                                             ' 18.03.2020 - ClientNo in the ERP-system are connected to SWIFT-accounts, not IBAN.
                                             ' Have changed to check Accounts.Account below
-                                            sI_Account = oPayment.I_Account
+                                            sCompany_Account = oPayment.I_Account
                                             bCreditAccountFound = False
                                             For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
                                                 'inner for-loop
@@ -241,7 +242,7 @@ Partial Module WriteSpecificERP
                                                     'most inner for-loop
                                                     For Each oaccount In oClient.Accounts
 
-                                                        If sI_Account = oaccount.Account Then
+                                                        If sCompany_Account = oaccount.Account Then
                                                             ' Must have ClientNumber, do not use the one on the payment-level, but
                                                             ' the client-object we are in now
                                                             sCreditAccount = Trim$(oaccount.GLAccount)
@@ -371,6 +372,7 @@ Partial Module WriteSpecificERP
                                                     End If
                                                 Next oFreeText
 
+                                                sMySQL = ""
                                                 ' Add matched/unmatched data from export file
                                                 ' --------------------------------------------
                                                 If oInvoice.MATCH_Matched Then
@@ -397,15 +399,17 @@ Partial Module WriteSpecificERP
                                                 End If
                                                 ' Each insert must touch exactly one row. Anything
                                                 ' else aborts and rolls back the whole export.
-                                                oMyDal.SQL = sMySQL
-                                                If oMyDal.ExecuteNonQuery Then
-                                                    If oMyDal.RecordsAffected = 1 Then
-                                                        ' OK
+                                                If Not EmptyString(sMySQL) Then
+                                                    oMyDal.SQL = sMySQL
+                                                    If oMyDal.ExecuteNonQuery Then
+                                                        If oMyDal.RecordsAffected = 1 Then
+                                                            ' OK
+                                                        Else
+                                                            Err.Raise(34222, "WriteIxnevia", "En uventet feil oppstod ved skriving av post til Ixnevia." & vbCrLf & "SQL: " & sMySQL & vbCrLf & vbCrLf & "PelnoVik avbrytes!")
+                                                        End If
                                                     Else
-                                                        Err.Raise(34222, "WriteIxnevia", "En uventet feil oppstod ved skriving av post til Ixnevia." & vbCrLf & "SQL: " & sMySQL & vbCrLf & vbCrLf & "PelnoVik avbrytes!")
+                                                        Throw New Exception(LRSCommon(45002) & vbCrLf & oMyDal.ErrorMessage)
                                                     End If
-                                                Else
-                                                    Throw New Exception(LRSCommon(45002) & vbCrLf & oMyDal.ErrorMessage)
                                                 End If
 
                                             End If ' If oInvoice.MATCH_Final Then
