@@ -50,6 +50,7 @@ Partial Module WriteSpecificERP
         Dim bExportoFile As Boolean
         Dim bExportoPayment As Boolean
         Dim bFileIsExported As Boolean
+        Dim oMarkedPayments As New System.Collections.Generic.List(Of Payment)
 
         Try
 
@@ -352,6 +353,7 @@ Partial Module WriteSpecificERP
                                     Next oInvoice
 
                                     ' 26.02.2020 mark as exported
+                                    If Not oPayment.Exported Then oMarkedPayments.Add(oPayment)
                                     oPayment.Exported = True
 
                                 End If
@@ -408,12 +410,16 @@ Partial Module WriteSpecificERP
                 ' attached, so validation runs on what was actually written. With async off,
                 ' parseError is complete when load returns.
                 xml_DOMDocument.load(sFilenameOut)
-                ' A file that fails validation is reported and deleted. The function still returns
-                ' True; only an exception signals failure to the caller.
+                ' A file that fails validation is reported and deleted. The payments marked in this
+                ' run are unmarked again and the function returns False.
                 If xml_DOMDocument.parseError.errorCode <> 0 Then
                     MsgBox(CStr(xml_DOMDocument.parseError.errorCode) & " " & xml_DOMDocument.parseError.reason)
                     oFs.DeleteFile(sFilenameOut, False)
                     bFileIsExported = False
+                    For Each oPayment In oMarkedPayments
+                        oPayment.Exported = False
+                    Next oPayment
+                    Return False
                 Else
                     bFileIsExported = True
                 End If
