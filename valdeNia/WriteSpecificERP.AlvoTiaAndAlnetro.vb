@@ -87,9 +87,7 @@ Partial Module WriteSpecificERP
 
             bX = WriteOCR.WriteOCRFile(oBabelFiles, bMultiFiles, sMySQL, iFormat_ID, sI_Account, "", "", True, True, "", True)
 
-            WriteAlvoTia = bX
-
-            WriteAlvoTia = True
+            WriteAlvoTia = WriteAlvoTia And bX
 
 
         Catch ex As Exception
@@ -268,7 +266,7 @@ Partial Module WriteSpecificERP
             bX2 = WriteTelepay2.WriteTelepay2File(oBabelFiles, bMultiFiles, sMySQL, iFormat_ID, sI_Account, "", 1, "", "", "", False, False, 0, 0, "", "", BabelFiles.Bank.No_Bank_Specified, Nothing, Nothing)
 
 
-            WriteAlnetro = True
+            WriteAlnetro = bX And bX2
 
 
         Catch ex As Exception
