@@ -368,7 +368,7 @@ Partial Module WriteSpecificERP
 
             ' Item(1) is the root element because the processing instruction was placed ahead of
             ' it.
-            If oXMLDocument.childNodes.Item(1).hasChildNodes = True Then
+            If oXMLDocument.childNodes.Item(1).hasChildNodes = True AndAlso nNoOfTransactions > 0 Then
 
                 ' NbOfEntTot
                 oXMLElement = oXMLDocument.createElement("NbOfEntTot")
