@@ -161,6 +161,7 @@ Partial Module WriteSpecificERP
                                 ' If no profile account matches, error 12003 is raised with
                                 ' the payment's account number and the export stops.
                                 If Not bFoundClient Then
+                                    oFile.Close()
                                     Err.Raise(12003, "WriteInfoEasy", LRS(12003, oPayment.I_Account))
                                 End If
 
@@ -343,6 +344,8 @@ Partial Module WriteSpecificERP
                     Next oPayment
                 Next oBatch
             Next oBabelfile
+
+            xlSheet.SaveAs(sFilenameOut)
 
         Catch ex As Exception
             ' The payment in progress is passed with the exception. It is Nothing if the
