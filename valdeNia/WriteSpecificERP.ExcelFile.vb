@@ -96,6 +96,7 @@ Partial Module WriteSpecificERP
                             Next oPayment
                         Next oBatch
                     Next oBabelFile
+                    oWb.SaveAs(sFilenameOut)
 
                 Case "ALRETIX_EXCEL"
 
@@ -159,7 +160,7 @@ Partial Module WriteSpecificERP
                             Next oPayment
                         Next oBatch
                     Next oBabelFile
-                    ' This layout, together with VALLETEC_RETURN, is the one that saves the
+                    ' Like the other layouts, this one saves the
                     ' workbook. It must stay after the loops because Close in Finally discards
                     ' anything written later.
                     oWb.SaveAs(sFilenameOut)
@@ -174,7 +175,7 @@ Partial Module WriteSpecificERP
                     ' 9999 are not formatted.
                     oWb.Sheets(1).Range("B2:B9999").NumberFormat = "#" & oWb.Application.ThousandsSeparator & "##0" & oWb.Application.DecimalSeparator & "00"
                     oWb.Sheets(1).Cells(1, 2).Value = "Beløp"
-                    oWb.Sheets(1).Columns("C:C").ColumnWidth = 15
+                    oWb.Sheets(1).Columns("B:B").ColumnWidth = 15
 
                     oWb.Sheets(1).Cells(1, 3).Value = "Valuta"
                     oWb.Sheets(1).Columns("C:C").ColumnWidth = 6
@@ -248,6 +249,7 @@ Partial Module WriteSpecificERP
                             Next oPayment
                         Next oBatch
                     Next oBabelFile
+                    oWb.SaveAs(sFilenameOut)
 
                 Case "ELRORIA_RETURN"
                     oWb.Sheets(1).Cells(1, 1).Value = "Teller"
@@ -263,7 +265,7 @@ Partial Module WriteSpecificERP
                     oWb.Sheets(1).Cells(1, 6).Value = "Valuta"
                     oWb.Sheets(1).Columns("F:F").ColumnWidth = 6
                     oWb.Sheets(1).Cells(1, 7).Value = "Belastet dato"
-                    oWb.Sheets(1).Columns("F:F").ColumnWidth = 12
+                    oWb.Sheets(1).Columns("G:G").ColumnWidth = 12
                     oWb.Sheets(1).Cells(1, 8).Value = "Bankreferanse"
                     oWb.Sheets(1).Cells(1, 9).Value = "Status"
                     oWb.Sheets(1).Cells(1, 10).Value = "Feilkode"
@@ -324,6 +326,7 @@ Partial Module WriteSpecificERP
                             Next oPayment
                         Next oBatch
                     Next oBabelFile
+                    oWb.SaveAs(sFilenameOut)
 
                 Case "SEBOCR"
                     ' Starting at 1 works because the row is advanced before each write, so the
@@ -386,6 +389,7 @@ Partial Module WriteSpecificERP
                             Next oPayment
                         Next oBatch
                     Next oBabelFile
+                    oWb.SaveAs(sFilenameOut)
 
                 Case "ELTATEC" 'Not in use, see code earlier
 
