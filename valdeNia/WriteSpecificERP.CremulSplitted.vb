@@ -84,6 +84,10 @@ Partial Module WriteSpecificERP
             For Each oFilesetup In oProfile.FileSetups
                 If oFilesetup.LogFilename <> "" Then
                     If InStr(oFilesetup.LogFilename, "\") > 0 And oFilesetup.Log Then
+                        If bLOGExists Then
+                            oLogFile.Close()
+                            oLogFile = Nothing
+                        End If
                         sLogFilename = oFilesetup.LogFilename
                         ' "_CremulSplit" is inserted before the first dot, so "\log\run.txt"
                         ' becomes "\log\run_CremulSplit.txt". Any old copy is deleted so each run
@@ -249,9 +253,9 @@ Partial Module WriteSpecificERP
 
                         End If
                         If InStr(sLine2, "BGM+435+") > 0 Then
-                            sMessageNo = Mid(sLine2, InStr(sLine2, "BGM+435+") + 9)
+                            sMessageNo = Mid(sLine2, InStr(sLine2, "BGM+435+") + 8)
                         ElseIf InStr(sLine2, "BGM+455+") > 0 Then
-                            sMessageNo = Mid(sLine2, InStr(sLine2, "BGM+455+") + 9)
+                            sMessageNo = Mid(sLine2, InStr(sLine2, "BGM+455+") + 8)
                         Else
                         End If
                         If Len(sMessageNo) > 3 Then
@@ -434,6 +438,9 @@ Partial Module WriteSpecificERP
                         sTestErrorString = "CheckForDoubleImport"
                         CheckForDoubleImport(oBabelFile.VB_Profile.Company_ID, oBabelFile.VB_FileSetupID, sMessageNo, oBabelFile.BankByCode, oBabelFile.ImportFormat, sInputFilename, True, True, DateToString(Today))
 
+                    Else
+                        oInFile.Close()
+                        oInFile = Nothing
                     End If
                 End If
             Next oBabelFile
@@ -512,6 +519,20 @@ Partial Module WriteSpecificERP
                 oLogFile = Nothing
             End If
         Catch ex As Exception
+            Try
+                If Not oOutFile Is Nothing Then
+                    oOutFile.Close()
+                End If
+            Catch
+            End Try
+            oOutFile = Nothing
+            Try
+                If Not oLogFile Is Nothing Then
+                    oLogFile.Close()
+                End If
+            Catch
+            End Try
+            oLogFile = Nothing
             ' sTestErrorString holds the last step reached, so the raised message shows where
             ' processing stopped.
             Throw New Payment.PaymentException("Function: Write_CremulSplitted" & vbCrLf & ex.Message & vbCrLf & sTestErrorString, ex, Nothing, "", sOutFilename)
