@@ -83,7 +83,12 @@ Partial Module WriteSpecificERP
                         sScreenLogFilename = oFilesetup.LogFilename
                         ' Inserts "_CremulSplit" before the first dot, e.g. "C:\log\run.txt"
                         ' becomes "C:\log\run_CremulSplit.txt".
-                        sScreenLogFilename = Left(sScreenLogFilename, InStr(sScreenLogFilename, ".") - 1) & "_CremulSplit" & Mid(sScreenLogFilename, InStr(sScreenLogFilename, "."))
+                        If InStr(sScreenLogFilename, ".") > 0 Then
+                            sScreenLogFilename = Left(sScreenLogFilename, InStr(sScreenLogFilename, ".") - 1) & "_CremulSplit" & Mid(sScreenLogFilename, InStr(sScreenLogFilename, "."))
+                        Else
+                            sScreenLogFilename = sScreenLogFilename & "_CremulSplit"
+                        End If
+                        If Not oFile2 Is Nothing Then oFile2.Close()
                         ' Deleting first makes each run start with an empty log, even though the
                         ' file is opened for appending.
                         If oFs.FileExists(sScreenLogFilename) Then oFs.DeleteFile(sScreenLogFilename, False)
@@ -238,6 +243,7 @@ Partial Module WriteSpecificERP
 
                         ' *****************************************************
                         Dim sToCompNo As String
+                        Dim sTempAddress3 As String
                         '*****************************************************
                         sToCompNo = sClientArray(4, iClientCounter)
                         '=====================================================================
@@ -248,9 +254,9 @@ Partial Module WriteSpecificERP
                             ' Invoices without a DeliveryPart Address3 never match any client and
                             ' end up in the ERR file.
                             If Not oFileNode Is Nothing Then
-                                sTempMessageNoIn = oFileElement.SelectSingleNode("e2b:InvoiceHeader/e2b:DeliveryPart/e2b:PostalAddress/e2b:Address3", oXMLNamespaceManager).InnerText
+                                sTempAddress3 = oFileElement.SelectSingleNode("e2b:InvoiceHeader/e2b:DeliveryPart/e2b:PostalAddress/e2b:Address3", oXMLNamespaceManager).InnerText
                                 ' is this import intended for this export?
-                                If InStr(sTempMessageNoIn, sToCompNo, CompareMethod.Text) > 0 Then   ' 2.Match
+                                If sToCompNo <> "" AndAlso InStr(sTempAddress3, sToCompNo, CompareMethod.Text) > 0 Then   ' 2.Match
                                     oFileNode = oExportXMLDoc.ImportNode(oFileElement, True)
                                     oExportFileElement.AppendChild(oFileNode) ' Flytt hele nodeset til ny fil, Pkt 6 -
                                     oFileNode = oFileElement.SelectSingleNode("e2b:MessageTimestamp", oXMLNamespaceManager)
@@ -361,7 +367,10 @@ Partial Module WriteSpecificERP
         Catch ex As Exception
             Throw New valdeNia.Payment.PaymentException("Function: Write_eFaktura_b2b_Splitted" & vbCrLf & ex.Message, ex, Nothing, "", sFilenameOutInSetup)
         Finally
-
+            If Not oFile2 Is Nothing Then
+                oFile2.Close()
+                oFile2 = Nothing
+            End If
         End Try
 
         ' iFiksjon is -1 after a user cancel or an existing export file. Exceptions never reach
