@@ -80,11 +80,16 @@ Partial Module WriteSpecificERP
         sLine = sLine & PadRight(oInvoice.InvoiceNo, 25) & ";"
 
         ' 14 - MatchId
-        sLine = sLine & PadLeft(Left(oInvoice.MATCH_ID, Len(oInvoice.MATCH_ID) - 3), 15) & ";"
+        sLine = sLine & PadLeft(Left(oInvoice.MATCH_ID, Max(0, Len(oInvoice.MATCH_ID) - 3)), 15) & ";"
         ' MATCH_ID is split in two. The last three characters go right-aligned in a 9-wide field,
         ' and everything before them goes right-aligned in a 15-wide field. For example, "123456"
-        ' gives "123" and "456".
-        sLine = sLine & PadLeft(Right(oInvoice.MATCH_ID, 3), 9) & ";"
+        ' gives "123" and "456". One or two characters are zero-filled to three, as in the
+        ' customer record, so "7" gives "007"; an empty ID gives nine spaces.
+        If Len(oInvoice.MATCH_ID) > 0 Then
+            sLine = sLine & PadLeft(Right("00" & oInvoice.MATCH_ID, 3), 9) & ";"
+        Else
+            sLine = sLine & Space(9) & ";"
+        End If
 
         ' 15 - ArkivRef 
         sLine = sLine & Space(30) & ";"
@@ -551,8 +556,8 @@ Partial Module WriteSpecificERP
         '13 - MatchId
         If Not EmptyString(sMatchedInvoiceNo) Then
 
-            sLine = sLine & PadLeft(Left(sMatchedInvoiceNo, Len(sMatchedInvoiceNo) - 3), 15) & ";"
-            sLine = sLine & PadLeft(Right(sMatchedInvoiceNo, 3), 9) & ";"
+            sLine = sLine & PadLeft(Left(sMatchedInvoiceNo, Max(0, Len(sMatchedInvoiceNo) - 3)), 15) & ";"
+            sLine = sLine & PadLeft(Right("00" & sMatchedInvoiceNo, 3), 9) & ";"
         Else
             sLine = sLine & Space(15) & ";"
             sLine = sLine & Space(9) & ";"
