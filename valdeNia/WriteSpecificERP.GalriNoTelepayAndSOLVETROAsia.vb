@@ -316,7 +316,7 @@ Partial Module WriteSpecificERP
                             bReturn = False
 
                             sMyString = "Function: WriteGalriNo_PrepareAndWriteTelepayFile" & vbCrLf
-                            sMyString = "Betalers navn: " & oTelepayPayment.E_Name & vbCrLf
+                            sMyString = sMyString & "Betalers navn: " & oTelepayPayment.E_Name & vbCrLf
                             sMyString = sMyString & "Mottakers konto: " & oTelepayPayment.E_Account & vbCrLf
                             ' MON_InvoiceAmount is held in hundredths. Str always writes a point
                             ' and a leading space for positive values, so 12550 is shown as
@@ -449,7 +449,6 @@ Partial Module WriteSpecificERP
 
                         If bFound Then
 
-                            iNoOfTransactions = 0
                             bPaymentReplacedWithKID = False
                             x = 0
 
@@ -518,6 +517,7 @@ Partial Module WriteSpecificERP
                                                                     sLine = WriteVisma_Business_HeadersSOLVETRO()
                                                                     oFileW.WriteLine(sLine)
                                                                     bFirstLine = False
+                                                                    iNoOfTransactions = 0
 
                                                                 End If
                                                             End If
