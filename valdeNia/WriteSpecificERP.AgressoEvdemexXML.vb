@@ -308,7 +308,7 @@ Partial Module WriteSpecificERP
 
                     ' The bank account is left out when it is 11 characters with "9" in the fifth
                     ' position and PayType is not "I".
-                    If Not (oPayment.E_Account.Trim.Length = 11 And oPayment.E_Account.Trim.Substring(4, 1) = "9" And oPayment.PayType <> "I") Then
+                    If Not (oPayment.E_Account.Trim.Length = 11 AndAlso oPayment.E_Account.Trim.Substring(4, 1) = "9" AndAlso oPayment.PayType <> "I") Then
                         writer.WriteStartElement(prefix, "BankAccount", agrlibNS)
                         writer.WriteString(oPayment.E_Account.Trim)
                         writer.WriteEndElement()
