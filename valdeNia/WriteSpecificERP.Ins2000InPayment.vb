@@ -30,6 +30,7 @@ Partial Module WriteSpecificERP
         Dim sLastAccount As String
         Dim sNhg As String
         Dim iNoOfBatchesInFile As Double
+        Dim iNoOfBatchesTotal As Double
         Dim oFilesetup As FileSetup
         Dim oClient As Client
         Dim oaccount As Account
@@ -131,13 +132,11 @@ Partial Module WriteSpecificERP
                             bNoErrorsWhenOpeningFiles = True
                         End If
 
-                        ' These counters restart for every exported BabelFile, and the header
-                        ' totals after the loop are read from them.
+                        ' These counters restart for every exported BabelFile. The header
+                        ' totals after the loop keep running across all exported BabelFiles.
                         iNoOfBatches = 0
                         iNoOfPayments = 0
-                        iNoOfPayments_zendelor = 0
                         ' New 24.02.2010
-                        dTotalOmkostning = 0
                         dTotalAmount = 0
                         ' End New
                         iNoOfBatchesInFile = iNoOfBatchesInFile + 1
@@ -192,6 +191,7 @@ Partial Module WriteSpecificERP
                                 oXMLWriter.WriteStartElement("bankbatch")
 
                                 iNoOfBatches = iNoOfBatches + 1
+                                iNoOfBatchesTotal = iNoOfBatchesTotal + 1
 
                                 ' New 24.02.2010
                                 iNoOfPayments = 0
@@ -250,19 +250,18 @@ Partial Module WriteSpecificERP
                                         dTotalAmount = dTotalAmount + oPayment.MON_InvoiceAmount
                                     End If
 
-                                    ' This pair is written for every payment in the batch,
-                                    ' selected or not, with running values. Two selected payments
-                                    ' of 100 and 50 give transactioncount 1 with sum 100, then
-                                    ' transactioncount 2 with sum 150.
-                                    oXMLWriter.WriteStartElement("transactioncount")
-                                    oXMLWriter.WriteString(iNoOfPayments.ToString)
-                                    oXMLWriter.WriteEndElement()
-
-                                    oXMLWriter.WriteStartElement("sum")
-                                    oXMLWriter.WriteString(ConvertFromAmountToString(dTotalAmount, "", "."))
-                                    oXMLWriter.WriteEndElement()
-
                                 Next oPayment
+
+                                ' This pair is written once per batch with the totals of the
+                                ' selected payments. Two selected payments of 100 and 50 give
+                                ' transactioncount 2 with sum 150.
+                                oXMLWriter.WriteStartElement("transactioncount")
+                                oXMLWriter.WriteString(iNoOfPayments.ToString)
+                                oXMLWriter.WriteEndElement()
+
+                                oXMLWriter.WriteStartElement("sum")
+                                oXMLWriter.WriteString(ConvertFromAmountToString(dTotalAmount, "", "."))
+                                oXMLWriter.WriteEndElement()
 
                                 For Each oPayment In oBatch.Payments
                                     ' XNET 14.09.2012 - Add next IF, to check aginst sClientNo
@@ -524,7 +523,7 @@ Partial Module WriteSpecificERP
                 oChildXMLElement.InsertAfter(oXMLNewElement, oXMLNode_FirstAfter)
 
                 oXMLNewElement = oXMLDoc.CreateElement("batchcount")
-                oXMLNewElement.InnerText = iNoOfBatches.ToString
+                oXMLNewElement.InnerText = iNoOfBatchesTotal.ToString
                 oChildXMLElement.InsertAfter(oXMLNewElement, oXMLNode_FirstAfter)
 
                 oXMLNewElement = oXMLDoc.CreateElement("transactioncount")
