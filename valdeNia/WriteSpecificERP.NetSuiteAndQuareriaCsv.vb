@@ -237,6 +237,7 @@ Partial Module WriteSpecificERP
             Throw New Payment.PaymentException("Function: Write_NetSuite_csv" & vbCrLf & ex.Message, ex, oPayment, "", sFilenameOut)
 
         Finally
+            If oFile IsNot Nothing Then oFile.Close()
         End Try
 
     End Function
@@ -431,7 +432,7 @@ Partial Module WriteSpecificERP
             Throw New Payment.PaymentException("Function: Write_Quareria_csv" & vbCrLf & ex.Message, ex, oPayment, "", sFilenameOut)
 
         Finally
-
+            If oFile IsNot Nothing Then oFile.Close()
         End Try
 
     End Function
