@@ -56,11 +56,13 @@ Partial Module WriteSpecificERP
         Dim bFound As Boolean
         Dim iPelnovikID As Integer
         Dim bSeqNoTotalSet As Boolean
+        Dim lstNewlyExported As New System.Collections.Generic.List(Of Payment)
 
 
         Try
 
-            bOK = False
+            ' With no matching payment there is no file to validate, and the export stands.
+            bOK = True
 
             bFound = False
             bFoundInFile = False
@@ -482,8 +484,11 @@ Partial Module WriteSpecificERP
                                     Next oInvoice
 
                                     ' The flag is set as soon as the payment's lines are built,
-                                    ' before the file is saved or validated. It stays set if
-                                    ' validation later deletes the file.
+                                    ' before the file is saved or validated. It is cleared again
+                                    ' if validation later deletes the file.
+                                    If Not oPayment.Exported Then
+                                        lstNewlyExported.Add(oPayment)
+                                    End If
                                     oPayment.Exported = True
                                 End If
                             Next oPayment
@@ -552,6 +557,9 @@ Partial Module WriteSpecificERP
                     MsgBox(oXMLDoc.parseError.errorCode & " " & oXMLDoc.parseError.reason)
                     oFs = New Scripting.FileSystemObject
                     oFs.DeleteFile(sFilenameOut, False)
+                    For Each oNewlyExported As Payment In lstNewlyExported
+                        oNewlyExported.Exported = False
+                    Next oNewlyExported
                     bOK = False
                 Else
                     bOK = True
@@ -583,7 +591,7 @@ Partial Module WriteSpecificERP
 
         End Try
 
-        WriteAlbelio_XML = True
+        WriteAlbelio_XML = bOK
 
     End Function
 
