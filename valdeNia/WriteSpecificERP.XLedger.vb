@@ -189,6 +189,10 @@ Partial Module WriteSpecificERP
                                                             ' type, row 1 the GL account and row 6 the
                                                             ' sub-analysis. The type is compared in upper case.
                                                             aAgioAccount = bb_utils.GetQuickPostingAccounts(iDBProfileId, oClient.Client_ID, False)
+                                                            sAGIOGLAccount = ""
+                                                            sDisAGIOGLAccount = ""
+                                                            sTmpAgioAccount = ""
+                                                            sTmpDisAgioAccount = ""
                                                             'Liability account used for agio
                                                             For i = 0 To aAgioAccount.GetUpperBound(1)
                                                                 If aAgioAccount(0, i).ToUpper = "AGIO" Then
@@ -425,9 +429,11 @@ Partial Module WriteSpecificERP
                                     oBatch.VB_Profile.FileSetups((iFormat_ID)).Status = Profile.CollectionStatus.SeqNoChange
                                 Case BabelFiles.SeqnoType.PerClient
                                     ' bruker SeqNo fra clientsetup. ligger under FileSetup
-                                    sVoucherNo = sVoucherPrefix & PadLeft(Trim(Str(nSeqNoTotal)), iPadLeft, "0")
-                                    oClient.VoucherNo = sVoucherNo
-                                    oClient.Status = Profile.CollectionStatus.Changed
+                                    If Not oClient Is Nothing Then
+                                        sVoucherNo = sVoucherPrefix & PadLeft(Trim(Str(nSeqNoTotal)), iPadLeft, "0")
+                                        oClient.VoucherNo = sVoucherNo
+                                        oClient.Status = Profile.CollectionStatus.Changed
+                                    End If
                                     oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
                                     oBatch.VB_Profile.FileSetups((iFormat_ID)).Status = Profile.CollectionStatus.ChangeUnder
                                 ' Any other sequence-number type stops the export with error
@@ -539,7 +545,7 @@ Partial Module WriteSpecificERP
         If oInvoice.MON_InvoiceAmount <> CDbl(Replace(CStr(Val(oInvoice.MyField3)), ".", ",")) Then
             'If Original amount is paid in different currency from local
             nMON_DiscountOriginal = System.Math.Round(CDbl(Replace(Val(oInvoice.MyField3).ToString(), ".", ",")) * oPayment.MON_LocalExchRate, 2)
-            nMON_DiscountOriginal = nMON_DiscountOriginal * System.Math.Round(oInvoice.MON_InvoiceAmount / CDbl(Replace(CStr(Val(oInvoice.MyField3)), ".", ",")), 2)
+            nMON_DiscountOriginal = System.Math.Round(nMON_DiscountOriginal * oInvoice.MON_InvoiceAmount / CDbl(Replace(CStr(Val(oInvoice.MyField3)), ".", ",")), 2)
             sText = sText & Replace((nMON_DiscountOriginal / -100).ToString(), ",", ".") & ";" 'AmountOriginal
 
             ' The agio is the paid amount at today's rate minus the original local amount. For
