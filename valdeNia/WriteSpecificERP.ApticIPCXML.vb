@@ -672,6 +672,7 @@ Partial Module WriteSpecificERP
                                                                         Else
                                                                             sQ4Text = sQ4Text & " " & oFreetext.Text.Trim
                                                                         End If
+                                                                        iCounter = iCounter + 1
                                                                     End If
                                                                 Next oFreetext
                                                             Next oInvoiceNOTFullyMatched
@@ -687,6 +688,7 @@ Partial Module WriteSpecificERP
                                                                     Else
                                                                         sQ4Text = sQ4Text & " " & oFreetext.Text.Trim
                                                                     End If
+                                                                    iCounter = iCounter + 1
                                                                     If Format(System.DateTime.Today, "yyyyMMdd").Substring(0, 8) = "20190227" Then
                                                                         MsgBox("sQ4Text = " & sQ4Text)
                                                                     End If
@@ -818,8 +820,8 @@ Partial Module WriteSpecificERP
                                                         ' is in the omit list with its flag set to "True".
                                                         ' An empty payer account never writes the attribute.
                                                         If Not vb_Utils.EmptyString(oPayment.E_Account) Then
+                                                            sOmitThisAccount = oPayment.E_Account
                                                             If Not bOmitThisAccount Then
-                                                                sOmitThisAccount = oPayment.E_Account
                                                                 For lCounter = 0 To aOmitAccount.GetUpperBound(1)
                                                                     If aOmitAccount(2, lCounter) = "True" Then
                                                                         If aOmitAccount(0, lCounter) = oPayment.E_Account Then
@@ -961,10 +963,10 @@ Partial Module WriteSpecificERP
                                             bPaymentWritten = True
                                         End If
 
-                                        ' Every payment that reaches this point in an exported
-                                        ' batch is flagged Exported, whether or not it passed the
-                                        ' format and client test or produced any line.
-                                        oPayment.Exported = True
+                                        ' Every payment that passed the format and client test in
+                                        ' an exported batch is flagged Exported, whether or not it
+                                        ' produced any line.
+                                        If bx = True Then oPayment.Exported = True
                                         If Not vb_Utils.IsOCR(oPayment.PayCode) Then
                                             If Format(System.DateTime.Today, "yyyyMMdd").Substring(0, 8) = "20190227" Then
                                                 MsgBox("Posten er skrevet Navn: " & oPayment.E_Name)
@@ -1008,9 +1010,9 @@ Partial Module WriteSpecificERP
                 ' xsi:noNamespaceSchemaLocation, using the prefix declared on the line above.
                 oXMLElement.SetAttribute("noNamespaceSchemaLocation", sNameSpace, "http://schema.aptic.net/aptic-link-import-payments-complex.xsd")
                 ' Without BOM (Byte Order Mark)
-                Using sw As StreamWriter = New StreamWriter(sFILE_Name, False)
-                    ' StreamWriter with append False overwrites the file. Its default encoding is
-                    ' UTF-8 without a byte order mark.
+                Using sw As StreamWriter = New StreamWriter(sFILE_Name, False, System.Text.Encoding.GetEncoding("ISO-8859-1"))
+                    ' StreamWriter with append False overwrites the file. It writes ISO-8859-1,
+                    ' matching the declaration, without a byte order mark.
                     sw.Write(oXMLDocument.OuterXml)
                     sw.Close()
                 End Using
