@@ -77,11 +77,11 @@ Partial Module WriteSpecificERP
             oBook.Sheets(1).Cells(iCellCounter, 10).Value = "Amount"
             ' The number format covers rows 2 to 9999 only. Rows written past that keep the
             ' default format.
-            oBook.Sheets(1).Range("J2:J9999").NumberFormat = "0,00"
+            oBook.Sheets(1).Range("J2:J9999").NumberFormat = "0.00"
 
             oBook.Sheets(1).Cells(iCellCounter, 11).Value = "Currency"
             oBook.Sheets(1).Cells(iCellCounter, 12).Value = "CurrencyAmount"
-            oBook.Sheets(1).Range("L2:L9999").NumberFormat = "0,00"
+            oBook.Sheets(1).Range("L2:L9999").NumberFormat = "0.00"
 
             oBook.Sheets(1).Cells(iCellCounter, 13).Value = "Discount"
             oBook.Sheets(1).Cells(iCellCounter, 14).Value = "Quantity"
@@ -318,21 +318,25 @@ Partial Module WriteSpecificERP
 
             Next oBabel
 
+            oBook.SaveAs(sFilenameOut)
+
         Catch Ex As Exception
             ' oPayment is Nothing if the failure happens before the first payment is reached.
             Throw New Payment.PaymentException("Function: " & "Write_PowerOfficeGo" & vbCrLf & Ex.Message, Ex, oPayment, "", sFilenameOut)
         Finally
-            If Not oBook Is Nothing Then
-                ' Closing with True saves the workbook to sFilenameOut. Because this runs in
-                ' Finally, a partly filled sheet is also saved when an error is thrown part way
-                ' through.
-                oBook.Close(True, sFilenameOut)
-                oBook = Nothing
-            End If
-            If Not oExcel Is Nothing Then
-                oExcel.Quit()
-                oExcel = Nothing
-            End If
+            Try
+                If Not oBook Is Nothing Then
+                    ' The workbook is saved to sFilenameOut only at the end of Try, so a partly
+                    ' filled sheet is not saved when an error is thrown part way through.
+                    oBook.Close(False)
+                    oBook = Nothing
+                End If
+            Finally
+                If Not oExcel Is Nothing Then
+                    oExcel.Quit()
+                    oExcel = Nothing
+                End If
+            End Try
         End Try
 
         ' Reached only when no exception was thrown, because the Catch always rethrows.
