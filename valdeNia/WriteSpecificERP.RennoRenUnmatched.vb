@@ -487,10 +487,19 @@ Partial Module WriteSpecificERP
                                             oInvoice.MATCH_Matched = False
                                         ElseIf oInvoice.MATCH_Final = True And oInvoice.MATCH_Matched = True Then
                                             ' Matched adjustment lines are exported with their
-                                            ' MATCH_ID as freetext. The rate used is whatever the
-                                            ' last lookup left in nExchRate.
+                                            ' MATCH_ID as freetext. The rate is looked up for this
+                                            ' payment's currency and date, or 1 with no match.
                                             If oInvoice.MATCH_ID.ToUpper = "EJAVSTEMDA" Or oInvoice.MATCH_ID.ToUpper = "DIFFERENCER" Or oInvoice.MATCH_ID.ToUpper = "AVRUNDNING" Or oInvoice.MATCH_ID.ToUpper = "BANKGEBYR" Then
                                                 sFreetext = oInvoice.MATCH_ID
+                                                nExchRate = 1
+                                                For i = 0 To UBound(aExchRateArray, 2)
+                                                    If oPayment.MON_InvoiceCurrency = aExchRateArray(0, i) Then
+                                                        If oPayment.DATE_Payment = aExchRateArray(2, i) Then
+                                                            nExchRate = aExchRateArray(1, i)
+                                                            Exit For
+                                                        End If
+                                                    End If
+                                                Next i
                                                 sLine = WriteRennoRen_UnmatchedRecord(oBabelFile, oBatch, oPayment, oInvoice, oClient, sFreetext, nExchRate)
                                                 oTS.WriteLine(sLine)
                                                 oInvoice.Exported = True
