@@ -95,7 +95,7 @@ Partial Module WriteSpecificERP
                     Do While DALzenreVik_Exch.Reader_ReadRecord
                         ' The array starts with one unfilled column. The first row fills it, and
                         ' each later row appends a column. With no rows it stays unfilled, and
-                        ' every lookup keeps the rate at 1.
+                        ' no lookup finds a rate.
                         If aExchRate(0, 0) <> "" Then
                             ReDim Preserve aExchRate(2, UBound(aExchRate, 2) + 1)
                         End If
@@ -158,6 +158,7 @@ Partial Module WriteSpecificERP
                 Next oBabelFile
             End If
 
+            sLastUsedKAFAccount = Nothing
             bTransactionIsStarted = False
             'Get a connection to the database
             DALzenreVik_Pay = New DAL()
@@ -295,13 +296,17 @@ Partial Module WriteSpecificERP
                                         If oPayment.MON_InvoiceCurrency = aExchRate(0, i) Then
                                             ' A rate is used only when both the currency and the
                                             ' payment date match exactly. Otherwise nExchRate
-                                            ' stays 1 and belopp carries the unconverted amount.
+                                            ' stays 1, which is accepted only for SEK or a code
+                                            ' that is not three characters.
                                             If oPayment.DATE_Payment = aExchRate(2, i) Then
                                                 nExchRate = aExchRate(1, i)
                                                 Exit For
                                             End If
                                         End If
                                     Next i
+                                    If i > UBound(aExchRate, 2) And Len(oPayment.MON_InvoiceCurrency) = 3 And oPayment.MON_InvoiceCurrency <> "SEK" Then
+                                        Throw New Exception("Ingen valutakurs funnet for " & oPayment.MON_InvoiceCurrency & " " & oPayment.DATE_Payment)
+                                    End If
 
 
                                     ' One bank record is written per batch, from the first
@@ -413,12 +418,12 @@ Partial Module WriteSpecificERP
 
                                         Next oInvoice
                                         ' The payment counts as exported only if every one of its
-                                        ' invoices was marked exported. One invoice that is not
-                                        ' both final and matched leaves the payment unexported.
+                                        ' final invoices was marked exported. One final invoice
+                                        ' that is not matched leaves the payment unexported.
                                         oPayment.Exported = True
                                         ' at last - make sure the payment is set to exported
                                         For Each oInvoice In oPayment.Invoices
-                                            If Not oInvoice.Exported Then
+                                            If oInvoice.MATCH_Final And Not oInvoice.Exported Then
                                                 oPayment.Exported = False
                                                 Exit For
                                             End If
