@@ -37,10 +37,12 @@ Partial Module WriteSpecificERP
         Dim oaccount As valdeNia.Account
         Dim sOldI_Account As String
         Dim iCounter As Integer
+        Dim bFileExisted As Boolean
 
         Try
             '09.01.2020 - This function is totally changed
             oFs = New Scripting.FileSystemObject
+            bFileExisted = System.IO.File.Exists(sFilenameOut)
             ' The file is opened for appending and created if missing, so repeated calls add to
             ' the same file rather than replacing it.
             oFile = oFs.OpenTextFile(sFilenameOut, IOMode.ForAppending, True)
@@ -135,9 +137,10 @@ Partial Module WriteSpecificERP
 
                                     ' The result account is looked up again only when the
                                     ' payment's account differs from the last one found. If no
-                                    ' account matches, sOldResultAccount keeps its previous value
+                                    ' account matches, sOldResultAccount is left empty
                                     ' and the lookup repeats for the next payment.
                                     If Not oPayment.I_Account = sOldI_Account Then
+                                        sOldResultAccount = ""
                                         'Find new mapping
                                         ' Find ClientNo if ProfileInUse
                                         If oPayment.VB_ProfileInUse Then
@@ -337,9 +340,8 @@ Partial Module WriteSpecificERP
             oFile = Nothing
             oFs = Nothing
 
-            ' When no invoice line was written, the whole file is deleted, including anything
-            ' appended to it before this call.
-            If iCounter = 0 Then
+            ' When no invoice line was written, the file is deleted if this call created it.
+            If iCounter = 0 And Not bFileExisted Then
                 System.IO.File.Delete(sFilenameOut)
             End If
 
@@ -352,7 +354,10 @@ Partial Module WriteSpecificERP
             Throw New Payment.PaymentException("Function: Write_NavigaIncoming" & vbCrLf & ex.Message, ex, oPayment, "", sFilenameOut)
 
         Finally
-
+            If Not oFile Is Nothing Then
+                oFile.Close()
+                oFile = Nothing
+            End If
         End Try
 
     End Function
