@@ -50,6 +50,7 @@ Partial Module WriteSpecificERP
 		Dim iSeqNoTotal As Integer
         Dim bUpdateSeqNoTotal As Boolean
         Dim sOldI_Account As String
+        Dim sPaymentI_Account As String
         Dim bAccountFound As Boolean
         Dim sMessage As String
 
@@ -274,7 +275,7 @@ Partial Module WriteSpecificERP
                                     ' To minimize chances for error each payment will be assosiated with a client_no, fetched from Debitaccount
                                     If oPayment.I_Account <> sOldI_Account Then
                                         If oPayment.VB_ProfileInUse Then
-                                            sI_Account = oPayment.I_Account
+                                            sPaymentI_Account = oPayment.I_Account
 
                                             bAccountFound = False
                                             ' Find Client and Account
@@ -282,7 +283,7 @@ Partial Module WriteSpecificERP
                                                 For Each oClient In oFileSetup.Clients
                                                     For Each oaccount In oClient.Accounts
 
-                                                        If sI_Account = oaccount.Account Then
+                                                        If sPaymentI_Account = oaccount.Account Then
                                                             sGLAccount = Trim$(oaccount.GLAccount)
                                                             sOldI_Account = oPayment.I_Account
                                                             bAccountFound = True
@@ -529,13 +530,14 @@ Partial Module WriteSpecificERP
 
                 'If an error occured within validation, presents it
                 If oDomdoc.parseError.errorCode <> 0 Then
-                    ' On a validation error the message is shown and the file deleted, but the
-                    ' function still returns True.
+                    ' On a validation error the message is shown, the file deleted and an
+                    ' exception raised.
                     MsgBox(CStr(oDomdoc.parseError.errorCode) & " " & oDomdoc.parseError.reason)
                     ' Delete the XML-file, ends up as empty
                     fs = New Scripting.FileSystemObject
                     fs.DeleteFile((sFilenameOut), False)
                     bFileStart = False
+                    Throw New Exception("XML validation failed: " & CStr(oDomdoc.parseError.errorCode) & " " & oDomdoc.parseError.reason)
                 Else
                     bFileStart = True
                 End If
@@ -545,8 +547,8 @@ Partial Module WriteSpecificERP
             oPI = Nothing
 
             If bUpdateSeqNoTotal Then
-                ' This only runs when at least one file was exported. It also runs when validation
-                ' failed and the file was deleted, so the consumed sequence numbers stay used.
+                ' This only runs when at least one file was exported. It does not run when validation
+                ' failed, since that raises an exception before this point.
                 oBabelFiles.VB_Profile.FileSetups(1).SeqNoTotal = iSeqNoTotal
                 oBabelFiles.VB_Profile.Status = 2
                 oBabelFiles.VB_Profile.FileSetups(1).Status = 1
