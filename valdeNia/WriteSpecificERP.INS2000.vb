@@ -26,6 +26,7 @@ Partial Module WriteSpecificERP
         Dim bDebitThisAccount As Boolean
         Dim sReportText As String
         Dim sTmp As String
+        Dim sProfileI_Account As String
         Dim bAccountFound As Boolean
         Dim oBabelFile As BabelFile
         Dim oBatch As Batch
@@ -196,16 +197,15 @@ Partial Module WriteSpecificERP
                                             ' Ny regnskap. Denne fra profile.
                                             If oPayment.VB_ProfileInUse Then
 
-                                                ' sI_Account is ByRef and is overwritten here with
-                                                ' this payment's account. From this point the
-                                                ' filters in this call compare against it, and the
-                                                ' caller gets the changed value back.
-                                                sI_Account = oPayment.I_Account
+                                                ' This payment's account is held in a local for the
+                                                ' profile lookup, so the ByRef sI_Account filter is
+                                                ' left as the caller passed it.
+                                                sProfileI_Account = oPayment.I_Account
                                                 bAccountFound = False
                                                 For Each oFilesetup In oBabelFile.VB_Profile.FileSetups
                                                     For Each oClient In oFilesetup.Clients
                                                         For Each oaccount In oClient.Accounts
-                                                            If sI_Account = oaccount.Account Then
+                                                            If sProfileI_Account = oaccount.Account Then
                                                                 sTmp = Trim$(oaccount.GLAccount)
                                                                 ' sOldI_Account only moves on when the account is
                                                                 ' found in the profile. An account missing from the
