@@ -14,8 +14,8 @@ Partial Module WriteSpecificERP
     ''' client filter, and saves it to sFilenameOut. The root is GJENESISEXPORT for the Philippine
     ''' variant and INS2000EXPORT otherwise. Each written payment becomes one ACCOUNT element under
     ''' the root, with PAYMENT children for its invoices. sI_Account is ByRef and can be overwritten
-    ''' further down, so the caller sees the last matched account. The result is always True unless
-    ''' an exception is thrown; a failed schema check does not change it.
+    ''' further down, so the caller sees the last matched account. The result is True unless
+    ''' an exception is thrown or the schema check fails.
     ''' </summary>
     Public Function WriteINS2000_Old(ByRef oBabelFiles As BabelFiles, ByRef bMultiFiles As Boolean, ByRef sFilenameOut As String, ByRef iFormat_ID As Short, ByRef sI_Account As String, ByRef sClientNo As String, ByRef bThisIsPhilippines As Boolean) As Boolean
 
@@ -70,6 +70,7 @@ Partial Module WriteSpecificERP
         Dim bExportoBabel As Boolean
         Dim bShowPayment As Boolean
         Dim iAcc As Short
+        Dim oWrittenPayments As New System.Collections.Generic.List(Of valdeNia.Payment)
 
         Try
 
@@ -426,7 +427,7 @@ Partial Module WriteSpecificERP
                                         'Special for Philippines
                                         If bThisIsPhilippines And bRejectedFile Then
                                             oNodeTransaction = .createElement("REJECTIONCODE")
-                                            oNodeTransaction.nodeTypedValue = oInvoice.StatusCode
+                                            oNodeTransaction.nodeTypedValue = oPayment.StatusCode
                                             oNodeAccount.appendChild(oNodeTransaction)
                                             oNodeTransaction = .createElement("REJECTIONREASON")
                                             oNodeTransaction.nodeTypedValue = oPayment.StatusText
@@ -573,6 +574,7 @@ Partial Module WriteSpecificERP
                                         ' The payment is marked as exported as soon as its nodes
                                         ' are built. This happens before the file is saved and
                                         ' before the schema check.
+                                        If Not oPayment.Exported Then oWrittenPayments.Add(oPayment)
                                         oPayment.Exported = True
 
                                     End If
@@ -619,7 +621,7 @@ Partial Module WriteSpecificERP
                     ' error.
                     If Not RunTime() Then
                         ' development path
-                        If oFs.FileExists("c:\Projects\PelnoVik\ins2000export.xsd") Then
+                        If oFs.FileExists(My.Application.Info.DirectoryPath & "\ins2000export.xsd") Then
                             oMySchemacache.Add("http://www.w3.org/2001/XMLSchema", My.Application.Info.DirectoryPath & "\ins2000export.xsd")
                         Else
                             Throw New System.Exception("WriteINS2000" & vbCrLf & "Kan ikke finne filen skjemafilen for INS2000, " & vbCrLf & My.Application.Info.DirectoryPath & "\ins2000export.xsd")
@@ -645,9 +647,14 @@ Partial Module WriteSpecificERP
 
                             MsgBox(oMyDom.parseError.errorCode & " " & oMyDom.parseError.reason)
                             ' When validation fails the message is shown and the saved file is
-                            ' deleted. No exception is raised, so the function still returns True.
+                            ' deleted. No exception is raised; the payments written here are marked
+                            ' as not exported again and the function returns False.
                             oFs.DeleteFile(sFilenameOut)
                             bExportoBabel = False
+                            For Each oPayment In oWrittenPayments
+                                oPayment.Exported = False
+                            Next oPayment
+                            Return False
 
                         Else
                             bExportoBabel = True
