@@ -52,11 +52,12 @@ Partial Module WriteSpecificERP
         Dim nTotalNumberOfTransactions As Long
         Dim sLastInternationDomestic As String
         Dim sAccountProcessed As String
+        Dim sProfileAccount As String
 
 
         Try
 
-            bReturnValue = False
+            bReturnValue = True
             bFileStartWritten = False
             bBatchStartWritten = False
             bExportoBabel = True
@@ -197,13 +198,13 @@ Partial Module WriteSpecificERP
 
                                         'DETTE HAR IKKE NOE VERDI I DENNE EKSPORTEN
                                         If oPayment.VB_ProfileInUse Then
-                                            sI_Account = oPayment.I_Account
+                                            sProfileAccount = oPayment.I_Account
                                             bThisAccount = False
                                             For Each dFilesetup In oBabelFile.VB_Profile.FileSetups
                                                 For Each dClient In dFilesetup.Clients
                                                     For Each dAccount In dClient.Accounts
 
-                                                        If sI_Account = dAccount.Account Then
+                                                        If sProfileAccount = dAccount.Account Then
                                                             sGLAccount = Trim(dAccount.GLAccount)
                                                             sAccountProcessed = oPayment.I_Account
                                                             bThisAccount = True
@@ -538,7 +539,7 @@ Partial Module WriteSpecificERP
             End If
 
 
-            Return True
+            Return bReturnValue
 
         Catch ex As Exception
 
