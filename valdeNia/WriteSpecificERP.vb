@@ -136,10 +136,8 @@ Partial Module WriteSpecificERP
                                     '19.04.2002 - Endret for å forhindre at en har to runder med beløp = 0
                                     If oPayment.I_Account <> sOldAccount Then
                                         If oPayment.VB_ProfileInUse Then
-                                            ' sI_Account is ByRef, so this overwrites the caller's
-                                            ' value and also becomes the account filter for every
-                                            ' later payment, batch and file checked in this call.
-                                            sI_Account = oPayment.I_Account
+                                            ' The account lookup below uses the payment's own account,
+                                            ' so the caller's account filter stays as passed.
                                             'This is a bit to clever: We will also set the correct company
                                             bAccountFound = False
                                             For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
@@ -150,7 +148,7 @@ Partial Module WriteSpecificERP
                                                         ' matched entries after the Exit For statements; the
                                                         ' record writers, the voucher update and the backups
                                                         ' below all rely on that.
-                                                        If sI_Account = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
                                                             sFileNameOut2 = oFileSetup.FileNameOut2
                                                             sCompanyNo = oClient.CompNo
                                                             sGLAccount = Trim(oaccount.GLAccount)
@@ -280,9 +278,9 @@ Partial Module WriteSpecificERP
                                 End If
                             Next oPayment
                         End If
-                        ' This runs for every batch with a profile in use, including batches that
-                        ' wrote nothing. FileSetups is indexed by iFormat_ID.
-                        If oBatch.VB_ProfileInUse Then
+                        ' This runs for every exported batch with a profile in use. FileSetups is
+                        ' indexed by iFormat_ID.
+                        If oBatch.VB_ProfileInUse AndAlso bExportLine Then
                             ' Added 20.05.2010
                             Select Case oBatch.VB_Profile.FileSetups(iFormat_ID).SeqnoType
                                 Case BabelFiles.SeqnoType.PerFilesetup
@@ -295,7 +293,7 @@ Partial Module WriteSpecificERP
                                     ' numbers.
                                     sNewVoucherNo = sVoucherPrefix & PadLeft(Trim(Str(nSequenceNoTotal)), iVoucherNoLength, "0")
                                     ' oClient here is the client from the most recent account
-                                    ' match, not necessarily one belonging to this batch.
+                                    ' match, made for a payment exported from this batch.
                                     oClient.VoucherNo = sNewVoucherNo
                                     oClient.Status = Profile.CollectionStatus.Changed
                                     oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
