@@ -54,7 +54,7 @@ Partial Module WriteSpecificERP
 
         Try
 
-            WriteIns2000_InPayment_DELETE = False
+            WriteIns2000_InPayment_DELETE = True
             bFirstAccount = False
             bProfileInUse = False
             bWriteFile = True
@@ -567,7 +567,7 @@ Partial Module WriteSpecificERP
 
         End Try
 
-        Return True
+        Return WriteIns2000_InPayment_DELETE
 
     End Function
 
