@@ -341,7 +341,7 @@ Module WriteSwift
                                             ' reference.
                                             sFileID = Right(Trim$(oBabelFile.File_id) & Trim$(Str(lPaymentCounter)) & Left(Format(Now, "SSMMHHDDMMYY"), 16), 16)
                                         Else
-                                            sFileID = Right(Format(Now, "YYMMDDHHMMSS") & Trim$(Str(lPaymentCounter)), 16)
+                                            sFileID = Right(Format(Now, "yyMMddHHmmss") & Trim$(Str(lPaymentCounter)), 16)
                                         End If
                                         ' The account passed in is whatever the client lookup
                                         ' matched last. It is only looked up again when the debit
@@ -422,6 +422,7 @@ Module WriteSwift
                                                     eInstructionCode = InstructionCode.CORT
                                             End Select
                                         Else
+                                            eInstructionCode = InstructionCode.No_Code
                                         End If
 
                                         '32B Currency/Amount
@@ -1166,7 +1167,7 @@ Module WriteSwift
                                                             If lFreetexts = 1 Then
                                                                 oFile.WriteLine(":70:" & Left$(sNarrative, 35))
                                                             ElseIf lFreetexts = 4 Then
-                                                                oFile.WriteLine(Left$(sNarrative, 3))
+                                                                oFile.WriteLine(Left$(sNarrative, 35))
                                                             Else
                                                                 oFile.WriteLine(Left$(sNarrative, 35))
                                                             End If
@@ -1233,7 +1234,7 @@ Module WriteSwift
                                                     sLine1 = sLine1 & sAmount
                                                     oFile.WriteLine(sLine1)
 
-                                                    If Not oPayment.Cheque Then
+                                                    If Not (oPayment.Cheque > 0) Then
                                                         If Not oPayment.BANK_BranchType = BabelFiles.BankBranchType.SortCode And oPayment.BANK_BranchType <> 0 Then
                                                             Err.Raise(1000, "WriteMT101File", "Wrong branchtype stated for a domestic Britsh payment. A sort code is mandatory." & vbCrLf & vbCrLf & sErrFixedText)
                                                         Else
@@ -1828,6 +1829,7 @@ Module WriteSwift
 
         Dim bPayment940 As Boolean = False
         Dim nSumTransferAmount As Double = 0
+        Dim oLastBatch As Batch = Nothing
         Dim bGlobalOnline As Boolean = True
 
         Try
@@ -2013,7 +2015,7 @@ Module WriteSwift
                                         End If
                                         sLine = sLine & Mid$(oBatch.DATE_BalanceIN, 3)
                                         sLine = sLine & sICurrCode
-                                        sText = SWIFTConvertToCorrectAmount(oBatch.MON_BalanceIN)
+                                        sText = SWIFTConvertToCorrectAmount(System.Math.Abs(oBatch.MON_BalanceIN))
                                         sLine = sLine & sText
                                         oFile.WriteLine(sLine)
                                         bMT940FirstLineWritten = True
@@ -2123,6 +2125,7 @@ Module WriteSwift
 
 
                                     oPayment.Exported = True
+                                    oLastBatch = oBatch
                                 End If
                             Next oPayment
                         End If
@@ -2131,6 +2134,9 @@ Module WriteSwift
             Next oBabelFile
 
 
+            If Not oLastBatch Is Nothing Then
+                oBatch = oLastBatch
+            End If
             ' For these two sSpecial values the closing balance is replaced with the sum of all
             ' invoices written, instead of the batch's own value.
             If sSpecial = "TELDAFEN_RETUR" Or sSpecial = "TELDAFEN_OCR" Then
@@ -2155,7 +2161,7 @@ Module WriteSwift
             End If
             sLine = sLine & Mid$(oBatch.DATE_BalanceOUT, 3)
             sLine = sLine & sICurrCode
-            sText = SWIFTConvertToCorrectAmount(oBatch.MON_BalanceOUT)
+            sText = SWIFTConvertToCorrectAmount(System.Math.Abs(oBatch.MON_BalanceOUT))
             sLine = sLine & sText
             oFile.WriteLine(sLine)
 
@@ -2176,7 +2182,7 @@ Module WriteSwift
             End If
             sLine = sLine & Mid$(oBatch.DATE_BalanceOUT, 3)
             sLine = sLine & sICurrCode
-            sText = SWIFTConvertToCorrectAmount(oBatch.MON_BalanceOUT)
+            sText = SWIFTConvertToCorrectAmount(System.Math.Abs(oBatch.MON_BalanceOUT))
             sLine = sLine & sText
             oFile.WriteLine(sLine)
 
