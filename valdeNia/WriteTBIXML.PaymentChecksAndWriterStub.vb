@@ -414,10 +414,9 @@ Module WriteTBIXML
                     ' Be aware that there can be freetexts alone with a zeroinvoice:
                     For Each oFreeText In oInvoice.Freetexts
                         ' ReDim arrFreeText and add text;
-                        If oFreeText.Index > 1 Then
-                            ' Freetext Index n is stored in slot n-1, so this assumes 1-based
-                            ' sequential indexes.
-                            ReDim Preserve arrFreeText(oFreeText.Index - 1)
+                        If UBound(arrFreeText, 1) > 0 Or arrFreeText(0) <> "" Then
+                            ' Each text is appended after those already collected.
+                            ReDim Preserve arrFreeText(UBound(arrFreeText, 1) + 1)
                         End If
                         arrFreeText(UBound(arrFreeText, 1)) = oFreeText.Text
                     Next
