@@ -44,7 +44,7 @@ Module WriteTelepay
         Dim nPaymentIndex As Double
         Dim bNewBatch As Boolean, bNewPayment As Boolean, bFileOpenedNow As Boolean
         Dim bContinue As Boolean, bBatchContinue As Boolean, bAccountsOK As Boolean, bNewFileSetup As Boolean
-        Dim bReturnMass As Boolean, bUseSpecial As Boolean, bNewClient As Boolean
+        Dim bReturnMass As Boolean, bUseSpecial As Boolean, bNewClient As Boolean, bSwiftFound As Boolean
         Dim nClientIndex As Double
         Dim sI_Swift As String = "", sSwift As String
         Dim bMassPayInOwnAccount As Boolean, bMassFound As Boolean, bFirstRecordFound As Boolean, bMassRefFound As Boolean
@@ -95,6 +95,7 @@ Module WriteTelepay
                     For Each oBatch In oBabel.Batches
                         If oBatch.Payments.Count > 0 Then
 
+                            bBatchContinue = False
                             If oBatch.BatchContainsPaymentsAccordingToQualifiers(iFormat_ID, bMultiFiles, sClientNo, nPaymentIndex, True, sOwnRef) Then
                                 ' Seems that the files was a mix, where both ECS and Telepay where within the same file.
                                 ' For now I will only skip batches, not import the mixed batches
@@ -143,12 +144,9 @@ Module WriteTelepay
                                             bNewFileSetup = False
                                         End If
                                     Else
-                                        If bNewBatch Then
-                                            bNewFileSetup = True
-                                        Else
-                                            ' reset bNewFileSetup from last batch
-                                            bNewFileSetup = False
-                                        End If
+                                        ' without a profile every batch writes its own 99,
+                                        ' so it also opens its own 00
+                                        bNewFileSetup = True
                                     End If
                                 End If
 
@@ -243,9 +241,11 @@ Module WriteTelepay
                                 Else
                                     ' Without a profile, numbering starts at nSequenceNumberStart
                                     ' + 1 and wraps after 9999 in the same way.
-                                    nSequenceNoTotal = nSequenceNumberStart + 1
-                                    If nSequenceNoTotal > 9999 Then '11.01.2018 - changed from 999
-                                        nSequenceNoTotal = 0
+                                    If bNewBatch Then
+                                        nSequenceNoTotal = nSequenceNumberStart + 1
+                                        If nSequenceNoTotal > 9999 Then '11.01.2018 - changed from 999
+                                            nSequenceNoTotal = 0
+                                        End If
                                     End If
                                     bUseSpecial = True
                                 End If
@@ -356,15 +356,16 @@ Module WriteTelepay
                                     ' changes.
                                     If sSpecial = "SEB" And bThisIsTBIO Then
                                         If sSwift <> oPayment.I_Account Then
+                                            bSwiftFound = False
                                             For Each oClient In oBatch.VB_Profile.FileSetups(iFormat_ID).Clients
                                                 For Each oaccount In oClient.Accounts
                                                     If oaccount.Account = oPayment.I_Account Then
                                                         sI_Swift = oaccount.SWIFTAddress
-                                                        bNewClient = True
+                                                        bSwiftFound = True
                                                         Exit For
                                                     End If
                                                 Next oaccount
-                                                If bNewClient Then
+                                                If bSwiftFound Then
                                                     sSwift = oPayment.I_Account
                                                     Exit For
                                                 End If
@@ -438,6 +439,7 @@ Module WriteTelepay
                                                     nMassTransferredAmount = 0
                                                     sMassOwnRef = oPayment.Payment_ID
                                                     bMassFound = True
+                                                    bMassRefFound = False
                                                     iSerialNo = 0
                                                     ' Looks ahead in the batch from position nInvCount.
                                                     ' It adds up MON_TransferredAmount of every invoice
@@ -475,9 +477,9 @@ Module WriteTelepay
                                                                 'Summing amount per invoice
                                                                 For Each oMassInvoice In oMassPayment.Invoices
                                                                     nMassTransferredAmount = nMassTransferredAmount + oMassInvoice.MON_TransferredAmount
-                                                                    nInvCount = nInvCount + 1
                                                                 Next oMassInvoice
                                                             End If
+                                                            nInvCount = nInvCount + 1
                                                         Else
                                                             Exit Do
                                                         End If
@@ -637,10 +639,12 @@ Module WriteTelepay
                                             Case BabelFiles.SeqnoType.PerClient
                                                 ' Per client, the stored value is always one below
                                                 ' the running number.
-                                                oBatch.VB_Profile.FileSetups(iFormat_ID).Clients(nClientIndex).SeqNoTotal = nSequenceNoTotal - 1
-                                                oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder 'Changes
-                                                oBatch.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.ChangeUnder 'Changes
-                                                oBatch.VB_Profile.FileSetups(iFormat_ID).Clients(nClientIndex).Status = Profile.CollectionStatus.SeqNoChange  'Changes
+                                                If bNewClient Then
+                                                    oBatch.VB_Profile.FileSetups(iFormat_ID).Clients(nClientIndex).SeqNoTotal = nSequenceNoTotal - 1
+                                                    oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder 'Changes
+                                                    oBatch.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.ChangeUnder 'Changes
+                                                    oBatch.VB_Profile.FileSetups(iFormat_ID).Clients(nClientIndex).Status = Profile.CollectionStatus.SeqNoChange  'Changes
+                                                End If
                                         End Select
                                     End If
                                 End If
@@ -663,7 +667,7 @@ Module WriteTelepay
                 If oBabelFiles.Count > 0 Then
                     If oBabelFiles(1).VB_ProfileInUse Then
                         If oBabelFiles(1).VB_Profile.FileSetups(iFormat_ID).FromAccountingSystem = False Then
-                            If oBabelFiles(1).VB_Profile.FileSetups(iFormat_ID).SeqnoType = BabelFiles.SeqnoType.PerClient Then
+                            If oBabelFiles(1).VB_Profile.FileSetups(iFormat_ID).SeqnoType = BabelFiles.SeqnoType.PerClient And bNewClient Then
                                 oBabelFiles(1).VB_Profile.FileSetups(iFormat_ID).Clients(nClientIndex).SeqNoTotal = nSequenceNoTotal - 1
                                 oBabelFiles(1).VB_Profile.Status = Profile.CollectionStatus.ChangeUnder 'Changes
                                 oBabelFiles(1).VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.ChangeUnder 'Changes
@@ -797,6 +801,8 @@ Module WriteTelepay
 
         If Len(oPayment.MON_InvoiceCurrency) = 3 Then
             sTxt = sTxt & oPayment.MON_InvoiceCurrency
+        Else
+            sTxt = sTxt & Space(3)
         End If
 
         ' Charges abroad and at home are each OUR when the payer bears them, and BEN otherwise.
@@ -1043,6 +1049,7 @@ Module WriteTelepay
         sTxt = sTxt & PadRight(oPayment.Payment_ID, 6, " ")
         sTxt = sTxt & PadRight(oPayment.E_Account, 35, " ")
         If oPayment.E_Name = vbNullString Then
+            sTxt = sTxt & Space(35)
         Else
             sTxt = sTxt & PadRight(oPayment.E_Name, 35, " ")
         End If
@@ -1279,9 +1286,9 @@ Module WriteTelepay
             If bFileFromBank Then
                 ' A cancelled payment's header status is forced to 02 for files from the bank and
                 ' to 00 otherwise, whatever the payment's own status.
-                sTxt = Left(sTxt, 3) & "02" & Mid(sTxt, 7) 'Changed from "00"
+                sTxt = Left(sTxt, 3) & "02" & Mid(sTxt, 6) 'Changed from "00"
             Else
-                sTxt = Left(sTxt, 3) & "00" & Mid(sTxt, 7)
+                sTxt = Left(sTxt, 3) & "00" & Mid(sTxt, 6)
             End If
         Else
             sTxt = sTxt & Space(1)
