@@ -711,6 +711,8 @@ Module WriteTelepay2
                                                                         End If
                                                                         If sOwnRefBbseg3 = sOwnRef Then
                                                                             bLastbatch = True
+                                                                        Else
+                                                                            bLastbatch = False
                                                                         End If
                                                                     Else
                                                                         Exit Do
@@ -736,6 +738,9 @@ Module WriteTelepay2
                                                                         Exit For
                                                                     End If
                                                                 Next oMassInvoice
+                                                            End If
+                                                            If Not bLastbatch Or oMassPayment.Invoices.Count = 0 Then
+                                                                iPaymentNo = iPaymentNo + 1
                                                             End If
                                                         Else
                                                             Exit Do
@@ -947,7 +952,6 @@ Module WriteTelepay2
 
                                                 If bPrematureEndOfBatch Then
                                                     oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = nSequenceNoTotal
-                                                    ApplicationHeader(False, "-1")
                                                 Else
                                                     oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = nSequenceNoTotal - 1
                                                     If sSpecial = "TALVOVIK" Then
@@ -972,7 +976,7 @@ Module WriteTelepay2
                             ' WriteLine leaves the counter one past the last record. Stepping it
                             ' back stores the last number used, and the next batch reads that
                             ' number and adds one.
-                            If bVismaIntegrator Then
+                            If bVismaIntegrator And bBatchOK Then
                                 nSequenceNoTotal = nSequenceNoTotal - 1
                                 Visma_SaveSequenceNumber(oExternalUpdateConnection, oExternalReadConnection, oBatch.I_EnterpriseNo, oBatch.I_Branch, nSequenceNoTotal, oBabelFile.Visma_ProfileID, "PelnoVik_" & oBabelFile.Visma_SystemDatabase, oBabelFile.Visma_User)
                             End If
@@ -1005,7 +1009,7 @@ Module WriteTelepay2
             nSequenceNumberEnd = nSequenceNoTotal
 
             If Not bVismaIntegrator And Not bb_utils.IsThisZENMETROIntegrator() Then ' If from VismaIntegrator, can be several BabelFiles in one exportcycle
-                If Left(sSpecial, 5) <> "SOLVETRO_" Then
+                If Left(sSpecial, 9) <> "SOLVETRO_" Then
                     If Not bFileStarted Then
                         If Not oFile Is Nothing Then
                             ' The stream is closed before DeleteFile, so the file is no longer
@@ -1269,7 +1273,7 @@ Module WriteTelepay2
                     Case "FAX"
                         sLine = sLine & "FAX " & PadRight(oPayment.NOTI_NotificationIdent, 26, " ")
                     Case "OTHER"
-                        sLine = sLine & "OTHER " & PadRight(oPayment.NOTI_NotificationIdent, 26, " ")
+                        sLine = sLine & "OTHER " & PadRight(oPayment.NOTI_NotificationIdent, 24, " ")
                     Case Else
                         sLine = sLine & PadRight(oPayment.NOTI_NotificationMessageToBank, 30, " ")
 
@@ -1783,6 +1787,8 @@ Module WriteTelepay2
                 Else
                     sLine = sLine & "9999"
                 End If
+            Else
+                sLine = sLine & "9999"
             End If
         Else
             sLine = sLine & PadRight(oPayment.E_Zip, 4, " ")
