@@ -385,7 +385,7 @@ Module WriteTelepayPlus
                                     ' batch. The value compared against means no date.
                                     sTransDate = Right(oBatch.DATE_Production, 4)
                                 Else
-                                    sTransDate = Format(Now, "MMDD")
+                                    sTransDate = Format(Now, "MMdd")
                                 End If
                                 bWriteAllInvoices = True
                                 If bNewBatch Then
@@ -607,6 +607,7 @@ Module WriteTelepayPlus
                                                             ' total therefore covers only adjacent payments
                                                             ' beginning where the previous run stopped.
                                                             Do While bContinue
+                                                                bMassPaymentFound = False
                                                                 If Not (lCounter > oBatch.Payments.Count) Then
                                                                     oPaymentMass = oBatch.Payments.Item(lCounter)
                                                                     If oPaymentMass.VB_FilenameOut_ID = iFormat_ID And (oPaymentMass.PayType = "S" Or oPaymentMass.PayType = "M") Then
@@ -1017,7 +1018,7 @@ Module WriteTelepayPlus
             ' date is used.
             sLine = sLine & VB.Right(oBatch.DATE_Production, 4) 'Month and Day
         Else
-            sLine = sLine & VB.Format(Now(), "MMDD")
+            sLine = sLine & VB.Format(Now(), "MMdd")
         End If
 
         'Reserved (10)
@@ -1186,7 +1187,7 @@ Module WriteTelepayPlus
                         sLine = sLine & "FAX " & PadRight(oPayment.NOTI_NotificationIdent, 26, " ")
 
                     Case "OTHER"
-                        sLine = sLine & "OTHER " & PadRight(oPayment.NOTI_NotificationIdent, 26, " ")
+                        sLine = sLine & "OTHER " & PadRight(oPayment.NOTI_NotificationIdent, 24, " ")
 
                     Case Else
                         sLine = sLine & PadRight(oPayment.NOTI_NotificationMessageToBank, 30, " ")
@@ -2901,7 +2902,7 @@ Module WriteTelepayPlus
         If oBatch.DATE_Production <> "19900101" Then
             sLine = sLine & VB.Right(oBatch.DATE_Production, 4)
         Else
-            sLine = sLine & VB.Format(Now(), "MMDD")
+            sLine = sLine & VB.Format(Now(), "MMdd")
         End If
 
         'Not used (4)
@@ -3026,7 +3027,7 @@ Module WriteTelepayPlus
             ' when it is blank, today's MMDD is used.
             If Trim(sTransDate) = vbNullString Then
                 'If no batch created or date missing
-                ApplicationHeader = ApplicationHeader & Format(Now, "MMDD")
+                ApplicationHeader = ApplicationHeader & Format(Now, "MMdd")
             Else
                 ApplicationHeader = ApplicationHeader & sTransDate
             End If
@@ -3119,7 +3120,7 @@ Module WriteTelepayPlus
             End If
         ElseIf IsOCR(oPayment.PayCode) Or oPayment.Structured Then
             ' Structured payments
-            If oPayment.BANK_CountryCode = "SE" Or oPayment.BANK_CountryCode = "FI" Then
+            If oPayment.BANK_CountryCode = "SE" Then
                 iMaxNumberOfBBRecs = 1
             ElseIf oPayment.BANK_CountryCode = "NO" Then
                 iMaxNumberOfBBRecs = 1
