@@ -283,23 +283,26 @@ Module WriteTotalIn
                                             sLine = WriteTotalIn_FreetextPost(Left(sFreetext, 35), Mid(sFreetext, 36, 35))
                                             oTStream.WriteLine(sLine)
 
-                                        End If
-                                        If Not EmptyString(oPayment.E_Name) Then
-                                            sFreetext = oPayment.E_Name
-                                            If sFreetext.Length > 35 Then
-                                                sFreetext = sFreetext.Substring(0, 35)
+                                            ' Each 20 or 25 record is read back as a payment of its own, so its name and
+                                            ' address records follow it.
+                                            If Not EmptyString(oPayment.E_Name) Then
+                                                sFreetext = oPayment.E_Name
+                                                If sFreetext.Length > 35 Then
+                                                    sFreetext = sFreetext.Substring(0, 35)
+                                                End If
+                                                sLine = WriteTotalIn_NamnPost(sFreetext)
+                                                oTStream.WriteLine(sLine)
                                             End If
-                                            sLine = WriteTotalIn_NamnPost(sFreetext)
-                                            oTStream.WriteLine(sLine)
-                                        End If
 
-                                        ' Address
-                                        If Not EmptyString(oPayment.E_City) Then
-                                            sLine = WriteTotalIn_AddressPost2(oPayment.E_Zip, oPayment.E_City, oPayment.E_CountryCode)
-                                            oTStream.WriteLine(sLine)
-                                        ElseIf Not EmptyString(oPayment.E_Adr1) Or Not EmptyString(oPayment.E_Adr2) Then
-                                            sLine = WriteTotalIn_AddressPost1(oPayment.E_Adr1, oPayment.E_Adr2)
-                                            oTStream.WriteLine(sLine)
+                                            ' Address
+                                            If Not EmptyString(oPayment.E_City) Then
+                                                sLine = WriteTotalIn_AddressPost2(oPayment.E_Zip, oPayment.E_City, oPayment.E_CountryCode)
+                                                oTStream.WriteLine(sLine)
+                                            ElseIf Not EmptyString(oPayment.E_Adr1) Or Not EmptyString(oPayment.E_Adr2) Then
+                                                sLine = WriteTotalIn_AddressPost1(oPayment.E_Adr1, oPayment.E_Adr2)
+                                                oTStream.WriteLine(sLine)
+                                            End If
+
                                         End If
 
                                         oInvoice.Exported = True
