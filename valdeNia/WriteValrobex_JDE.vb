@@ -479,10 +479,9 @@ Module WriteValrobex_JDE
 
         Catch e As System.Exception
 
-            ' Exceptions end the run without being passed on. Lines already written stay in the
-            ' file and their payments stay Exported. True is returned here and again after
-            ' Finally, so the result is True either way.
-            WriteValrobexJDE_S12GL = True
+            ' Exceptions are passed on as PaymentException. Lines already written stay in the
+            ' file and their payments stay Exported.
+            Throw New Payment.PaymentException("Function: WriteValrobexJDE_S12GL" & vbNewLine & e.Message, e, oPayment, "", sFilenameOut)
 
         Finally
             If Not oTsR Is Nothing Then
@@ -658,14 +657,14 @@ Module WriteValrobex_JDE
 
         Catch e As System.Exception
 
-            ' Exceptions are not passed on and True is returned in every case. Records and
+            ' Exceptions are passed on as PaymentException after the file is closed. Records and
             ' Exported flags set before the failure remain.
             If Not oTsR Is Nothing Then
                 oTsR.Close()
                 oTsR = Nothing
             End If
 
-            WriteValrobexJDE_Basware_SUGL = True
+            Throw New Payment.PaymentException("Function: WriteValrobexJDE_Basware_SUGL" & vbNewLine & e.Message, e, oPayment, "", sFilenameOut)
 
         Finally
             If Not oFile Is Nothing Then
@@ -1198,9 +1197,8 @@ Module WriteValrobex_JDE
 
         Catch e As System.Exception
 
-            ' As in the other fixed-width writers, the exception is swallowed and True is
-            ' returned.
-            WriteValrobexJDE_Filenet_Address = True
+            ' The exception is passed on as PaymentException.
+            Throw New Payment.PaymentException("Function: WriteValrobexJDE_Filenet_Address" & vbNewLine & e.Message, e, oPayment, "", sFilenameOut)
 
         Finally
             If Not oTsR Is Nothing Then
@@ -1400,6 +1398,7 @@ Module WriteValrobex_JDE
                     lastMergeReferanse = ""
                     For Each oBatch In oMyFile.Batches
                         nTotalAmount = 0
+                        lTransNo = 0
                         ' Each run of MergeThis payments with the same MergeCriteria collapses
                         ' into the last payment of the run. Every member is marked Exported and
                         ' added to the running total. When the criteria change, the total goes
@@ -2070,6 +2069,13 @@ Module WriteValrobex_JDE
                                                 ' Amounts are read as hundredths: 0 gives "0.00", 5
                                                 ' gives "0.05", 12345 gives "123.45". An SU amount
                                                 ' of 12345 gives "-123.45".
+                                                If Len(sXTMP) < 4 Then
+                                                    If sXTMP.IndexOf("-") > -1 Then
+                                                        sXTMP = "-" & PadLeft(Mid(sXTMP, 2), 3, "0")
+                                                    Else
+                                                        sXTMP = PadLeft(sXTMP, 3, "0")
+                                                    End If
+                                                End If
                                                 If sXTMP = "0" Then
                                                     sLine = sLine & "0.00" & ";"
                                                 ElseIf Len(sXTMP) = 1 Then
