@@ -53,6 +53,7 @@ Module WriteValvoro_DK
         Dim sBelop As String
         Dim sDato As String
         Dim sFreeText As String
+        Dim sRefOwn As String
         Dim i As Short
         Dim iFreetextCounter As Short
 
@@ -134,7 +135,7 @@ Module WriteValvoro_DK
                                         sTegnkode = Trim$(oPayment.I_Account)
                                         sAvsendernr = Trim$(oPayment.E_Account)
                                         sSpName = Trim$(Left$(oPayment.E_Name, 35))
-                                        sOwnRef = Trim$(Left$(oPayment.REF_Own, 20))
+                                        sRefOwn = Trim$(Left$(oPayment.REF_Own, 20))
 
                                         ' 28.08.2019 - Ny swiftkode
                                         For i = 1 To oPayment.Invoices.Count
@@ -221,7 +222,7 @@ Module WriteValvoro_DK
                                             sLine = sLine & """" & sTegnkode & ""","
 
                                             ' intern reference
-                                            sLine = sLine & """" & sOwnRef & ""","
+                                            sLine = sLine & """" & sRefOwn & ""","
 
                                             ' avsendernr
                                             '01.06.2016 - for fellesinnbetaling skal det stå "FI  " før avsendernr
@@ -327,7 +328,7 @@ Module WriteValvoro_DK
                                         sTegnkode = Trim$(oPayment.I_Account)
                                         sAvsendernr = Trim$(oPayment.E_Account)
                                         sSpName = Trim$(Left$(oPayment.E_Name, 35))
-                                        sOwnRef = Trim$(Left$(oPayment.REF_Own, 20))
+                                        sRefOwn = Trim$(Left$(oPayment.REF_Own, 20))
 
                                         lBeloep = 0
                                         For Each oInvoice In oPayment.Invoices
@@ -340,7 +341,7 @@ Module WriteValvoro_DK
                                         'Tegnekonto
                                         sLine = sLine & """" & sTegnkode & ""","
                                         'Transaksjonsreferanse
-                                        sLine = sLine & """" & sOwnRef & ""","
+                                        sLine = sLine & """" & sRefOwn & ""","
                                         'Mottakers konto
                                         sLine = sLine & """" & sAvsendernr & ""","
                                         'Mottakers navn
@@ -455,7 +456,7 @@ Module WriteValvoro_DK
                                         sLine = sLine & """" & Left$(sFreeText, 35) & ""","
                                         sLine = sLine & """" & Mid$(sFreeText, 36, 35) & ""","
                                         sLine = sLine & """" & Mid$(sFreeText, 71, 35) & ""","
-                                        sLine = sLine & """" & Mid$(sFreeText, 105, 35) & ""","
+                                        sLine = sLine & """" & Mid$(sFreeText, 106, 35) & ""","
 
                                         sLine = sLine & """""" & ","
 
@@ -1270,7 +1271,11 @@ Module WriteValvoro_DK
                                                         ' ValidateFI fills sFIKode and sFIRef from sTmp. The
                                                         ' code it returns picks the :59: prefix and the
                                                         ' remittance below.
-                                                        If Not ValidateFI(sTmp, sFIKode, sFIRef, sFIKreditor, BabelFiles.FileType.HB_GlobalOnline_MT101, sErrorString, True) Then
+                                                        ' The reference holds no kreditor number (that is E_Account), so a known type fails the
+                                                        ' length test and is still written. An unknown type would leave out :59:.
+                                                        If Not ValidateFI(sTmp, sFIKode, sFIRef, sFIKreditor, BabelFiles.FileType.HB_GlobalOnline_MT101, sErrorString, True) And EmptyString(sFIKode) Then
+                                                            Err.Raise(1000, "WriteHBGlobalOnline_MT101File", sErrorString _
+                                                                & vbCrLf & vbCrLf & "Reference:" & sTmp & vbCrLf & sMessage)
                                                         End If
 
                                                         ' Codes 01 and 73 send free text; 04, 15, 71 and 75
@@ -1680,7 +1685,7 @@ Module WriteValvoro_DK
                                                         If iCounter = 1 Then
                                                             oFile.WriteLine(":70:" & Left$(sString, 35))
                                                         ElseIf iCounter = 4 Then
-                                                            oFile.WriteLine(Left$(sString, 3))
+                                                            oFile.WriteLine(Left$(sString, 35))
                                                         Else
                                                             oFile.WriteLine(Left$(sString, 35))
                                                         End If
