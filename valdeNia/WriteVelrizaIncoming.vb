@@ -197,9 +197,13 @@ Module WriteVelrizaIncoming
 
             ' Pad trailing zeros at end
             If InStr(1, sFraction, ",") > 0 Then
-                ' Pads to six decimals: for "0,5" the length is 3 and the comma is at 2, so 3 - 2
-                ' - 6 = -5, and five zeros give "0,500000".
-                i = System.Math.Abs(Len(sFraction) - InStr(1, sFraction, ",") - 6)
+                ' Pads or cuts to six decimals: for "0,5" the length is 3 and the comma is at 2, so
+                ' 6 - (3 - 2) = 5, and five zeros give "0,500000".
+                i = 6 - (Len(sFraction) - InStr(1, sFraction, ","))
+                If i < 0 Then
+                    sFraction = Left(sFraction, InStr(1, sFraction, ",") + 6)
+                    i = 0
+                End If
             Else
                 sFraction = sFraction & "."
                 i = 6
@@ -788,6 +792,7 @@ Module WriteVelrizaIncoming
         Else
             sLine = sLine & "0"
         End If
+        ' PadLeft trims its input, so the blank that Str puts first never reaches the field.
         sLine = sLine & PadLeft(Str(System.Math.Abs(oInvoice.MON_TransferredAmount)), 13, "0")
 
         ' Transaction code
@@ -813,6 +818,7 @@ Module WriteVelrizaIncoming
         Dim sLine As String
 
         sLine = "9"
+        ' PadLeft trims its input, so the blank that Str puts first never reaches the fields.
         sLine = sLine & PadLeft(Str(nFileNoTransactions), 6, "0")
         sLine = sLine & PadLeft(Str(nFileSumAmount), 11, "0")
         sLine = sLine & "000000" ' sum credit
@@ -929,10 +935,8 @@ Module WriteVelrizaIncoming
                                         ' code is passed.
                                         oNewInvoice.MyField = oInvoice.MyField & "-" & Trim(Str(iAdjustmentType))
                                         oNewInvoice.VB_Profile = oPayment.VB_Profile
-                                        If iAdjustmentType = 5017 Then
-                                            ' To be able to find the records later, we insert "random" chars in VATCode;
-                                            oNewInvoice.MATCH_VATCode = "ABCDEF" & Trim(Str(iAdjustmentCounter))
-                                        End If
+                                        ' To be able to find the records later, we insert "random" chars in VATCode;
+                                        oNewInvoice.MATCH_VATCode = "ABCDEF" & Trim(Str(iAdjustmentCounter))
                                     End If
                                 End If
                                 If IsEqualAmount(nChargesToAllocate, 0) Then
