@@ -173,6 +173,7 @@ Module WriteWachovia_820
 
                                         Else
 
+                                            iNoOfTransactions = iNoOfTransactions + 1
                                             sLine = Write_BPR(oBatch, oPayment)
                                             oFile.Write(sLine)
                                             sLine = Write_TRN(oPayment)
@@ -217,8 +218,10 @@ Module WriteWachovia_820
 
             Next oBabelFile
 
-            sLine = Write_IEA(nSequenceNumberEnd)
-            oFile.Write(sLine)
+            If bFileStartWritten Then
+                sLine = Write_IEA(nSequenceNumberEnd)
+                oFile.Write(sLine)
+            End If
 
             Return True
 
@@ -253,7 +256,7 @@ Module WriteWachovia_820
         Write_ISA = Write_ISA & "00|"
         Write_ISA = Write_ISA & Space(10) & "|"
         Write_ISA = Write_ISA & "17|"
-        Write_ISA = Write_ISA & "02600005610|"
+        Write_ISA = Write_ISA & PadRight("02600005610", 15, " ") & "|"
         Write_ISA = Write_ISA & "01|"
         ' The sender ID is padded to 15 characters because ISA fields are fixed width.
         Write_ISA = Write_ISA & PadRight(Trim(oBabelFile.VB_Profile.AdditionalNo), 15, " ") & "|"
@@ -261,7 +264,7 @@ Module WriteWachovia_820
         Write_ISA = Write_ISA & Format(Now, "HHmm") & "|"
         Write_ISA = Write_ISA & "U|"
         Write_ISA = Write_ISA & "00401|"
-        Write_ISA = Write_ISA & LTrim(Str(nSequenceNumberStart)) & "|"
+        Write_ISA = Write_ISA & Right("000000000" & LTrim(Str(nSequenceNumberStart)), 9) & "|"
         Write_ISA = Write_ISA & "0|"
         Write_ISA = Write_ISA & "P|"
         Write_ISA = Write_ISA & ">|"
@@ -273,13 +276,14 @@ Module WriteWachovia_820
 
         iGroupControlNumber = iGroupControlNumber + 1
         iNoOfFunctionalGroups = iNoOfFunctionalGroups + 1
+        iNoOfTransactions = 0
 
         Write_GS = "GS|RA|"
         Write_GS = Write_GS & "026006510|"
         Write_GS = Write_GS & PadRight(Trim(oBabelFile.VB_Profile.AdditionalNo), 15, " ") & "|"
-        Write_GS = Write_GS & Format(Now, "yyMMdd") & "|"
+        Write_GS = Write_GS & Format(Now, "yyyyMMdd") & "|"
         Write_GS = Write_GS & Format(Now, "HHmm") & "|"
-        Write_GS = Write_GS & LTrim(Str(nSequenceNumberStart)) & "|"
+        Write_GS = Write_GS & LTrim(Str(iGroupControlNumber)) & "|"
         Write_GS = Write_GS & "X|"
         Write_GS = Write_GS & "004010"
         Write_GS = Write_GS & sSegmentSeparator
@@ -346,7 +350,7 @@ Module WriteWachovia_820
 
         Write_IEA = "IEA|"
         Write_IEA = Write_IEA & LTrim(Str(iNoOfFunctionalGroups)) & "|"
-        Write_IEA = Write_IEA & LTrim(Str(nSequenceNumberStart)) & "|"
+        Write_IEA = Write_IEA & Right("000000000" & LTrim(Str(nSequenceNumberStart)), 9) & "|"
         Write_IEA = Write_IEA & sSegmentSeparator
 
 
