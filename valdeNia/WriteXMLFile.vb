@@ -139,7 +139,7 @@ Module WriteXMLFile
 
             oXmlDeclaration = oXmlDocument.CreateXmlDeclaration("1.0", "UTF-8", "yes")
             ' Hvorfor har vi med denne overskriften for Invoice og ikke Paymentfile ???
-            oXMLElement = oXmlDocument.CreateElement("n1:Message", "urn:oasis:names:specification:ubl:schema:xsd:Invoice-2")
+            oXMLElement = oXmlDocument.CreateElement("n1:Message", sAppHdrNameSpace)
 
             'Append Elements
             oXmlDocument.InsertBefore(oXmlDeclaration, oXmlDocument.DocumentElement)
@@ -465,7 +465,7 @@ Module WriteXMLFile
                     ' Only the first statement file is checked. With NFOU or NOAP, no statement is
                     ' embedded and the result carries just the status code and optional text. When
                     ' oBabelFilesStatement is empty, no InvstgtnRslt is written at all.
-                    If oBabelFilesStatement(1).StatusCode.Trim = "NFOU" Or oBabelFilesStatement.Item(1).StatusCode = "NOAP" Then
+                    If oBabelFilesStatement(1).StatusCode.Trim = "NFOU" Or oBabelFilesStatement.Item(1).StatusCode.Trim = "NOAP" Then
                         ' Add information about the values. We might as well give the statuscode and statusinfo
 
                         ' InvestigationResult
@@ -582,7 +582,7 @@ Module WriteXMLFile
                                                                     oWriter.WriteString(nSecond.ChildNodes.Item(0).InnerText)
                                                                 End If
                                                             End If
-                                                            If nSecond.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                            If nSecond.HasChildNodes AndAlso nSecond.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                 For Each nThird In nSecond.ChildNodes
                                                                     If nThird.NodeType = XmlNodeType.Attribute Then
                                                                     Else
@@ -601,7 +601,7 @@ Module WriteXMLFile
                                                                                     oWriter.WriteString(nThird.ChildNodes.Item(0).InnerText)
                                                                                 End If
                                                                             End If
-                                                                            If nThird.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                            If nThird.HasChildNodes AndAlso nThird.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                 For Each nFourth In nThird.ChildNodes
                                                                                     If nFourth.NodeType = XmlNodeType.Attribute Then
                                                                                     Else
@@ -620,7 +620,7 @@ Module WriteXMLFile
                                                                                                     oWriter.WriteString(nFourth.ChildNodes.Item(0).InnerText)
                                                                                                 End If
                                                                                             End If
-                                                                                            If nFourth.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                            If nFourth.HasChildNodes AndAlso nFourth.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                 For Each n5 In nFourth.ChildNodes
                                                                                                     If n5.NodeType = XmlNodeType.Attribute Then
                                                                                                     Else
@@ -639,7 +639,7 @@ Module WriteXMLFile
                                                                                                                     oWriter.WriteString(n5.ChildNodes.Item(0).InnerText)
                                                                                                                 End If
                                                                                                             End If
-                                                                                                            If n5.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                                            If n5.HasChildNodes AndAlso n5.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                                 For Each n6 In n5.ChildNodes
                                                                                                                     If n6.NodeType = XmlNodeType.Attribute Then
                                                                                                                     Else
@@ -658,7 +658,7 @@ Module WriteXMLFile
                                                                                                                                     oWriter.WriteString(n6.ChildNodes.Item(0).InnerText)
                                                                                                                                 End If
                                                                                                                             End If
-                                                                                                                            If n6.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                                                            If n6.HasChildNodes AndAlso n6.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                                                 For Each n7 In n6.ChildNodes
                                                                                                                                     If n7.NodeType = XmlNodeType.Attribute Then
                                                                                                                                     Else
@@ -677,7 +677,7 @@ Module WriteXMLFile
                                                                                                                                                     oWriter.WriteString(n7.ChildNodes.Item(0).InnerText)
                                                                                                                                                 End If
                                                                                                                                             End If
-                                                                                                                                            If n7.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                                                                            If n7.HasChildNodes AndAlso n7.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                                                                 For Each n8 In n7.ChildNodes
                                                                                                                                                     If n8.NodeType = XmlNodeType.Attribute Then
                                                                                                                                                     Else
@@ -696,7 +696,7 @@ Module WriteXMLFile
                                                                                                                                                                     oWriter.WriteString(n8.ChildNodes.Item(0).InnerText)
                                                                                                                                                                 End If
                                                                                                                                                             End If
-                                                                                                                                                            If n8.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                                                                                            If n8.HasChildNodes AndAlso n8.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                                                                                 For Each n9 In n8.ChildNodes
                                                                                                                                                                     If n9.NodeType = XmlNodeType.Attribute Then
                                                                                                                                                                     Else
@@ -715,7 +715,7 @@ Module WriteXMLFile
                                                                                                                                                                                     oWriter.WriteString(n9.ChildNodes.Item(0).InnerText)
                                                                                                                                                                                 End If
                                                                                                                                                                             End If
-                                                                                                                                                                            If n9.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                                                                                                            If n9.HasChildNodes AndAlso n9.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                                                                                                 For Each n10 In n9.ChildNodes
                                                                                                                                                                                     If n10.NodeType = XmlNodeType.Attribute Then
                                                                                                                                                                                     Else
@@ -735,7 +735,7 @@ Module WriteXMLFile
                                                                                                                                                                                                     oWriter.WriteString(n10.ChildNodes.Item(0).InnerText)
                                                                                                                                                                                                 End If
                                                                                                                                                                                             End If
-                                                                                                                                                                                            If n10.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                                                                                                                            If n10.HasChildNodes AndAlso n10.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                                                                                                                 For Each n11 In n10.ChildNodes
                                                                                                                                                                                                     If n11.NodeType = XmlNodeType.Attribute Then
                                                                                                                                                                                                     Else
@@ -755,7 +755,7 @@ Module WriteXMLFile
                                                                                                                                                                                                                     oWriter.WriteString(n11.ChildNodes.Item(0).InnerText)
                                                                                                                                                                                                                 End If
                                                                                                                                                                                                             End If
-                                                                                                                                                                                                            If n11.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
+                                                                                                                                                                                                            If n11.HasChildNodes AndAlso n11.ChildNodes.Item(0).NodeType = XmlNodeType.Element Then
                                                                                                                                                                                                                 For Each n12 In n11.ChildNodes
                                                                                                                                                                                                                     If n12.NodeType = XmlNodeType.Attribute Then
                                                                                                                                                                                                                     Else
@@ -864,6 +864,7 @@ Module WriteXMLFile
         End If
 
         'Save the document
+        If Not oXmlDocument Is Nothing Then
         Using oStreamWriter = New System.IO.StreamWriter(sFILE_Name)
             ' OuterXml is written without indentation. A StreamWriter opened with only a path
             ' writes UTF-8 without a byte order mark, which matches the encoding in the
@@ -875,6 +876,7 @@ Module WriteXMLFile
 
 
         End Using
+        End If
         oXmlDocument = Nothing
 
         Return True
@@ -954,6 +956,9 @@ Module WriteXMLFile
                     Exit For
                 End If
             Next oBatch
+            If bClientFound Then
+                Exit For
+            End If
         Next oBabel
 
         If bClientFound Then
@@ -968,6 +973,9 @@ Module WriteXMLFile
                     Exit For
                 End If
             Next oClient
+            If Not bFound And sVB_ClientNo <> "" And sVB_ClientNo <> "DIV" And sVB_ClientNo <> "XXX" Then
+                Throw New Exception("Klient " & sVB_ClientNo & " finnes ikke i oppsettet!")
+            End If
 
             ' The choice is made on the client number, ignoring case. K90 gets the fixed-width
             ' text format, DIV and XXX get the semicolon file, and MOC gets the newer UBL layout.
@@ -1039,6 +1047,9 @@ Module WriteXMLFile
                             Exit For
                         End If
                     Next
+                    If bAddDeclarationNode Then
+                        Exit For
+                    End If
                 Next oBatch
 
                 If bAddDeclarationNode Then
@@ -1478,7 +1489,9 @@ Module WriteXMLFile
 
                     End Using
 
-                    'Loop through all payments on a Batch
+                    'Loop through all payments on all Batches
+                    For Each oBabel In oBabelFiles
+                    For Each oBatch In oBabel.Batches
                     For Each oPayment In oBatch.Payments
                         bFound = False
                         ' This is the same qualification rule as the search above. Payments
@@ -1521,6 +1534,8 @@ Module WriteXMLFile
                             oPayment.Exported = True
                         End If
                     Next
+                    Next oBatch
+                    Next oBabel
                 End If
 
                 ' The prefixes in the XPath expressions below are resolved through this manager.
@@ -1666,6 +1681,9 @@ Module WriteXMLFile
                     Exit For
                 End If
             Next oBatch
+            If bClientFound Then
+                Exit For
+            End If
         Next oBabel
 
         If bClientFound Then
@@ -1679,6 +1697,9 @@ Module WriteXMLFile
                     Exit For
                 End If
             Next oClient
+            If Not bFound And sVB_ClientNo <> "" Then
+                Throw New Exception("Klient " & sVB_ClientNo & " finnes ikke i oppsettet!")
+            End If
 
             sAccountToAdd = ""
             For Each oAccount In oClient.Accounts
@@ -1723,6 +1744,9 @@ Module WriteXMLFile
                         Exit For
                     End If
                 Next
+                If bAddDeclarationNode Then
+                    Exit For
+                End If
             Next oBatch
 
             If bAddDeclarationNode Then
@@ -2128,7 +2152,9 @@ Module WriteXMLFile
 
                 End Using
 
-                'Loop through all payments on a Batch
+                'Loop through all payments on all Batches
+                For Each oBabel In oBabelFiles
+                For Each oBatch In oBabel.Batches
                 For Each oPayment In oBatch.Payments
                     bFound = False
                     If oPayment.VB_FilenameOut_ID = iVB_Format_ID And Not oPayment.Exported Then
@@ -2165,6 +2191,8 @@ Module WriteXMLFile
                         oPayment.Exported = True
                     End If
                 Next
+                Next oBatch
+                Next oBabel
             End If
 
             xmlNsmanager = New XmlNamespaceManager(oXmlInvoice.NameTable)
@@ -2656,7 +2684,6 @@ Module WriteXMLFile
                             Exit For
                         End If
                     Next oPayment
-                Next oBatch
 
                 'Loop through all payments on the Batch
                 If bWriteClientBatch Then
@@ -2696,6 +2723,7 @@ Module WriteXMLFile
                                             Case "XXX"
                                                 sNewExcelLine = "DUBLETT"
                                             Case Else
+                                                oFile.Close()
                                                 Throw New System.Exception("Det er ikke angitt et ukjent system betalingen skal sendes til. " & "System: " & oPayment.VB_ClientNo & vbCrLf & vbCrLf & sError_Text)
                                         End Select
 
@@ -2736,6 +2764,7 @@ Module WriteXMLFile
                         End If
                     Next oPayment
                 End If
+                Next oBatch
             End If ' If bFound Then
 
             ' What about footerinformation On Excel file ???
@@ -2846,7 +2875,6 @@ Module WriteXMLFile
                             Exit For
                         End If
                     Next oPayment
-                Next oBatch
 
                 If bWriteClientBatch Then
 
@@ -2948,6 +2976,7 @@ Module WriteXMLFile
                         End If
                     Next oPayment
                 End If
+                Next oBatch
 
             End If ' If bFound then
 
