@@ -142,7 +142,7 @@ Module Write_RENLENEX
                                             ' check if any marked
                                             ' Changes 15.01.2011
                                             ' Implemented new grouping functionality from version 2.3.1.2
-                                            If oPayment.BANK_CountryCode = "SG" Then
+                                            If oPayment.BANK_CountryCode = "SG" And oPayment.SpecialMark Then
                                                 If Not bMultiFiles Then
                                                     bExportoBabel = True
                                                 Else
