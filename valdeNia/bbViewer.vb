@@ -44,6 +44,7 @@ Public Class bbViewer
         Dim frmView As New frmViewBatch
         Dim iImportFormat As BabelFiles.FileType
         Dim aColumnsInView(,) As Object
+        Dim sStatusCode As String = ""
 
         Try
 
@@ -89,11 +90,12 @@ Public Class bbViewer
 
                 If oBabelFiles.Count > 0 Then
                     iImportFormat = oBabelFiles.Item(1).ImportFormat
+                    sStatusCode = oBabelFiles.Item(1).StatusCode
                 End If
 
                 ' The first file's import format and status code decide the columns for every file
                 ' in the view.
-                aColumnsInView = FindViewColumnsBatch(iImportFormat, oBabelFiles.Item(1).StatusCode)
+                aColumnsInView = FindViewColumnsBatch(iImportFormat, sStatusCode)
                 'Populate the grid columns depending on the columns to be viewed
 
                 For i = 0 To aColumnsInView.GetUpperBound(1)
@@ -119,6 +121,7 @@ Public Class bbViewer
 
             End With
 
+            nCurrentNoOfPayments_Batch = 0
             For Each oBabelFile In oBabelFiles
                 ' Amounts are held in hundredths, so 12345 shows as 123.45. Files with status "02"
                 ' add their transferred amount and other files their invoice amount, matching the
@@ -139,7 +142,6 @@ Public Class bbViewer
 
                 iImportFormat = oBabelFile.ImportFormat
                 ' fill count of payments in current batch
-                nCurrentNoOfPayments_Batch = 0
                 For Each oBatch In oBabelFile.Batches
                     'Count payments in the current batch
                     iNoOfPayments = 0
@@ -217,6 +219,8 @@ Public Class bbViewer
             ' Any exception ends Show with only its message in a message box; a failure before
             ' ShowDialog means the form never opens.
             MessageBox.Show(ex.Message)
+        Finally
+            frmView.Dispose()
         End Try
 
     End Sub
