@@ -27,9 +27,12 @@ Partial Module bb_utils
                 'UPGRADE_WARNING: Couldn't resolve default property of object eERP. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 Select Case eERP
                     Case BabelFiles.FileType.OCR_Bankgirot
-                        ' In this branch only "-" and J to R (in either case) are decoded. A
-                        ' positive ending such as a digit or "A" leaves the result at 0.
+                        ' In this branch only "-", plain digits and J to R (in either case) are
+                        ' decoded. Another ending such as "A" leaves the result at 0.
                         Select Case Asc(sLastSign)
+                            Case 48 To 57
+                                '0 to 9, plain positive amount
+                                nAmount = Val(sAmount)
                             Case 45
                                 '-, 0
                                 nAmount = Val(Left(sAmount, Len(sAmount) - 1)) * -10
