@@ -145,6 +145,7 @@ Partial Module bb_utils
                 Else
                     If Len(sTxt) > 2 Then
                         lPos = Len(sTxt)
+                        FindNextSubfieldMT940 = LocalFindNextSubfieldMT940(sTxt, lPos, " 32", "")
                     Else
                         FindNextSubfieldMT940 = -1
                     End If
