@@ -265,8 +265,8 @@ Partial Module bb_utils
                         ' "Kbh".
                         If vbIsNumeric(Mid$(sAdrTextField, 4, 4), "0123456789 -") And Not vbIsNumeric(Mid$(sAdrTextField, 3, 1), "0123456789") Then
                             ' DK-1234SOMETHING
-                            If vbIsNumeric(Mid$(sAdrTextField, 9, 1), "0123456789 -") Then
-                                If vbIsNumeric(Mid$(sAdrTextField, 10, 1), "0123456789 -") Then
+                            If vbIsNumeric(Mid$(sAdrTextField, 8, 1), "0123456789 -") Then
+                                If vbIsNumeric(Mid$(sAdrTextField, 9, 1), "0123456789 -") Then
                                     iNumberOfDigitsInZipCode = 6
                                 Else
                                     iNumberOfDigitsInZipCode = 5
