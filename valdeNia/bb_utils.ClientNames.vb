@@ -181,6 +181,7 @@ Partial Module bb_utils
             oMyDal = Nothing
         End If
 
+        ' The second connection is closed here and in the Catch, so no call leaves it open.
         If Not oMyDal2 Is Nothing Then
             oMyDal2.Close()
             oMyDal2 = Nothing
