@@ -10,7 +10,7 @@ Partial Module bb_utils
 
     ''' <summary>
     ''' Priority alone returns True whatever the bank; otherwise a "D" payment with a receiver
-    ''' account qualifies unless the bank code is DNBASG.
+    ''' account qualifies unless the bank code begins with DNBASG.
     ''' </summary>
     Public Function IsThisMeps(ByVal oPayment As Payment) As Boolean
         Dim b As Boolean = False
@@ -20,9 +20,9 @@ Partial Module bb_utils
             b = True
         End If
 
-        ' The whole code is compared, not its first six characters, case-insensitively under
+        ' The first six characters of the code are compared, case-insensitively under
         ' Option Compare Text.
-        If oPayment.BANK_SWIFTCode <> "DNBASG" Then
+        If Left(oPayment.BANK_SWIFTCode, 6) <> "DNBASG" Then
             If oPayment.PayType = "D" And oPayment.E_Account <> "" Then
                 b = True
             End If
