@@ -419,8 +419,8 @@ Partial Module bb_utils
                         sNewCode = "56000"
                     Case Else
                         ' Any other three-character prefix stops the conversion with error 10025.
-                        ' The message gets only the first two characters of the input code.
-                        Err.Raise(10025, "vbBabel", LRS(10025, Left(sInCode, 2)))
+                        ' The message gets the input code.
+                        Err.Raise(10025, "vbBabel", LRS(10025, sInCode))
                 End Select
 
             Case "ShipNet"
