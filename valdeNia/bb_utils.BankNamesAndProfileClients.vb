@@ -81,6 +81,7 @@ Partial Module bb_utils
 			Case BabelFiles.Bank.Danske_Bank_SF
 				GetEnumBank = "S|E|B (Finland)"
 			Case BabelFiles.Bank.A_Finnish_bank
+				' A_Finnish_bank is 36000, the value of A_Hungarian_bank (+36, as Citibank_H 36001), so the label stays.
 				GetEnumBank = "A hungarian bank"
 			Case BabelFiles.Bank.Citibank_CZ
 				GetEnumBank = "Citibank (Czech Republic)"
