@@ -68,10 +68,9 @@ Partial Module bb_utils
                 ' Each numeric type has one fixed length, passed to LRSCommon(20005) for the
                 ' message: Fedwire 9, sort code 6, Bankleitzahl 8, CHIPS 6, MEPS 7, BSB 6, CC 9.
                 If Len(sCode) = 9 Then
-                    ' IsNumeric is the only character check here and in the branches below. It
-                    ' tests whether the whole string parses as a number, not that every character
-                    ' is a digit.
-                    If IsNumeric(sCode) Then
+                    ' The character check here and in the branches below requires every
+                    ' character to be a digit 0-9.
+                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -86,7 +85,7 @@ Partial Module bb_utils
 
             Case BabelFiles.BankBranchType.SortCode
                 If Len(sCode) = 6 Then
-                    If IsNumeric(sCode) Then
+                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -101,7 +100,7 @@ Partial Module bb_utils
 
             Case BabelFiles.BankBranchType.Bankleitzahl
                 If Len(sCode) = 8 Then
-                    If IsNumeric(sCode) Then
+                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -116,7 +115,7 @@ Partial Module bb_utils
             Case BabelFiles.BankBranchType.Chips
                 If bIntermediaryBank = False Then
                     If Len(sCode) = 6 Then
-                        If IsNumeric(sCode) Then
+                        If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                             bReturnValue = True
                         Else
                             ' XNET begin
@@ -131,7 +130,7 @@ Partial Module bb_utils
                 Else
                     ' Intermediary CHIPS codes are 4 digits instead of the usual 6.
                     If Len(sCode) = 4 Then
-                        If IsNumeric(sCode) Then
+                        If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                             bReturnValue = True
                         Else
                             ' XNET begin
@@ -147,7 +146,7 @@ Partial Module bb_utils
 
             Case BabelFiles.BankBranchType.MEPS
                 If Len(sCode) = 7 Then
-                    If IsNumeric(sCode) Then
+                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -161,7 +160,7 @@ Partial Module bb_utils
                 End If
             Case BabelFiles.BankBranchType.BSB
                 If Len(sCode) = 6 Then
-                    If IsNumeric(sCode) Then
+                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -175,7 +174,7 @@ Partial Module bb_utils
                 End If
             Case BabelFiles.BankBranchType.CC
                 If Len(sCode) = 9 Then
-                    If IsNumeric(sCode) Then
+                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
