@@ -215,6 +215,7 @@ Partial Module bb_utils
 
                 Else
                     bAutoBookingExists = False
+                    i2 = -1
 
                 End If
 
@@ -256,6 +257,7 @@ Partial Module bb_utils
                     ' Reached after an empty entry too, in which case column 3 (ToAccount) is
                     ' empty.
                     i2 = i2 + 1
+                    bAutoBookingExists = True
                     ReDim Preserve aAutobookArray(20, i2)
                     aAutobookArray(0, i2) = sClientNo
                     aAutobookArray(1, i2) = "I_Account"
