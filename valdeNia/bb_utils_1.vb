@@ -128,9 +128,11 @@ Partial Module bb_utils
                         Loop
                         sConString = sConString.Substring(CInt(sBBString))
                         sBBString = CStr(sConString.IndexOf(";"))
-                        ' The name is taken only when a ";" follows it.
+                        ' The name runs to the next ";", or to the end of the string when it is the last entry.
                         If CDbl(sBBString) > 0 Then
                             sMyConString = sConString.Substring(0, CInt(sBBString))
+                        ElseIf CDbl(sBBString) < 0 Then
+                            sMyConString = sConString
                         End If
                     End If
                     'If Not found in INITIAL CATALOG then try with DATABASE-keyword;
@@ -413,6 +415,7 @@ Partial Module bb_utils
                 For Each oBatch In oBabelFile.Batches
                     For Each oPayment In oBatch.Payments
                         If oPayment.Exported Then
+                            ' The DAL writes True as 1 on SQL Server.
                             sSQL = "UPDATE Payment SET Exported = " & Str(oPayment.Exported)
                             sSQL = sSQL & " WHERE PaymentCounter = "
                             sSQL = sSQL & oPayment.PaymentCounter.ToString & " AND BabelFile_ID = " & oBabelFile.VB_DBBabelFileIndex.ToString
@@ -469,24 +472,26 @@ Partial Module bb_utils
         Dim oAccount As Account
         Dim sAccount As String
 
-        For Each oClient In oFilesetup.Clients
-            For Each oAccount In oClient.Accounts
-                If EmptyString(sAccount) Then
-                    sAccount = oAccount.GLAccount
-                Else
-                    If sAccount <> oAccount.GLAccount Then
-                        ' This is a sentinel. Exit For leaves only the account loop, and the check
-                        ' below leaves the client loop.
-                        sAccount = "SeveralAccounts"
-                        Exit For
+        If Not oFilesetup Is Nothing Then
+            For Each oClient In oFilesetup.Clients
+                For Each oAccount In oClient.Accounts
+                    If EmptyString(sAccount) Then
+                        sAccount = oAccount.GLAccount
+                    Else
+                        If sAccount <> oAccount.GLAccount Then
+                            ' This is a sentinel. Exit For leaves only the account loop, and the check
+                            ' below leaves the client loop.
+                            sAccount = "SeveralAccounts"
+                            Exit For
+                        End If
                     End If
-                End If
 
-            Next oAccount
-            If sAccount = "SeveralAccounts" Then
-                Exit For
-            End If
-        Next oClient
+                Next oAccount
+                If sAccount = "SeveralAccounts" Then
+                    Exit For
+                End If
+            Next oClient
+        End If
 
         If sAccount <> "SeveralAccounts" And Not EmptyString(sAccount) Then
             sDefaultAccount = sAccount
