@@ -162,7 +162,7 @@ Partial Module WriteSpecial
                 sName = Replace(sName, " JR", vbNullString)
             ElseIf Right(sName, 4) = " Sen" Then
                 sTempFirstName = "Sen"
-                sName = Replace(sName, " Sen", vbNullString)
+                sName = Left(sName, Len(sName) - 4)
             ElseIf Right(sName, 4) = " sen" Then
                 sTempFirstName = "sen"
                 sName = Replace(sName, " sen", vbNullString)
@@ -201,10 +201,10 @@ Partial Module WriteSpecial
                 sName = Replace(sName, "Fru ", vbNullString)
             ElseIf Right(UCase(sName), 4) = " D.Y" Then
                 sTempFirstName = vbNullString
-                sName = Replace(UCase(sName), " D.Y ", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             ElseIf Right(UCase(sName), 4) = " D.E" Then
                 sTempFirstName = vbNullString
-                sName = Replace(UCase(sName), " D.E ", vbNullString)
+                sName = Left(UCase(sName), Len(sName) - 4)
             Else
                 sTempFirstName = vbNullString
             End If
@@ -495,9 +495,11 @@ Partial Module WriteSpecial
                     ' 09.07.2007 Changes made to avoid company names
                     If sTmpCustomerNo <> "69015" And sTmpCustomerNo <> "69016" And sTmpCustomerNo <> "69017" Then
 
-                        ' Only 69015, 69016 and 69017 survive this branch. Any other value,
-                        ' including a 69018 set for "NN" above, becomes 69014 here.
-                        sTmpCustomerNo = "69014"
+                        ' Only 69015, 69016, 69017 and 69018 survive this branch. Any other
+                        ' value becomes 69014 here.
+                        If sTmpCustomerNo <> "69018" Then
+                            sTmpCustomerNo = "69014"
+                        End If
                         sName = Replace(Replace(sName, ".", vbNullString), ",", vbNullString)
                         ' Consecutive spaces give empty words, which shift the positions used by
                         ' the reorder below.
