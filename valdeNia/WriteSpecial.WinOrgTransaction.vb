@@ -96,7 +96,7 @@ Partial Module WriteSpecial
                 End If
                 sName = sName & aName(i) & " "
             Next i
-            sLast = sName & " " & sSuffix  'The rest...
+            sLast = Trim(sName) & " " & sSuffix  'The rest...
             ' Pads and cuts to exactly 40 characters; the padding is trimmed again when written,
             ' so the effect is a 40-character cap.
             sLast = PadRight(sLast, 40, " ")
@@ -139,7 +139,7 @@ Partial Module WriteSpecial
                         aName(i) = Left(aName(i), InStr(aName(i), "/")) & UCase(Mid(aName(i), InStr(aName(i), "/") + 1, 1)) & LCase(Mid(aName(i), InStr(aName(i), "/") + 2))
                     End If
                 Next i
-                Select Case UBound(aName)
+                Select Case If(Len(Trim(sName)) = 0, -1, UBound(aName))
                     Case -1
                         ' The marker is checked below to write "Mangler navn" with an empty
                         ' last-name field.
