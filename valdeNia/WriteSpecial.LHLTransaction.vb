@@ -448,10 +448,10 @@ Partial Module WriteSpecial
                     End If
                     sName = sName & aArr(lCounter) & " "
                 Next
-                ' Each word already ends with a space, so two spaces precede the type: "BYGG OG
-                ' ANLEGG AS" becomes "Bygg Og Anlegg  AS", which is then cut or padded to exactly
-                ' 40. The Jr./Sen suffix is not added for companies.
-                sName = Left(PadRight(sName & " " & sAsInName, 40, " "), 40)
+                ' The trailing space of the last word is trimmed, so one space precedes the type:
+                ' "BYGG OG ANLEGG AS" becomes "Bygg Og Anlegg AS", which is then cut or padded to
+                ' exactly 40. The Jr./Sen suffix is not added for companies.
+                sName = Left(PadRight(Trim(sName) & " " & sAsInName, 40, " "), 40)
             Else
                 'code for eliminating ref from donor name
                 If InStr(sName, ",") > 0 Then
