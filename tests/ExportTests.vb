@@ -415,4 +415,29 @@ Public Class ExportTests
         Assert.Equal("000000" & "99998888777", sRecord31.Substring(41, 17))
     End Sub
 
+    ' ShipNet: a Fedwire payment of two invoices to the beneficiary's bank, with no notification to
+    ' the beneficiary, gives two lines in the reader's fields: the branch number with its prefix
+    ' once (38), the correspondent bank (39), an empty notification (40), the state bank code (41).
+    <Fact>
+    Public Sub ShipNet_FedwirePaymentOfTwoInvoices_EachLineKeepsTheReadersFields()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oFiles.VB_Profile = New valdeNia.Profile
+        oPayment.BANK_BranchType = valdeNia.BabelFiles.BankBranchType.Fedwire
+        oPayment.BANK_BranchNo = "026009593"
+        oPayment.BANK_SWIFTCodeCorrBank = "CORRUS33"
+        oPayment.Invoices.Add().STATEBANK_Code = "14"
+        oPayment.Invoices.Add().STATEBANK_Code = "14"
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "shipnet_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        Assert.True(valdeNia.WriteShipNet.WriteShipNetFile(oFiles, False, sFile, 1, "", ""))
+
+        Dim aLines As String() = IO.File.ReadAllLines(sFile)
+        Assert.Equal(2, aLines.Length)
+        For Each sLine As String In aLines
+            Dim aFields As String() = sLine.Split(";"c)
+            Assert.Equal({"FW026009593", "CORRUS33", "", "14"}, {aFields(37), aFields(38), aFields(39), aFields(40)})
+        Next
+    End Sub
+
 End Class
