@@ -440,4 +440,31 @@ Public Class ExportTests
         Next
     End Sub
 
+    ' SEB Sisu: a batch holding a payment for this file and one for another output, same account
+    ' and date, writes only the first; the other is left unexported for its own file. No licence
+    ' file is where BabelLicense points, as the sender record asks it for the integrator service.
+    <Fact>
+    Public Sub SebSisu_PaymentOfAnotherOutputInTheBatch_IsLeftForItsOwnFile()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oFiles.Item(1).StatusCode = "00"
+        oFiles.Item(1).Batches.Item(1).VB_ProfileInUse = False
+        oPayment.Invoices.Add().MON_InvoiceAmount = 10000
+        Dim oOther As valdeNia.Payment = oFiles.Item(1).Batches.Item(1).Payments.Add()
+        oOther.VB_FilenameOut_ID = 2
+        oOther.I_Account = "12345678901"
+        oOther.DATE_Payment = "20260105"
+        oOther.Invoices.Add().MON_InvoiceAmount = 20000
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "sisu_" & Guid.NewGuid().ToString("N") & ".txt")
+        Environment.SetEnvironmentVariable("BabelLicense", IO.Path.Combine(IO.Path.GetTempPath(), "licence_" & Guid.NewGuid().ToString("N")))
+        Try
+            Assert.True(valdeNia.WriteSEBSisu.WriteSEB_Sisu(oFiles, False, sFile, 1, "", "", ""))
+
+            Assert.True(oPayment.Exported)
+            Assert.False(oOther.Exported)
+        Finally
+            Environment.SetEnvironmentVariable("BabelLicense", Nothing)
+        End Try
+    End Sub
+
 End Class
