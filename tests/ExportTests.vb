@@ -467,4 +467,28 @@ Public Class ExportTests
         End Try
     End Sub
 
+    ' Archer US CSV: a payment with no pay code whose original invoice was matched into another
+    ' invoice writes the matched one; the pay code test does not stop the export.
+    <Fact>
+    Public Sub ArcherUsCsv_PaymentWithoutPayCode_WritesItsMatchedInvoice()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oPayment.PayCode = ""
+        oPayment.MON_InvoiceAmount = 10000
+        Dim oOriginal As valdeNia.Invoice = oPayment.Invoices.Add()
+        oOriginal.MATCH_Original = True
+        oOriginal.MON_TransferredAmount = 10000
+        Dim oMatched As valdeNia.Invoice = oPayment.Invoices.Add()
+        oMatched.MATCH_Original = False
+        oMatched.InvoiceNo = "INV-4711"
+        oMatched.MON_TransferredAmount = 10000
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "archer_" & Guid.NewGuid().ToString("N") & ".csv")
+
+        Assert.True(valdeNia.WriteSpecial.Write_Archer_US_CSV(oFiles, False, sFile, 1, "", "", ""))
+
+        Dim aLines As String() = IO.File.ReadAllLines(sFile)
+        Assert.Equal(2, aLines.Length)
+        Assert.Contains(";INV-4711;", aLines(1))
+    End Sub
+
 End Class
