@@ -400,9 +400,8 @@ Partial Module WriteSpecificERP
             End If
 
             ' Currency Rate (1 = 100)
-            If oPayment.MON_InvoiceCurrency = "NOK" Then
-                ' The rate is per 100 units, so NOK is 100. Only the literal "NOK" takes this
-                ' branch, not an empty currency.
+            If oPayment.MON_InvoiceCurrency = "NOK" Or EmptyString(oPayment.MON_InvoiceCurrency) Then
+                ' The rate is per 100 units, so NOK, or an empty currency written as NOK, is 100.
                 sLine = sLine & "100" & ";"
             Else
                 If oPayment.MON_OriginallyPaidCurrency = oPayment.MON_AccountCurrency Then
