@@ -347,10 +347,10 @@ Partial Module WriteSpecificERP
                 sLine = sLine & "NOK;"
             End If
 
-            ' Same rate rule as the customer record. It is 100 for NOK, account amount /
+            ' Same rate rule as the customer record. It is 100 for NOK or empty, account amount /
             ' originally paid amount when the currencies differ (1050 / 100 = 10.5), and otherwise
             ' 0.
-            If oPayment.MON_InvoiceCurrency = "NOK" Then
+            If oPayment.MON_InvoiceCurrency = "NOK" Or EmptyString(oPayment.MON_InvoiceCurrency) Then
                 sLine = sLine & "100;"
             Else
                 If oPayment.MON_OriginallyPaidCurrency <> oPayment.MON_AccountCurrency Then
