@@ -491,4 +491,24 @@ Public Class ExportTests
         Assert.Contains(";INV-4711;", aLines(1))
     End Sub
 
+    ' A QXL OCR amount file of two payments without invoices, of 0,05 and of -1,50: each amount
+    ' is written with its whole part and two decimals after a dot.
+    <Fact>
+    Public Sub QxlOcr_SmallAndNegativeAmounts_AreWrittenWithTwoDecimals()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "qxl_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each nAmount As Double In {5.0, -150.0}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.MON_TransferredAmount = nAmount
+        Next
+
+        Assert.True(valdeNia.WriteQXLOCR(oFiles, False, sFile, 1, "", ""))
+
+        Assert.Equal({"0000000,0.05", "0000000,-1.50"}, IO.File.ReadAllLines(sFile))
+    End Sub
+
 End Class
