@@ -511,4 +511,19 @@ Public Class ExportTests
         Assert.Equal({"0000000,0.05", "0000000,-1.50"}, IO.File.ReadAllLines(sFile))
     End Sub
 
+    ' A business ledger run for client F14080 where the files hold only another client's payment:
+    ' nothing is written, the empty file is deleted and the run ends without an error.
+    <Fact>
+    Public Sub VismaBusiness_ClientF14080WithNothingToWrite_DeletesTheEmptyFileOnce()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "visma_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        oFile.Batches.Add().Payments.Add().VB_ClientNo = "F14003"
+
+        Assert.True(valdeNia.WriteVisma_Business(oFiles, True, sFile, 1, "", "F14080", False))
+
+        Assert.False(IO.File.Exists(sFile))
+    End Sub
+
 End Class
