@@ -92,7 +92,11 @@ Partial Module WriteSpecificERP
                         ' "_CremulSplit" is inserted before the first dot, so "\log\run.txt"
                         ' becomes "\log\run_CremulSplit.txt". Any old copy is deleted so each run
                         ' starts a fresh log.
-                        sLogFilename = Left(sLogFilename, InStr(sLogFilename, ".") - 1) & "_CremulSplit" & Mid(sLogFilename, InStr(sLogFilename, "."))
+                        If InStr(sLogFilename, ".") > 0 Then
+                            sLogFilename = Left(sLogFilename, InStr(sLogFilename, ".") - 1) & "_CremulSplit" & Mid(sLogFilename, InStr(sLogFilename, "."))
+                        Else
+                            sLogFilename = sLogFilename & "_CremulSplit"
+                        End If
                         If oFs.FileExists(sLogFilename) Then
                             oFs.DeleteFile(sLogFilename, False)
                         End If
