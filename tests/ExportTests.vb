@@ -526,4 +526,27 @@ Public Class ExportTests
         Assert.False(IO.File.Exists(sFile))
     End Sub
 
+    ' Spreadsheet export, layout SEBOCR: the batch row and the row of its payment are saved to the
+    ' output file, so the file is there after the call and carries the payment's KID (column 11).
+    <Fact>
+    Public Sub ExcelFile_SebOcr_SavesTheRowsToTheOutputFile()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "sebocr_" & Guid.NewGuid().ToString("N") & ".xls")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Special = "SEBOCR"
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.I_Account = "12345678903"
+        oPayment.MON_InvoiceAmount = 12500
+        oPayment.Invoices.Add().Unique_Id = "1001"
+
+        Assert.True(valdeNia.Write_ExcelFile(oFiles, False, sFile, 1, "", ""))
+
+        Assert.True(IO.File.Exists(sFile))
+        Dim oExcel As New Microsoft.Office.Interop.Excel.Application
+        Dim oBook As Microsoft.Office.Interop.Excel.Workbook = oExcel.Workbooks.Open(sFile)
+        Assert.Equal("1001", CStr(oBook.Sheets(1).Cells(3, 11).Value))
+        oExcel.Quit()
+    End Sub
+
 End Class
