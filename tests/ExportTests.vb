@@ -549,4 +549,22 @@ Public Class ExportTests
         oExcel.Quit()
     End Sub
 
+    ' VelraRa: a payment to account 50810790102 whose text holds two five-digit numbers, of which
+    ' only 12344 has a valid modulus-10 check digit, gets 12344 as its invoice number (field 17).
+    <Fact>
+    Public Sub VelraRa_TwoNumbersInTheText_TakesTheOneWithAValidCheckDigit()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "velrara_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.I_Account = "50810790102"
+        oPayment.MON_InvoiceAmount = 12500
+        oPayment.Invoices.Add().Freetexts.Add().Text = "Faktura 12344 og 55555"
+
+        Assert.True(valdeNia.WriteVelraRa(oFiles, False, sFile, 1, "", ""))
+
+        Assert.Equal("12344", IO.File.ReadAllLines(sFile)(0).Split(";"c)(16))
+    End Sub
+
 End Class
