@@ -202,16 +202,11 @@ Partial Module WriteSpecificERP
                                     If oPayment.I_Account <> sOldI_Account Then
                                         If oPayment.VB_ProfileInUse Then
 
-                                            ' sI_Account is ByRef and is reassigned here. Later
-                                            ' filter tests in this call compare against the newly
-                                            ' matched account, and the caller gets the last
-                                            ' matched account back.
-                                            sI_Account = oPayment.I_Account
                                             bFileSetupOK = False
                                             For Each oFilesetup In oBabelFile.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sI_Account = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
 
                                                             sGLAccountnoDngC = Trim(oaccount.GLAccount)
                                                             sOldI_Account = oPayment.I_Account
