@@ -232,18 +232,14 @@ Partial Module WriteSpecificERP
 
                                         sSpecial = ""
 
-                                        ' sI_Account is ByRef, so the assignment below changes the
-                                        ' account that later filter checks compare with and the
-                                        ' value the caller gets back.
                                         If oPayment.VB_ProfileInUse Then
                                             ' find the correct FileSetup, to send along
                                             ' 16.03.2023 - removed test for FileSetup_ID
-                                            sI_Account = oPayment.I_Account
                                             bSetAPartner = False
                                             For Each oFileSetup In oBabel.VB_Profile.FileSetups
                                                 For Each oClient In oFileSetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sI_Account = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
                                                             sAccountIDENR = Trim$(oaccount.GLAccount)
                                                             sOldI_Account = oPayment.I_Account
                                                             bSetAPartner = True
