@@ -9,8 +9,8 @@ Module WriteDatabase
     ''' Exports the payments selected by bMultiFiles, sI_Account, sClientNo and eTypeofRecords
     ''' through the SQL statements configured for the ERP database. The run has four levels:
     ''' initiate once, then file, batch and one statement per invoice, then terminate once.
-    ''' sI_Account is ByRef and may be overwritten during the run. The function returns True
-    ''' whenever no exception is thrown. Every failure is rethrown as a PaymentException.
+    ''' The function returns True whenever no exception is thrown. Every failure is rethrown as a
+    ''' PaymentException.
     ''' </summary>
     Function WriteDatabase_Innbetaling(ByRef oBabelFiles As BabelFiles, ByRef bMultiFiles As Boolean, ByRef sFilenameOut As String, ByRef iFormat_ID As Short, ByRef sI_Account As String, ByRef sClientNo As String, ByRef eTypeofRecords As BabelFiles.TypeofRecords) As Boolean
         ' Alle opplysninger om det som skal skrives hentes ut i eksportsetup.
@@ -468,15 +468,11 @@ Module WriteDatabase
                                         ' unknown account is searched again for every payment.
                                         If oPayment.I_Account <> sOldI_Account Then
                                             If oPayment.VB_ProfileInUse Then
-                                                ' This assignment goes back to the caller through
-                                                ' ByRef. It also changes the account filter applied
-                                                ' to the payments that follow in this call.
-                                                sI_Account = oPayment.I_Account
                                                 bAccountFound = False
                                                 For Each oFileSetup In oBabel.VB_Profile.FileSetups
                                                     For Each oClient In oFileSetup.Clients
                                                         For Each oAccount In oClient.Accounts
-                                                            If sI_Account = oAccount.Account Then
+                                                            If oPayment.I_Account = oAccount.Account Then
                                                                 sClientGL = Trim(oAccount.GLAccount)
                                                                 sOldI_Account = oPayment.I_Account
                                                                 bAccountFound = True
