@@ -1112,13 +1112,11 @@ Module WriteFile
                         If sSpecial = "ELNONEXLAND_INNBETCSV" Then
                             ' For this code each batch gets a summary line first, and the first
                             ' payment's receiving account selects the GL account.
-                            sI_Account = oBatch.Payments.Item(1).I_Account
-
                             bAccountFound = False
                             For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
                                 For Each oClient In oFileSetup.Clients
                                     For Each oAccount In oClient.Accounts
-                                        If sI_Account = oAccount.Account Then
+                                        If oBatch.Payments.Item(1).I_Account = oAccount.Account Then
                                             sGLAccount = Trim(oAccount.GLAccount)
                                             ' sOldFilenameOut holds the account last looked up,
                                             ' not a file name. The per-payment lookup below is
@@ -1247,13 +1245,11 @@ Module WriteFile
                                         ' over from the previous payment.
                                         If oPayment.I_Account <> sOldFilenameOut Then
                                             If oPayment.VB_ProfileInUse Then
-                                                sI_Account = oPayment.I_Account
-
                                                 bAccountFound = False
                                                 For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
                                                     For Each oClient In oFileSetup.Clients
                                                         For Each oAccount In oClient.Accounts
-                                                            If sI_Account = oAccount.Account Then
+                                                            If oPayment.I_Account = oAccount.Account Then
                                                                 sOldFilenameOut = oPayment.I_Account
                                                                 sGLAccount = Trim(oAccount.GLAccount)
                                                                 bAccountFound = True
