@@ -567,4 +567,25 @@ Public Class ExportTests
         Assert.Equal("12344", IO.File.ReadAllLines(sFile)(0).Split(";"c)(16))
     End Sub
 
+    ' Garnenix spreadsheet: the control row of the batch and the row of its KID payment are saved
+    ' to the output file, so the file is there after the call and carries the KID (column 5).
+    <Fact>
+    Public Sub GarnenixXLS_KidPayment_SavesTheRowsToTheOutputFile()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "garnenix_" & Guid.NewGuid().ToString("N") & ".xls")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.PayCode = "510"
+        oPayment.Invoices.Add().Unique_Id = "1001"
+
+        Assert.True(valdeNia.Write_GarnenixXLSFile(oFiles, False, sFile, 1, "", ""))
+
+        Assert.True(IO.File.Exists(sFile))
+        Dim oExcel As New Microsoft.Office.Interop.Excel.Application
+        Dim oBook As Microsoft.Office.Interop.Excel.Workbook = oExcel.Workbooks.Open(sFile)
+        Assert.Equal("1001", CStr(oBook.Sheets(1).Cells(3, 5).Value))
+        oExcel.Quit()
+    End Sub
+
 End Class
