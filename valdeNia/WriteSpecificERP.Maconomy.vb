@@ -194,11 +194,12 @@ Partial Module WriteSpecificERP
 									' Bank posting
 									If Not bGLBankRecordMade Then 'Write only one Bankrecord per batch
 										dGLForInterestAmount = 0
-										' The sum covers every payment in the batch not yet marked
-										' Exported. The current payment is included because it is
-										' flagged only after its invoice lines are written.
+										' The sum covers every payment in the batch that this call
+										' exports and that is not yet marked Exported. The current
+										' payment is included because it is flagged only after its
+										' invoice lines are written.
 										For Each oPayment2 In oBatch.Payments
-											If Not oPayment2.Exported Then
+											If Not oPayment2.Exported AndAlso (Not bMultiFiles OrElse Len(oPayment2.VB_ClientNo) = 0 OrElse oPayment2.VB_ClientNo = sClientNo) AndAlso Not (eTypeOfRecords = BabelFiles.TypeofRecords.OCRonly AndAlso Not IsOCR(oPayment2.PayCode)) Then
 												dGLForInterestAmount = dGLForInterestAmount + oPayment2.MON_InvoiceAmount
 											End If
 										Next
@@ -279,6 +280,7 @@ Partial Module WriteSpecificERP
 							' the two handled raises 12002.
 							Select Case oBatch.VB_Profile.FileSetups(iFormat_ID).SeqnoType
 								Case BabelFiles.SeqnoType.PerFilesetup
+									nSequenceNoTotal = oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal
 									oBatch.VB_Profile.FileSetups(iFormat_ID).SeqNoTotal = nSequenceNoTotal
 									oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
 									oBatch.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.SeqNoChange
@@ -301,6 +303,7 @@ Partial Module WriteSpecificERP
 			Next oBabelFile
 
 		Catch ex As Exception
+			Throw
 
 		Finally
 			'Close the output file
@@ -597,6 +600,7 @@ Partial Module WriteSpecificERP
             Next oBabelFile
 
         Catch ex As Exception
+            Throw
 
         Finally
             'Close the output file
