@@ -588,4 +588,25 @@ Public Class ExportTests
         oExcel.Quit()
     End Sub
 
+    ' Naviga incoming: a second export to the same file that finds nothing to write (the OCR
+    ' payment went out in the first, the KID-only one) leaves the file with the first export's line.
+    <Fact>
+    Public Sub NavigaIncoming_SecondExportWithNothingToWrite_KeepsTheFirstExportsLines()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "naviga_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oPayment.VB_ProfileInUse = False
+        oPayment.PayCode = "510"
+        oPayment.MON_InvoiceAmount = 12500
+        Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+        oInvoice.MON_InvoiceAmount = 12500
+        oInvoice.Unique_Id = "1004711000010010"
+
+        Assert.True(valdeNia.WriteSpecificERP.Write_NavigaIncoming(oFiles, False, sFile, 1, "", "", "", "", True))
+        Assert.True(valdeNia.WriteSpecificERP.Write_NavigaIncoming(oFiles, False, sFile, 1, "", "", "", "", False))
+
+        Assert.True(IO.File.Exists(sFile))
+        Assert.EndsWith(vbTab & "1004711000010010", IO.File.ReadAllLines(sFile).Single(Function(s) s.StartsWith("NMG")))
+    End Sub
+
 End Class
