@@ -500,4 +500,21 @@ Public Class RunTests
         Assert.Equal("1 SEK", BatchesOf(oFiles).Last())
     End Sub
 
+    ' Behind the licence: the return profile's OCR file as a journal of client 1001 alone, the
+    ' second payment (300,50) belonging to another client: the bank's line carries only the 125,00
+    ' of the payment that the journal credits, so the journal balances.
+    <Fact>
+    Public Sub MaconomyJournalOfOneClientBanksOnlyThatClientsPayments()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        Dim oOut As valdeNia.FileSetup = oProfile.FileSetups(4)
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(3))
+        oFiles(1).Batches(1).Payments(2).VB_ClientNo = "2002"
+
+        Assert.True(valdeNia.WriteSpecificERP.WriteMaconomy(oFiles, True, oOut.FileNameOut1, oOut.FileSetup_ID, "", "1001", 1, "", valdeNia.BabelFiles.TypeofRecords.AllRecords))
+
+        Assert.Equal({"20.05.2024||G|1920||NOK|125",
+                      "20.05.2024|Kunde: 004711 Faktura: 00001001 KID: 1004711000010010|R|4711||NOK|-125"},
+                     IO.File.ReadAllLines(oOut.FileNameOut1).Skip(3).Select(Function(l) String.Join("|", l.Split(vbTab(0)).Skip(3).Take(7))))
+    End Sub
+
 End Class
