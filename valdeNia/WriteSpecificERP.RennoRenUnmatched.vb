@@ -465,8 +465,8 @@ Partial Module WriteSpecificERP
                                             ' The rate must match both currency and payment date
                                             ' exactly. The first matching row wins, so duplicate
                                             ' rows for one currency and date are ignored. With no
-                                            ' match the rate stays 1, and amounts go out
-                                            ' unconverted.
+                                            ' match the rate stays 1, which is accepted only for
+                                            ' SEK or a code that is not three characters.
                                             For i = 0 To UBound(aExchRateArray, 2)
                                                 If oPayment.MON_InvoiceCurrency = aExchRateArray(0, i) Then
                                                     If oPayment.DATE_Payment = aExchRateArray(2, i) Then
@@ -478,6 +478,9 @@ Partial Module WriteSpecificERP
                                                     End If
                                                 End If
                                             Next i
+                                            If i > UBound(aExchRateArray, 2) And Len(oPayment.MON_InvoiceCurrency) = 3 And oPayment.MON_InvoiceCurrency <> "SEK" Then
+                                                Throw New System.Exception("Ingen valutakurs funnet for " & oPayment.MON_InvoiceCurrency & " " & oPayment.DATE_Payment)
+                                            End If
                                             sLine = WriteRennoRen_UnmatchedRecord(oBabelFile, oBatch, oPayment, oInvoice, oClient, sFreetext, nExchRate)
                                             oTS.WriteLine(sLine)
 
@@ -488,7 +491,7 @@ Partial Module WriteSpecificERP
                                         ElseIf oInvoice.MATCH_Final = True And oInvoice.MATCH_Matched = True Then
                                             ' Matched adjustment lines are exported with their
                                             ' MATCH_ID as freetext. The rate is looked up for this
-                                            ' payment's currency and date, or 1 with no match.
+                                            ' payment's currency and date as above.
                                             If oInvoice.MATCH_ID.ToUpper = "EJAVSTEMDA" Or oInvoice.MATCH_ID.ToUpper = "DIFFERENCER" Or oInvoice.MATCH_ID.ToUpper = "AVRUNDNING" Or oInvoice.MATCH_ID.ToUpper = "BANKGEBYR" Then
                                                 sFreetext = oInvoice.MATCH_ID
                                                 nExchRate = 1
@@ -500,6 +503,9 @@ Partial Module WriteSpecificERP
                                                         End If
                                                     End If
                                                 Next i
+                                                If i > UBound(aExchRateArray, 2) And Len(oPayment.MON_InvoiceCurrency) = 3 And oPayment.MON_InvoiceCurrency <> "SEK" Then
+                                                    Throw New System.Exception("Ingen valutakurs funnet for " & oPayment.MON_InvoiceCurrency & " " & oPayment.DATE_Payment)
+                                                End If
                                                 sLine = WriteRennoRen_UnmatchedRecord(oBabelFile, oBatch, oPayment, oInvoice, oClient, sFreetext, nExchRate)
                                                 oTS.WriteLine(sLine)
                                                 oInvoice.Exported = True
