@@ -289,8 +289,10 @@ Partial Module WriteSpecificERP
 									' removes before zero-padding. Example: prefix "V", 42 and 6
 									' digits give "V000042".
 									sVoucherNo = sVoucherPrefix & PadLeft(Trim(Str(nSequenceNoTotal)), iVoucherDigits, "0")
-									oClient.VoucherNo = sVoucherNo
-									oClient.Status = Profile.CollectionStatus.Changed
+									If Not oClient Is Nothing Then
+										oClient.VoucherNo = sVoucherNo
+										oClient.Status = Profile.CollectionStatus.Changed
+									End If
 									oBatch.VB_Profile.Status = Profile.CollectionStatus.ChangeUnder
 									oBatch.VB_Profile.FileSetups(iFormat_ID).Status = Profile.CollectionStatus.ChangeUnder
 								Case Else
