@@ -609,4 +609,31 @@ Public Class ExportTests
         Assert.EndsWith(vbTab & "1004711000010010", IO.File.ReadAllLines(sFile).Single(Function(s) s.StartsWith("NMG")))
     End Sub
 
+    ' Ins2000 incoming payments: a batch of two payments, 100,00 and 50,00, carries one
+    ' transactioncount and sum, the batch's totals.
+    <Fact>
+    Public Sub Ins2000InPayment_BatchOfTwoPayments_CarriesOneTotalPair()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "ins2000_" & Guid.NewGuid().ToString("N") & ".xml")
+        Dim oProfile As New valdeNia.Profile
+        oProfile.FileSetups.Add()
+        Dim oFiles As New valdeNia.BabelFiles
+        oFiles.VB_Profile = oProfile
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = oProfile
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        For Each nAmount As Double In {10000, 5000}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_ProfileInUse = False
+            oPayment.I_Account = "12345678903"
+            oPayment.PayCode = "510"
+            oPayment.MON_InvoiceAmount = nAmount
+        Next
+
+        Assert.True(valdeNia.WriteSpecificERP.WriteIns2000_InPayment(oFiles, False, sFile, 1, "", ""))
+
+        Dim oBankBatch As XElement = XDocument.Load(sFile).Root.Element("bankfile").Element("bankbatch")
+        Assert.Equal({"2|150.00"}, oBankBatch.Elements("transactioncount").Zip(oBankBatch.Elements("sum"), Function(c, s) c.Value & "|" & s.Value))
+    End Sub
+
 End Class
