@@ -636,4 +636,33 @@ Public Class ExportTests
         Assert.Equal({"2|150.00"}, oBankBatch.Elements("transactioncount").Zip(oBankBatch.Elements("sum"), Function(c, s) c.Value & "|" & s.Value))
     End Sub
 
+    ' Telepay without a profile, two batches of a domestic payment each: each batch is its own
+    ' 00-99 frame, and the sequence numbers (71-74) run on through the second batch.
+    <Fact>
+    Public Sub Telepay_TwoBatchesWithoutProfile_EachGetsItsFrameAndTheNumbersRunOn()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_FilenameInNo = 1
+        oFile.Batches = New valdeNia.Batches
+        For i As Integer = 1 To 2
+            Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+            oBatch.VB_ProfileInUse = False
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.I_Account = "12345678903"
+            oPayment.E_Account = "9999111111" & i
+            oPayment.DATE_Payment = "20240520"
+            oPayment.MON_InvoiceAmount = 10000
+            oPayment.Invoices.Add().MON_InvoiceAmount = 10000
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "telepay_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        Assert.True(valdeNia.WriteTelepay.WriteTelepayFile(oFiles, False, sFile, 1, "", "", 1, "", "", "", False, False, False, 0, 0, "", ""))
+
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Dim aRecords = Enumerable.Range(0, aLines.Length \ 4).Select(Function(i) aLines(i * 4))
+        Assert.Equal({"BETFOR00", "BETFOR21", "BETFOR23", "BETFOR99", "BETFOR00", "BETFOR21", "BETFOR23", "BETFOR99"}, aRecords.Select(Function(r) r.Substring(40, 8)))
+        Assert.Equal({"0001", "0002", "0003", "0004", "0005", "0006", "0007", "0008"}, aRecords.Select(Function(r) r.Substring(70, 4)))
+    End Sub
+
 End Class
