@@ -1254,7 +1254,7 @@ Module WriteSwift
                                                         oFile.WriteLine(sLine1)
                                                     Else
                                                         'E_Account not necessary if you receive a cheque
-                                                        If EmptyString(oPayment.E_Account) And Not oPayment.Cheque Then
+                                                        If EmptyString(oPayment.E_Account) And Not (oPayment.Cheque > 0) Then
                                                             Err.Raise(1000, "WriteMT101File", "No accountnumber for beneficiary stated. It is mandatory." & vbCrLf & vbCrLf & "Accountnumber:" & Trim$(oPayment.E_Account) & vbCrLf & sErrFixedText)
                                                         Else
                                                             If oPayment.Cheque Then
