@@ -319,9 +319,11 @@ Module WriteTelepay2
                                         End Select
                                     End If
                                 Else
-                                    nSequenceNoTotal = nSequenceNumberStart + 1
-                                    If nSequenceNoTotal > 9999 Then
-                                        nSequenceNoTotal = 0
+                                    If bNewBatch Then
+                                        nSequenceNoTotal = nSequenceNumberStart + 1
+                                        If nSequenceNoTotal > 9999 Then
+                                            nSequenceNoTotal = 0
+                                        End If
                                     End If
                                     bWriteJUBackToStartPos = True
                                 End If
