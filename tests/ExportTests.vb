@@ -665,4 +665,35 @@ Public Class ExportTests
         Assert.Equal({"0001", "0002", "0003", "0004", "0005", "0006", "0007", "0008"}, aRecords.Select(Function(r) r.Substring(70, 4)))
     End Sub
 
+    ' Telepay, a salary transfer of two payments whose own reference carries the suffix "&?2",
+    ' written without an own-reference filter: the export ends, with a 22 record per payment.
+    <Fact>
+    Public Sub Telepay_SalaryWithOwnReferenceSuffix_EndsWithARecordPerPayment()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_FilenameInNo = 1
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        oBatch.VB_ProfileInUse = False
+        For i As Integer = 1 To 2
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.PayType = "S"
+            oPayment.Payment_ID = "1"
+            oPayment.REF_Own = "Salary&?2"
+            oPayment.I_Account = "12345678903"
+            oPayment.E_Account = "9999111111" & i
+            oPayment.DATE_Payment = "20240520"
+            oPayment.MON_InvoiceAmount = 5000
+            oPayment.Invoices.Add().MON_InvoiceAmount = 5000
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "telepay_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        Dim oExport As Task = Task.Run(Sub() valdeNia.WriteTelepay.WriteTelepayFile(oFiles, False, sFile, 1, "12345678903", "", 1, "", "", "", False, False, False, 0, 0, "", ""))
+
+        Assert.True(oExport.Wait(TimeSpan.FromSeconds(60)), "the export did not end")
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Assert.Equal(2, Enumerable.Range(0, aLines.Length \ 4).Count(Function(i) aLines(i * 4).Substring(40, 8) = "BETFOR22"))
+    End Sub
+
 End Class
