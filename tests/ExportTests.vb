@@ -696,4 +696,37 @@ Public Class ExportTests
         Assert.Equal(2, Enumerable.Range(0, aLines.Length \ 4).Count(Function(i) aLines(i * 4).Substring(40, 8) = "BETFOR22"))
     End Sub
 
+    ' MT940 of an account whose opening balance is -123,45 and closing balance -0,42: the balance
+    ' lines carry the debit mark D and the amounts without a sign.
+    <Fact>
+    Public Sub MT940_NegativeBalances_CarryTheMarkAndUnsignedAmounts()
+        Dim oProfile As New valdeNia.Profile
+        Dim oSetup As valdeNia.FileSetup = oProfile.FileSetups.Add()
+        oSetup.FileSetupOut = 1
+        Dim oAccount As valdeNia.Account = oSetup.Clients.Add().Accounts.Add()
+        oAccount.Account = "12345678903"
+        oAccount.CurrencyCode = "NOK"
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = oProfile
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        oBatch.VB_Profile = oProfile
+        oBatch.DATE_BalanceIN = "20240520"
+        oBatch.DATE_BalanceOUT = "20240520"
+        oBatch.MON_BalanceIN = -12345
+        oBatch.MON_BalanceOUT = -42
+        Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.I_Account = "12345678903"
+        oPayment.DATE_Payment = "20240520"
+        oPayment.Invoices.Add().MON_InvoiceAmount = 12303
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "mt940_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        Assert.True(valdeNia.WriteSwift.WriteMT940File(oFiles, False, sFile, 1, "", "", 1, "", "", "", valdeNia.BabelFiles.Bank.No_Bank_Specified, ""))
+
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Assert.Equal({":60F:D240520NOK123,45", ":62F:D240520NOK0,42", ":64:D240520NOK0,42"}, aLines.Where(Function(l) l.StartsWith(":60F:") Or l.StartsWith(":62F:") Or l.StartsWith(":64:")))
+    End Sub
+
 End Class
