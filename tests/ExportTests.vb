@@ -729,4 +729,32 @@ Public Class ExportTests
         Assert.Equal({":60F:D240520NOK123,45", ":62F:D240520NOK0,42", ":64:D240520NOK0,42"}, aLines.Where(Function(l) l.StartsWith(":60F:") Or l.StartsWith(":62F:") Or l.StartsWith(":64:")))
     End Sub
 
+    ' Wachovia 820: one payment in a file whose sequence stands at 0. The ISA keeps its fixed layout
+    ' (receiver id 15 wide, control number 2 as nine digits, repeated in IEA), and GE counts the one
+    ' transaction set.
+    <Fact>
+    Public Sub Wachovia820_EnvelopeHasItsFixedWidthsAndCounts()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "wachovia_" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.VB_Profile.FileSetups.Add()
+        oFile.VB_Profile.AdditionalNo = "123456789"
+        oFile.Batches = New valdeNia.Batches
+        Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+        oPayment.VB_FilenameOut_ID = 1
+        oPayment.I_Name = "Payee"
+        oPayment.E_Name = "Payer"
+        oPayment.MON_InvoiceAmount = 12500
+
+        valdeNia.WriteWachovia_820.WriteWachovia_820_Receivables(oFiles, False, sFile, 1, "", "", "", 0, 0)
+
+        Dim aSegments() As String = IO.File.ReadAllText(sFile).Split("~"c)
+        Dim aIsa() As String = aSegments(0).Split("|"c)
+        Assert.Equal("02600005610".PadRight(15), aIsa(6))
+        Assert.Equal("000000002", aIsa(13))
+        Assert.Contains("GE|1|1|", aSegments)
+        Assert.Contains("IEA|1|000000002|", aSegments)
+    End Sub
+
 End Class
