@@ -757,4 +757,29 @@ Public Class ExportTests
         Assert.Contains("IEA|1|000000002|", aSegments)
     End Sub
 
+    ' SI export for client DIV, the semicolon file: a file of two batches of a matched payment
+    ' each, customers 1001 and 1002, gives a line for each of them, the first batch's too.
+    <Fact>
+    Public Sub SIInvoiceForDiv_WritesThePaymentsOfEveryBatch()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "si_" & Guid.NewGuid().ToString("N") & ".xml")
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_Profile = New valdeNia.Profile
+        oFile.VB_Profile.FileSetups.Add()
+        oFile.Batches = New valdeNia.Batches
+        For Each sCustomer As String In {"1001", "1002"}
+            Dim oPayment As valdeNia.Payment = oFile.Batches.Add().Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.VB_ClientNo = "DIV"
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.MATCH_Matched = True
+            oInvoice.MATCH_Final = True
+            oInvoice.CustomerNo = sCustomer
+        Next
+
+        valdeNia.WriteXMLFile.WriteSI_Invoice(oFiles, False, 1, sFile, "", "DIV")
+
+        Assert.Equal({"1001", "1002"}, IO.File.ReadAllLines(sFile).Skip(1).Select(Function(l) l.Split(";"c)(1)))
+    End Sub
+
 End Class
