@@ -16,8 +16,8 @@ Partial Module bb_utils
 		sString = Replace(sString, Chr("&H7B"), "ä")
 		sString = Replace(sString, Chr("&H7C"), "ö")
 		sString = Replace(sString, Chr("&H7D"), "å")
-		sString = Replace(sString, "Æ", "Ä")
-		sString = Replace(sString, "æ", "ä")
+		sString = Replace(sString, "Æ", "Ä", 1, -1, CompareMethod.Binary)
+		sString = Replace(sString, "æ", "ä", 1, -1, CompareMethod.Binary)
 
 		ConvertCharactersForNordeaeGateway_FI = sString
 
@@ -28,20 +28,20 @@ Partial Module bb_utils
 		'UTF8 format is not supported for Miderel, and ANSI-NO doesn't support some chars
 
 		sString = Replace(sString, "Ã¦", "æ")
-		sString = Replace(sString, "ä", "æ")
+		sString = Replace(sString, "ä", "æ", 1, -1, CompareMethod.Binary)
 		sString = Replace(sString, "Ã¤", "ä")
 		sString = Replace(sString, "Ã¸", "ø")
-		sString = Replace(sString, "ö", "ø")
+		sString = Replace(sString, "ö", "ø", 1, -1, CompareMethod.Binary)
 		sString = Replace(sString, "Ã¶", "ö")
 		sString = Replace(sString, "Ã¥", "å")
 		sString = Replace(sString, "Ã˜", "Ø")
-		sString = Replace(sString, "Ö", "Ø")
+		sString = Replace(sString, "Ö", "Ø", 1, -1, CompareMethod.Binary)
 		sString = Replace(sString, "Ã†", "Æ")
-		sString = Replace(sString, "Ä", "Æ")
+		sString = Replace(sString, "Ä", "Æ", 1, -1, CompareMethod.Binary)
 		sString = Replace(sString, "Ã…", "Å")
-		sString = Replace(sString, "é", "é") 'chr(233)
-		sString = Replace(sString, "è", "é") 'chr(232)
-		sString = Replace(sString, "ü", "u")
+		sString = Replace(sString, "é", "é", 1, -1, CompareMethod.Binary) 'chr(233)
+		sString = Replace(sString, "è", "é", 1, -1, CompareMethod.Binary) 'chr(232)
+		sString = Replace(sString, "ü", "u", 1, -1, CompareMethod.Binary)
 		sString = Replace(sString, "Ã¼", "ü")
 		sString = Replace(sString, "Ã©", "é")
 		sString = Replace(sString, "Ã¨", "é")
