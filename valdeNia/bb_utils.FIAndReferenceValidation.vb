@@ -394,6 +394,9 @@ ErrValidateReference:
                     Exit For
                 End If
             Next oClient
+            If bFound Then
+                Exit For
+            End If
         Next oFilesetup
 
         FindAccountFromCurrencyCode = sReturnValue
