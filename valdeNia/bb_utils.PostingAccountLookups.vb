@@ -699,7 +699,6 @@ ERR_ReplaceTextString:
                         ' From here the answer defaults to True; a query that fails to execute
                         ' answers False.
                         bReturnValue = True
-                        bCheckFailed = False
 
                         'Since unique_erpid functions are not decided, only one alternative at the moment, but may be changed later
                         sMySQL = Replace(sCheckERPSQL, "BB_ERPID", Replace(sUnique_ERPID, "'", "''"), , , CompareMethod.Text)
@@ -757,6 +756,7 @@ ERR_ReplaceTextString:
                         Else
                             bReturnValue = False
                         End If
+                        bCheckFailed = False
                     End If
 
                 Else
@@ -777,10 +777,9 @@ ERR_ReplaceTextString:
                 oERPDB = Nothing
             End If
 
-            ' bCheckFailed is always False here, because it is cleared right after being set. Any
-            ' exception is therefore swallowed, and the result is whatever bReturnValue held:
-            ' False before the connection succeeded, True after it unless a row had already
-            ' cleared it.
+            ' bCheckFailed is True only between connecting and finishing the check, so an
+            ' exception there gives False. Any other exception is swallowed, and the result is
+            ' whatever bReturnValue held.
             If bCheckFailed Then
                 bReturnValue = False
                 CheckIfPaymentIsOpenInERP = False
