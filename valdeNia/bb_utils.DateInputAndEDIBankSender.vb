@@ -497,6 +497,7 @@ ERR_Renamed:
 				Next iCounter
 			End If
 			
+			' The last position, the check digit, stays untested: a modulus 11 check digit may be "-".
 			For iCounter = 1 To iLen - 1
 				'Check numbers
 				If Mid(sMask, iCounter, 1) = "#" Then
