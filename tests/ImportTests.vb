@@ -334,4 +334,19 @@ Public Class ImportTests
         End Try
     End Sub
 
+    ' An MT940 statement whose structured :86: on one line ends in a short subfield 31 (account
+    ' 12345), the name in 32 and the closing 34: account and name are read, as after a longer 31.
+    <Fact>
+    Public Sub Mt940ShortSubfield31IsReadAsTheAccount()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.MT940_E_Valvoro,
+            "{1:F01TESTNOKKAXXX0000000000}{2:O9401200240520TESTNOKKAXXX00000000002405201200N}{4:",
+            ":20:STMT1", ":25:12345678903", ":28C:1/1", ":60F:C240520NOK1000,00",
+            ":61:2405200520C125,00NTRFREF1//BANKREF1",
+            ":86:166 00GUTSCHRIFT 10999 20Invoice 4711 30DNBANOKK 3112345 32Ann 34",
+            ":62F:C240520NOK1125,00", "-}")
+
+        Assert.Equal("12345", oFile.Batches(1).Payments(1).E_Account)
+        Assert.Equal("Ann", oFile.Batches(1).Payments(1).E_Name)
+    End Sub
+
 End Class
