@@ -782,4 +782,29 @@ Public Class ExportTests
         Assert.Equal({"1001", "1002"}, IO.File.ReadAllLines(sFile).Skip(1).Select(Function(l) l.Split(";"c)(1)))
     End Sub
 
+    ' RENLENEX SG GIRO: a salary and a supplier payment from the same account on the same date are
+    ' grouped apart by pay type, so each starts its own batch with its own type ("30" salary, "10"
+    ' other).
+    <Fact>
+    Public Sub RenlenexSgGiro_SalaryAndSupplierPayment_EachGetsItsOwnBatch()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        Dim oSecond As valdeNia.Payment = oFiles.Item(1).Batches.Item(1).Payments.Add()
+        For Each p As valdeNia.Payment In {oPayment, oSecond}
+            p.VB_FilenameOut_ID = 1
+            p.I_Account = "12345678901"
+            p.DATE_Payment = "20260105"
+            p.BANK_CountryCode = "SG"
+            p.MON_InvoiceAmount = 10000
+            p.Invoices.Add().MON_InvoiceAmount = 10000
+        Next
+        oPayment.PayType = "S"
+        oSecond.PayType = "D"
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "renlenex_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        valdeNia.Write_RENLENEX.WriteRENLENEX_SG_Giro(oFiles, False, sFile, 1, "", "", "", "")
+
+        Assert.Equal({"30", "10"}, IO.File.ReadAllLines(sFile).Where(Function(l) l.StartsWith("30") Or l.StartsWith("10")).Select(Function(l) l.Substring(0, 2)))
+    End Sub
+
 End Class
