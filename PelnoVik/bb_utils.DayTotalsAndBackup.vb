@@ -17,6 +17,8 @@ Partial Module bb_utils
         Dim sSQL As String = ""
         Dim sSQLUpd As String = ""
         Dim sSQLBB As String = ""
+        Dim sZeroColumns As String = ""
+        Dim sZeroValues As String = ""
         Dim bAccountFound As Boolean = False
         Dim bGetBB As Boolean = True 'Var GetDBTotal
 
@@ -110,9 +112,10 @@ Partial Module bb_utils
                         End If
 
                         sSQLUpd = "INSERT INTO DayTotals(Company_ID, ProdDate, "
-                        ' Only the first value column depends on sType. The fixed Imported,
-                        ' Matched_BB, Ocr and Matched_GL columns that follow are always inserted
-                        ' as 0.
+                        ' Only the first value column depends on sType. The others of Imported,
+                        ' Matched_BB, Ocr and Matched_GL that follow are inserted as 0.
+                        sZeroColumns = ", Imported, Matched_BB, Ocr, Matched_GL"
+                        sZeroValues = ", 0, 0, 0, 0"
                         Select Case UCase(sType)
 
                             Case "IB"
@@ -124,12 +127,18 @@ Partial Module bb_utils
 
                             Case "IMPORTED"
                                 sSQLUpd = sSQLUpd & "Imported"
+                                sZeroColumns = ", Matched_BB, Ocr, Matched_GL"
+                                sZeroValues = ", 0, 0, 0"
 
                             Case "OCR"
                                 sSQLUpd = sSQLUpd & "Ocr"
+                                sZeroColumns = ", Imported, Matched_BB, Matched_GL"
+                                sZeroValues = ", 0, 0, 0"
 
                             Case "MATCHED_BB"
                                 sSQLUpd = sSQLUpd & "Matched_BB"
+                                sZeroColumns = ", Imported, Ocr, Matched_GL"
+                                sZeroValues = ", 0, 0, 0"
 
                             Case "UNMATCHED_BB"
                                 If bGetBB Then
@@ -140,6 +149,8 @@ Partial Module bb_utils
 
                             Case "MATCHED_GL"
                                 sSQLUpd = sSQLUpd & "Matched_GL"
+                                sZeroColumns = ", Imported, Matched_BB, Ocr"
+                                sZeroValues = ", 0, 0, 0"
 
                             Case Else
                                 iCounter = 15016
@@ -149,8 +160,8 @@ Partial Module bb_utils
 
                         End Select
 
-                        sSQLUpd = sSQLUpd & ", AccountNo, Client_ID, Imported, Matched_BB, Ocr, Matched_GL"
-                        sSQLUpd = sSQLUpd & ") VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & Replace(sAccount_To_Read, "'", "''") & "', " & iClient_ID.ToString & ", 0, 0, 0, 0)"
+                        sSQLUpd = sSQLUpd & ", AccountNo, Client_ID" & sZeroColumns
+                        sSQLUpd = sSQLUpd & ") VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & Replace(sAccount_To_Read, "'", "''") & "', " & iClient_ID.ToString & sZeroValues & ")"
 
                         oDbb.SQL = sSQLUpd
                         If oDbb.ExecuteNonQuery Then
