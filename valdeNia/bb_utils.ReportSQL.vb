@@ -4,7 +4,7 @@ Partial Module bb_utils
 
     ''' <summary>
     ''' Builds the SQL text for one report number. The result is the select part, where part,
-    ''' filters, sort order and group part joined in that order. The same pieces come back
+    ''' filters, group part and sort order joined in that order. The same pieces come back
     ''' separately through the ByRef arguments, so a caller can rebuild the query around its own
     ''' conditions. bSQLServer selects SQL Server syntax: CASE, with bit flags compared to 0.
     ''' Otherwise Access syntax is produced: IIF, with Yes/No flags compared to True or False.
@@ -34,7 +34,7 @@ Partial Module bb_utils
                 If iBreakLevel = 5 Then ' Customerbreak
 
                     ' Reports 510 and 990 both join Client as C. A customer break sorts them on
-                    ' C.ClientNo; any other break level adds no ORDER BY.
+                    ' the client number; any other break level adds no ORDER BY.
                     sOrderBy = "ORDER BY C.ClientNo ASC"
                 Else
                     sOrderBy = ""
@@ -795,9 +795,8 @@ Partial Module bb_utils
                     sSQL = "SELECT D.ProdDate AS DATE_Production, D.IB/100 AS IB, D.Imported/100 AS Imported, D.OCR/100 AS OCR, D.Matched_BB/100 AS Matched_BB, " & _
                             "D.UnMatched_BB/100 AS UnMatched_BB, D.Matched_GL/100 AS Matched_GL, D.AccountNo AS AccountNo, C.ClientNo AS Client FROM DayTotals D, Client C "
                     sWhere = "WHERE D.Client_ID = C.Client_ID "
-                    ' The client and OCR filters built above are dropped, so the rows are limited
-                    ' only by the client join. A customer break still sorts on C.ClientNo.
-                    sExtraWhere = String.Empty
+                    ' No OCR filter is built for this report; a given client number limits the
+                    ' rows to that client. A customer break still sorts on C.ClientNo.
                 Case "512"
                     If bSQLServer Then
                         Throw New Exception("The SQL-Server version of PelnoVik is not adopted to create a report based on the database for reportno. " & sReportNo)
@@ -1014,8 +1013,9 @@ Partial Module bb_utils
                         sWhere = "WHERE P.VB_ClientNo = C.ClientNo "
                         ' This is the only report that uses the separate group part. It is
                         ' returned through sGROUPBYPart and comes before the sort order in the
-                        ' returned text.
+                        ' returned text. The sort may name only the grouped P.VB_ClientNo.
                         sGroupBy = "GROUP BY P.VB_ClientNo, C.Name "
+                        sOrderBy = Replace(sOrderBy, "C.ClientNo", "P.VB_ClientNo")
                         sExtraWhere = String.Empty
                         sTEMPWhere = String.Empty
                     End If
