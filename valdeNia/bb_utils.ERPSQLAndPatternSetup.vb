@@ -124,6 +124,9 @@ Partial Module bb_utils
                         If oMyDal2.Reader_Execute Then
                             If oMyDal2.Reader_HasRows = True Then
 
+                                If Not oMyDal3 Is Nothing Then
+                                    oMyDal3.Close()
+                                End If
                                 oMyDal3 = New DAL()
                                 oMyDal3.TypeOfDB = DAL.DatabaseType.BBDB
                                 If oMyDal3.ConnectToDB() = False Then
@@ -155,6 +158,7 @@ Partial Module bb_utils
                                     ' ERPQueryLine_ID order.
                                     sMySQLName = sMySQLName & " ORDER BY ERPQueryLine_ID"
 
+                                    sTmpQueryLines = String.Empty
                                     oMyDal3.SQL = sMySQLName
                                     If oMyDal3.Reader_Execute Then
                                         If oMyDal3.Reader_HasRows = True Then
