@@ -153,6 +153,8 @@ Partial Module bb_utils
                             sBBString = CStr(sConString.IndexOf(";"))
                             If CDbl(sBBString) > 0 Then
                                 sMyConString = sConString.Substring(0, CInt(sBBString))
+                            ElseIf CDbl(sBBString) < 0 Then
+                                sMyConString = sConString
                             End If
                         End If
                     End If
