@@ -19,8 +19,8 @@ Partial Module bb_utils
             bReturnValue = True
         End If
 
-        ' This compares the whole code, not its first six characters.
-        If oPayment.BANK_SWIFTCode = "DNBASG" Then
+        ' This compares the first six characters of the code.
+        If Left$(oPayment.BANK_SWIFTCode, 6) = "DNBASG" Then
             ' Dont let Singapore transactions go via MEPS
         ElseIf oPayment.PayType = "D" And oPayment.E_Account <> "" Then
             bReturnValue = True
