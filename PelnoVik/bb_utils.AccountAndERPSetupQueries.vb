@@ -629,6 +629,9 @@ Partial Module bb_utils
                             If oERPDB.Reader_HasRows Then
                                 ' A third connection is used for query lines because oERPDB's
                                 ' reader stays open while its queries are walked.
+                                If Not oERPQLDB Is Nothing Then
+                                    oERPQLDB.Close()
+                                End If
                                 oERPQLDB = New valdeNia.DAL
                                 oERPQLDB.TypeOfDB = valdeNia.DAL.DatabaseType.BBDB
                                 If Not oERPQLDB.ConnectToDB() Then
@@ -657,6 +660,7 @@ Partial Module bb_utils
                                         " ORDER BY ERPQueryLine_ID"
 
 
+                                    sQueryLine = String.Empty
                                     oERPQLDB.SQL = sSQL
                                     If oERPQLDB.Reader_Execute(-1) Then
                                         If oERPQLDB.Reader_HasRows Then
