@@ -198,4 +198,30 @@ Public Class ReportTests
         End Try
     End Sub
 
+    ' Report 510 (day totals) for client 1001 of two clients with day totals: only that client's
+    ' totals are read.
+    <Fact>
+    Public Sub DayTotals_ForOneClient_ListOnlyThatClientsTotals()
+        ReportData.NewProfile()
+        ReportData.Execute("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 2, '1002', 'Sorlys');" &
+            "INSERT INTO DayTotals (Company_ID, Client_ID, ProdDate, AccountNo, Imported) VALUES (1, 1, '20261201', '15030012345', 125000), (1, 2, '20261201', '15030054321', 30050)")
+        Dim sSQL As String = valdeNia.bb_utils.RetrieveSQLForReports(False, "510", 0, True, False, "1001")
+
+        Dim aClients As New List(Of String)
+        Using c As Data.Common.DbConnection = Data.Common.DbProviderFactories.GetFactory("Mono.Data.Sqlite").CreateConnection
+            c.ConnectionString = "Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+            c.Open()
+            Using k As Data.Common.DbCommand = c.CreateCommand
+                k.CommandText = sSQL
+                Using r As Data.Common.DbDataReader = k.ExecuteReader()
+                    While r.Read()
+                        aClients.Add(CStr(r("Client")))
+                    End While
+                End Using
+            End Using
+        End Using
+
+        Assert.Equal({"1001"}, aClients)
+    End Sub
+
 End Class
