@@ -807,4 +807,17 @@ Public Class ExportTests
         Assert.Equal({"30", "10"}, IO.File.ReadAllLines(sFile).Where(Function(l) l.StartsWith("30") Or l.StartsWith("10")).Select(Function(l) l.Substring(0, 2)))
     End Sub
 
+    ' The receiver's address line that the writers read the postcode and city from, with a country
+    ' prefix and a five-digit postcode written right before the city: the postcode keeps its five
+    ' digits and the city none of them.
+    <Fact>
+    Public Sub ZipAndCity_AfterACountryPrefix_KeepTheFifthDigitInTheZip()
+        Dim oPayment As New valdeNia.Payment
+        oPayment.E_Adr1 = "SE-12345Stockholm"
+
+        Assert.True(valdeNia.bb_utils.RetrieveZipAndCityFromTheAddress(oPayment, False))
+        Assert.Equal("12345", oPayment.E_Zip)
+        Assert.Equal("Stockholm", oPayment.E_City)
+    End Sub
+
 End Class
