@@ -291,22 +291,7 @@ Partial Module WriteSpecificERP
                                         Err.Raise(12003, "WriteRennoRen_MatchedToKAF", LRS(12003, Nothing, Nothing, Nothing))
                                     End If
 
-                                    nExchRate = 1
-                                    For i = 0 To UBound(aExchRate, 2)
-                                        If oPayment.MON_InvoiceCurrency = aExchRate(0, i) Then
-                                            ' A rate is used only when both the currency and the
-                                            ' payment date match exactly. Otherwise nExchRate
-                                            ' stays 1, which is accepted only for SEK or a code
-                                            ' that is not three characters.
-                                            If oPayment.DATE_Payment = aExchRate(2, i) Then
-                                                nExchRate = aExchRate(1, i)
-                                                Exit For
-                                            End If
-                                        End If
-                                    Next i
-                                    If i > UBound(aExchRate, 2) And Len(oPayment.MON_InvoiceCurrency) = 3 And oPayment.MON_InvoiceCurrency <> "SEK" Then
-                                        Throw New Exception("Ingen valutakurs funnet for " & oPayment.MON_InvoiceCurrency & " " & oPayment.DATE_Payment)
-                                    End If
+                                    nExchRate = RennoRenExchRate(aExchRate, oPayment)
 
 
                                     ' One bank record is written per batch, from the first

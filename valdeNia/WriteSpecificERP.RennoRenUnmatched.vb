@@ -461,26 +461,7 @@ Partial Module WriteSpecificERP
                                             Next oFreetext
                                             'Moved exchangerate selection to this level
                                             'B4 exchangerate incorrect upon memory overuse due to loops
-                                            nExchRate = 1
-                                            ' The rate must match both currency and payment date
-                                            ' exactly. The first matching row wins, so duplicate
-                                            ' rows for one currency and date are ignored. With no
-                                            ' match the rate stays 1, which is accepted only for
-                                            ' SEK or a code that is not three characters.
-                                            For i = 0 To UBound(aExchRateArray, 2)
-                                                If oPayment.MON_InvoiceCurrency = aExchRateArray(0, i) Then
-                                                    If oPayment.DATE_Payment = aExchRateArray(2, i) Then
-                                                        ' The rate is stored as a string and converted
-                                                        ' implicitly under Option Strict Off, so parsing
-                                                        ' follows the current culture's decimal separator.
-                                                        nExchRate = aExchRateArray(1, i)
-                                                        Exit For
-                                                    End If
-                                                End If
-                                            Next i
-                                            If i > UBound(aExchRateArray, 2) And Len(oPayment.MON_InvoiceCurrency) = 3 And oPayment.MON_InvoiceCurrency <> "SEK" Then
-                                                Throw New System.Exception("Ingen valutakurs funnet for " & oPayment.MON_InvoiceCurrency & " " & oPayment.DATE_Payment)
-                                            End If
+                                            nExchRate = RennoRenExchRate(aExchRateArray, oPayment)
                                             sLine = WriteRennoRen_UnmatchedRecord(oBabelFile, oBatch, oPayment, oInvoice, oClient, sFreetext, nExchRate)
                                             oTS.WriteLine(sLine)
 
@@ -494,18 +475,7 @@ Partial Module WriteSpecificERP
                                             ' payment's currency and date as above.
                                             If oInvoice.MATCH_ID.ToUpper = "EJAVSTEMDA" Or oInvoice.MATCH_ID.ToUpper = "DIFFERENCER" Or oInvoice.MATCH_ID.ToUpper = "AVRUNDNING" Or oInvoice.MATCH_ID.ToUpper = "BANKGEBYR" Then
                                                 sFreetext = oInvoice.MATCH_ID
-                                                nExchRate = 1
-                                                For i = 0 To UBound(aExchRateArray, 2)
-                                                    If oPayment.MON_InvoiceCurrency = aExchRateArray(0, i) Then
-                                                        If oPayment.DATE_Payment = aExchRateArray(2, i) Then
-                                                            nExchRate = aExchRateArray(1, i)
-                                                            Exit For
-                                                        End If
-                                                    End If
-                                                Next i
-                                                If i > UBound(aExchRateArray, 2) And Len(oPayment.MON_InvoiceCurrency) = 3 And oPayment.MON_InvoiceCurrency <> "SEK" Then
-                                                    Throw New System.Exception("Ingen valutakurs funnet for " & oPayment.MON_InvoiceCurrency & " " & oPayment.DATE_Payment)
-                                                End If
+                                                nExchRate = RennoRenExchRate(aExchRateArray, oPayment)
                                                 sLine = WriteRennoRen_UnmatchedRecord(oBabelFile, oBatch, oPayment, oInvoice, oClient, sFreetext, nExchRate)
                                                 oTS.WriteLine(sLine)
                                                 oInvoice.Exported = True
@@ -553,6 +523,25 @@ Partial Module WriteSpecificERP
 
     End Function
 
+    ''' <summary>
+    ''' The rate of the payment's currency on its payment date. The rate must match both currency
+    ''' and payment date exactly, and the first matching row wins. The rate is stored as a string
+    ''' and converted implicitly under Option Strict Off, so parsing follows the current culture's
+    ''' decimal separator. With no match the rate is 1, which is accepted only for SEK or a code
+    ''' that is not three characters; any other currency raises an error.
+    ''' </summary>
+    Friend Function RennoRenExchRate(ByVal aExchRate(,) As Object, ByVal oPayment As Payment) As Double
+        Dim i As Integer
+        For i = 0 To UBound(aExchRate, 2)
+            If oPayment.MON_InvoiceCurrency = aExchRate(0, i) And oPayment.DATE_Payment = aExchRate(2, i) Then
+                Return aExchRate(1, i)
+            End If
+        Next i
+        If Len(oPayment.MON_InvoiceCurrency) = 3 And oPayment.MON_InvoiceCurrency <> "SEK" Then
+            Throw New System.Exception("Ingen valutakurs funnet for " & oPayment.MON_InvoiceCurrency & " " & oPayment.DATE_Payment)
+        End If
+        Return 1
+    End Function
     Private Function WriteRennoRen_UnmatchedRecord(ByRef oBabelFile As BabelFile, ByRef oBatch As Batch, ByRef oPayment As Payment, ByRef oInvoice As Invoice, ByRef oClient As Client, ByRef sFreetext As String, ByRef nExchRate As Double) As String
         Dim sLine As String
         Dim sDate As String = ""
