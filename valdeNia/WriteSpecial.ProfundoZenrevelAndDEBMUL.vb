@@ -268,9 +268,9 @@ Module WriteSpecial
                                         ' written as "123,45". When DATE_Value equals "19900101",
                                         ' DATE_Payment is written instead and the line ends in
                                         ' "S".
-                                        oFile.WriteLine((oPayment.MON_TransferredAmount / 100).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture).Replace(".", ",") & ";" & oPayment.DATE_Payment & ";" & Trim(oPayment.REF_Own) & ";S")
+                                        oFile.WriteLine(ConvertFromAmountToString(oPayment.MON_TransferredAmount, "", ",") & ";" & oPayment.DATE_Payment & ";" & Trim(oPayment.REF_Own) & ";S")
                                     Else
-                                        oFile.WriteLine((oPayment.MON_TransferredAmount / 100).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture).Replace(".", ",") & ";" & oPayment.DATE_Value & ";" & Trim(oPayment.REF_Own) & ";")
+                                        oFile.WriteLine(ConvertFromAmountToString(oPayment.MON_TransferredAmount, "", ",") & ";" & oPayment.DATE_Value & ";" & Trim(oPayment.REF_Own) & ";")
                                     End If
 
                                     oPayment.Exported = True

@@ -266,16 +266,16 @@ Module WriteSpecial
                                             ' MON_TransferredAmount is in hundredths. It is written
                                             ' with two decimals after a dot,
                                             ' for example 12345 gives "123.45".
-                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 7) & "," & Trim$(Replace(VB6.Format(oPayment.MON_TransferredAmount / 100, "0.00"), ",", "."))
+                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 7) & "," & ConvertFromAmountToString(oPayment.MON_TransferredAmount, "", ".")
                                             oExcelTS.WriteLine(sLine)
                                         Else 'NB Må endres hvis endring i OCR-ref
-                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 9) & "," & Trim$(Replace(VB6.Format(oPayment.MON_TransferredAmount / 100, "0.00"), ",", "."))
+                                            sLine = Left$(Trim$(oPayment.Invoices.Item(1).Unique_Id), 9) & "," & ConvertFromAmountToString(oPayment.MON_TransferredAmount, "", ".")
                                             oExcelTS.WriteLine(sLine)
                                         End If
                                     Else
                                         ' A payment without invoices is written with the reference
                                         ' 0000000.
-                                        sLine = "0000000," & Trim$(Replace(VB6.Format(oPayment.MON_TransferredAmount / 100, "0.00"), ",", "."))
+                                        sLine = "0000000," & ConvertFromAmountToString(oPayment.MON_TransferredAmount, "", ".")
                                         oExcelTS.WriteLine(sLine)
                                     End If
                                     ' In a batch that has a match, a matching payment is marked

@@ -2061,28 +2061,13 @@ Module WriteValrobex_JDE
                                             If Not oPayment.MON_InvoiceCurrency = oPayment.MON_AccountCurrency Then
                                                 If oPayment.PayType = "SU" Or oPayment.PayType = "SU_FileNet" Or oPayment.PayType = "SU_P2000" Then
                                                     x = oPayment.MON_InvoiceAmount * -1
-                                                    sXTMP = x.ToString
                                                 Else
                                                     x = oPayment.MON_InvoiceAmount
-                                                    sXTMP = x.ToString
                                                 End If
                                                 ' Amounts are read as hundredths: 0 gives "0.00", 5
                                                 ' gives "0.05", 12345 gives "123.45". An SU amount
                                                 ' of 12345 gives "-123.45".
-                                                If Len(sXTMP) < 4 Then
-                                                    If sXTMP.IndexOf("-") > -1 Then
-                                                        sXTMP = "-" & PadLeft(Mid(sXTMP, 2), 3, "0")
-                                                    Else
-                                                        sXTMP = PadLeft(sXTMP, 3, "0")
-                                                    End If
-                                                End If
-                                                If sXTMP = "0" Then
-                                                    sLine = sLine & "0.00" & ";"
-                                                ElseIf Len(sXTMP) = 1 Then
-                                                    sLine = sLine & "0.0" & sXTMP & ";"
-                                                Else
-                                                    sLine = sLine & Left(sXTMP, Len(sXTMP) - 2) & "." & Right(sXTMP, 2) & ";"
-                                                End If
+                                                sLine = sLine & ConvertFromAmountToString(x, "", ".") & ";"
 
                                                 sLine = sLine & ";"
                                             Else
