@@ -35,7 +35,6 @@ Partial Module WriteSpecificERP
         Dim nPreviousVoucherNo As Double
         Dim sGLAccount As String = Nothing
         Dim sOldAccountNo As String
-        Dim sPaymentAccount As String
         Dim bAccountFound As Boolean = False
         Dim sVoucherSerial As String, sVoucherType As String
         Dim sOldClientNo As String = Nothing
@@ -151,12 +150,11 @@ Partial Module WriteSpecificERP
                                     ' Find the client and the GL account of the receiving account
                                     If oPayment.I_Account <> sOldAccountNo Then
                                         If oPayment.VB_ProfileInUse Then
-                                            sPaymentAccount = oPayment.I_Account
                                             bAccountFound = False
                                             For Each oFilesetup In oBabel.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sPaymentAccount = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
                                                             sGLAccount = Trim(oaccount.GLAccount)
                                                             sOldAccountNo = oPayment.I_Account
                                                             bAccountFound = True

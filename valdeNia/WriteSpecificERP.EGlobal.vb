@@ -52,7 +52,6 @@ Partial Module WriteSpecificERP
         Dim nTotalNumberOfTransactions As Long
         Dim sLastInternationDomestic As String
         Dim sAccountProcessed As String
-        Dim sProfileAccount As String
 
 
         Try
@@ -198,13 +197,12 @@ Partial Module WriteSpecificERP
 
                                         'DETTE HAR IKKE NOE VERDI I DENNE EKSPORTEN
                                         If oPayment.VB_ProfileInUse Then
-                                            sProfileAccount = oPayment.I_Account
                                             bThisAccount = False
                                             For Each dFilesetup In oBabelFile.VB_Profile.FileSetups
                                                 For Each dClient In dFilesetup.Clients
                                                     For Each dAccount In dClient.Accounts
 
-                                                        If sProfileAccount = dAccount.Account Then
+                                                        If oPayment.I_Account = dAccount.Account Then
                                                             sGLAccount = Trim(dAccount.GLAccount)
                                                             sAccountProcessed = oPayment.I_Account
                                                             bThisAccount = True

@@ -26,7 +26,6 @@ Partial Module WriteSpecificERP
         Dim bDebitThisAccount As Boolean
         Dim sReportText As String
         Dim sTmp As String
-        Dim sProfileI_Account As String
         Dim bAccountFound As Boolean
         Dim oBabelFile As BabelFile
         Dim oBatch As Batch
@@ -197,15 +196,13 @@ Partial Module WriteSpecificERP
                                             ' Ny regnskap. Denne fra profile.
                                             If oPayment.VB_ProfileInUse Then
 
-                                                ' This payment's account is held in a local for the
-                                                ' profile lookup, so the ByRef sI_Account filter is
-                                                ' left as the caller passed it.
-                                                sProfileI_Account = oPayment.I_Account
+                                                ' The lookup compares this payment's own account, so the
+                                                ' ByRef sI_Account filter is left as the caller passed it.
                                                 bAccountFound = False
                                                 For Each oFilesetup In oBabelFile.VB_Profile.FileSetups
                                                     For Each oClient In oFilesetup.Clients
                                                         For Each oaccount In oClient.Accounts
-                                                            If sProfileI_Account = oaccount.Account Then
+                                                            If oPayment.I_Account = oaccount.Account Then
                                                                 sTmp = Trim$(oaccount.GLAccount)
                                                                 ' sOldI_Account only moves on when the account is
                                                                 ' found in the profile. An account missing from the

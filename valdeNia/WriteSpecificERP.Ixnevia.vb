@@ -234,7 +234,6 @@ Partial Module WriteSpecificERP
                                         If oPayment.VB_ProfileInUse Then
                                             ' 18.03.2020 - ClientNo in the ERP-system are connected to SWIFT-accounts, not IBAN.
                                             ' Have changed to check Accounts.Account below
-                                            sCompany_Account = oPayment.I_Account
                                             bCreditAccountFound = False
                                             For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
                                                 'inner for-loop
@@ -242,7 +241,7 @@ Partial Module WriteSpecificERP
                                                     'most inner for-loop
                                                     For Each oaccount In oClient.Accounts
 
-                                                        If sCompany_Account = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
                                                             ' Must have ClientNumber, do not use the one on the payment-level, but
                                                             ' the client-object we are in now
                                                             sCreditAccount = Trim$(oaccount.GLAccount)

@@ -50,7 +50,6 @@ Partial Module WriteSpecificERP
 		Dim iSeqNoTotal As Integer
         Dim bUpdateSeqNoTotal As Boolean
         Dim sOldI_Account As String
-        Dim sPaymentI_Account As String
         Dim bAccountFound As Boolean
         Dim sMessage As String
 
@@ -275,15 +274,13 @@ Partial Module WriteSpecificERP
                                     ' To minimize chances for error each payment will be assosiated with a client_no, fetched from Debitaccount
                                     If oPayment.I_Account <> sOldI_Account Then
                                         If oPayment.VB_ProfileInUse Then
-                                            sPaymentI_Account = oPayment.I_Account
-
                                             bAccountFound = False
                                             ' Find Client and Account
                                             For Each oFileSetup In oBabelFile.VB_Profile.FileSetups
                                                 For Each oClient In oFileSetup.Clients
                                                     For Each oaccount In oClient.Accounts
 
-                                                        If sPaymentI_Account = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
                                                             sGLAccount = Trim$(oaccount.GLAccount)
                                                             sOldI_Account = oPayment.I_Account
                                                             bAccountFound = True

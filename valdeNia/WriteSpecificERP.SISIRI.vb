@@ -51,7 +51,6 @@ Partial Module WriteSpecificERP
         Dim bTransOK As Boolean = False
         Dim sSpecial As String
         Dim nClientVoucherNo As Double
-        Dim sPaymentAccount As String
         Dim oVoucherClient As Client = Nothing
         Dim oVoucherFilesetup As FileSetup = Nothing
 
@@ -459,13 +458,11 @@ Partial Module WriteSpecificERP
 
                                         If oPayment.VB_ProfileInUse Then
 
-                                            sPaymentAccount = oPayment.I_Account
-
                                             bFoundClient = False
                                             For Each oFilesetup In oFile.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sPaymentAccount = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
                                                             ' Keep track of own GL-account:
                                                             sGLAccountCurrent = Trim$(oaccount.GLAccount)
 

@@ -221,7 +221,6 @@ Partial Module WriteSpecificERP
         Dim oBatch As Batch
         Dim iPayCounter As Short
         Dim sLine, sAccount As String
-        Dim sCurrentI_Account As String
 
         Dim nCounter As Double
 
@@ -413,12 +412,11 @@ Partial Module WriteSpecificERP
 
                                     If oPayment.I_Account <> sAccount Then
                                         If oPayment.VB_ProfileInUse Then
-                                            sCurrentI_Account = oPayment.I_Account
                                             bFoundOKAccount = False
                                             For Each oFilesetup In oBabel.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
-                                                        If sCurrentI_Account = oaccount.Account Then
+                                                        If oPayment.I_Account = oaccount.Account Then
                                                             sGLAccount = Trim(oaccount.GLAccount)
                                                             sAccount = oPayment.I_Account
                                                             bFoundOKAccount = True
