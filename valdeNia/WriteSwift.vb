@@ -1166,8 +1166,6 @@ Module WriteSwift
                                                         If Not EmptyString(sNarrative) Then
                                                             If lFreetexts = 1 Then
                                                                 oFile.WriteLine(":70:" & Left$(sNarrative, 35))
-                                                            ElseIf lFreetexts = 4 Then
-                                                                oFile.WriteLine(Left$(sNarrative, 35))
                                                             Else
                                                                 oFile.WriteLine(Left$(sNarrative, 35))
                                                             End If

@@ -1684,8 +1684,6 @@ Module WriteValvoro_DK
                                                         End If
                                                         If iCounter = 1 Then
                                                             oFile.WriteLine(":70:" & Left$(sString, 35))
-                                                        ElseIf iCounter = 4 Then
-                                                            oFile.WriteLine(Left$(sString, 35))
                                                         Else
                                                             oFile.WriteLine(Left$(sString, 35))
                                                         End If
