@@ -70,7 +70,7 @@ Partial Module bb_utils
                 If Len(sCode) = 9 Then
                     ' The character check here and in the branches below requires every
                     ' character to be a digit 0-9.
-                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                    If vbIsNumeric(sCode, "0123456789") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -85,7 +85,7 @@ Partial Module bb_utils
 
             Case BabelFiles.BankBranchType.SortCode
                 If Len(sCode) = 6 Then
-                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                    If vbIsNumeric(sCode, "0123456789") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -100,7 +100,7 @@ Partial Module bb_utils
 
             Case BabelFiles.BankBranchType.Bankleitzahl
                 If Len(sCode) = 8 Then
-                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                    If vbIsNumeric(sCode, "0123456789") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -115,7 +115,7 @@ Partial Module bb_utils
             Case BabelFiles.BankBranchType.Chips
                 If bIntermediaryBank = False Then
                     If Len(sCode) = 6 Then
-                        If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                        If vbIsNumeric(sCode, "0123456789") Then
                             bReturnValue = True
                         Else
                             ' XNET begin
@@ -130,7 +130,7 @@ Partial Module bb_utils
                 Else
                     ' Intermediary CHIPS codes are 4 digits instead of the usual 6.
                     If Len(sCode) = 4 Then
-                        If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                        If vbIsNumeric(sCode, "0123456789") Then
                             bReturnValue = True
                         Else
                             ' XNET begin
@@ -146,7 +146,7 @@ Partial Module bb_utils
 
             Case BabelFiles.BankBranchType.MEPS
                 If Len(sCode) = 7 Then
-                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                    If vbIsNumeric(sCode, "0123456789") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -160,7 +160,7 @@ Partial Module bb_utils
                 End If
             Case BabelFiles.BankBranchType.BSB
                 If Len(sCode) = 6 Then
-                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                    If vbIsNumeric(sCode, "0123456789") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
@@ -174,7 +174,7 @@ Partial Module bb_utils
                 End If
             Case BabelFiles.BankBranchType.CC
                 If Len(sCode) = 9 Then
-                    If Regex.IsMatch(sCode, "\A[0-9]+\z") Then
+                    If vbIsNumeric(sCode, "0123456789") Then
                         bReturnValue = True
                     Else
                         ' XNET begin
