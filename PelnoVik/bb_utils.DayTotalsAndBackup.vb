@@ -17,8 +17,9 @@ Partial Module bb_utils
         Dim sSQL As String = ""
         Dim sSQLUpd As String = ""
         Dim sSQLBB As String = ""
-        Dim sZeroColumns As String = ""
-        Dim sZeroValues As String = ""
+        Dim sZeroColumns As String
+        Dim sZeroValues As String
+        Dim sZeroColumn As String
         Dim bAccountFound As Boolean = False
         Dim bGetBB As Boolean = True 'Var GetDBTotal
 
@@ -114,8 +115,6 @@ Partial Module bb_utils
                         sSQLUpd = "INSERT INTO DayTotals(Company_ID, ProdDate, "
                         ' Only the first value column depends on sType. The others of Imported,
                         ' Matched_BB, Ocr and Matched_GL that follow are inserted as 0.
-                        sZeroColumns = ", Imported, Matched_BB, Ocr, Matched_GL"
-                        sZeroValues = ", 0, 0, 0, 0"
                         Select Case UCase(sType)
 
                             Case "IB"
@@ -127,18 +126,12 @@ Partial Module bb_utils
 
                             Case "IMPORTED"
                                 sSQLUpd = sSQLUpd & "Imported"
-                                sZeroColumns = ", Matched_BB, Ocr, Matched_GL"
-                                sZeroValues = ", 0, 0, 0"
 
                             Case "OCR"
                                 sSQLUpd = sSQLUpd & "Ocr"
-                                sZeroColumns = ", Imported, Matched_BB, Matched_GL"
-                                sZeroValues = ", 0, 0, 0"
 
                             Case "MATCHED_BB"
                                 sSQLUpd = sSQLUpd & "Matched_BB"
-                                sZeroColumns = ", Imported, Ocr, Matched_GL"
-                                sZeroValues = ", 0, 0, 0"
 
                             Case "UNMATCHED_BB"
                                 If bGetBB Then
@@ -149,8 +142,6 @@ Partial Module bb_utils
 
                             Case "MATCHED_GL"
                                 sSQLUpd = sSQLUpd & "Matched_GL"
-                                sZeroColumns = ", Imported, Matched_BB, Ocr"
-                                sZeroValues = ", 0, 0, 0"
 
                             Case Else
                                 iCounter = 15016
@@ -159,6 +150,14 @@ Partial Module bb_utils
                                 Err.Raise(15016, "dbUpDayTotals", LRS(15016))
 
                         End Select
+                        sZeroColumns = ""
+                        sZeroValues = ""
+                        For Each sZeroColumn In New String() {"Imported", "Matched_BB", "Ocr", "Matched_GL"}
+                            If UCase(sZeroColumn) <> UCase(sType) Then
+                                sZeroColumns = sZeroColumns & ", " & sZeroColumn
+                                sZeroValues = sZeroValues & ", 0"
+                            End If
+                        Next sZeroColumn
 
                         sSQLUpd = sSQLUpd & ", AccountNo, Client_ID" & sZeroColumns
                         sSQLUpd = sSQLUpd & ") VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & Replace(sAccount_To_Read, "'", "''") & "', " & iClient_ID.ToString & sZeroValues & ")"

@@ -18,8 +18,9 @@ Partial Module bb_utils
         Dim sDelete As String = ""
         Dim sInsert As String = ""
         Dim sUpdate As String = ""
-        Dim sZeroColumns As String = ""
-        Dim sZeroValues As String = ""
+        Dim sZeroColumns As String
+        Dim sZeroValues As String
+        Dim sZeroColumn As String
         Dim bInsertDone As Boolean = False
         Dim bCalcTotal As Boolean = True
         Dim lErrorNumber As Short = -1
@@ -100,8 +101,6 @@ Partial Module bb_utils
                             Throw New Exception(LRSCommon(45002) & oConverterDb.ErrorMessage)
                         End If
                         sInsert = "INSERT INTO DayTotals(Company_ID, ProdDate, "
-                        sZeroColumns = ", Imported, Matched_BB, Ocr, Matched_GL"
-                        sZeroValues = ", 0, 0, 0, 0"
                         Select Case UCase(sType)
                             Case "IB"
                                 If bCalcTotal = True Then
@@ -110,16 +109,10 @@ Partial Module bb_utils
                                 sInsert = sInsert & "IB"
                             Case "IMPORTED"
                                 sInsert = sInsert & "Imported"
-                                sZeroColumns = ", Matched_BB, Ocr, Matched_GL"
-                                sZeroValues = ", 0, 0, 0"
                             Case "OCR"
                                 sInsert = sInsert & "Ocr"
-                                sZeroColumns = ", Imported, Matched_BB, Matched_GL"
-                                sZeroValues = ", 0, 0, 0"
                             Case "MATCHED_BB"
                                 sInsert = sInsert & "Matched_BB"
-                                sZeroColumns = ", Imported, Ocr, Matched_GL"
-                                sZeroValues = ", 0, 0, 0"
                             Case "UNMATCHED_BB"
                                 If bCalcTotal = True Then
                                     dAmount = GetDBTotal(sCompanyID, sAccountNo)
@@ -127,12 +120,18 @@ Partial Module bb_utils
                                 sInsert = sInsert & "UnMatched_BB"
                             Case "MATCHED_GL"
                                 sInsert = sInsert & "Matched_GL"
-                                sZeroColumns = ", Imported, Matched_BB, Ocr"
-                                sZeroValues = ", 0, 0, 0"
                             Case Else
                                 lErrorNumber = 15016
                                 Err.Raise(15016, "dbUpDayTotals", LRS(15016))
                         End Select
+                        sZeroColumns = ""
+                        sZeroValues = ""
+                        For Each sZeroColumn In New String() {"Imported", "Matched_BB", "Ocr", "Matched_GL"}
+                            If UCase(sZeroColumn) <> UCase(sType) Then
+                                sZeroColumns = sZeroColumns & ", " & sZeroColumn
+                                sZeroValues = sZeroValues & ", 0"
+                            End If
+                        Next sZeroColumn
                         ' The column chosen by sType takes dAmount. The others of Imported,
                         ' Matched_BB, Ocr and Matched_GL are set to 0 here.
                         sInsert = sInsert & ", AccountNo, Client_ID" & sZeroColumns & ") VALUES( " & sCompanyID & ", '" & Replace(sDate, "'", "''") & "', " & dAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & ", '" & Replace(sAccountNo, "'", "''") & "', " & iClient_ID.ToString & sZeroValues & ")"
