@@ -30,10 +30,10 @@ Friend Class frmSpecial
 		Select Case sSpecial
 			
 			Case "LANVITIX_NV" 'Gammel
-				e.Graphics.DrawLine(Pens.Orange, 9, 300, 582, 300)
+				e.Graphics.DrawLine(Pens.Orange, 9, (cmbCombobox.Bottom + cmdOK.Top) \ 2, 582, (cmbCombobox.Bottom + cmdOK.Top) \ 2)
 				
 			Case "SYBEVEL"
-				e.Graphics.DrawLine(Pens.Orange, 9, 320, 582, 320)
+				e.Graphics.DrawLine(Pens.Orange, 9, (Check1.Bottom + cmdOK.Top) \ 2, 582, (Check1.Bottom + cmdOK.Top) \ 2)
 				
 			Case Else 'Dnaul
 				e.Graphics.DrawLine(Pens.Orange, 9, 230, 582, 230)
@@ -89,7 +89,7 @@ Friend Class frmSpecial
 					End If
 				End If
 				If Val(sTmp2) = 2 Then
-					If Val(sTmp1) > 29 Then
+					If Val(sTmp1) > 29 Or (Val(sTmp1) = 29 And (Val(sTmp3) Mod 4 <> 0 Or (Val(sTmp3) Mod 100 = 0 And Val(sTmp3) Mod 400 <> 0))) Then
 						MsgBox(LRSCommon(20034) & LRSCommon(20031), MsgBoxStyle.Information)
 						bContinue = False
 					End If
@@ -121,7 +121,7 @@ Friend Class frmSpecial
 						End If
 					End If
 					If Val(sTmp2) = 2 Then
-						If Val(sTmp1) > 29 Then
+						If Val(sTmp1) > 29 Or (Val(sTmp1) = 29 And (Val(sTmp3) Mod 4 <> 0 Or (Val(sTmp3) Mod 100 = 0 And Val(sTmp3) Mod 400 <> 0))) Then
 							MsgBox(LRSCommon(20034) & LRSCommon(20031), MsgBoxStyle.Information)
 							bContinue = False
 						End If
