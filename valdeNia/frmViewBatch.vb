@@ -146,7 +146,7 @@ Public Class frmViewBatch
                 End If
 
                 'Add different Fields, depending on Importformat
-                aColumns = FindViewColumnsPayment(iImportFormat, oBabelFiles.Item(1).StatusCode)
+                aColumns = FindViewColumnsPayment(iImportFormat, oBabelFiles.Item(nBabelFileIndex).StatusCode)
 
                 ' GetUpperBound(1) is the last view column. For the 4 x 6 array from
                 ' FindViewColumnsPayment this is 5, giving six visible columns.
