@@ -64,6 +64,9 @@ Public Class frmViewFilter
 
         Dim lngHitRow As Long
 
+        If grid.CurrentCell Is Nothing Then
+            Exit Sub
+        End If
         intCurrentColumnIndex = grid.CurrentCell.ColumnIndex
         intCurrentRowIndex = grid.CurrentRow.Index
         lngHitRow = grid.CurrentRow.Index
@@ -107,7 +110,7 @@ Public Class frmViewFilter
             ' caps it at Rows.Count so the outer loop ends instead of indexing past the grid.
             If di >= grid.Rows.Item(dg).Cells.Count Then
                 dg = Math.Min(grid.Rows.Count, grid.CurrentRow.Index + 1)
-            Else
+            ElseIf lngHitCount > 0 Then
                 ' Start one column after the previous hit so the same cell is not found again.
                 di = di + 1
             End If
