@@ -194,7 +194,7 @@ Public Class frmViewPayment
 				End If
 
 				' Headers and widths
-				aColumns = FindViewColumnsInvoice(eImportFormat, oBabelFiles.Item(1).StatusCode)
+				aColumns = FindViewColumnsInvoice(eImportFormat, oBabelFiles.Item(nBabelFileIndex).StatusCode)
 
 				' Numeric columns are right-aligned and typed as Double. All other columns are
 				' plain text.
@@ -510,6 +510,9 @@ Public Class frmViewPayment
 	End Sub
 	Private Sub cmdSearch_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSearch.Click
 		'12.02.2019 - Have to check if we are in gridPayment or gridInvoice - send correct grid to search
+		If Not frmViewSearch Is Nothing Then
+			frmViewSearch.Close()
+		End If
 		frmViewSearch = New frmViewFilter
 		' The search acts on the grid clicked last, which the Click handlers track.
 		If bInGridInvoice Then
