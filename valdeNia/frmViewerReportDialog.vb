@@ -122,13 +122,13 @@ Friend Class frmViewerReportDialog
 			txtFilename.Visible = True
 			
 		Else
-			optHTML.Visible = True
-			optPDF.Visible = True
-			optRTF.Visible = True
-			optTIFF.Visible = True
-			optTXT.Visible = True
-			optXLS.Visible = True
-			txtFilename.Visible = True
+			optHTML.Visible = False
+			optPDF.Visible = False
+			optRTF.Visible = False
+			optTIFF.Visible = False
+			optTXT.Visible = False
+			optXLS.Visible = False
+			txtFilename.Visible = False
 		End If
 		
 	End Sub
