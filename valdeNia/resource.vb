@@ -304,7 +304,7 @@ Module resource
 
         ' This query path reads bMultiFiles only and leaves the session state as it is.
         If bGetMultiFiles Then
-            Return CShort(Val(CStr(bMultiFiles)))
+            Return CShort(bMultiFiles)
 
         Else
             ' An empty sI_AccountIn marks the first account of a session. If that account is in no
