@@ -301,7 +301,7 @@ Public Class rp_001_Batches
 
 			'26.11.07 - Added a special date format
 			If sSpecial = "LORNEZO" Then
-				Me.Fields.Item("DATE_Production").Value = (Format(oBatch.DATE_Production, "dd/MM/yyyy"))
+				Me.Fields.Item("DATE_Production").Value = Microsoft.VisualBasic.Right(oBatch.DATE_Production, 2) & "/" & Mid(oBatch.DATE_Production, 5, 2) & "/" & Microsoft.VisualBasic.Left(oBatch.DATE_Production, 4)
 			Else
                 Me.Fields.Item("DATE_Production").Value = oBatch.DATE_Production
 			End If
@@ -324,7 +324,11 @@ Public Class rp_001_Batches
 				End If
 			Else
 				Me.Fields.Item("MON_TransferredAmount").Value = oBatch.MON_TransferredAmount / 100
-				Me.Fields.Item("MON_TransferCurrency").Value = oBatch.Payments.Item(1).MON_TransferCurrency
+				If oBatch.Payments.Count = 0 Then
+					Me.Fields.Item("MON_TransferCurrency").Value = ""
+				Else
+					Me.Fields.Item("MON_TransferCurrency").Value = oBatch.Payments.Item(1).MON_TransferCurrency
+				End If
 			End If
 			Me.Fields.Item("REF_Bank").Value = oBatch.REF_Bank
 			If oBatch.Payments.Count = 0 Then
@@ -393,8 +397,13 @@ Public Class rp_001_Batches
 			sDate = Me.Fields("DATE_Production").Value
 
 			' The date string is read as year in the first four characters, month in characters 5
-			' and 6, and day in the last two.
-			txtDATE_Production.Value = DateSerial(CInt(Microsoft.VisualBasic.Left(sDate, 4)), CInt(Mid(sDate, 5, 2)), CInt(Microsoft.VisualBasic.Right(sDate, 2)))
+			' and 6, and day in the last two. The special date format is already day/month/year
+			' text and is shown as it is.
+			If sSpecial = "LORNEZO" Then
+				txtDATE_Production.Value = sDate
+			Else
+				txtDATE_Production.Value = DateSerial(CInt(Microsoft.VisualBasic.Left(sDate, 4)), CInt(Mid(sDate, 5, 2)), CInt(Microsoft.VisualBasic.Right(sDate, 2)))
+			End If
 
 			sDate = Me.Fields("DATE_Payment").Value
 			' Batches without payments have an empty payment date, so the detail date is left
