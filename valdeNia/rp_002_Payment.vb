@@ -42,6 +42,7 @@ Public Class rp_002_Payment
     Dim bReportOnSelectedItems As Boolean
     Dim bIncludeOCR As Boolean
     Dim bSQLServer As Boolean = False
+    Dim oFilenameFont As System.Drawing.Font
 
 	Public Sub New()
 		MyBase.New
@@ -52,8 +53,11 @@ Public Class rp_002_Payment
 	
 	'ActiveReports overrides the Dispose method to clean up the component list.
 	Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
-		' The report holds no resources of its own to release.
+		' Releases the filename font created for the special layout.
 		If disposing Then
+			If Not oFilenameFont Is Nothing Then
+				oFilenameFont.Dispose()
+			End If
 		End If
 		MyBase.Dispose(disposing)
 	End Sub
@@ -737,6 +741,10 @@ Public Class rp_002_Payment
         If sSpecial = "VismaBusiness" Then
             lblDate_Production.Text = LRS(40044, Nothing, Nothing, Nothing) ' Dato
             Me.grBatchHeader.Height = 0.927
+            If Not oFilenameFont Is Nothing Then
+                oFilenameFont.Dispose()
+            End If
+            oFilenameFont = myFont
             lblFilename.Font = myFont
             txtFilename.Font = myFont
             'Nye plasseringer
@@ -831,6 +839,7 @@ Public Class rp_002_Payment
 
         Else
             txtREF_Own.Visible = False
+            myFont.Dispose()
         End If
         ' Shifts from the current positions. For this layout those are the designer ones: REF_Own
         ' moves from 2.3 to 3.2 and REF_Bank1 from 3.1 to 3.8.
@@ -1121,7 +1130,10 @@ Public Class rp_002_Payment
                 ' one looked up last time.
                 If (sI_Account <> sOldI_Account) And Not vb_Utils.EmptyString(sI_Account) Then
                     sClientInfo = bb_utils.FindClientName(sI_Account, False)
+                    sClientName = sClientInfo
                     sOldI_Account = sI_Account
+                ElseIf Not vb_Utils.EmptyString(sI_Account) Then
+                    sClientInfo = sClientName
                 End If
 
             Else
