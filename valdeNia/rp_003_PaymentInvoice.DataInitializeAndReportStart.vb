@@ -292,6 +292,8 @@ Partial Public Class rp_003_PaymentInvoice
             Me.txtE_Adr3.Location = tmpPoint
             If sReportNumber <> "11" Then
                 txtE_Adr3.Visible = True
+            Else
+                txtE_Adr3.Visible = False
             End If
             Me.txtE_Zip.Visible = False
             Me.txtE_City.Visible = False
