@@ -56,6 +56,13 @@ Partial Public Class rp_003_PaymentInvoice
                     ' first time for each new file
                     oBabelFile = oBabelFiles.Item(lBabelFilePointer)
                     lOldBabelFilePointer = lBabelFilePointer
+                    ' Find out if file has errors
+                    bBabelFileHasError = False
+                    If IsNumeric(oBabelFile.StatusCode) Then
+                        If CLng(oBabelFile.StatusCode) > 2 Then
+                            bBabelFileHasError = True
+                        End If
+                    End If
                 Else
                     If lOldBabelFilePointer <> lBabelFilePointer Then
                         ' first time for each new file
@@ -483,10 +490,14 @@ Partial Public Class rp_003_PaymentInvoice
                 ElseIf Me.Fields("ImportFormat").Value = BabelFiles.FileType.Pain002 _
                 Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.Pain002_Rejected Then
                     txtErrorText.Value = Me.Fields("StatusCode").Value & " " & Me.Fields("StatusText").Value
-                ElseIf Me.Fields("ImportFormat").Value > BabelFiles.FileType.Camt053 _
-                Or Me.Fields("ImportFormat").Value > BabelFiles.FileType.Camt053_Outgoing _
-                Or Me.Fields("ImportFormat").Value > BabelFiles.FileType.Camt054 _
-                Or Me.Fields("ImportFormat").Value > BabelFiles.FileType.Camt054_Outgoing Then
+                ElseIf Me.Fields("ImportFormat").Value = BabelFiles.FileType.Camt053 _
+                Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.Camt053_Outgoing _
+                Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.Camt054 _
+                Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.Camt054_Outgoing _
+                Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.Camt053_Incoming _
+                Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.Camt054_Incoming _
+                Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.Swedbank_SUS _
+                Or Me.Fields("ImportFormat").Value = BabelFiles.FileType.MiderelCorporateFilePayments Then
                     txtErrorText.Value = Me.Fields("StatusCode").Value & " " & Me.Fields("StatusText").Value
                 Else
                     txtErrorText.Value = Me.Fields("StatusCode").Value & " - " & TelepayStatusTxts(Me.Fields("StatusCode").Value)
