@@ -60,6 +60,7 @@ Partial Public Class rp_003_PaymentInvoice
             sMySQL = sMySQL & " AND PDC.Batch_ID = " & Trim$(Str(iBatch_ID))
             sMySQL = sMySQL & " AND PDC.Payment_ID = " & Trim$(Str(iPayment_ID))
             sMySQL = sMySQL & " AND PDC.Invoice_ID = " & Trim$(Str(iInvoice_ID))
+            sMySQL = sMySQL & " AND PDC.Company_ID = " & Trim$(Str(iCompany_ID))
             ' The EvdeMexTeller filter keeps rows from other double-check runs on the same
             ' invoice out of this report.
             sMySQL = sMySQL & " AND PDC.EvdeMexTeller = " & iEvdeMexTeller.ToString()
@@ -86,7 +87,7 @@ Partial Public Class rp_003_PaymentInvoice
                     oDs.SQL = sMySQL
                     oRpSub.DataSource = oDs
                     SubRptFreetext.Report = oRpSub
-                End If
+                Else
 
                 oDs.ConnectionString = CType(DataSource, DataDynamics.ActiveReports.DataSources.OleDBDataSource).ConnectionString
                 sMySQL = "SELECT XText AS [Freetext], '' AS Label FROM [Freetext] WHERE Company_ID = " & Trim$(Str(iCompany_ID))
@@ -102,6 +103,7 @@ Partial Public Class rp_003_PaymentInvoice
                 oRpSub.Label = LRS(40010, Nothing, Nothing, Nothing)
                 oRpSub.DataSource = oDs
                 SubRptFreetext.Report = oRpSub
+                End If
             Else
                 If oInvoice.Freetexts.Count > 0 Then
                     s = ""
