@@ -337,9 +337,15 @@ Public Class rp_004_IncomingOCR
                                 End If
 
                             Loop
+                            If bx And iInvoiceCounter > oPayment.Invoices.Count Then
+                                bx = False
+                                iPaymentCounter = iPaymentCounter + 1
+                            End If
                         Else
+                            If bx Then
+                                iPaymentCounter = iPaymentCounter + 1
+                            End If
                             bx = False
-                            iPaymentCounter = iPaymentCounter + 1
                             iInvoiceCounter = 1
                         End If
 
