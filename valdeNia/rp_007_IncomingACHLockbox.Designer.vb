@@ -333,7 +333,7 @@ Partial Public Class rp_007_IncomingACHLockbox
         'grBabelFileFooter
         '
         Me.grBabelFileFooter.CanShrink = True
-        Me.grBabelFileFooter.Controls.AddRange(New DataDynamics.ActiveReports.ARControl() {Me.txtTotalNoOfPayments, Me.lblTotalNoOfPayments, Me.txtTotalAmount, Me.lblTotalAmount})
+        Me.grBabelFileFooter.Controls.AddRange(New DataDynamics.ActiveReports.ARControl() {Me.LineBabelFileFooter2, Me.LineBabelFileFooter1, Me.txtTotalNoOfPayments, Me.lblTotalNoOfPayments, Me.txtTotalAmount, Me.lblTotalAmount})
         Me.grBabelFileFooter.Height = 0.3541667!
         Me.grBabelFileFooter.Name = "grBabelFileFooter"
         '
@@ -516,7 +516,7 @@ Partial Public Class rp_007_IncomingACHLockbox
         'grBatchFooter
         '
         Me.grBatchFooter.CanShrink = True
-        Me.grBatchFooter.Controls.AddRange(New DataDynamics.ActiveReports.ARControl() {Me.txtTotalDebitAmount})
+        Me.grBatchFooter.Controls.AddRange(New DataDynamics.ActiveReports.ARControl() {Me.lblTotalCreditAmount, Me.txtTotalCreditAmount, Me.lblTotalDebitAmount, Me.txtTotalDebitAmount, Me.LineBatchFooter1})
         Me.grBatchFooter.Height = 0.25!
         Me.grBatchFooter.Name = "grBatchFooter"
         '
@@ -926,7 +926,6 @@ Partial Public Class rp_007_IncomingACHLockbox
         'grPaymentFooter
         '
         Me.grPaymentFooter.CanShrink = True
-        Me.grPaymentFooter.Controls.AddRange(New DataDynamics.ActiveReports.ARControl() {Me.lblTotalDebitAmount, Me.lblTotalCreditAmount, Me.txtTotalCreditAmount, Me.LineBatchFooter1, Me.LineBabelFileFooter1, Me.LineBabelFileFooter2})
         Me.grPaymentFooter.Height = 0.5104167!
         Me.grPaymentFooter.Name = "grPaymentFooter"
         '
