@@ -324,6 +324,7 @@ Partial Public Class rp_007_IncomingACHLockbox
                 ' A zero transferred amount shows the invoice amount on the line instead. The
                 ' debit box still receives MON_TransferredAmount, which is zero on this branch.
                 Me.txtMON_P_TransferredAmount.Text = Me.Fields("MON_InvoiceAmount").Value
+                Me.txtTotalCreditAmount.Text = 0
 
                 If Me.Fields("MATCH_Original").Value = True And Me.Fields("NoOfFreetexts").Value < 2 Then
                     Me.txtTotalDebitAmount.Text = Me.Fields("MON_TransferredAmount").Value
@@ -431,6 +432,8 @@ Partial Public Class rp_007_IncomingACHLockbox
 
             SubReportFreetextSpecial.Report = rptSubFreetext2
 
+        Else
+            SubReportFreetextSpecial.Report = Nothing
         End If
     End Sub
 
