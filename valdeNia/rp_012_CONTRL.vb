@@ -199,6 +199,7 @@ Public Class rp_012_CONTRL
                 ' The error count lives in the text box itself. Val reads the current count, which
                 ' starts at "0" from ReportStart, and each failing row adds one.
                 txtNoOfErrors.Text = CStr(Val(txtNoOfErrors.Text) + 1)
+                txtErrorMark.Text = "1"
 
             ElseIf Me.Fields("BatchStatusCode").Value <> "7" And Not (Me.Fields("BatchStatusCode").Value = "01" Or Me.Fields("BatchStatusCode").Value = "02") Then
 
@@ -213,6 +214,7 @@ Public Class rp_012_CONTRL
                     txtStatus.Text = "CONTRL FEIL, Statuskode : " & Me.Fields("BatchStatusCode").Value & " - " & Me.Fields("XText").Value
                 End If
                 txtNoOfErrors.Text = CStr(Val(txtNoOfErrors.Text) + 1)
+                txtErrorMark.Text = "1"
 
             Else
                 txtStatus.Text = "CONTRL OK"
