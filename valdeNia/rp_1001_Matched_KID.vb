@@ -523,6 +523,7 @@ Public Class rp_1001_Matched_KID
                   End If
                 End If
                 If bContinue = True Then
+                  bContinue = False
                   Do While iInvoicesCounter <= oPayment.Invoices.Count
 
                     bContinue = False
