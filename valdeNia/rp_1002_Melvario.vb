@@ -893,6 +893,7 @@ Public Class rp_1002_Melvario
 
             If Not EmptyString(sTmp) Then
                 Fields("Filenames").Value = sTmp
+                txtFilenames.Visible = True
             Else
                 txtFilenames.Visible = False
             End If
@@ -909,6 +910,7 @@ Public Class rp_1002_Melvario
 
             If Not EmptyString(sReplaceKonto) Then
                 Fields("MedelandeForbud").Value = sReplaceKonto
+                txtMedelandeForbud.Visible = True
             Else
                 txtMedelandeForbud.Visible = False
             End If
