@@ -231,9 +231,10 @@ Public Class rp_1005_RalnoFen_CREMUL
                     Next
                 Next oFilesetup
 
-                ' When no profile account matches, the label is hidden and Client is not set.
+                ' When no profile account matches, the label is hidden and Client is cleared.
                 If sClientNo = vbNullString And sClientName = vbNullString Then
                     lblClient.Visible = False
+                    Me.Fields("Client").Value = vbNullString
                 Else
                     lblClient.Visible = True
                     Me.Fields("Client").Value = sClientNo & " " & sClientName
@@ -274,7 +275,7 @@ Public Class rp_1005_RalnoFen_CREMUL
 
             Me.Fields("E_Account").Value = Trim$(oPayment.E_Account)
 
-            If IsOCR(oPayment.PayCode) Then
+            If IsOCR(oPayment.PayCode) AndAlso oPayment.Invoices.Count > 0 Then
                 ' Only OCR payments get a reference, and the column is hidden in the layout.
                 Me.Fields("Unique_ID").Value = oInvoice.Unique_Id
             Else
