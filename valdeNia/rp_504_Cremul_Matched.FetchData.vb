@@ -512,7 +512,7 @@ Partial Public Class rp_504_Cremul_Matched
                 End If
                 txtCustomer.Text = ""
             ElseIf Me.Fields("MATCH_Type").Value = 3 Then
-                If txtInvoice.Text <> "" Then
+                If Me.Fields("InvoiceNumber").Value & "" <> "" Then
                     txtInvoice.Value = LRS(40051, Nothing, Nothing, Nothing) & " " & Me.Fields("InvoiceNumber").Value
                 Else
                     txtInvoice.Value = ""
@@ -532,6 +532,7 @@ Partial Public Class rp_504_Cremul_Matched
                 If Me.Fields("MATCH_UseOriginalAmountInMatching").Value = True Then
                     txtInvoiceCurrency.Value = Me.Fields("MON_OriginallyPaidCurrency").Value
                     lblOriginalAMountUsed.Value = LRS(40113, Nothing, Nothing, Nothing)
+                    lblOriginalAMountUsed.Visible = True
                 Else
                     txtInvoiceCurrency.Value = Me.Fields("MON_InvoiceCurrency").Value
                     lblOriginalAMountUsed.Visible = False
