@@ -31,6 +31,7 @@ Partial Public Class rp_504_Cremul_Matched
       Dim sTmp As String
       Dim pLocation As System.Drawing.PointF
       Dim sText As String = String.Empty
+      Static sCustomerWidth As Single = txtCustomer.Width
 
       ' Option Compare Text makes this and the other string tests case-insensitive. The counter is
       ' never reset in this class, so invoices are numbered 1, 2, 3 through the whole report.
@@ -40,6 +41,7 @@ Partial Public Class rp_504_Cremul_Matched
          txtInvoice.Value = VB6.Format(nInvoiceCounter, "###") & " Saksnr: " & txtInvoice.Value
       End If
 
+      txtCustomer.Width = sCustomerWidth
       If EmptyString(txtUniqueID.Value) Then
          txtUniqueID.Visible = False
       Else
@@ -48,7 +50,7 @@ Partial Public Class rp_504_Cremul_Matched
             txtUniqueID.Visible = False
          Else
             txtUniqueID.Value = "KID: " & txtUniqueID.Value
-            ' No branch restores this narrower width, so the rows that follow keep it.
+            ' The narrower width applies to this row only; each row starts from the layout width.
             txtCustomer.Width = 1.75
             txtUniqueID.Visible = True
             If Not EmptyString(txtInvoice.Value) Then
