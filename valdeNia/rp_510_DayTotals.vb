@@ -56,6 +56,7 @@ Public Class rp_510_DayTotals
     iBatch_ID = -1
     bShowBatchfooterTotals = True
     sBreakField = ""
+    bEmptyReport = False
 
     Select Case iBreakLevel
       Case 0
