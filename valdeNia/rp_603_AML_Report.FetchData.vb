@@ -70,6 +70,12 @@ Partial Public Class rp_603_AML_Report
                 If oBabelFile Is Nothing Then
                     oBabelFile = oBabelFiles.Item(lStructLevel1)
                     lLastStructLevel1 = lStructLevel1
+                    bHasErrorsOnBabelFileLevel = False
+                    If IsNumeric(oBabelFile.StatusCode) Then
+                        If CLng(oBabelFile.StatusCode) > 2 Then
+                            bHasErrorsOnBabelFileLevel = True
+                        End If
+                    End If
                 Else
                     ' A new file index means the lower cursors, the previous-value markers and the
                     ' file-level error flag must start fresh for this file.
@@ -537,14 +543,14 @@ Partial Public Class rp_603_AML_Report
                 ElseIf (Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Pain002 Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Pain002_Rejected) Then ' 25.06.2010
                     ' 08.03.2012 fiks så ErrorCode kommer med denne typen filer
                     txtErrorText.Value = Me.Fields.Item("StatusCode").Value & " " & Me.Fields.Item("StatusText").Value 'BABELFILE, BATCH, PAYMENT, INVOICE, OVERFØRINGSBILAG (Betaling), AVVIST BETALING, HVA MANGLER
-                ElseIf Me.Fields.Item("ImportFormat").Value > BabelFiles.FileType.Camt053 Or Me.Fields.Item("ImportFormat").Value > BabelFiles.FileType.Camt053_Outgoing Or Me.Fields.Item("ImportFormat").Value > BabelFiles.FileType.Camt054 Or Me.Fields.Item("ImportFormat").Value > BabelFiles.FileType.Camt054_Outgoing Then
+                ElseIf Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Camt053 Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Camt053_Outgoing Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Camt054 Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Camt054_Outgoing Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Camt053_Incoming Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Camt054_Incoming Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Swedbank_SUS Or Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.MiderelCorporateFilePayments Then
                     txtErrorText.Value = Me.Fields.Item("StatusCode").Value & " " & Me.Fields.Item("StatusText").Value 'BABELFILE, BATCH, PAYMENT, INVOICE, OVERFØRINGSBILAG (Betaling), AVVIST BETALING, HVA MANGLER
                 Else
                     txtErrorText.Value = Me.Fields.Item("StatusCode").Value & " - " & TelepayStatusTxts(Me.Fields.Item("StatusCode").Value)
                 End If
             Else
                 If Val(Me.Fields.Item("InvoiceStatusCode").Value) > 2 Then
-                    txtErrorText.Visible = False
+                    txtErrorText.Visible = True
 
                     If Me.Fields.Item("ImportFormat").Value = BabelFiles.FileType.Leverantorsbetalningar Then
                         txtErrorText.Value = Me.Fields.Item("InvoiceStatusCode").Value & " - " & BankgirotStatusTxts(Me.Fields.Item("InvoiceStatusCode").Value)
