@@ -381,7 +381,7 @@ Partial Public Class rp_992_GalbemexDetail
                 Me.Fields("E_Adr3").Value = oPayment.E_Adr3
                 Me.txtE_City.Visible = False
                 Me.txtE_Zip.Visible = False
-                Me.txtE_Adr3.Visible = False
+                Me.txtE_Adr3.Visible = True
             End If
 
             ' The payment amount is the sum of its flagged invoices, in hundredths divided by 100.
@@ -448,7 +448,7 @@ Partial Public Class rp_992_GalbemexDetail
             iPayment_ID = Me.Fields("Payment_ID").Value
             iInvoice_ID = Me.Fields("Invoice_ID").Value
 
-            If cHentCounter < 2 Then
+            If Not oInvoice Is Nothing Then
 
                 ' Calculate cAccumulatedTotal
                 If oInvoice.MON_TransferredAmount <> 0 Then
@@ -573,7 +573,7 @@ Partial Public Class rp_992_GalbemexDetail
         nNoOfPayments = 0
 
         For iBatch = iBatches To oBabelFile.Batches.Count
-            For iPayment = 1 To oBabelFile.Batches.Item(iBatch).Payments.Count
+            For iPayment = IIf(iBatch = iBatches, iPayments, 1) To oBabelFile.Batches.Item(iBatch).Payments.Count
                 ' Exit For leaves only the payment loop. The next batch is still scanned from its
                 ' first payment.
                 If oBabelFile.Batches.Item(iBatch).Payments.Item(iPayment).I_Account <> sAccount Then
