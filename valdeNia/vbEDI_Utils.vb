@@ -59,8 +59,10 @@ Module vbEDI_utils
         Dim iGroupNum As Short
         Dim nodeDate As MSXML2.IXMLDOMElement
         Dim sFindAppearance As String
+        Dim oStartSegment As MSXML2.IXMLDOMElement
 
         sFindAppearance = sVariable
+        oStartSegment = oSegment
 
         ' The searchstring is a combination of node.element
         ' Find the variable information in the mapping file
@@ -70,7 +72,9 @@ Module vbEDI_utils
             sBatchVariable = VB.Left(sFindAppearance, InStr(1, sFindAppearance, "/") - 1)
             sBatchElement = VB.Right(sFindAppearance, Len(sFindAppearance) - InStr(1, sFindAppearance, "/"))
             sVariableMapping = oEDIMapping.selectSingleNode(sBatchVariable)
-            sVariableMapping = sVariableMapping.selectSingleNode(sBatchElement)
+            If Not (sVariableMapping Is Nothing) Then
+                sVariableMapping = sVariableMapping.selectSingleNode(sBatchElement)
+            End If
             If (sVariableMapping Is Nothing) Then
                 sReturn = ""
                 Exit For
@@ -79,6 +83,7 @@ Module vbEDI_utils
                 ' passed supplies the group number and index used to find the current occurrence.
                 ' Zero or negative levels climb nothing.
                 iLevel = CInt(sVariableMapping.getAttribute("level"))
+                oSegment = oStartSegment
                 For i = 1 To iLevel
 
                     If oSegment.nodeName = "GROUP" Then
@@ -230,7 +235,9 @@ Module vbEDI_utils
                                     End If
                                     ' Get the date and check what formatcode comes from data ( and force 8 character-date)
                                     ' NOTE!! Parameter is SENT BY REFERENCE!
-                                    sReturn = FindDateFormat(sReturn, nodeDate.nodeTypedValue)
+                                    If Not (nodeDate Is Nothing) Then
+                                        sReturn = FindDateFormat(sReturn, nodeDate.nodeTypedValue)
+                                    End If
                                 End If
 
                             End If
