@@ -247,7 +247,7 @@ Partial Module vb_Utils
     ''' Collects one row per customer and client from the final postings, with the columns described
     ''' below. Messages are built in sErrorMessage, and iErrorType holds the last error type found.
     ''' </summary>
-    Public Function ValidateCreditnotes(oPayment As Payment, sErrorMessage As String, bCalledFromAutoMatch As Boolean, bCalledFromManualMatch As Boolean, bCalledFromExport As Boolean, Optional ByVal bErrorExists As Boolean = False, Optional ByVal iErrorType As Integer = 0) As String(,)
+    Public Function ValidateCreditnotes(oPayment As Payment, ByRef sErrorMessage As String, bCalledFromAutoMatch As Boolean, bCalledFromManualMatch As Boolean, bCalledFromExport As Boolean, Optional ByRef bErrorExists As Boolean = False, Optional ByRef iErrorType As Integer = 0) As String(,)
         Dim oInvoice As Invoice
         Dim i As Integer
         Dim Arr2D(,) As String
