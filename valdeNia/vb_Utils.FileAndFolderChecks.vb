@@ -638,9 +638,9 @@ CheckFile_Error:
             ' For "C:\Out\Pay": "C:\Out" is made first, then the search finds no backslash, the
             ' whole path is made, and nPos becomes 1, which ends the loop.
             nPos = InStr(CInt(nPos), sMakePath, "\", CompareMethod.Text) + 1
-            ' nPos <= 1 means no backslash is left. nPos >= Len means the last backslash ends the
+            ' nPos <= 1 means no backslash is left. nPos > Len means the last backslash ends the
             ' string, so a trailing backslash adds no empty segment.
-            If nPos <= 1 Or nPos >= Len(sMakePath) Then Exit Do
+            If nPos <= 1 Or nPos > Len(sMakePath) Then Exit Do
 
         Loop
 
