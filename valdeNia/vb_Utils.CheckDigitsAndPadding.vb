@@ -438,6 +438,7 @@ NextTest:
         Dim sReturnValue As String = String.Empty
         Dim iPos As Integer
         Dim nAmount As Double = 0
+        Dim sSep As String
 
         If EmptyString(sAmount) Then
             sReturnValue = CStr(0)
@@ -445,19 +446,20 @@ NextTest:
             If EmptyString(sPossibleDecimalSep) Then
                 sReturnValue = sAmount
             Else
-                iPos = sAmount.IndexOf(sPossibleDecimalSep)
+                iPos = sAmount.LastIndexOfAny(sPossibleDecimalSep.ToCharArray())
                 ' A separator at index 0, or none at all, leaves the amount unchanged. More than
-                ' two characters after the first separator trigger rounding.
+                ' two characters after the last separator trigger rounding.
                 If iPos > 0 Then
                     ' number of decimals
                     iPos = sAmount.Length - iPos - 1
                     If iPos > 2 Then
                         ' InvariantCulture reads "." as the decimal point. Math.Round rounds
-                        ' midpoints to even by default. ToString uses the current culture, so a
-                        ' comma is replaced by ".", e.g. "12.34567" becomes "12.35".
-                        nAmount = Convert.ToDouble(Decimal.Parse(sAmount, System.Globalization.CultureInfo.InvariantCulture))
+                        ' midpoints to even by default. ToString uses the current culture, so the
+                        ' result is given the separator found, e.g. "12,34567" becomes "12,35".
+                        sSep = sAmount.Substring(sAmount.Length - iPos - 1, 1)
+                        nAmount = Convert.ToDouble(Decimal.Parse(sAmount.Substring(0, sAmount.Length - iPos - 1).Replace(",", "").Replace(".", "") & "." & sAmount.Substring(sAmount.Length - iPos), System.Globalization.CultureInfo.InvariantCulture))
                         sAmount = Math.Round(nAmount, 2).ToString()
-                        sReturnValue = sAmount.Replace(",", ".")
+                        sReturnValue = sAmount.Replace(",", ".").Replace(".", sSep)
                     Else
                         sReturnValue = sAmount
                     End If
@@ -519,7 +521,7 @@ NextTest:
             ElseIf VB.Right(sAmount, 1) = "+" Then
                 ' some times Telepay/Visa adds '+'  to amount
                 ' system would crash
-                bSignedAmount = True
+                bSignedAmount = False
                 sAmount = Trim(VB.Left(sAmount, Len(sAmount) - 1))
             End If
         End If
