@@ -37,6 +37,10 @@ Partial Module vb_Utils
 
         ' sAmount is ByRef, so the trimmed value without its sign is written back to the caller.
         sAmount = sAmount.Trim()
+        If sAmount = "" Then
+            ConvertToAmountNet = 0
+            Exit Function
+        End If
 
         ' The sign may lead or trail: "123-" counts as negative.
         If bSigned Then
@@ -650,10 +654,10 @@ Partial Module vb_Utils
                     cont.BackColor = System.Drawing.Color.White
                 End If
 
-            ElseIf sControlName = "OptionButton" Then
+            ElseIf sControlName = "RadioButton" Then
                 cont.BackColor = System.Drawing.Color.White
 
-            ElseIf sControlName = "CommandButton" Then
+            ElseIf sControlName = "Button" Then
                 cont.BackColor = System.Drawing.Color.White
 
             ElseIf sControlName = "Menu" Then
@@ -665,7 +669,7 @@ Partial Module vb_Utils
             ElseIf sControlName = "ListView" Then
                 cont.BackColor = System.Drawing.Color.White
 
-            ElseIf sControlName = "Frame" Then
+            ElseIf sControlName = "GroupBox" Then
                 If cont.Name = "frameLabels" Then
                     ' The frame named frameLabels gets a pale yellow instead of white.
                     cont.BackColor = System.Drawing.ColorTranslator.FromOle(RGB(250, 240, 180))
