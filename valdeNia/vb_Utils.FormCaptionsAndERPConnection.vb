@@ -66,7 +66,7 @@ Partial Module vb_Utils
                         aXInt = Left$(Ctl.Text, 5)
                         sCtlText = ""
                         bTypeOK = vbIsNumeric(aXInt, sCtlText)
-                        If bTypeOK And Left$(frm.Text, 5) <> "00000" Then
+                        If bTypeOK And Left$(Ctl.Text, 5) <> "00000" Then
                             Ctl.Text = LRS(CInt(Left$(Ctl.Text, 5)))
                         End If
                         ControlsLRSCaptions(Ctl)
