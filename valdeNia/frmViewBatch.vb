@@ -489,8 +489,9 @@ Public Class frmViewBatch
 
     Private Sub cmdSearch_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSearch.Click
 
-        ' Each click creates a new search form. Only the last one created is closed with this
-        ' dialog.
+        If Not frmViewSearch Is Nothing Then
+            frmViewSearch.Close()
+        End If
         frmViewSearch = New frmViewFilter
         frmViewSearch.passGrid(gridBatch)
         frmViewSearch.SetBabelFilesInViewSearch(oBabelFiles)
