@@ -224,4 +224,24 @@ Public Class ReportTests
         Assert.Equal({"1001"}, aClients)
     End Sub
 
+    ' Report 1 (batches) in the special layout with day/month/year dates: the batch's production
+    ' date is shown in that order and the report runs to its end.
+    <Fact>
+    Public Sub BatchReport_WithDayMonthYearDates_ShowsTheProductionDate()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim sDate As String = oBabelFiles(1).Batches(1).DATE_Production
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim oReport As New valdeNia.BabelReport
+        oReport.BabelFiles = oBabelFiles
+        oReport.ReportNumber = 1
+        oReport.Special = "LORNEZO"
+        oReport.ExportType = "TXT"
+        oReport.ExportFilename = sFile.Replace("/", "\")
+        oReport.BBIsInSilentMode()
+
+        Assert.True(oReport.RunReport())
+
+        Assert.Contains(sDate.Substring(6, 2) & "/" & sDate.Substring(4, 2) & "/" & sDate.Substring(0, 4), IO.File.ReadAllText(sFile))
+    End Sub
+
 End Class
