@@ -244,4 +244,17 @@ Public Class ReportTests
         Assert.Contains(sDate.Substring(6, 2) & "/" & sDate.Substring(4, 2) & "/" & sDate.Substring(0, 4), IO.File.ReadAllText(sFile))
     End Sub
 
+    ' Report 11 (errors) on a file whose own status is an error (12) while its payments carry
+    ' none: as the first file of the run, its payments are listed.
+    <Fact>
+    Public Sub ErrorReport_OnTheFirstFileInError_ListsItsPayments()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        oBabelFiles.Item(1).StatusCode = "12"
+
+        Dim sReport As String = ReportData.TextReport(oBabelFiles, 11)
+
+        Assert.Contains("Receiver 1", sReport)
+        Assert.Contains("Receiver 2", sReport)
+    End Sub
+
 End Class
