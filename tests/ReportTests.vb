@@ -257,4 +257,21 @@ Public Class ReportTests
         Assert.Contains("Receiver 2", sReport)
     End Sub
 
+    ' Report 1001 (matched KID) from memory on three matched OCR payments of one invoice each: each
+    ' is listed and the report ends after the last.
+    <Fact>
+    Public Sub MatchedKidReport_OnMatchedOcrPayments_Ends()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        For Each oPayment As valdeNia.Payment In oBabelFiles.Item(1).Batches.Item(1).Payments
+            oPayment.PayCode = "510"
+            oPayment.MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched
+        Next
+        Dim sReport As String = Nothing
+
+        Dim oRun As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() sReport = ReportData.TextReport(oBabelFiles, 1001))
+
+        Assert.True(oRun.Wait(TimeSpan.FromMinutes(1)))
+        Assert.Contains("Receiver 3", sReport)
+    End Sub
+
 End Class
