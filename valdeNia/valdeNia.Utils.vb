@@ -103,9 +103,9 @@ Partial Module vb_Utils
 
             ' Str puts a leading space before non-negative numbers, hence the Trim and PadLeft
             ' calls.
-            sTmp = Replace(sTmp, "Y", Trim(Str(Year(sTmpDate))), 1, , CompareMethod.Text)
+            sTmp = Replace(sTmp, "Y", Trim(Str(Year(sTmpDate))), 1, , CompareMethod.Binary)
             sTmp = Replace(sTmp, "y", Right(CStr(Year(sTmpDate)), 2), 1, , CompareMethod.Text)
-            sTmp = Replace(sTmp, "M", PadLeft(Str(Month(sTmpDate)), 2, "0"), 1, , CompareMethod.Text)
+            sTmp = Replace(sTmp, "M", PadLeft(Str(Month(sTmpDate)), 2, "0"), 1, , CompareMethod.Binary)
             sTmp = Replace(sTmp, "D", PadLeft(Str(Day(sTmpDate)), 2, "0"), 1, , CompareMethod.Text)
             ' Hours, minutes and seconds always come from Now, so the Y, M and D offsets never
             ' move them.
