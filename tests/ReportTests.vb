@@ -274,4 +274,21 @@ Public Class ReportTests
         Assert.Contains("Receiver 3", sReport)
     End Sub
 
+    ' A report exported to a name with a stamp: %y% gives the year's last two digits.
+    <Fact>
+    Public Sub ExportedReport_NameStampedWithTheShortYear_GetsTwoDigits()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & "_")
+        Dim oReport As New valdeNia.BabelReport
+        oReport.BabelFiles = oBabelFiles
+        oReport.ReportNumber = 2
+        oReport.ExportType = "TXT"
+        oReport.ExportFilename = (sFile & "%y%.txt").Replace("/", "\")
+        oReport.BBIsInSilentMode()
+
+        Assert.True(oReport.RunReport())
+
+        Assert.True(IO.File.Exists(sFile & Now.ToString("yy") & ".txt"))
+    End Sub
+
 End Class
