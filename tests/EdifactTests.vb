@@ -218,4 +218,12 @@ Public Class EdifactTests
         Assert.Equal("18", oBatch.StatusCode)
     End Sub
 
+    ' A DTM without its format code: the date is read as it stands.
+    <Fact>
+    Public Sub Import_ReadsADateWithoutItsFormatCode()
+        Dim oFile As valdeNia.BabelFile = Import(valdeNia.BabelFiles.FileType.CREMUL, CREMUL.Replace("DTM+209:20240315:102", "DTM+209:20240315"))(1)
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Cast(Of valdeNia.Batch).Single()
+        Assert.Equal({"20240315", "20240315"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.DATE_Value))
+    End Sub
+
 End Class
