@@ -259,7 +259,7 @@ Partial Module vb_Utils
     ''' after a negative on-account posting, 5 the client number, and 6 "True" once the row is
     ''' counted in a creditor total. The array is returned to the caller.
     ''' </summary>
-    Public Function ValidateCreditnotes(ByVal oPayment As valdeNia.Payment, ByVal sErrorMessage As String, ByVal bCalledFromAutoMatch As Boolean, ByVal bCalledFromManualMatch As Boolean, ByVal bCalledFromExport As Boolean, Optional ByVal bErrorExists As Boolean = False, Optional ByVal iErrorType As Integer = 0) As String(,)
+    Public Function ValidateCreditnotes(ByVal oPayment As valdeNia.Payment, ByRef sErrorMessage As String, ByVal bCalledFromAutoMatch As Boolean, ByVal bCalledFromManualMatch As Boolean, ByVal bCalledFromExport As Boolean, Optional ByRef bErrorExists As Boolean = False, Optional ByRef iErrorType As Integer = 0) As String(,)
         ' Look fo creditnotes without permission to be allowed to post on accountno/contractno
         ' 1 - Check that creditnotes posted are posted within groups of creditor
         '     OK and not spread over different creditors
