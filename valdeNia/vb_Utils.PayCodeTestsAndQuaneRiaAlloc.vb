@@ -498,12 +498,12 @@ ERR_TransformDnBNORReference:
                                         sErrorMessage = sErrorMessage & "Negativ A-konto - Klient: " & oInvoice.MATCH_ClientNo & "   Engasjement: " & oInvoice.CustomerNo & "   Beløp: " & VB6.Format(oInvoice.MON_InvoiceAmount / 100, "##,##0.00") & vbNewLine
                                         bErrorExists = True
                                         iErrorType = 1
-                                        iaArray(5, iInvoiceCounter) = "1"
+                                        iaArray(5, If(bNewClient, iInvoiceCounter, iCounter)) = "1"
                                     Else
                                         sErrorMessage = sErrorMessage & "Negativ A-konto - Klient: " & oInvoice.MATCH_ClientNo & "   Engasjement: " & oInvoice.CustomerNo & "   Beløp: " & VB6.Format(oInvoice.MON_InvoiceAmount / 100, "##,##0.00") & vbNewLine
                                         bErrorExists = True
                                         iErrorType = 1
-                                        iaArray(5, iInvoiceCounter) = "1"
+                                        iaArray(5, If(bNewClient, iInvoiceCounter, iCounter)) = "1"
                                     End If
                                 End If
                             End If
