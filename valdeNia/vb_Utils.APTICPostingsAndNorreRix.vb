@@ -104,10 +104,10 @@ Partial Module vb_Utils
 
             'Check if the OBS amount is less than 0
             If nOBSAmount < 0 Then
-                sErrorMessage = sErrorMessage & vbCrLf & "Det er ikke lov å fære et negativt beløp mot OBS-konto." & vbCrLf & "Kreditor: " & aGLCustomerList(0, nCustomerCounter) & "   Beløp: " & VB6.Format(nOBSAmount / 100, "##,##0.00") & vbCrLf
+                sErrorMessage = sErrorMessage & vbCrLf & "Det er ikke lov å fære et negativt beløp mot OBS-konto." & vbCrLf & "Kreditor: " & aGLCustomerList(0, nCustomerListSize) & "   Beløp: " & VB6.Format(nOBSAmount / 100, "##,##0.00") & vbCrLf
                 bValidateOK = False
             ElseIf nMatchedAmount > oPayment.MON_InvoiceAmount Then
-                sErrorMessage = sErrorMessage & vbCrLf & "Det er ikke lov å fære et negativt beløp mot OBS-konto." & vbCrLf & "Kreditor: " & aGLCustomerList(0, nCustomerCounter) & "   Beløp: " & VB6.Format(nOBSAmount / 100, "##,##0.00") & vbCrLf
+                sErrorMessage = sErrorMessage & vbCrLf & "Det er ikke lov å fære et negativt beløp mot OBS-konto." & vbCrLf & "Kreditor: " & aGLCustomerList(0, nCustomerListSize) & "   Beløp: " & VB6.Format(nOBSAmount / 100, "##,##0.00") & vbCrLf
                 bValidateOK = False
             End If
 
