@@ -820,4 +820,24 @@ Public Class ExportTests
         Assert.Equal("Stockholm", oPayment.E_City)
     End Sub
 
+    ' Gardavex XML: a negative posting on account is an invalid posting; the export stops and says so.
+    <Fact>
+    Public Sub GardavexXML_NegativePostingOnAccount_StopsTheExport()
+        Dim oPayment As valdeNia.Payment = Nothing
+        Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
+        oPayment.VB_ProfileInUse = False
+        oPayment.MON_InvoiceAmount = 10000
+        For Each nAmount As Double In {15000, -5000}
+            Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+            oInvoice.MATCH_Final = True
+            oInvoice.MATCH_Matched = True
+            oInvoice.MATCH_MatchType = If(nAmount < 0, valdeNia.BabelFiles.MatchType.MatchedOnCustomer, valdeNia.BabelFiles.MatchType.MatchedOnInvoice)
+            oInvoice.CustomerNo = "1001"
+            oInvoice.MON_InvoiceAmount = nAmount
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "gardavex_" & Guid.NewGuid().ToString("N") & ".xml")
+
+        Assert.Contains("Negativ A-konto", Assert.ThrowsAny(Of Exception)(Function() valdeNia.WriteSpecificERP.WriteXML_Gardavex(oFiles, False, sFile, 1, "", "", "", "")).Message)
+    End Sub
+
 End Class
