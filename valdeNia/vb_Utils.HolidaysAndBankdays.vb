@@ -208,7 +208,7 @@ Partial Module vb_Utils
                                 End If
                             End If
                         Case 11 ' Thanks giving
-                            If Microsoft.VisualBasic.Day(dDate) > 22 And Microsoft.VisualBasic.Day(dDate) < 29 Then
+                            If Microsoft.VisualBasic.Day(dDate) > 21 And Microsoft.VisualBasic.Day(dDate) < 29 Then
                                 If Weekday(dDate, FirstDayOfWeek.Monday) = 4 Then
                                     bReturnValue = True
                                 End If
@@ -406,7 +406,7 @@ Partial Module vb_Utils
                     Case 0
                         ' Easter Sunday
                         bReturnValue = True
-                    Case 40
+                    Case -2, 1
                         bReturnValue = True
                     Case Else
                         'New Year's Day
