@@ -457,7 +457,7 @@ Partial Module vb_Utils
                 Select Case iDaysDifference
                     Case 0 'Easter Sunday
                         bReturnValue = True
-                    Case 40
+                    Case -2, 1
                         bReturnValue = True
                     Case Else
                         ' Rest of the year;
