@@ -48,7 +48,7 @@ Partial Module vb_Utils
                         Call ControlsLRSCaptions(tempCtrl)
 
                     Case "GroupBox", "ComboBox"
-                        If vbIsNumeric(Left(tempCtrl.Text, 5), "") And Left(frm.Text, 5) <> "00000" Then
+                        If vbIsNumeric(Left(tempCtrl.Text, 5), "") And Left(tempCtrl.Text, 5) <> "00000" Then
                             tempCtrl.Text = CStr(LRS(CInt(Left(tempCtrl.Text, 5))))
                         End If
                         Call ControlsLRSCaptions(tempCtrl)
