@@ -809,10 +809,10 @@ Partial Module vb_Utils
                         ctl.BackColor = Color.White
                     End If
 
-                Case "OptionButton"
+                Case "RadioButton"
                     ctl.BackColor = Color.White
 
-                Case "CommandButton"
+                Case "Button"
                     ctl.BackColor = Color.White
 
                 Case "Menu"
@@ -824,7 +824,7 @@ Partial Module vb_Utils
                 Case "ListView"
                     ctl.BackColor = Color.White
 
-                Case "Frame"
+                Case "GroupBox"
                     If ctl.Name = "frameLabels" Then
                         ctl.BackColor = ColorTranslator.FromOle(RGB(255, 240, 180))
                     Else
