@@ -41,7 +41,7 @@ Partial Module vb_Utils
         bError = False
         'End new code
 
-        If sAmount = "" Or sAmount Is Nothing Then
+        If Trim(sAmount) = "" Then
 
             ConvertToAmountNet = "0"
 
