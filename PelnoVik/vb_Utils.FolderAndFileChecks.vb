@@ -658,7 +658,7 @@ ErrorCheckFile:
             ' With a trailing backslash the position passes the length, so no empty component is
             ' tried.
             iLoopPos = InStr(iLoopPos, sMakeFolder, "\") + 1
-        Loop While iLoopPos > 1 And iLoopPos < Len(sMakeFolder)
+        Loop While iLoopPos > 1 And iLoopPos <= Len(sMakeFolder)
 
         If oFSO.FolderExists(sFolderName) Then
             MakeFolder = True
