@@ -349,4 +349,15 @@ Public Class ImportTests
         Assert.Equal("Ann", oFile.Batches(1).Payments(1).E_Name)
     End Sub
 
+    ' A Sage bulk Bacs file whose deposit amount 250.00 carries a trailing plus sign, as some files
+    ' write a credit: the amount is read as positive.
+    <Fact>
+    Public Sub SageDepositWithTrailingPlusIsReadAsPositive()
+        Dim oFile As valdeNia.BabelFile = ImportLines(valdeNia.BabelFiles.FileType.Sage_UK_Bacs,
+            """S"",""Ola Salary"",""12-34-56"",""11112222"",""100.00"",""Salary May"",""99998888"","""",""20240520""",
+            """B"",""Deposit Ltd"",""65-43-21"",""33334444"",""250.00+"",""Inv 17""")
+
+        Assert.Equal(25000.0, oFile.Batches(1).Payments(2).MON_InvoiceAmount)
+    End Sub
+
 End Class
