@@ -367,7 +367,7 @@ GetstandardError:
             oFileBrowse = New System.Windows.Forms.OpenFileDialog
 
             'If the user specified a path and filename, we must remove filename from the path:
-            If InStr(sSelpath, ".") > 0 Then
+            If InStr(sSelpath, ".") > 0 AndAlso Not System.IO.Directory.Exists(sSelpath) Then
                 sSelpath = System.IO.Path.GetDirectoryName(sSelpath)
             End If
 
