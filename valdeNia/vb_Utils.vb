@@ -180,12 +180,12 @@ Public Partial Module vb_Utils
 
     End Function
     Public Sub ProfileDeleteItem(ByRef lpSectionName As String, ByRef lpKeyName As String, ByRef inifile As String)
-        WritePrivateProfileString(lpSectionName, lpKeyName, "", inifile)
+        WritePrivateProfileString(lpSectionName, lpKeyName, vbNullString, inifile)
 
     End Sub
     Public Sub ProfileDeleteSection(ByRef lpSectionName As String, ByRef inifile As String)
 
-        WritePrivateProfileString(lpSectionName, "", "", inifile)
+        WritePrivateProfileString(lpSectionName, vbNullString, vbNullString, inifile)
 
     End Sub
 
@@ -359,15 +359,20 @@ ERR_xDelim:
         If Not EmptyString(sInitialString) Then
             sDirectory = sInitialString
 
-            ' Walks up one folder at a time until an existing directory is found. After 20 tries
-            ' it gives up and leaves the initial directory unset.
+            ' Walks up one folder at a time until an existing directory is found. After 20 tries,
+            ' or when no "\" is left past the first character, it leaves the initial directory unset.
             While Not bFound
                 iCount += 1
                 ' A path to a file is not a directory, so its file name is the first part removed.
                 If DetermineIfDirectoryExists(sDirectory) Then
                     bFound = True
                 Else
-                    sDirectory = VB.Mid(sDirectory, 1, InStrRev(sDirectory, "\", -1, vbTextCompare) - 1)
+                    If InStrRev(sDirectory, "\", -1, vbTextCompare) > 1 Then
+                        sDirectory = VB.Mid(sDirectory, 1, InStrRev(sDirectory, "\", -1, vbTextCompare) - 1)
+                    Else
+                        sDirectory = ""
+                        bFound = True
+                    End If
                 End If
                 If iCount = 20 Then
                     sDirectory = ""
@@ -442,9 +447,10 @@ ERR_xDelim:
             Array_IsEmpty = True
         Else
             ' LBound raises an error for a value that is not an array. On Error Resume Next lets
-            ' that error be read from Err.Number instead of being thrown.
+            ' that error be read from Err.Number instead of being thrown. A zero-length array has
+            ' an upper bound below its lower bound.
             Dim lCode As Integer = LBound(x, 1)
-            If Err.Number > 0 Then
+            If Err.Number > 0 OrElse UBound(x, 1) < lCode Then
                 Array_IsEmpty = True
             Else
                 Array_IsEmpty = False
