@@ -247,9 +247,9 @@ ErrorExtractInfoFromIBAN:
             ' New code for .NET
             fDialog = New OpenFileDialog()
 
-            ' Any dot, including one in a folder name, makes the parent folder the start
+            ' A path with a dot that is not an existing folder makes its parent folder the start
             ' directory. sSelpath is ByRef, so the caller sees the changed path.
-            If InStr(sSelpath, ".") > 0 Then
+            If InStr(sSelpath, ".") > 0 AndAlso Not System.IO.Directory.Exists(sSelpath) Then
                 sSelpath = System.IO.Path.GetDirectoryName(sSelpath)
 
             End If
