@@ -492,10 +492,10 @@ ErrXdelim:
         ' failure into Err.Number.
         On Error Resume Next
         If x Is Nothing Then Return True
-        ' A zero-length array has a valid LBound and so is reported as not empty. Nothing and
-        ' non-array values return True.
+        ' Nothing, non-array values and a zero-length array (upper bound below its lower bound)
+        ' return True.
         Dim Y As Integer = LBound(x) ' Assuming x is a valid array, you will get an exception ...
-        If Err.Number > 0 Then       ' ... if x is not a valid array.
+        If Err.Number > 0 OrElse UBound(x) < Y Then       ' ... if x is not a valid array.
             Return True
         Else
             Return False
