@@ -129,6 +129,39 @@ Public Class ViewerTests
         Assert.Contains(aDetail, Function(s) s.StartsWith("E_Name|") AndAlso s.EndsWith("|Receiver 2"))
     End Sub
 
+    ' The report dialog's file button, with the export folder typed in, a folder whose name holds a
+    ' dot: the file dialog opens in that folder, not in its parent.
+    <Fact>
+    Public Sub ReportDialog_FileButton_OpensInADottedFolderTyped()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "reports." & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        Dim sOpenedIn As String = ""
+        Dim oViewer As New valdeNia.bbViewer
+        oViewer.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+
+        Dim bDone As Boolean = UiScript.Run(AddressOf oViewer.Show,
+            UiScript.On("frmViewBatch", Sub(f) UiScript.Click(f, "cmdReport")),
+            UiScript.On("frmViewerReportDialog", Sub(f)
+                CType(UiScript.Ctl(f, "chkExport"), CheckBox).Checked = True
+                MatchingData.Member(f, "chkExport_Click", Nothing, Nothing)
+                UiScript.Ctl(f, "txtFilename").Text = sDir
+                UiScript.Click(f, "cmdFileOpen")
+            End Sub),
+            Function(f As Form) As Boolean
+                ' The file dialog (Mono's own form): the folder it opened in, and Cancel.
+                If f.GetType.Name <> "DialogForm" Then Return False
+                sOpenedIn = CType(MatchingData.Member(f, "owner"), OpenFileDialog).InitialDirectory
+                Dim oCancel As Button = UiScript.All(Of Button)(f).Single(Function(b) b.Text = "Cancel")
+                f.BeginInvoke(New Action(AddressOf oCancel.PerformClick))
+                Return True
+            End Function,
+            UiScript.On("frmViewerReportDialog", Sub(f) UiScript.Click(f, "cmdCancel")),
+            UiScript.On("frmViewBatch", Sub(f) UiScript.Click(f, "OK_Button")))
+
+        Assert.True(bDone)
+        Assert.Equal(sDir, sOpenedIn)
+    End Sub
+
 End Class
 
 Public Class CorrectionTests
