@@ -224,4 +224,71 @@ Public Class ReportTests
         Assert.Equal({"1001"}, aClients)
     End Sub
 
+    ' Report 1 (batches) in the special layout with day/month/year dates: the batch's production
+    ' date is shown in that order and the report runs to its end.
+    <Fact>
+    Public Sub BatchReport_WithDayMonthYearDates_ShowsTheProductionDate()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim sDate As String = oBabelFiles(1).Batches(1).DATE_Production
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
+        Dim oReport As New valdeNia.BabelReport
+        oReport.BabelFiles = oBabelFiles
+        oReport.ReportNumber = 1
+        oReport.Special = "LORNEZO"
+        oReport.ExportType = "TXT"
+        oReport.ExportFilename = sFile.Replace("/", "\")
+        oReport.BBIsInSilentMode()
+
+        Assert.True(oReport.RunReport())
+
+        Assert.Contains(sDate.Substring(6, 2) & "/" & sDate.Substring(4, 2) & "/" & sDate.Substring(0, 4), IO.File.ReadAllText(sFile))
+    End Sub
+
+    ' Report 11 (errors) on a file whose own status is an error (12) while its payments carry
+    ' none: as the first file of the run, its payments are listed.
+    <Fact>
+    Public Sub ErrorReport_OnTheFirstFileInError_ListsItsPayments()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        oBabelFiles.Item(1).StatusCode = "12"
+
+        Dim sReport As String = ReportData.TextReport(oBabelFiles, 11)
+
+        Assert.Contains("Receiver 1", sReport)
+        Assert.Contains("Receiver 2", sReport)
+    End Sub
+
+    ' Report 1001 (matched KID) from memory on three matched OCR payments of one invoice each: each
+    ' is listed and the report ends after the last.
+    <Fact>
+    Public Sub MatchedKidReport_OnMatchedOcrPayments_Ends()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        For Each oPayment As valdeNia.Payment In oBabelFiles.Item(1).Batches.Item(1).Payments
+            oPayment.PayCode = "510"
+            oPayment.MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched
+        Next
+        Dim sReport As String = Nothing
+
+        Dim oRun As Threading.Tasks.Task = Threading.Tasks.Task.Run(Sub() sReport = ReportData.TextReport(oBabelFiles, 1001))
+
+        Assert.True(oRun.Wait(TimeSpan.FromMinutes(1)))
+        Assert.Contains("Receiver 3", sReport)
+    End Sub
+
+    ' A report exported to a name with a stamp: %y% gives the year's last two digits.
+    <Fact>
+    Public Sub ExportedReport_NameStampedWithTheShortYear_GetsTwoDigits()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & "_")
+        Dim oReport As New valdeNia.BabelReport
+        oReport.BabelFiles = oBabelFiles
+        oReport.ReportNumber = 2
+        oReport.ExportType = "TXT"
+        oReport.ExportFilename = (sFile & "%y%.txt").Replace("/", "\")
+        oReport.BBIsInSilentMode()
+
+        Assert.True(oReport.RunReport())
+
+        Assert.True(IO.File.Exists(sFile & Now.ToString("yy") & ".txt"))
+    End Sub
+
 End Class

@@ -146,7 +146,7 @@ Public Class frmViewBatch
                 End If
 
                 'Add different Fields, depending on Importformat
-                aColumns = FindViewColumnsPayment(iImportFormat, oBabelFiles.Item(1).StatusCode)
+                aColumns = FindViewColumnsPayment(iImportFormat, oBabelFiles.Item(nBabelFileIndex).StatusCode)
 
                 ' GetUpperBound(1) is the last view column. For the 4 x 6 array from
                 ' FindViewColumnsPayment this is 5, giving six visible columns.
@@ -489,8 +489,9 @@ Public Class frmViewBatch
 
     Private Sub cmdSearch_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdSearch.Click
 
-        ' Each click creates a new search form. Only the last one created is closed with this
-        ' dialog.
+        If Not frmViewSearch Is Nothing Then
+            frmViewSearch.Close()
+        End If
         frmViewSearch = New frmViewFilter
         frmViewSearch.passGrid(gridBatch)
         frmViewSearch.SetBabelFilesInViewSearch(oBabelFiles)
