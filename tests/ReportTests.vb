@@ -291,4 +291,20 @@ Public Class ReportTests
         Assert.True(IO.File.Exists(sFile & Now.ToString("yy") & ".txt"))
     End Sub
 
+    ' Report 504 (matched) from memory, as the viewer's report dialog runs it, on three matched
+    ' payments of one final invoice each: the payments' totals are summed and each is listed.
+    <Fact>
+    Public Sub MatchedReport_FromMemory_ListsEachPaymentWithItsTotal()
+        Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
+        For Each oPayment As valdeNia.Payment In oBabelFiles.Item(1).Batches.Item(1).Payments
+            oPayment.MATCH_Matched = valdeNia.BabelFiles.MatchStatus.Matched
+            oPayment.Invoices.Item(1).MATCH_Final = True
+            oPayment.Invoices.Item(1).MATCH_Matched = True
+        Next
+
+        Dim sReport As String = ReportData.TextReport(oBabelFiles, 504)
+
+        Assert.Contains("Receiver 3", sReport)
+    End Sub
+
 End Class

@@ -288,6 +288,7 @@ Partial Public Class rp_504_Cremul_Matched
         ' reset counters etc.
         txtMatchedAmount.Value = 0
         txtUnmatchedAmount.Value = 0
+        txtTotalPayment.Value = 0
         txtMatchedBatchAmount.Value = 0
         txtMatchedBatchCount.Value = 0
         txtMatchedTotalAmount.Value = 0
