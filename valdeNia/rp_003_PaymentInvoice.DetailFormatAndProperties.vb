@@ -88,21 +88,20 @@ Partial Public Class rp_003_PaymentInvoice
                     oRpSub.DataSource = oDs
                     SubRptFreetext.Report = oRpSub
                 Else
-
-                oDs.ConnectionString = CType(DataSource, DataDynamics.ActiveReports.DataSources.OleDBDataSource).ConnectionString
-                sMySQL = "SELECT XText AS [Freetext], '' AS Label FROM [Freetext] WHERE Company_ID = " & Trim$(Str(iCompany_ID))
-                sMySQL = sMySQL & " AND BabelFile_ID = " & Trim$(Str(iBabelfile_ID))
-                sMySQL = sMySQL & " AND Batch_ID = " & Trim$(Str(iBatch_ID))
-                sMySQL = sMySQL & " AND Payment_ID = " & Trim$(Str(iPayment_ID))
-                sMySQL = sMySQL & " AND Invoice_ID = " & Trim$(Str(iInvoice_ID))
-                ' Qualifier below 3 selects invoice-level texts. Freetext_ID order keeps them in
-                ' stored order.
-                sMySQL = sMySQL & " AND Qualifier < 3 ORDER BY Freetext_ID ASC"
-                oRpSub.ReportFromDatabase = True
-                oDs.SQL = sMySQL
-                oRpSub.Label = LRS(40010, Nothing, Nothing, Nothing)
-                oRpSub.DataSource = oDs
-                SubRptFreetext.Report = oRpSub
+                    oDs.ConnectionString = CType(DataSource, DataDynamics.ActiveReports.DataSources.OleDBDataSource).ConnectionString
+                    sMySQL = "SELECT XText AS [Freetext], '' AS Label FROM [Freetext] WHERE Company_ID = " & Trim$(Str(iCompany_ID))
+                    sMySQL = sMySQL & " AND BabelFile_ID = " & Trim$(Str(iBabelfile_ID))
+                    sMySQL = sMySQL & " AND Batch_ID = " & Trim$(Str(iBatch_ID))
+                    sMySQL = sMySQL & " AND Payment_ID = " & Trim$(Str(iPayment_ID))
+                    sMySQL = sMySQL & " AND Invoice_ID = " & Trim$(Str(iInvoice_ID))
+                    ' Qualifier below 3 selects invoice-level texts. Freetext_ID order keeps them in
+                    ' stored order.
+                    sMySQL = sMySQL & " AND Qualifier < 3 ORDER BY Freetext_ID ASC"
+                    oRpSub.ReportFromDatabase = True
+                    oDs.SQL = sMySQL
+                    oRpSub.Label = LRS(40010, Nothing, Nothing, Nothing)
+                    oRpSub.DataSource = oDs
+                    SubRptFreetext.Report = oRpSub
                 End If
             Else
                 If oInvoice.Freetexts.Count > 0 Then
