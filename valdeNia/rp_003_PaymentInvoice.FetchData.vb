@@ -56,13 +56,6 @@ Partial Public Class rp_003_PaymentInvoice
                     ' first time for each new file
                     oBabelFile = oBabelFiles.Item(lBabelFilePointer)
                     lOldBabelFilePointer = lBabelFilePointer
-                    ' Find out if file has errors
-                    bBabelFileHasError = False
-                    If IsNumeric(oBabelFile.StatusCode) Then
-                        If CLng(oBabelFile.StatusCode) > 2 Then
-                            bBabelFileHasError = True
-                        End If
-                    End If
                 Else
                     If lOldBabelFilePointer <> lBabelFilePointer Then
                         ' first time for each new file
@@ -73,15 +66,15 @@ Partial Public Class rp_003_PaymentInvoice
                         sOldREF_Bank1 = "x"
                         oBabelFile = oBabelFiles.Item(lBabelFilePointer)
                         lOldBabelFilePointer = lBabelFilePointer
-                        ' Find out if file has errors
-                        bBabelFileHasError = False
-                        ' Only numeric status codes are compared, because CLng throws on text such
-                        ' as an empty code. Codes above 2 mark errors.
-                        If IsNumeric(oBabelFile.StatusCode) Then
-                            If CLng(oBabelFile.StatusCode) > 2 Then
-                                bBabelFileHasError = True
-                            End If
-                        End If
+                    End If
+                End If
+                ' Find out if file has errors
+                bBabelFileHasError = False
+                ' Only numeric status codes are compared, because CLng throws on text such
+                ' as an empty code. Codes above 2 mark errors.
+                If IsNumeric(oBabelFile.StatusCode) Then
+                    If CLng(oBabelFile.StatusCode) > 2 Then
+                        bBabelFileHasError = True
                     End If
                 End If
 

@@ -70,15 +70,9 @@ Partial Public Class rp_603_AML_Report
                 If oBabelFile Is Nothing Then
                     oBabelFile = oBabelFiles.Item(lStructLevel1)
                     lLastStructLevel1 = lStructLevel1
-                    bHasErrorsOnBabelFileLevel = False
-                    If IsNumeric(oBabelFile.StatusCode) Then
-                        If CLng(oBabelFile.StatusCode) > 2 Then
-                            bHasErrorsOnBabelFileLevel = True
-                        End If
-                    End If
                 Else
-                    ' A new file index means the lower cursors, the previous-value markers and the
-                    ' file-level error flag must start fresh for this file.
+                    ' A new file index means the lower cursors and the previous-value markers must
+                    ' start fresh for this file.
                     If lLastStructLevel1 <> lStructLevel1 Then
                         lStructLevel2 = 1
                         lStructLevel3 = 1
@@ -87,14 +81,14 @@ Partial Public Class rp_603_AML_Report
                         sOld_REF_Own = "x"
                         oBabelFile = oBabelFiles.Item(lStructLevel1)
                         lLastStructLevel1 = lStructLevel1
-                        bHasErrorsOnBabelFileLevel = False
-                        If IsNumeric(oBabelFile.StatusCode) Then
-                            ' Status codes above 2 count as errors, so 00, 01 and 02 pass. A
-                            ' non-numeric code never sets the flag.
-                            If CLng(oBabelFile.StatusCode) > 2 Then
-                                bHasErrorsOnBabelFileLevel = True
-                            End If
-                        End If
+                    End If
+                End If
+                bHasErrorsOnBabelFileLevel = False
+                If IsNumeric(oBabelFile.StatusCode) Then
+                    ' Status codes above 2 count as errors, so 00, 01 and 02 pass. A
+                    ' non-numeric code never sets the flag.
+                    If CLng(oBabelFile.StatusCode) > 2 Then
+                        bHasErrorsOnBabelFileLevel = True
                     End If
                 End If
 
