@@ -677,7 +677,7 @@ Partial Module bb_utils
                                     If sCountry <> "DK" And sCountry <> "PL" Then
                                         sPayCode = "PMNT&RCCN&ICCT"
                                     Else
-                                        'Denmark, because of Miderel, Poland because of Miderel,  #79406
+                                        'Denmark, because of Miderel, Poland because of Miderel
                                         sPayCode = "PMNT&RCDT&AUTT"
                                     End If
                                 Else
@@ -737,7 +737,7 @@ Partial Module bb_utils
                                     ' For own-account debits, only FI, NO and SE take ICCN&ICCT.
                                     ' DK and EE have their own codes, and any other country takes
                                     ' RCDT&AUTT.
-                                    If sCountry = "FI" Or sCountry = "NO" Or sCountry = "SE" Then 'Norway, Sverige, Finland  #71916
+                                    If sCountry = "FI" Or sCountry = "NO" Or sCountry = "SE" Then 'Norway, Sverige, Finland
                                         sPayCode = "PMNT&ICCN&ICCT"
                                     ElseIf sCountry = "DK" Then
                                         'Only Danske Bank, not supported
@@ -775,8 +775,8 @@ Partial Module bb_utils
                 ' sPayType and took the own-account or country path. Only the value handed back to
                 ' the caller becomes "D". It applies to ISO20022 only.
                 If EmptyString(sPayType) Then
-                    'ISO abroad  #66957
-                    'Kontering is to be printed on 02 (2)  #68465
+                    'ISO abroad
+                    'Kontering is to be printed on 02 (2)
                     sPayType = "D"
                 End If
         End Select
