@@ -616,7 +616,7 @@ Partial Module TreatSpecial
                         oPayment.StatusCode = sStatusCode
                     End If
 
-                    oPayment = SEBISO20022_RetrievePaymentInfo(bSQLServer, oPayment, oBatchLocal, iCompanyNo, mySEB_AccessConnection, dr.GetString(0).Trim, True)  '-#134-Errorhandling - XOKNET 11.02.2012 - add parameter bSilent = True
+                    oPayment = SEBISO20022_RetrievePaymentInfo(bSQLServer, oPayment, oBatchLocal, iCompanyNo, mySEB_AccessConnection, dr.GetString(0).Trim, True)  'Errorhandling - XOKNET 11.02.2012 - add parameter bSilent = True
 
                     ' Assign correct filenameout_id;
                     oPayment.VB_FilenameOut_ID = iVB_FilenameOut_ID
