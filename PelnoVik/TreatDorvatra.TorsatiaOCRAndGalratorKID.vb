@@ -287,7 +287,7 @@ Partial Module TreatDorvatra
                                                     If Not RunTime() Then
                                                         Dim fs As New Scripting.FileSystemObject
                                                         Dim oTStream As Scripting.TextStream
-                                                        oTStream = fs.OpenTextFile("C:\Slett\Torsatia\20220324\Feil KID.txt", 8, False)
+                                                        oTStream = fs.OpenTextFile("C:\Slett\Torsatia\20220324\Feil KID.txt", Scripting.IOMode.ForAppending, False)
                                                         ' The amount is divided by 100, so 12345 is written
                                                         ' as 123.45, using the decimal separator of the
                                                         ' current culture. Mode 8 is ForAppending with
@@ -306,7 +306,7 @@ Partial Module TreatDorvatra
                                                 If Not RunTime() Then
                                                     Dim fs As New Scripting.FileSystemObject
                                                     Dim oTStream As Scripting.TextStream
-                                                    oTStream = fs.OpenTextFile("C:\Slett\Torsatia\20220324\Feil KID.txt", 8, False)
+                                                    oTStream = fs.OpenTextFile("C:\Slett\Torsatia\20220324\Feil KID.txt", Scripting.IOMode.ForAppending, False)
                                                     oTStream.WriteLine(oPayment.E_Name & "-" & (oInvoice.MON_InvoiceAmount / 100).ToString & "-" & oInvoice.Unique_Id)
                                                     oTStream.Close()
 
@@ -321,7 +321,7 @@ Partial Module TreatDorvatra
                                             If Not RunTime() Then
                                                 Dim fs As New Scripting.FileSystemObject
                                                 Dim oTStream As Scripting.TextStream
-                                                oTStream = fs.OpenTextFile("C:\Slett\Torsatia\20220324\Feil KID.txt", 8, False)
+                                                oTStream = fs.OpenTextFile("C:\Slett\Torsatia\20220324\Feil KID.txt", Scripting.IOMode.ForAppending, False)
                                                 oTStream.WriteLine(oPayment.E_Name & "-" & (oInvoice.MON_InvoiceAmount / 100).ToString & "-" & oInvoice.Unique_Id)
                                                 oTStream.Close()
 
