@@ -80,7 +80,7 @@ Partial Friend Class frmStart
                             ' for the same account and date therefore adds a second header to the
                             ' existing file. The account and date of the first payment name the
                             ' single file that receives every picked file's payments.
-                            oTextFile = fs.OpenTextFile("C:\CONCAT\RTVSamlet" & oPayment.E_Account & oPayment.DATE_Payment & ".TXT", 8, True)
+                            oTextFile = fs.OpenTextFile("C:\CONCAT\RTVSamlet" & oPayment.E_Account & oPayment.DATE_Payment & ".TXT", Scripting.IOMode.ForAppending, True)
 
                             ' Add Headerrecord 1
                             sLine = "1"
@@ -301,7 +301,7 @@ Partial Friend Class frmStart
                                         Err.Raise(2983, "NAV_SplitT14Files", "PelnoVik is not able to create a unique filename because there are to many identical files.")
                                     End If
 
-                                    fT = fs.OpenTextFile(sBFilename, 8, True)
+                                    fT = fs.OpenTextFile(sBFilename, Scripting.IOMode.ForAppending, True)
 
                                     sLine = "H;"
                                     sLine = sLine & oBabelFile.DATE_Production & ";"
