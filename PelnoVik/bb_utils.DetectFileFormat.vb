@@ -16,7 +16,7 @@ Partial Module bb_utils
         Dim oFs As New Scripting.FileSystemObject
         Dim oFile As Scripting.TextStream
 
-        oFile = oFs.OpenTextFile(sFilename, 1)
+        oFile = oFs.OpenTextFile(sFilename, Scripting.IOMode.ForReading)
         If Not oFile.AtEndOfStream Then
             sString = oFile.Read(2000)
             ' Find Linebreaktype
