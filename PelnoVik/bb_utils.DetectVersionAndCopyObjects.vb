@@ -13,9 +13,9 @@ Partial Module bb_utils
         Dim oFile As Scripting.TextStream
         Dim sLineOne As String
 
-        ' The arguments are 1 = ForReading, False = do not create a missing file, and 0 = ASCII. A
-        ' missing file raises an error here.
-        oFile = oFs.OpenTextFile(sFilename, 1, False, 0)
+        ' The arguments are ForReading, False = do not create a missing file, and TristateFalse =
+        ' ASCII. A missing file raises an error here.
+        oFile = oFs.OpenTextFile(sFilename, Scripting.IOMode.ForReading, False, Scripting.Tristate.TristateFalse)
 
         If Not oFile.AtEndOfStream = True Then
             ' Read takes a fixed 500 characters rather than a line, so the header is found even in
