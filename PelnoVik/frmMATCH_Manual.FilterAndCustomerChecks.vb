@@ -108,7 +108,7 @@ Partial Friend Class frmMATCH_Manual
                         ' caller that no move happened.
                         bOK = True
                         Beep()
-                        MsgBox(oBabelFiles.MATCH_ErrorText, 48 + MsgBoxStyle.OkOnly)
+                        MsgBox(oBabelFiles.MATCH_ErrorText, MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
                         bReturnValue = False
 
                         'Finds again, in case the original open file has been closed
