@@ -148,10 +148,10 @@ Partial Module AutoMatch
                     ' TORSATIA_NY_EKKID, ignoring case. Later rows with the same name are ignored.
                     If Not vb_Utils.Array_IsEmpty(aReturnValuesArray) Then
 
-                        ' Despite its name, this holds the upper bound of the third dimension:
-                        ' rule names are read from slot 2 and rule values from slot 0.
-                        Dim iLowerbound As Integer = aReturnValuesArray.GetUpperBound(2)
-                        For iRuleIndex = 0 To iLowerbound
+                        ' The upper bound of the third dimension: rule names are read from slot 2
+                        ' and rule values from slot 0.
+                        Dim iUpperbound As Integer = aReturnValuesArray.GetUpperBound(2)
+                        For iRuleIndex = 0 To iUpperbound
                             If aReturnValuesArray(0, 2, iRuleIndex).ToUpper = "TORSATIA_NY_EKKID" Then
                                 ' This is our rule
                                 sRuleValue = aReturnValuesArray(0, 0, iRuleIndex)
