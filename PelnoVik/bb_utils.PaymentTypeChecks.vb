@@ -185,7 +185,7 @@ BarsEkstraher:
         ' Use BANK_CountryCode when BANK_BranchType = Domestic, and E_CountryCode when BANK_BranchType AbroadMark, or BANK_BranchType misses
 
         Dim bReturnValue As Boolean
-        Dim sE_CountryCode As String
+        Dim sE_Account As String
         Dim bValidatedOnCountryCode As Boolean = False
         Dim bSearchBankAccount As Boolean
         Dim sDebitCountryCode As String
@@ -224,10 +224,10 @@ BarsEkstraher:
 
         oPayment.BANK_SWIFTCode = Trim(oPayment.BANK_SWIFTCode)
 
-        ' sE_CountryCode holds the trimmed account here, not a country code. For an IBAN, the
+        ' sE_Account holds the trimmed account. For an IBAN, the
         ' first two characters are its country code, and they are compared with the debit country.
-        sE_CountryCode = Trim(oPayment.E_Account)
-        If IsIBANNumber(sE_CountryCode, False, True, "") Then
+        sE_Account = Trim(oPayment.E_Account)
+        If IsIBANNumber(sE_Account, False, True, "") Then
 
             If sDebitCountryCode = Trim(Left(oPayment.E_Account, 2)) Then
                 bReturnValue = True
