@@ -15,7 +15,7 @@ Partial Module bb_utils
         Dim sOrderby As String
         Dim sWhere As String = ""
         Dim sWhere2 As String = ""
-        Dim sOrderByExtra As String = ""
+        Dim sFileIDCondition As String = ""
         Dim sGroupBy As String = ""
 
         Try
@@ -155,7 +155,7 @@ Partial Module bb_utils
                     sWhere2 = ""
                     ' This starts with AND and is appended right after the WHERE clause that ends
                     ' sSQL, when bSavebeforeReport is set.
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
                     ' Only the first match is removed, and the leading ", " goes with it. Every
                     ' break-level ORDER BY ends with ", I.Invoice_ID ASC", so the ending "ASC,
                     ' I.Invoice_ID ASC" becomes "ASC". The Invoice table is not joined in this
@@ -211,7 +211,7 @@ Partial Module bb_utils
                     ' ">= 0" keeps batches with a zero invoice amount. Reports that use "> 0"
                     ' leave them out.
                     sWhere = "WHERE BA.MON_InvoiceAmount >= 0 "
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
                     ' Payment-level report: the Invoice table is not joined, so the invoice sort
                     ' key is removed. Break level ORDER BY text otherwise stays as built above.
                     sOrderby = Replace(sOrderby, ", I.Invoice_ID ASC", "", 1, 1)
@@ -275,7 +275,7 @@ Partial Module bb_utils
                     Else
                         sWhere = "WHERE(BA.MON_InvoiceAmount >= 0 And I.MATCH_Final = True) "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "004" ' REPORT OCR ON ZENMETRO, as text file
                     sSQL = "SELECT str(P.Company_ID) + '-' + str(P.BabelFile_ID) + '-' +str(P.Batch_ID) + '-' + str(P.Payment_ID) AS Grouping, P.Company_ID AS Company_ID, "
@@ -315,7 +315,7 @@ Partial Module bb_utils
                     Else
                         sWhere = "WHERE BA.MON_InvoiceAmount > 0 AND VAL(P.Paycode) > 509 AND VAL(P.Paycode) < 518 "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "005"
                     ' Reports 005, 007, 012, 506, 512 and 990 build Access syntax only (IIF,
@@ -340,7 +340,7 @@ Partial Module bb_utils
                     ' Paycode is compared as the text '510' here, not as a number as in report
                     ' 004. Only original invoices (MATCH_Original) are listed.
                     sWhere = "WHERE BA.MON_InvoiceAmount > 0 AND P.Paycode = '510' AND I.MATCH_Original = True "
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "007" ' Detail - Grunnlag for avstemming
                     If bSQLServer Then Throw New Exception("The SQL-Server version of PelnoVik is not adopted to create a report based on the database for reportno. " & sReportNo)
@@ -374,7 +374,7 @@ Partial Module bb_utils
                     sSQL = sSQL & "INNER JOIN Invoice AS I ON P.Payment_ID = I.Payment_ID AND P.Batch_ID = I.Batch_ID AND P.BabelFile_ID = I.BabelFile_ID AND P.Company_ID = I.Company_ID "
                     'NOT MT942
                     sWhere = "WHERE (BA.MON_InvoiceAmount > 0 And I.MATCH_Original = True) AND P.DnBNORTBIPayType <> 'MT942' "
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "011"
                     If bSQLServer Then
@@ -406,7 +406,7 @@ Partial Module bb_utils
                         ' whose invoice status is not '01'. Status codes are compared as text.
                         sWhere = "WHERE (BA.MON_InvoiceAmount > 0 And I.MATCH_Final = True) "
                         sWhere = sWhere & "AND (P.Statuscode <> '00' AND I.Statuscode <> '01' AND P.Statuscode <> '02') "
-                        sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                        sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
                     End If
 
                 Case "012"
@@ -441,7 +441,7 @@ Partial Module bb_utils
                     sSQL = sSQL & "AND I.Payment_ID = F.Payment_ID AND I.Batch_ID = F.Batch_ID AND I.BabelFile_ID = F.BabelFile_ID AND I.Company_ID = F.Company_ID "
                     ' Only company 1 is reported here, whatever the client filter holds.
                     sWhere = "WHERE B.Company_ID = 1 "
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
                     ' A fixed batch-level sort replaces the break-level ORDER BY. Grouping here is
                     ' built from the batch key only, with no payment ID.
                     sOrderby = "ORDER BY BA.Company_ID ASC, BA.BabelFile_ID ASC, BA.Batch_ID ASC "
@@ -502,7 +502,7 @@ Partial Module bb_utils
                     Else
                         sWhere = "WHERE (BA.MON_InvoiceAmount > 0 And P.MATCH_Matched < 3 And I.MATCH_Final = True) AND P.StatusCode <> '-1' "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "504" 'Matched results only
                     sSQL = "SELECT str(I.Company_ID) + '-' + str(I.BabelFile_ID) + '-' +str(I.Batch_ID) + '-' + str(I.Payment_ID) AS Grouping, I.Company_ID AS Company_ID, "
@@ -551,7 +551,7 @@ Partial Module bb_utils
                     Else
                         sWhere = "WHERE (BA.MON_InvoiceAmount > 0 And P.MATCH_Matched > 1 And I.MATCH_Final = True) "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "505" 'MENU HEADLINES - key ford to scroll down.
                     ' One row per payment. The amount columns are per payment and do not add
@@ -593,7 +593,7 @@ Partial Module bb_utils
                     ' here.
                     sWhere = ""
                     sWhere2 = ""
-                    sOrderByExtra = ""
+                    sFileIDCondition = ""
                 Case "506" 'MENU Settlement Report SETTLEMENT - key ordx to scroll down.
                     If bSQLServer Then Throw New Exception("The SQL-Server version of PelnoVik is not adopted to create a report based on the database for reportno. " & sReportNo)
                     ' Three blocks joined by UNION: totals per value date, per account and per
@@ -641,7 +641,7 @@ Partial Module bb_utils
                     ' block. No break-level sort, filter or file-ID condition may be appended.
                     sOrderby = String.Empty
                     sWhere2 = String.Empty
-                    sOrderByExtra = String.Empty
+                    sFileIDCondition = String.Empty
 
                 Case "507" 'MENU matched payments - key ford to scroll down.
                     sSQL = "SELECT str(I.Company_ID) + '-' + str(I.BabelFile_ID) + '-' +str(I.Batch_ID) + '-' + str(I.Payment_ID) AS Grouping, I.Company_ID AS Company_ID, "
@@ -694,7 +694,7 @@ Partial Module bb_utils
                         sWhere = "WHERE (BA.MON_InvoiceAmount > 0 And P.MATCH_Matched > 1 And I.MATCH_Final = True) AND "
                         sWhere = sWhere & "(SELECT  COUNT(*) FROM Invoice II WHERE I.Payment_ID = II.Payment_ID AND I.Batch_ID = II.Batch_ID AND I.BabelFile_ID = II.BabelFile_ID AND I.Company_ID = II.Company_ID AND II.MATCH_Matched = True AND II.MATCH_Final = True AND II.MATCH_Type = 1) > 0 "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "508" 'MENU matched payments - key ford to scroll down.
                     ' XNET 10.04.2015
@@ -749,7 +749,7 @@ Partial Module bb_utils
                         sWhere = "WHERE (BA.MON_InvoiceAmount > 0 And P.MATCH_Matched > 1 And I.MATCH_Final = True) AND "
                         sWhere = sWhere & "(SELECT  COUNT(*) FROM Invoice II WHERE I.Payment_ID = II.Payment_ID AND I.Batch_ID = II.Batch_ID AND I.BabelFile_ID = II.BabelFile_ID AND I.Company_ID = II.Company_ID AND II.MATCH_Matched = True AND II.MATCH_Final = True AND II.MATCH_Type = 2) > 0 "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "510" 'Database day totals, sorted by date
                     ' Day totals are stored in hundredths like the other amounts. DayTotals and
@@ -837,7 +837,7 @@ Partial Module bb_utils
                     Else
                         sWhere = "WHERE(BA.MON_InvoiceAmount >= 0 And I.MATCH_Final = True) "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "912" 'Settlement Report
                     sSQL = "SELECT str(I.Company_ID) + '-' + str(I.BabelFile_ID) + '-' +str(I.Batch_ID) + '-' + str(I.Payment_ID) AS Grouping, I.Company_ID AS Company_ID, "
@@ -886,7 +886,7 @@ Partial Module bb_utils
                     Else
                         sWhere = "WHERE(BA.MON_InvoiceAmount > 0 And I.MATCH_Final = True) "
                     End If
-                    sOrderByExtra = " AND B.Babelfile_ID > 11000000 "
+                    sFileIDCondition = " AND B.Babelfile_ID > 11000000 "
 
                 Case "950" ' No longer used, use report from database, formatnr 600
                     ' Returns no select part. Only filter and sort text can remain in the result.
@@ -926,7 +926,7 @@ Partial Module bb_utils
                         ' appended.
                         sWhere = ""
                         sWhere2 = ""
-                        sOrderByExtra = String.Empty
+                        sFileIDCondition = String.Empty
                         sOrderby = ""
                     Else
                         ' Same text as the SQL Server branch, because the statement uses no IIF,
@@ -954,7 +954,7 @@ Partial Module bb_utils
                         sSQL = sSQL & "FROM [Statistics] WHERE Date_Run >= '" & sDate_from & "' AND Date_Run <= '" & sDate_To & "' AND InfoType <> 'Manual'"
                         sWhere = ""
                         sWhere2 = ""
-                        sOrderByExtra = String.Empty
+                        sFileIDCondition = String.Empty
                         sOrderby = ""
                     End If
 
@@ -970,7 +970,7 @@ Partial Module bb_utils
                     ' Clears the client and OCR conditions and the file-ID condition, so all
                     ' clients are summed.
                     sWhere2 = String.Empty
-                    sOrderByExtra = String.Empty
+                    sFileIDCondition = String.Empty
                 Case Else
                     ' Error 30050 is raised for an unknown report number. It is caught below and
                     ' wrapped in a new Exception.
@@ -979,11 +979,10 @@ Partial Module bb_utils
             End Select  '(sReportNo)
 
             If bSavebeforeReport Then
-                ' sOrderByExtra holds an AND condition on the file ID, not a sort, despite its
-                ' name. It is added only when bSavebeforeReport is True. Because it starts with
-                ' AND, the statement must already contain a WHERE, either in sWhere or inside sSQL
-                ' as in report 001.
-                sWhere2 = sWhere2 & sOrderByExtra
+                ' sFileIDCondition holds an AND condition on the file ID. It is added only when
+                ' bSavebeforeReport is True. Because it starts with AND, the statement must already
+                ' contain a WHERE, either in sWhere or inside sSQL as in report 001.
+                sWhere2 = sWhere2 & sFileIDCondition
             End If
 
             sSELECTPart = sSQL
