@@ -27,7 +27,7 @@ Partial Module TreatDorvatra
         Dim sDocumentDate As String = ""
         Dim sCustomerNo As String = ""
         Dim sAllSQLClientNo As String = ""
-        Dim sAllSQLCustomerNo As String = ""
+        Dim sInvoiceSQL As String = ""
         Dim sInvoiceNo As String = ""
         Dim nTotalAmount As Double
         Dim sClientNo As String = ""
@@ -105,15 +105,13 @@ Partial Module TreatDorvatra
             If Not EmptyString(sSQL) And Not EmptyString(sAllSQLClientNo) Then
                 If InStr(1, sAllSQLClientNo, "BBRET_Amount", CompareMethod.Text) Then
                     ' Changed submitted variables 11.04.2019 (BC)
-                    sAllSQLCustomerNo = Replace(sSQL, "BB_InvoiceIdentifier", Replace(RemoveLeadingCharacters(Mid(sUnique_Id, 7, 7), "0"), "'", "''"), 1, -1, CompareMethod.Text)
+                    sInvoiceSQL = Replace(sSQL, "BB_InvoiceIdentifier", Replace(RemoveLeadingCharacters(Mid(sUnique_Id, 7, 7), "0"), "'", "''"), 1, -1, CompareMethod.Text)
                     ' The invoice number is characters 7 to 13 of the KID with leading zeros
                     ' removed, so "0012345" becomes "12345".
-                    sAllSQLCustomerNo = Replace$(sAllSQLCustomerNo, "BB_ClientNo", Replace(sClientNo, "'", "''"), , , CompareMethod.Text)
+                    sInvoiceSQL = Replace$(sInvoiceSQL, "BB_ClientNo", Replace(sClientNo, "'", "''"), , , CompareMethod.Text)
                     sLog = sLog & " - " & RemoveLeadingCharacters(Mid(sUnique_Id, 7, 7), "0")
 
-                    ' sAllSQLCustomerNo holds the single-invoice lookup here, not the customer
-                    ' query.
-                    oDB.SQL = sAllSQLCustomerNo
+                    oDB.SQL = sInvoiceSQL
 
                     lNoOfRecords = 0
                     bDontSplit = False
@@ -123,8 +121,8 @@ Partial Module TreatDorvatra
                             ' These tests look at the query text, not at the row. A query that
                             ' does not name both BBRET_DocumentDate and BBRET_CustomerNo never
                             ' sets bDontSplit, so nothing is split.
-                            If InStr(1, sAllSQLCustomerNo, "BBRET_DocumentDate", CompareMethod.Text) > 0 Then
-                                If InStr(1, sAllSQLCustomerNo, "BBRET_CustomerNo", CompareMethod.Text) > 0 Then
+                            If InStr(1, sInvoiceSQL, "BBRET_DocumentDate", CompareMethod.Text) > 0 Then
+                                If InStr(1, sInvoiceSQL, "BBRET_CustomerNo", CompareMethod.Text) > 0 Then
                                     ' We have  found invoice for 'delkunde' ;
                                     ' now we know: Date and partial CustomerNo
                                     ' -------------------------------------
