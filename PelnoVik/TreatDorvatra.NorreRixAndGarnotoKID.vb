@@ -35,7 +35,7 @@ Partial Module TreatDorvatra
         Dim bBadNews As Boolean
         Dim bDontSplit As Boolean = False
         Dim nUnOKPostingDifferences As Double = 0
-        Dim sMatchID As String
+        Dim sCustomerSQL As String
         Dim sINVOICEAmount As String
 
         ' Vi gjør følgende:
@@ -172,11 +172,11 @@ Partial Module TreatDorvatra
                         lNoOfRecords = 0
                         ' Every occurrence of each placeholder is replaced, case-insensitively.
                         ' The same text is reused for the second read below.
-                        sMatchID = Replace(sAllSQLClientNo, "BB_DocumentDate", Replace(sDocumentDate, "'", "''"), 1, -1, CompareMethod.Text)
-                        sMatchID = Replace(sMatchID, "BB_ClientNo", Replace(sClientNo, "'", "''"), 1, -1, CompareMethod.Text)
-                        sMatchID = Replace(sMatchID, "BB_CustomerNo", Replace(sCustomerNo, "'", "''"), 1, -1, CompareMethod.Text)
+                        sCustomerSQL = Replace(sAllSQLClientNo, "BB_DocumentDate", Replace(sDocumentDate, "'", "''"), 1, -1, CompareMethod.Text)
+                        sCustomerSQL = Replace(sCustomerSQL, "BB_ClientNo", Replace(sClientNo, "'", "''"), 1, -1, CompareMethod.Text)
+                        sCustomerSQL = Replace(sCustomerSQL, "BB_CustomerNo", Replace(sCustomerNo, "'", "''"), 1, -1, CompareMethod.Text)
 
-                        oDB.SQL = sMatchID
+                        oDB.SQL = sCustomerSQL
 
                         If oDB.Reader_Execute(-1) Then
                             If oDB.Reader_HasRows Then
@@ -243,7 +243,7 @@ Partial Module TreatDorvatra
 
                             ' Runs the same query again to create the items. If its rows differ
                             ' from the first read, the final sum check catches it.
-                            oDB.SQL = sMatchID
+                            oDB.SQL = sCustomerSQL
 
                             If oDB.Reader_Execute(-1) Then
                                 Do While oDB.Reader_ReadRecord()
