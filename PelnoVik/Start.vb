@@ -603,9 +603,9 @@ Partial Module Start
                 Loop
             End If
         Else
-            sSQL = LRSCommon(45002) & oDb.ErrorMessage
+            Dim sErrorMessage As String = LRSCommon(45002) & oDb.ErrorMessage
             oDb.Close()
-            Throw New Exception(sSQL)
+            Throw New Exception(sErrorMessage)
         End If
 
         If bReturnValue Then
@@ -628,9 +628,9 @@ Partial Module Start
                     bReturnValue = False
                 End If
             Else
-                sSQL = LRSCommon(45002) & oDb.ErrorMessage
+                Dim sErrorMessage As String = LRSCommon(45002) & oDb.ErrorMessage
                 oDb.Close()
-                Throw New Exception(sSQL)
+                Throw New Exception(sErrorMessage)
             End If
             ' If no record has a FileType, nothing is filtered.
             If i = -1 Then bReturnValue = False
