@@ -16,7 +16,6 @@ Partial Friend Class frmMATCH_Manual
         ' In caller we use Account to otain TransactionInfo (InvoiceInfo), unless we return
         ' an emty Account, then we use the Account, if empty (never empty however, since if there is no
         ' Transaction Info we return Account):
-        Dim sAccount As String
         Dim sValue, sPattern As String
 
         If Len(sCustomerText) = 0 Then
@@ -77,8 +76,7 @@ Partial Friend Class frmMATCH_Manual
             Else
                 ' We have only CustomerInfo
                 ' Try to make sense of this Info
-                sAccount = FindAKontoAccount(oClient.AkontoPattern, sCustomerText)
-                FindMatchingInfo = sAccount
+                FindMatchingInfo = FindAKontoAccount(oClient.AkontoPattern, sCustomerText)
                 iColumnNo = lColMatchedMatchID
             End If
         End If
