@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 ''' <summary>
 ''' The main program's message texts. The files hold none of the texts for its message numbers, so
-''' every number gives what 002's lrs_Setup.LRS gives for a number it has no text for: the notice
-''' that names the number.
+''' every number gives what BabelSetup's lrs_Setup.LRS gives for a number it has no text for: the
+''' notice that names the number.
 ''' </summary>
 Module lrs_BBExe
     Public Function LRS(ByVal StringIndex As Long, Optional ByVal sString1 As String = Nothing, Optional ByVal sString2 As String = Nothing, Optional ByVal sString3 As String = Nothing) As String
