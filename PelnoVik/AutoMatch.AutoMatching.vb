@@ -119,7 +119,7 @@ Partial Module AutoMatch
                                     sQuery = aERPArray(iProfile, 0, iQuery)
                                     iType = Val(aERPArray(iProfile, 1, iQuery))
                                     If EmptyString(sQuery) Then Continue For
-                                    If IsOCR(oPayment.PayCode) And Not oBabelFiles.MATCH_MatchOCR And Not CBool(Val(aERPArray(iProfile, 7, iQuery)) <> 0 Or aERPArray(iProfile, 7, iQuery) = "True") Then
+                                    If IsOCR(oPayment.PayCode) And Not oBabelFiles.MATCH_MatchOCR And Not (Val(aERPArray(iProfile, 7, iQuery)) <> 0 Or aERPArray(iProfile, 7, iQuery) = "True") Then
                                         Continue For
                                     End If
                                     sNameOfRule = aERPArray(iProfile, 2, iQuery)
