@@ -9,7 +9,7 @@ Partial Friend Class frmClientSettings
     Private Sub cmdRemoveClient_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRemoveClient.Click
 		Dim sMySQL As String
 		Dim sMyString As String
-        Dim nReturnValue As Integer
+        Dim iRemovedIndex As Integer
 		Dim aAccountArray() As String
 
         If ClientSelected() = True Then
@@ -78,12 +78,12 @@ Partial Friend Class frmClientSettings
                 txtClientName.Text = ""
                 bAnythingChanged = False
                 'Delete from list
-                nReturnValue = lstClients.SelectedIndex
-                lstClients.Items.RemoveAt(nReturnValue)
-                If nReturnValue < lstClients.Items.Count Then
-                    lstClients.SelectedIndex = nReturnValue
-                ElseIf nReturnValue > 0 Then
-                    lstClients.SelectedIndex = nReturnValue - 1
+                iRemovedIndex = lstClients.SelectedIndex
+                lstClients.Items.RemoveAt(iRemovedIndex)
+                If iRemovedIndex < lstClients.Items.Count Then
+                    lstClients.SelectedIndex = iRemovedIndex
+                ElseIf iRemovedIndex > 0 Then
+                    lstClients.SelectedIndex = iRemovedIndex - 1
 
                 End If
 
