@@ -8,7 +8,7 @@ Partial Friend Class frmClientSettings
 
     Private Sub cmdRemoveClient_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdRemoveClient.Click
 		Dim sMySQL As String
-		Dim sMyString As String
+		Dim sCompany_ID As String
         Dim iRemovedIndex As Integer
 		Dim aAccountArray() As String
 
@@ -16,9 +16,9 @@ Partial Friend Class frmClientSettings
             If MsgBox(LRS(60020, Nothing, Nothing, Nothing) & " " & lstClients.Items.Item(lstClients.SelectedIndex).itemstring & " ?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "PelnoVik") = MsgBoxResult.Yes Then
 
                 ' Every delete is limited to Company_ID 1.
-                sMyString = "1"
+                sCompany_ID = "1"
                 ' Delete Client;
-                sMySQL = "DELETE FROM Client WHERE Company_ID = " & sMyString & " AND "
+                sMySQL = "DELETE FROM Client WHERE Company_ID = " & sCompany_ID & " AND "
                 sMySQL = sMySQL & "Client_ID = " & iClient_ID.ToString
                 'UPGRADE_WARNING: Couldn't resolve default property of object oMyDal.SQL. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 oMyDal.SQL = sMySQL
@@ -35,7 +35,7 @@ Partial Friend Class frmClientSettings
                 End If
 
                 ' Delete ClientFormat
-                sMySQL = "DELETE FROM ClientFormat WHERE Company_ID = " & sMyString & " AND "
+                sMySQL = "DELETE FROM ClientFormat WHERE Company_ID = " & sCompany_ID & " AND "
                 sMySQL = sMySQL & "Client_ID = " & iClient_ID.ToString
                 'UPGRADE_WARNING: Couldn't resolve default property of object oMyDal.SQL. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 oMyDal.SQL = sMySQL
@@ -46,7 +46,7 @@ Partial Friend Class frmClientSettings
                     Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oMyDal.ErrorMessage)
                 End If
                 ' Delete UserDefinedClientFormats
-                sMySQL = "DELETE FROM Pattern WHERE Company_ID = " & sMyString & " AND "
+                sMySQL = "DELETE FROM Pattern WHERE Company_ID = " & sCompany_ID & " AND "
                 sMySQL = sMySQL & "Client_ID = " & Str(iClient_ID)
                 'UPGRADE_WARNING: Couldn't resolve default property of object oMyDal.SQL. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 oMyDal.SQL = sMySQL
@@ -55,9 +55,9 @@ Partial Friend Class frmClientSettings
                     Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oMyDal.ErrorMessage)
                 End If
                 ' Delete MATCH_Diff
-                sMySQL = "DELETE FROM MATCH_Diff WHERE Company_ID = " & sMyString & " AND MATCH_DiffAccountID " & _
+                sMySQL = "DELETE FROM MATCH_Diff WHERE Company_ID = " & sCompany_ID & " AND MATCH_DiffAccountID " & _
                     "IN (SELECT DiffAccount_ID FROM MATCH_DiffAccounts A WHERE A.Client_ID = " & Str(iClient_ID) & _
-                    " AND A.Company_ID = " & sMyString & ")"
+                    " AND A.Company_ID = " & sCompany_ID & ")"
                 'UPGRADE_WARNING: Couldn't resolve default property of object oMyDal.SQL. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 oMyDal.SQL = sMySQL
                 If oMyDal.ExecuteNonQuery Then
@@ -65,7 +65,7 @@ Partial Friend Class frmClientSettings
                     Throw New Exception(LRSCommon(45002, Nothing, Nothing, Nothing) & vbCrLf & oMyDal.ErrorMessage)
                 End If
                 ' Delete Match_DiffAccounts;
-                sMySQL = "DELETE FROM Match_DiffAccounts WHERE Company_ID = " & sMyString & " AND "
+                sMySQL = "DELETE FROM Match_DiffAccounts WHERE Company_ID = " & sCompany_ID & " AND "
                 sMySQL = sMySQL & "Client_ID = " & iClient_ID.ToString
                 oMyDal.SQL = sMySQL
                 If oMyDal.ExecuteNonQuery Then
