@@ -146,7 +146,7 @@ Partial Module Setup
 
                 If iJump > 0 Then
                     If frmWiz4_FilenameAccount.txtFromInternal.Text = "" Then
-                        MsgBox(LRS(60007), 48) 'Du må fylle inn filnavn.
+                        MsgBox(LRS(60007), MsgBoxStyle.Exclamation) 'Du må fylle inn filnavn.
                         bOK = False
                     End If
                     If bOK Then
