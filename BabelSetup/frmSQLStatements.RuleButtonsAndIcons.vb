@@ -266,7 +266,7 @@ ErrorCheck:
             oFrmSQL.txtDescription.Text = Trim(sQueryDescription)
         End If
 
-        VB6.ShowForm(oFrmSQL, 1, Me)
+        VB6.ShowForm(oFrmSQL, VB6.FormShowConstants.Modal, Me)
 
         ' Save any changes;
         If oFrmSQL.AnythingChanged() Then
