@@ -6,14 +6,11 @@ Friend Class frmWiz5_FormatToBank
 	Dim listitem As _MyListBoxItem
 	
 	Private Sub cmdFlere_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdFlere.Click
-		Dim Slutten As String
 		txtFlere.Visible = True
 		If InStr(lstFormats.Text, "*") > 0 Then
-			Slutten = RTrim(Microsoft.VisualBasic.Left(lstFormats.Text, InStr(lstFormats.Text, "*") - 1))
-			lstFormats.Text = Slutten
+			lstFormats.Text = RTrim(Microsoft.VisualBasic.Left(lstFormats.Text, InStr(lstFormats.Text, "*") - 1))
 		Else
-			Slutten = lstFormats.Text & " *" & Trim(txtFlere.Text)
-			lstFormats.Text = Slutten
+			lstFormats.Text = lstFormats.Text & " *" & Trim(txtFlere.Text)
 			lstFormats.Refresh()
 		End If
 	End Sub
