@@ -28,15 +28,11 @@ Friend Class frmWiz12_FormatToAccount
 
     End Sub
     Private Sub cmdFlere_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdFlere.Click
-        Dim sText As String
-
         txtFlere.Visible = True
         If InStr(lstFormats.Text, "*") > 0 Then
-            sText = RTrim(VB.Left(lstFormats.Text, InStr(lstFormats.Text, "*") - 1))
-            lstFormats.Text = sText
+            lstFormats.Text = RTrim(VB.Left(lstFormats.Text, InStr(lstFormats.Text, "*") - 1))
         Else
-            sText = lstFormats.Text & " *" & Trim(txtFlere.Text)
-            lstFormats.Text = sText
+            lstFormats.Text = lstFormats.Text & " *" & Trim(txtFlere.Text)
             lstFormats.Refresh()
         End If
 
