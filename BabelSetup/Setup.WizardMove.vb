@@ -22,7 +22,7 @@ Partial Module Setup
         ' the end.
         Dim bOK As Boolean = True
         Dim bReportGenerated As Boolean
-        Dim b1 As Short
+        Dim iBank_ID As Short
         Dim sDescription As String
         Dim bSilent As Boolean
         Dim bAddBank As Boolean
@@ -710,9 +710,9 @@ Partial Module Setup
                             '--------
                             iSendProfile = oFilesetup.FileSetup_ID
                             oFilesetup = oProfile.FileSetups.Item(oProfile.FileSetups.Setup_GotoInitReturn())
-                            b1 = oFilesetup.Bank_ID
+                            iBank_ID = oFilesetup.Bank_ID
                             oFilesetup = oProfile.FileSetups.Item(iSendProfile)
-                            oFilesetup.Bank_ID = b1
+                            oFilesetup.Bank_ID = iBank_ID
                             ' KeepBatch is forced on unless Enum_ID is 33, in which case the setup
                             ' keeps its earlier value.
                             If oFilesetup.Enum_ID <> 33 Then '33 = AutoGiro
