@@ -264,28 +264,28 @@ Public Class frmSpecifyFileContent
 	Private Function RemoveExplaination(ByRef sFileType As String) As String
 		Dim sOutPut As String
 		Dim iPos As Integer
-		Dim s532 As String
+		Dim sTypeCode As String
 
 		sOutPut = ""
 		iPos = -1
 
 		If sFileType.Contains("-") Then
 			iPos = sFileType.IndexOf("-")
-			s532 = sFileType.Substring(0, iPos)
+			sTypeCode = sFileType.Substring(0, iPos)
 
-			Select Case s532
+			Select Case sTypeCode
 				Case "NDARCRAXMLO"
-					sOutPut = s532
+					sOutPut = sTypeCode
 				Case "NDAREXXMLO"
-					sOutPut = s532
+					sOutPut = sTypeCode
 				Case "NDARSTXMLO"
-					sOutPut = s532
+					sOutPut = sTypeCode
 				Case "NDCAPXMLD54O"
-					sOutPut = s532
+					sOutPut = sTypeCode
 				Case "NDCAPXMLI"
-					sOutPut = s532
+					sOutPut = sTypeCode
 				Case "NDCAPXMLO"
-					sOutPut = s532
+					sOutPut = sTypeCode
 				Case Else
 					sOutPut = "ERROR"
 			End Select
