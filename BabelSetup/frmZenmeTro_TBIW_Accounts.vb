@@ -20,13 +20,13 @@ Friend Class frmZenmeTro_TBIW_Accounts
 		Dim oMyDal As valdeNia.DAL = Nothing
 		Dim oMySQLDal As valdeNia.DAL = Nothing
 
-		Dim iCompany_ID As String
+		Dim sCompany_ID As String
 		Dim iMax As Integer
 		Dim sFormatIn As String = ""
 		Dim sFormatOut As String = ""
 
 		' The company is always 1. It is put into the SQL unquoted, as a number.
-		iCompany_ID = "1"
+		sCompany_ID = "1"
 
 		Try
 
@@ -56,7 +56,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 					If Not oMyDal.Reader_HasRows Then
 
 						sMySQL = "INSERT INTO Client(Company_ID, Client_ID, ClientNo, Name) VALUES("
-						sMySQL = sMySQL & iCompany_ID & ", 1, 'TBI1', 'TBI1')"
+						sMySQL = sMySQL & sCompany_ID & ", 1, 'TBI1', 'TBI1')"
 
 						oMyDal.SQL = sMySQL
 						If oMyDal.ExecuteNonQuery Then
@@ -126,7 +126,7 @@ Friend Class frmZenmeTro_TBIW_Accounts
 											sMySQL = sMySQL & "(Company_ID, ClientFormat_ID, Client_ID, "
 											sMySQL = sMySQL & "FormatIn, FormatOut, KIDStart, KIDLength, "
 											sMySQL = sMySQL & "KIDValue) VALUES("
-											sMySQL = sMySQL & iCompany_ID & ","
+											sMySQL = sMySQL & sCompany_ID & ","
 											' Str gives a leading space for positive numbers ("
 											' 8"), which SQL ignores.
 											sMySQL = sMySQL & Str(iMax) & ", "
