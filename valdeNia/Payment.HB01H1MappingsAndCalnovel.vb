@@ -10,7 +10,7 @@ Partial Public Class Payment
         'Function for finding FBS
         Dim sFilename As String = ""
         Dim sLine As String = ""
-        Dim xLAnAr As Microsoft.Office.Interop.Excel.Application
+        Dim xlApp As Microsoft.Office.Interop.Excel.Application
         Dim xWrkB As Microsoft.Office.Interop.Excel.Workbook
         Dim xSheet As Microsoft.Office.Interop.Excel.Worksheet
         Dim i As Long
@@ -35,11 +35,11 @@ Partial Public Class Payment
 
             If Not EmptyString(sFilename) AndAlso Not sFilename.EndsWith("\") Then
 
-                xLAnAr = New Microsoft.Office.Interop.Excel.Application()
+                xlApp = New Microsoft.Office.Interop.Excel.Application()
                 xWrkB = Nothing
                 Try
                 ' Opened read-only, so the mapping workbook is never changed.
-                xWrkB = xLAnAr.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
+                xWrkB = xlApp.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
                 xSheet = xWrkB.Worksheets(3)
 
                 'Check entity - i.e. account
@@ -73,8 +73,8 @@ Partial Public Class Payment
                 xWrkB = Nothing
 
                 'Destroy Excel object
-                xLAnAr.Quit()
-                xLAnAr = Nothing
+                xlApp.Quit()
+                xlApp = Nothing
                 End Try
 
                 oCargo.StatusCode = oCargo.ImportedLines.Count.ToString
@@ -113,7 +113,7 @@ Partial Public Class Payment
 
         Dim sFilename As String = ""
         Dim sLine As String = ""
-        Dim xLAnAr As Microsoft.Office.Interop.Excel.Application
+        Dim xlApp As Microsoft.Office.Interop.Excel.Application
         Dim xWrkB As Microsoft.Office.Interop.Excel.Workbook
         Dim xSheet As Microsoft.Office.Interop.Excel.Worksheet
         Dim intCol As Integer
@@ -135,10 +135,10 @@ Partial Public Class Payment
 
             If Not EmptyString(sFilename) AndAlso Not sFilename.EndsWith("\") Then
 
-                xLAnAr = New Microsoft.Office.Interop.Excel.Application()
+                xlApp = New Microsoft.Office.Interop.Excel.Application()
                 xWrkB = Nothing
                 Try
-                xWrkB = xLAnAr.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
+                xWrkB = xlApp.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
                 xSheet = xWrkB.Worksheets(4)
 
                 intCol = 0
@@ -176,8 +176,8 @@ Partial Public Class Payment
                 xWrkB = Nothing
 
                 'Destroy Excel object
-                xLAnAr.Quit()
-                xLAnAr = Nothing
+                xlApp.Quit()
+                xlApp = Nothing
                 End Try
 
             End If 'If EmptyString(sFilename) Then
@@ -205,7 +205,7 @@ Partial Public Class Payment
         'Function for finding company-number from entity-code
         Dim sFilename As String = ""
         Dim sLine As String = ""
-        Dim xLAnAr As Microsoft.Office.Interop.Excel.Application
+        Dim xlApp As Microsoft.Office.Interop.Excel.Application
         Dim xWrkB As Microsoft.Office.Interop.Excel.Workbook
         Dim xSheet As Microsoft.Office.Interop.Excel.Worksheet
         Dim i As Long
@@ -223,8 +223,8 @@ Partial Public Class Payment
 
             If Not EmptyString(sFilename) AndAlso Not sFilename.EndsWith("\") Then
 
-                xLAnAr = New Microsoft.Office.Interop.Excel.Application()
-                xWrkB = xLAnAr.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
+                xlApp = New Microsoft.Office.Interop.Excel.Application()
+                xWrkB = xlApp.Workbooks.Open(getlongpath(sFilename), , True) ' (FileName, ReadOnly)
                 xSheet = xWrkB.Worksheets(1) 'worksheet 1 is Sheet1 of the workbook
 
                 'Check entity - i.e. account
@@ -257,8 +257,8 @@ Partial Public Class Payment
                 xWrkB = Nothing
 
                 'Destroy Excel object
-                xLAnAr.Quit()
-                xLAnAr = Nothing
+                xlApp.Quit()
+                xlApp = Nothing
 
             End If ' If Not EmptyString(sFilename) Then
         End If
