@@ -26,7 +26,7 @@ Partial Public Class Payment
 
         Dim sMappingFile As String = ""
         Dim sTmp As String = ""
-        Dim noMappingFileExcel As Excel.Application
+        Dim oExcel As Excel.Application
         Dim oBk2 As Excel.Workbook
         Dim oSheet As Excel.Worksheet
         Dim lCounter As Integer = 1
@@ -53,10 +53,10 @@ Partial Public Class Payment
             ' same cargo reuse the cached rows.
             If Not EmptyString(sMappingFile) AndAlso Not sMappingFile.EndsWith("\") Then
                 'Create a new application
-                noMappingFileExcel = New Excel.Application
+                oExcel = New Excel.Application
                 Try
                 'Point to the book
-                oBk2 = noMappingFileExcel.Workbooks.Open(getlongpath(sMappingFile), ReadOnly:=True)
+                oBk2 = oExcel.Workbooks.Open(getlongpath(sMappingFile), ReadOnly:=True)
                 oSheet = oBk2.Worksheets(lCounter)
 
                 'Read headers first
@@ -83,8 +83,8 @@ Partial Public Class Payment
                 oSheet = Nothing
                 If oBk2 IsNot Nothing Then oBk2.Close()
                 oBk2 = Nothing
-                noMappingFileExcel.Quit()
-                noMappingFileExcel = Nothing
+                oExcel.Quit()
+                oExcel = Nothing
                 End Try
             End If
         End If
