@@ -557,9 +557,9 @@ Partial Public Class DAL
                             ' Missing days
                             iDayCount = 0
                             Do
-                                Dim lRet As DateInterval = 4
+                                Dim lRet As DateInterval = DateInterval.Day
                                 Dim xx As Double = -1
-                                ' DateInterval value 4 is Day, so each pass moves the date back
+                                ' The interval is a day, so each pass moves the date back
                                 ' one day, and the first date queried is already the day before
                                 ' the one supplied. The query asks for rates dated on or after
                                 ' that day.
