@@ -522,7 +522,7 @@ Module WriteDravobex
                                                             If Val(oPayment.StatusCode) > 99 Then
                                                                 ' For bank code 47001 an invoice with neither freetext
                                                                 ' nor Unique_Id gets no record; others are written below.
-                                                                If Val(CStr(oBabelFile.BankByCode)) = 47001 And oInvoice.Freetexts.Count = 0 And oInvoice.Unique_Id = "" Then
+                                                                If oBabelFile.BankByCode = BabelFiles.Bank.ZenmeTro And oInvoice.Freetexts.Count = 0 And oInvoice.Unique_Id = "" Then
                                                                     Exit Do
                                                                 Else
                                                                     ' In this branch a status above 99 is replaced on
