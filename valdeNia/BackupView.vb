@@ -136,7 +136,6 @@ Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
         Dim oMyMail As New vbMail
         Dim sCompanyName As String
         Dim sMessage As String
-        Dim sShortMessage As String
         Dim i As Integer
         Dim oDb As DAL = Nothing
         Dim sSQL As String = ""
@@ -231,8 +230,7 @@ Public Sub eMailBackup(Optional ByVal aFilesArray As Object(,) = Nothing)
         Catch ex As Exception
             oMyMail = Nothing
 
-            sShortMessage = Err.Description
-            Err.Raise(15011, , sShortMessage)
+            Err.Raise(15011, , Err.Description)
         End Try ' We had an error
 
     End Sub
