@@ -775,7 +775,7 @@ Partial Public Class BabelExport
         If Not oCargo Is Nothing Then
             If Not oCargo.ImportedLines Is Nothing Then
                 oImportedLines = oCargo.ImportedLines
-                ' Mode 8 opens for appending, and True creates the file if it is missing, so
+                ' ForAppending opens for appending, and True creates the file if it is missing, so
                 ' existing content is kept. The file is created even when no line matches the
                 ' qualifier.
                 oFile = oFs.OpenTextFile(sFilenameOut, Scripting.IOMode.ForAppending, True)
