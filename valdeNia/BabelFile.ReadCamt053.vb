@@ -64,7 +64,7 @@ Partial Public Class BabelFile
                 'aka "XML in a Dirty GZ file" or "Secure Envelope"
                 'This part is Miderel-spesific
                 'Extract xml content from the Secure Envelope and save the xml code into sXMLContent
-                oFile = oFs.OpenTextFile(sFilenameIn, 1, False, -2)
+                oFile = oFs.OpenTextFile(sFilenameIn, Scripting.IOMode.ForReading, False, Scripting.Tristate.TristateUseDefault)
                 sTmp = ""
                 sTmp = oFile.ReadAll
                 oFile.Close()
