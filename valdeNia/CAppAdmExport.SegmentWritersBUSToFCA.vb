@@ -244,7 +244,6 @@ Partial Public Class CAppAdmExport
 		Dim sSegmentString As String
 		
 		sSegmentString = "FCA+"
-		' Dette gjøres for å oppnå krav #2022112900008
 		
 		If bOutgoingPayment Then
 			If bChargeMeDomestic Then
