@@ -283,7 +283,7 @@ Partial Public Class Payment
                                 End If
                                 ' Kundens ref:
                                 sREF_Own = Mid(sImportLineBuffer, 40, 15)
-                                sREF_Bank2 = Trim(Mid(sImportLineBuffer, 4, 9)) ' #21788 "Trim" added 26.oct. 2018 - changed from fixed 8 to 9 digits
+                                sREF_Bank2 = Trim(Mid(sImportLineBuffer, 4, 9)) ' "Trim" added 26.oct. 2018 - changed from fixed 8 to 9 digits
 
                                 sREF_Bank1 = Mid(sImportLineBuffer, 80, 15)
                                 nMON_InvoiceAmount = Val(Trim(Mid(sImportLineBuffer, 30, 10)))
