@@ -220,7 +220,7 @@ Module WriteDirRem
                                 If bWriteFile Then
                                     o = o + 1
 
-                                    'New check #289235, 11.03.2011
+                                    'New check, 11.03.2011
                                     If sOldI_Account <> oPayment.I_Account Then
                                         sLine = WriteDirRemBatchEnd()
                                         oFile1.WriteLine(sLine)
@@ -614,7 +614,7 @@ Module WriteDirRem
         End If
 
         'Transaksjonsgruppen
-        sLine = sLine & "50" '50 according to #30978 ##2: '08 - 09
+        sLine = sLine & "50" '50: '08 - 09
 
         'Transaksjonsnummer
         sLine = sLine & PadLeft((Str(iTransactionNo)), 7, "0") '7 : 10 - 16
