@@ -49,7 +49,6 @@ Partial Public Class Payment
                     dDate_Payment = DateSerial(CInt(Microsoft.VisualBasic.Right(sDatoRec, 4)), CInt(Mid(sDatoRec, 4, 2)), CInt(Microsoft.VisualBasic.Left(sDatoRec, 2)))
                     '05.11.2019
                     'Endret fra PayType "A" til "M" fordi vi ønsker å zippe og sende epost.
-                    '(saksnr 2019-00030)
                     sFormatType = "CyraTorExcel"
                     sPayType = "M"
                     sPayCode = "222"
