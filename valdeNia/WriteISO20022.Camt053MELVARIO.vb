@@ -56,9 +56,9 @@ Partial Module WriteISO20022
         Dim sClientName As String = ""
         Dim sClientCompanyNo As String = ""
         Dim sClientDivision As String = ""
-        Dim sCurrency As String
+        Dim sCountry As String
         Dim eCountryName As BabelFiles.CountryName
-        Dim sCountry As String = ""
+        Dim sCurrency As String = ""
         Dim sAcctSvcrRef As String = ""
         Dim dTmp As Double
         Dim sSetupCompanyNo As String = ""
@@ -261,18 +261,18 @@ Partial Module WriteISO20022
                                             ' The profile lookup only runs when I_Account differs
                                             ' from the last value stored in sOldI_Account.
                                             ' Payments that follow on the same account reuse
-                                            ' sCountry, sCurrency, sAcctSvcrRef, dTmp and the
+                                            ' sCurrency, sCountry, sAcctSvcrRef, dTmp and the
                                             ' validation settings found for the first one.
                                             ' sOldI_Account itself is only updated inside the
                                             ' account loop below.
                                             If oPayment.I_Account <> sOldI_Account Then
                                                 bFileIsExported = False
-                                                sCurrency = ""
+                                                sCountry = ""
                                                 If oPayment.VB_ProfileInUse Then
                                                     For Each oFilesetup In oBatch.VB_Profile.FileSetups
                                                         For Each oClient In oFilesetup.Clients
                                                             bSpecifiedBankFound = True
-                                                            sCountry = ""
+                                                            sCurrency = ""
                                                             For Each oAccount In oClient.Accounts
                                                                 sOldI_Account = oPayment.I_Account
                                                                 If oAccount.Account = oPayment.I_Account Then
@@ -291,20 +291,20 @@ Partial Module WriteISO20022
 
                                                                 If bFileIsExported Then
 
-                                                                    ' sCountry takes the account's CurrencyCode and is
+                                                                    ' sCurrency takes the account's CurrencyCode and is
                                                                     ' what the Ccy attributes of the account and
                                                                     ' balances carry. It must be exactly three
                                                                     ' characters further down, or the export stops.
-                                                                    ' sCurrency takes DebitAccountCountryCode.
-                                                                    sCountry = oAccount.CurrencyCode
-                                                                    sCurrency = oAccount.DebitAccountCountryCode
+                                                                    ' sCountry takes DebitAccountCountryCode.
+                                                                    sCurrency = oAccount.CurrencyCode
+                                                                    sCountry = oAccount.DebitAccountCountryCode
                                                                     sAcctSvcrRef = Trim(oAccount.SWIFTAddress)
 
-                                                                    If EmptyString(sCurrency) Then
+                                                                    If EmptyString(sCountry) Then
                                                                         ' When no country code is set, characters 5 and 6 of
                                                                         ' the BIC are used, the country part of a BIC.
                                                                         ' Example: "ABCDSEXX" gives "SE".
-                                                                        sCurrency = Mid(sAcctSvcrRef, 5, 2)
+                                                                        sCountry = Mid(sAcctSvcrRef, 5, 2)
                                                                     End If
 
                                                                     If EmptyString(oClient.MsgID_Variable) Then
@@ -434,19 +434,19 @@ Partial Module WriteISO20022
                                             If Len(sAcctSvcrRef) <> 8 And Len(sAcctSvcrRef) <> 11 Then
                                                 Err.Raise(15144, "WriteISO_Camt_053_001_02_MELVARIO", LRS(15144, oPayment.BANK_I_SWIFTCode, Nothing, Nothing) & vbCrLf & sErrorString & vbCrLf & sErrorString)
                                             Else
-                                                ' A two-character sCurrency is passed on as a
+                                                ' A two-character sCountry is passed on as a
                                                 ' country code. Otherwise the full BIC is given to
                                                 ' FindCountryNameFromSWIFT.
-                                                If Len(sCurrency) = 2 Then
-                                                    eCountryName = FindCountryNameFromSWIFT(sCurrency)
+                                                If Len(sCountry) = 2 Then
+                                                    eCountryName = FindCountryNameFromSWIFT(sCountry)
                                                 Else
                                                     eCountryName = FindCountryNameFromSWIFT(sAcctSvcrRef)
                                                 End If
                                             End If
 
-                                            ' sCountry is written as Ccy, and any length other
+                                            ' sCurrency is written as Ccy, and any length other
                                             ' than three raises error 15144 with message 15145.
-                                            If Len(sCountry) <> 3 Then
+                                            If Len(sCurrency) <> 3 Then
                                                 Err.Raise(15144, "WriteISO_Camt_053_001_02_MELVARIO", LRS(15145, oPayment.I_Account, Nothing, Nothing) & vbCrLf & sErrorString & vbCrLf & sErrorString)
                                             End If
 
@@ -661,7 +661,7 @@ Partial Module WriteISO20022
                                                 End If
 
                                                 oXmlWriter.WriteStartElement("Ccy")
-                                                oXmlWriter.WriteString(sCountry)  ' currency
+                                                oXmlWriter.WriteString(sCurrency)  ' currency
                                                 oXmlWriter.WriteEndElement()
 
                                                 oXmlWriter.WriteStartElement("Ownr")
@@ -782,7 +782,7 @@ Partial Module WriteISO20022
 
                                                 oXmlWriter.WriteStartElement("Amt")
                                                 oXmlWriter.WriteStartAttribute("Ccy")
-                                                oXmlWriter.WriteValue(sCountry)  ' currency
+                                                oXmlWriter.WriteValue(sCurrency)  ' currency
                                                 oXmlWriter.WriteEndAttribute()
                                                 ' Balances are written unsigned, and the sign goes
                                                 ' into CdtDbtInd. Only a balance above zero is CRDT,
@@ -825,7 +825,7 @@ Partial Module WriteISO20022
 
                                                 oXmlWriter.WriteStartElement("Amt")
                                                 oXmlWriter.WriteStartAttribute("Ccy")
-                                                oXmlWriter.WriteValue(sCountry)  ' currency
+                                                oXmlWriter.WriteValue(sCurrency)  ' currency
                                                 oXmlWriter.WriteEndAttribute()
                                                 oXmlWriter.WriteString(ConvertFromAmountToString(System.Math.Abs(oBatch.MON_BalanceOUT), "", "."))  ' closing/ending balance
                                                 oXmlWriter.WriteEndElement()
@@ -890,7 +890,7 @@ Partial Module WriteISO20022
                                                 oXmlWriter.WriteStartElement("Ntry")
 
                                                 If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                    sLastCurrency = sCountry
+                                                    sLastCurrency = sCurrency
                                                 Else
                                                     sLastCurrency = oPayment.MON_InvoiceCurrency
                                                 End If
