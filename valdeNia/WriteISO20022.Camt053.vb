@@ -88,7 +88,7 @@ Partial Module WriteISO20022
         Dim eTypeOfTransaction As BabelFiles.TypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Unknown
         Dim lTransactionCounter As Long = 0
         Dim iPaymentMode As Integer
-        Dim sAddDays As String
+        Dim sVersion As String
 
         Try
             ' Error types
@@ -113,7 +113,7 @@ Partial Module WriteISO20022
 
             ' Check versioning ----------------
             ' Get current DLL version
-            sAddDays = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
+            sVersion = Replace(System.Diagnostics.FileVersionInfo.GetVersionInfo(My.Application.Info.DirectoryPath & "\valdeNia.dll").ProductVersion, ".0.", ".")
 
             ' ---------------------------------
 
