@@ -64,7 +64,7 @@ Partial Module WriteISO20022
         Dim sReference As String
         Dim iIBANResult As Integer
         Dim bAmountPresent As Boolean
-        Dim sOldOurID As String = ""
+        Dim sErrorString As String = ""
         Dim sOurID As String = ""
         Dim sOurIDDiv As String = ""
         Dim sOurIDName As String = ""
@@ -72,8 +72,8 @@ Partial Module WriteISO20022
         Dim sZenmeTroCompanyNo As String = ""
         Dim sZenmeTroDivision As String = ""
         Dim eCountry As BabelFiles.CountryName
-        Dim sSourceAccount As String = ""
-        Dim sOurIDBranch As String = ""
+        Dim sAccountCurrency As String = ""
+        Dim sI_SWIFTCode As String = ""
         Dim sFileSetupCompanyNo As String = ""
         Dim sFileSetupDivision As String = ""
         Dim bDISOutput As Boolean
@@ -277,7 +277,7 @@ Partial Module WriteISO20022
                                 ' 5-digit part of the generated Ntfctn and entry references.
                                 iPmtInfTotalCount = iPmtInfTotalCount + 1
                                 iPmtInfCount = 0
-                                sOldOurID = ""
+                                sErrorString = ""
                                 ' Each pass of this loop exports one group of identical
                                 ' payments. MarkIdenticalPayments sets SpecialMark on a group,
                                 ' only marked payments are written, and the marks are cleared
@@ -291,7 +291,7 @@ Partial Module WriteISO20022
                                     ' as TxDtls.
                                     bISOFirstNtry = True
                                     iPmtInfCount = 0
-                                    sOldOurID = ""
+                                    sErrorString = ""
                                     oGroupPayments.Batch = oBatch
                                     ' Only payments that carry SpecialMark after this call
                                     ' pass the check further down. RemoveSpecialMark at the
@@ -346,10 +346,10 @@ Partial Module WriteISO20022
                                         End If
 
                                         If bSendThisInvoice Then
-                                            ' sOldOurID holds this payment's standard error
+                                            ' sErrorString holds this payment's standard error
                                             ' text, which is appended to the messages of the
                                             ' Err.Raise calls that follow for this payment.
-                                            sOldOurID = bb_utils.CreateStandardErrorText(oPayment, Nothing)
+                                            sErrorString = bb_utils.CreateStandardErrorText(oPayment, Nothing)
 
                                             iPmtInfCount = iPmtInfCount + 1
                                             sFileSetupCompanyNo = ""
@@ -360,7 +360,7 @@ Partial Module WriteISO20022
                                             ' exported payment. sOldI_Account is never reset
                                             ' between batches or files, so a later file that
                                             ' starts with the same account reuses sOurID,
-                                            ' sOurIDBranch, the currency, the validation level
+                                            ' sI_SWIFTCode, the currency, the validation level
                                             ' and sNoMatchAccount from the earlier lookup. An
                                             ' account change also forces a new Ntfctn, so each
                                             ' Ntfctn covers one receiving account.
@@ -378,7 +378,7 @@ Partial Module WriteISO20022
                                                             ' when the file setups have no clients at all.
                                                             bFoundCountry = True
 
-                                                            sSourceAccount = ""
+                                                            sAccountCurrency = ""
                                                             For Each oAccount In oClient.Accounts
                                                                 ' This is updated inside the account loop. If no
                                                                 ' client account is examined at all, sOldI_Account
@@ -396,18 +396,18 @@ Partial Module WriteISO20022
                                                                     End If
                                                                 End If
                                                                 If bOurIdFound Then
-                                                                    ' sSourceAccount receives the account's currency
+                                                                    ' sAccountCurrency receives the account's currency
                                                                     ' code. It is later required to be exactly three
                                                                     ' characters and is written as the Acct Ccy.
-                                                                    sSourceAccount = oAccount.CurrencyCode
+                                                                    sAccountCurrency = oAccount.CurrencyCode
                                                                     sOutCountryCode = oAccount.DebitAccountCountryCode
-                                                                    sOurIDBranch = Trim(oAccount.SWIFTAddress)
+                                                                    sI_SWIFTCode = Trim(oAccount.SWIFTAddress)
                                                                     If EmptyString(sOutCountryCode) Then
                                                                         ' Without a configured country code, the country is
                                                                         ' taken from characters 5 and 6 of the BIC, which is
                                                                         ' where a BIC carries its country. Example:
                                                                         ' "AAAABBCC" gives "BB".
-                                                                        sOutCountryCode = Mid(sOurIDBranch, 5, 2)
+                                                                        sOutCountryCode = Mid(sI_SWIFTCode, 5, 2)
                                                                     End If
                                                                     nCorrelationID = bb_utils.GetNoMatchAccountType(oPayment.VB_Profile.Company_ID, oClient.Client_ID)
                                                                     sNoMatchAccount = bb_utils.GetNoMatchAccount(oPayment.VB_Profile.Company_ID, oClient.Client_ID, "", "", "", "", "", "", "", "", "", "")
@@ -539,11 +539,11 @@ Partial Module WriteISO20022
                                                     ' Catch below rewraps it.
                                                     If EmptyString(sOurIDName) Then
                                                         'REB-booked statements don't have Name for our account in the incoming file, so we check for it here.
-                                                        Err.Raise(35072, "WriteISO_Camt_054_001_02", LRS(35072, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
+                                                        Err.Raise(35072, "WriteISO_Camt_054_001_02", LRS(35072, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sErrorString & vbNewLine & sErrorString)
                                                     End If
                                                     If EmptyString(sOurID) Then
                                                         'REB-booked statements don't have CompanyNo for our account in the incoming file, so we check for it here.
-                                                        Err.Raise(35073, "WriteISO_Camt_054_001_02", LRS(35073, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
+                                                        Err.Raise(35073, "WriteISO_Camt_054_001_02", LRS(35073, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sErrorString & vbNewLine & sErrorString)
                                                     End If
                                                 End If
                                                 ' A new receiving account always starts a new
@@ -555,23 +555,23 @@ Partial Module WriteISO20022
                                             ' characters, the two BIC lengths. A two-letter
                                             ' sOutCountryCode takes precedence over the BIC when
                                             ' the country is looked up.
-                                            If EmptyString(sOurIDBranch) Then
-                                                Err.Raise(15144, "WriteISO_Camt_054_001_02", LRS(15144, " ", Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
+                                            If EmptyString(sI_SWIFTCode) Then
+                                                Err.Raise(15144, "WriteISO_Camt_054_001_02", LRS(15144, " ", Nothing, Nothing) & vbNewLine & sErrorString & vbNewLine & sErrorString)
                                             End If
-                                            If Len(sOurIDBranch) <> 8 And Len(sOurIDBranch) <> 11 Then
-                                                Err.Raise(15144, "WriteISO_Camt_054_001_02", LRS(15144, oPayment.BANK_I_SWIFTCode, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
+                                            If Len(sI_SWIFTCode) <> 8 And Len(sI_SWIFTCode) <> 11 Then
+                                                Err.Raise(15144, "WriteISO_Camt_054_001_02", LRS(15144, oPayment.BANK_I_SWIFTCode, Nothing, Nothing) & vbNewLine & sErrorString & vbNewLine & sErrorString)
                                             Else
                                                 'Find country
                                                 If Len(sOutCountryCode) = 2 Then
                                                     eCountry = bb_utils.FindCountryNameFromSWIFT(sOutCountryCode)
                                                 Else
-                                                    eCountry = bb_utils.FindCountryNameFromSWIFT(sOurIDBranch)
+                                                    eCountry = bb_utils.FindCountryNameFromSWIFT(sI_SWIFTCode)
                                                 End If
                                             End If
 
                                             'Check for currency
-                                            If Len(sSourceAccount) <> 3 Then
-                                                Err.Raise(15145, "WriteISO_Camt_054_001_02", LRS(15145, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sOldOurID & vbNewLine & sOldOurID)
+                                            If Len(sAccountCurrency) <> 3 Then
+                                                Err.Raise(15145, "WriteISO_Camt_054_001_02", LRS(15145, oPayment.I_Account, Nothing, Nothing) & vbNewLine & sErrorString & vbNewLine & sErrorString)
                                             End If
 
                                             ' Once any payment gets this far, the file is kept,
@@ -842,7 +842,7 @@ Partial Module WriteISO20022
                                                 oIsoWriter.WriteEndElement()
 
                                                 oIsoWriter.WriteStartElement("Ccy")
-                                                oIsoWriter.WriteString(sSourceAccount)
+                                                oIsoWriter.WriteString(sAccountCurrency)
                                                 'END Ccy
                                                 oIsoWriter.WriteEndElement()
 
@@ -851,7 +851,7 @@ Partial Module WriteISO20022
 
                                                 'START BIC
                                                 oIsoWriter.WriteStartElement("BIC")
-                                                oIsoWriter.WriteString(sOurIDBranch)
+                                                oIsoWriter.WriteString(sI_SWIFTCode)
                                                 'END BIC
                                                 oIsoWriter.WriteEndElement()
 
@@ -924,7 +924,7 @@ Partial Module WriteISO20022
                                                 bCurrencyFound = False
 
                                                 If EmptyString(oPayment.MON_InvoiceCurrency) Then
-                                                    sCurrency = sSourceAccount
+                                                    sCurrency = sAccountCurrency
                                                 Else
                                                     sCurrency = oPayment.MON_InvoiceCurrency
                                                 End If
