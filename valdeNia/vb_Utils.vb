@@ -91,7 +91,7 @@ Public Partial Module vb_Utils
     Public Const MAXSIZE As Short = 4096
 
     'Declarations from owrections
-    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByVal ByValnBufferLength As Integer) As Integer
+    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByVal nBufferLength As Integer) As Integer
     ''' <summary>
     ''' Pointers and handles in these declarations are 32-bit Integer, so they only match a 32-bit
     ''' process.
