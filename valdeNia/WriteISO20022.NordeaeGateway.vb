@@ -77,7 +77,7 @@ Partial Module WriteISO20022
         Dim bExportIsIPayType As Boolean = False
 
         ' The two VALROBEX specials force NoControl, which skips every check guarded by
-        ' eControlLevel > 0 or a specific control level. They also take EndToEndId from the
+        ' eControlLevel > NoControl or a specific control level. They also take EndToEndId from the
         ' payer's own reference. Every other value runs under NormalControl.
         If sSpecial = "VALROBEX_PAIN001" Then
             bExportIsIPayType = True
@@ -554,7 +554,7 @@ Partial Module WriteISO20022
                                                     xTW.WriteStartElement("IBAN")
                                                     xTW.WriteString(sDirectDebitCollection)
                                                     xTW.WriteEndElement() ' "IBAN")
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("I_Account", LRS(15142, sDirectDebitCollection, Nothing, Nothing), "0")
                                                     End If
                                                 Else
@@ -785,7 +785,7 @@ Partial Module WriteISO20022
                                             ' Intermediary bank
                                             If Not EmptyString(oPayment.BANK_I_SWIFTCode) Then
                                                 If Mid$(sSWIFTAddress, 5, 2) = "DK" Or Mid$(sSWIFTAddress, 5, 2) = "LT" Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         Err.Raise(15146, "WriteISO_20022Miderel", "Intermediary bank: The use of intermediary bank is not allowed for Denmark and Lithuania!" & vbCrLf & "Please contact Your dealer!")
                                                     End If
                                                 End If
@@ -810,7 +810,7 @@ Partial Module WriteISO20022
                                             ' CdtrAgt
                                             If EmptyString(oPayment.E_Account) And oPayment.PayCode <> "160" Then
                                                 If (Len(oPayment.BANK_SWIFTCode) <> 8 And Len(oPayment.BANK_SWIFTCode) <> 11) Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         Err.Raise(15146, "WriteISO_20022Miderel", "No valid BIC-code is stated for this check-payment." & vbCrLf & "Please contact Your dealer!")
                                                     End If
                                                 End If
@@ -835,7 +835,7 @@ Partial Module WriteISO20022
                                                     xTW.WriteStartElement("FinInstnId")
                                                     bCdtrAgtOpen = True
                                                     If (Len(oPayment.BANK_SWIFTCode) <> 8 And Len(oPayment.BANK_SWIFTCode) <> 11) Then
-                                                        If eControlLevel > 0 Then
+                                                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                             AddToErrorArray("BANK_SWIFTCODE", LRS(15148, oPayment.BANK_SWIFTCode, Nothing, Nothing), "1")
                                                         End If
                                                     End If
@@ -847,7 +847,7 @@ Partial Module WriteISO20022
                                                     xTW.WriteStartElement("FinInstnId")
                                                     bCdtrAgtOpen = True
                                                     If EmptyString(oPayment.BANK_SWIFTCode) And EmptyString(oPayment.BANK_Name) Then
-                                                        If eControlLevel > 0 Then
+                                                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                             AddToErrorArray("BANK_SWIFTCODE", LRS(15160, Nothing, Nothing, Nothing), "1")
                                                         End If
                                                     Else
@@ -857,7 +857,7 @@ Partial Module WriteISO20022
                                                         If EmptyString(oPayment.BANK_Name) And Not EmptyString(oPayment.BANK_SWIFTCode) And oPayment.BANK_BranchType <= BabelFiles.BankBranchType.NoBranchType Then
                                                             'Only BIC
                                                             If (Len(oPayment.BANK_SWIFTCode) <> 8 And Len(oPayment.BANK_SWIFTCode) <> 11) Then
-                                                                If eControlLevel > 0 Then
+                                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                     AddToErrorArray("BANK_SWIFTCODE", LRS(15148, oPayment.BANK_SWIFTCode, Nothing, Nothing), "1")
                                                                 End If
                                                             End If
@@ -900,7 +900,7 @@ Partial Module WriteISO20022
                                                                         AddToErrorArray("BENBANKID_BRANCH", LRS(15161, Trim(Str(oPayment.BANK_BranchType)), Nothing, Nothing), "1")
                                                                 End Select
                                                                 If EmptyString(oPayment.BANK_BranchNo) Then
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("BENBANKID_BRANCH", LRS(30011, oPayment.BANK_BranchNo, Nothing, Nothing), "1")
                                                                     End If
                                                                 End If
@@ -1023,7 +1023,7 @@ Partial Module WriteISO20022
                                                             xTW.WriteString(ValidateISO20022Characters(oPayment.E_Adr3, "BENEFICIARYADDRESS4"))
                                                             xTW.WriteEndElement() 'End AdrLine")
                                                         Else
-                                                            If eControlLevel > 0 Then
+                                                            If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                 AddToErrorArray("BENEFICIARYADDRESS4", LRS(15150, oPayment.E_Name, Nothing, Nothing), "1")
                                                             End If
                                                         End If
@@ -1097,7 +1097,7 @@ Partial Module WriteISO20022
                                                                     oPayment.BANK_BranchNo = Left$(oPayment.E_Account, 4)
 
                                                                 Case Else
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("E_Account", LRS(35024, oPayment.E_Account, Nothing, Nothing), "0")
                                                                     Else
                                                                         oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
@@ -1121,7 +1121,7 @@ Partial Module WriteISO20022
                                                 ' BBAN, and anything else goes out as IBAN.
                                                 If IsSEPAPayment(oPayment, sSWIFTAddress, True, False) Or eCountryName = BabelFiles.CountryName.Finland Or eCountryName = BabelFiles.CountryName.Latvia Or eCountryName = BabelFiles.CountryName.Lithuania Then
                                                     If Not (IsIBANNumber(oPayment.E_Account, True, False, sDirectDebitCollection) = Scripting.Tristate.TristateTrue) Then
-                                                        If eControlLevel > 0 Then
+                                                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                             AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account, Nothing, Nothing), "1")
                                                         End If
                                                     End If
@@ -1441,7 +1441,7 @@ Partial Module WriteISO20022
                                                 ' is still written. The value 9999 stands for no
                                                 ' practical limit.
                                                 If oPayment.Invoices.Count > nMaxNoOfStructuredRemittance Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("INFOTOBENEFICIARY", LRS(15152, oPayment.E_Name, CStr(nMaxNoOfStructuredRemittance), Nothing), "1")
                                                     End If
                                                 End If
@@ -1687,13 +1687,13 @@ Partial Module WriteISO20022
                 ' missing or the level is NoControl.
                 If RunTime() Then
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_ValrobexeGateway.xsd") Then
-                        If eControlLevel > 0 Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             XMLValidate(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_ValrobexeGateway.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
                 Else
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\pain.001.001.02_ValrobexeGateway.xsd") Then
-                        If eControlLevel > 0 Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             XMLValidate(My.Application.Info.DirectoryPath & "\pain.001.001.02_ValrobexeGateway.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
@@ -1702,14 +1702,14 @@ Partial Module WriteISO20022
                 ' Validation errors and warnings are both turned into an exception listing every
                 ' message from aValidationError. The output file is left on disk.
                 If bValidationErrorExists Then
-                    If eControlLevel > 0 Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         For Each sDirectDebitCollection In aValidationError
                             sTmp = sTmp & sDirectDebitCollection & vbCrLf
                         Next
                         Throw New System.Exception(LRS(35074, sTmp, Nothing, Nothing))
                     End If
                 ElseIf bValidationWarningExists Then
-                    If eControlLevel > 0 Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         For Each sDirectDebitCollection In aValidationError
                             sTmp = sTmp & sDirectDebitCollection & vbCrLf
                         Next

@@ -440,7 +440,7 @@ Partial Module WriteISO20022
                                                             ' Under any control level an unrecognised account is
                                                             ' reported. With NoControl it is treated as a
                                                             ' Bankgiro account instead.
-                                                            If eControlLevel > 0 Then
+                                                            If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                 AddToErrorArray("E_Account", LRS(35024, oPayment.E_Account), "0")
                                                             Else
                                                                 oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
@@ -884,7 +884,7 @@ Partial Module WriteISO20022
                                                     oXmlWriter.WriteStartElement("IBAN")
                                                     oXmlWriter.WriteString(sTxt)
                                                     oXmlWriter.WriteEndElement()
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("I_Account", LRS(15142, sTxt), "0")
                                                     End If
                                                 Else
@@ -964,7 +964,7 @@ Partial Module WriteISO20022
                                                 ' characters after cleaning is reported and its
                                                 ' InstrId element is left empty. Under NoControl it
                                                 ' is written in full.
-                                                If eControlLevel > 0 Then
+                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                     ' New 250518
                                                     If Len(sEndToEndName) > 35 Then
                                                         AddToErrorArray("PAYERSREFERENCE", LRS(15183, 35), "1")
@@ -1134,7 +1134,7 @@ Partial Module WriteISO20022
                                                 ' aborts the file for the countries listed here.
                                                 ' With NoControl it is written.
                                                 If sCountryCode = BabelFiles.CountryName.Canada Or sCountryCode = BabelFiles.CountryName.Denmark Or sCountryCode = BabelFiles.CountryName.Germany Or sCountryCode = BabelFiles.CountryName.Great_Britain Or sCountryCode = BabelFiles.CountryName.Lithuania Or sCountryCode = BabelFiles.CountryName.USA Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         Err.Raise(15146, "WriteISO_20022SEB_Pain_001_001_03", "Intermediary bank: The use of intermediary bank is not allowed for Canada, Denmark, Germany, UK, Lithusania or USA!" & vbCrLf & "Please contact Your dealer!")
                                                     End If
                                                 End If
@@ -1167,7 +1167,7 @@ Partial Module WriteISO20022
                                                 oXmlWriter.WriteStartElement("CdtrAgt")
                                                 oXmlWriter.WriteStartElement("FinInstnId")
                                                 If Len(oPayment.BANK_SWIFTCode) <> 8 And Len(oPayment.BANK_SWIFTCode) <> 11 Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BANK_SWIFTCODE", LRS(15148, oPayment.BANK_SWIFTCode), "1")
                                                     End If
                                                 End If
@@ -1184,7 +1184,7 @@ Partial Module WriteISO20022
                                                     oXmlWriter.WriteStartElement("FinInstnId")
                                                     oXmlWriter.WriteStartElement("BIC")
                                                     If Len(oPayment.BANK_SWIFTCode) <> 8 And Len(oPayment.BANK_SWIFTCode) <> 11 And Not EmptyString(oPayment.BANK_SWIFTCode) Then
-                                                        If eControlLevel > 0 Then
+                                                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                             Err.Raise(15146, "WriteISO_20022SEB_Pain_001_001_03", "No valid BIC-code is stated for this check-payment." & vbCrLf & "Please contact Your dealer!")
                                                         End If
                                                     End If
@@ -1339,7 +1339,7 @@ Partial Module WriteISO20022
                                                 ' An empty branch number is reported only under
                                                 ' control, and the empty MmbId is still written.
                                                 If EmptyString(oPayment.BANK_BranchNo) Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENBANKID_BRANCH", LRS(30011, oPayment.BANK_BranchNo), "1")
                                                     End If
                                                 End If
@@ -1357,7 +1357,7 @@ Partial Module WriteISO20022
                                                 ' branch type, the missing clearing code is reported
                                                 ' under any control level.
                                                 If bAddCrdtrAgt Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENBANKID_BRANCH", LRS(15164), "1")
                                                     End If
                                                 End If
@@ -1438,19 +1438,19 @@ Partial Module WriteISO20022
                                                 'Added 27.03.2019
                                                 If EmptyString(oPayment.E_Name) Then
                                                     bPrintBankAdress = False
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENEFICIARYADDRESS1", LRS(15167), "1")
                                                     End If
                                                 End If
                                                 If EmptyString(oPayment.E_Adr1) Then
                                                     bPrintBankAdress = False
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENEFICIARYADDRESS2", LRS(15168), "1")
                                                     End If
                                                 End If
                                                 If EmptyString(oPayment.E_City) Then
                                                     bPrintBankAdress = False
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENEFICIARYADDRESS4", LRS(15169), "1")
                                                     End If
                                                 End If
@@ -1700,7 +1700,7 @@ Partial Module WriteISO20022
                                                                 ' An international creditor without a derivable
                                                                 ' country is reported under normal and tight
                                                                 ' control, and no Ctry is written.
-                                                                If eControlLevel > 0 Then
+                                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                     AddToErrorArray("BENEFICIARYCOUNTRY", LRS(15174), "1")
                                                                 End If
                                                             End If
@@ -1834,7 +1834,7 @@ Partial Module WriteISO20022
                                                             ' Should check if IBAN is required for SEPA payment
                                                             If IsSEPAPayment(oPayment, sCdtrAgtFinInstnIdClrSysMmbIdMmbId, True, False) Then
                                                                 If IsIBANNumber(oPayment.E_Account, True, False, sTxt) <> -1 Then
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account) & vbCrLf & sTxt, "1")
                                                                     End If
                                                                 End If
@@ -1860,7 +1860,7 @@ Partial Module WriteISO20022
                                                     ' Payments to internal accounts from foreign countries or Internations
                                                     If IsSEPAPayment(oPayment, sCdtrAgtFinInstnIdClrSysMmbIdMmbId, True, False) Then
                                                         If IsIBANNumber(oPayment.E_Account, True, False, sTxt) <> -1 Then
-                                                            If eControlLevel > 0 Then
+                                                            If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                 AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account) & vbCrLf & sTxt, "1")
                                                             End If
                                                         End If
@@ -2123,7 +2123,7 @@ Partial Module WriteISO20022
                                                     ' Under control a missing code is always an error. A
                                                     ' missing text is an error only for Norwegian
                                                     ' accounts.
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         If EmptyString(sNationalCode) Then
                                                             ' 10.01.2019 - Changed from 0 to 1
                                                             AddToErrorArray("NATIONALCODE", LRS(15176, sTxt, "11", "16"), "1")
@@ -2376,7 +2376,7 @@ Partial Module WriteISO20022
                                                 ' Too many invoices are reported under control, but
                                                 ' all of them are still written.
                                                 If oPayment.Invoices.Count > iFreetext1CharacterCount Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("INFOTOBENEFICIARY", LRS(15152, oPayment.E_Name, iFreetext1CharacterCount), "1")
                                                     End If
                                                 End If
@@ -2680,13 +2680,13 @@ Partial Module WriteISO20022
                 ' is set. In production, with NoControl, the file is not validated.
                 If RunTime() Then
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_ValrobexeGateway.xsd") Then
-                        If eControlLevel > 0 Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             XMLValidate(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_ValrobexeGateway.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
                 Else
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\pain.001.001.02_ValrobexeGateway.xsd") Then
-                        If eControlLevel > 0 Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             XMLValidate(My.Application.Info.DirectoryPath & "\pain.001.001.02_ValrobexeGateway.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
@@ -2696,14 +2696,14 @@ Partial Module WriteISO20022
                 ' Validation errors, and also warnings, abort the run when a control level is set
                 ' or when RunTime() is False. The file already written stays on disk.
                 If bValidationErrorExists Then
-                    If eControlLevel > 0 Or Not RunTime() Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Or Not RunTime() Then
                         For Each sTxt In aValidationError
                             sStartElements = sStartElements & sTxt & vbCrLf
                         Next
                         Throw New System.Exception(LRS(35074, sStartElements))
                     End If
                 ElseIf bValidationWarningExists Then
-                    If eControlLevel > 0 Or Not RunTime() Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Or Not RunTime() Then
                         For Each sTxt In aValidationError
                             sStartElements = sStartElements & sTxt & vbCrLf
                         Next

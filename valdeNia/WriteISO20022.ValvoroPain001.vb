@@ -576,7 +576,7 @@ Partial Module WriteISO20022
                                                     writer.WriteStartElement("IBAN")
                                                     writer.WriteString(sTmp)
                                                     writer.WriteEndElement()
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("I_Account", LRS(15142, sTmp, Nothing, Nothing), "0")
                                                     End If
                                                 Else
@@ -836,7 +836,7 @@ Partial Module WriteISO20022
                                                                     oPayment.BANK_BranchNo = "SESBA" & Left(oPayment.E_Account, 4)
                                                                     oPayment.E_Account = Mid(oPayment.E_Account, 5)
                                                                 Case Else
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("E_Account", LRS(35024, oPayment.E_Account, Nothing, Nothing), "0")
                                                                     Else
                                                                         oPayment.BANK_BranchNo = "SESBA9900"
@@ -1018,7 +1018,7 @@ Partial Module WriteISO20022
                                                 ' on.
                                                 If bb_utils.IsSEPAPayment(oPayment, sOwnAccountSWIFTAddress, True, False) Then
                                                     If Not IsIBANNumber(oPayment.E_Account, True, False, sTmp) = Scripting.Tristate.TristateTrue Then
-                                                        If eControlLevel > 0 Then
+                                                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                             AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account, Nothing, Nothing), "1")
                                                         End If
                                                     End If
@@ -1123,7 +1123,7 @@ Partial Module WriteISO20022
                                             ' control is on, but all invoices are still written.
                                             If bStructuredPayment And oPayment.PayType = "D" Then
                                                 If oPayment.Invoices.Count > 9 Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("INFOTOBENEFICIARY", LRS(15152, oPayment.E_Name, CStr(9), Nothing), "1")
                                                     End If
                                                 End If
@@ -1360,14 +1360,14 @@ Partial Module WriteISO20022
                 If RunTime() Then
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_Valvoro.xsd") Then
                         ' Validate new XML-file against schema
-                        If eControlLevel > 0 Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             XMLValidate(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_Valvoro.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
                 Else
                     If oFs.FileExists(My.Application.Info.DirectoryPath & "\pain.001.001.02_Valvoro.xsd") Then
                         ' Validate new XML-file against schema
-                        If eControlLevel > 0 Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             XMLValidate(My.Application.Info.DirectoryPath & "\pain.001.001.02_Valvoro.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                         End If
                     End If
@@ -1375,14 +1375,14 @@ Partial Module WriteISO20022
                 ' Errors and warnings from validation both stop the export with one exception
                 ' listing every collected message. The file has already been saved at this point.
                 If bValidationErrorExists Then
-                    If eControlLevel > 0 Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         For Each sTmp In aValidationError
                             sErrorString = sErrorString & sTmp & vbCrLf
                         Next sTmp
                         Throw New System.Exception(LRS(35074, sErrorString, Nothing, Nothing))
                     End If
                 ElseIf bValidationWarningExists Then
-                    If eControlLevel > 0 Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         For Each sTmp In aValidationError
                             sErrorString = sErrorString & sTmp & vbCrLf
                         Next sTmp

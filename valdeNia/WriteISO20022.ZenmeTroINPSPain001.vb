@@ -389,7 +389,7 @@ Partial Module WriteISO20022
                                                     sTmp = ""
                                                     If oPayment.E_AccountType = BabelFiles.AccountType.NoAccountType Then
                                                         If Not FindTypeOfSwedishAccount(oPayment, sTmp) Then
-                                                            If eControlLevel > 0 Then
+                                                            If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                 AddToErrorArray("E_Account", LRS(35024, oPayment.E_Account), "0") ' Unrecognized Swedish account
                                                             Else
                                                                 oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankgiro
@@ -713,7 +713,7 @@ Partial Module WriteISO20022
                                                     writer.WriteStartElement("IBAN")
                                                     writer.WriteString(sTmp)
                                                     writer.WriteEndElement()
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("I_Account", LRS(15142, sTmp), "0")
                                                     End If
                                                 Else
@@ -799,7 +799,7 @@ Partial Module WriteISO20022
                                                 ' Under control levels above zero, a reference over
                                                 ' 35 characters is logged and not written, which
                                                 ' leaves InstrId empty.
-                                                If eControlLevel > 0 Then
+                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                     If Len(sTmp) > 35 Then
                                                         AddToErrorArray("PAYERSREFERENCE", LRS(15183, CStr(35)), "1")
                                                     Else
@@ -818,7 +818,7 @@ Partial Module WriteISO20022
                                             If Not EmptyString(sEndToEnd) Then
                                                 sEndToEnd = ValidateISO20022Characters(sEndToEnd, "")
                                                 writer.WriteStartElement("EndToEndId")
-                                                If eControlLevel > 0 Then
+                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                     If Len(sEndToEnd) > 35 Then
                                                         AddToErrorArray("ENDTOENDREFERENCE", LRS(15183, CStr(35)), "1")
                                                     Else
@@ -832,7 +832,7 @@ Partial Module WriteISO20022
                                                 ' A missing end-to-end reference is logged under
                                                 ' control levels above zero, and no EndToEndId is
                                                 ' written.
-                                                If eControlLevel > 0 Then
+                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                     AddToErrorArray("ENDTOENDREFERENCE", LRS(15183, CStr(35)), "1")
                                                 End If
                                             End If
@@ -945,7 +945,7 @@ Partial Module WriteISO20022
                                             ' *** Intermediary ***
                                             If Not EmptyString(oPayment.BANK_I_SWIFTCode) And oPayment.PayType = "I" Then
                                                 If eBankCountryName = BabelFiles.CountryName.Canada Or eBankCountryName = BabelFiles.CountryName.Denmark Or eBankCountryName = BabelFiles.CountryName.Germany Or eBankCountryName = BabelFiles.CountryName.Great_Britain Or eBankCountryName = BabelFiles.CountryName.Lithuania Or eBankCountryName = BabelFiles.CountryName.USA Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         Err.Raise(15146, "WriteISO_ZenmeTro_INPS", "Intermediary bank: The use of intermediary bank is not allowed for Canada, Denmark, Germany, UK, Lithusania or USA!" & vbCrLf & "Please contact Your dealer!")
                                                     End If
                                                 End If
@@ -978,7 +978,7 @@ Partial Module WriteISO20022
                                                 writer.WriteStartElement("CdtrAgt")
                                                 writer.WriteStartElement("FinInstnId")
                                                 If Not (Len(oPayment.BANK_SWIFTCode) = 8) And Not (Len(oPayment.BANK_SWIFTCode) = 11) Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BANK_SWIFTCODE", LRS(15148, oPayment.BANK_SWIFTCode), "1")
                                                     End If
                                                 End If
@@ -995,7 +995,7 @@ Partial Module WriteISO20022
                                                     writer.WriteStartElement("FinInstnId")
                                                     writer.WriteStartElement("BIC")
                                                     If (Not (Len(oPayment.BANK_SWIFTCode) = 8) And Not (Len(oPayment.BANK_SWIFTCode) = 11)) And Not EmptyString(oPayment.BANK_SWIFTCode) Then
-                                                        If eControlLevel > 0 Then
+                                                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                             Err.Raise(15146, "WriteISO_ZenmeTro_INPS", "No valid BIC-code is stated for this check-payment." & vbCrLf & "Please contact Your dealer!")
                                                         End If
                                                     End If
@@ -1068,7 +1068,7 @@ Partial Module WriteISO20022
                                                 End Select
                                                 writer.WriteString(sTmp)
                                                 If EmptyString(oPayment.BANK_BranchNo) Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENBANKID_BRANCH", LRS(30011, oPayment.BANK_BranchNo), "1")
                                                     End If
                                                 End If
@@ -1082,7 +1082,7 @@ Partial Module WriteISO20022
                                                 ' German and British domestic payments need a branch
                                                 ' code when they have no branch type.
                                                 If bBranchRequired Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENBANKID_BRANCH", LRS(15164), "1")
                                                     End If
                                                 End If
@@ -1156,19 +1156,19 @@ Partial Module WriteISO20022
                                                 bOK = True
                                                 If EmptyString(oPayment.E_Name) Then
                                                     bOK = False
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENEFICIARYADDRESS1", LRS(15167), "1")
                                                     End If
                                                 End If
                                                 If EmptyString(oPayment.E_Adr1) Then
                                                     bOK = False
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENEFICIARYADDRESS2", LRS(15168), "1")
                                                     End If
                                                 End If
                                                 If EmptyString(oPayment.E_City) Then
                                                     bOK = False
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("BENEFICIARYADDRESS4", LRS(15169), "1")
                                                     End If
                                                 End If
@@ -1403,7 +1403,7 @@ Partial Module WriteISO20022
                                                             writer.WriteEndElement()
                                                         Else
                                                             If oPayment.PayType = "I" Then
-                                                                If eControlLevel > 0 Then
+                                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                     AddToErrorArray("BENEFICIARYCOUNTRY", LRS(15174), "1")
                                                                 End If
                                                             End If
@@ -1527,7 +1527,7 @@ Partial Module WriteISO20022
                                                                 ' One that fails the IBAN check is logged under
                                                                 ' control levels above zero.
                                                                 If Not (IsIBANNumber(oPayment.E_Account, True, False, sTmp) = -1) Then
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account) & vbCrLf & sTmp, "1")
                                                                     End If
                                                                 End If
@@ -1549,7 +1549,7 @@ Partial Module WriteISO20022
                                                 Else
                                                     If IsSEPAPayment(oPayment, sOwnerSwiftCode, True, False) Then
                                                         If Not (IsIBANNumber(oPayment.E_Account, True, False, sTmp) = -1) Then
-                                                            If eControlLevel > 0 Then
+                                                            If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                 AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account) & vbCrLf & sTmp, "1")
                                                             End If
                                                         End If
@@ -1797,7 +1797,7 @@ Partial Module WriteISO20022
                                                         sNationalstateCode = sDefaultStateCode
                                                         sNationalstateText = sDefaultStateText
                                                     End If
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         If EmptyString(sNationalstateCode) Then
                                                             ' A missing regulatory code is logged under control
                                                             ' levels above zero. Missing text is logged only for
@@ -2044,7 +2044,7 @@ Partial Module WriteISO20022
                                                 ' Going over the limit is only logged; all invoices
                                                 ' are still written.
                                                 If oPayment.Invoices.Count > lMaxNumberOfInvoices Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("INFOTOBENEFICIARY", LRS(15152, oPayment.E_Name, CStr(lMaxNumberOfInvoices)), "1")
                                                     End If
                                                 End If
@@ -2318,7 +2318,7 @@ Partial Module WriteISO20022
                 ' present.
                 If RunTime() Then
                     If fs.FileExists(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.03_ValrobexeGateway.xsd") Then
-                        If eControlLevel > 0 Then
+                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                             XMLValidate(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.03_ValrobexeGateway.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.03", sFILE_Name, False)
                         End If
                     End If
@@ -2330,14 +2330,14 @@ Partial Module WriteISO20022
                 ' Validation errors or warnings abort with the collected messages, except at run
                 ' time under NoControl.
                 If bValidationErrorExists Then
-                    If eControlLevel > 0 Or Not RunTime() Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Or Not RunTime() Then
                         For Each sTmp In aValidationError
                             sErrorString = sErrorString & sTmp & vbCrLf
                         Next sTmp
                         Throw New System.Exception(LRS(35074, sErrorString))
                     End If
                 ElseIf bValidationWarningExists Then
-                    If eControlLevel > 0 Or Not RunTime() Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Or Not RunTime() Then
                         For Each sTmp In aValidationError
                             sErrorString = sErrorString & sTmp & vbCrLf
                         Next sTmp

@@ -325,7 +325,7 @@ Partial Module WriteISO20022
                                             If bIsSEPAPayment And bInvoiceMode Then
                                                 bCountCreditTransferTX = AnalyseSEPAStructured(oPayment, bValidateSEPA, eDestinationCountry, bNameAddr)
                                                 If Not bValidateSEPA Then
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("INFOTOBENEFICIARY", LRS(15152, oPayment.E_Name, CStr(9), Nothing), "1")
                                                     End If
                                                 End If
@@ -650,7 +650,7 @@ Partial Module WriteISO20022
                                                     oWriter.WriteStartElement("IBAN")
                                                     oWriter.WriteString(sOwnRef)
                                                     oWriter.WriteEndElement() ' from IBAN
-                                                    If eControlLevel > 0 Then
+                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                         AddToErrorArray("I_Account", LRS(15142, sOwnRef, Nothing, Nothing), "0")
                                                     End If
                                                 Else
@@ -1223,7 +1223,7 @@ Partial Module WriteISO20022
                                                         ' written as IBAN.
                                                         If eBank = BabelFiles.Bank.DnBNOR_D Then
                                                             If IsIBANNumber(oPayment.E_Account, True, False, sOwnRef) > -1 Then
-                                                                If eControlLevel > 0 Then
+                                                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                     AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account, Nothing, Nothing) & vbCrLf & sOwnRef, "1")
                                                                 End If
                                                             End If
@@ -1235,21 +1235,21 @@ Partial Module WriteISO20022
                                                             ' IsIBANNumber returns 0.
                                                             If Mid(sSWIFTAddress, 5, 2) = "FI" And oPayment.PayType = "D" Then
                                                                 If IsIBANNumber(oPayment.E_Account, True, False, sOwnRef) <> -1 Then
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account, Nothing, Nothing) & vbCrLf & sOwnRef, "1")
                                                                     End If
                                                                 End If
                                                                 bUseIBAN = True
                                                             ElseIf IsSEPACountry(oPayment.E_CountryCode) And oPayment.PayType = "I" Then
                                                                 If IsIBANNumber(oPayment.E_Account, True, False, sOwnRef) <> -1 Then
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account, Nothing, Nothing) & vbCrLf & sOwnRef, "1")
                                                                     End If
                                                                 End If
                                                                 bUseIBAN = True
                                                             ElseIf IsSEPAPayment(oPayment, sSWIFTAddress, True, False) Then
                                                                 If IsIBANNumber(oPayment.E_Account, True, False, sOwnRef) <> -1 Then
-                                                                    If eControlLevel > 0 Then
+                                                                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                                         AddToErrorArray("E_ACCOUNT", LRS(15151, oPayment.E_Account, Nothing, Nothing), "1")
                                                                     End If
                                                                 End If
@@ -1377,7 +1377,7 @@ Partial Module WriteISO20022
                                                     ' More than 9 invoices on a structured payment are
                                                     ' reported (15152) but still written.
                                                     If oPayment.Invoices.Count > 9 Then
-                                                        If eControlLevel > 0 Then
+                                                        If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                                             AddToErrorArray("INFOTOBENEFICIARY", LRS(15152, oPayment.E_Name, CStr(9), Nothing), "1")
                                                         End If
                                                     End If
@@ -1582,14 +1582,14 @@ Partial Module WriteISO20022
                     Select Case eBank
                         Case BabelFiles.Bank.DnBNOR_D
                             If oFs.FileExists(My.Application.Info.DirectoryPath & "\Mapping\pain.001.002.03_ZenmeTro_D.xsd") Then
-                                If eControlLevel > 0 Then
+                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                     XMLValidate(My.Application.Info.DirectoryPath & "\Mapping\" & "pain.001.002.03_ZenmeTro_D.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.002.03", sFILE_Name, False, Nothing)
                                 End If
                             End If
 
                         Case BabelFiles.Bank.ZenmeTro, BabelFiles.Bank.ZENMETRO_FI
                             If oFs.FileExists(My.Application.Info.DirectoryPath & "\Mapping\pain.001.001.02_ZenmeTro.xsd") Then
-                                If eControlLevel > 0 Then
+                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                     XMLValidate(My.Application.Info.DirectoryPath & "\Mapping\" & "pain.001.001.02_ZenmeTro.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                                 End If
                             End If
@@ -1598,14 +1598,14 @@ Partial Module WriteISO20022
                     Select Case eBank
                         Case BabelFiles.Bank.DnBNOR_D
                             If oFs.FileExists(My.Application.Info.DirectoryPath & "\pain.001.002.03_ZenmeTro_D.xsd") Then
-                                If eControlLevel > 0 Then
+                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                     XMLValidate(My.Application.Info.DirectoryPath & "\" & "pain.001.002.03_ZenmeTro_D.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.002.03", sFILE_Name, False, Nothing)
                                 End If
                             End If
 
                         Case BabelFiles.Bank.ZenmeTro, BabelFiles.Bank.ZENMETRO_FI
                             If oFs.FileExists(My.Application.Info.DirectoryPath & "\pain.001.001.02_ZenmeTro.xsd") Then
-                                If eControlLevel > 0 Then
+                                If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                                     XMLValidate(My.Application.Info.DirectoryPath & "\" & "pain.001.001.02_ZenmeTro.xsd", "urn:iso:std:iso:20022:tech:xsd:pain.001.001.02", sFILE_Name, False, Nothing)
                                 End If
                             End If
@@ -1615,14 +1615,14 @@ Partial Module WriteISO20022
                 ' The file is already on disk when these exceptions are thrown, so a rejected file
                 ' stays behind. Warnings fail the file the same way errors do.
                 If bValidationErrorExists Then
-                    If eControlLevel > 0 Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         For Each sOwnRef In aValidationError
                             sValidationMessages = sValidationMessages & sOwnRef & vbCrLf
                         Next sOwnRef
                         Throw New Exception(LRS(35074, sValidationMessages, Nothing, Nothing))
                     End If
                 ElseIf bValidationWarningExists Then
-                    If eControlLevel > 0 Then
+                    If eControlLevel > BabelFiles.ControlLevel.NoControl Then
                         For Each sOwnRef In aValidationError
                             sValidationMessages = sValidationMessages & sOwnRef & vbCrLf
                         Next sOwnRef
