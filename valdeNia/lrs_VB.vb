@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 ''' <summary>
 ''' The core's message texts. The files hold none of the texts for its message numbers, so every
-''' number gives what 002's lrs_Setup.LRS gives for a number it has no text for: the notice that
+''' number gives what BabelSetup's lrs_Setup.LRS gives for a number it has no text for: the notice that
 ''' names the number.
 ''' </summary>
 Module lrs_VB
