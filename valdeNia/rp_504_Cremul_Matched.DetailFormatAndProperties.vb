@@ -31,7 +31,7 @@ Partial Public Class rp_504_Cremul_Matched
       Dim sTmp As String
       Dim pLocation As System.Drawing.PointF
       Dim sText As String = String.Empty
-      Static sCustomerWidth As Single = txtCustomer.Width
+      Static nCustomerWidth As Single = txtCustomer.Width
 
       ' Option Compare Text makes this and the other string tests case-insensitive. The counter is
       ' never reset in this class, so invoices are numbered 1, 2, 3 through the whole report.
@@ -41,7 +41,7 @@ Partial Public Class rp_504_Cremul_Matched
          txtInvoice.Value = VB6.Format(nInvoiceCounter, "###") & " Saksnr: " & txtInvoice.Value
       End If
 
-      txtCustomer.Width = sCustomerWidth
+      txtCustomer.Width = nCustomerWidth
       If EmptyString(txtUniqueID.Value) Then
          txtUniqueID.Visible = False
       Else
