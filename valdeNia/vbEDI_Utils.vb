@@ -35,7 +35,7 @@ Module vbEDI_utils
     Public Function GetPropValue(ByRef sVariable As String, ByVal oSegment As MSXML2.IXMLDOMElement, ByRef oEDIMapping As MSXML2.IXMLDOMElement, Optional ByRef lNoOfAppearence As Integer = 0) As String
 
         ' Find element with mapping information about the variable that we need to find
-        Dim sVariableMapping As MSXML2.IXMLDOMElement
+        Dim nodVariableMapping As MSXML2.IXMLDOMElement
         Dim xmlEDIElements As MSXML2.IXMLDOMNodeList
         Dim iLevel As Integer
         Dim iAppearance As Integer
@@ -71,18 +71,18 @@ Module vbEDI_utils
             ' "batch" and element "ref_bank".
             sBatchVariable = VB.Left(sFindAppearance, InStr(1, sFindAppearance, "/") - 1)
             sBatchElement = VB.Right(sFindAppearance, Len(sFindAppearance) - InStr(1, sFindAppearance, "/"))
-            sVariableMapping = oEDIMapping.selectSingleNode(sBatchVariable)
-            If Not (sVariableMapping Is Nothing) Then
-                sVariableMapping = sVariableMapping.selectSingleNode(sBatchElement)
+            nodVariableMapping = oEDIMapping.selectSingleNode(sBatchVariable)
+            If Not (nodVariableMapping Is Nothing) Then
+                nodVariableMapping = nodVariableMapping.selectSingleNode(sBatchElement)
             End If
-            If (sVariableMapping Is Nothing) Then
+            If (nodVariableMapping Is Nothing) Then
                 sReturn = ""
                 Exit For
             Else
                 ' The level attribute says how many parents to climb from oSegment. The last GROUP
                 ' passed supplies the group number and index used to find the current occurrence.
                 ' Zero or negative levels climb nothing.
-                iLevel = CInt(sVariableMapping.getAttribute("level"))
+                iLevel = CInt(nodVariableMapping.getAttribute("level"))
                 oSegment = oStartSegment
                 For i = 1 To iLevel
 
@@ -93,15 +93,15 @@ Module vbEDI_utils
                     oSegment = oSegment.parentNode
                 Next i
                 ' Extract TAGGROUP and TAG for current Variable From Mapping-XML
-                sGroup = CStr(sVariableMapping.getAttribute("group"))
-                sSegment = CStr(sVariableMapping.getAttribute("segment"))
-                sTagGroup = CStr(sVariableMapping.getAttribute("taggroup"))
-                sTag = CStr(sVariableMapping.getAttribute("tag"))
-                sElement = CStr(sVariableMapping.getAttribute("line"))
+                sGroup = CStr(nodVariableMapping.getAttribute("group"))
+                sSegment = CStr(nodVariableMapping.getAttribute("segment"))
+                sTagGroup = CStr(nodVariableMapping.getAttribute("taggroup"))
+                sTag = CStr(nodVariableMapping.getAttribute("tag"))
+                sElement = CStr(nodVariableMapping.getAttribute("line"))
 
                 ' NEW 07.05.98
-                sqTagGroup = CStr(sVariableMapping.getAttribute("qtaggroup"))
-                sqTag = CStr(sVariableMapping.getAttribute("qtag"))
+                sqTagGroup = CStr(nodVariableMapping.getAttribute("qtaggroup"))
+                sqTag = CStr(nodVariableMapping.getAttribute("qtag"))
                 'END NEW
 
                 ' For the given Variable, loop through all tagvalue until appropriate value is found.
@@ -109,7 +109,7 @@ Module vbEDI_utils
 
                 ' y is forced to start at 1, so the body runs once per qualifier value, with i
                 ' indexing them from 0. With no qualifier values the body still runs once.
-                For y = 0 To sVariableMapping.childNodes.Item(0).childNodes.length  ' 27.01.2010 Added y
+                For y = 0 To nodVariableMapping.childNodes.Item(0).childNodes.length  ' 27.01.2010 Added y
                     If y = 0 Then
                         y = 1
                     End If
@@ -130,7 +130,7 @@ Module vbEDI_utils
                         End If
                     ElseIf iLevel = -2 Then ' Looking for a GROUP inside a GROUP, use parentgroup ( FI)
                         sFind = "GROUP[@group = ' "
-                        sFind = sFind & sVariableMapping.getAttribute("parentgroup") & "']/"
+                        sFind = sFind & nodVariableMapping.getAttribute("parentgroup") & "']/"
                         sFind = sFind & "GROUP[@group = ' "
                         sFind = sFind & sGroup & "']/"
                     ElseIf iLevel = 0 Then ' find Batch
@@ -141,10 +141,10 @@ Module vbEDI_utils
                     End If
 
                     sFind = sFind & sSegment & "/TG"
-                    If sVariableMapping.childNodes.Item(0).hasChildNodes Then
+                    If nodVariableMapping.childNodes.Item(0).hasChildNodes Then
                         ' This builds a qualifier test. For example, sqTagGroup "010", sqTag
                         ' "1153" and value "ACD" give "RFF/TG010[T1153= 'ACD']".
-                        sFind = sFind & sqTagGroup & "[T" & sqTag & "= '" & sVariableMapping.childNodes.Item(0).childNodes.Item(i).nodeTypedValue & "']"
+                        sFind = sFind & sqTagGroup & "[T" & sqTag & "= '" & nodVariableMapping.childNodes.Item(0).childNodes.Item(i).nodeTypedValue & "']"
                     Else
                         sFind = sFind & sTagGroup
                     End If ' has childnodes
