@@ -35,7 +35,7 @@ Partial Module WriteISO20022
         Dim oFs As Scripting.FileSystemObject
         Dim sErrString As String
         Dim sVersion As String
-        Dim ge As GroupPayments
+        Dim oGroupPayments As GroupPayments
         Dim bExportoBabel As Boolean
         Dim bExportBatch As Boolean
         Dim bIncludeThisBatch As Boolean
@@ -119,9 +119,9 @@ Partial Module WriteISO20022
             nMaxNo = 9999
             nLineNo = 0
 
-            ge = New GroupPayments
-            ge.GroupCrossBorderPayments = True
-            ge.SetGroupingParameters(True, True, True, True, True, True, True, False, False)
+            oGroupPayments = New GroupPayments
+            oGroupPayments.GroupCrossBorderPayments = True
+            oGroupPayments.SetGroupingParameters(True, True, True, True, True, True, True, False, False)
 
             ' Validation is done towards a local copy of camt.054.001.02.xsd,
             ' if this file is located in the application path
@@ -281,7 +281,7 @@ Partial Module WriteISO20022
 
                                 sTxt = ""
 
-                                ' Repeats up to Payments.Count rounds. Each round, ge groups
+                                ' Repeats up to Payments.Count rounds. Each round, oGroupPayments groups
                                 ' the batch, only the payments it marks are written, and the
                                 ' round ends with RemoveSpecialMark. The loop stops early once
                                 ' every payment is exported.
@@ -293,8 +293,8 @@ Partial Module WriteISO20022
 
                                     sTxt = ""
 
-                                    ge.Batch = oBatch
-                                    ge.MarkIdenticalPayments(False)
+                                    oGroupPayments.Batch = oBatch
+                                    oGroupPayments.MarkIdenticalPayments(False)
 
                                     If sSpecial = "VALROBEX_UTBYTTE" Then
                                         ' For some reason, the payments array tends to grow immensely. 500.000 x 2K -> 1GB of memory!
@@ -1476,8 +1476,8 @@ Partial Module WriteISO20022
 
                                     Next
 
-                                    ge.RemoveSpecialMark()
-                                    If ge.AllPaymentsMarkedAsExported Then
+                                    oGroupPayments.RemoveSpecialMark()
+                                    If oGroupPayments.AllPaymentsMarkedAsExported Then
                                         Exit For
                                     End If
                                 Next
