@@ -98,7 +98,7 @@ Partial Module WriteISO20022
         Dim bTemp As Boolean
         Dim dControlAmount As Double
         Dim bNegativeInvoice As Boolean
-        Dim nfInfType As BabelFiles.TypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Unknown
+        Dim eTypeOfTransaction As BabelFiles.TypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Unknown
         Dim sPaymentType As String
         Dim bDelieveredFromAccSys As Boolean
         Dim bPaymentOut As Boolean
@@ -169,7 +169,7 @@ Partial Module WriteISO20022
                             Throw New System.Exception(oDal.ErrorMessage)
                         End If
 
-                        nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Unknown
+                        eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Unknown
                         sPaymentType = "SELECT PaymentOut, FromAccountingSystem FROM Format F, FileSetup Fi WHERE FI.Format_ID = F.Format_ID AND FI.Filesetup_ID = " & oBabel.VB_FileSetupID.ToString
 
                         oDal.SQL = sPaymentType
@@ -186,14 +186,14 @@ Partial Module WriteISO20022
                                     bDelieveredFromAccSys = CBool(oDal.Reader_GetString("FromAccountingSystem", True))
                                     bPaymentOut = CBool(oDal.Reader_GetString("PaymentOut", True))
                                     If bPaymentOut Then
-                                        nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Outgoing
+                                        eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Outgoing
                                     Else
-                                        nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Incoming
+                                        eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Incoming
                                     End If
                                     Exit While 'Only support one paymenttype per company/filesetup
                                 End While
                                 If oBabel.ImportFormat = BabelFiles.FileType.Camt053 Or oBabel.ImportFormat = BabelFiles.FileType.Camt054 Then
-                                    nfInfType = BabelFiles.TypeOfTransaction.TransactionType_OutgoingAndIncoming
+                                    eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_OutgoingAndIncoming
                                 End If
                             End If
                         End If
@@ -678,11 +678,11 @@ Partial Module WriteISO20022
                                                 xmlW5.WriteEndElement() 'End MsgRcpt
 
                                                 ' Information about transaction type - debit/credit
-                                                If nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Incoming Then
+                                                If eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Incoming Then
                                                     xmlW5.WriteStartElement("AddtlInf")
                                                     xmlW5.WriteString("/CRED/")
                                                     xmlW5.WriteEndElement() ' End AddtlInf
-                                                ElseIf nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
+                                                ElseIf eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
                                                     xmlW5.WriteStartElement("AddtlInf")
                                                     xmlW5.WriteString("/DEBT/")
                                                     xmlW5.WriteEndElement() ' End AddtlInf
@@ -880,13 +880,13 @@ Partial Module WriteISO20022
                                                 ' write CRDT for zero or positive amounts and DBIT
                                                 ' for negative ones. Outgoing files do the reverse.
                                                 xmlW5.WriteStartElement("CdtDbtInd")
-                                                If nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Incoming Then
+                                                If eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Incoming Then
                                                     If oPayment.MON_InvoiceAmount < 0 Then
                                                         xmlW5.WriteString("DBIT")
                                                     Else
                                                         xmlW5.WriteString("CRDT")
                                                     End If
-                                                ElseIf nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
+                                                ElseIf eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
                                                     If oPayment.MON_InvoiceAmount < 0 Then
                                                         xmlW5.WriteString("CRDT")
                                                     Else
@@ -974,7 +974,7 @@ Partial Module WriteISO20022
                                                 ' pass "NO", and outgoing Norwegian payments also
                                                 ' pass ToOwnAccount. All other cases use the same
                                                 ' general call.
-                                                If nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
+                                                If eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
                                                     If nReturn = BabelFiles.CountryName.Norway Then
                                                         sTmpString = bbGetPayCode(oPayment.PayCode, "ISO20022", "", False, "NO", oPayment.ToOwnAccount)
                                                     Else
@@ -1023,7 +1023,7 @@ Partial Module WriteISO20022
                                                 End If
 
                                                 '<Prtry>  Proprietary
-                                                If nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Incoming Then
+                                                If eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Incoming Then
                                                     If Not (eBank = BabelFiles.Bank.Miderel_eGateway) Then
 
                                                         xmlW5.WriteStartElement("Prtry")
@@ -1057,7 +1057,7 @@ Partial Module WriteISO20022
                                             ' the counterpart bank is CdtrAgt. Incoming and
                                             ' two-way files use the other layout, in which the
                                             ' counterpart is Dbtr.
-                                            If nfInfType = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
+                                            If eTypeOfTransaction = BabelFiles.TypeOfTransaction.TransactionType_Outgoing Then
 
                                                 xmlW5.WriteStartElement("TxDtls")
                                                 xmlW5.WriteStartElement("Refs")
