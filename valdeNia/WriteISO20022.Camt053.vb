@@ -49,7 +49,7 @@ Partial Module WriteISO20022
         Dim sStmtInf_I_Division As String = ""
         Dim sSWIFT As String = ""
         Dim sCountry As String
-        Dim siCountryCode As BabelFiles.CountryName
+        Dim eCountryName As BabelFiles.CountryName
         Dim dMsgIDAddition As Double
         Dim sMessageID As String
         Dim dNumericPartOfMessageReference As Double
@@ -470,7 +470,7 @@ Partial Module WriteISO20022
                                                 Err.Raise(15144, "WriteISO_Camt_053_001_02", LRS(15144, " ") & vbNewLine & sErrString & vbNewLine & sErrString)
                                             End If
 
-                                            'siCountryCode, need it later
+                                            'eCountryName, need it later
                                             If Not (Len(sSWIFT) = 8) And Not (Len(sSWIFT) = 11) Then
                                                 ' A BIC must have 8 or 11 characters; any other
                                                 ' length raises before anything for this payment is
@@ -481,9 +481,9 @@ Partial Module WriteISO20022
                                                 ' the BIC when finding the country. The result
                                                 ' selects the Norwegian paycode mapping at 814.
                                                 If Len(sCountry) = 2 Then
-                                                    siCountryCode = FindCountryNameFromSWIFT(sCountry)
+                                                    eCountryName = FindCountryNameFromSWIFT(sCountry)
                                                 Else
-                                                    siCountryCode = FindCountryNameFromSWIFT(sSWIFT)
+                                                    eCountryName = FindCountryNameFromSWIFT(sSWIFT)
                                                 End If
                                             End If
 
@@ -998,7 +998,7 @@ Partial Module WriteISO20022
                                                 ' separated by &. For example, PMNT&RCDT&DMCT
                                                 ' becomes Domn Cd PMNT, Fmly Cd RCDT and SubFmlyCd
                                                 ' DMCT.
-                                                If siCountryCode = BabelFiles.CountryName.Norway Then
+                                                If eCountryName = BabelFiles.CountryName.Norway Then
 
                                                     sTmp = bbGetPayCode(oPayment.PayCode, "ISO20022", "", True, "NO", False)
 
