@@ -35,7 +35,7 @@ Partial Module WriteSpecificERP
         Dim sTxt1 As String
         Dim sLastI_Account As String
         Dim sGLResultsAccount As String = ""
-        Dim ay As Boolean
+        Dim bAccountFound As Boolean
         Dim nAgioAmount As Double = 0.0#
         Dim oDal As DAL = Nothing
         Dim sSQL As String = ""
@@ -173,7 +173,7 @@ Partial Module WriteSpecificERP
                                             ' sI_Account is ByRef, so the caller sees the last
                                             ' account that was looked up.
                                             sI_Account = oPayment.I_Account
-                                            ay = False
+                                            bAccountFound = False
                                             For Each oFilesetup In oBabelFile.VB_Profile.FileSetups
                                                 For Each oClient In oFilesetup.Clients
                                                     For Each oaccount In oClient.Accounts
@@ -182,7 +182,7 @@ Partial Module WriteSpecificERP
                                                             sGLAccount = Trim$(oaccount.GLAccount)
                                                             sGLResultsAccount = Trim$(oaccount.GLResultsAccount)
                                                             sLastI_Account = oPayment.I_Account
-                                                            ay = True
+                                                            bAccountFound = True
                                                             '20.11.2020 - Added
                                                             iDBProfileId = 1
                                                             ' Row 0 of the quick-posting array is the posting
@@ -214,11 +214,11 @@ Partial Module WriteSpecificERP
                                                             Exit For
                                                         End If
                                                     Next oaccount
-                                                    If ay = True Then
+                                                    If bAccountFound = True Then
                                                         Exit For
                                                     End If
                                                 Next oClient
-                                                If ay = True Then
+                                                If bAccountFound = True Then
                                                     Exit For
                                                 End If
                                             Next oFilesetup
@@ -228,7 +228,7 @@ Partial Module WriteSpecificERP
                                     ' If no profile account matches the payment's account, raise
                                     ' 12003. The catch below rethrows it with this payment
                                     ' attached.
-                                    If ay = False Then
+                                    If bAccountFound = False Then
                                         Err.Raise(12003, "WriteXLedger", LRS(12003, Nothing, Nothing, Nothing)) ' Klientnummeret finnes ikke
                                     End If
 
