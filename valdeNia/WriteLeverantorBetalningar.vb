@@ -79,7 +79,7 @@ Module WriteLeverantorBetalningar
 
             ' This sentinel makes the first invoice's account compare as different, so its account
             ' and address records are written.
-            Dim userOctogram As String = "--------------------"
+            Dim sPrevE_Account As String = "--------------------"
 
             ' An existing output file is appended to and starts with the header flag set. A change
             ' of account below can still clear that flag.
@@ -385,7 +385,7 @@ Module WriteLeverantorBetalningar
                                                         ' the supplier differs from the previous invoice.
                                                         If oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankaccount Or oPayment.PayCode = "160" Or oPayment.PayCode = "151" Or oPayment.PayCode = "203" Or Len(Trim(oPayment.E_Account)) = 0 Then
                                                             ' New SupplierNo or new Account ==> New PayNumber
-                                                            If oPayment.E_Account <> userOctogram Or oInvoice.SupplierNo <> sPrevSupplierNo Then
+                                                            If oPayment.E_Account <> sPrevE_Account Or oInvoice.SupplierNo <> sPrevSupplierNo Then
                                                                 ' A SupplierNo supplies its last five characters, so
                                                                 ' "1234567" gives "34567". Without one, the previous
                                                                 ' number is counted up: "0" becomes "1" and "34567"
@@ -403,7 +403,7 @@ Module WriteLeverantorBetalningar
                                                         ' Swedish bank accounts and PayType "S". It is
                                                         ' written only when the account or supplier changes.
                                                         If oPayment.PayCode = "151" Or oPayment.PayCode = "203" Or oPayment.E_AccountType = BabelFiles.AccountType.SE_Bankaccount Or oPayment.PayType = "S" Then
-                                                            If oPayment.E_Account <> userOctogram Or oInvoice.SupplierNo <> sPrevSupplierNo Then
+                                                            If oPayment.E_Account <> sPrevE_Account Or oInvoice.SupplierNo <> sPrevSupplierNo Then
                                                                 sLine = WriteLevBetKontoinsetting(oBatch, oPayment, oInvoice, sTmpString)
                                                                 oFile.WriteLine(sLine)
                                                             End If
@@ -414,7 +414,7 @@ Module WriteLeverantorBetalningar
                                                         ' They too are written only on a change of account
                                                         ' or supplier.
                                                         If oPayment.PayCode = "160" Or oPayment.PayCode = "151" Or Len(Trim(oPayment.E_Account)) = 0 Then
-                                                            If oPayment.E_Account <> userOctogram Or oInvoice.SupplierNo <> sPrevSupplierNo Then
+                                                            If oPayment.E_Account <> sPrevE_Account Or oInvoice.SupplierNo <> sPrevSupplierNo Then
                                                                 sLine = WriteLevBetAdressOne(oPayment)
                                                                 oFile.WriteLine(sLine)
 
@@ -499,7 +499,7 @@ Module WriteLeverantorBetalningar
                                                     ' This is updated for every invoice, exported or
                                                     ' not, so the next invoice is compared against this
                                                     ' payment's account.
-                                                    userOctogram = oPayment.E_Account
+                                                    sPrevE_Account = oPayment.E_Account
                                                     ' Setting the flags per invoice and per payment
                                                     ' keeps these items out of the second pass.
                                                     oInvoice.Exported = True
