@@ -1,6 +1,7 @@
 ' Stand-in for Thinktecture.IdentityModel.Client (an OAuth2 client library not served here): the
-' members that 003 calls. It makes the real token request, a resource owner password grant posted
-' as a form to the token endpoint, with the client id and secret sent as Basic authentication.
+' members that BB_Special.EvdemexUpdate calls. It makes the real token request, a resource owner
+' password grant posted as a form to the token endpoint, with the client id and secret sent as
+' Basic authentication.
 Option Strict Off
 Option Explicit On
 
