@@ -44,7 +44,7 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         End Function
 
         ' Shows a form as VB6's Form.Show did: modal (1) waits until it is closed.
-        Public Sub ShowForm(ByVal Form As System.Windows.Forms.Form, Optional ByVal Modal As Integer = 0, Optional ByVal OwnerForm As Object = Nothing)
+        Public Sub ShowForm(ByVal Form As System.Windows.Forms.Form, Optional ByVal Modal As Integer = FormShowConstants.Modeless, Optional ByVal OwnerForm As Object = Nothing)
             Dim oOwner As System.Windows.Forms.IWin32Window = TryCast(OwnerForm, System.Windows.Forms.IWin32Window)
             If Modal = FormShowConstants.Modal Then
                 If oOwner Is Nothing Then
