@@ -118,7 +118,7 @@ Namespace Servers
             Do
                 Dim iByte As Integer = oStream.ReadByte()
                 If iByte < 0 Then Throw New IO.EndOfStreamException()
-                If iByte = 10 Then Return oLine.ToString().TrimEnd(ChrW(13))
+                If iByte = AscW(ControlChars.Lf) Then Return oLine.ToString().TrimEnd(ControlChars.Cr)
                 oLine.Append(ChrW(iByte))
             Loop
         End Function
