@@ -155,7 +155,7 @@ Public Class ExportTests
     Public Sub Dravobex_ReturnedPaymentOfBank47001_WritesItsInvoiceRecord()
         Dim oPayment As valdeNia.Payment = Nothing
         Dim oFiles As valdeNia.BabelFiles = OnePaymentFiles(oPayment)
-        oFiles.Item(1).BankByCode = CType(47001, valdeNia.BabelFiles.Bank)
+        oFiles.Item(1).BankByCode = valdeNia.BabelFiles.Bank.ZenmeTro
         oFiles.Item(1).Batches.Item(1).VB_ProfileInUse = False
         oPayment.StatusCode = "101"
         oPayment.E_Account = "98765432109"
