@@ -106,7 +106,7 @@ Public Class ImportTests
 
         Assert.Equal({12500.0, 30000.0}, oFile.Batches.Cast(Of valdeNia.Batch).Select(Function(b) b.MON_InvoiceAmount))
         Assert.Equal(42500.0, oFile.MON_InvoiceAmount)
-        Assert.Equal(2.0, CDbl(oFile.No_Of_Transactions))
+        Assert.Equal(2.0, oFile.No_Of_Transactions)
     End Sub
 
     ' A reconciliation file (Avprickning) of two sections, each an 11 record for its account, one
