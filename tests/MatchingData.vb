@@ -63,7 +63,7 @@ Friend Module MatchingData
         s = s & "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name, DBProfile_ID) VALUES (1, 1, '1001', 'Nordlys', 1);"
         s = s & "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn) VALUES (1, 1, 1, 1);"
         s = s & "INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account) VALUES (1, 1, 1, '" & ClientAccount & "');"
-        s = s & "INSERT INTO DB_Profile (Constring1, Constring2, UID, PWD, DBProfile_ID, Name, ProviderType, DatabaseType, Company_ID) VALUES ('Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sERP & "', '', '', '', 1, 'ERP', 0, 0, 1);"
+        s = s & "INSERT INTO DB_Profile (Constring1, Constring2, UID, PWD, DBProfile_ID, Name, ProviderType, DatabaseType, Company_ID) VALUES ('Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sERP & "', '', '', '', 1, 'ERP', " & CInt(valdeNia.DAL.ProviderType.OleDb) & ", 0, 1);"
         s = s & "INSERT INTO PatternGroup (Company_ID, PatternGroup_ID, DBProfile_ID, Name) VALUES ('1', 1, 1, 'Fakturanr');"
         s = s & "INSERT INTO Pattern (Company_ID, PatternGroup_ID, Description, Client_ID, Pattern_ID, DBProfile_ID, KID) VALUES (1, 1, '@#####@', 1, 1, 1, 'False');"
         s = s & "INSERT INTO Match_DiffAccounts (DiffAccount_ID, Company_ID, Client_ID, Name, Pattern, Type, Txt, [Function]) VALUES (9, '1', 1, 'Observasjon', '2999', '2', 'Observasjon', 'NOMATCH');"
