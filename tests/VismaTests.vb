@@ -71,8 +71,8 @@ Public Class VismaTests
         Assert.Contains("MESSAGE: 35207", sOutput) ' no client set up yet
         MatchingData.Execute(Database("PelnoVik_VBSYS"),
             "INSERT INTO bbProfileGroup VALUES (1, 'Nordlys', 20240101, 1200, 'ADMIN');" &
-            "INSERT INTO bbProfile VALUES (1, 'Telepay ut', 1, 1, 33, '" & WindowsPath("out/telepay.txt") & "', 20240101, 1200, 'ADMIN');" &
-            "INSERT INTO bbProfile VALUES (2, 'Telepay retur', 1, 0, 33, '" & WindowsPath("in") & "', 20240101, 1200, 'ADMIN');" &
+            "INSERT INTO bbProfile VALUES (1, 'Telepay ut', 1, 1, " & CInt(valdeNia.BabelFiles.FileType.Telepay2) & ", '" & WindowsPath("out/telepay.txt") & "', 20240101, 1200, 'ADMIN');" &
+            "INSERT INTO bbProfile VALUES (2, 'Telepay retur', 1, 0, " & CInt(valdeNia.BabelFiles.FileType.Telepay2) & ", '" & WindowsPath("in") & "', 20240101, 1200, 'ADMIN');" &
             "INSERT INTO bbClient VALUES (1, 1, 1, '1', 'Nordlys AS', '12345678903', 1, '', '', 20240101, 1200, 'ADMIN');")
     End Sub
 
@@ -135,7 +135,7 @@ Public Class VismaTests
         Assert.Equal("7|1|1;7|2|0", Query(Database("F0001"), "SELECT * FROM OpSupTr ORDER BY EntNo"))
         Assert.False(IO.File.Exists(sAnswer))
         Assert.Single(IO.Directory.GetFiles(IO.Path.Combine(sServer, "in", "Backup"), "*retur.txt"))
-        Assert.Equal("33|True", Query(Database("PelnoVik_VBSYS"), "SELECT FormatType, Succeeded FROM bbImportedFiles"))
+        Assert.Equal(CInt(valdeNia.BabelFiles.FileType.Telepay2) & "|True", Query(Database("PelnoVik_VBSYS"), "SELECT FormatType, Succeeded FROM bbImportedFiles"))
 
         IO.File.WriteAllLines(sAnswer, BankAnswer())
         MatchingData.Execute(Database("F0001"), "UPDATE BPmtLn SET LnSt = 2")
