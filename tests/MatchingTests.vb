@@ -50,10 +50,10 @@ Public Class MatchingTests
     ' The manual window's searches: amount (BB_Amount in hundredths), customer, invoice and two free.
     Private Const Manual As String = "SELECT O.ClientNo AS BBRET_ClientNo, O.CustomerNo AS BBRET_CustomerNo, O.InvoiceNo AS BBRET_InvoiceNo, O.Amount AS BBRET_Amount, O.Currency AS BBRET_Currency, O.MatchID AS BBRET_MatchID, C.Name AS BBRET_Name FROM OpenItem O, Customer C WHERE O.CustomerNo = C.CustomerNo AND "
 
-    ' Payments from a bank file to the client's account: on an invoice number, from customer 502's
-    ' account, and two the ERP can't tell (Per Olsen pays customer 503's 300,00).
     Private Shared sArchive As String
 
+    ' Payments from a bank file to the client's account: on an invoice number, from customer 502's
+    ' account, and two the ERP can't tell (Per Olsen pays customer 503's 300,00).
     Private Shared Function ImportAndMatch() As PelnoVik.frmStart
         MatchingData.Folder = IO.Path.Combine(IO.Path.GetTempPath(), "match" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(MatchingData.Folder)
