@@ -13,7 +13,8 @@ Public Class MatchingTests
     End Sub
 
     ' ERP open items: invoice 10001 of customer 501 (1 250,00), invoice 20002 of customer 502, whose
-    ' bank account is 98765432103 (800,00), and two items of customer 503 (300,00 and 450,00).
+    ' bank account is 98765432103 (800,00), two items of customer 503 (300,00 and 450,00), and
+    ' invoice 40004 of customer 501 in SEK (99,00).
     Private Const ERPItems As String = "INSERT INTO Customer VALUES ('501', 'Kari Nordmann', '', '0150', '12345678903'); " &
         "INSERT INTO Customer VALUES ('502', 'Ola Hansen', '', '5003', '98765432103'); " &
         "INSERT INTO Customer VALUES ('503', 'Per Olsen', '', '7010', '11112222333'); " &
