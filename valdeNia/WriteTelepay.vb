@@ -538,7 +538,7 @@ Module WriteTelepay
                                                             ' For bank code 47001, an invoice with neither
                                                             ' freetext nor Unique_Id ends this payment's invoice
                                                             ' loop without a record.
-                                                            If Val(CStr(oBabel.BankByCode)) = 47001 Then
+                                                            If oBabel.BankByCode = BabelFiles.Bank.ZenmeTro Then
                                                                 'On TBIO there aren't 02-records, only 00-records   AH2TBIOkkmmdd   (dd=kreditdag)
                                                                 If oInvoice.Freetexts.Count > 0 Or oInvoice.Unique_Id <> "" Then
                                                                     If bFileFromBank Then

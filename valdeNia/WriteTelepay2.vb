@@ -849,7 +849,7 @@ Module WriteTelepay2
                                                             ' payment.
                                                             If Val(oPayment.StatusCode) > 99 Then
 
-                                                                If Val(oBabelFile.BankByCode) = 47001 Then
+                                                                If oBabelFile.BankByCode = BabelFiles.Bank.ZenmeTro Then
                                                                     ' Valvoro Norge
                                                                     If oInvoice.Freetexts.Count > 0 Or oInvoice.Unique_Id <> "" Then
                                                                         If bFileFromBank Then

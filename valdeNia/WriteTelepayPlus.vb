@@ -756,7 +756,7 @@ Module WriteTelepayPlus
                                                             ' text nor Unique_Id leaves the invoice loop for
                                                             ' this payment, so none of its remaining invoices
                                                             ' are written.
-                                                            If Val(oBabelFile.BankByCode) = 47001 Then
+                                                            If oBabelFile.BankByCode = BabelFiles.Bank.ZenmeTro Then
                                                                 If oInvoice.Freetexts.Count > 0 Or oInvoice.Unique_Id <> vbNullString Then
                                                                     If bFileFromBank Then
                                                                         oPayment.StatusCode = "02"
