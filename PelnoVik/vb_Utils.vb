@@ -25,7 +25,7 @@ Partial Module vb_Utils
     ''' Windows path length limit, used to size path buffers.
     ''' </summary>
     Public Const MAX_PATH As Short = 260
-    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByVal ByValnBufferLength As Integer) As Integer
+    Public Declare Function GetLongPathName Lib "kernel32" Alias "GetLongPathNameA" (ByVal lpShortPath As String, ByVal lpLongPath As String, ByVal nBufferLength As Integer) As Integer
     '--- Selects a directory
     ' For the BrowseForFolder function:
     Public Const WM_USER As Integer = 1024
