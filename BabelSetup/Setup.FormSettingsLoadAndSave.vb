@@ -78,7 +78,7 @@ Partial Module Setup
             frmSecureEnvelope.chkGZIP.CheckState = System.Windows.Forms.CheckState.Checked
         End If
         frmSecureEnvelope.txtSenderID.Text = oFilesetup.secUserID
-        frmSecureEnvelope.PassFilesetupTofrmSecurity(oFilesetup)
+        frmSecureEnvelope.PassFilesetupTofrmSecureEnvelope(oFilesetup)
         frmSecureEnvelope.txtfilenamePublicKey.Text = oFilesetup.secFileNamePublicKey
         ' vil vise passordet (???)
         frmSecureEnvelope.txtPassword.Text = BBDecrypt(oFilesetup.secPassword, 8197, False)

@@ -8,7 +8,7 @@ Friend Class frmSecureEnvelope
 	Inherits System.Windows.Forms.Form
 	Private oFilesetup As valdeNia.FileSetup
 
-	Public Sub PassFilesetupTofrmSecurity(ByVal oFS As valdeNia.FileSetup)
+	Public Sub PassFilesetupTofrmSecureEnvelope(ByVal oFS As valdeNia.FileSetup)
 		oFilesetup = oFS
 	End Sub
 	Private Sub frmSecureEnvelope_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
