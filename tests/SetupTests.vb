@@ -461,6 +461,7 @@ Public Class SetupTests
         Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oProfile.FileSetups(3).Status)
     End Sub
 
+    <Fact>
     Public Sub AutoBookRuleRemoved_AnotherClientsRuleOfTheSameNumberStays()
         NewDatabase("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');" &
                     "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 2, '1002', 'Birk');" &
