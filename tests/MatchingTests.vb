@@ -13,7 +13,8 @@ Public Class MatchingTests
     End Sub
 
     ' ERP open items: invoice 10001 of customer 501 (1 250,00), invoice 20002 of customer 502, whose
-    ' bank account is 98765432103 (800,00), and two items of customer 503 (300,00 and 450,00).
+    ' bank account is 98765432103 (800,00), two items of customer 503 (300,00 and 450,00), and
+    ' invoice 40004 of customer 501 in SEK (99,00).
     Private Const ERPItems As String = "INSERT INTO Customer VALUES ('501', 'Kari Nordmann', '', '0150', '12345678903'); " &
         "INSERT INTO Customer VALUES ('502', 'Ola Hansen', '', '5003', '98765432103'); " &
         "INSERT INTO Customer VALUES ('503', 'Per Olsen', '', '7010', '11112222333'); " &
@@ -50,10 +51,10 @@ Public Class MatchingTests
     ' The manual window's searches: amount (BB_Amount in hundredths), customer, invoice and two free.
     Private Const Manual As String = "SELECT O.ClientNo AS BBRET_ClientNo, O.CustomerNo AS BBRET_CustomerNo, O.InvoiceNo AS BBRET_InvoiceNo, O.Amount AS BBRET_Amount, O.Currency AS BBRET_Currency, O.MatchID AS BBRET_MatchID, C.Name AS BBRET_Name FROM OpenItem O, Customer C WHERE O.CustomerNo = C.CustomerNo AND "
 
-    ' Payments from a bank file to the client's account: on an invoice number, from customer 502's
-    ' account, and two the ERP can't tell (Per Olsen pays customer 503's 300,00).
     Private Shared sArchive As String
 
+    ' Payments from a bank file to the client's account: on an invoice number, from customer 502's
+    ' account, and two the ERP can't tell (Per Olsen pays customer 503's 300,00).
     Private Shared Function ImportAndMatch() As PelnoVik.frmStart
         MatchingData.Folder = IO.Path.Combine(IO.Path.GetTempPath(), "match" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(MatchingData.Folder)
