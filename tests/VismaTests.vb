@@ -135,7 +135,7 @@ Public Class VismaTests
         Assert.Equal("7|1|1;7|2|0", Query(Database("F0001"), "SELECT * FROM OpSupTr ORDER BY EntNo"))
         Assert.False(IO.File.Exists(sAnswer))
         Assert.Single(IO.Directory.GetFiles(IO.Path.Combine(sServer, "in", "Backup"), "*retur.txt"))
-        Assert.Equal(CInt(valdeNia.BabelFiles.FileType.Telepay2) & "|True", Query(Database("PelnoVik_VBSYS"), "SELECT FormatType, Succeeded FROM bbImportedFiles"))
+        Assert.Equal("33|True", Query(Database("PelnoVik_VBSYS"), "SELECT FormatType, Succeeded FROM bbImportedFiles"))
 
         IO.File.WriteAllLines(sAnswer, BankAnswer())
         MatchingData.Execute(Database("F0001"), "UPDATE BPmtLn SET LnSt = 2")
