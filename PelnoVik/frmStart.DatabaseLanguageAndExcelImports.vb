@@ -250,7 +250,7 @@ Partial Friend Class frmStart
         iAnswer = Math.Truncate(dYear / dDay * dMonth * 3.14)
 
         ' CDbl throws InvalidCastException on non-numeric input.
-        If Math.Truncate(CDbl(neste) - iAnswer) < 2 Then
+        If Math.Abs(Math.Truncate(CDbl(neste) - iAnswer)) < 2 Then
             If Start.CreateSQLServerDatabase Then
                 MsgBox("Ny database ble vellykket opprettet!", MsgBoxStyle.Information + MsgBoxStyle.OkOnly)
             End If

@@ -202,4 +202,24 @@ Public Class MenuTests
         Assert.Equal({"PelnoVik2.db"}, IO.Directory.GetFiles(sServer).Select(Function(s) IO.Path.GetFileName(s)))
     End Sub
 
+    ' Create SQL Server database (File menu) as its handler runs it: a code typed far below the
+    ' day's code (0) is refused, so the database's name is never asked for.
+    <Fact>
+    Public Sub CreateSQLServerDatabaseMenu_RefusesACodeFarBelowTheDaysCode()
+        Dim iAsked As Integer = 0
+        ' VB's input box (a plain form under Mono): counted, the answer typed, and OK.
+        Dim Answer = Function(sText As String) Function(f As Form) As Boolean
+                                                   If f.GetType IsNot GetType(Form) Then Return False
+                                                   iAsked = iAsked + 1
+                                                   UiScript.All(Of TextBox)(f).Single().Text = sText
+                                                   f.BeginInvoke(New Action(AddressOf UiScript.All(Of Button)(f).Single(Function(b) b.Text = "OK").PerformClick))
+                                                   Return True
+                                               End Function
+
+        ' The code, then (if the code were taken) no name, which ends the job.
+        UiScript.Run(Sub() MatchingData.Member(PelnoVik.frmStart.Instance, "CreateSQLServerDB_Click", Nothing, Nothing), Answer("0"), Answer(""))
+
+        Assert.Equal(1, iAsked)
+    End Sub
+
 End Class
