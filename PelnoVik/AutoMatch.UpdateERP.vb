@@ -119,7 +119,8 @@ Partial Module AutoMatch
                                 End If
                                 If nUpdated = 0 Then
                                     ' no updates done to RK_Bankkonto, try insert
-                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES(" & sInvoiceNo & ", '" & oPayment.E_Account & "', TO_DATE('" & oPayment.DATE_Value & "', 'YYYYMMDD'), 1)"
+                                    ' Each value goes in quoted, its quotes doubled, so no text of it can change the statement
+                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES('" & Replace(sInvoiceNo, "'", "''") & "', '" & Replace(oPayment.E_Account, "'", "''") & "', TO_DATE('" & Replace(oPayment.DATE_Value, "'", "''") & "', 'YYYYMMDD'), 1)"
                                     oMyERPDal.SQL = sTmp
                                     If oMyERPDal.ExecuteNonQuery Then
                                     Else
@@ -150,7 +151,8 @@ Partial Module AutoMatch
                                 End If
                                 If nUpdated = 0 Then
                                     ' no updates done to NF_Bankkonto, try insert
-                                    sTmp = "INSERT INTO NF_bankkonto (NF_ps_id, NF_konto, NF_sistbrukt, NF_antbrukt) VALUES(" & sInvoiceNo & ", '" & oPayment.E_Account & "', TO_DATE('" & oPayment.DATE_Value & "', 'YYYYMMDD'), 1)"
+                                    ' Each value goes in quoted, its quotes doubled, so no text of it can change the statement
+                                    sTmp = "INSERT INTO NF_bankkonto (NF_ps_id, NF_konto, NF_sistbrukt, NF_antbrukt) VALUES('" & Replace(sInvoiceNo, "'", "''") & "', '" & Replace(oPayment.E_Account, "'", "''") & "', TO_DATE('" & Replace(oPayment.DATE_Value, "'", "''") & "', 'YYYYMMDD'), 1)"
                                     oMyERPDal.SQL = sTmp
                                     If oMyERPDal.ExecuteNonQuery Then
                                     Else
@@ -181,7 +183,8 @@ Partial Module AutoMatch
                                 End If
                                 If nUpdated = 0 Then
                                     ' no updates done to RK_Bankkonto, try insert
-                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES(" & sInvoiceNo & ", '" & BBEncrypt(oPayment.E_Account, 95) & "', TO_DATE('" & oPayment.DATE_Value & "', 'YYYYMMDD'), 1)"
+                                    ' Each value goes in quoted, its quotes doubled, so no text of it can change the statement
+                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES('" & Replace(sInvoiceNo, "'", "''") & "', '" & Replace(BBEncrypt(oPayment.E_Account, 95), "'", "''") & "', TO_DATE('" & Replace(oPayment.DATE_Value, "'", "''") & "', 'YYYYMMDD'), 1)"
                                     oMyERPDal.SQL = sTmp
                                     If oMyERPDal.ExecuteNonQuery Then
                                     Else
