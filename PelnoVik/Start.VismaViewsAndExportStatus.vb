@@ -6,9 +6,9 @@ Partial Module Start
 #Region "Visma Payment"
     ''' <summary>
     ''' Returns the database name for a company number, and only when that database exists on the
-    ''' server.
+    ''' server, unless bMustExist is False.
     ''' </summary>
-    Private Function Visma_FindDatabaseName(ByVal sFrmNo As String) As String
+    Private Function Visma_FindDatabaseName(ByVal sFrmNo As String, Optional ByVal bMustExist As Boolean = True) As String
         Dim sSQL As String
         Dim sFolder As String
         Dim sBBDatabase As String
@@ -31,14 +31,14 @@ Partial Module Start
         Else
             sName = "F" & sFrmNo
         End If
-        ' The name is matched against the server's database list. A missing database raises 35300,
-        ' and a failed query throws.
+        ' The name is matched against the server's database list. A missing database raises 35300
+        ' when bMustExist is set, and a failed query throws.
         sSQL = "SELECT name FROM master.sys.databases WHERE name = N'" & Visma_SqlText(sName) & "'"
         oMyDal.SQL = sSQL
         If oMyDal.Reader_Execute Then
             If oMyDal.Reader_HasRows Then
                 ' OK
-            Else
+            ElseIf bMustExist Then
                 Err.Raise(35300, "Visma_FindDatabaseName", LRS(35300, sName))
             End If
         Else
@@ -174,8 +174,8 @@ Partial Module Start
 
                         lFrmNo = CLng(oMyDal.Reader_GetString("FrmNo"))
 
-                        ' Find dbAlias
-                        sFrmSelDB = Visma_FindDatabaseName(lFrmNo.ToString)
+                        ' Find dbAlias; a company without a database is told of below and passed over
+                        sFrmSelDB = Visma_FindDatabaseName(lFrmNo.ToString, False)
 
                         sSQL = "SELECT name FROM master.sys.databases WHERE name = N'" & sFrmSelDB & "'"
                         oMyDal2.SQL = sSQL

@@ -228,4 +228,19 @@ Public Class VismaTests
         Assert.Equal({0.0, 10000.0}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.MON_TransferredAmount))
     End Sub
 
+    ' Company views (Visma_CheckIfBBViewsExists): a second company in the system database, 2, has
+    ' no database on the server (no F0002). It is passed over, and /U goes on to offer company 1's
+    ' open lines.
+    <Fact>
+    Public Sub ExportRun_PassesOverACompanyWithoutADatabase()
+        NewServer()
+        NewSetup()
+        MatchingData.Execute(Database("VBSYS"), "INSERT INTO Frm VALUES (2, 'Sør AS');")
+
+        Dim sOutput As String = Start("/U")
+
+        Assert.DoesNotContain("Visma_CheckIfBBViewsExists", sOutput)
+        Assert.Matches("GRID: Payment \|  \| True \| 1 \| 12345678903 \| [^|]* \| Ola Hansen ", sOutput)
+    End Sub
+
 End Class
