@@ -541,13 +541,20 @@ Partial Module Start
                                                 bOneOrMoreErrors = True
                                             End If
                                         Next oInvoice
-                                        If Not bOneOrMoreErrors Then
-                                            ' change code to 99 for treated payments in this check
-                                            oPayment.Visma_StatusCode = "99"
-                                        End If
                                     End If
                                 Next oPayment
                             Next oBatch
+                            ' Only when no payment of the group has errors are they all changed
+                            If Not bOneOrMoreErrors Then
+                                For Each oBatch In oVismaBabel.Batches
+                                    For Each oPayment In oBatch.Payments
+                                        If oPayment.ExtraD1 = sIDCode Then
+                                            ' change code to 99 for treated payments in this check
+                                            oPayment.Visma_StatusCode = "99"
+                                        End If
+                                    Next oPayment
+                                Next oBatch
+                            End If
                         End If
                     Else
                         ' gone through this vismababel file. Next VismaBabel object

@@ -243,4 +243,24 @@ Public Class VismaTests
         Assert.Matches("GRID: Payment \|  \| True \| 1 \| 12345678903 \| [^|]* \| Ola Hansen ", sOutput)
     End Sub
 
+    ' The approved payments that make up one check in Visma (the same ExtraD1), every invoice of
+    ' them finished there (status 98), get status 99 only when no invoice of the check has errors:
+    ' check A, whose second payment has an invoice with an error, leaves both its payments without
+    ' a status; check B, without errors, gets 99 on both.
+    <Fact>
+    Public Sub ApprovedChecks_GetStatus99_OnlyWhenNoPaymentOfTheCheckHasErrors()
+        Dim oFiles As valdeNia.BabelFiles = MatchingData.NewFiles(New valdeNia.Profile)
+        Dim oBatch As valdeNia.Batch = oFiles(1).Batches(1)
+        For Each sCheck As String In {"A", "A", "B", "B"}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.ExtraD1 = sCheck
+            oPayment.Invoices.Add().Visma_StatusCode = "98"
+        Next
+        oBatch.Payments(2).Invoices(1).ErrorObjects.Add()
+
+        GetType(PelnoVik.Start).GetMethod("Visma_CheckIfAllPaymentlinesAreUnselected", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {oFiles})
+
+        Assert.Equal({Nothing, Nothing, "99", "99"}, oBatch.Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.Visma_StatusCode))
+    End Sub
+
 End Class
