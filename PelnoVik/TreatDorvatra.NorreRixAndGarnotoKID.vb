@@ -645,9 +645,9 @@ Partial Module TreatDorvatra
                                                             MsgBox("Ingen treff på spørringen!")
                                                         End If
                                                     End If
-                                                    ' Every row is counted, including "INGEN TREFF"
-                                                    ' rows.
-                                                    lNoOfRecords = lNoOfRecords + 1
+                                                    ' Only hits are counted, not the "INGEN TREFF"
+                                                    ' row.
+                                                    If sName <> "INGEN TREFF" Then lNoOfRecords = lNoOfRecords + 1
                                                 Loop
 
                                                 ' Exactly one row is required. With two or more

@@ -517,4 +517,25 @@ Public Class RunTests
                      IO.File.ReadAllLines(oOut.FileNameOut1).Skip(3).Select(Function(l) String.Join("|", l.Split(vbTab(0)).Skip(3).Take(7))))
     End Sub
 
+    ' Garnoto's KID conversion (KID_CONVERT, a query of the ERP query setup) looks up an OCR
+    ' payment's KID in K90's table; the stand-in app server gives case 0, for which the table holds
+    ' only K90's no-hit row ("Ingen treff"). No customer is found, so the invoice keeps its KID.
+    <Fact>
+    Public Sub GarnotoKidConversionKeepsTheKidWhenK90AnswersNoHit()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup("INSERT INTO Customer (CustomerNo, Name) VALUES ('0', 'Ingen treff');",
+            MatchingData.Query(1, "5", 1, "", "KID", "SELECT Name AS BBRET_Name, CustomerNo AS BBRET_MatchID FROM Customer WHERE CustomerNo = 'BB_MyText'") &
+            "UPDATE ERPQuery SET SpecialMatch = 'KID_CONVERT' WHERE ERPQuery_ID = 1;")
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.VB_Profile = oProfile
+        oPayment.PayCode = "510"
+        Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+        oInvoice.Unique_Id = "1004711000010010"
+        oInvoice.MATCH_ID = "1004711000010010"
+
+        Assert.True(PelnoVik.TreatDorvatra.PrepareKIDConversionGARNOTONew(oFiles))
+
+        Assert.Equal("1004711000010010|1004711000010010", oInvoice.Unique_Id & "|" & oInvoice.MATCH_ID)
+    End Sub
+
 End Class
