@@ -49,6 +49,7 @@ Partial Module TreatDorvatra
         Dim sAccountNo As String
         Dim lArrayCounter As Long
         Dim sTekst As String
+        Dim aUsedClients As New System.Collections.Generic.Dictionary(Of String, String)
 
 
         Try
@@ -154,6 +155,7 @@ Partial Module TreatDorvatra
                                                     ' example "GL" and 41 give "GL42".
                                                     sVoucherNo = sVoucherPrefix & (nNextTempNumber + 1).ToString
                                                 End If
+                                                aUsedClients(oClient.ClientNo) = sVoucherNo
 
 
                                                 ' find index in array
@@ -286,6 +288,7 @@ Partial Module TreatDorvatra
                                                             bNumericFound = FindNumericPartOfString(oClient.VoucherNo.Trim, nNextTempNumber, sVoucherPrefix)
                                                             sVoucherNo = sVoucherPrefix & (nNextTempNumber + 1).ToString
                                                         End If
+                                                        aUsedClients(oClient.ClientNo) = sVoucherNo
                                                     End If
 
                                                     If Not EmptyString(oClient.Division) Then
@@ -418,11 +421,14 @@ Partial Module TreatDorvatra
                 End If
             Else
 
-                ' increase voucherno
+                ' increase voucherno, for each client that took a number in this run, in every
+                ' file setup that holds it; the other clients keep theirs
                 For Each oProfileFilesetup In oBabelFile.VB_Profile.FileSetups
                     For Each oClient In oProfileFilesetup.Clients
-                        oClient.VoucherNo = sVoucherNo
-                        oClient.Status = valdeNia.Profile.CollectionStatus.Changed
+                        If aUsedClients.ContainsKey(oClient.ClientNo) Then
+                            oClient.VoucherNo = aUsedClients(oClient.ClientNo)
+                            oClient.Status = valdeNia.Profile.CollectionStatus.Changed
+                        End If
                     Next oClient
 
                     ' ChangeUnder on the file setups and profile marks the changed clients

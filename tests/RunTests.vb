@@ -538,4 +538,32 @@ Public Class RunTests
         Assert.Equal("1004711000010010|1004711000010010", oInvoice.Unique_Id & "|" & oInvoice.MATCH_ID)
     End Sub
 
+    ' Treatments of the return profile that take voucher numbers or merge the bank's detail files.
+
+    ' The GL treatment NORLALIX_AGRESSO on the return profile's OCR file, whose batch is on the
+    ' account of client 1001 (voucher number 100, in the return pair); the send pair holds another
+    ' client, 2002 (voucher number 500), with an account that the file does not touch. Only 1001
+    ' takes a new number, in each setup that holds it; 2002 keeps its own.
+    <Fact>
+    Public Sub NorlalixAgressoGLFileStoresTheNewVoucherNumberOnlyOnTheClientThatTookIt()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        MatchingData.Execute(IO.Path.Combine(sFolder, "Profile.mdb"), "INSERT INTO Match_DiffAccounts (Company_ID, Client_ID, Pattern, [Function]) VALUES ('1', 3, '1599', 'NOMATCH')")
+        oProfile.BackupPath = sFolder
+        For i As Integer = 1 To 4
+            Dim oClient As valdeNia.Client = oProfile.FileSetups(i).Clients(1)
+            If i <= 2 Then
+                oClient.ClientNo = "2002"
+                oClient.VoucherNo = "500"
+                oClient.Accounts(1).Account = "99998888777"
+            Else
+                oClient.VoucherNo = "100"
+            End If
+        Next
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(3))
+
+        Assert.True(PelnoVik.TreatDorvatra.TreatNORLALIX_Agresso_GLFile(oFiles, sFolder & "\gl.txt", 4, oProfile.FileSetups(4)))
+
+        Assert.Equal({"2002|500", "2002|500", "1001|101", "1001|101"}, oProfile.FileSetups.Cast(Of valdeNia.FileSetup).Select(Function(f) f.Clients(1).ClientNo & "|" & f.Clients(1).VoucherNo))
+    End Sub
+
 End Class
