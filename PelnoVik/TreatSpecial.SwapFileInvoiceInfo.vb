@@ -550,6 +550,9 @@ Partial Module TreatSpecial
                     If Math.Abs(StringToDate(oBabelFile.Batches.Item(1).Payments.Item(1).DATE_Payment).ToOADate - StringToDate(oOrigPayment.DATE_Payment).ToOADate) < 10 Then
                         bContinue = False
                         Exit Do
+                    Else
+                        ' Dates too far apart: this file is not the one, as when the amount differs
+                        bContinue = True
                     End If
                 Else
                     ' Problem if we don't have paymentdate in order ????

@@ -566,4 +566,28 @@ Public Class RunTests
         Assert.Equal({"2002|500", "2002|500", "1001|101", "1001|101"}, oProfile.FileSetups.Cast(Of valdeNia.FileSetup).Select(Function(f) f.Clients(1).ClientNo & "|" & f.Clients(1).VoucherNo))
     End Sub
 
+    ' The RTV swap of the return profile (EVDAREL): the only bank detail file has the payment's
+    ' amount, 125,00, but is dated 20.05.2024, twelve days before the payment. It is not the
+    ' payment's file: nothing is merged into the payment and the swap reports no file found.
+    <Fact>
+    Public Sub EvdarelRtvFileTenOrMoreDaysFromThePaymentIsNotMerged()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "rtv" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, {"0 20240520".PadRight(80),
+                                      ("10301      200524   " & "OSLO KOMMUNE".PadRight(40)).PadRight(80),
+                                      ("2        01017012345" & "OLA HANSEN".PadRight(30) & "000012500").PadRight(80),
+                                      "3000001" & "0000012500".PadRight(73),
+                                      ("9" & Space(19) & "0000004").PadRight(80)})
+        Dim aFiles(0, 0) As String
+        aFiles(0, 0) = sFile
+        Dim oPayment As New valdeNia.Payment
+        oPayment.DATE_Payment = "20240601"
+        oPayment.MON_InvoiceAmount = 12500
+        oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+        Dim t As Integer
+
+        Assert.False(PelnoVik.TreatSpecial.EvdarelChangeInvoiceInfo(aFiles, oPayment, t, False))
+
+        Assert.Equal(1, oPayment.Invoices.Count)
+    End Sub
+
 End Class
