@@ -213,7 +213,7 @@ Partial Module Start
                                     'UPGRADE_WARNING: Couldn't resolve default property of object oInvoice.Exported. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                                     oInvoice.Exported = True
                                 ElseIf Val(oInvoice.StatusCode) > 2 Then
-                                    ' not 00 or 01, but a valid status code., 02 and higher
+                                    ' not 00, 01 or 02 (a settlement return), but a valid status code, 03 and higher
                                     'UPGRADE_WARNING: Couldn't resolve default property of object oPayment.ToSpecialReport. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                                     oPayment.ToSpecialReport = True
                                     ' Update BPmtLn for Visma with error-status
