@@ -517,4 +517,77 @@ Public Class RunTests
                      IO.File.ReadAllLines(oOut.FileNameOut1).Skip(3).Select(Function(l) String.Join("|", l.Split(vbTab(0)).Skip(3).Take(7))))
     End Sub
 
+    ' Garnoto's KID conversion (KID_CONVERT, a query of the ERP query setup) looks up an OCR
+    ' payment's KID in K90's table; the stand-in app server gives case 0, for which the table holds
+    ' only K90's no-hit row ("Ingen treff"). No customer is found, so the invoice keeps its KID.
+    <Fact>
+    Public Sub GarnotoKidConversionKeepsTheKidWhenK90AnswersNoHit()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup("INSERT INTO Customer (CustomerNo, Name) VALUES ('0', 'Ingen treff');",
+            MatchingData.Query(1, "5", 1, "", "KID", "SELECT Name AS BBRET_Name, CustomerNo AS BBRET_MatchID FROM Customer WHERE CustomerNo = 'BB_MyText'") &
+            "UPDATE ERPQuery SET SpecialMatch = 'KID_CONVERT' WHERE ERPQuery_ID = 1;")
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.VB_Profile = oProfile
+        oPayment.PayCode = "510"
+        Dim oInvoice As valdeNia.Invoice = oPayment.Invoices.Add()
+        oInvoice.Unique_Id = "1004711000010010"
+        oInvoice.MATCH_ID = "1004711000010010"
+
+        Assert.True(PelnoVik.TreatDorvatra.PrepareKIDConversionGARNOTONew(oFiles))
+
+        Assert.Equal("1004711000010010|1004711000010010", oInvoice.Unique_Id & "|" & oInvoice.MATCH_ID)
+    End Sub
+
+    ' Treatments of the return profile that take voucher numbers or merge the bank's detail files.
+
+    ' The GL treatment NORLALIX_AGRESSO on the return profile's OCR file, whose batch is on the
+    ' account of client 1001 (voucher number 100, in the return pair); the send pair holds another
+    ' client, 2002 (voucher number 500), with an account that the file does not touch. Only 1001
+    ' takes a new number, in each setup that holds it; 2002 keeps its own.
+    <Fact>
+    Public Sub NorlalixAgressoGLFileStoresTheNewVoucherNumberOnlyOnTheClientThatTookIt()
+        Dim oProfile As valdeNia.Profile = NewProfile(NewTelepayFile(), NewOcrFile())
+        MatchingData.Execute(IO.Path.Combine(sFolder, "Profile.mdb"), "INSERT INTO Match_DiffAccounts (Company_ID, Client_ID, Pattern, [Function]) VALUES ('1', 3, '1599', 'NOMATCH')")
+        oProfile.BackupPath = sFolder
+        For i As Integer = 1 To 4
+            Dim oClient As valdeNia.Client = oProfile.FileSetups(i).Clients(1)
+            If i <= 2 Then
+                oClient.ClientNo = "2002"
+                oClient.VoucherNo = "500"
+                oClient.Accounts(1).Account = "99998888777"
+            Else
+                oClient.VoucherNo = "100"
+            End If
+        Next
+        Dim oFiles As valdeNia.BabelFiles = ImportAsTheRunDoes(oProfile, oProfile.FileSetups(3))
+
+        Assert.True(PelnoVik.TreatDorvatra.TreatNORLALIX_Agresso_GLFile(oFiles, sFolder & "\gl.txt", 4, oProfile.FileSetups(4)))
+
+        Assert.Equal({"2002|500", "2002|500", "1001|101", "1001|101"}, oProfile.FileSetups.Cast(Of valdeNia.FileSetup).Select(Function(f) f.Clients(1).ClientNo & "|" & f.Clients(1).VoucherNo))
+    End Sub
+
+    ' The RTV swap of the return profile (EVDAREL): the only bank detail file has the payment's
+    ' amount, 125,00, but is dated 20.05.2024, twelve days before the payment. It is not the
+    ' payment's file: nothing is merged into the payment and the swap reports no file found.
+    <Fact>
+    Public Sub EvdarelRtvFileTenOrMoreDaysFromThePaymentIsNotMerged()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "rtv" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, {"0 20240520".PadRight(80),
+                                      ("10301      200524   " & "OSLO KOMMUNE".PadRight(40)).PadRight(80),
+                                      ("2        01017012345" & "OLA HANSEN".PadRight(30) & "000012500").PadRight(80),
+                                      "3000001" & "0000012500".PadRight(73),
+                                      ("9" & Space(19) & "0000004").PadRight(80)})
+        Dim aFiles(0, 0) As String
+        aFiles(0, 0) = sFile
+        Dim oPayment As New valdeNia.Payment
+        oPayment.DATE_Payment = "20240601"
+        oPayment.MON_InvoiceAmount = 12500
+        oPayment.Invoices.Add().MON_InvoiceAmount = 12500
+        Dim t As Integer
+
+        Assert.False(PelnoVik.TreatSpecial.EvdarelChangeInvoiceInfo(aFiles, oPayment, t, False))
+
+        Assert.Equal(1, oPayment.Invoices.Count)
+    End Sub
+
 End Class
