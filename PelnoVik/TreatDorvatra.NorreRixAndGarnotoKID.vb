@@ -640,14 +640,13 @@ Partial Module TreatDorvatra
                                                             ' to kundenr
                                                             sNewKID = ""
                                                         End If
+                                                        ' Only hits are counted, not the "INGEN TREFF" row.
+                                                        lNoOfRecords = lNoOfRecords + 1
                                                     Else
                                                         If bDEBUG Then
                                                             MsgBox("Ingen treff på spørringen!")
                                                         End If
                                                     End If
-                                                    ' Only hits are counted, not the "INGEN TREFF"
-                                                    ' row.
-                                                    If sName <> "INGEN TREFF" Then lNoOfRecords = lNoOfRecords + 1
                                                 Loop
 
                                                 ' Exactly one row is required. With two or more
