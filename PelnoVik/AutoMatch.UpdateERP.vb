@@ -120,7 +120,7 @@ Partial Module AutoMatch
                                 If nUpdated = 0 Then
                                     ' no updates done to RK_Bankkonto, try insert
                                     ' Each value goes in quoted, its quotes doubled, so no text of it can change the statement
-                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES('" & Replace(sInvoiceNo, "'", "''") & "', '" & Replace(oPayment.E_Account, "'", "''") & "', TO_DATE('" & Replace(oPayment.DATE_Value, "'", "''") & "', 'YYYYMMDD'), 1)"
+                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES('" & DoubleSqlQuotes(sInvoiceNo) & "', '" & DoubleSqlQuotes(oPayment.E_Account) & "', TO_DATE('" & DoubleSqlQuotes(oPayment.DATE_Value) & "', 'YYYYMMDD'), 1)"
                                     oMyERPDal.SQL = sTmp
                                     If oMyERPDal.ExecuteNonQuery Then
                                     Else
@@ -152,7 +152,7 @@ Partial Module AutoMatch
                                 If nUpdated = 0 Then
                                     ' no updates done to NF_Bankkonto, try insert
                                     ' Each value goes in quoted, its quotes doubled, so no text of it can change the statement
-                                    sTmp = "INSERT INTO NF_bankkonto (NF_ps_id, NF_konto, NF_sistbrukt, NF_antbrukt) VALUES('" & Replace(sInvoiceNo, "'", "''") & "', '" & Replace(oPayment.E_Account, "'", "''") & "', TO_DATE('" & Replace(oPayment.DATE_Value, "'", "''") & "', 'YYYYMMDD'), 1)"
+                                    sTmp = "INSERT INTO NF_bankkonto (NF_ps_id, NF_konto, NF_sistbrukt, NF_antbrukt) VALUES('" & DoubleSqlQuotes(sInvoiceNo) & "', '" & DoubleSqlQuotes(oPayment.E_Account) & "', TO_DATE('" & DoubleSqlQuotes(oPayment.DATE_Value) & "', 'YYYYMMDD'), 1)"
                                     oMyERPDal.SQL = sTmp
                                     If oMyERPDal.ExecuteNonQuery Then
                                     Else
@@ -184,7 +184,7 @@ Partial Module AutoMatch
                                 If nUpdated = 0 Then
                                     ' no updates done to RK_Bankkonto, try insert
                                     ' Each value goes in quoted, its quotes doubled, so no text of it can change the statement
-                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES('" & Replace(sInvoiceNo, "'", "''") & "', '" & Replace(BBEncrypt(oPayment.E_Account, 95), "'", "''") & "', TO_DATE('" & Replace(oPayment.DATE_Value, "'", "''") & "', 'YYYYMMDD'), 1)"
+                                    sTmp = "INSERT INTO rk_bankgiro (bg_ps_id, bg_konto, bg_sistbrukt, bg_antbrukt) VALUES('" & DoubleSqlQuotes(sInvoiceNo) & "', '" & DoubleSqlQuotes(BBEncrypt(oPayment.E_Account, 95)) & "', TO_DATE('" & DoubleSqlQuotes(oPayment.DATE_Value) & "', 'YYYYMMDD'), 1)"
                                     oMyERPDal.SQL = sTmp
                                     If oMyERPDal.ExecuteNonQuery Then
                                     Else
