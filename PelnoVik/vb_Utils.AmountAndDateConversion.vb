@@ -41,7 +41,7 @@ Partial Module vb_Utils
         bError = False
         'End new code
 
-        If Trim(sAmount) = "" Then
+        If EmptyString(sAmount) Then
 
             ConvertToAmountNet = "0"
 
