@@ -13,7 +13,7 @@ Friend Module ReportData
         Environment.SetEnvironmentVariable("BabelBase", IO.Path.Combine(IO.Path.GetTempPath(), "Profile" & Guid.NewGuid.ToString("N") & ".mdb"))
         Execute(IO.File.ReadAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Profile.sql")) &
                     "INSERT INTO Company (Company_ID, Name) VALUES (1, 'Nordlys');" &
-                    "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Format_ID, EnumID, Bank_ID, ShortName) VALUES (1, 1, " & CInt(valdeNia.BabelFiles.FileType.Telepay) & ", " & CInt(valdeNia.BabelFiles.FileType.Telepay) & ", 0, 'Telepay');" &
+                    "INSERT INTO FileSetup (Company_ID, FileSetup_ID, Format_ID, EnumID, Bank_ID, ShortName) VALUES (1, 1, 4, " & CInt(valdeNia.BabelFiles.FileType.Telepay) & ", 0, 'Telepay');" &
                     "INSERT INTO FileSetup2 (Company_ID, FileSetup_ID2) VALUES (1, 1);" &
                     "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Nordlys');" &
                     "INSERT INTO ClientFormat (Company_ID, ClientFormat_ID, Client_ID, FormatIn, FormatOut) VALUES (1, 1, 1, 1, 1);" &
