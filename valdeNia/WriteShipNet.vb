@@ -302,9 +302,9 @@ Module WriteShipNet
 
                                     Next oInvoice
 
+                                    ' melding div
+                                    oPayment.Exported = True
                                 End If
-                                ' melding div
-                                If bd = True Then oPayment.Exported = True
                             Next oPayment
                         End If
                     Next oBatch
