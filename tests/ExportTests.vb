@@ -696,6 +696,47 @@ Public Class ExportTests
         Assert.Equal(2, Enumerable.Range(0, aLines.Length \ 4).Count(Function(i) aLines(i * 4).Substring(40, 8) = "BETFOR22"))
     End Sub
 
+    ' Telepay 2, a returned salary transfer (status 02) of three payments under one Payment_ID,
+    ' the first with two invoices: the BETFOR21 carries the sum of all four invoices, 150,00. The
+    ' writer asks the licence only after the records are written, for the integrator service, and
+    ' stops there, as no licence file is where BabelLicense points.
+    <Fact>
+    Public Sub Telepay2_SalaryPaymentWithTwoInvoices_SumsEveryPaymentOfTheTransfer()
+        Dim oFiles As New valdeNia.BabelFiles
+        Dim oFile As valdeNia.BabelFile = oFiles.Add()
+        oFile.VB_FilenameInNo = 1
+        oFile.StatusCode = "02"
+        oFile.Batches = New valdeNia.Batches
+        Dim oBatch As valdeNia.Batch = oFile.Batches.Add()
+        oBatch.VB_ProfileInUse = False
+        For Each aAmounts As Double() In {New Double() {1000, 2000}, New Double() {4000}, New Double() {8000}}
+            Dim oPayment As valdeNia.Payment = oBatch.Payments.Add()
+            oPayment.VB_FilenameOut_ID = 1
+            oPayment.VB_ProfileInUse = False
+            oPayment.PayType = "S"
+            oPayment.StatusCode = "02"
+            oPayment.Payment_ID = "1"
+            oPayment.I_Account = "12345678903"
+            oPayment.E_Account = "99991111111"
+            oPayment.DATE_Payment = "20240520"
+            For Each nAmount As Double In aAmounts
+                oPayment.Invoices.Add().MON_TransferredAmount = nAmount
+            Next
+        Next
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "telepay2_" & Guid.NewGuid().ToString("N") & ".txt")
+
+        Environment.SetEnvironmentVariable("BabelLicense", IO.Path.Combine(IO.Path.GetTempPath(), "licence_" & Guid.NewGuid().ToString("N")))
+        Try
+            Assert.ThrowsAny(Of Exception)(Function() valdeNia.WriteTelepay2.WriteTelepay2File(oFiles, False, sFile, 1, "12345678903", "", 1, "", "", "", False, False, 0, 0, "", "", valdeNia.BabelFiles.Bank.No_Bank_Specified))
+        Finally
+            Environment.SetEnvironmentVariable("BabelLicense", Nothing)
+        End Try
+
+        Dim aLines() As String = IO.File.ReadAllLines(sFile)
+        Dim sMass As String = Enumerable.Range(0, aLines.Length \ 4).Select(Function(i) String.Concat(aLines.Skip(i * 4).Take(4))).Single(Function(r) r.Substring(40, 8) = "BETFOR21")
+        Assert.Contains("000000000015000", sMass)
+    End Sub
+
     ' MT940 of an account whose opening balance is -123,45 and closing balance -0,42: the balance
     ' lines carry the debit mark D and the amounts without a sign.
     <Fact>

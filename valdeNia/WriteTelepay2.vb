@@ -729,7 +729,6 @@ Module WriteTelepay2
                                                             If bLastbatch Then
                                                                 For Each oMassInvoice In oMassPayment.Invoices
                                                                     nAmount = nAmount + oMassInvoice.MON_TransferredAmount
-                                                                    iPaymentNo = iPaymentNo + 1
                                                                     ' This is true on every 500th step, which keeps the
                                                                     ' UI responsive during long scans.
                                                                     If iPaymentNo / 500 = System.Math.Round(iPaymentNo / 500, 0) Then
@@ -741,9 +740,7 @@ Module WriteTelepay2
                                                                     End If
                                                                 Next oMassInvoice
                                                             End If
-                                                            If Not bLastbatch Or oMassPayment.Invoices.Count = 0 Then
-                                                                iPaymentNo = iPaymentNo + 1
-                                                            End If
+                                                            iPaymentNo = iPaymentNo + 1
                                                         Else
                                                             Exit Do
                                                         End If
