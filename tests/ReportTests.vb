@@ -68,12 +68,14 @@ Friend Module ReportData
         Return oBabelFiles
     End Function
 
-    ' A report run from memory, as the viewer's report dialog runs one, exported to a text file.
-    Friend Function TextReport(ByVal oBabelFiles As valdeNia.BabelFiles, ByVal iReportNumber As Integer) As String
+    ' A report run from memory, as the viewer's report dialog runs one, exported to a text file;
+    ' sSpecial is the report's special layout, if any.
+    Friend Function TextReport(ByVal oBabelFiles As valdeNia.BabelFiles, ByVal iReportNumber As Integer, Optional ByVal sSpecial As String = Nothing) As String
         Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
         Dim oReport As New valdeNia.BabelReport
         oReport.BabelFiles = oBabelFiles
         oReport.ReportNumber = iReportNumber
+        oReport.Special = sSpecial
         oReport.ExportType = "TXT"
         ' The program's paths: it finds the folder before the last backslash.
         oReport.ExportFilename = sFile.Replace("/", "\")
@@ -230,18 +232,8 @@ Public Class ReportTests
     Public Sub BatchReport_WithDayMonthYearDates_ShowsTheProductionDate()
         Dim oBabelFiles As valdeNia.BabelFiles = ReportData.ImportedFile(ReportData.NewProfile())
         Dim sDate As String = oBabelFiles(1).Batches(1).DATE_Production
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "report_" & Guid.NewGuid.ToString("N") & ".txt")
-        Dim oReport As New valdeNia.BabelReport
-        oReport.BabelFiles = oBabelFiles
-        oReport.ReportNumber = 1
-        oReport.Special = "LORNEZO"
-        oReport.ExportType = "TXT"
-        oReport.ExportFilename = sFile.Replace("/", "\")
-        oReport.BBIsInSilentMode()
 
-        Assert.True(oReport.RunReport())
-
-        Assert.Contains(sDate.Substring(6, 2) & "/" & sDate.Substring(4, 2) & "/" & sDate.Substring(0, 4), IO.File.ReadAllText(sFile))
+        Assert.Contains(sDate.Substring(6, 2) & "/" & sDate.Substring(4, 2) & "/" & sDate.Substring(0, 4), ReportData.TextReport(oBabelFiles, 1, "LORNEZO"))
     End Sub
 
     ' Report 11 (errors) on a file whose own status is an error (12) while its payments carry
