@@ -17,6 +17,18 @@ Public Class MenuTests
                End Function
     End Function
 
+    ' A step for VB's input box (a plain form under Mono): sText typed, and OK; aTyped, if given,
+    ' keeps each answer typed.
+    Private Shared Function InputBox(ByVal sText As String, Optional ByVal aTyped As List(Of String) = Nothing) As Func(Of Form, Boolean)
+        Return Function(f As Form) As Boolean
+                   If f.GetType IsNot GetType(Form) Then Return False
+                   If aTyped IsNot Nothing Then aTyped.Add(sText)
+                   UiScript.All(Of TextBox)(f).Single().Text = sText
+                   f.BeginInvoke(New Action(AddressOf UiScript.All(Of Button)(f).Single(Function(b) b.Text = "OK").PerformClick))
+                   Return True
+               End Function
+    End Function
+
     ' Galrator, find account: the clients whose accounts hold the digits typed.
     <Fact>
     Public Sub AccountSearch_ListsTheClientWhoseAccountHoldsTheDigits()
@@ -182,17 +194,10 @@ Public Class MenuTests
         IO.Directory.CreateDirectory(sServer)
         Dim aTexts As New List(Of String)
         Dim bMade, bAgain As Boolean
-        ' VB's input box (a plain form under Mono): the answer typed, and OK.
-        Dim Answer = Function(sText As String) Function(f As Form) As Boolean
-                                                   If f.GetType IsNot GetType(Form) Then Return False
-                                                   UiScript.All(Of TextBox)(f).Single().Text = sText
-                                                   f.BeginInvoke(New Action(AddressOf UiScript.All(Of Button)(f).Single(Function(b) b.Text = "OK").PerformClick))
-                                                   Return True
-                                               End Function
         Dim sConnection As String = "Provider=sqloledb;Data Source=" & sServer & ";Integrated Security=SSPI"
 
-        Assert.True(UiScript.Run(Sub() bMade = PelnoVik.Start.CreateSQLServerDatabase(), Answer("PelnoVik2"), Answer(sConnection)))
-        Assert.True(UiScript.Run(Sub() bAgain = PelnoVik.Start.CreateSQLServerDatabase(), Answer("PelnoVik2"), Answer(sConnection), MessageBox(aTexts)))
+        Assert.True(UiScript.Run(Sub() bMade = PelnoVik.Start.CreateSQLServerDatabase(), InputBox("PelnoVik2"), InputBox(sConnection)))
+        Assert.True(UiScript.Run(Sub() bAgain = PelnoVik.Start.CreateSQLServerDatabase(), InputBox("PelnoVik2"), InputBox(sConnection), MessageBox(aTexts)))
 
         Dim sColumns As String = "SELECT m.name || '.' || p.name FROM sqlite_master m, pragma_table_info(m.name) p WHERE m.type = 'table' ORDER BY m.name, p.cid"
         Assert.True(bMade)
@@ -206,20 +211,11 @@ Public Class MenuTests
     ' day's code (0) is refused, so the database's name is never asked for.
     <Fact>
     Public Sub CreateSQLServerDatabaseMenu_RefusesACodeFarBelowTheDaysCode()
-        Dim iAsked As Integer = 0
-        ' VB's input box (a plain form under Mono): counted, the answer typed, and OK.
-        Dim Answer = Function(sText As String) Function(f As Form) As Boolean
-                                                   If f.GetType IsNot GetType(Form) Then Return False
-                                                   iAsked = iAsked + 1
-                                                   UiScript.All(Of TextBox)(f).Single().Text = sText
-                                                   f.BeginInvoke(New Action(AddressOf UiScript.All(Of Button)(f).Single(Function(b) b.Text = "OK").PerformClick))
-                                                   Return True
-                                               End Function
-
         ' The code, then (if the code were taken) no name, which ends the job.
-        UiScript.Run(Sub() MatchingData.Member(PelnoVik.frmStart.Instance, "CreateSQLServerDB_Click", Nothing, Nothing), Answer("0"), Answer(""))
+        Dim aTyped As New List(Of String)
+        UiScript.Run(Sub() MatchingData.Member(PelnoVik.frmStart.Instance, "CreateSQLServerDB_Click", Nothing, Nothing), InputBox("0", aTyped), InputBox("", aTyped))
 
-        Assert.Equal(1, iAsked)
+        Assert.Equal({"0"}, aTyped)
     End Sub
 
 End Class
