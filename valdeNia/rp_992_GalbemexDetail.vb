@@ -165,7 +165,6 @@ Partial Public Class rp_992_GalbemexDetail
         ' Static locals keep their values between FetchData calls and act as the cursor into the
         ' file, batch, payment and invoice collections.
         Static iBabelFileNoSum As Long
-        Static cHentCounter As Long
         Static iBabelFileCounter As Long
         Static iBatchCounter As Long
         Static iPaymentCounter As Long
@@ -188,7 +187,6 @@ Partial Public Class rp_992_GalbemexDetail
             iBatchCounter = 1
             iPaymentCounter = 1
             iInvoiceCounter = 1
-            cHentCounter = 0
             sLastAccount = "xxxx"
             sLastInvtDate = "x"
             iBabelFileNoSum = 0
@@ -196,8 +194,6 @@ Partial Public Class rp_992_GalbemexDetail
 
         ' Cleared on each call so the loops keep searching until a row is found.
         bAdvanceToNext = False
-        ' Accumulate a RecordCounter for grouping purpose
-        cHentCounter = cHentCounter + 1
 
         ' Each call walks file, batch, payment and invoice from the saved counters and stops at
         ' the first invoice of a flagged payment. So every call returns exactly one invoice row.
