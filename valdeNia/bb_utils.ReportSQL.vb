@@ -29,25 +29,25 @@ Partial Module bb_utils
 
             ' Special handling for the sort-order of the report;
             ' NB! Not when reportnumber = 510
-            If sReportNo = "510" Or sReportNo = "990" Then
+            If sReportNo = "510" Then
                 ' If it's a customerbreak
                 If iBreakLevel = 5 Then ' Customerbreak
 
-                    ' Reports 510 and 990 both join Client as C. A customer break sorts them on
-                    ' the client number; any other break level adds no ORDER BY.
+                    ' Report 510 joins Client as C. A customer break sorts it on the client
+                    ' number; any other break level adds no ORDER BY.
                     sOrderBy = "ORDER BY C.ClientNo ASC"
                 Else
                     sOrderBy = ""
                 End If
 
             Else
-                If sReportNo = "505" Then
+                If sReportNo = "505" Or sReportNo = "990" Then
                     ' If it's a customerbreak
                     If iBreakLevel = 5 Then ' Customerbreak
 
-                        ' Report 505 groups its rows, so its ORDER BY may name only grouped
-                        ' columns. P.VB_ClientNo is in its GROUP BY list; the general orders below
-                        ' name columns that are not.
+                        ' Reports 505 and 990 group their rows, so their ORDER BY may name only
+                        ' grouped columns. P.VB_ClientNo is in their GROUP BY lists; the general
+                        ' orders below name columns that are not.
                         sOrderBy = "ORDER BY P.VB_ClientNo ASC"
                     Else
                         sOrderBy = ""
@@ -1013,9 +1013,8 @@ Partial Module bb_utils
                         sWhere = "WHERE P.VB_ClientNo = C.ClientNo "
                         ' This is the only report that uses the separate group part. It is
                         ' returned through sGROUPBYPart and comes before the sort order in the
-                        ' returned text. The sort may name only the grouped P.VB_ClientNo.
+                        ' returned text.
                         sGroupBy = "GROUP BY P.VB_ClientNo, C.Name "
-                        sOrderBy = Replace(sOrderBy, "C.ClientNo", "P.VB_ClientNo")
                         sExtraWhere = String.Empty
                         sTEMPWhere = String.Empty
                     End If
