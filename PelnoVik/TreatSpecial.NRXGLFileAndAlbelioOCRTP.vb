@@ -414,7 +414,7 @@ errCode:
                                         sKID_Number = Mid(sKID, 3, 12)
 
                                         'Find all documentnumbers belonging to this number
-                                        oDAL.SQL = sIndividualSQL
+                                        oDAL.SQL = Replace(sIndividualSQL, "BB_InvoiceIdentifier", Replace(sKID_Number, "'", "''"), 1, -1, CompareMethod.Text)
                                         If oDAL.Reader_Execute(-1) Then
                                             Do While oDAL.Reader_ReadRecord
                                                 'Each record returned contains all info for one field of another

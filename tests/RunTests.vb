@@ -538,6 +538,27 @@ Public Class RunTests
         Assert.Equal("1004711000010010|1004711000010010", oInvoice.Unique_Id & "|" & oInvoice.MATCH_ID)
     End Sub
 
+    ' Albelio's OCR treatment looks up the case number of each 15-character KID (characters 3 to 14)
+    ' in the ERP with the first query of the ERP query setup. The two KIDs name cases of clients 5
+    ' and 7, so each payment gets the account of its own client in client 99, and each KID is
+    ' rebuilt from its own case. The export that follows stops at the licence.
+    <Fact>
+    Public Sub AlbelioOcrTakesEachKidsOwnCaseFromTheERP()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup("CREATE TABLE DebtCase (CaseNo TEXT, crappdebtcase_id TEXT, crapp_agresso_id TEXT); INSERT INTO DebtCase VALUES ('000000001234', '1234', '5'), ('000000005678', '5678', '7');",
+            "UPDATE Client SET ClientNo = '99'; UPDATE Account SET GLResultsAccount = '5'; INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account, GLResultsAccount) VALUES (1, 2, 1, '22220000002', '7');",
+            "", "Saker", "SELECT crappdebtcase_id, crapp_agresso_id FROM DebtCase WHERE CaseNo = 'BB_InvoiceIdentifier'")
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        For Each sKID As String In {"010000000012349", "010000000056787"}
+            Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+            oPayment.PayCode = "510"
+            oPayment.Invoices.Add().Unique_Id = sKID
+        Next
+
+        Assert.False(PelnoVik.TreatSpecial.TreatAlbelio_OCRTP(oFiles))
+
+        Assert.Equal({MatchingData.ClientAccount & "|05999900001234", "22220000002|07999900005678"}, oFiles(1).Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Account & "|" & Left(p.Invoices(1).Unique_Id, 14)))
+    End Sub
+
     ' Treatments of the return profile that take voucher numbers or merge the bank's detail files.
 
     ' The GL treatment NORLALIX_AGRESSO on the return profile's OCR file, whose batch is on the
