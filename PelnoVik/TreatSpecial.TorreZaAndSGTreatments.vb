@@ -55,6 +55,7 @@ ERR_TreatTalvaVel:
         Dim sTmp As String
         Dim vTmp As Object
         Dim sTmp2 As String
+        Dim sAccount As String
 
 
         On Error GoTo ERR_TreatTORNEVEL
@@ -66,6 +67,7 @@ ERR_TreatTalvaVel:
                     ' Only payments whose E_Account starts with "0000" are handled. A match strips
                     ' those four characters.
                     If Left(oPayment.E_Account, 4) = "0000" Then
+                        sAccount = oPayment.E_Account
 
                         For Each oInvoice In oPayment.Invoices
                             ' use freetext to find unique_id
@@ -106,7 +108,7 @@ ERR_TreatTalvaVel:
                                         End Select
 
                                         ' Remove first 4 digits from E_Account
-                                        oPayment.E_Account = Mid(oPayment.E_Account, 5)
+                                        oPayment.E_Account = Mid(sAccount, 5)
                                     End If
                                     End If
                                     ' Runs for every non-empty free text, independent of the
@@ -120,7 +122,7 @@ ERR_TreatTalvaVel:
                                         oInvoice.Unique_Id = "04" & Mid(sTmp, 1)
 
                                         ' Remove first 4 digits from E_Account
-                                        oPayment.E_Account = Mid(oPayment.E_Account, 5)
+                                        oPayment.E_Account = Mid(sAccount, 5)
                                     End If
 
                             End If

@@ -559,6 +559,21 @@ Public Class RunTests
         Assert.Equal({MatchingData.ClientAccount & "|05999900001234", "22220000002|07999900005678"}, oFiles(1).Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Account & "|" & Left(p.Invoices(1).Unique_Id, 14)))
     End Sub
 
+    ' TORNEVEL's treatment of a payment from an account that starts with "0000": both invoices'
+    ' free texts are references, and the four zeros are taken off the account once.
+    <Fact>
+    Public Sub TornevelCutsTheFourZerosOffTheAccountOnce()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.E_Account = "000012345678903"
+        oPayment.Invoices.Add().Freetexts.Add().Text = "B1234567"
+        oPayment.Invoices.Add().Freetexts.Add().Text = "1004711000010010"
+
+        Assert.True(PelnoVik.TreatSpecial.TreatTORNEVEL(oFiles))
+
+        Assert.Equal("12345678903|041234567|041004711000010010", oPayment.E_Account & "|" & oPayment.Invoices(1).Unique_Id & "|" & oPayment.Invoices(2).Unique_Id)
+    End Sub
+
     ' Treatments of the return profile that take voucher numbers or merge the bank's detail files.
 
     ' The GL treatment NORLALIX_AGRESSO on the return profile's OCR file, whose batch is on the
