@@ -120,8 +120,9 @@ Partial Module TreatSpecial
         End If
 
         ' Only text longer than the limit opens the dialog; on cancel sFreetext becomes
-        ' "##CANCELLED##", which the caller has to check for.
-        If Len(sFreetext) > iFreetextAllowedLength Then
+        ' "##CANCELLED##", which the caller has to check for. Specials that set no limit keep
+        ' the text as it is.
+        If iFreetextAllowedLength > 0 And Len(sFreetext) > iFreetextAllowedLength Then
             sFreetext = DiminishFreetext(sFreetext, iFreetextAllowedLength, sInfoText)
         End If
 

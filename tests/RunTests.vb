@@ -500,6 +500,36 @@ Public Class RunTests
         Assert.Equal("1 SEK", BatchesOf(oFiles).Last())
     End Sub
 
+    ' HÅG merges a domestic payment's two invoices without invoice numbers (100,00 and 200,00) into
+    ' one, with their freetexts joined; no freetext limit is set for HÅG, so no text is cut.
+    <Fact>
+    Public Sub HagMergeKeepsTheJoinedFreetextsOfTheInvoices()
+        Dim oFiles As valdeNia.BabelFiles = NewBatchesFile({"99991111111", "NOK"})
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments(1)
+        oPayment.VB_Profile = oFiles.VB_Profile
+        oPayment.PayType = "D"
+        oPayment.PayCode = "150"
+        oPayment.MON_InvoiceAmount = 30000
+        oPayment.MON_TransferredAmount = 30000
+        oPayment.Invoices.Add()
+        For i As Integer = 1 To 2
+            oPayment.Invoices(i).MON_InvoiceAmount = i * 10000
+            oPayment.Invoices(i).MON_TransferredAmount = i * 10000
+            oPayment.Invoices(i).Freetexts.Add().Text = "Faktura 100" & i
+        Next
+        Dim aCut As New List(Of String)
+
+        ' A dialog to cut the text, if one is shown, is closed with what it keeps.
+        UiScript.Run(Sub() Assert.True(PelnoVik.TreatSpecial.MergeAndTrimFreetext(oFiles, "HÅG", 1)),
+                     UiScript.On("frmDiminishFreetext", Sub(f)
+                                                           aCut.Add(UiScript.Ctl(f, "txtTextOutsideLimit").Text)
+                                                           UiScript.Click(f, "cmdOK")
+                                                       End Sub))
+
+        Assert.Empty(aCut)
+        Assert.Equal("Faktura 1001 Faktura 1002", oPayment.Invoices(1).Freetexts(1).Text)
+    End Sub
+
     ' Behind the licence: the return profile's OCR file as a journal of client 1001 alone, the
     ' second payment (300,50) belonging to another client: the bank's line carries only the 125,00
     ' of the payment that the journal credits, so the journal balances.
