@@ -107,14 +107,13 @@ Partial Module TreatSpecial
                         aReturnArray(2, nReturnValue) = oDAL.Reader_GetString("EMail_Adress", True)
                         aReturnArray(2, nReturnValue) = "notify.uk@bank.example"
                     Case Else '("DNBNOR NORGE", "DNBNOR SVERIGE")
-                        ' Rows in this branch are written at the current index before it is
-                        ' incremented; the named branches above increment first. Only this branch
-                        ' fills Notification_ID.
+                        ' Like the named branches above, the index is incremented first, so
+                        ' records start at 1. Only this branch fills Notification_ID.
+                        nReturnValue = nReturnValue + 1
                         ReDim Preserve aReturnArray(2, nReturnValue)
                         aReturnArray(0, nReturnValue) = oDAL.Reader_GetString("Notification_ID", True)
                         aReturnArray(1, nReturnValue) = oDAL.Reader_GetString("Name", True)
                         aReturnArray(2, nReturnValue) = oDAL.Reader_GetString("EMail_Adress", True)
-                        nReturnValue = nReturnValue + 1
                     End Select
 
                 Loop

@@ -349,6 +349,18 @@ Public Class RunTests
         Assert.Equal("160", oPayment.PayCode)
     End Sub
 
+    ' The TBI notification recipients of the database: a country row (DnBNOR UK) before an
+    ' ordinary one, each in a slot of its own from 1 on.
+    <Fact>
+    Public Sub TBINotificationsKeepAnOrdinaryRowAfterACountryRow()
+        NewProfile(NewTelepayFile(), NewOcrFile())
+        MatchingData.Execute(IO.Path.Combine(sFolder, "Profile.mdb"), "INSERT INTO Notification (Company_ID, Notification_ID, EMail_Adress, DnBNORTBI, Name) VALUES (1, 1, 'uk@example.com', 1, 'DnBNOR UK'), (1, 2, 'ola@example.com', 1, 'Ola Hansen')")
+
+        Dim a(,) As String = CType(GetType(PelnoVik.TreatSpecial).GetMethod("dbSelectTBINotifications", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing), String(,))
+
+        Assert.Equal({"DnBNOR UK", "Ola Hansen"}, Enumerable.Range(1, a.GetUpperBound(1)).Select(Function(i) a(1, i)))
+    End Sub
+
     ' A customer treatment of the send profile (Telriro BAX): the payer number that the setup's
     ' spreadsheet gives for characters 20-22 of a line goes into positions 151-156 of that line,
     ' the file's last line too, which has no line break after it.
