@@ -339,12 +339,12 @@ Public Function TreatEvtafen(ByRef oBabelFiles As valdeNia.BabelFiles, Optional 
                                         For Each oFreeText In oInvoice.Freetexts
                                             oFreeText.Text = ""
                                         Next
+                                    End If
 
-                                    ElseIf Left$(oInvoice.Freetexts.Item(1).Text, 1) = "*" Then
-                                        If bb_utils.ValidateFI(Left(Trim$(oInvoice.Freetexts.Item(1).Text), 2), sInvoiceText, sBIC, sIBAN, valdeNia.BabelFiles.FileType.Finnish_FUK, sErrorText, False) Then
-                                            oInvoice.Unique_Id = oInvoice.Freetexts.Item(1).Text
-                                            oPayment.PayCode = "301"
-                                        End If
+                                ElseIf Left$(oInvoice.Freetexts.Item(1).Text, 1) = "*" Then
+                                    If bb_utils.ValidateFI(Mid(Trim$(oInvoice.Freetexts.Item(1).Text), 2), sInvoiceText, sBIC, sIBAN, valdeNia.BabelFiles.FileType.Finnish_FUK, sErrorText, False) Then
+                                        oInvoice.Unique_Id = oInvoice.Freetexts.Item(1).Text
+                                        oPayment.PayCode = "301"
                                     End If
                                 End If
                             End If

@@ -361,6 +361,20 @@ Public Class RunTests
         Assert.Equal({"DnBNOR UK", "Ola Hansen"}, Enumerable.Range(1, a.GetUpperBound(1)).Select(Function(i) a(1, i)))
     End Sub
 
+    ' A customer treatment of the send profile (EVTAFENTBI): a Danish domestic payment whose free
+    ' text is a star and a valid FIK string (type 71) is given the structured pay code.
+    <Fact>
+    Public Sub EvtafenTBIMakesAStarredDanishFikReferenceStructured()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.E_Account = "INDLAND DANMARK12345678"
+        oPayment.Invoices.Add().Freetexts.Add().Text = "*7100000000000000077777776"
+
+        Assert.True(PelnoVik.TreatSpecial.TreatEvtafenTBI(oFiles))
+
+        Assert.Equal("301", oPayment.PayCode)
+    End Sub
+
     ' A customer treatment of the send profile (Telriro BAX): the payer number that the setup's
     ' spreadsheet gives for characters 20-22 of a line goes into positions 151-156 of that line,
     ' the file's last line too, which has no line break after it.
