@@ -18,7 +18,7 @@ Partial Module Start
     ' you should really keep this code in this modul (Start.vb) and 
     ' not move it to a separate module. It gives walt else stange answers
     ' to be in the code one and not have to search in other modules/files
-    Private Function TestForTreatSpecial(ByVal sSpecial As String, ByVal oBabelFiles As valdeNia.BabelFiles, ByVal iFileSetup_ID As Integer, ByVal oProfile As valdeNia.Profile, ByRef bExitFor As Boolean, ByVal bLog As Boolean, ByVal oBabelLog As vbLog.vbLogging, ByVal bSilent As Boolean) As Boolean
+    Private Function TestForTreatSpecial(ByVal sSpecial As String, ByRef oBabelFiles As valdeNia.BabelFiles, ByVal iFileSetup_ID As Integer, ByVal oProfile As valdeNia.Profile, ByRef bExitFor As Boolean, ByVal bLog As Boolean, ByVal oBabelLog As vbLog.vbLogging, ByVal bSilent As Boolean) As Boolean
         ' Applies the adjustment chosen by sSpecial and returns False only if some treatment it
         ' called returned False. iResult is a failure flag. It starts at 0 and any
         ' failing step sets it to -1. A later success in the same call does not clear it. A code

@@ -284,7 +284,7 @@ Partial Module TreatZaldeVia
     ''' batch holds exactly one payment, and that payment accumulates the amounts of all payments in
     ''' the file that share its currency.
     ''' </summary>
-    Public Function TreatZallaNix(ByVal oBabelFiles As valdeNia.BabelFiles) As Boolean
+    Public Function TreatZallaNix(ByRef oBabelFiles As valdeNia.BabelFiles) As Boolean
         Dim sOldInvoicecurrency As String
         Dim bNewBabelFile As Boolean
         Dim oBabelFiles2 As valdeNia.BabelFiles

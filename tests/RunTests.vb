@@ -458,6 +458,23 @@ Public Class RunTests
         Assert.Equal("", oPayment.Invoices(2).Freetexts(1).Text)
     End Sub
 
+    ' The treatment CAPPELENDAMM: a file's payments become one payment per currency, each in a
+    ' batch of its own, and the files handed in are the consolidated ones.
+    <Fact>
+    Public Sub ZallaNixConsolidatesThePaymentsOfTheFilesHandedIn()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        oFiles(1).ImportFormat = valdeNia.BabelFiles.FileType.Telepay
+        For Each p In {({"NOK", "12500"}), ({"EUR", "5000"}), ({"NOK", "30000"})}
+            Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+            oPayment.MON_InvoiceCurrency = p(0)
+            oPayment.MON_InvoiceAmount = CDbl(p(1))
+        Next
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatZallaNix(oFiles))
+
+        Assert.Equal({"NOK|42500", "EUR|5000"}, oFiles(1).Batches.Cast(Of valdeNia.Batch).Select(Function(b) String.Join(",", b.Payments.Cast(Of valdeNia.Payment).Select(Function(o) o.MON_InvoiceCurrency & "|" & o.MON_InvoiceAmount))))
+    End Sub
+
     <Fact>
     Public Sub PeriodFilterRemovesPaymentsBookedAfterTheDateAndWhatIsLeftEmpty()
         ' Both payments of the file are to be paid 20.05.2024.
