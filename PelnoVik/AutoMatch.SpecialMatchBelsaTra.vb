@@ -1173,13 +1173,13 @@ Partial Module AutoMatch
                                                 If InStr(1, sERPText1, "Belop1", vbTextCompare) > 0 Then
                                                     If Math.Abs(oPayment.MON_InvoiceAmount - Val(oMyERPDal2.Reader_GetString("Belop1", True))) < 100 Then
                                                         bAmountOK = True
-                                                        Exit For
+                                                        Exit Do
                                                     End If
                                                 End If
                                                 If InStr(1, sERPText1, "Belop2", vbTextCompare) > 0 Then
                                                     If Math.Abs(oPayment.MON_InvoiceAmount - Val(oMyERPDal2.Reader_GetString("Belop2", True))) < 100 Then
                                                         bAmountOK = True
-                                                        Exit For
+                                                        Exit Do
                                                     End If
                                                 End If
                                             Loop
