@@ -85,6 +85,19 @@ Partial Module AutoMatch
             'Matching done, ready for payment matching
             bMATCH_ExpectPayment = False
 
+            ' The case rules run their installment and amount queries on a connection of their own
+            ' to the client's ERP database, beside the open reader of oMyERPDal.
+            If sNameOfRule <> "GALRIVEL_KID" And sNameOfRule <> "AKTIV_KONTO" And sNameOfRule <> "AKTIV_NAV" Then
+                oMyERPDal2 = New valdeNia.DAL
+                oMyERPDal2.TypeOfDB = valdeNia.DAL.DatabaseType.ERPDB
+                oMyERPDal2.Company_ID = 1
+                ' Profile 99 is mapped to profile 1 for the connection.
+                oMyERPDal2.DBProfile_ID = If(oClient.DBProfile_ID = 99, 1, oClient.DBProfile_ID)
+                If Not oMyERPDal2.ConnectToDB() Then
+                    Throw New Exception(oMyERPDal2.ErrorMessage)
+                End If
+            End If
+
             If sNameOfRule = "GALRIVEL_KID" Then
                 'KID as KID, not text in the KID-field
 
@@ -338,6 +351,7 @@ Partial Module AutoMatch
                         ' ReInitialize for each Invoice
                         If iCounter <> oPayment.MATCH_InvoiceIndex Then
                             iCounter2 = 0
+                            bMatchOK = False
                         End If
 
                         ' With a single invoice, every extracted number belongs to Invoices(1).
@@ -761,6 +775,7 @@ Partial Module AutoMatch
                                 End If
                             End If
                         End If 'If bLastInvoice Then
+                        oPayment.MATCH_NextInvoice()
                     Next lCounter
                     oPayment.MATCH_Reset()
 
@@ -875,6 +890,7 @@ Partial Module AutoMatch
                         ' ReInitialize for each Invoice
                         If iCounter <> oPayment.MATCH_InvoiceIndex Then
                             iCounter2 = 0
+                            bMatchOK = False
                         End If
 
                         If iInvoiceNoCounter = 1 Then
@@ -1191,6 +1207,7 @@ Partial Module AutoMatch
                                 End If
                             End If
                         End If 'If bLastInvoice Then
+                        oPayment.MATCH_NextInvoice()
                     Next lCounter
                     oPayment.MATCH_Reset()
 
@@ -1261,6 +1278,11 @@ Partial Module AutoMatch
             bMatch = False
 
         End Try
+
+        If Not oMyERPDal2 Is Nothing Then
+            oMyERPDal2.Close()
+            oMyERPDal2 = Nothing
+        End If
 
         SpecialMatch_BelsaTra = bMatch
 

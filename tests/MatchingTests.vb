@@ -331,6 +331,30 @@ Public Class MatchingTests
         Assert.Equal("M10001 M20002 ", MatchingData.FinalIDs(oPayment))
     End Sub
 
+    ' The case rule AKTIV_SAK_NY looks up each number of each invoice's text: the first invoice's
+    ' case (10001, its other number 77777 unknown) is matched, the second's (99999) is not known and
+    ' stays open.
+    <Fact>
+    Public Sub CaseRule_MatchesEachInvoiceOnTheNumbersOfItsOwnText()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup(ERPItems,
+            MatchingData.Query(2, "5", 1, "1", "Avdrag", "SELECT O.Amount*100 AS BBRET_Amount FROM OpenItem O WHERE O.InvoiceNo = 'BB_InvoiceIdentifier'") &
+            "UPDATE ERPQuery SET SpecialMatch = 'AKTIV_SAK_NY' WHERE ERPQuery_ID = 1; UPDATE ERPQuery SET SpecialMatch = 'AKTIV_TILLEGG' WHERE ERPQuery_ID = 2",
+            "3", "Sak", "SELECT O.InvoiceNo AS BBRET_InvoiceNo, O.CustomerNo AS BBRET_CustomerNo, '0' AS BBRET_String1 FROM OpenItem O WHERE O.InvoiceNo = 'BB_InvoiceIdentifier'")
+        Dim oBabelFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        Dim oPayment As valdeNia.Payment = Payment(oBabelFiles(1).Batches(1), "Kari Nordmann", "", 125000, "Sak 10001 ref 77777")
+        Dim oSecond As valdeNia.Invoice = oPayment.Invoices.Add()
+        oSecond.MATCH_Original = True
+        oSecond.MATCH_Final = True
+        oSecond.Freetexts.Add().Text = "Sak 99999"
+        Dim sError As String = ""
+
+        Assert.Equal(1S, PelnoVik.AutoMatch.AutoMatching(oBabelFiles, 1, 1, False, 10, 1, sError, "", True, False))
+
+        Assert.Equal(valdeNia.BabelFiles.MatchStatus.PartlyMatched, oPayment.MATCH_Matched)
+        Assert.Equal("10001", oPayment.Invoices(1).MATCH_ID)
+        Assert.False(oSecond.MATCH_Matched)
+    End Sub
+
     ' A forward contract (SYVADEX_TERMIN) to a EUR account of the client: the amount after the
     ' currency code in the text, at the ERP's rate, is booked on the account's G/L account.
     <Fact>
