@@ -156,7 +156,7 @@ Partial Module TreatZaldeVia
                         sDummy = sDummy.Substring(sSwift02Block.Length)
                     Else
                         sNewString = sNewString & sTmp1
-                        sDummy = sDummy.Substring(82)
+                        sDummy = Mid(sDummy, 83)
                     End If
 
                 Loop

@@ -399,6 +399,22 @@ Public Class RunTests
         Assert.Equal(sPaid & vbCrLf & sPaid, oFiles(1).GenericText)
     End Sub
 
+    ' The anonymised copy (RalnoVo Helse) of a statement without SWIFT02 blocks is the file itself,
+    ' its last record too, which has no line break after it.
+    <Fact>
+    Public Sub RalnoVoHelseCopiesAStatementWithoutPaymentsUpToItsLastRecord()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "swi" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        Dim sText As String = "940SWI01".PadRight(80, "1"c) & vbCrLf & "940SWI09".PadRight(80, "9"c)
+        IO.File.WriteAllText(IO.Path.Combine(sDir, "stmt.txt"), sText)
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Custom1Value = sDir & "\*.txt"
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatRalnoVoHelse(New valdeNia.BabelFiles, oProfile))
+
+        Assert.Equal(sText, IO.File.ReadAllText(IO.Path.Combine(sDir, "stmt.Anonym")))
+    End Sub
+
     ' The return profile's treatment for Dranonex: a payment to the client's account gets the
     ' account's converted account; one to an account not in the setup keeps its own, and the next
     ' payment to the client's account is converted again.
