@@ -349,6 +349,32 @@ Public Class RunTests
         Assert.Equal("160", oPayment.PayCode)
     End Sub
 
+    ' The TBI notification recipients of the database: a country row (DnBNOR UK) before an
+    ' ordinary one, each in a slot of its own from 1 on.
+    <Fact>
+    Public Sub TBINotificationsKeepAnOrdinaryRowAfterACountryRow()
+        NewProfile(NewTelepayFile(), NewOcrFile())
+        MatchingData.Execute(IO.Path.Combine(sFolder, "Profile.mdb"), "INSERT INTO Notification (Company_ID, Notification_ID, EMail_Adress, DnBNORTBI, Name) VALUES (1, 1, 'uk@example.com', 1, 'DnBNOR UK'), (1, 2, 'ola@example.com', 1, 'Ola Hansen')")
+
+        Dim a(,) As String = CType(GetType(PelnoVik.TreatSpecial).GetMethod("dbSelectTBINotifications", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing), String(,))
+
+        Assert.Equal({"DnBNOR UK", "Ola Hansen"}, Enumerable.Range(1, a.GetUpperBound(1)).Select(Function(i) a(1, i)))
+    End Sub
+
+    ' A customer treatment of the send profile (EVTAFENTBI): a Danish domestic payment whose free
+    ' text is a star and a valid FIK string (type 71) is given the structured pay code.
+    <Fact>
+    Public Sub EvtafenTBIMakesAStarredDanishFikReferenceStructured()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.E_Account = "INDLAND DANMARK12345678"
+        oPayment.Invoices.Add().Freetexts.Add().Text = "*7100000000000000077777776"
+
+        Assert.True(PelnoVik.TreatSpecial.TreatEvtafenTBI(oFiles))
+
+        Assert.Equal("301", oPayment.PayCode)
+    End Sub
+
     ' A customer treatment of the send profile (Telriro BAX): the payer number that the setup's
     ' spreadsheet gives for characters 20-22 of a line goes into positions 151-156 of that line,
     ' the file's last line too, which has no line break after it.
@@ -371,6 +397,22 @@ Public Class RunTests
 
         Dim sPaid As String = sLine.Substring(0, 150) & "4711  " & sLine.Substring(156)
         Assert.Equal(sPaid & vbCrLf & sPaid, oFiles(1).GenericText)
+    End Sub
+
+    ' The anonymised copy (RalnoVo Helse) of a statement without SWIFT02 blocks is the file itself,
+    ' its last record too, which has no line break after it.
+    <Fact>
+    Public Sub RalnoVoHelseCopiesAStatementWithoutPaymentsUpToItsLastRecord()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "swi" & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        Dim sText As String = "940SWI01".PadRight(80, "1"c) & vbCrLf & "940SWI09".PadRight(80, "9"c)
+        IO.File.WriteAllText(IO.Path.Combine(sDir, "stmt.txt"), sText)
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Custom1Value = sDir & "\*.txt"
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatRalnoVoHelse(New valdeNia.BabelFiles, oProfile))
+
+        Assert.Equal(sText, IO.File.ReadAllText(IO.Path.Combine(sDir, "stmt.Anonym")))
     End Sub
 
     ' The return profile's treatment for Dranonex: a payment to the client's account gets the
@@ -430,6 +472,23 @@ Public Class RunTests
 
         Assert.Equal("1004711000010010", oPayment.Invoices(2).Unique_Id)
         Assert.Equal("", oPayment.Invoices(2).Freetexts(1).Text)
+    End Sub
+
+    ' The treatment CAPPELENDAMM: a file's payments become one payment per currency, each in a
+    ' batch of its own, and the files handed in are the consolidated ones.
+    <Fact>
+    Public Sub ZallaNixConsolidatesThePaymentsOfTheFilesHandedIn()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        oFiles(1).ImportFormat = valdeNia.BabelFiles.FileType.Telepay
+        For Each p In {({"NOK", "12500"}), ({"EUR", "5000"}), ({"NOK", "30000"})}
+            Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+            oPayment.MON_InvoiceCurrency = p(0)
+            oPayment.MON_InvoiceAmount = CDbl(p(1))
+        Next
+
+        Assert.True(PelnoVik.TreatZaldeVia.TreatZallaNix(oFiles))
+
+        Assert.Equal({"NOK|42500", "EUR|5000"}, oFiles(1).Batches.Cast(Of valdeNia.Batch).Select(Function(b) String.Join(",", b.Payments.Cast(Of valdeNia.Payment).Select(Function(o) o.MON_InvoiceCurrency & "|" & o.MON_InvoiceAmount))))
     End Sub
 
     <Fact>
@@ -500,6 +559,36 @@ Public Class RunTests
         Assert.Equal("1 SEK", BatchesOf(oFiles).Last())
     End Sub
 
+    ' HÅG merges a domestic payment's two invoices without invoice numbers (100,00 and 200,00) into
+    ' one, with their freetexts joined; no freetext limit is set for HÅG, so no text is cut.
+    <Fact>
+    Public Sub HagMergeKeepsTheJoinedFreetextsOfTheInvoices()
+        Dim oFiles As valdeNia.BabelFiles = NewBatchesFile({"99991111111", "NOK"})
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments(1)
+        oPayment.VB_Profile = oFiles.VB_Profile
+        oPayment.PayType = "D"
+        oPayment.PayCode = "150"
+        oPayment.MON_InvoiceAmount = 30000
+        oPayment.MON_TransferredAmount = 30000
+        oPayment.Invoices.Add()
+        For i As Integer = 1 To 2
+            oPayment.Invoices(i).MON_InvoiceAmount = i * 10000
+            oPayment.Invoices(i).MON_TransferredAmount = i * 10000
+            oPayment.Invoices(i).Freetexts.Add().Text = "Faktura 100" & i
+        Next
+        Dim aCut As New List(Of String)
+
+        ' A dialog to cut the text, if one is shown, is closed with what it keeps.
+        UiScript.Run(Sub() Assert.True(PelnoVik.TreatSpecial.MergeAndTrimFreetext(oFiles, "HÅG", 1)),
+                     UiScript.On("frmDiminishFreetext", Sub(f)
+                                                           aCut.Add(UiScript.Ctl(f, "txtTextOutsideLimit").Text)
+                                                           UiScript.Click(f, "cmdOK")
+                                                       End Sub))
+
+        Assert.Empty(aCut)
+        Assert.Equal("Faktura 1001 Faktura 1002", oPayment.Invoices(1).Freetexts(1).Text)
+    End Sub
+
     ' Behind the licence: the return profile's OCR file as a journal of client 1001 alone, the
     ' second payment (300,50) belonging to another client: the bank's line carries only the 125,00
     ' of the payment that the journal credits, so the journal balances.
@@ -536,6 +625,42 @@ Public Class RunTests
         Assert.True(PelnoVik.TreatDorvatra.PrepareKIDConversionGARNOTONew(oFiles))
 
         Assert.Equal("1004711000010010|1004711000010010", oInvoice.Unique_Id & "|" & oInvoice.MATCH_ID)
+    End Sub
+
+    ' Albelio's OCR treatment looks up the case number of each 15-character KID (characters 3 to 14)
+    ' in the ERP with the first query of the ERP query setup. The two KIDs name cases of clients 5
+    ' and 7, so each payment gets the account of its own client in client 99, and each KID is
+    ' rebuilt from its own case. The export that follows stops at the licence.
+    <Fact>
+    Public Sub AlbelioOcrTakesEachKidsOwnCaseFromTheERP()
+        Dim oProfile As valdeNia.Profile = MatchingData.NewSetup("CREATE TABLE DebtCase (CaseNo TEXT, crappdebtcase_id TEXT, crapp_agresso_id TEXT); INSERT INTO DebtCase VALUES ('000000001234', '1234', '5'), ('000000005678', '5678', '7');",
+            "UPDATE Client SET ClientNo = '99'; UPDATE Account SET GLResultsAccount = '5'; INSERT INTO Account (Company_ID, Account_ID, Client_ID, Account, GLResultsAccount) VALUES (1, 2, 1, '22220000002', '7');",
+            "", "Saker", "SELECT crappdebtcase_id, crapp_agresso_id FROM DebtCase WHERE CaseNo = 'BB_InvoiceIdentifier'")
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(oProfile)
+        For Each sKID As String In {"010000000012349", "010000000056787"}
+            Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+            oPayment.PayCode = "510"
+            oPayment.Invoices.Add().Unique_Id = sKID
+        Next
+
+        Assert.False(PelnoVik.TreatSpecial.TreatAlbelio_OCRTP(oFiles))
+
+        Assert.Equal({MatchingData.ClientAccount & "|05999900001234", "22220000002|07999900005678"}, oFiles(1).Batches(1).Payments.Cast(Of valdeNia.Payment).Select(Function(p) p.E_Account & "|" & Left(p.Invoices(1).Unique_Id, 14)))
+    End Sub
+
+    ' TORNEVEL's treatment of a payment from an account that starts with "0000": both invoices'
+    ' free texts are references, and the four zeros are taken off the account once.
+    <Fact>
+    Public Sub TornevelCutsTheFourZerosOffTheAccountOnce()
+        Dim oFiles As valdeNia.BabelFiles = NewFiles(New valdeNia.Profile)
+        Dim oPayment As valdeNia.Payment = oFiles(1).Batches(1).Payments.Add()
+        oPayment.E_Account = "000012345678903"
+        oPayment.Invoices.Add().Freetexts.Add().Text = "B1234567"
+        oPayment.Invoices.Add().Freetexts.Add().Text = "1004711000010010"
+
+        Assert.True(PelnoVik.TreatSpecial.TreatTORNEVEL(oFiles))
+
+        Assert.Equal("12345678903|041234567|041004711000010010", oPayment.E_Account & "|" & oPayment.Invoices(1).Unique_Id & "|" & oPayment.Invoices(2).Unique_Id)
     End Sub
 
     ' Treatments of the return profile that take voucher numbers or merge the bank's detail files.
