@@ -108,7 +108,7 @@ Partial Module bb_utils
                 If Mid(sString, 18, 8) = "NOKRE101" Then
                     ' 19.02.2020
                     ' Move content in LineTwo to LineOne
-                    LineOne = Left(LineTwo, InStr(sString, vbLf) - 1)
+                    LineOne = Left(LineTwo, InStr(LineTwo & vbLf, vbLf) - 1)
                     LineTwo = Mid(LineTwo, InStr(LineTwo, vbLf) + 1)
                 End If
             End If

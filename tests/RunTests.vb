@@ -715,4 +715,15 @@ Public Class RunTests
         Assert.Equal(1, oPayment.Invoices.Count)
     End Sub
 
+    ' A file that starts with the FMS01 line of the bank's transmission (NOKRE101) is told by
+    ' the line after it, here a fixed-length record of 94 characters starting 101 (Codata), longer
+    ' than the FMS01 line.
+    <Fact>
+    Public Sub DetectFileFormatReadsTheWholeLineAfterAnFms01Header()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "fms" & Guid.NewGuid.ToString("N") & ".txt")
+        IO.File.WriteAllLines(sFile, {"FMS01" & Space(12) & "NOKRE101" & "20240520", ("101" & "12345678903").PadRight(94, "0"c), ("101" & "12345678904").PadRight(94, "0"c)})
+
+        Assert.Equal(valdeNia.BabelFiles.FileType.SpecialCodata, PelnoVik.bb_utils.DetectFileFormat(sFile, False, ""))
+    End Sub
+
 End Class

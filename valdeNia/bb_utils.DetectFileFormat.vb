@@ -114,7 +114,7 @@ Partial Module bb_utils
             If Left(sTestLine, 5) = "FMS01" Then
                 If Mid(sTestString, 18, 8) = "NOKRE101" Then
                     ' We have to test the second line before we decide the format
-                    sTestLine = Left(sRestString, InStr(sTestString, vbLf) - 1)
+                    sTestLine = Left(sRestString, InStr(sRestString & vbLf, vbLf) - 1)
                     ' Remove the test line from the rest
                     sRestString = Mid(sRestString, InStr(sRestString, vbLf) + 1)
                 End If
