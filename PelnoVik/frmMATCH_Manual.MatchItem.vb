@@ -830,9 +830,9 @@ Partial Friend Class frmMATCH_Manual
                                 sFoundValue = FindMatchingInfo(oClient, bFoundInClient, sMissingAccount, sMyClientNo, sMissingInvoice, iFoundColumn)
 
                                 lErrorLine = 110
-                                ' iFoundColumn tells which grid column the lookup hit. Only
-                                ' MatchID and AKontoID hits change anything; a ledger hit changes
-                                ' nothing.
+                                ' iFoundColumn tells what the lookup found: lColMatchedMatchID
+                                ' an AKonto account made from the customer, lColMatchedAKontoID
+                                ' the invoice as the MatchID; a ledger hit changes nothing.
                                 If iFoundColumn > 0 Then
                                     Select Case iFoundColumn
                                         Case lColMatchedLedgerAccount
@@ -841,7 +841,7 @@ Partial Friend Class frmMATCH_Manual
                                             oPayment.MATCH_InvoiceAKontoID = sFoundValue
 
                                         Case lColMatchedAKontoID
-                                            myGrid.Rows(lCounter).Cells(iFoundColumn).Value = sFoundValue
+                                            myGrid.Rows(lCounter).Cells(lColMatchedMatchID).Value = sFoundValue
                                             oPayment.MATCH_InvoiceMatchID = sFoundValue
 
                                         Case Else

@@ -55,7 +55,7 @@ Public Class MatchingTests
 
     ' Payments from a bank file to the client's account: on an invoice number, from customer 502's
     ' account, and two the ERP can't tell (Per Olsen pays customer 503's 300,00).
-    Private Shared Function ImportAndMatch() As PelnoVik.frmStart
+    Private Shared Function ImportAndMatch(Optional ByVal sRows As String = "") As PelnoVik.frmStart
         MatchingData.Folder = IO.Path.Combine(IO.Path.GetTempPath(), "match" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(MatchingData.Folder)
         Dim sBank As String = MatchingData.BankFile({"Kari Nordmann", "12345678901", "125000", "Faktura 10001"}, {"Ola Hansen", "98765432103", "80000", "Husleie mars"},
@@ -67,7 +67,7 @@ Public Class MatchingTests
         s = s & "INSERT INTO Match_Manual (Company_ID, JumpToNext, MatchedColumns, ColumnsToEnterData, DeductMatched) VALUES (1, 0, '011111111100100000000000000000000000', '011111111100100000000000000000000000', 1);"
         s = s & MatchingData.Query(3, "2", 1, "1", "Amount", Manual & "O.Amount*100 = BB_Amount") & MatchingData.Query(4, "2", 2, "1", "Customer", Manual & "O.CustomerNo = 'BB_CustomerNo'") &
             MatchingData.Query(5, "2", 3, "1", "Invoice", Manual & "O.InvoiceNo = 'BB_InvoiceNo'") & MatchingData.Query(6, "2", 4, "1", "Name", Manual & "C.Name = 'BB_Name'") & MatchingData.Query(7, "2", 5, "1", "Item", Manual & "O.MatchID = 'BB_MyText'")
-        Dim frm As PelnoVik.frmStart = MatchingData.MainWindow(MatchingData.NewSetup(ERPItems, s, "1", "On invoice", OnInvoice, "2", "On customer", OnCustomer))
+        Dim frm As PelnoVik.frmStart = MatchingData.MainWindow(MatchingData.NewSetup(ERPItems, s & sRows, "1", "On invoice", OnInvoice, "2", "On customer", OnCustomer))
         MatchingData.AnswerMessages()
         frm.mnuImportFiles_Click(Nothing, Nothing)
         frm.AutomaticMatching_Click(Nothing, Nothing)
@@ -140,6 +140,32 @@ Public Class MatchingTests
         Assert.Null(MatchingData.StepError)
         Assert.Equal("Lise Berg, Per Olsen, Per Olsen 3, 0", sSeen)
         Assert.Equal("Kari Nordmann|3|M10001" & vbLf & "Ola Hansen|3|M20002" & vbLf & "Per Olsen|3|M30003" & vbLf & "Lise Berg|0|" & vbLf, Payments())
+    End Sub
+
+    ' A line typed with customer and invoice, under a client whose match pattern (all F's) makes the
+    ' invoice the identification, is matched on the invoice also when it was saved before.
+    <Fact>
+    Public Sub ATypedInvoiceLineSavedBeforeItIsMatchedIsMatchedOnTheInvoice()
+        Dim frm As PelnoVik.frmStart = ImportAndMatch("UPDATE Client SET MatchPattern = 'FFFFF';")
+        Dim Click = Sub(w As Form, sButton As String) MatchingData.Member(w, "ToolbarMatchManual_ItemClicked", Nothing, New ToolStripItemClickedEventArgs(DirectCast(w, PelnoVik.frmMATCH_Manual).ToolbarMatchManual.Items(sButton)))
+        MatchingData.StepError = Nothing
+        MatchingData.WhenShown("frmMATCH_Manual",
+            Sub(w)
+                Dim oGrid As DataGridView = DirectCast(w, PelnoVik.frmMATCH_Manual).gridMatched
+                For Each a() As String In {New String() {"2", "503"}, New String() {"3", "30003"}, New String() {"5", "300"}}
+                    oGrid.CurrentCell = oGrid.Rows(1).Cells(CInt(a(0)))
+                    oGrid.BeginEdit(True)
+                    oGrid.EditingControl.Text = a(1)
+                    oGrid.EndEdit()
+                Next
+                Click(w, "Save")
+            End Sub,
+            Sub(w) Click(w, "Match"),
+            Sub(w) Click(w, "Exit"))
+        frm.ManualMatching_Click(Nothing, Nothing)
+
+        Assert.Null(MatchingData.StepError)
+        Assert.Equal("30003|" & CInt(valdeNia.BabelFiles.MatchType.MatchedOnInvoice) & vbLf, MatchingData.Rows(MatchingData.ProgramDB, "SELECT I.MATCH_ID, I.MATCH_Type FROM Invoice I JOIN Payment P ON I.Payment_ID = P.Payment_ID WHERE P.E_Name = 'Per Olsen' AND I.MATCH_Final <> 0"))
     End Sub
 
     <Fact>
