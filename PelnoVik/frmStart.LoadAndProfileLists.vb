@@ -496,7 +496,7 @@ Load_Error:
         If Not oProfile.DisableAdminMenus Then
 
             iCounter = 0
-            ' Selected names are collected into an array; with nothing selected it stays Nothing.
+            ' Selected names are collected into an array; with nothing selected nothing is run.
             For i = 0 To lstSendProfiles.Items.Count - 1
                 If lstSendProfiles.GetSelected(i) Then
                     ReDim Preserve aSelectedProfile(iCounter)
@@ -504,7 +504,7 @@ Load_Error:
                     iCounter = iCounter + 1
                 End If
             Next i
-            bVoid = ImportExport(aSelectedProfile, oProfile, 1, True, True, Nothing, False, False, False, Me, "", False, True, True)
+            If iCounter > 0 Then bVoid = ImportExport(aSelectedProfile, oProfile, 1, True, True, Nothing, False, False, False, Me, "", False, True, True)
 
         End If
     End Sub
@@ -526,7 +526,7 @@ Load_Error:
                     iCounter = iCounter + 1
                 End If
             Next i
-            bVoid = ImportExport(aSelectedProfile, oProfile, 1, True, True, Nothing, False, False, False, Me, "", False, True, True)
+            If iCounter > 0 Then bVoid = ImportExport(aSelectedProfile, oProfile, 1, True, True, Nothing, False, False, False, Me, "", False, True, True)
 
         End If
     End Sub

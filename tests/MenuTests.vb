@@ -207,6 +207,16 @@ Public Class MenuTests
         Assert.Equal({"PelnoVik2.db"}, IO.Directory.GetFiles(sServer).Select(Function(s) IO.Path.GetFileName(s)))
     End Sub
 
+    ' A double-click on the send profiles list while it holds no profile (a company with return
+    ' profiles only) runs nothing.
+    <Fact>
+    Public Sub SendProfilesDoubleClick_OnAnEmptyList_RunsNothing()
+        Dim frm As PelnoVik.frmStart = MatchingData.MainWindow(MatchingData.NewSetup("SELECT 1", ""))
+        frm.lstSendProfiles.Items.Clear()
+
+        MatchingData.Member(frm, "lstSendProfiles_DoubleClick", Nothing, Nothing)
+    End Sub
+
     ' Create SQL Server database (File menu) as its handler runs it: a code typed far below the
     ' day's code (0) is refused, so the database's name is never asked for.
     <Fact>
