@@ -101,9 +101,10 @@ Partial Friend Class frmClientSettings
 
             cmdRemovePatternGroup.Enabled = True
             ' Empties the pattern dialog so that the new group does not show the previous group's
-            ' patterns.
+            ' patterns, and gives it the ID the new group was stored under.
             frmPatterns.txtPattern.Text = ""
             frmPatterns.lstPatterns.Items.Clear()
+            frmPatterns.SetPatternGroup_ID((iPatternGroup_ID))
 
             bAnythingChanged = True
 
@@ -484,12 +485,12 @@ Partial Friend Class frmClientSettings
         DatabaseUtils.dbGetPatterns(oMyDal, iDBProfile_ID, iPatternGroup_ID, iClient_ID)
 
         With frmPatterns
+            ' The dialog gets the profile, client and group IDs also when the group has no
+            ' patterns yet.
+            .SetDBProfileID((iDBProfile_ID))
+            .SetClient_ID((iClient_ID))
+            .SetPatternGroup_ID((iPatternGroup_ID))
             If oMyDal.Reader_HasRows Then
-                ' The dialog gets the profile, client and group IDs only when the group already
-                ' has patterns.
-                .SetDBProfileID((iDBProfile_ID))
-                .SetClient_ID((iClient_ID))
-                .SetPatternGroup_ID((iPatternGroup_ID))
 
 
                 Do While oMyDal.Reader_ReadRecord

@@ -484,6 +484,39 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub PatternRemoved_FromAGroupThatHadNoPatterns_IsDeleted()
+        NewDatabase("INSERT INTO DB_Profile (Company_ID, DBProfile_ID, Name) VALUES (1, 1, 'ERP');" &
+                    "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name, DBProfile_ID) VALUES (1, 1, '1001', 'Acme', 1);" &
+                    "INSERT INTO PatternGroup (Company_ID, PatternGroup_ID, DBProfile_ID, Name) VALUES ('1', 1, 1, 'Alfa');" &
+                    "INSERT INTO PatternGroup (Company_ID, PatternGroup_ID, DBProfile_ID, Name) VALUES ('1', 2, 1, 'Beta');" &
+                    "INSERT INTO Pattern (Company_ID, PatternGroup_ID, Description, Client_ID, Pattern_ID, DBProfile_ID, KID) VALUES (1, 1, 'INV', 1, 1, 1, 'False');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.Answer = "Yes" ' remove the pattern
+            oUser.At("frmClientSettings", Sub(f)
+                                               ScreenUser.Find(Of ListBox)(f, "lstPatternGroup").SelectedIndex = 0
+                                               ScreenUser.Find(Of ListBox)(f, "lstPatternGroup").SelectedIndex = 1
+                                               ScreenUser.Press(f, "cmdShowPatterns")
+                                           End Sub)
+            oUser.At("frmPatterns", Sub(f)
+                                         ScreenUser.Find(Of TextBox)(f, "txtPattern").Text = "ORD"
+                                         ScreenUser.Press(f, "cmdAddPattern")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "cmdShowPatterns"))
+            oUser.At("frmPatterns", Sub(f)
+                                         ScreenUser.Find(Of ListBox)(f, "lstPatterns").SelectedIndex = 0
+                                         ScreenUser.Press(f, "cmdRemovePattern")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            oSetup.StartNew()
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("1|INV" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT PatternGroup_ID, Description FROM Pattern"))
+    End Sub
+
+    <Fact>
     Public Sub NotificationRecipient_StoredWithTheNameAndAddressTyped()
         NewDatabase("INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name) VALUES (1, 1, '1001', 'Acme');")
         Dim oSetup As New BabelSetup.ClientSetup
