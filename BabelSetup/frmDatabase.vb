@@ -291,7 +291,7 @@ Friend Class frmDatabase
                 ' characters) into Constring2.
                 If Len(sPartOfNewConString) > 255 Then
                     If Len(sPartOfNewConString) > 510 Then
-                        MsgBox("The Connectionstring is too long.", MsgBoxStyle.Exclamation)
+                        Throw New Exception("The Connectionstring is too long.")
                     Else
                         sTempConString1 = Microsoft.VisualBasic.Left(sPartOfNewConString, 255)
                         sTempConString2 = Mid(sPartOfNewConString, 256)

@@ -399,6 +399,27 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub ErpConnectionStringTooLong_NotSaved_TheStoredOneStays()
+        NewDatabase("INSERT INTO DB_Profile (Company_ID, DBProfile_ID, Name, Constring1, Constring2) VALUES (1, 1, 'ERP', 'Data Source=erp.db', '');")
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oQuery As New BabelSetup.Query
+        oQuery.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.At("frmDatabase", Sub(f)
+                                         ScreenUser.Find(Of ComboBox)(f, "cmbDatabase").SelectedIndex = 1
+                                         ScreenUser.Find(Of TextBox)(f, "txtConnectionString").Text = "Data Source=" & New String("x"c, 600)
+                                         ScreenUser.Press(f, "cmdUse")
+                                         ScreenUser.Press(f, "cmdCancel")
+                                     End Sub)
+            Assert.False(oQuery.Start())
+            Assert.Empty(oUser.Errors)
+            Assert.Equal({"The Connectionstring is too long."}, oUser.Messages)
+        End Using
+        Assert.Equal("Data Source=erp.db", Scalar("SELECT Constring1 FROM DB_Profile WHERE DBProfile_ID = 1"))
+    End Sub
+
+    <Fact>
     Public Sub ErpRuleWithoutAName_ShowsItsOwnMessage_AndTheFormGoesOn()
         NewDatabase()
         Dim oProfile As New valdeNia.Profile
