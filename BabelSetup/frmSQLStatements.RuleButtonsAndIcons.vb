@@ -373,7 +373,7 @@ ErrorCheck:
     Private Sub imgArrowDown_Click(eventSender As System.Object, eventArgs As System.EventArgs) Handles imgArrowDown.Click
         Dim iOldIndex, iNewIndex As Short
 
-        If lstMatchingRules.SelectedIndex < lstMatchingRules.Items.Count - 1 Then
+        If lstMatchingRules.SelectedIndex > -1 And lstMatchingRules.SelectedIndex < lstMatchingRules.Items.Count - 1 Then
             ' iOldIndex is the 1-based position of the selected rule and iNewIndex is the one
             ' below it. Selecting row 0 gives 1 and 2, sends UpdateQorder(False, 2), swaps
             ' find_1.bmp with find_2.bmp and reselects row 1.
@@ -381,7 +381,8 @@ ErrorCheck:
             iNewIndex = iOldIndex + 1
             oQuery.UpdateQorder(False, iOldIndex + 1)
         Else
-            ' On the last row no reorder is sent, and iOldIndex keeps the current row selected.
+            ' On the last row, or with no row selected, no reorder is sent, and iOldIndex keeps the
+            ' current row selected.
             iOldIndex = lstMatchingRules.SelectedIndex
             iNewIndex = lstMatchingRules.Items.Count - 1
         End If

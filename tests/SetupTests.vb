@@ -420,6 +420,34 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub ErpRuleMovedDown_WithNoRuleSelected_TheOrderStays()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oQuery As New BabelSetup.Query
+        oQuery.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.Answer = "No" ' keep the new rule unsaved
+            oUser.At("frmDatabase", Sub(f)
+                                         ScreenUser.Press(f, "cmdNew")
+                                         ScreenUser.Find(Of TextBox)(f, "txtNewDatabase").Text = "ERP"
+                                         ScreenUser.Find(Of TextBox)(f, "txtConnectionString").Text = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmSQLStatements", Sub(f)
+                                              ScreenUser.Find(Of RadioButton)(f, "optManual").Checked = True
+                                              ScreenUser.Press(f, "cmdNewRule")
+                                              GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ScreenUser.Find(Of PictureBox)(f, "imgArrowDown"), {EventArgs.Empty})
+                                              ScreenUser.Press(f, "cmdEnd")
+                                          End Sub)
+            Assert.True(oQuery.Start())
+            Assert.Empty(oUser.Errors)
+            Assert.Equal(1, oUser.Messages.Count)
+        End Using
+        Assert.Equal("1|1" & vbLf & "2|2" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT ERPQuery_ID, Qorder FROM ERPQuery WHERE ERPQuery_ID < 3 ORDER BY ERPQuery_ID"))
+    End Sub
+
+    <Fact>
     Public Sub ErpRuleWithoutAName_ShowsItsOwnMessage_AndTheFormGoesOn()
         NewDatabase()
         Dim oProfile As New valdeNia.Profile
