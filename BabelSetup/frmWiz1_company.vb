@@ -194,9 +194,9 @@ Friend Class frmWiz1_Company
 		oProfile.BaseCurrency = txtBaseCurrency.Text
 		
 		oProfile.Backup = chkBackup.CheckState
-        ' This expects a whole number within Short range. CShort raises an exception on empty or
-        ' non-numeric text, even while the field is disabled.
-        oProfile.DelDays = CShort(txtDelDays.Text)
+        ' The number shown is stored; empty or non-numeric text, as the disabled field may hold,
+        ' stores 0.
+        oProfile.DelDays = CShort(Val(txtDelDays.Text))
 		oProfile.BackupPath = txtBackupPath.Text
 		
 		' This expects digits only. ValidatetxtMaxsizeDB raises anything below 3 to "3" when the

@@ -269,6 +269,27 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub CompanyInfo_BackupOffWithTheDaysEmptied_KeptInTheProfile()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        Dim oCompany As New BabelSetup.Company
+        oCompany.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz1_Company", Sub(f)
+                                             ScreenUser.Find(Of TextBox)(f, "txtCompany").Text = "Nordlys AS"
+                                             ScreenUser.Find(Of CheckBox)(f, "chkBackup").Checked = True
+                                             ScreenUser.Find(Of TextBox)(f, "txtDelDays").Text = ""
+                                             ScreenUser.Find(Of CheckBox)(f, "chkBackup").Checked = False
+                                             ScreenUser.Press(f, "CmdNext")
+                                         End Sub)
+            Assert.True(oCompany.Start())
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("Nordlys AS", oProfile.CompanyName)
+        Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oProfile.Status)
+    End Sub
+
+    <Fact>
     Public Sub ClientSetup_AccountAndProfileForAClient_StoredInTheDatabase()
         ' A new install's first client, with an account, a profile and a difference account: each
         ' numbered from the highest number stored, of which there is none yet.
