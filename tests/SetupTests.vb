@@ -269,6 +269,27 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub CompanyInfo_BackupOffWithTheDaysEmptied_KeptInTheProfile()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        Dim oCompany As New BabelSetup.Company
+        oCompany.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.At("frmWiz1_Company", Sub(f)
+                                             ScreenUser.Find(Of TextBox)(f, "txtCompany").Text = "Nordlys AS"
+                                             ScreenUser.Find(Of CheckBox)(f, "chkBackup").Checked = True
+                                             ScreenUser.Find(Of TextBox)(f, "txtDelDays").Text = ""
+                                             ScreenUser.Find(Of CheckBox)(f, "chkBackup").Checked = False
+                                             ScreenUser.Press(f, "CmdNext")
+                                         End Sub)
+            Assert.True(oCompany.Start())
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("Nordlys AS", oProfile.CompanyName)
+        Assert.Equal(valdeNia.Profile.CollectionStatus.Changed, oProfile.Status)
+    End Sub
+
+    <Fact>
     Public Sub ClientSetup_AccountAndProfileForAClient_StoredInTheDatabase()
         ' A new install's first client, with an account, a profile and a difference account: each
         ' numbered from the highest number stored, of which there is none yet.
@@ -399,6 +420,55 @@ Public Class SetupTests
     End Sub
 
     <Fact>
+    Public Sub ErpConnectionStringTooLong_NotSaved_TheStoredOneStays()
+        NewDatabase("INSERT INTO DB_Profile (Company_ID, DBProfile_ID, Name, Constring1, Constring2) VALUES (1, 1, 'ERP', 'Data Source=erp.db', '');")
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oQuery As New BabelSetup.Query
+        oQuery.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.At("frmDatabase", Sub(f)
+                                         ScreenUser.Find(Of ComboBox)(f, "cmbDatabase").SelectedIndex = 1
+                                         ScreenUser.Find(Of TextBox)(f, "txtConnectionString").Text = "Data Source=" & New String("x"c, 600)
+                                         ScreenUser.Press(f, "cmdUse")
+                                         ScreenUser.Press(f, "cmdCancel")
+                                     End Sub)
+            Assert.False(oQuery.Start())
+            Assert.Empty(oUser.Errors)
+            Assert.Equal({"The Connectionstring is too long."}, oUser.Messages)
+        End Using
+        Assert.Equal("Data Source=erp.db", Scalar("SELECT Constring1 FROM DB_Profile WHERE DBProfile_ID = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub ErpRuleMovedDown_WithNoRuleSelected_TheOrderStays()
+        NewDatabase()
+        Dim oProfile As New valdeNia.Profile
+        oProfile.Load(1)
+        Dim oQuery As New BabelSetup.Query
+        oQuery.Profile = oProfile
+        Using oUser As New ScreenUser
+            oUser.Answer = "No" ' keep the new rule unsaved
+            oUser.At("frmDatabase", Sub(f)
+                                         ScreenUser.Press(f, "cmdNew")
+                                         ScreenUser.Find(Of TextBox)(f, "txtNewDatabase").Text = "ERP"
+                                         ScreenUser.Find(Of TextBox)(f, "txtConnectionString").Text = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Environment.GetEnvironmentVariable("BabelBase")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmSQLStatements", Sub(f)
+                                              ScreenUser.Find(Of RadioButton)(f, "optManual").Checked = True
+                                              ScreenUser.Press(f, "cmdNewRule")
+                                              GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ScreenUser.Find(Of PictureBox)(f, "imgArrowDown"), {EventArgs.Empty})
+                                              ScreenUser.Press(f, "cmdEnd")
+                                          End Sub)
+            Assert.True(oQuery.Start())
+            Assert.Empty(oUser.Errors)
+            Assert.Equal(1, oUser.Messages.Count)
+        End Using
+        Assert.Equal("1|1" & vbLf & "2|2" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT ERPQuery_ID, Qorder FROM ERPQuery WHERE ERPQuery_ID < 3 ORDER BY ERPQuery_ID"))
+    End Sub
+
+    <Fact>
     Public Sub ErpRuleWithoutAName_ShowsItsOwnMessage_AndTheFormGoesOn()
         NewDatabase()
         Dim oProfile As New valdeNia.Profile
@@ -481,6 +551,39 @@ Public Class SetupTests
             Assert.Empty(oUser.Errors)
         End Using
         Assert.Equal("2|Fees" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT Client_ID, Name FROM Autobook"))
+    End Sub
+
+    <Fact>
+    Public Sub PatternRemoved_FromAGroupThatHadNoPatterns_IsDeleted()
+        NewDatabase("INSERT INTO DB_Profile (Company_ID, DBProfile_ID, Name) VALUES (1, 1, 'ERP');" &
+                    "INSERT INTO Client (Company_ID, Client_ID, ClientNo, Name, DBProfile_ID) VALUES (1, 1, '1001', 'Acme', 1);" &
+                    "INSERT INTO PatternGroup (Company_ID, PatternGroup_ID, DBProfile_ID, Name) VALUES ('1', 1, 1, 'Alfa');" &
+                    "INSERT INTO PatternGroup (Company_ID, PatternGroup_ID, DBProfile_ID, Name) VALUES ('1', 2, 1, 'Beta');" &
+                    "INSERT INTO Pattern (Company_ID, PatternGroup_ID, Description, Client_ID, Pattern_ID, DBProfile_ID, KID) VALUES (1, 1, 'INV', 1, 1, 1, 'False');")
+        Dim oSetup As New BabelSetup.ClientSetup
+        Using oUser As New ScreenUser
+            oUser.Answer = "Yes" ' remove the pattern
+            oUser.At("frmClientSettings", Sub(f)
+                                               ScreenUser.Find(Of ListBox)(f, "lstPatternGroup").SelectedIndex = 0
+                                               ScreenUser.Find(Of ListBox)(f, "lstPatternGroup").SelectedIndex = 1
+                                               ScreenUser.Press(f, "cmdShowPatterns")
+                                           End Sub)
+            oUser.At("frmPatterns", Sub(f)
+                                         ScreenUser.Find(Of TextBox)(f, "txtPattern").Text = "ORD"
+                                         ScreenUser.Press(f, "cmdAddPattern")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "cmdShowPatterns"))
+            oUser.At("frmPatterns", Sub(f)
+                                         ScreenUser.Find(Of ListBox)(f, "lstPatterns").SelectedIndex = 0
+                                         ScreenUser.Press(f, "cmdRemovePattern")
+                                         ScreenUser.Press(f, "cmdOK")
+                                     End Sub)
+            oUser.At("frmClientSettings", Sub(f) ScreenUser.Press(f, "CmdCancel"))
+            oSetup.StartNew()
+            Assert.Empty(oUser.Errors)
+        End Using
+        Assert.Equal("1|INV" & vbLf, MatchingData.Rows(Environment.GetEnvironmentVariable("BabelBase"), "SELECT PatternGroup_ID, Description FROM Pattern"))
     End Sub
 
     <Fact>
