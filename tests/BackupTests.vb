@@ -12,6 +12,7 @@ Public Class BackupTests
     Public Sub Dispose() Implements IDisposable.Dispose
         MatchingData.Timers.ForEach(Sub(t) t.Stop())
         MatchingData.Timers.Clear()
+        UiScript.Release()
         For Each sName As String In {"BabelBase", "BabelLicense", "SQL_SERVER"}
             Environment.SetEnvironmentVariable(sName, Nothing)
         Next

@@ -163,6 +163,7 @@ Friend Module MatchingData
         Timers.Add(oTimer)
         AddHandler oTimer.Tick, Sub()
                                     For Each f As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
+                                        UiScript.Seen(f)
                                         If f.Modal And f.GetType.Name.Contains("MessageBox") Then f.DialogResult = Windows.Forms.DialogResult.Yes
                                     Next
                                 End Sub
@@ -179,6 +180,7 @@ Friend Module MatchingData
                                     Dim aForms() As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToArray
                                     If aForms.Any(Function(f) f.GetType.Name.Contains("MessageBox")) Then Exit Sub
                                     For Each f As Windows.Forms.Form In aForms
+                                        UiScript.Seen(f)
                                         If f.GetType.Name = sForm And f.Visible Then
                                             i = i + 1
                                             If i = aSteps.Length Then oTimer.Stop()

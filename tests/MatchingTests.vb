@@ -10,6 +10,7 @@ Public Class MatchingTests
     Public Sub Dispose() Implements IDisposable.Dispose
         MatchingData.Timers.ForEach(Sub(t) t.Stop())
         MatchingData.Timers.Clear()
+        UiScript.Release()
     End Sub
 
     ' ERP open items: invoice 10001 of customer 501 (1 250,00), invoice 20002 of customer 502, whose

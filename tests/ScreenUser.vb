@@ -33,6 +33,7 @@ Friend Class ScreenUser
     Private Sub oTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles oTimer.Tick
         Dim oTop As Form = Nothing
         For Each oForm As Form In Application.OpenForms
+            UiScript.Seen(oForm)
             If oForm.Visible Then oTop = oForm
         Next
         If oTop Is Nothing Then Exit Sub
@@ -66,6 +67,7 @@ Friend Class ScreenUser
 
     Public Sub Dispose() Implements IDisposable.Dispose
         oTimer.Dispose()
+        UiScript.Release()
     End Sub
 
     Public Shared Function Find(Of T As Control)(ByVal oForm As Form, ByVal sName As String) As T

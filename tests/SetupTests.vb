@@ -185,6 +185,7 @@ Public Class SetupTests
         MatchingData.AnswerMessages()
         Dim ex As Exception = Record.Exception(Sub() MatchingData.Member(frm, "cmdDeleteProfile_Click", Nothing, Nothing))
         MatchingData.Timers.ForEach(Sub(t) t.Stop())
+        UiScript.Release()
         ' Save asks the licence, which stays in force, once the company's setups are deleted.
         Assert.Contains("LicRead", ex.InnerException.Message)
         ' The refused save is rolled back and its transaction ended: the database takes a write.

@@ -6,6 +6,22 @@ Imports Xunit
 
 Friend Module UiScript
 
+    ' The forms the steps saw. Mono keeps a closed dialog in its owner's list; one still listed when
+    ' the test domain is unloaded lays out its owner with fonts already freed, and that ends the
+    ' run. Release takes the closed ones off their owners.
+    Private ReadOnly oSeen As New HashSet(Of Form)
+
+    Friend Sub Seen(ByVal f As Form)
+        oSeen.Add(f)
+    End Sub
+
+    Friend Sub Release()
+        For Each f As Form In oSeen
+            If Not f.Visible AndAlso f.Owner IsNot Nothing Then f.Owner = Nothing
+        Next
+        oSeen.Clear()
+    End Sub
+
     ' Runs the action (which shows modal forms) while a timer does each step in turn, on the first
     ' visible form that the step takes; a step's clicks are queued, so the form's modal loop runs
     ' them. False when the action returned before every step was done; after 60 s the forms go.
@@ -17,6 +33,7 @@ Friend Module UiScript
             Sub()
                 If iStep = aSteps.Length Then Exit Sub
                 For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    Seen(f)
                     If f.Visible AndAlso aSteps(iStep)(f) Then
                         iStep = iStep + 1
                         Exit Sub
@@ -35,6 +52,7 @@ Friend Module UiScript
             oAction()
         Finally
             oTimer.Stop()
+            Release()
         End Try
         Return iStep = aSteps.Length
     End Function
